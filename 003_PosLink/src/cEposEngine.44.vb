@@ -1,0 +1,357 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Xml.XPath
+Imports System.Xml.Schema
+Imports System.ServiceProcess
+Imports System.Reflection.MethodInfo
+Imports EposDatabase
+Imports CustomControl
+Imports System.Text
+Imports System.Net
+
+Partial Public Class cEposEngine
+    Inherits cEngineBase
+
+    Private Sub CallStockAPI(ByVal arrEnabledItems As ArrayList, ByVal arrDisabledItems As ArrayList, ByVal bFromEod As Boolean, ByVal bFromStockBuffer As Boolean, ByVal dStockQty As Double)
+        SendMenuManagerPLUStatus(arrEnabledItems, arrDisabledItems)
+        Dim lStockQty As Int64
+        Try
+            lStockQty = dStockQty
+        Catch ex As Exception
+            lStockQty = 0
+        End Try
+
+
+        If arrEnabledItems IsNot Nothing AndAlso arrEnabledItems.Count > 0 Then
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.StockAPI, "Set Enabled bFromEod: " & bFromEod & " bFromStockBuffer: " & bFromStockBuffer & " PLU: " & arrEnabledItems(0).ToString & " PluCount: " & arrEnabledItems.Count)
+            Dim objSend As New cWebOrdersAPI.cSendPluStock()
+            objSend.SendMultiEnabledDisabled(gblOptions.cThisECR, gblOptions.szAppPath, EposDatabase.cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, arrEnabledItems, SoapApis.WebOrdersReference.eInuse.Enabled, gblOptions.InstanceGUID, True, bFromEod, lStockQty)
+            SetXMLPLUSStatus(arrEnabledItems, "Enabled")
+        End If
+
+        If arrDisabledItems IsNot Nothing AndAlso arrDisabledItems.Count > 0 Then
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.StockAPI, "Set Disabled bFromEod: " & bFromEod & " bFromStockBuffer: " & bFromStockBuffer & " PLU: " & arrDisabledItems(0).ToString & " PluCount: " & arrDisabledItems.Count)
+            Dim objSend As New cWebOrdersAPI.cSendPluStock()
+            objSend.SendMultiEnabledDisabled(gblOptions.cThisECR, gblOptions.szAppPath, EposDatabase.cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, arrDisabledItems, SoapApis.WebOrdersReference.eInuse.Disabled, gblOptions.InstanceGUID, True, bFromEod, lStockQty)
+            SetXMLPLUSStatus(arrDisabledItems, "Disabled")
+        End If
+    End Sub
+
+    Private Sub SendMenuManagerPLUStatus(ByVal arrEnabledItems As ArrayList, ByVal arrDisabledItems As ArrayList)
+        Dim objPluInterface As cInterfaces.cMenuManagerInterface = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.MenuManager)
+
+        If objPluInterface.URL.Length > 0 AndAlso objPluInterface.Secret.Length > 0 Then
+
+            If arrDisabledItems Is Nothing Then
+                arrDisabledItems = New ArrayList
+            End If
+            If arrEnabledItems Is Nothing Then
+                arrEnabledItems = New ArrayList
+            End If
+
+            If arrEnabledItems.Count > 0 OrElse arrDisabledItems.Count > 0 Then
+                Dim objSender As New cURLSender.cSendRequest
+                Dim objCaller As New cMenuManagerRequests(gblOptions.cThisECR, gblOptions.szAppPath, objPluInterface.URL, objPluInterface.Secret, objPluInterface.TimeOut, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode, gblOptions.szVersionString)
+                objCaller.ItemAvailability(arrEnabledItems, arrDisabledItems, objSender)
+                objCaller.Dispose()
+                If Not m_objMenuManagerSender Is Nothing Then
+                    If Not m_objMenuManagerSender.IsRunning Then
+                        m_objMenuManagerSender.StartTimer(gblOptions.szAppPath, gblOptions.szVersionString, gblOptions.cThisECR, objPluInterface.TimeOut, cLog.eLogType.MenuManager, 5, 200)
+                    End If
+                    m_objMenuManagerSender.AddRequest(objSender)
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub SetXMLPLUSStatus(ByVal arrItems As ArrayList, ByVal szStatus As String)
+        If arrItems.Count > 0 Then
+            Dim szPluList As New StringBuilder("")
+            For Each lPLU As Long In arrItems
+                If szPluList.Length > 0 Then
+                    szPluList.Append(",")
+                End If
+                szPluList.Append(lPLU.ToString)
+            Next
+            Dim arrXML As New ArrayList From {"<PluStatus>" & vbNewLine}
+            arrXML.Add("  <Plus>" & szPluList.ToString & "</Plus>" & vbNewLine)
+            arrXML.Add("  <Status>" & szStatus & "</Status>" & vbNewLine)
+            arrXML.Add("</PluStatus>" & vbNewLine)
+            If Not m_objXMLSender_1 Is Nothing Then
+                If (m_objXMLSender_1.URL.Length > 0) Then
+                    m_objXMLSender_1.Send(arrXML)
+                End If
+            End If
+            If Not m_objXMLSender_2 Is Nothing Then
+                If (m_objXMLSender_2.URL.Length > 0) Then
+                    m_objXMLSender_2.Send(arrXML)
+                End If
+            End If
+        End If
+    End Sub
+
+    Public Sub ChangeTrackingMaster(ByVal objNewMasterEcr As cECRRec, ByVal bWantMessage As Boolean, ByVal bUpdateStatus As Boolean, ByVal bWantConfirmation As Boolean)
+        If objNewMasterEcr.EcrNo > 0 AndAlso cTracking.MasterTerminal.EcrNo <> objNewMasterEcr.EcrNo Then
+            Dim eReply As frmPopupBase.eButtonSelected = frmPopupBase.eButtonSelected.eButton1
+
+            If bWantConfirmation Then
+                eReply = Me.SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("A New Tracking Master Has Come OnLine") & vbCrLf & objNewMasterEcr.FormattedDescription & vbCrLf & cUsrTxt.Txt("Switch To This Master Terminal") & " ?", DATADUMPCHECK_SECONDS, cUsrTxt.Txt("OK"), cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2)
+            End If
+
+            If eReply = frmPopupBase.eButtonSelected.eButton1 Then
+                Dim objIRC As New cIRCFile
+                objIRC.ClearAllMasters()
+                objIRC.Find(objNewMasterEcr.EcrNo, False)
+                objIRC.UpdateFromEcrRec(objNewMasterEcr)
+                objIRC.Close()
+
+                cTracking.MasterTerminal.InitFromEcrRec(objNewMasterEcr)
+                cLastMaster.UpdateLastMaster(objNewMasterEcr)
+                If bUpdateStatus Then
+                    UpdateMasterTerminal()
+                End If
+
+                If Not gblOptions.cThisECR Is Nothing Then
+                    If objNewMasterEcr.EcrNo = gblOptions.cThisECR.EcrNo Then
+                        gblOptions.cThisECR.IsMaster = True
+                    Else
+                        gblOptions.cThisECR.IsMaster = False
+                    End If
+                End If
+                Dim objTerminalConfig As New cTerminalConfig
+                objTerminalConfig.UpdateConfig(gblOptions.cThisECR)
+                If Not m_UDPServer Is Nothing Then
+                    m_UDPServer.ThisEcr = gblOptions.cThisECR
+                End If
+
+                If bWantMessage Then
+                    Me.SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("Tracking Master Terminal Has Changed") & vbCrLf & cUsrTxt.Txt("Tracking Master Is Now") & vbCrLf & cTracking.MasterTerminal.FormattedDescriptionWithIP, DATADUMPCHECK_SECONDS, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub IRCBackupHasBecomeMaster(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        SyncLock m_objIRCUpdateLock
+            Try
+                Dim objEcr As New cECRRec
+                objEcr.DecodePacket(objPacket.DataArray)
+
+                ChangeTrackingMaster(objEcr, True, True, False)
+
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+        End SyncLock
+    End Sub
+
+    Private Sub IRCBroadCastConfigChange(ByVal objPacket As EposComms.cUDPDataBuffer2)
+
+        If Not gblOptions.cThisECR Is Nothing Then
+            If objPacket.FromEcr <> gblOptions.cThisECR.EcrNo Then
+                If CInt(objPacket.DataArray(0)) > 0 Then
+                    Dim objIRC As New cIRCFile
+                    Dim objIncoming As New cECRRec
+                    objIRC.DecodePacket(objPacket.DataArray)
+                    objIncoming.DecodePacket(objPacket.DataArray)
+                    If objIncoming.IsMaster Then
+                        If cTracking.MasterTerminal.EcrNo < 1 Then
+                            ChangeTrackingMaster(objIncoming, False, True, False)
+                        End If
+                    End If
+                End If
+            End If
+        End If
+    End Sub
+
+
+    Public Sub ShowLoggedOffMessage(ByRef objRearDisplay As cRearDisplay)
+        With CType(m_rstGlobalSettings.GetInterFace(cGlobalSettings.eGlobalSettingsType.RearDisplaySettings), EposDatabase.cGlobalSettings.cRearDisplaySettings)
+            AddDisplayLines(.RearMessage1, .RearMessage2, objRearDisplay)
+        End With
+    End Sub
+
+    Public Sub ShowTerminalLockedMessage(ByRef objRearDisplay As cRearDisplay)
+        With CType(m_rstGlobalSettings.GetInterFace(cGlobalSettings.eGlobalSettingsType.RearDisplaySettings), EposDatabase.cGlobalSettings.cRearDisplaySettings)
+            AddDisplayLines(.TerminalLockedMessage1, .TerminalLockedMessage2, objRearDisplay)
+        End With
+    End Sub
+
+    Private Sub IRCInit(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        Dim iFromTill As Int32
+        Try
+            iFromTill = CInt(objPacket.DataArray(0))
+        Catch ex As Exception
+            DoAssert(ex)
+            iFromTill = 0
+        End Try
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eIRCMessages, "In IRCInit From Till:  " & iFromTill & " Data = " & objPacket.DataString)
+
+        Dim objIRC As New cIRCFile
+        If iFromTill > 0 Then
+            objIRC.DecodePacket(objPacket.DataArray)
+        End If
+        objIRC = Nothing
+
+        Dim objEcr As New cECRRec
+        objEcr.DecodePacket(objPacket.DataArray)
+
+        If objEcr.IsMaster Then
+            If cTracking.MasterTerminal.EcrNo < 1 Then
+                ChangeTrackingMaster(objEcr, False, False, False)
+            End If
+        End If
+
+    End Sub
+
+    Private Sub RefreshAfterFile(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        Dim strReadAfterOption As String = String.Empty
+        Try
+            strReadAfterOption = objPacket.DataArray(0)
+        Catch ex As Exception
+            DoAssert(ex)
+        End Try
+
+        If objPacket.IPAddress <> gblOptions.cThisECR.IPAddress Then
+            Dim option_name = strReadAfterOption.ToLower
+            Select Case option_name
+                Case "kvredirect"
+                    EposDatabase.cKPKVOptions.ReadRedirectors(gblOptions.szAppPath, EposDatabase.cKPKVOptions.ePrinterRecType.Kitchen_Video)
+                Case "kpredirect"
+                    EposDatabase.cKPKVOptions.ReadRedirectors(gblOptions.szAppPath, EposDatabase.cKPKVOptions.ePrinterRecType.Kitchen_Printer)
+            End Select
+        End If
+    End Sub
+
+    Private Sub HandleEODRequest(ByVal objPacket As EposComms.cUDPDataBuffer2, ByRef objTrans As cTransaction, ByVal objEndPoint As IPEndPoint, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearDisplay As cRearDisplay, ByVal objThisECR As cECRRec)
+        'Run the EOD at the date passed
+        Dim objKeyresult As KEYRETURN_STRUCT
+        Dim dt As Date
+        If objPacket.dataarray.length = 3 Then
+            dt = cUtilities.MakeDate(CInt(objPacket.dataarray(0)), CInt(objPacket.dataarray(1)), CInt(objPacket.dataarray(2)))
+        End If
+        Dim objSession As New EposComms.cUDPSession(gblOptions.szAppPath, objEndPoint, gblOptions.cThisECR)
+        If dt.Year > 1900 Then
+            objKeyresult = DoEndOfDayProc(Nothing, objTrans, False, dt, True, objCurrentClerk, objKeyEventArgs, True, False, objRearDisplay, GetCurrentSession, objThisECR)
+        Else
+            objKeyresult.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objKeyresult.szText = "Date Error"
+        End If
+
+        If objKeyresult.iRetCode = 0 Then
+            objSession.SendReply(EposComms.cUDPSender.eIRCJobTypes.SetDisabledResult, "1" & vbLf)
+        Else
+            objSession.SendReply(EposComms.cUDPSender.eIRCJobTypes.SetDisabledResult, "0" & vbLf & objKeyresult.szText)
+        End If
+        objSession.Close()
+    End Sub
+
+    Private Sub HandleKioskOrderUpdated(ByRef objPacket As EposComms.cUDPDataBuffer2)
+        Dim objUpdateKioskOrder As New EposComms.cTCPServer2.KioskOrderUpdatedEventArgs(0, "", "", 0)
+        objUpdateKioskOrder.Decode(objPacket.DataString)
+        If Not gblOptions.cThisECR Is Nothing Then
+            If objUpdateKioskOrder.FromECR <> gblOptions.cThisECR.EcrNo Then 'Only update this ECR
+                If objUpdateKioskOrder.Status = 6 Then
+                    Dim objCancel As cKioskOrders.cSetOrderStatusResult = New cKioskOrders().CancelOrder(gblOptions.szAppPath, objUpdateKioskOrder.KioskOrderRef, objUpdateKioskOrder.KioskID)
+                    Dim objPOS As cClerkRec = New cClerk().FindCache(999999998)
+                    Dim objPosLinkKeyEventArgs As New PosLinkKeyEventArgs
+                    If Not objCancel.m_objTransaction Is Nothing AndAlso objCancel.m_bError = False Then
+                        Dim arrTransItems As ArrayList = objCancel.m_objTransaction.VOIDTransaction(gblOptions.szAppPath, cLog.eLogType.eKioskOrders, Nothing, String.Empty, objPOS, gblOptions.cThisECR, Nothing, Nothing, Nothing, Nothing, 0, 0)
+                        If Not arrTransItems Is Nothing Then
+                            For Each objItem As cTransItem In arrTransItems
+                                If Not objItem Is Nothing Then
+                                    Me.OnBeforeErrorCorrectItem(gblOptions.cThisECR, Nothing, objItem, cTransItem.eCorrectionType.eMinus, objPOS, objPosLinkKeyEventArgs, objCancel.m_objTransaction, Nothing, True, Nothing, Nothing, Nothing, True)
+                                    Me.OnAfterErrorCorrectItem(Nothing, objItem, cTransItem.eCorrectionType.eMinus, True, False, False, objCancel.m_objTransaction, False, objPOS, objPosLinkKeyEventArgs, Nothing, True, False, False, Nothing, gblOptions.cThisECR, Nothing, Nothing, Nothing, Nothing, True, 0, False, False)
+                                End If
+                            Next
+                        End If
+                    End If
+                End If
+
+                Try
+                    If Me.m_objCurrentSplitBill.m_eMode = EngineEnums.eContainterForm.eShowKioskOrders Then
+                        If Not m_objCurrentSplitBillForm Is Nothing Then
+                            Try
+                                CType(m_objCurrentSplitBillForm, frmKioskOrders).BreakWait = True
+                            Catch ex As Exception
+
+                            End Try
+
+                        End If
+                    End If
+                Catch ex As Exception
+                    cUtilities.DoAssert(ex, cLog.eLogType.eKioskOrders, gblOptions.szAppPath, "Ex ProcessOrdersProc HandleKioskUpdate")
+                End Try
+            End If
+        End If
+    End Sub
+
+
+
+    Private Sub HandleTrackUpdated(ByRef objPacket As EposComms.cUDPDataBuffer2)
+        If Not m_objILinkServer Is Nothing Then
+            Dim objTrackUpdated As New EposComms.cTCPServer2.TrackUpdatedEventArgs(0, "", EposComms.cTCPServer2.IRCJobTypes.ProfileUpdated)
+            objTrackUpdated.Decode(objPacket.DataString)
+            m_objILinkServer.TrackChanged(objTrackUpdated)
+        End If
+    End Sub
+
+    Private Sub HandleSimTrans(ByRef objPacket As EposComms.cUDPDataBuffer2)
+        If Me.InvokeRequired Then
+            Dim objParmaeters() As Object = {objPacket}
+            Try
+                Me.m_ObjBaseForm.Invoke(Me.InvokeHandleSimTrans, objParmaeters)
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            objPacket = objParmaeters(0)
+        Else
+            If Not objPacket Is Nothing Then
+                Dim args As New PosLinkKeyEventArgs
+                If gblOptions.objCurrentTransaction Is Nothing AndAlso gblOptions.objCurrentClerk.ClerkID < 1 Then
+                    LogonLogoff(m_ObjJournal, "1", cClerkRec.eLogonType.eLogon, False, True, False, True, True, m_objRearForm, False, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, "HandleSimTrans", gblOptions.cThisECR, False)
+                End If
+                If gblOptions.objCurrentClerk.ClerkID > 0 Then
+                    SellOneOfEachPLU(m_ObjJournal, Nothing, gblOptions.objCurrentTransaction, args, m_objRearForm, gblOptions.objCurrentClerk, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice, 20, True)
+                    Dim objTotals = gblOptions.objCurrentTransaction.GetTotals(True)
+                    ShowPaymentScreen(gblOptions.objCurrentTransaction)
+                    Dim objMediaRec = New cMedia().FindMediaType(cMediaRec.eNumMediaTypes.eCash)
+                    If Not objMediaRec Is Nothing Then
+                        PrepareSubTotal(m_ObjJournal, gblOptions.szAppPath, False, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, gblOptions.objSalesBroadcast, m_objRearForm, gblOptions.objRearDisplay, gblOptions.objCCTVDevice, gblOptions.cThisECR, args, False, False, True, False, cLog.eLogType.eGeneral)
+                        MEDIA_KeyAction(m_ObjJournal, gblOptions.objCurrentTransaction, objMediaRec.m_lMediaNo, True, Nothing, "", cKeyboardWedge.ReaderTypes.none, CDbl(objTotals.m_dTotalToPay), objMediaRec, False, False, gblOptions.objClerkSecurity, True, gblOptions.objCurrentClerk, args, m_objRearForm, False, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice, EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.DCWEB, "", gblOptions.cThisECR)
+                    End If
+
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub HandleSetTableEnabledDisabled(ByRef objPacket As EposComms.cUDPDataBuffer2)
+        If Not objPacket Is Nothing Then
+            If Not m_objTablePlan Is Nothing Then
+                Dim lTableReference As Int64
+                Dim lSectionID As Int64
+                Dim bDisabled As Boolean
+                Dim szParts() As String = objPacket.DataString.Split(",")
+                For i As Integer = 0 To szParts.Length - 1
+                    Select Case i
+                        Case 0
+                            lTableReference = cUtilities.StringToLong(szParts(i))
+                        Case 1
+                            lSectionID = cUtilities.StringToLong(szParts(i))
+                        Case 2
+                            bDisabled = cUtilities.StringToBool(szParts(i))
+                    End Select
+                Next
+
+                If Not m_objTablePlan Is Nothing Then
+                    m_objTablePlan.SetDisabled(lTableReference, lSectionID, bDisabled, TablePlanMode)
+                End If
+
+            End If
+        End If
+    End Sub
+
+
+End Class

@@ -1,0 +1,29 @@
+Imports EposComms
+Imports System.ServiceProcess
+Imports EposDatabase
+Imports SoapApis.Speech
+
+Imports CustomControl
+Imports cKeyboardInput
+Imports cCashDraw2
+Imports EposWebComms
+Imports BioMetricsV2
+
+
+Partial Public Class cEposEngine
+    Inherits cEngineBase
+#Region "Windowing Stuff"
+
+#End Region
+
+#Region "Private Variables"
+
+    ''' <summary>
+    ''' One statement declares both senders, so each is WithEvents and of type cSendXMLFile; a
+    ''' Handles clause must name each field separately.
+    ''' </summary>
+    Private WithEvents m_objXMLSender_1, m_objXMLSender_2 As cSendXMLFile
+
+#End Region
+
+End Class

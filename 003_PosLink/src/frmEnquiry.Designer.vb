@@ -1,0 +1,107 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmEnquiry
+    Inherits frmPopupBase
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.RoundedListview1 = New CustomControl.RoundedListview
+        Me.OnScreenKeyboard1 = New CustomControl.OnScreenKeyboard
+        Me.SuspendLayout()
+        '
+        'RoundedListview1
+        '
+        Me.RoundedListview1.AllowHilightItem = True
+        Me.RoundedListview1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.RoundedListview1.BackColor = System.Drawing.Color.Transparent
+        Me.RoundedListview1.BackGroundColour = System.Drawing.Color.Black
+        Me.RoundedListview1.BeepDisabled = False
+        Me.RoundedListview1.ButtonTheme = CustomControl.fsButton.Themes.AquaNoRounding
+        Me.RoundedListview1.CancelButtonText = "ESC"
+        Me.RoundedListview1.ClearBufferDelay = 3
+        Me.RoundedListview1.DefaultFontName = "Microsoft Sans Serif"
+        Me.RoundedListview1.DefaultFontSize = 12.0!
+        Me.RoundedListview1.Font = New System.Drawing.Font("Microsoft Sans Serif", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.RoundedListview1.ForeColor = System.Drawing.Color.White
+        Me.RoundedListview1.HeaderHeight = 30
+        Me.RoundedListview1.HilightBackColour = System.Drawing.Color.White
+        Me.RoundedListview1.HilightForeColour = System.Drawing.Color.Black
+        Me.RoundedListview1.ItemPadding = CType(0, Short)
+        Me.RoundedListview1.Location = New System.Drawing.Point(22, 60)
+        Me.RoundedListview1.MultiSelectMode = False
+        Me.RoundedListview1.MultiToggleMode = False
+        Me.RoundedListview1.Name = "RoundedListview1"
+        Me.RoundedListview1.NoRecordsText = ""
+        Me.RoundedListview1.OKButtonText = "OK"
+        Me.RoundedListview1.ResizeColNo = 0
+        Me.RoundedListview1.SearchCol = 2
+        Me.RoundedListview1.SelectedIndex = 0
+        Me.RoundedListview1.ShowOkCancelKeys = True
+        Me.RoundedListview1.ShowScrollKeys = True
+        Me.RoundedListview1.Size = New System.Drawing.Size(736, 258)
+        Me.RoundedListview1.TabIndex = 5
+        Me.RoundedListview1.Text = "RoundedListview1"
+        Me.RoundedListview1.TopIndex = 0
+        Me.RoundedListview1.UseFilteredSearch = False
+        '
+        'OnScreenKeyboard1
+        '
+        Me.OnScreenKeyboard1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.OnScreenKeyboard1.ArrowKeys = False
+        Me.OnScreenKeyboard1.BackColor = System.Drawing.Color.Transparent
+        Me.OnScreenKeyboard1.BeepDisabled = False
+        Me.OnScreenKeyboard1.ButtonColour = System.Drawing.Color.LightGray
+        Me.OnScreenKeyboard1.ButtonTheme = CustomControl.fsButton.Themes.AquaNoRounding
+        Me.OnScreenKeyboard1.CapsLock = False
+        Me.OnScreenKeyboard1.DontShiftNumbers = False
+        Me.OnScreenKeyboard1.FocusControl = Nothing
+        Me.OnScreenKeyboard1.Location = New System.Drawing.Point(22, 324)
+        Me.OnScreenKeyboard1.MaxChars = 0
+        Me.OnScreenKeyboard1.MultiLine = False
+        Me.OnScreenKeyboard1.Name = "OnScreenKeyboard1"
+        Me.OnScreenKeyboard1.ShowCaps = True
+        Me.OnScreenKeyboard1.Size = New System.Drawing.Size(736, 183)
+        Me.OnScreenKeyboard1.SuspendPaint = False
+        Me.OnScreenKeyboard1.TabIndex = 6
+        Me.OnScreenKeyboard1.Text = "OnScreenKeyboard1"
+        '
+        'frmEnquiry
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(12.0!, 24.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(778, 533)
+        Me.Controls.Add(Me.OnScreenKeyboard1)
+        Me.Controls.Add(Me.RoundedListview1)
+        Me.Font = New System.Drawing.Font("Microsoft Sans Serif", 14.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ForeColor = System.Drawing.Color.Black
+        Me.Margin = New System.Windows.Forms.Padding(6, 5, 6, 5)
+        Me.Name = "frmEnquiry"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "frmEnquiry"
+        Me.WantExitButton = False
+        Me.WantOKButton = False
+        Me.Controls.SetChildIndex(Me.RoundedListview1, 0)
+        Me.Controls.SetChildIndex(Me.OnScreenKeyboard1, 0)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents RoundedListview1 As CustomControl.RoundedListview
+    Friend WithEvents OnScreenKeyboard1 As CustomControl.OnScreenKeyboard
+End Class

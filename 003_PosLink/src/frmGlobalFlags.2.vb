@@ -1,0 +1,4 @@
+Partial Public Class frmGlobalFlags
+    Inherits PosLink.frmProgramBase
+
+End Class

@@ -1,0 +1,99 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmSendProgram
+    Inherits PosLink.frmPopupBase
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.RoundedListview1 = New CustomControl.RoundedListview
+        Me.lblMessage = New System.Windows.Forms.Label
+        Me.ProgressBar1 = New System.Windows.Forms.ProgressBar
+        Me.SuspendLayout()
+        '
+        'RoundedListview1
+        '
+        Me.RoundedListview1.AllowHilightItem = True
+        Me.RoundedListview1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or (System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right)), System.Windows.Forms.AnchorStyles)
+        Me.RoundedListview1.BackColor = System.Drawing.Color.Transparent
+        Me.RoundedListview1.BackGroundColour = System.Drawing.Color.Black
+        Me.RoundedListview1.BeepDisabled = False
+        Me.RoundedListview1.ClearBufferDelay = 3
+        Me.RoundedListview1.Font = New System.Drawing.Font("Microsoft Sans Serif", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.RoundedListview1.ForeColor = System.Drawing.Color.White
+        Me.RoundedListview1.HeaderHeight = 30
+        Me.RoundedListview1.HilightBackColour = System.Drawing.Color.White
+        Me.RoundedListview1.HilightForeColour = System.Drawing.Color.Black
+        Me.RoundedListview1.ItemPadding = 0
+        Me.RoundedListview1.Location = New System.Drawing.Point(15, 57)
+        Me.RoundedListview1.MultiSelectMode = False
+        Me.RoundedListview1.MultiToggleMode = False
+        Me.RoundedListview1.Name = "RoundedListview1"
+        Me.RoundedListview1.SelectedIndex = 0
+        Me.RoundedListview1.ShowHeaders = False
+        Me.RoundedListview1.ShowOkCancelKeys = True
+        Me.RoundedListview1.ShowScrollKeys = True
+        Me.RoundedListview1.Size = New System.Drawing.Size(482, 421)
+        Me.RoundedListview1.TabIndex = 3
+        Me.RoundedListview1.Text = "RoundedListview1"
+        Me.RoundedListview1.TopIndex = 0
+        '
+        'lblMessage
+        '
+        Me.lblMessage.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or (System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right)), System.Windows.Forms.AnchorStyles)
+        Me.lblMessage.BackColor = System.Drawing.Color.Transparent
+        Me.lblMessage.Font = New System.Drawing.Font("Microsoft Sans Serif", 12.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblMessage.Location = New System.Drawing.Point(14, 120)
+        Me.lblMessage.Name = "lblMessage"
+        Me.lblMessage.Size = New System.Drawing.Size(483, 242)
+        Me.lblMessage.TabIndex = 4
+        Me.lblMessage.Text = "lblMessage"
+        Me.lblMessage.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        Me.lblMessage.Visible = False
+        '
+        'ProgressBar1
+        '
+        Me.ProgressBar1.Location = New System.Drawing.Point(15, 365)
+        Me.ProgressBar1.Name = "ProgressBar1"
+        Me.ProgressBar1.Size = New System.Drawing.Size(482, 44)
+        Me.ProgressBar1.Style = System.Windows.Forms.ProgressBarStyle.Continuous
+        Me.ProgressBar1.TabIndex = 7
+        Me.ProgressBar1.Visible = False
+        '
+        'frmSendProgram
+        '
+        Me.ClientSize = New System.Drawing.Size(517, 490)
+        Me.Controls.Add(Me.ProgressBar1)
+        Me.Controls.Add(Me.lblMessage)
+        Me.Controls.Add(Me.RoundedListview1)
+        Me.Margin = New System.Windows.Forms.Padding(8, 10, 8, 10)
+        Me.Name = "frmSendProgram"
+        Me.ShowInTaskbar = False
+        Me.Title = "Select Program"
+        Me.WantExitButton = False
+        Me.WantOKButton = False
+        Me.Controls.SetChildIndex(Me.RoundedListview1, 0)
+        Me.Controls.SetChildIndex(Me.lblMessage, 0)
+        Me.Controls.SetChildIndex(Me.ProgressBar1, 0)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents RoundedListview1 As CustomControl.RoundedListview
+    Friend WithEvents lblMessage As System.Windows.Forms.Label
+    Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+End Class

@@ -1,0 +1,66 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmVLanSelect
+    Inherits frmPopupBase
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.RoundedListview1 = New CustomControl.RoundedListview
+        Me.SuspendLayout()
+        '
+        'RoundedListview1
+        '
+        Me.RoundedListview1.AllowHilightItem = True
+        Me.RoundedListview1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.RoundedListview1.BackGroundColour = System.Drawing.Color.Black
+        Me.RoundedListview1.BeepDisabled = False
+        Me.RoundedListview1.ClearBufferDelay = 3
+        Me.RoundedListview1.Font = New System.Drawing.Font("Microsoft Sans Serif", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.RoundedListview1.HeaderHeight = 30
+        Me.RoundedListview1.HilightBackColour = System.Drawing.Color.White
+        Me.RoundedListview1.HilightForeColour = System.Drawing.Color.Black
+        Me.RoundedListview1.ItemPadding = 0
+        Me.RoundedListview1.Location = New System.Drawing.Point(13, 59)
+        Me.RoundedListview1.MultiSelectMode = False
+        Me.RoundedListview1.MultiToggleMode = False
+        Me.RoundedListview1.Name = "RoundedListview1"
+        Me.RoundedListview1.SelectedIndex = 0
+        Me.RoundedListview1.ShowHeaders = False
+        Me.RoundedListview1.ShowOkCancelKeys = True
+        Me.RoundedListview1.ShowScrollKeys = True
+        Me.RoundedListview1.Size = New System.Drawing.Size(604, 497)
+        Me.RoundedListview1.TabIndex = 5
+        Me.RoundedListview1.Text = "RoundedListview1"
+        Me.RoundedListview1.TopIndex = CType(0, Long)
+        '
+        'frmIPSelect
+        '
+        Me.ClientSize = New System.Drawing.Size(632, 568)
+        Me.Controls.Add(Me.RoundedListview1)
+        Me.Margin = New System.Windows.Forms.Padding(2)
+        Me.Name = "frmIPSelect"
+        Me.Title = "Select IP Address"
+        Me.WantExitButton = False
+        Me.WantOKButton = False
+        Me.Controls.SetChildIndex(Me.RoundedListview1, 0)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents RoundedListview1 As CustomControl.RoundedListview
+End Class
