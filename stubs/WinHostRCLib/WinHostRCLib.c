@@ -45,18 +45,30 @@ static int ticket_len;
 /* Formats into dst, cut to cap bytes (NUL included) at a UTF-8 character boundary. */
 static void put(char *dst, size_t cap, const char *fmt, ...)
 {
-    va_list ap;
+    va_list ap, ap2;
     if (dst == NULL || cap == 0)
         return;
     va_start(ap, fmt);
-    int n = vsnprintf(dst, cap, fmt, ap);
+    va_copy(ap2, ap);
+    int n = vsnprintf(NULL, 0, fmt, ap);
     va_end(ap);
-    if (n >= (int)cap) {
-        size_t end = cap - 1;
-        while (end > 0 && ((unsigned char)dst[end] & 0xC0) == 0x80)
-            end--;
-        dst[end] = '\0';
+    char *text = malloc((size_t)n + 1);
+    if (text == NULL) {
+        va_end(ap2);
+        dst[0] = '\0';
+        return;
     }
+    vsnprintf(text, (size_t)n + 1, fmt, ap2);
+    va_end(ap2);
+    size_t end = (size_t)n;
+    if (end > cap - 1) {
+        end = cap - 1;
+        while (end > 0 && ((unsigned char)text[end] & 0xC0) == 0x80)
+            end--;
+    }
+    memcpy(dst, text, end);
+    dst[end] = '\0';
+    free(text);
 }
 
 static int all_digits(const char *s)
