@@ -2,7 +2,7 @@ Imports System.Text
 Imports EposComms
 Imports EposDatabase
 Imports EposDatabase.FunctionFlags
-Imports PosLink.PosLink.Classes.GetPosData
+Imports PosLink.Classes.GetPosData
 
 Partial Public Class cEposEngine
     Inherits cEngineBase

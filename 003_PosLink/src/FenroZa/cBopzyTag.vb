@@ -2,9 +2,9 @@ Imports PosLink
 Imports SoapApis
 Imports EposDatabase.FunctionFlags
 Imports SoapApis.BopzyWebService2
-Imports SoapApis.FenroZaLoyaltyWebService
+Imports SoapApis.PosLinkLoyaltyWebService
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 
     ''' <summary>
     ''' Till-side client for the loyalty web service. InitHost must run first, because it sets the
@@ -103,7 +103,7 @@ L0:
         Public Function GetAdjustmentNo(ByVal szCode As String, ByVal szDesc As String) As cGetBopzyAdjustmentCodeResult
             Dim objResult As cGetBopzyAdjustmentCodeResult
             If m_arrAdjustmentCodes.ContainsKey(szCode.ToUpper) = False Then
-                Dim objRequest As New cFenroZaLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, EposDatabase.cGlobalOptions.GetOption.WebServiceUserName, EposDatabase.cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString)
+                Dim objRequest As New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, EposDatabase.cGlobalOptions.GetOption.WebServiceUserName, EposDatabase.cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString)
                 objResult = objRequest.GetBopzyAdjustmentCode(szCode, szDesc)
                 If objResult IsNot Nothing Then
                     If objResult.m_bError = False Then

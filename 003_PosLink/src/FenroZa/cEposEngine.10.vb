@@ -37,7 +37,7 @@ Imports BioMetricsV2
 Imports SoapApis.BioMetrics
 Imports EposDatabase.cEmarsysCustomerEmail
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -117,7 +117,7 @@ Partial Public Class cEposEngine
                             ByRef objRetValue As KEYRETURN_STRUCT, _
                             ByRef objTrans As cTransaction, _
                             ByRef objCurrentClerk As cClerkRec, _
-                            ByRef objKeyEventArgs As FenroZaKeyEventArgs, _
+                            ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                             ByRef objRearForm As CustomControl.frmRearScreen, _
                             ByVal bUnattended As Boolean, _
                             ByRef objRearDisplay As cRearDisplay, _
@@ -219,7 +219,7 @@ Partial Public Class cEposEngine
     End Sub
 
     Private Sub ReverseEmployeeCash(ByRef objTransItem As cTransItem, ByVal eCorrectMethod As cTransItem.eCorrectionType, ByRef objRetValue As KEYRETURN_STRUCT, ByVal bUnattended As Boolean, ByRef objCurrentClerk As cClerkRec, ByVal szCardNo As String)
-        Dim objLoyalty As cFenroZaLoyaltyRequests = New cFenroZaLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
+        Dim objLoyalty As cPosLinkLoyaltyRequests = New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
                                                                                 cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, _
                                                                                 cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
 
@@ -230,8 +230,8 @@ Partial Public Class cEposEngine
                                                                          objCurrentClerk.ClerkID, _
                                                                          objTransItem.SchemeNoUsed, _
                                                                          Now, _
-                                                                         FenroZaLoyaltyWebService.eNumTransType.eBetweenCards, _
-                                                                         FenroZaLoyaltyWebService.eNumValueType.eCash, _
+                                                                         PosLinkLoyaltyWebService.eNumTransType.eBetweenCards, _
+                                                                         PosLinkLoyaltyWebService.eNumValueType.eCash, _
                                                                          objTransItem.TotalValue * -1, _
                                                                          1, _
                                                                          String.Empty)
@@ -281,7 +281,7 @@ Partial Public Class cEposEngine
     End Function
 
     Private Sub ReverseEmployeePoints(ByRef objTransItem As cTransItem, ByVal eCorrectMethod As cTransItem.eCorrectionType, ByRef objRetValue As KEYRETURN_STRUCT, ByVal bUnattended As Boolean, ByRef objCurrentClerk As cClerkRec)
-        Dim objLoyalty As cFenroZaLoyaltyRequests = New cFenroZaLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
+        Dim objLoyalty As cPosLinkLoyaltyRequests = New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
                                                                                 cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, _
                                                                                 cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
 
@@ -292,8 +292,8 @@ Partial Public Class cEposEngine
                                                                          objCurrentClerk.ClerkID, _
                                                                          objTransItem.SchemeNoUsed, _
                                                                          Now, _
-                                                                         FenroZaLoyaltyWebService.eNumTransType.eError, _
-                                                                         FenroZaLoyaltyWebService.eNumValueType.ePoints, _
+                                                                         PosLinkLoyaltyWebService.eNumTransType.eError, _
+                                                                         PosLinkLoyaltyWebService.eNumValueType.ePoints, _
                                                                          objTransItem.CardPointsUsed, _
                                                                          1, _
                                                                          String.Empty)
@@ -496,7 +496,7 @@ Partial Public Class cEposEngine
     ''' </summary>
     Private Sub RemoveRedemptions(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByRef objCurrentClerk As cClerkRec, ByVal szRedemptionGUID As String, _
                                   ByVal eCorrectMethod As cTransItem.eCorrectionType, ByRef objRetValue As KEYRETURN_STRUCT, ByVal bUnattended As Boolean, _
-                                  ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objTransItem As cTransItem, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast)
+                                  ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objTransItem As cTransItem, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast)
 
         Dim lTotalPointsToReinstate As Long = 0
         Dim szEmpID As String = String.Empty
@@ -542,7 +542,7 @@ Partial Public Class cEposEngine
         ' The points are posted back as one eError transaction, and only when the total is
         ' non-zero. The service result is not examined.
         If lTotalPointsToReinstate <> 0 Then
-            Dim objLoyalty As cFenroZaLoyaltyRequests = New cFenroZaLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
+            Dim objLoyalty As cPosLinkLoyaltyRequests = New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
                                                                                     cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, _
                                                                                     cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
             Dim objResult As Loyalty.AddEmployeeTransactionResult = objLoyalty.AddEmployeeTransaction(String.Empty, _
@@ -550,8 +550,8 @@ Partial Public Class cEposEngine
                                                                              objCurrentClerk.ClerkID, _
                                                                              lSchemeID, _
                                                                              Now, _
-                                                                             FenroZaLoyaltyWebService.eNumTransType.eError, _
-                                                                             FenroZaLoyaltyWebService.eNumValueType.ePoints, _
+                                                                             PosLinkLoyaltyWebService.eNumTransType.eError, _
+                                                                             PosLinkLoyaltyWebService.eNumValueType.ePoints, _
                                                                              lTotalPointsToReinstate, _
                                                                              1, _
                                                                              String.Empty)
@@ -566,7 +566,7 @@ Partial Public Class cEposEngine
 
     Private Sub ReverseRenewLoyaltyCard(ByRef objTransItem As cTransItem, ByVal eCorrectMethod As cTransItem.eCorrectionType, ByRef objRetValue As KEYRETURN_STRUCT, ByVal bUnattended As Boolean, ByVal objCurrentClerk As cClerkRec)
 
-        Dim objLoyalty As cFenroZaLoyaltyRequests = New cFenroZaLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
+        Dim objLoyalty As cPosLinkLoyaltyRequests = New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
                                                                                 cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, _
                                                                                 cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
 

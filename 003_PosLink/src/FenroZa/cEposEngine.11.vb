@@ -3,25 +3,25 @@ Option Explicit On
 
 Imports PosLink
 Imports System.Threading
-Imports SoapApis.FenroZaWebService
+Imports SoapApis.PosLinkWebService
 Imports EposDatabase.cInterfaces.cCrossRitesInterface
 Imports EposDatabase.cInterfaces.cJsonWebInterface
 Imports SoapApis
 Imports CustomControl.TouchControls
-Imports FenroZa.cConnect
+Imports PosLink.cConnect
 Imports EposDatabase.cInterfaces.cConnectInterface
 Imports System.Security.Cryptography
-Imports FenroZa.cVCTxConnect
-Imports FenroZa.cOmniChannel
-Imports FenroZa.cOlymerActivity
-Imports FenroZa.cSmartSaver
+Imports PosLink.cVCTxConnect
+Imports PosLink.cOmniChannel
+Imports PosLink.cOlymerActivity
+Imports PosLink.cSmartSaver
 Imports WebSocketSharp
 Imports NWML
 Imports Newtonsoft.Json.Linq
 Imports CustomControl
-Imports FenroZa.TouchControls
+Imports PosLink.TouchControls
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -215,7 +215,7 @@ Partial Public Class cEposEngine
         Return eResponse
     End Function
     Private Function ProcessLogicGroupLoyalty(ByRef objJournal As CustomJournal, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objTrans As EposDatabase.cTransaction, _
-                                              ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearform As frmRearScreen, ByRef objRearDisplay As EposDatabase.cRearDisplay, _
+                                              ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearform As frmRearScreen, ByRef objRearDisplay As EposDatabase.cRearDisplay, _
                                               ByRef objCCTVDevice As EposDatabase.cCCTVDevice, ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, _
                                               ByVal objThisEcr As EposDatabase.cECRRec, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
         ProcessLogicGroupLoyalty = New KEYRETURN_STRUCT
@@ -313,19 +313,19 @@ Partial Public Class cEposEngine
             Dim arrLoyaltyRedeem As ArrayList = objTrans.GetLineItemsNotCorrectedWithTransPOS(EposDatabase.cTransItem.eLineTypes.eLoyaltyVoucher_B, iTransPOS)
 
             If arrLoyaltyRedeem IsNot Nothing AndAlso arrLoyaltyRedeem.Count > 0 Then
-                Dim objFenroZaLoyaltyRequests As New cFenroZaLoyaltyRequests(objThisECR, gblOptions.szAppPath, EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, EposDatabase.cGlobalOptions.GetOption.WebServiceUserName, EposDatabase.cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
+                Dim objPosLinkLoyaltyRequests As New cPosLinkLoyaltyRequests(objThisECR, gblOptions.szAppPath, EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, EposDatabase.cGlobalOptions.GetOption.WebServiceUserName, EposDatabase.cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
                 For Each objTransItem As EposDatabase.cTransItem In arrLoyaltyRedeem
                     ' Only vouchers with an EmployeeRewardID are posted. A failed or missing
                     ' result leaves TransactionRef unchanged and is not reported to the operator.
                     If objTransItem.EmployeeRewardID.Length > 0 Then
-                        Dim objRedeemResult As SoapApis.Loyalty.AddEmployeeTransactionResult = objFenroZaLoyaltyRequests.AddEmployeeTransaction(String.Empty, objTransItem.CardNoUsed, objCurrentClerk.ClerkID, CInt(objTransItem.SchemeNoUsed), Date.Now, SoapApis.FenroZaLoyaltyWebService.eNumTransType.eEmployeeRewards, SoapApis.FenroZaLoyaltyWebService.eNumValueType.eMoney, objTransItem.TotalValue, objTransItem.Quantity, objTransItem.EmployeeRewardID)
+                        Dim objRedeemResult As SoapApis.Loyalty.AddEmployeeTransactionResult = objPosLinkLoyaltyRequests.AddEmployeeTransaction(String.Empty, objTransItem.CardNoUsed, objCurrentClerk.ClerkID, CInt(objTransItem.SchemeNoUsed), Date.Now, SoapApis.PosLinkLoyaltyWebService.eNumTransType.eEmployeeRewards, SoapApis.PosLinkLoyaltyWebService.eNumValueType.eMoney, objTransItem.TotalValue, objTransItem.Quantity, objTransItem.EmployeeRewardID)
                         If Not objRedeemResult Is Nothing AndAlso Not objRedeemResult.m_bError Then
                             objTransItem.TransactionRef = objRedeemResult.m_szGUID    'Tracked for possible future corrections
                         End If
                     End If
                 Next
-                objFenroZaLoyaltyRequests.Dispose()
-                objFenroZaLoyaltyRequests = Nothing
+                objPosLinkLoyaltyRequests.Dispose()
+                objPosLinkLoyaltyRequests = Nothing
             End If
         End If
     End Sub
@@ -438,7 +438,7 @@ Partial Public Class cEposEngine
     End Sub
 
     Private Function ProcessComoLoyalty(ByRef objJournal As CustomJournal, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objTrans As EposDatabase.cTransaction, _
-                                              ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearform As frmRearScreen, ByVal bUnattended As Boolean, ByRef objRearDisplay As EposDatabase.cRearDisplay, _
+                                              ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearform As frmRearScreen, ByVal bUnattended As Boolean, ByRef objRearDisplay As EposDatabase.cRearDisplay, _
                                               ByRef objCCTVDevice As EposDatabase.cCCTVDevice, ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, ByVal objThisEcr As EposDatabase.cECRRec) As KEYRETURN_STRUCT
         ProcessComoLoyalty = New KEYRETURN_STRUCT
         ' Runs only when uncorrected Como loyalty lines exist.

@@ -7,7 +7,7 @@ Imports System.Linq
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -22,7 +22,7 @@ Partial Public Class cEposEngine
         Dim szTrackPath As String
         Dim szKeyed As String
         Dim decTotal As Decimal
-        Dim objKeyArgs As New FenroZaKeyEventArgs()
+        Dim objKeyArgs As New PosLinkKeyEventArgs()
         Dim aryTracks As New ArrayList()
         Dim lCurrentClerkID As Long = 0
 

@@ -4,11 +4,11 @@ Imports CustomControl
 Imports SoapApis
 Imports SoapApis.EposDataImport
 Imports EposComms
-Imports FenroZa.EngineEnums
-Imports FenroZa.cEngineUtils.DelegatePrintText
-Imports FenroZa.cEngineUtils.DelegateMultiReceiptPrint
+Imports PosLink.EngineEnums
+Imports PosLink.cEngineUtils.DelegatePrintText
+Imports PosLink.cEngineUtils.DelegateMultiReceiptPrint
 Imports EposWebComms
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -27,7 +27,7 @@ Partial Public Class cEposEngine
     ''' screen named by m_eReturnMode. The form is read first and disposed only after that, so its
     ''' results must be taken before the dispose near the end.
     ''' </summary>
-    Private Sub SplitBillFormClosed(ByVal bPocketPc As Boolean, ByRef objCurrentclerk As EposDatabase.cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs)
+    Private Sub SplitBillFormClosed(ByVal bPocketPc As Boolean, ByRef objCurrentclerk As EposDatabase.cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs)
 
         Dim eFormMode As EngineEnums.eContainterForm
         eFormMode = m_objCurrentSplitBill.m_eMode
@@ -49,7 +49,7 @@ Partial Public Class cEposEngine
 
                         ' A new GUID is made on every submit, so each close counts as a separate
                         ' submission.
-                        Dim bError As EposDataImport.cFenroZaWastageResult = SubmitWastageProc(objForm.WastageItems, objCurrentclerk.ClerkID, String.Empty, False, gblOptions.cThisECR.BusinessDate, wastageNO, Guid.NewGuid.ToString)
+                        Dim bError As EposDataImport.cPosLinkWastageResult = SubmitWastageProc(objForm.WastageItems, objCurrentclerk.ClerkID, String.Empty, False, gblOptions.cThisECR.BusinessDate, wastageNO, Guid.NewGuid.ToString)
                         If bError.m_bError = False Then
                             objForm.ResetWastage(gblOptions.cThisECR.BusinessDate, bError.m_lWastageNo)
                         End If
@@ -477,7 +477,7 @@ Partial Public Class cEposEngine
                     ' On the payment screen the subtotal and payment keyboard are rebuilt for the
                     ' newly shown transaction. In other modes its subtotal lines are removed.
                     If CurrentMode = EngineEnums.eMode.ePaymentScreen Then
-                        PrepareSubTotal(m_ObjJournal, gblOptions.szAppPath, False, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, gblOptions.objSalesBroadcast, m_objRearForm, gblOptions.objRearDisplay, gblOptions.objCCTVDevice, gblOptions.cThisECR, New FenroZaKeyEventArgs)
+                        PrepareSubTotal(m_ObjJournal, gblOptions.szAppPath, False, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, gblOptions.objSalesBroadcast, m_objRearForm, gblOptions.objRearDisplay, gblOptions.objCCTVDevice, gblOptions.cThisECR, New PosLinkKeyEventArgs)
                         SafeInitPaymentKeyboard(m_ObjJournal, True, False, gblOptions.objCurrentTransaction)
                     Else
 

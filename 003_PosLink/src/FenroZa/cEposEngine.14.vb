@@ -2,13 +2,13 @@ Imports PosLink
 Imports EposDatabase
 Imports System.Math
 Imports System.Security.Cryptography
-Imports FenroZa
+Imports PosLink
 Imports CustomControl
 Imports GlobalSettings
 Imports System.Threading
 
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -21,7 +21,7 @@ Partial Public Class cEposEngine
     ''' attended. The work depends on the loyalty type in the function flags. The function returns
     ''' ResultOK unless a lookup fails. If no card number is obtained, nothing is looked up.
     ''' </summary>
-    Private Function CheckLoyaltyPoints_Function(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal szKeyPadValue As String, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, ByVal bUnattended As Boolean, ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
+    Private Function CheckLoyaltyPoints_Function(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal szKeyPadValue As String, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, ByVal bUnattended As Boolean, ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
 
         Dim szCardNo As String = String.Empty
         Dim rCheckLoyaltyReturn As New KEYRETURN_STRUCT
@@ -80,7 +80,7 @@ Partial Public Class cEposEngine
 
                 Case FunctionFlags.cCheckLoyaltyBalance.eLoyaltyType.eCDS
 
-                    Dim objResult As cFenroZaLoyaltyRequests.GetCardDetailsResult = GetCardDetails(szCardNo, False, False, objCurrentClerk, bUnattended)
+                    Dim objResult As cPosLinkLoyaltyRequests.GetCardDetailsResult = GetCardDetails(szCardNo, False, False, objCurrentClerk, bUnattended)
                     If Not objResult Is Nothing Then
                         If objResult.IsError = False Then
                             Dim szMessageLines As String = String.Empty
@@ -101,7 +101,7 @@ Partial Public Class cEposEngine
                                     Select Case objResult.LoyaltyCard.SchemeDetails.LoyaltySchemeType
                                         ' Points are listed only for points-based schemes. Cash
                                         ' schemes add their balance line in the switch below.
-                                        Case cFenroZaLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.SpendReachesXGetXPoints, cFenroZaLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.Points
+                                        Case cPosLinkLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.SpendReachesXGetXPoints, cPosLinkLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.Points
                                             szMessageLines &= cUsrTxt.Txt("Points") & " = " & CStr(objResult.LoyaltyCard.CustomerDetails.LoyaltyPoints) & vbNewLine
                                     End Select
                                 End If
@@ -117,22 +117,22 @@ Partial Public Class cEposEngine
                                 Dim szLine2Text As String = String.Empty
 
                                 Select Case objResult.LoyaltyCard.SchemeDetails.LoyaltySchemeType
-                                    Case cFenroZaLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.Points
+                                    Case cPosLinkLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.Points
                                         ' Points are converted to money at the scheme redemption
                                         ' value and rounded to pence. For example, 1250 points ×
                                         ' 0.01 = 12.50.
                                         dAvailableSpend = Math.Round(objResult.LoyaltyCard.CustomerDetails.LoyaltyPoints * objResult.LoyaltyCard.SchemeDetails.RedValue, 2)
                                         szLine1Text = cUsrTxt.Txt("Points Balance")
                                         szLine2Text = CStr(objResult.LoyaltyCard.CustomerDetails.LoyaltyPoints)
-                                    Case cFenroZaLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.SpendReachesXGetXPoints
+                                    Case cPosLinkLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.SpendReachesXGetXPoints
                                         dAvailableSpend = Math.Round(objResult.LoyaltyCard.CustomerDetails.LoyaltyPoints * objResult.LoyaltyCard.SchemeDetails.RedValue, 2)
                                         szLine1Text = cUsrTxt.Txt("Points Balance")
                                         szLine2Text = CStr(objResult.LoyaltyCard.CustomerDetails.LoyaltyPoints)
-                                    Case cFenroZaLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.CashLess
+                                    Case cPosLinkLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.CashLess
                                         szMessageLines &= cUsrTxt.Txt("Current Balance") & " = " & FormatVal(objResult.LoyaltyCard.CustomerDetails.CashValue) & vbNewLine
                                         szLine1Text = cUsrTxt.Txt("Cash Balance")
                                         szLine2Text = FormatVal(objResult.LoyaltyCard.CustomerDetails.CashValue)
-                                    Case cFenroZaLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.CashLessAdjusmentsAtZeroBalance
+                                    Case cPosLinkLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.CashLessAdjusmentsAtZeroBalance
                                         szMessageLines &= cUsrTxt.Txt("Current Balance") & " = " & FormatVal(objResult.LoyaltyCard.CustomerDetails.CashValue) & vbNewLine
                                         szLine1Text = cUsrTxt.Txt("Cash Balance")
                                         szLine2Text = FormatVal(objResult.LoyaltyCard.CustomerDetails.CashValue)
@@ -444,7 +444,7 @@ Partial Public Class cEposEngine
             ' cover open all count as errors.
             If (bLockPOS) AndAlso (gblOptions.cThisECR.PosMode = cECRRec.eNumPosMode.eFineDineQSR) AndAlso (gblOptions.cThisECR.GetFlag2(cECRRec.eFlags2.eQCLockPOSOnPrinterError)) AndAlso Not m_objTerminalLock Is Nothing AndAlso m_objTerminalLock.TerminalLocked = False Then
                 ' The printer message is cancelled only when the lock actually succeeded.
-                If (LockTerminal_Function(m_ObjJournal, Nothing, New FenroZaKeyEventArgs, m_objRearForm, False, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, gblOptions.cThisECR).iRetCode = eNumRetCode.ResultOK) Then e.CancelMessage = True
+                If (LockTerminal_Function(m_ObjJournal, Nothing, New PosLinkKeyEventArgs, m_objRearForm, False, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, gblOptions.cThisECR).iRetCode = eNumRetCode.ResultOK) Then e.CancelMessage = True
             End If
         End If
     End Sub

@@ -1,9 +1,9 @@
 Option Explicit On
 
 Imports PosLink
-Imports FenroZa.EngineEnums
+Imports PosLink.EngineEnums
 Imports CustomControl.KeyboardControl
-Imports FenroZa.mainModule
+Imports PosLink.mainModule
 Imports EposDatabase
 Imports EposDatabase.FunctionFlags
 Imports CustomControl
@@ -39,7 +39,7 @@ Imports SagePayApi.SagePayApiRequests.Association
 Imports fastJSON
 
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 
     Partial Public Class cEposEngine
         Inherits cEngineBase
@@ -68,7 +68,7 @@ Namespace Global.FenroZa
                                     ByVal bFromSignOnCheck As Boolean, _
                                     ByVal bFromMacro As Boolean, _
                                     ByVal exItemData As String, _
-                                    ByRef objKeyEventArgs As mainModule.FenroZaKeyEventArgs, _
+                                    ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                                     ByRef objRearForm As CustomControl.frmRearScreen, _
                                     ByVal bUnattended As Boolean, _
                                     ByVal objRearDisplay As cRearDisplay, _

@@ -16,7 +16,7 @@ Imports EposComms.c5WebHost
 Imports EposComms.cStockLinkHost
 
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -75,7 +75,7 @@ Partial Public Class cEposEngine
     ''' payment screen is refreshed afterwards.
     ''' </summary>
     Public Function RedeemLogicGroupVoucher_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByVal szVoucherNo As String, _
-                                                     ByVal bShowVouchersIfError As Boolean, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean, ByRef objRearDisplay As cRearDisplay,
+                                                     ByVal bShowVouchersIfError As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean, ByRef objRearDisplay As cRearDisplay,
                                                      ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast) As KEYRETURN_STRUCT
 
         Dim cLogicGroupVoucherResult As cLogicGroupLoyalty.cRedeemVoucherResult
@@ -242,7 +242,7 @@ Partial Public Class cEposEngine
     ''' The keypad value goes to EnterLogicGroupDetails as the mask. Its result is returned
     ''' unchanged, followed by the same payment screen refresh as voucher redemption.
     ''' </summary>
-    Private Function EnterLogicGroupLoyaltyID_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, _
+    Private Function EnterLogicGroupLoyaltyID_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                                                ByRef objRearForm As CustomControl.frmRearScreen, ByVal szKeyPadValue As String, ByVal bUnattended As Boolean,
                                                        ByRef objRearDisplay As cRearDisplay,
                                                        ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast) As KEYRETURN_STRUCT
@@ -276,7 +276,7 @@ Partial Public Class cEposEngine
     ''' </summary>
     Private Function AddMember_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec,
                                         ByRef objCurrentClerk As cClerkRec,
-                                        ByRef objKeyEventArgs As FenroZaKeyEventArgs, _
+                                        ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                                         ByRef objRearForm As CustomControl.frmRearScreen,
                                         ByVal objKey As KeyboardControl.cButton,
                                         ByVal bUnattended As Boolean,
@@ -349,7 +349,7 @@ Partial Public Class cEposEngine
     ''' Neon, and bCheckCheckDigit only by External.
     ''' </summary>
     Private Function LoyaltyFunctionProc(ByRef objJournal As CustomControl.CustomJournal, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, _
-                                     ByRef objRearForm As CustomControl.frmRearScreen, ByRef objTrans As cTransaction, ByVal objCurrentClerk As cClerkRec, ByVal objKeyEventArgs As FenroZaKeyEventArgs, _
+                                     ByRef objRearForm As CustomControl.frmRearScreen, ByRef objTrans As cTransaction, ByVal objCurrentClerk As cClerkRec, ByVal objKeyEventArgs As PosLinkKeyEventArgs, _
                                      ByVal bUnattended As Boolean, _
                                      ByVal objThisEcr As cECRRec, ByVal bAlphaEntry As Boolean, ByVal bCheckCheckDigit As Boolean, ByVal eLoyType As FunctionFlags.cLoyalty.eLoyaltyType, ByVal szCardNo As String) As cEnterLoyaltyDetailsResult
 
@@ -498,7 +498,7 @@ Partial Public Class cEposEngine
     ''' Takes a loyalty ID with the provider and options set in the key's function flags. A Nothing
     ''' result is an error with no message.
     ''' </summary>
-    Private Function Loyalty_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, _
+    Private Function Loyalty_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                                           ByRef objRearForm As CustomControl.frmRearScreen, ByVal objKey As KeyboardControl.cButton, ByVal bUnattended As Boolean, _
                                           ByVal szKeyPadValue As String, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
 
@@ -549,7 +549,7 @@ Partial Public Class cEposEngine
     ''' RefundTransactionProc.
     ''' </summary>
     Private Function RefundTransaction_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, _
-                            ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean, ByVal objThisECR As cECRRec, ByRef objRearDisplay As cRearDisplay, _
+                            ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean, ByVal objThisECR As cECRRec, ByRef objRearDisplay As cRearDisplay, _
                                                 ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByRef objRearForm As CustomControl.frmRearScreen) As KEYRETURN_STRUCT
 
         Dim cKeyReturn As New KEYRETURN_STRUCT

@@ -3,8 +3,8 @@ Imports EposDatabase
 Imports CustomControl
 Imports SoapApis
 Imports BouncyCastle
-Imports SoapApis.FenroZaBakeryWebService
-Imports FenroZa.eposServer.UdpMessages
+Imports SoapApis.PosLinkBakeryWebService
+Imports PosLink.eposServer.UdpMessages
 Imports PosRs232Connection.rs232connectionMessages
 Imports System.Drawing
 Imports System.Windows.Forms
@@ -15,7 +15,7 @@ Imports SoapApis.Loyalty
 Imports SoapApis.JustEatApiErrors
 
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -28,7 +28,7 @@ Partial Public Class cEposEngine
 
 #Region "Main Functions Not All Databased"
 
-    Private Function OpenTable_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal szKeypadValue As String, ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice) As KEYRETURN_STRUCT
+    Private Function OpenTable_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal szKeypadValue As String, ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice) As KEYRETURN_STRUCT
 
         Dim KeyReturn As New KEYRETURN_STRUCT
         KeyReturn.szJournalText = String.Empty
@@ -79,7 +79,7 @@ Partial Public Class cEposEngine
     ''' result becomes the return code and text.
     ''' </summary>
     Private Function AddCustomerToTrans(ByVal objRec As cFunctionsRec, ByRef objTrans As cTransaction, ByRef objCustomerRec As cCustomerInfo, _
-                                        ByVal objJournal As CustomJournal, ByRef objCurrentClerk As cClerkRec, ByVal objRearForm As frmRearScreen, ByRef objKeyEventArgs As FenroZaKeyEventArgs, _
+                                        ByVal objJournal As CustomJournal, ByRef objCurrentClerk As cClerkRec, ByVal objRearForm As frmRearScreen, ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                                         ByVal bUnattended As Boolean, ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, _
                                         ByVal objCCTVDevice As cCCTVDevice) As KEYRETURN_STRUCT
 
@@ -146,7 +146,7 @@ Partial Public Class cEposEngine
 
     End Function
 
-    Private Function AddCustomer_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal bAddCustmoerToTrans As Boolean, ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice) As cAddCustomerResult
+    Private Function AddCustomer_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal bAddCustmoerToTrans As Boolean, ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice) As cAddCustomerResult
 
         Dim objReturn As New cAddCustomerResult
         ' m_szError is filled only when a customer is already assigned or when adding to the
@@ -164,7 +164,7 @@ Partial Public Class cEposEngine
             Dim szPhoneOrCardNo As String = String.Empty
             Dim objCustomerCache As cCustomerInfo = Nothing
 
-            Dim objSearchDialog As New frmLoyaltyCustomerSearch(FenroZaLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, True, True, True)
+            Dim objSearchDialog As New frmLoyaltyCustomerSearch(PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, True, True, True)
             ' If the search dialog cannot initialise, a plain customer form is shown instead, in
             ' no update mode.
             If objSearchDialog.Init(m_ObjBaseForm, szPhoneOrCardNo) = True Then
@@ -177,8 +177,8 @@ Partial Public Class cEposEngine
                         Case frmLoyaltyCustomerSearch.eEditMode.eAddNew
 
                             Dim szSearchInfo As SoapApis.Loyalty.SearchOptions = objSearchDialog.SearchInfo
-                            Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, FenroZaLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
-                                                                     cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, szSearchInfo, False, FenroZaLoyaltyWebService.eUpdateMode.eInsert)
+                            Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
+                                                                     cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, szSearchInfo, False, PosLinkLoyaltyWebService.eUpdateMode.eInsert)
 
                             objAddEdit.ShowDialog(m_ObjBaseForm)
 
@@ -201,8 +201,8 @@ Partial Public Class cEposEngine
 
                                 If objCustomerCache Is Nothing = False Then
                                     objReturn.m_objCustomer = objCustomerCache
-                                    Dim objAddEdit As New frmCustomerAddEdit(objReturn.m_objCustomer, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, FenroZaLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
-cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, Nothing, False, FenroZaLoyaltyWebService.eUpdateMode.eUpdate)
+                                    Dim objAddEdit As New frmCustomerAddEdit(objReturn.m_objCustomer, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
+cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, Nothing, False, PosLinkLoyaltyWebService.eUpdateMode.eUpdate)
 
                                     objAddEdit.ShowDialog(m_ObjBaseForm)
 
@@ -244,8 +244,8 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, Nothing, 
                 End If
             Else
 
-                Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, FenroZaLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
-cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing, True, FenroZaLoyaltyWebService.eUpdateMode.eNone)
+                Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
+cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing, True, PosLinkLoyaltyWebService.eUpdateMode.eNone)
 
                 objAddEdit.ShowDialog(m_ObjBaseForm)
 
@@ -279,7 +279,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
     End Function
 
 
-    Private Function EnterQty_Function(ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
+    Private Function EnterQty_Function(ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
 
         Dim KeyReturn As New KEYRETURN_STRUCT
         KeyReturn.szJournalText = String.Empty
@@ -319,7 +319,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
                                              ByRef objTrans As cTransaction, _
                                              ByVal objRec As cFunctionsRec, _
                                              ByRef objCurrentClerk As cClerkRec, _
-                                             ByRef objKeyEventArgs As FenroZaKeyEventArgs, _
+                                             ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                                              ByRef objRearForm As frmRearScreen, _
                                              ByVal bUnattended As Boolean, _
                                              ByRef objRearDisplay As cRearDisplay, _
@@ -469,7 +469,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
     End Function
 
     Private Function NoSale_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, _
-                                        ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, _
+                                        ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
                                         ByRef objRearForm As frmRearScreen, ByRef objCurrentClerk As cClerkRec, _
                                         ByRef objFromKeyboard As CustomControl.KeyboardControl, ByVal bFromMacro As Boolean, _
                                         ByVal objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, _
@@ -579,7 +579,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
 
     End Function
 
-    Private Function SeatView_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal szKeyPadValue As String) As KEYRETURN_STRUCT
+    Private Function SeatView_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal szKeyPadValue As String) As KEYRETURN_STRUCT
 
         Dim KeyReturn As New KEYRETURN_STRUCT
         KeyReturn.szJournalText = String.Empty
@@ -641,7 +641,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
     End Function
 
 
-    Private Function SeatingArea_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByVal objCCTV As cCCTVDevice) As KEYRETURN_STRUCT
+    Private Function SeatingArea_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByVal objCCTV As cCCTVDevice) As KEYRETURN_STRUCT
 
         Dim KeyReturn As New KEYRETURN_STRUCT
         KeyReturn.szJournalText = String.Empty

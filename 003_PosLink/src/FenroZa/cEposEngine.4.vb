@@ -5,9 +5,9 @@ Imports CustomControl
 Imports System.Windows.Forms
 Imports System.Windows.Forms.VisualStyles
 Imports EposDatabase.KeyboardControl
-Imports FenroZa.cEngineBase
+Imports PosLink.cEngineBase
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -368,7 +368,7 @@ Partial Public Class cEposEngine
     ''' bWantConfirmation asks first. bDeleteALLFirst clears every terminal but this one.
     ''' bPrintTicket needs a receipt printer configured. bShowDialogResults shows the result list.
     ''' </summary>
-    Private Sub InitIRC(ByVal bWantConfirmation As Boolean, ByVal bDeleteALLFirst As Boolean, ByVal bPrintTicket As Boolean, ByVal bShowDialogResults As Boolean, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs)
+    Private Sub InitIRC(ByVal bWantConfirmation As Boolean, ByVal bDeleteALLFirst As Boolean, ByVal bPrintTicket As Boolean, ByVal bShowDialogResults As Boolean, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs)
 
         UnhandledExceptionManager.AddCustomTrace("In InitIRC WantConfirm = " & bWantConfirmation & " DeleteAll = " & bDeleteALLFirst & " PrintTicket = " & bPrintTicket & " ShowRes = " & bShowDialogResults)
 
@@ -807,7 +807,7 @@ Partial Public Class cEposEngine
 
     End Function
 
-    Public Function BatchReports_KeyAction(ByRef objTrans As EposDatabase.cTransaction, ByRef objKey As CustomControl.KeyboardControl.cButton, ByVal objFromKeybard As CustomControl.KeyboardControl, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objRearDisplay As EposDatabase.cRearDisplay, ByVal objThisECR As EposDatabase.cECRRec) As KEYRETURN_STRUCT
+    Public Function BatchReports_KeyAction(ByRef objTrans As EposDatabase.cTransaction, ByRef objKey As CustomControl.KeyboardControl.cButton, ByVal objFromKeybard As CustomControl.KeyboardControl, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objRearDisplay As EposDatabase.cRearDisplay, ByVal objThisECR As EposDatabase.cECRRec) As KEYRETURN_STRUCT
         Dim objBatchReportsHead As New EposDatabase.cBatchReportsHead
         Dim objBatchReportsHeadRec As EposDatabase.cBatchReportsHeadRec = Nothing
 

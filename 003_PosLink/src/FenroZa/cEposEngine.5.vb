@@ -5,7 +5,7 @@ Imports CustomControl
 Imports System.Drawing.Printing
 
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine : Inherits cEngineBase
 
 #Region "Declarations"
@@ -386,7 +386,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
     ''' Debug routine until premodifiers are done
     ''' </summary>
     Private Function PaymentScreen(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction,
-                                   ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs,
+                                   ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
                                    ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean,
                                    ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice,
                                    ByVal objSalesBroadcast As cSalesBroadcast, ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
@@ -451,7 +451,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
     ''' only acts on attended sale transactions.
     ''' </summary>
     Private Function CheckFunctionSubTotalOps(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal bFromPluKeyPress As Boolean, ByVal objCurrentPlu As cPluRec,
-                                              ByVal bCheckLogoffOnTableXFerFlag As Boolean, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs,
+                                              ByVal bCheckLogoffOnTableXFerFlag As Boolean, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
                                               ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean, ByRef objRearDisplay As cRearDisplay,
                                               ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast) As KEYRETURN_STRUCT
 

@@ -3,12 +3,12 @@ Option Explicit On
 
 Imports PosLink
 Imports EposDatabase.cTransaction.cCardProcessingRec
-Imports FenroZa.frmMain.GlobalVariables
+Imports PosLink.frmMain.GlobalVariables
 Imports Newtonsoft.Json
 Imports EposDatabase
 Imports System.Convert
 Imports System.Math
-Imports FenroZa.EngineEnums
+Imports PosLink.EngineEnums
 Imports CustomControl
 Imports System.Web
 Imports EposDatabase.cUDFCommon
@@ -19,7 +19,7 @@ Imports EposDatabase.cTransaction
 Imports EposDatabase.cSalesBroadcast
 Imports System.Windows.Forms
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -64,15 +64,15 @@ Partial Public Class cEposEngine
                         ' Without a LoyaltySchemeNoUsed line no points are booked here, but the
                         ' change line below is still added.
                         If objLineItem IsNot Nothing Then
-                            'Create the FenroZa loyalty object
-                            Dim objFenrozaLoyalty As cFenroZaLoyaltyRequests = New cFenroZaLoyaltyRequests(objThisECR, szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName,
+                            'Create the PosLink loyalty object
+                            Dim objFenrozaLoyalty As cPosLinkLoyaltyRequests = New cPosLinkLoyaltyRequests(objThisECR, szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName,
                                                                                                              cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
                             ' Points are booked as a negative amount, so change of 2.50 is sent as
                             ' -2.5 points against the card and scheme on the loyalty line.
                             Dim objResult As SoapApis.Loyalty.AddEmployeeTransactionResult
 
                             'Get the value remaining on the loyalty card
-                            objResult = objFenrozaLoyalty.AddEmployeeTransaction(String.Empty, objLineItem.CardNoUsed, objCurrentClerk.ClerkID, CInt(objLineItem.SchemeNoUsed), Date.Now, SoapApis.FenroZaLoyaltyWebService.eNumTransType.Used, SoapApis.FenroZaLoyaltyWebService.eNumValueType.Points, CDbl(dRoundedChange * -1), -1, String.Empty)
+                            objResult = objFenrozaLoyalty.AddEmployeeTransaction(String.Empty, objLineItem.CardNoUsed, objCurrentClerk.ClerkID, CInt(objLineItem.SchemeNoUsed), Date.Now, SoapApis.PosLinkLoyaltyWebService.eNumTransType.Used, SoapApis.PosLinkLoyaltyWebService.eNumValueType.Points, CDbl(dRoundedChange * -1), -1, String.Empty)
 
                             'Check result
                             If objResult IsNot Nothing Then

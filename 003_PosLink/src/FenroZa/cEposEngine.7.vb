@@ -3,7 +3,7 @@ Imports CustomControl
 Imports EposDatabase
 Imports EposComms
 Imports BioMetricsV2
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 

@@ -10,7 +10,7 @@ Imports EposWebComms
 Imports EposDatabase
 Imports EposComms
 
-Imports FenroZa.EngineEnums
+Imports PosLink.EngineEnums
 Imports System.Drawing.Drawing2D
 Imports System.Xml.Serialization
 Imports System.ComponentModel
@@ -18,7 +18,7 @@ Imports System.ComponentModel
 Imports System.Web
 Imports WebSocketSharp
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -466,7 +466,7 @@ Partial Public Class cEposEngine
     ''' Attaches a loyalty scheme member to the open sale by card number. The card number is
     ''' prompted for when none is passed in. Only one member line is allowed per sale.
     ''' </summary>
-    Private Function EnterLogicGroupDetails(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByVal szCardNo As String, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objKeyEventArgs As FenroZaKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByRef objRearDisplay As EposDatabase.cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast) As KEYRETURN_STRUCT
+    Private Function EnterLogicGroupDetails(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByVal szCardNo As String, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByRef objRearDisplay As EposDatabase.cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast) As KEYRETURN_STRUCT
         Dim res As New KEYRETURN_STRUCT
         ' A null card number is treated as empty so the Length checks below hold.
         If szCardNo Is Nothing Then szCardNo = String.Empty

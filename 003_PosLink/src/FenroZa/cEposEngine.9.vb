@@ -4,10 +4,10 @@ Imports EposDatabase
 Imports EposDatabase.FunctionFlags
 Imports System.Windows.Forms
 Imports System.Threading
-Imports FenroZa.EposComms.PassThroughRequests
+Imports PosLink.EposComms.PassThroughRequests
 Imports BioMetricsV2
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
@@ -26,7 +26,7 @@ Partial Public Class cEposEngine
         Dim bExitCondimentsMode As Boolean = False
         ' Condiment mode is ended with default key event args, so no security clerk override
         ' reaches the automatic adjustments.
-        Dim objDummyKeyEventArgs As New FenroZaKeyEventArgs
+        Dim objDummyKeyEventArgs As New PosLinkKeyEventArgs
 
         Select Case CurrentMode
             Case eMode.eProgramMode
@@ -64,7 +64,7 @@ Partial Public Class cEposEngine
     ''' ActiveCondiment.Reset(). The main keyboard is only re-initialised after that call, so it
     ''' must use these copies.
     ''' </summary>
-    Private Sub ExitCondimentModeProc(ByRef objTrans As cTransaction, ByVal objKeyEventArgs As FenroZaKeyEventArgs)
+    Private Sub ExitCondimentModeProc(ByRef objTrans As cTransaction, ByVal objKeyEventArgs As PosLinkKeyEventArgs)
         If objTrans Is Nothing Then
             Return
         End If
@@ -103,7 +103,7 @@ Partial Public Class cEposEngine
     ''' Automatic adjustments are only checked when a main PLU was being built. MainPluKey is read
     ''' before Reset() because the check needs the value it had before the reset.
     ''' </summary>
-    Private Sub EndCondimentMode(ByRef objTrans As cTransaction, ByRef objJournal As CustomJournal, ByRef objCurrentClerk As cClerkRec, ByRef objRearForm As frmRearScreen, objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, objCCTV As cCCTVDevice, ByRef objKeyEventArgs As FenroZaKeyEventArgs, bUnattended As Boolean, lEcrLocationSoldAt As Long, objItem As cTransItem)
+    Private Sub EndCondimentMode(ByRef objTrans As cTransaction, ByRef objJournal As CustomJournal, ByRef objCurrentClerk As cClerkRec, ByRef objRearForm As frmRearScreen, objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, objCCTV As cCCTVDevice, ByRef objKeyEventArgs As PosLinkKeyEventArgs, bUnattended As Boolean, lEcrLocationSoldAt As Long, objItem As cTransItem)
         If objTrans Is Nothing Then
             Return
         End If
@@ -177,7 +177,7 @@ Partial Public Class cEposEngine
                                        , ByRef objTrans As cTransaction _
                                        , bPrintErrorCorrectsAfterStore As Boolean _
                                        , ByRef objCurrentClerk As cClerkRec _
-                                       , ByRef objKeyEventArgs As FenroZaKeyEventArgs _
+                                       , ByRef objKeyEventArgs As PosLinkKeyEventArgs _
                                        , ByRef objRearForm As frmRearScreen _
                                        , bUnattended As Boolean _
                                        , bCheckNegative As Boolean _
@@ -261,7 +261,7 @@ Partial Public Class cEposEngine
                 ' Each web voucher used by this PLU is corrected through a recursive call. That
                 ' call shares arrCorrectedItems, bCorrectDone and the flags, and then runs the
                 ' undo steps for the voucher line's own type.
-                Dim arrVouchersUsed As ArrayList = objTransItem.GetVouchersUsed(objTrans, cRedeemWebVoucher.enumVoucherSystem.eFenroZaWebVouchers)
+                Dim arrVouchersUsed As ArrayList = objTransItem.GetVouchersUsed(objTrans, cRedeemWebVoucher.enumVoucherSystem.ePosLinkWebVouchers)
                 If arrVouchersUsed.Count > 0 Then
                     Dim objVoucherUsed As cTransItem
                     For Each objVoucherUsed In arrVouchersUsed
@@ -450,9 +450,9 @@ Partial Public Class cEposEngine
                         ' points as a negative use, dated by the ECR business date rather than the
                         ' clock.
                         If objTransItem.LongData1 > 0 Then
-                            Dim cLoyalty As cFenroZaLoyaltyRequests
-                            cLoyalty = New cFenroZaLoyaltyRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
-                            cLoyalty.FenroZaUsePointsReward(objLoyaltyInfo.m_lCustomerNo, objLoyaltyInfo.CardNo, (objTransItem.CardPointsUsed * -1), 0, objThisEcr.BusinessDate.Day, objThisEcr.BusinessDate.Month, objThisEcr.BusinessDate.Year, objLoyaltyInfo.m_bOffLine, False, objTransItem.LongData1)
+                            Dim cLoyalty As cPosLinkLoyaltyRequests
+                            cLoyalty = New cPosLinkLoyaltyRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
+                            cLoyalty.PosLinkUsePointsReward(objLoyaltyInfo.m_lCustomerNo, objLoyaltyInfo.CardNo, (objTransItem.CardPointsUsed * -1), 0, objThisEcr.BusinessDate.Day, objThisEcr.BusinessDate.Month, objThisEcr.BusinessDate.Year, objLoyaltyInfo.m_bOffLine, False, objTransItem.LongData1)
                             cLoyalty.Dispose()
                             cLoyalty = Nothing
                         End If

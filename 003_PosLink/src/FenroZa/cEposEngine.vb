@@ -4,7 +4,7 @@ Imports EposDatabase
 Imports EposComms
 Imports CustomControl
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cEposEngine
   Inherits cEngineBase
 
@@ -74,7 +74,7 @@ Partial Public Class cEposEngine
             ' An active condiment with an empty main PLU key is left as it is and is not ended
             ' before the sale is stored.
             If gblOptions.objCurrentTransaction.ActiveCondiment.MainPluKey <> String.Empty Then
-              Dim objArgs As New FenroZaKeyEventArgs
+              Dim objArgs As New PosLinkKeyEventArgs
               ' A failure to end condiment mode is only asserted, so the sale is still stored
               ' below.
               Try
@@ -97,7 +97,7 @@ Partial Public Class cEposEngine
         ' With no open sale, the shutdown journal entry is written only when an app path is set,
         ' because the journal lives under that path.
         If gblOptions.szAppPath IsNot Nothing AndAlso gblOptions.szAppPath.Length > 0 Then
-          cJournalFile.AddJournalEntry(gblOptions.szAppPath, cUsrTxt.Txt("FenroZa ShutDown") & " " & Date.Now.ToShortTimeString, cTransaction.eManualJournalTypes.eFullEcho, gblOptions.cThisECR, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, False, 0, 0, Nothing, GetCurrentSession, 0)
+          cJournalFile.AddJournalEntry(gblOptions.szAppPath, cUsrTxt.Txt("PosLink ShutDown") & " " & Date.Now.ToShortTimeString, cTransaction.eManualJournalTypes.eFullEcho, gblOptions.cThisECR, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, False, 0, 0, Nothing, GetCurrentSession, 0)
         End If
         ' Only a clerk with an ID above zero is marked as logged out; a zero or negative ID skips
         ' the clerk status update.
@@ -481,7 +481,7 @@ Partial Public Class cEposEngine
       ' example, "12.0.1" triggers a download and "13.0.3" does not. A null version string skips
       ' the download.
       If szFileVersion IsNot Nothing AndAlso Not szFileVersion.StartsWith("13") Then
-        Dim objInterface As cInterfaces.cProxyInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eFenroZaLiveSupport), cInterfaces.cProxyInterface)
+        Dim objInterface As cInterfaces.cProxyInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.ePosLinkLiveSupport), cInterfaces.cProxyInterface)
 
         Dim objVersionCheck As cCheckForUpdates = New cCheckForUpdates(gblOptions.cThisECR.GetFlag2(cECRRec.eFlags2.NoVersionUpdatesCheck), objInterface.Address, objInterface.UserName, objInterface.Password,
                                                                        objInterface.Domain, objInterface.Port, gblOptions.szVersionString, objInterface.Flag1(cInterfaces.cProxyInterface.eProxyFlags.DisableProxy),

@@ -6,7 +6,7 @@ Imports System.Drawing.Printing
 Imports EposComms
 Imports EposDatabase
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cPrintDocument
 
 #Region " Lookups and Config "

@@ -7,7 +7,7 @@ Imports EposDatabase.cTransaction
 Imports HoneywellDriver.basPrinter
 Imports EposDatabase.cMedia
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class cPrinting
     ''' <summary>
     ''' Returns the SendMail result. It returns False without trying to send when no receipt file

@@ -1,5 +1,5 @@
 Imports PosLink
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Public Class frmChangePrinterTextDetail
     Inherits frmProgramBase
 
@@ -48,7 +48,7 @@ Public Class frmChangePrinterTextDetail
     ''' <summary>
     ''' Only the confirmed path copies the edited values back; callers read them through DetRecord.
     ''' </summary>
-    Private Sub frmChangeAdjustmentWatch_OnOKPressed(ByVal sender As Object, ByVal e As FenroZa.frmProgramBase.ProgramOKEventArgs) Handles MyBase.OnOKPressed
+    Private Sub frmChangeAdjustmentWatch_OnOKPressed(ByVal sender As Object, ByVal e As PosLink.frmProgramBase.ProgramOKEventArgs) Handles MyBase.OnOKPressed
       m_objRec.m_szText = Me.txtDescription.Text
       m_objRec.m_bBold = Me.chkBold.Checked
       m_objRec.m_bDBLWidth = Me.chkDBLWidth.Checked

@@ -24,7 +24,7 @@ Imports WindowsServices
 Imports System.Net.Sockets
 Imports WindowsServices.cTCPServer
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class frmChipAndPinProcess
     Inherits frmPopupBase
 

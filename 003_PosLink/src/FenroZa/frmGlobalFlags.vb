@@ -9,7 +9,7 @@ Imports CustomControl
 Imports SoapApis
 
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class frmGlobalFlags
     Inherits frmProgramBase
 

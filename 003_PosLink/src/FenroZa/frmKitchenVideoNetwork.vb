@@ -1,7 +1,7 @@
 Imports PosLink
 Imports EposDatabase
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Public Class frmKitchenVideoNetwork
     Inherits frmProgramBase
     Private m_rstKVNetwork As New cKitchenVideo
@@ -279,7 +279,7 @@ Public Class frmKitchenVideoNetwork
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim lDOCNo As Long = cKVDocument.GetDOCID(gblOptions.cThisECR)
-        Dim oKvDocument As cKVDocument = New cKVDocument(lDOCNo, Date.Now, gblOptions.cThisECR.FenroZaVersion, gblOptions.cThisECR.BusinessDate)
+        Dim oKvDocument As cKVDocument = New cKVDocument(lDOCNo, Date.Now, gblOptions.cThisECR.PosLinkVersion, gblOptions.cThisECR.BusinessDate)
         oKvDocument.KVNo = m_lCurrentOffset
         oKvDocument.TransType = cTransaction.eTrackType.eKVNetwork
         oKvDocument.TransOffset = 1

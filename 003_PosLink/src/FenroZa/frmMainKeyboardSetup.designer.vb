@@ -1,8 +1,8 @@
 Imports PosLink
-Namespace Global.FenroZa
+Namespace Global.PosLink
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmMainKeyboardSetup
-    Inherits FenroZa.frmProgramBase
+    Inherits PosLink.frmProgramBase
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -2,7 +2,7 @@ Imports PosLink
 Imports CustomControl
 Imports EposDatabase
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Public Class frmMainKeyboardSetup
     Private m_KeyHead As New cKeyboardHead
     Private m_KeyDet As New cKeyboardDet

@@ -1,9 +1,9 @@
 Imports PosLink
 Imports EposDatabase.cTimeRestrictionsRec
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Public Class frmMediaPromptGroups
-    Inherits FenroZa.frmProgramBase
+    Inherits PosLink.frmProgramBase
     Private m_RstPromptGroupsHead As New EposDatabase.cMediaPrompGroupsHead
     Private m_RstPromptGroupsDet As New EposDatabase.cMediaPrompGroupsDetail
     Private m_rstTimeRestrictions As New EposDatabase.cTimeRestrictions

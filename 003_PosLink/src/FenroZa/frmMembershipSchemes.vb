@@ -2,9 +2,9 @@ Imports PosLink
 Imports System.Drawing.Drawing2D
 Imports EposDatabase
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Public Class frmMembershipSchemes
-    Inherits FenroZa.frmProgramBase
+    Inherits PosLink.frmProgramBase
 
     Private m_rst As New cMembershipSchemes
     Private m_rstMembershipSchemesAdjustments As New cMembershipSchemesAdjustments
@@ -222,7 +222,7 @@ Public Class frmMembershipSchemes
 
     End Sub
 
-    Private Sub frmCID_OnOKPressed(ByVal sender As Object, ByVal e As FenroZa.frmProgramBase.ProgramOKEventArgs) Handles Me.OnOKPressed
+    Private Sub frmCID_OnOKPressed(ByVal sender As Object, ByVal e As PosLink.frmProgramBase.ProgramOKEventArgs) Handles Me.OnOKPressed
 
         Call SaveRecord()
 

@@ -2,11 +2,11 @@ Imports PosLink
 Imports EposDatabase
 Imports CustomControl.ListBoxEx
 Imports CustomControl
-Imports FenroZa.mainModule
+Imports PosLink.mainModule
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 Partial Public Class frmPlus
-    Inherits FenroZa.frmProgramBase
+    Inherits PosLink.frmProgramBase
 
 
 #Region "Diet Suitabilitty"

@@ -1,5 +1,5 @@
 Imports PosLink
-Namespace Global.FenroZa
+Namespace Global.PosLink
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmPrinterNetwork
     Inherits frmProgramBase

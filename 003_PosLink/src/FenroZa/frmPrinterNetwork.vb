@@ -1,7 +1,7 @@
 Imports PosLink
 Imports EposDatabase
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 ''' <summary>
 ''' Back-office screen for one printer record, keyed by PrinterNo, which is held in
 ''' m_lCurrentOffset.

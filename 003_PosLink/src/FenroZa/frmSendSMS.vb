@@ -1,10 +1,10 @@
 Imports PosLink
-Namespace Global.FenroZa
+Namespace Global.PosLink
 ''' <summary>
 ''' Progress popup that sends one text message on a worker thread.
 ''' </summary>
 Public Class frmSendSMS
-    Inherits FenroZa.frmPopupBase
+    Inherits PosLink.frmPopupBase
 
 
     Private m_szPhoneNo As String = String.Empty

@@ -1,13 +1,13 @@
 Imports PosLink
 Imports CustomControl
 
-Namespace Global.FenroZa
+Namespace Global.PosLink
 ''' <summary>
 ''' Popup listing kitchen orders of one status type, refreshed every five seconds, with one button
 ''' that moves the selected order to its next status.
 ''' </summary>
 Public Class frmShowKitchenOrders
-    Inherits FenroZa.frmPopupBase
+    Inherits PosLink.frmPopupBase
 
 
     Private m_objHandleKeys As cEposEngine = Nothing

@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json
-Imports PosLink.PosLink.Classes
+Imports PosLink.Classes
 
-Namespace PosLink.Classes.GetPosData
+Namespace Classes.GetPosData
 
     ''' <summary>
     ''' This class is both the formatter and the record it serializes. Newtonsoft writes every

@@ -1,6 +1,6 @@
 Imports System.Drawing.Printing
 Imports PosLink.cStockNetConnection
-Namespace PosLink.Classes.GetPosData
+Namespace Classes.GetPosData
 Interface IPosDataFormatter
     ''' <summary>
     ''' ByRef: an implementation may replace the caller's response object itself.
