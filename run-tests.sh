@@ -9,10 +9,15 @@ dotnet build PosLink.slnx -nologo -v q
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 status=0
 found=0
+log=$(mktemp)
 for dll in $(find . -path '*/tests/*/bin/Debug/*.Tests.dll' -not -path '*/obj/*' | sort); do
   found=1
   echo "== $dll"
-  mono "$runner" "$dll" -noshadow || status=1
+  mono "$runner" "$dll" -noshadow | tee -a "$log" || status=1
 done
 [ "$found" = 1 ] || { echo "no test assembly found"; exit 1; }
+# One closing line for all assemblies: "N passed, N failed".
+grep -oE 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' "$log" |
+  awk -F'[:,] *' '{t+=$2; e+=$4; f+=$6; s+=$8} END {printf "%d passed, %d failed, %d skipped\n", t-e-f-s, e+f, s}'
+rm -f "$log"
 exit $status
