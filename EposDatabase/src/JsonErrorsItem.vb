@@ -1,0 +1,2 @@
+Public Class JsonErrorsItem
+End Class

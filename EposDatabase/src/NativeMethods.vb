@@ -1,0 +1,8 @@
+Public Class NativeMethods
+
+    Public Enum ICMPStatusEnum
+        BadRoute
+        Success
+    End Enum
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cAdjustMentGroups
+End Class

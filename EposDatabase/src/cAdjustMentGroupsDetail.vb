@@ -1,0 +1,2 @@
+Public Class cAdjustMentGroupsDetail
+End Class

@@ -1,0 +1,12 @@
+Public Class cAdjustMentGroupsDetailRec
+
+    Public Enum enumLinkType
+        eLinkMajor
+        eLinkPlu
+        eLinkSales
+        MajorGroup
+        Plu
+        SalesGroup
+    End Enum
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cAdjustmentTotal
+End Class

@@ -1,0 +1,2 @@
+Public Class cAdjustments
+End Class

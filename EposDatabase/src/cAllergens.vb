@@ -1,0 +1,2 @@
+Public Class cAllergens
+End Class

@@ -1,0 +1,6 @@
+Public Class cBarcodes
+
+    Public Class cPriceFromBarCodeResult
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cBatchReportsDet
+End Class

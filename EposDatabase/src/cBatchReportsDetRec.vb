@@ -1,0 +1,2 @@
+Public Class cBatchReportsDetRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cBatchReportsHead
+End Class

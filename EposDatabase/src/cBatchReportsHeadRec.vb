@@ -1,0 +1,2 @@
+Public Class cBatchReportsHeadRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cCCTVDevice
+End Class

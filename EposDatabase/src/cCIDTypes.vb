@@ -1,0 +1,2 @@
+Public Class cCIDTypes
+End Class

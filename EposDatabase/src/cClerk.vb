@@ -1,0 +1,2 @@
+Public Class cClerk
+End Class

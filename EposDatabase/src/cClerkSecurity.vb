@@ -1,0 +1,2 @@
+Public Class cClerkSecurity
+End Class

@@ -1,0 +1,2 @@
+Public Class cClerkSecurityRec
+End Class

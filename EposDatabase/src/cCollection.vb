@@ -1,0 +1,2 @@
+Public Class cCollection
+End Class

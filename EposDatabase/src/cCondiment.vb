@@ -1,0 +1,2 @@
+Public Class cCondiment
+End Class

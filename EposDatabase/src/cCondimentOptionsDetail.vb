@@ -1,0 +1,2 @@
+Public Class cCondimentOptionsDetail
+End Class

@@ -1,0 +1,6 @@
+Public Class cCondimentOptionsHeader
+
+    Public Class cCondimentOptionsHeaderRec
+    End Class
+
+End Class

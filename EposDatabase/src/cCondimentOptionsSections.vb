@@ -1,0 +1,2 @@
+Public Class cCondimentOptionsSections
+End Class

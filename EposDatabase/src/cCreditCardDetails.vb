@@ -1,0 +1,2 @@
+Public Class cCreditCardDetails
+End Class

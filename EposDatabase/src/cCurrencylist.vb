@@ -1,0 +1,2 @@
+Public Class cCurrencylist
+End Class

@@ -1,0 +1,2 @@
+Public Class cCustomCashDec
+End Class

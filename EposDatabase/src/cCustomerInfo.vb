@@ -1,0 +1,2 @@
+Public Class cCustomerInfo
+End Class

@@ -1,0 +1,2 @@
+Public Class cDRSValues
+End Class

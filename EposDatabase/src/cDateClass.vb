@@ -1,0 +1,2 @@
+Public Class cDateClass
+End Class

@@ -1,0 +1,2 @@
+Public Class cDateRestrictions
+End Class

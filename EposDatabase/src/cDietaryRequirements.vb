@@ -1,0 +1,2 @@
+Public Class cDietaryRequirements
+End Class

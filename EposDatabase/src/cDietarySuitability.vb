@@ -1,0 +1,2 @@
+Public Class cDietarySuitability
+End Class

@@ -1,0 +1,2 @@
+Public Class cEFTCardMappings
+End Class

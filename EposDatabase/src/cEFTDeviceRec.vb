@@ -1,0 +1,9 @@
+Public Class cEFTDeviceRec
+
+    Public Enum eWorldPayType
+        ePayAtTable
+        ePayPoint
+        eTerminal
+    End Enum
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cExternalAppConfiguration
+End Class

@@ -1,0 +1,2 @@
+Public Class cExternalDeviceScreen
+End Class

@@ -1,0 +1,6 @@
+Public Class cFiscalisationClientID
+
+    Public Class cFiscalisationClientIDRec
+    End Class
+
+End Class

@@ -1,0 +1,6 @@
+Public Class cFiscalisationErrors
+
+    Public Class cFiscalisationErrorsRec
+    End Class
+
+End Class

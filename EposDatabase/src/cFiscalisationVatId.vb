@@ -1,0 +1,6 @@
+Public Class cFiscalisationVatId
+
+    Public Class cFiscalisationVatIdRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cFontFamily
+End Class

@@ -1,0 +1,2 @@
+Public Class cFunctionsRec
+End Class

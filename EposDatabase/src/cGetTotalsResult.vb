@@ -1,0 +1,2 @@
+Public Class cGetTotalsResult
+End Class

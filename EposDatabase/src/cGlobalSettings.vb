@@ -1,0 +1,9 @@
+Public Class cGlobalSettings
+
+    Public Class cBaseGlobalSettingsRec
+    End Class
+
+    Public Class cCurrencySettings
+    End Class
+
+End Class

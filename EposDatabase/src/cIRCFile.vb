@@ -1,0 +1,2 @@
+Public Class cIRCFile
+End Class

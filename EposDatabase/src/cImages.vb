@@ -1,0 +1,58 @@
+Public Class cImages
+
+    Public Enum eImageType
+        All
+        BIOSCAN
+        Coin_Denomination_Images_Jpg
+        Coin_Selector_Logo
+        DOUBLESCREEN
+        eBackground
+        eBioMetrics
+        eClerkBioMetricTemplate
+        EFT_APK_FLAGS
+        eImageButton
+        eImageCustomButton
+        eImageFooter
+        eImageHeader
+        eImageModifiers
+        eImageScreen
+        eImageSlideShow1
+        eKeyboardImages
+        eKioskImages
+        eKioskScreenSaverImages
+        eNotesImages
+        eOrderButton
+        ePrinterLogoImages
+        eRearDisplay
+        eRearDisplayImages
+        eRearDisplayPole
+        eRearDisplayVideos
+        eReceiptImages
+        eScreenSaverImages
+        eSlideShow
+        eSlideShowVideo
+        eSplashImage2
+        eTablePlan
+        eTablePlanImages
+        eWhiteZapper
+        eZapperImages
+        Image_Config_Xml
+        KEYBOARD
+        KIOSK
+        KIOSKSCREENSAVER
+        m_kiRearImage
+        ParkingImages
+        PLU
+        PRINTERLOGO
+        RECEIPTIMAGE
+        SCREENSAVER
+        TABLEPLAN
+        Tender_Denomination_Images
+        Tender_Denomination_Images_Jpg
+        TickSnake
+        TickSparkle
+        TickStripe
+        Till_Receipt_Logo
+    End Enum
+
+End Class

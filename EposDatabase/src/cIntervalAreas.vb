@@ -1,0 +1,2 @@
+Public Class cIntervalAreas
+End Class

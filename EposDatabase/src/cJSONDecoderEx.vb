@@ -1,0 +1,2 @@
+Public Class cJSONDecoderEx
+End Class

@@ -1,0 +1,2 @@
+Public Class cKeyboardDet
+End Class

@@ -1,0 +1,2 @@
+Public Class cKeyboardDetRec
+End Class

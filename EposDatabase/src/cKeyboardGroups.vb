@@ -1,0 +1,2 @@
+Public Class cKeyboardGroups
+End Class

@@ -1,0 +1,2 @@
+Public Class cKeyboardHead
+End Class

@@ -1,0 +1,76 @@
+Public Class cKeyboardWedge
+
+    Public Event OnBufferCleared(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Event OnKeyPress(ByVal sender As Object, ByVal e As cKeyboardWedge.WedgeKeyPressEventArgs)
+    Public Event OnPacketRecieved(ByVal sender As Object, ByVal e As cKeyboardWedge.PacketRecievedEventArgs)
+    Public Event OnUnHandledData(ByVal sender As Object, ByVal e As cKeyboardWedge.UnHandledDataEventArgs)
+
+    Public Class PacketRecievedEventArgs
+        Inherits EventArgs
+    End Class
+
+    Public Enum ReaderTypes
+        _NotDefined
+        eNone
+        eUnknown
+        none
+        NotSet
+        Unknown
+        BarCode
+        BarCodeReader
+        Biometric
+        CardSwipe
+        ClerkButton
+        Dallas
+        e_5LoyaltyQR
+        eBarCode
+        eBarCodeScanner
+        eBarReaderType
+        eBluetooth
+        eCardReaderNFC
+        eClear
+        eDallasKey
+        eDallasKeyOff
+        eDallasKeyOn
+        eFingerPrint
+        eKeyboard
+        eKeyboardEntry
+        eMagCard
+        eMagCardReader
+        eMagReaderType
+        eMagStripe
+        eMagSwipe
+        eManual
+        eManualEntry
+        eMsrMid
+        eNoCardType
+        eNoDeviceRead
+        enotspecifed
+        eProximity
+        eProximityTag
+        eRIFIDCard
+        eScanner
+        Fargo
+        FingerPrint
+        Mag1
+        Mag2
+        Magnetic
+        MagTek
+        MANENTRY
+        MSR
+        NoReader
+        SCANENTRY
+        ScottishIntervetCard
+        UnknownType
+        Verifone
+    End Enum
+
+    Public Class UnHandledDataEventArgs
+        Inherits EventArgs
+    End Class
+
+    Public Class WedgeKeyPressEventArgs
+        Inherits EventArgs
+    End Class
+
+End Class

@@ -1,0 +1,51 @@
+Public Class cKioskOrders
+
+    Public Class cAllocateOrderResult
+    End Class
+
+    Public Class cKioskOrdersRec
+
+        Public Enum eKPSendStatus
+            eAuthorised
+            eKPNotSend
+            eKPPending
+            eKPPrinterNotFound
+            eKPSend
+            eNoItems
+            eNotSendAsNotHot
+            eNotSent
+            ePrinted
+            eSent
+            eSentToPrinter
+            Failed
+            NoneRequired
+            NotSetUp
+            Pending
+            PendingPrint
+            Printed
+            Sent
+            WaitToSend
+        End Enum
+
+        Public Enum eStatusCode
+            Cancelled
+            Closed
+            Complete
+            eAccepted
+            eCancelled
+            eCollected
+            eComplete
+            eEposComplete
+            eEposPending
+            eNew
+            ePaid
+            eReady
+            eStarted
+            OrderComplete
+            pending
+            Placed
+        End Enum
+
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cKitchenVideoRec
+End Class

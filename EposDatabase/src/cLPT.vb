@@ -1,0 +1,2 @@
+Public Class cLPT
+End Class

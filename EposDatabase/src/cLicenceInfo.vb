@@ -1,0 +1,2 @@
+Public Class cLicenceInfo
+End Class

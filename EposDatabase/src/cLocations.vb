@@ -1,0 +1,2 @@
+Public Class cLocations
+End Class

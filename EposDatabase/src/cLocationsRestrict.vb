@@ -1,0 +1,2 @@
+Public Class cLocationsRestrict
+End Class

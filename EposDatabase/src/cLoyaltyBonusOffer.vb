@@ -1,0 +1,6 @@
+Public Class cLoyaltyBonusOffer
+
+    Public Class cLoyaltyBonusRewardRec
+    End Class
+
+End Class

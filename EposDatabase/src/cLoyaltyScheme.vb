@@ -1,0 +1,2 @@
+Public Class cLoyaltyScheme
+End Class

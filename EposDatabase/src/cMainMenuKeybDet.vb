@@ -1,0 +1,2 @@
+Public Class cMainMenuKeybDet
+End Class

@@ -1,0 +1,2 @@
+Public Class cMajorGroups
+End Class

@@ -1,0 +1,2 @@
+Public Class cMedia
+End Class

@@ -1,0 +1,6 @@
+Public Class cMediaPrompGroupsDetail
+
+    Public Class cMediaPrompGroupsDetailRec
+    End Class
+
+End Class

@@ -1,0 +1,6 @@
+Public Class cMediaPrompGroupsHead
+
+    Public Class cMediaPrompGroupsHeadRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cMicrosComms
+End Class

@@ -1,0 +1,2 @@
+Public Class cModifiers
+End Class

@@ -1,0 +1,2 @@
+Public Class cModifiersRec
+End Class

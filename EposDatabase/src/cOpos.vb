@@ -1,0 +1,2 @@
+Public Class cOpos
+End Class

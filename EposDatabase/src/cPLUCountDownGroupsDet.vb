@@ -1,0 +1,2 @@
+Public Class cPLUCountDownGroupsDet
+End Class

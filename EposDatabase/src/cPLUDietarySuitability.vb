@@ -1,0 +1,6 @@
+Public Class cPLUDietarySuitability
+
+    Public Class cPLUDietarySuitabilityRec
+    End Class
+
+End Class

@@ -1,0 +1,6 @@
+Public Class cPLUVariants
+
+    Public Class cPLUVariantsRec
+    End Class
+
+End Class

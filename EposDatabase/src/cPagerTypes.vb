@@ -1,0 +1,6 @@
+Public Class cPagerTypes
+
+    Public Class cPagerTypesRec
+    End Class
+
+End Class

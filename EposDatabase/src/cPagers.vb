@@ -1,0 +1,6 @@
+Public Class cPagers
+
+    Public Class cPagersRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cPaymentKeybDet
+End Class

@@ -1,0 +1,2 @@
+Public Class cPingUtil
+End Class

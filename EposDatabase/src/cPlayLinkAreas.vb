@@ -1,0 +1,6 @@
+Public Class cPlayLinkAreas
+
+    Public Class cPlayLinkAreasRec
+    End Class
+
+End Class

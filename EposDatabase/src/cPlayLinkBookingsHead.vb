@@ -1,0 +1,18 @@
+Public Class cPlayLinkBookingsHead
+
+    Public Class cPlayLinkBookingAvailabilityRec
+    End Class
+
+    Public Class cPlayLinkBookingsHeadRec
+    End Class
+
+    Public Enum eStatus
+        Departed
+        eAdvanceBooking
+        eCheckIn
+        eComplete
+        ePulledTrans
+        SeatedCheckedIn
+    End Enum
+
+End Class

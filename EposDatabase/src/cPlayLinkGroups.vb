@@ -1,0 +1,15 @@
+Public Class cPlayLinkGroups
+
+    Public Class cPlayLinkGroupsRec
+
+        Public Enum eDepositType
+            eNone
+            eAmount
+            ePercentage
+            ePercentageAmount
+            eQty
+        End Enum
+
+    End Class
+
+End Class

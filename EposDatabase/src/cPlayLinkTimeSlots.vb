@@ -1,0 +1,6 @@
+Public Class cPlayLinkTimeSlots
+
+    Public Class cPlayLinkSlot
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cPlu
+End Class

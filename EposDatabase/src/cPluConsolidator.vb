@@ -1,0 +1,2 @@
+Public Class cPluConsolidator
+End Class

@@ -1,0 +1,2 @@
+Public Class cPluCountDownGroups
+End Class

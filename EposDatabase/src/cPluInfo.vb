@@ -1,0 +1,2 @@
+Public Class cPluInfo
+End Class

@@ -1,0 +1,2 @@
+Public Class cPluPrices
+End Class

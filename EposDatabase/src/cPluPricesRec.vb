@@ -1,0 +1,2 @@
+Public Class cPluPricesRec
+End Class

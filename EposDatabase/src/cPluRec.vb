@@ -1,0 +1,2 @@
+Public Class cPluRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cPluStock
+End Class

@@ -1,0 +1,2 @@
+Public Class cPosError
+End Class

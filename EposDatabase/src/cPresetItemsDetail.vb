@@ -1,0 +1,6 @@
+Public Class cPresetItemsDetail
+
+    Public Class cPresetItemsDetailRec
+    End Class
+
+End Class

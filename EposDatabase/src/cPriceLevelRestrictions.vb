@@ -1,0 +1,2 @@
+Public Class cPriceLevelRestrictions
+End Class

@@ -1,0 +1,2 @@
+Public Class cPriceLevelsRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cPricelevels
+End Class

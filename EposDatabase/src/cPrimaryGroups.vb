@@ -1,0 +1,2 @@
+Public Class cPrimaryGroups
+End Class

@@ -1,0 +1,2 @@
+Public Class cPrintGroup
+End Class

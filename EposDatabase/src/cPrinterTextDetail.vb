@@ -1,0 +1,6 @@
+Public Class cPrinterTextDetail
+
+    Public Class cPrinterTextDetailRec
+    End Class
+
+End Class

@@ -1,0 +1,12 @@
+Public Class cPrintersRec
+
+    Public Enum eNumLabelSize
+        None
+        e1inchLabel
+        Small
+        XTRASmall
+        ZSmall
+        ZZSmall
+    End Enum
+
+End Class

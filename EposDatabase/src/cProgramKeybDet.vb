@@ -1,0 +1,2 @@
+Public Class cProgramKeybDet
+End Class

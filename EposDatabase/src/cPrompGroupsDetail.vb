@@ -1,0 +1,38 @@
+Public Class cPrompGroupsDetail
+
+    Public Class cPrompGroupsDetailRec
+    End Class
+
+    Public Enum ePromptType
+        eNone
+        eCONDIMENT
+        eItemIngredient
+        eItemNumber
+        eItemPlu
+        eMainKeyBoard
+        eModifier
+        eNOTE_LINE
+        eOpenPriceLevel
+        ePLU
+        eQuikeyKeyBoard
+        LinkToCondimentGrp
+        LinkToMainKeyboardGrp
+        Modifier
+        NoPopup
+        PLU
+        PricedModifier
+        PriceLevel
+        PROMPT_PLU_CATEGORY
+        PROMPT_PLU_NO
+        PromptUpgrade_2
+        PromptUpsell_1
+        QuickService_7
+        RelayPluGrp
+        SetDependanttotallisted_8
+        SetDeptart_6
+        StockItem
+        UpSell
+        VoucherUpsell
+    End Enum
+
+End Class

@@ -1,0 +1,6 @@
+Public Class cPrompGroupsHead
+
+    Public Class cPrompGroupsHeadRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cQuickServiceKeyboardDet
+End Class

@@ -1,0 +1,2 @@
+Public Class cRearDisplay
+End Class

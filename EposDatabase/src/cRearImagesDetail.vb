@@ -1,0 +1,6 @@
+Public Class cRearImagesDetail
+
+    Public Class cRearImagesDetailRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cRearImagesHead
+End Class

@@ -1,0 +1,2 @@
+Public Class cReasonCodesRec
+End Class

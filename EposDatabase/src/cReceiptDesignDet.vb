@@ -1,0 +1,2 @@
+Public Class cReceiptDesignDet
+End Class

@@ -1,0 +1,2 @@
+Public Class cReceiptDesignHead
+End Class

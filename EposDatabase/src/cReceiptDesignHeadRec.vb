@@ -1,0 +1,2 @@
+Public Class cReceiptDesignHeadRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cReceiptDesignRec
+End Class

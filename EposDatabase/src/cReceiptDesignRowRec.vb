@@ -1,0 +1,2 @@
+Public Class cReceiptDesignRowRec
+End Class

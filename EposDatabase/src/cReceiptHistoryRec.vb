@@ -1,0 +1,2 @@
+Public Class cReceiptHistoryRec
+End Class

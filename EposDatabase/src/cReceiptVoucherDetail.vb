@@ -1,0 +1,2 @@
+Public Class cReceiptVoucherDetail
+End Class

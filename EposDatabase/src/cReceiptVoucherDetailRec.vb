@@ -1,0 +1,2 @@
+Public Class cReceiptVoucherDetailRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cReceiptVoucherHead
+End Class

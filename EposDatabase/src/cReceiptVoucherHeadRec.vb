@@ -1,0 +1,2 @@
+Public Class cReceiptVoucherHeadRec
+End Class

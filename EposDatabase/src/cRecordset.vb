@@ -1,0 +1,6 @@
+Public Class cRecordset
+
+    Public Class cProgInfo
+    End Class
+
+End Class

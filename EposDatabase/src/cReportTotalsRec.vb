@@ -1,0 +1,2 @@
+Public Class cReportTotalsRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cReportsKeybDet
+End Class

@@ -1,0 +1,2 @@
+Public Class cRoomChargeCodeMappingsRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cRoomShiftNumbersRec
+End Class

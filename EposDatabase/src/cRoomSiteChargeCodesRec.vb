@@ -1,0 +1,2 @@
+Public Class cRoomSiteChargeCodesRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cSalesBroadcast
+End Class

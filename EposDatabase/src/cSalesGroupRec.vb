@@ -1,0 +1,2 @@
+Public Class cSalesGroupRec
+End Class

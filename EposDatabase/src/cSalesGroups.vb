@@ -1,0 +1,2 @@
+Public Class cSalesGroups
+End Class

@@ -1,0 +1,6 @@
+Public Class cSeatingAreaDefaultKeyboards
+
+    Public Class cSeatingAreaDefaultKeyboardsRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cSeatingAreaTableZones
+End Class

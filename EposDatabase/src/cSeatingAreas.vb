@@ -1,0 +1,2 @@
+Public Class cSeatingAreas
+End Class

@@ -1,0 +1,2 @@
+Public Class cSeatingAreasRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cSerialPortEx
+End Class

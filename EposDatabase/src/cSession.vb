@@ -1,0 +1,2 @@
+Public Class cSession
+End Class

@@ -1,0 +1,6 @@
+Public Class cSimpleJSONRead
+
+    Public Class cFieldRec
+    End Class
+
+End Class

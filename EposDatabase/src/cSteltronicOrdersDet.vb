@@ -1,0 +1,12 @@
+Public Class cSteltronicOrdersDet
+
+    Public Class cSteltronicOrdersDetRec
+
+        ' 003 names no member of this enum: it holds only the zero value.
+        Public Enum eLineType
+            None
+        End Enum
+
+    End Class
+
+End Class

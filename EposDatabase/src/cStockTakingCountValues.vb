@@ -1,0 +1,2 @@
+Public Class cStockTakingCountValues
+End Class

@@ -1,0 +1,2 @@
+Public Class cStockTakingItemRec
+End Class

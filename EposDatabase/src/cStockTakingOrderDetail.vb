@@ -1,0 +1,6 @@
+Public Class cStockTakingOrderDetail
+
+    Public Class cOrderDetRec
+    End Class
+
+End Class

@@ -1,0 +1,6 @@
+Public Class cStockTakingProducts
+
+    Public Class cProductRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cStockTakingRecipies
+End Class

@@ -1,0 +1,2 @@
+Public Class cStockTakingTaxRates
+End Class

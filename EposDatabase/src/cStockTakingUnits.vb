@@ -1,0 +1,2 @@
+Public Class cStockTakingUnits
+End Class

@@ -1,0 +1,2 @@
+Public Class cTablePlanDet
+End Class

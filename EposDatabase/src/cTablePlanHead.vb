@@ -1,0 +1,2 @@
+Public Class cTablePlanHead
+End Class

@@ -1,0 +1,26 @@
+Public Class cTaxGroupLinks
+
+    Public Class cTaxGroupsLinksTreeRec
+    End Class
+
+    Public Enum eLinkType
+        Major
+        MajorGroupNode
+        Plu
+        PluNode
+        re_MajorGroup
+        re_PLU
+        re_PLUTaxCodes
+        re_SalesGroup
+        re_System
+        RULE_TYPE_INITIAL
+        RULE_TYPE_TAXGROUP_FOR_MAJORGROUP
+        RULE_TYPE_TAXGROUP_FOR_PRODUCT
+        RULE_TYPE_TAXGROUP_FOR_PRODUCT_CODE
+        RULE_TYPE_TAXGROUP_FOR_SALESGROUP
+        SalesGroupNode
+        System
+        TaxRateNode
+    End Enum
+
+End Class

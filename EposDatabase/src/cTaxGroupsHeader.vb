@@ -1,0 +1,2 @@
+Public Class cTaxGroupsHeader
+End Class

@@ -1,0 +1,2 @@
+Public Class cTaxRates
+End Class

@@ -1,0 +1,2 @@
+Public Class cThemes
+End Class

@@ -1,0 +1,2 @@
+Public Class cTillRestrictions
+End Class

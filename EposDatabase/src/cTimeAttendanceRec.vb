@@ -1,0 +1,2 @@
+Public Class cTimeAttendanceRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cTimeRestrictions
+End Class

@@ -1,0 +1,2 @@
+Public Class cTrackMasterRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cTrackingMaster
+End Class

@@ -1,0 +1,249 @@
+Public Class cTransaction
+
+    Public Class cAdjustmentResult
+    End Class
+
+    Public Class cApplyDiscItem
+    End Class
+
+    Public Class cBasketTotalResult
+    End Class
+
+    Public Class cEndTransactionResult
+    End Class
+
+    Public Class cPrintText
+    End Class
+
+    Public Class cRefundMediaRec
+    End Class
+
+    Public Class cWritePendingSalesResult
+    End Class
+
+    Public Enum eManualJournalTypes
+        CheckDiskRunAtEOD
+        eBreakIn
+        eBreakOut
+        eClockOff
+        eClockOn
+        eEftBillLodge
+        eEFTInfo
+        EFTLockReset
+        eFullEcho
+        eGeneralMsg
+        eJnlEndOfSession
+        ejtTimeAdjustment
+        ektjEFTBillLodgeAbort
+        ektjManual
+        eMgrManualConfigUpdate
+        EodCompleted
+        eOverrideClerk
+        ErrMsg
+        ErrorLog
+        eShutDownPC
+        eStoreTrackMarker
+        eTranServer
+        eTranServiceJournal
+        FunctionKey
+        PaymentMediaUsed
+        Report
+        StartOfDay
+        TimeServerTimeAdjustment
+    End Enum
+
+    Public Enum eNumResStatus
+        NotSet
+        eArrived
+        eBill
+        eBillPrinted
+        eClean
+        eCleaned
+        eCleaning
+        eClosed
+        eCourse10
+        eCourse11
+        eCourse12
+        eCourse13
+        eCourse14
+        eCourse15
+        eCourse16
+        eCourse5
+        eCourse6
+        eCourse7
+        eCourse8
+        eCourse9
+        eDessert
+        eDessertCalled
+        eDrinks
+        eDrinksCalled
+        eMain
+        eMainCalled
+        eNeutral
+        eNoStatus
+        eOpen
+        ePaid
+        ePrepaid
+        eRound10Called
+        eRound11Called
+        eRound1Called
+        eRound2Called
+        eRound3Called
+        eRound4Called
+        eRound5Called
+        eRound6Called
+        eRound7Called
+        eRound8Called
+        eRound9Called
+        eSaleFinalised
+        eSeated
+        eStarter
+        eStarterCalled
+        eStarters
+        ResBillPrinted
+    End Enum
+
+    Public Enum eNumResType
+        None
+        Deposit
+        eArrived
+        eFromResTable
+        eNumResType_ComeAndPay
+        eResConfirmed
+        eReservation
+        eReservationAllocated
+        eReservationArrived
+        eReservationNoShow
+        eReservationsUnallocated
+        eReservationWalkin
+        eTableReservation
+        eWalkIn
+    End Enum
+
+    Public Enum eNumWebOrderType
+        CollectionOrder
+        DeliveryOrder
+        eCollection
+        eDelivery
+        kiosk
+        not_set
+        PAT
+        QSO
+    End Enum
+
+    Public Enum eTrackType
+        eNone
+        eUnknown
+        None
+        [Nothing]
+        Unknown
+        _NoSale
+        _TableNo
+        AccountTabs
+        AddTransaction
+        Any
+        BarT
+        Bill
+        BillNo
+        Check
+        Clerk
+        ClerkTrack
+        Cover
+        Covers
+        CT_CLERK
+        CT_TAB
+        CT_TABLE
+        eAdded
+        eAll
+        eBarTab
+        eBooked
+        eCachedBill
+        eCashier
+        eCashSale
+        eCheckInGuest
+        eCheckTrack
+        eClerk
+        eClerkTrack
+        eCustomer
+        eFastTrack
+        eFloatTrack
+        ekSale
+        ekTab
+        ekTable
+        eKVNetwork
+        eNo
+        ENormalTrade
+        eNoTypeEntered
+        eOnTable
+        ePayZoneBilled
+        ePayZoneTransaction
+        ePed
+        ePos
+        ePreReceiptOrChit
+        eQuickSale
+        eRegularSale
+        eRestaurant
+        eRetail
+        eSale
+        eSaleTrack
+        eStaffClerk
+        eta_GlobalTable
+        eta_LocalTable
+        eta_NamedTab
+        eTab
+        eTabCompress
+        eTable
+        eTableAndTab
+        eTableNumber
+        eTablePlan
+        eTables
+        eTableTrack
+        eTabs
+        eTabTrack
+        etClerkTrack
+        eTrackChecks
+        eTrackClerkSale
+        eTrackOnly
+        eTrackSaveCheck
+        eTrackTableNo
+        eTransactionHistory
+        eTransactionHistorySeatingArea
+        eTTOpenTable
+        eTTRunningTotal
+        eWaiterTrack
+        eWebTrack
+        InternalCleckTrack
+        Locator
+        NormalSale
+        not_set
+        NotUsed
+        Pass
+        Pos
+        QSR
+        RestaurantTable
+        Sale
+        Sales
+        SeatingArea
+        Suspend
+        Tab
+        Table
+        TableTrack
+        Tabs
+        TabTrack
+        Till
+        TRACK_TYPE_CLERK
+        TRACK_TYPE_NONE
+        TRACK_TYPE_TAB
+        TRACK_TYPE_TABLE
+        trtClerk
+        trtCustomer
+        trtTable
+        TT_ALEX
+        TT_LOCAL
+        TT_UNPAID
+        UserTab
+        UserTrack
+        WaiterTrack
+    End Enum
+
+End Class

@@ -1,0 +1,6 @@
+Public Class cUSB
+
+    Public Class cDeviceInfo
+    End Class
+
+End Class

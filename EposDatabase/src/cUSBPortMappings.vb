@@ -1,0 +1,2 @@
+Public Class cUSBPortMappings
+End Class

@@ -1,0 +1,8 @@
+Public Class cUpSellRulesDetRec
+
+    Public Enum eRuleCat
+        Apply
+        Show
+    End Enum
+
+End Class

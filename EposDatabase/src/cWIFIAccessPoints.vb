@@ -1,0 +1,2 @@
+Public Class cWIFIAccessPoints
+End Class

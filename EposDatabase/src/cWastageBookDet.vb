@@ -1,0 +1,6 @@
+Public Class cWastageBookDet
+
+    Public Class cWastageBookDetRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cWindowsPrinting
+End Class
