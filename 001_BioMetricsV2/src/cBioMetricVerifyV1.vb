@@ -487,7 +487,7 @@ Public Class cBioMetricVerifyV1
     ''' </summary>
     Protected Function ExtractFeatures(ByVal Sample As DPFP.Sample, ByVal Purpose As DPFP.Processing.DataPurpose, ByRef szException As String) As DPFP.FeatureSet
         Dim Extractor As New cDPFPFeatureExtraction()
-        Dim feedback As DPFP.Capture.CaptureFeedback = Capture.CaptureFeedback.None
+        Dim feedback As DPFP.Capture.CaptureFeedback = DPFP.Capture.CaptureFeedback.None
         Dim features As New DPFP.FeatureSet()
 
         Try

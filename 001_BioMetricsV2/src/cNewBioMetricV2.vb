@@ -103,6 +103,8 @@ Public Class cNewBioMetricV2
         eClosed = 0
         eOpenReader = 1
         eOpenEnrollment = 2
+        eVerification = eOpenReader
+        eEnrollment = eOpenEnrollment
     End Enum
     ''' <summary>
     ''' Chooses how m_objReader_On_Captured treats a capture. eClosed matches no case, so captures
