@@ -19,7 +19,7 @@ Public Class AppInsightsLogger
 
         ' Fails at construction if the container supplies no client, rather than on the first
         ' Track call.
-        ArgumentNullException.ThrowIfNull(telemetryClient, NameOf(telemetryClient))
+        If telemetryClient Is Nothing Then Throw New ArgumentNullException(NameOf(telemetryClient))
 
         _telemetryClient = telemetryClient
     End Sub

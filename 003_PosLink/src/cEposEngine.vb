@@ -64,7 +64,7 @@ Partial Public Class cEposEngine
     Private m_objWIFIMonitorThread As Thread
 
     'AppInsight Crash Logging
-    Private m_appInsights As IAppInsightLogger
+    Private m_appInsights As IAppInsightsLogger
 
     'Locks
 
