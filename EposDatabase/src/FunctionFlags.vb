@@ -1,5 +1,8 @@
 Namespace FunctionFlags
 
+    Public Class cAllocatePLUToKeyboardFlags
+    End Class
+
     Public Class cBaseFunctionFlags
 
         <Flags>
@@ -50,6 +53,9 @@ Namespace FunctionFlags
             eQualitySolutions
         End Enum
 
+    End Class
+
+    Public Class cEditPluFlags
     End Class
 
     Public Class cEmployeeRewards
@@ -247,6 +253,9 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cSplitBill
+    End Class
+
     Public Class cStockTaking
 
         Public Enum eEntryMethod
@@ -275,6 +284,21 @@ Namespace FunctionFlags
             eInPrepOrders
             eNewOrders
             eReadyOrders
+        End Enum
+
+    End Class
+
+    Public Class cWebBrowser
+
+        Public Enum eOSKType
+            None
+            Embedded
+            Windows
+        End Enum
+
+        <Flags>
+        Public Enum Flags
+            SHOW_SOFTKEYBOARD = 1
         End Enum
 
     End Class

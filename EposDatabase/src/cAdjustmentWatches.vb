@@ -1,0 +1,2 @@
+Public Class cAdjustmentWatches
+End Class

@@ -1,0 +1,2 @@
+Public Class cAdjustmentWatchesItem
+End Class

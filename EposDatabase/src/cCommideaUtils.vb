@@ -1,0 +1,6 @@
+Public Class cCommideaUtils
+
+    Public Class cGetIntegrationVersionResult
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cDeliveryLocationMappings
+End Class

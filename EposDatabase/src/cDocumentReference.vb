@@ -1,0 +1,9 @@
+Public Class cDocumentReference
+
+    Public Enum eProcessedState
+        eError
+        eProcessed
+        eWaiting
+    End Enum
+
+End Class

@@ -1,0 +1,6 @@
+Public Class cInStoreOrders
+
+    Public Class cInStoreOrdersRec
+    End Class
+
+End Class

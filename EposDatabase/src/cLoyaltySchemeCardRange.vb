@@ -1,0 +1,2 @@
+Public Class cLoyaltySchemeCardRange
+End Class

@@ -1,0 +1,2 @@
+Public Class cLoyaltySchemeCardRangeRec
+End Class

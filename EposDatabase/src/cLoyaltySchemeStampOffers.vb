@@ -1,0 +1,2 @@
+Public Class cLoyaltySchemeStampOffers
+End Class

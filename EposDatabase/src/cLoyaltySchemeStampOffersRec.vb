@@ -1,0 +1,2 @@
+Public Class cLoyaltySchemeStampOffersRec
+End Class

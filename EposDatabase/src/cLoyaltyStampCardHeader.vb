@@ -1,0 +1,2 @@
+Public Class cLoyaltyStampCardHeader
+End Class

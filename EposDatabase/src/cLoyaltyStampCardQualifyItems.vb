@@ -1,0 +1,2 @@
+Public Class cLoyaltyStampCardQualifyItems
+End Class

@@ -1,0 +1,2 @@
+Public Class cLoyaltyStampCardQualifyItemsRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cLoyaltyStampCardRewards
+End Class

@@ -1,0 +1,2 @@
+Public Class cLoyaltyStampCardRewardsRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cMacroDet
+End Class

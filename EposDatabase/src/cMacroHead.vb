@@ -1,0 +1,2 @@
+Public Class cMacroHead
+End Class

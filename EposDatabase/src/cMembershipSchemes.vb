@@ -1,0 +1,2 @@
+Public Class cMembershipSchemes
+End Class

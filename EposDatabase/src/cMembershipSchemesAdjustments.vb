@@ -1,0 +1,6 @@
+Public Class cMembershipSchemesAdjustments
+
+    Public Class cMembershipSchemesAdjustmentsRec
+    End Class
+
+End Class

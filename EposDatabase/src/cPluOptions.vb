@@ -1,0 +1,2 @@
+Public Class cPluOptions
+End Class

@@ -1,0 +1,2 @@
+Public Class cPluStockBuffer
+End Class

@@ -1,0 +1,2 @@
+Public Class cRoomShiftNumbers
+End Class

@@ -1,0 +1,11 @@
+Public Class cRoomSiteChargeCodes
+
+    Public Enum enumCodeType
+        CCT_ITEM
+        CCT_MEDIA
+        eGeneral
+        MediaCodes
+        PosCodes
+    End Enum
+
+End Class

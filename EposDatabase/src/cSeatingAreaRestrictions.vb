@@ -1,0 +1,2 @@
+Public Class cSeatingAreaRestrictions
+End Class

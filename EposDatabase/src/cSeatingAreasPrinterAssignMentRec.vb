@@ -1,0 +1,2 @@
+Public Class cSeatingAreasPrinterAssignMentRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cSeatingAreasPrinterAssignment
+End Class

@@ -1,0 +1,6 @@
+Public Class cStockTakingOrderHeader
+
+    Public Class cOrderHeaderRec
+    End Class
+
+End Class

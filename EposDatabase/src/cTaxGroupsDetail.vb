@@ -1,0 +1,2 @@
+Public Class cTaxGroupsDetail
+End Class

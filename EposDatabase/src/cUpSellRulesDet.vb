@@ -1,0 +1,2 @@
+Public Class cUpSellRulesDet
+End Class

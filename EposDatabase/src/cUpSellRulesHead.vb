@@ -1,0 +1,2 @@
+Public Class cUpSellRulesHead
+End Class
