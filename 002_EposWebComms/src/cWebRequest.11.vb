@@ -148,7 +148,7 @@ Partial Public Class cWebRequest
                     ' Mid is 1-based, so iPos + 7 starts just after the 6-character "<BODY>".
                     Dim szBody As String = Mid(objRet.m_szError, iPos + 7)
                     iPos = szBody.IndexOf("</BODY>")
-                    objRet.m_szError = Mid(szBody, 1, iPos - 1)
+                    objRet.m_szError = Mid(szBody, 1, iPos)
                 End If
             End If
         End If
