@@ -2,7 +2,7 @@ Imports System.Text
 Imports EposDatabase
 Imports System.Net.WebRequestMethods
 
-Public Class cSoapApiBase
+Public Class cSoapServiceBase
     Private m_bDisableKeepAliveService As Boolean
     Private m_iTimeOutSeconds As Integer
     Private m_bSendChunked As Boolean
