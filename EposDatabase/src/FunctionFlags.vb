@@ -1,19 +1,47 @@
 Namespace FunctionFlags
 
+    Public Class cAddBarcode
+    End Class
+
+    Public Class cAddBill
+    End Class
+
+    Public Class cAddCustomer
+    End Class
+
+    Public Class cAddGiftCard
+    End Class
+
+    Public Class cAddLoyaltyPoints
+    End Class
+
+    Public Class cAddMember
+    End Class
+
+    Public Class cAllocateBioMetricDevice
+    End Class
+
+    Public Class cAllocateClerkPin
+    End Class
+
+    Public Class cAllocateClerkSettings
+    End Class
+
     Public Class cAllocatePLUToKeyboardFlags
+    End Class
+
+    Public Class cAutoSetPrinterGroup
     End Class
 
     Public Class cBaseFunctionFlags
 
-        <Flags>
-        Public Enum ClerkDrawerFlags
+        <Flags> Public Enum ClerkDrawerFlags
             None = 1
             Clerk = 2
             enNone = 4
         End Enum
 
-        <Flags>
-        Public Enum DrawerFlags
+        <Flags> Public Enum DrawerFlags
             CashOrTill = 1
             eDrawer1 = 2
             eDrawer2 = 4
@@ -26,7 +54,22 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cBuzzPager
+    End Class
+
+    Public Class cCashDec
+    End Class
+
     Public Class cCashLift
+    End Class
+
+    Public Class cChangePrintGroup
+    End Class
+
+    Public Class cCharityDonation
+    End Class
+
+    Public Class cCheckCashLessBalance
     End Class
 
     Public Class cCheckGiftCardBalance
@@ -55,7 +98,40 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cCheckLoyaltyBalance
+    End Class
+
+    Public Class cCheckRoomBalance
+    End Class
+
+    Public Class cCheckStockBalance
+    End Class
+
+    Public Class cComplimentary
+    End Class
+
+    Public Class cCustomerValidation
+    End Class
+
+    Public Class cDepositTaken
+    End Class
+
+    Public Class cDRSPaidOut
+    End Class
+
+    Public Class cDutchPrint
+    End Class
+
     Public Class cEditPluFlags
+    End Class
+
+    Public Class cEditTerminalConfig
+    End Class
+
+    Public Class cEFTBillLodging
+    End Class
+
+    Public Class cEMailReport
     End Class
 
     Public Class cEmployeeRewards
@@ -68,10 +144,55 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cEnableDisableTimedEvent
+    End Class
+
+    Public Class cEnterFloat
+    End Class
+
+    Public Class cErrorCorrect
+    End Class
+
+    Public Class ceServiceEFTReport
+    End Class
+
+    Public Class cExtraCharge
+    End Class
+
+    Public Class cHoldResume
+    End Class
+
+    Public Class cInstantKPMessage
+
+        ' 003 names no member of this enum: it holds only the zero value.
+        <Flags> Public Enum Flags
+            None = 1
+        End Enum
+
+    End Class
+
+    Public Class cIntelligentMedia
+    End Class
+
     Public Class cKPRedirect
+
+        ' 003 names no member of this enum: it holds only the zero value.
+        <Flags> Public Enum Flags
+            None = 1
+        End Enum
+
+    End Class
+
+    Public Class cKVCourseAway
     End Class
 
     Public Class cKVRedirect
+
+        ' 003 names no member of this enum: it holds only the zero value.
+        <Flags> Public Enum Flags
+            None = 1
+        End Enum
+
     End Class
 
     Public Class cLaunchApp
@@ -82,6 +203,15 @@ Namespace FunctionFlags
             eOSKTypeSecond
         End Enum
 
+    End Class
+
+    Public Class cLedgerSettlement
+    End Class
+
+    Public Class cLinkCheckedInCustomer
+    End Class
+
+    Public Class cLockTerminal
     End Class
 
     Public Class cLoyalty
@@ -107,6 +237,9 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cLoyaltyCustomerSearch
+    End Class
+
     Public Class cLoyaltyRewards
 
         Public Enum eLoyaltyType
@@ -127,7 +260,22 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cMakeBackupAMaster
+    End Class
+
+    Public Class cMobileNumber
+    End Class
+
+    Public Class cNextSeat
+    End Class
+
+    Public Class cNOSale
+    End Class
+
     Public Class cNutritionInfo
+    End Class
+
+    Public Class cOciusOffLine
     End Class
 
     Public Class cOciusReport
@@ -168,7 +316,67 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cOnAccount
+    End Class
+
+    Public Class cOpenTable
+    End Class
+
+    Public Class cPagerNumber
+    End Class
+
+    Public Class cPaidIn
+    End Class
+
+    Public Class cPaidOut
+    End Class
+
+    Public Class cPaySenseReport
+    End Class
+
+    Public Class cPLUInfo
+    End Class
+
+    Public Class cPluSearch
+    End Class
+
+    Public Class cPluStockQtyReport
+    End Class
+
+    Public Class cPreBookedTransaction
+    End Class
+
+    Public Class cPreFixPLU
+    End Class
+
+    Public Class cPresetTender
+    End Class
+
+    Public Class cPriceCheck
+    End Class
+
+    Public Class cPriceLevels
+    End Class
+
+    Public Class cPrintBill
+    End Class
+
     Public Class cPrintLabels
+    End Class
+
+    Public Class cPrintReceipt
+    End Class
+
+    Public Class cPrintReceiptWithTemplate
+    End Class
+
+    Public Class cPrintReport
+    End Class
+
+    Public Class cPrintStockCount
+    End Class
+
+    Public Class cPrintVoucher
     End Class
 
     Public Class cRedeemWebVoucher
@@ -233,6 +441,45 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cRefund
+    End Class
+
+    Public Class cRefundTransaction
+    End Class
+
+    Public Class cRemoteAssistance
+    End Class
+
+    Public Class cReOrder
+    End Class
+
+    Public Class cReprintEFTReceipt
+    End Class
+
+    Public Class cSagePayReport
+    End Class
+
+    Public Class cSeatingAreaDefaultKeyboard
+    End Class
+
+    Public Class cSeatingAreas
+    End Class
+
+    Public Class cSeatView
+    End Class
+
+    Public Class cSendToKPS
+    End Class
+
+    Public Class cSetPLUStockQty
+    End Class
+
+    Public Class cSetTerminalKPEnabled
+    End Class
+
+    Public Class cSetTerminalKVEnabled
+    End Class
+
     Public Class cShowAdjustments
     End Class
 
@@ -253,7 +500,16 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cShowWebOrders
+    End Class
+
     Public Class cSplitBill
+    End Class
+
+    Public Class cStockNetEOD
+    End Class
+
+    Public Class cStockNetEOS
     End Class
 
     Public Class cStockTaking
@@ -266,7 +522,31 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cStoreTable
+    End Class
+
+    Public Class cSuffixPLU
+    End Class
+
+    Public Class cTablePlanLevel
+    End Class
+
+    Public Class cTableReservationFunction
+    End Class
+
+    Public Class cTALogonLogoff
+    End Class
+
+    Public Class cTaxShift
+    End Class
+
     Public Class cTrackSpendLimit
+    End Class
+
+    Public Class cTransactionName
+    End Class
+
+    Public Class cUpdateTableStatus
     End Class
 
     Public Class cVerifonePointReport
@@ -288,6 +568,26 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cViewReceipts
+    End Class
+
+    Public Class cViewTimeAttendance
+    End Class
+
+    Public Class cVoidTransaction
+    End Class
+
+    Public Class cWaitingList
+    End Class
+
+    Public Class cWastage
+
+        Public Enum eWastageMethod
+            eIndividual
+        End Enum
+
+    End Class
+
     Public Class cWebBrowser
 
         Public Enum eOSKType
@@ -296,11 +596,13 @@ Namespace FunctionFlags
             Windows
         End Enum
 
-        <Flags>
-        Public Enum Flags
+        <Flags> Public Enum Flags
             SHOW_SOFTKEYBOARD = 1
         End Enum
 
+    End Class
+
+    Public Class cWorldPayReport
     End Class
 
 End Namespace

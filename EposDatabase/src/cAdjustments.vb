@@ -1,2 +1,15 @@
 Public Class cAdjustments
+
+    Public Class cAdjustmentSort
+
+        Public Enum eSortOrder
+            Priority
+        End Enum
+
+    End Class
+
+    Public Enum enumBOGOFTriggerSource
+        eSSTAddCardPoints
+    End Enum
+
 End Class

@@ -1,2 +1,6 @@
 Public Class cAllergens
+
+    Public Class cAllergenRec
+    End Class
+
 End Class

@@ -1,2 +1,6 @@
 Public Class cCondimentOptionsSections
+
+    Public Class cCondimentOptionsSectionsRec
+    End Class
+
 End Class

@@ -1,2 +1,6 @@
 Public Class cCustomerInfo
+
+    Public Class cDietRequirementsRec
+    End Class
+
 End Class

@@ -1,2 +1,6 @@
 Public Class cEFTCardMappings
+
+    Public Class CheckSwapMediaResult
+    End Class
+
 End Class

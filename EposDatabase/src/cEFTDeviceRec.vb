@@ -1,5 +1,13 @@
 Public Class cEFTDeviceRec
 
+    Public Enum eEFTPrinting
+        eBuffered
+        ePOSPrinter
+        ePrintOnPED
+        eUsePosPrinter
+        ieNone
+    End Enum
+
     Public Enum eWorldPayType
         ePayAtTable
         ePayPoint

@@ -86,4 +86,10 @@ Public Class cEFTDevices
         WorldPayPosDriver
     End Enum
 
+    Public Enum ePaySenseTerminalType
+        ePayPoint
+        Hospitality
+        Terminal23
+    End Enum
+
 End Class

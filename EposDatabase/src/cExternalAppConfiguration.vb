@@ -1,2 +1,16 @@
 Public Class cExternalAppConfiguration
+
+    Public Class cExterNalAppConfigRec
+
+        Public Enum eAppType
+            Acrelec_KioskComms
+            eAppKiosk
+            eAppWeb
+            eKPApp
+            ePosLink
+            PPNET
+        End Enum
+
+    End Class
+
 End Class

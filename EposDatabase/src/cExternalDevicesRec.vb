@@ -47,4 +47,49 @@ Public Class cExternalDevicesRec
         Zonal_700u_RS232
     End Enum
 
+    Public Enum eDeviceType
+        eNone
+        CashDrawer1
+        CashDrawer2
+        cctv
+        Dallas
+        eBackPrinter
+        eBioMetric
+        eBioMetrics
+        eCashDrawer
+        eCashDrawer2
+        eCentaCCTV
+        eCompriseKeyboard
+        eCRCMK1000
+        eDeviceForeign1
+        eDeviceForeign2
+        eHMFD
+        eHoneyWell
+        enmCashDrawerSecondarySerial
+        enmCashDrawerSerial
+        enmCashDrawerUSB
+        enmRearDisplay
+        ePinPad
+        ePULLERPX
+        eRearDisplay
+        eRearPoleDisplay
+        eRFIDScanner
+        eScale
+        eScanner
+        eSerialCashDr1
+        eSerialCashDr2
+        eSnappy
+        eTill
+        eTouchScreen
+        eWavetec
+        eWebCams
+        LoyTek
+        MagSwipe
+        Proximity
+        RearDisplay
+        ScalesPort
+        Scanner
+        Scanner2
+    End Enum
+
 End Class

@@ -1,5 +1,12 @@
 Public Class cFunctions
 
+    Public Class cFunctionKeyTypes
+    End Class
+
+    Public Enum eFileTypes
+        eAutoDis
+    End Enum
+
     Public Enum ePageKeys
         eDown
         eNextPageKey

@@ -1,2 +1,6 @@
 Public Class cGetTotalsResult
+
+    Public Class cRoomsUsed
+    End Class
+
 End Class

@@ -1,2 +1,6 @@
 Public Class cIRCFile
+
+    Public Class cTerminalRec
+    End Class
+
 End Class

@@ -1,18 +1,121 @@
 Public Class cInterfaces
 
+    Public Class c5LoyaltyInterface
+
+        Public Enum eNumFlags1
+            CanSearchForCustomer
+            e5LoyaltyOffLineMode
+            enumTransactionCodeSameAsReceiptNumber
+            MustLookup
+            UseLoyalty
+        End Enum
+
+    End Class
+
+    Public Class cAcrelecKioskInterface
+
+        Public Enum eOrderSequence
+            StockNetNumber
+        End Enum
+
+        Public Enum eVersion
+            eVersion_1
+            Version2
+        End Enum
+
+    End Class
+
     Public Class cAtreeMoInterface
+
+        <Flags> Public Enum eNumFlags
+            eSend_SplitCheck_DM = 1
+            eSendEMenu = 2
+            eSendRemovedLines = 4
+            UseDiscountCodes = 8
+            UseReservations = 16
+        End Enum
+
     End Class
 
     Public Class cBaseInterfaceRec
     End Class
 
+    Public Class cComoInterface
+    End Class
+
     Public Class cDrinkExchangeInterface
+    End Class
+
+    Public Class cEagleEyeInterface
+
+        <Flags> Public Enum eNumFlags
+            eef_Reuest_Pin = 1
+            eEnterPinWhenCheckGift = 2
+        End Enum
+
+    End Class
+
+    Public Class ceMailInterface
+
+        <Flags> Public Enum eEmailFlags
+            eTLS = 1
+            msgFlg_SSL = 2
+        End Enum
+
     End Class
 
     Public Class cFishBowlInterface
     End Class
 
+    Public Class cFLYPayInterface
+    End Class
+
+    Public Class cGaltatiaCubcardInterface
+    End Class
+
+    Public Class cGammaInterface
+    End Class
+
+    Public Class cGenericKioskInterface
+
+        Public Enum eOrderSequence
+            eSameAsLive
+            eSequencial
+            Sequence_BillNo
+        End Enum
+
+    End Class
+
+    Public Class cGivexInterface
+
+        <Flags> Public Enum eNumGivexFlags
+            eAlphaNumericNumbers = 1
+        End Enum
+
+    End Class
+
+    Public Class cGuestVoucherInterface
+    End Class
+
+    Public Class cHugggInterface
+    End Class
+
+    Public Class ciCouponInterface
+    End Class
+
+    Public Class cKitchenBrainsInterface
+    End Class
+
+    Public Class cLiveStoreInterface
+    End Class
+
+    Public Class cLogicGroupInterface
+    End Class
+
     Public Class cLokeInterface
+    End Class
+
+    Public Class cMenuManagerInterface
     End Class
 
     Public Class cNoIPInterface
@@ -24,6 +127,21 @@ Public Class cInterfaces
             eNot_Defined
         End Enum
 
+    End Class
+
+    Public Class cOLDRoomsInterface
+    End Class
+
+    Public Class cOrderGenie
+    End Class
+
+    Public Class cPassBookInterface
+    End Class
+
+    Public Class cPaydiantQRScanInterface
+    End Class
+
+    Public Class cPaymentSenseCloud
     End Class
 
     Public Class cPepperInterface
@@ -38,6 +156,42 @@ Public Class cInterfaces
             SubTotal
         End Enum
 
+        <Flags> Public Enum eNumPepperFlags
+            BlockTransferToCustomerTrack = 1
+            Disable_Photo_Display = 2
+            eAllowMultipleCheckins = 4
+            eManualCheckInButtonEnabled = 8
+            Enable = 16
+            eNameOnMagCardForCheckins = 32
+            eNameOnMagCardForRefunds = 64
+            ForceCheckin = 128
+        End Enum
+
+    End Class
+
+    Public Class cPlaytechNeonInterface
+    End Class
+
+    Public Class cProxyInterface
+
+        <Flags> Public Enum eProxyFlags
+            DisableProxy = 1
+            eAutoDetect = 2
+            eBypassLocal = 4
+            eEnableAuthentication = 8
+            eEnableProxy = 16
+            eEnableProxyBypass = 32
+            eEnableProxySelection = 64
+            eUseCustom = 128
+            eUseDefault = 256
+            eUseProxyProfile = 512
+            eUsesSocks5 = 1024
+            eUseSysLoginDetails = 2048
+            eUseSystemWideProxy = 4096
+            SOCKSAddress = 8192
+            SOCKSVersion5 = 16384
+        End Enum
+
     End Class
 
     Public Class cRetailForceInterface
@@ -47,6 +201,9 @@ Public Class cInterfaces
             eVatNumber
         End Enum
 
+    End Class
+
+    Public Class cRippleEffectInterface
     End Class
 
     Public Class cSMSInterface
@@ -69,7 +226,14 @@ Public Class cInterfaces
 
     End Class
 
+    Public Class cSteltronicInterface
+    End Class
+
     Public Class cStockLinkInterface
+
+        <Flags> Public Enum eNumFlags
+            eEnableWebSocket = 1
+        End Enum
 
         Public Enum UrlType
             EposManager
@@ -78,6 +242,14 @@ Public Class cInterfaces
             PosServicesApi
             Service
             StockNetApi
+        End Enum
+
+    End Class
+
+    Public Class cTableCodeInterface
+
+        Public Enum enumQRCode
+            NotPrinted
         End Enum
 
     End Class
@@ -136,15 +308,86 @@ Public Class cInterfaces
             tblNone
         End Enum
 
+        <Flags> Public Enum eTableResFlags
+            eLoadPreOrder = 1
+            eResFlagAllowDynamicsCancel = 2
+            eResFlagDontAllowTableTransfer = 4
+            eResFlagIgnoreOpenStatus = 8
+            UseMinCovers = 16
+        End Enum
+
     End Class
 
     Public Class cTabPaymentsInterface
+
+        <Flags> Public Enum eNumFlags
+            AutoCloseOnTabComplete = 1
+            BulkChargeHotelGuestsOnCheckIn = 2
+        End Enum
+
+    End Class
+
+    Public Class cThankQInterface
     End Class
 
     Public Class cTimeAttendanceInterface
+
+        Public Enum enumBreakSystem
+            eShowAll
+        End Enum
+
+        Public Enum enumTimeAttendanceSystem
+            eNone
+            None
+            eAPI
+            eExternalApplication
+            ePeoplesHR
+            ePosLink
+            eQuinyxTa
+            eWebserver
+            SydeBex
+        End Enum
+
+        <Flags> Public Enum eTAFlags
+            eBioMetricsOnlyOnTouchScreen = 1
+            eDontAllowClockOffIfOpenTrack = 2
+            ePaperlessClocking = 4
+            ePromptForBillPrint = 8
+        End Enum
+
+    End Class
+
+    Public Class cTimeServerInterface
+    End Class
+
+    Public Class cToggleInterface
+    End Class
+
+    Public Class cTransactionXMLInterface
+
+        <Flags> Public Enum eNumFlags
+            eNoCompression = 1
+        End Enum
+
+    End Class
+
+    Public Class cVivaInterface
+    End Class
+
+    Public Class cYOYOInterface
+
+        <Flags> Public Enum eNumYOYOFlags
+            AddHistoricTransactions = 1
+            Payment_Screen_only = 2
+        End Enum
+
     End Class
 
     Public Class cZapperInterface
+
+        <Flags> Public Enum eNumZapperFlags
+            DontShowReturnURL = 1
+        End Enum
 
         Public Enum eZapperTipOption
             eNone
@@ -157,5 +400,155 @@ Public Class cInterfaces
         End Enum
 
     End Class
+
+    Public Enum eInterfaceType
+        AcrelecKioskInterface
+        Atreemo
+        c5LoyaltyInterface
+        CageUp
+        ciCoupon_Rest_API
+        ciLogicGroupInterface
+        DrinksExchange
+        e5Loyalty
+        e5LoyaltyEngine
+        e5LoyaltyInterface
+        eAcrelecKiosk
+        eAdyen
+        EagleEye
+        eAtreemo
+        eAtreemoInterface
+        eColloCard
+        eCommerceOneCards
+        eComo
+        eComoInterface
+        eDMNBookingBooking
+        eDrinksExchane
+        eDrinksExchange
+        eEagleEye
+        eEagleEyeGiftCards
+        eEagleEyeInterface
+        eElviDor
+        eEpos
+        eFishBowl
+        eGaltatiaCubcardInterface
+        eGammaRewards
+        eGenericKiosk
+        eGenericKioskType
+        eGivex
+        eGiveXEx
+        eGreeceFIIB
+        eGuestPay
+        eGuestVoucher
+        eIBWebServer
+        eICMEmail
+        eIConnectSMS
+        eiCouponInterface
+        eInterfaceCOMO
+        eistimeserver
+        eit_EagleEye
+        eKitchenBrains
+        eLiveStoreInterface
+        eLoke
+        eLoyalty5
+        emailInterface
+        eMailOption
+        eNoIPInterface
+        enumPepper
+        ePassBook
+        ePaymentSenseApi
+        ePaymentSenseCloud
+        ePaySenseCloud
+        ePepper
+        ePepperInterface
+        ePlaytechNeon
+        ePlaytechNeonInterface
+        ePosLink
+        ePOSLink_AcrelecKiosk
+        ePosLinkLiveSupport
+        ePosLinkV2
+        ePosUpdate
+        ePROXY
+        eProxyInterface
+        eResLink
+        eRetailForce
+        eRezlink
+        eScotlandDG
+        eSemiAtmKioskPostPayTopUpType
+        eSemiAtmKioskType
+        eSMSInterface
+        eSodaVoucher
+        eSteltronic
+        eSteltronicKiosk
+        eStockLink
+        eStockNet
+        eTAB_Payments
+        eTAB_PaymentsV2
+        eTableReservation
+        eTechnicolour_Telecom
+        eThankQ
+        eThankQInterface
+        eTimeAttendance
+        eTimeAttendanceInterface
+        eTimeServer
+        eToggle
+        eToggleInterface
+        eTransactionXML
+        eVivaInterface
+        eVivaVouchers
+        eWebSocketServer
+        eXMLSender
+        eYOYOInterface
+        eZapperWebInterface
+        FiveLoyalty
+        FLYPay
+        GammaV2
+        GenericKioskInterface
+        givex
+        GuestVoucher
+        Huggg
+        HuuuggSolutions
+        i5Loyalty
+        iAtreemo
+        iComoVoucher
+        iCoupon
+        iCouponScheme
+        iEagleEye
+        ieRetailForce
+        iGuestVoucher
+        iiTableRes
+        INT_PLAYTECHNEON
+        iPlaytechNeon
+        iSoda
+        ite_Pepper
+        KitchenBrains
+        LiveStore
+        LokeInterface
+        LokeService
+        Loyalty
+        MenuManager
+        MEWS
+        OrderGenie
+        PassBook
+        PaydiantQR
+        Pepper
+        PepperInterface
+        PLAYTECH_NEON
+        PlaytechNeon
+        RestApi
+        RippleEffect
+        SodaGiftVouchers
+        TableCode
+        TableCodeInterface
+        TableResInterface
+        TabPaymentsInterface
+        TabPaymentsInterfaceV2
+        TimeAttendance
+        TimeSync
+        Toggle
+        YOYO
+        YOYOInterface
+        Zapper
+        ZapperInterface
+    End Enum
 
 End Class

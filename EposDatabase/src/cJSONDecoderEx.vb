@@ -1,2 +1,6 @@
 Public Class cJSONDecoderEx
+
+    Public Class cRecordObject
+    End Class
+
 End Class

@@ -1,6 +1,21 @@
 Public Class cKPKVOptions
 
     Public Class cKPKVOptionsRec
+
+        Public Enum eFlags1
+            eBannerCovers
+            eClerkHasEcrBasedDefaultFloorPlan
+            eConsolidateKV
+            eNoW_NotAsWaiting
+            eOverriddenGlobalVideo
+            eSendIgnorePriority
+            eWantKPCats
+            KpCategory
+            KpConsolidate
+            KpPrintIfForced
+            KpSeatsInSeatingNumberOrder
+        End Enum
+
     End Class
 
     Public Enum ePrinterRecType

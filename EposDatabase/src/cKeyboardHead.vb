@@ -1,2 +1,12 @@
 Public Class cKeyboardHead
+
+    Public Enum eKeyBoardType
+        eKB1
+        eKB4
+    End Enum
+
+    Public Enum eKeyboardTypes
+        ManagedCondiment
+    End Enum
+
 End Class

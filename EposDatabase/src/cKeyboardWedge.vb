@@ -5,6 +5,12 @@ Public Class cKeyboardWedge
     Public Event OnPacketRecieved(ByVal sender As Object, ByVal e As cKeyboardWedge.PacketRecievedEventArgs)
     Public Event OnUnHandledData(ByVal sender As Object, ByVal e As cKeyboardWedge.UnHandledDataEventArgs)
 
+    Public Enum eTrackType
+        Track1
+        Track2
+        Track3
+    End Enum
+
     Public Class PacketRecievedEventArgs
         Inherits EventArgs
     End Class

@@ -5,6 +5,24 @@ Public Class cKioskOrders
 
     Public Class cKioskOrdersRec
 
+        Public Class cKioskOrderTenderItem
+        End Class
+
+        Public Class cKioskOrderVoucherItem
+
+            Public Enum eVoucherStatus
+                Failed
+                Pending
+                Processed
+            End Enum
+
+        End Class
+
+        Public Enum eFunctionIds
+            AllocateOrderKiosk
+            eUpdate
+        End Enum
+
         Public Enum eKPSendStatus
             eAuthorised
             eKPNotSend
@@ -46,6 +64,9 @@ Public Class cKioskOrders
             Placed
         End Enum
 
+    End Class
+
+    Public Class cSetOrderStatusResult
     End Class
 
 End Class

@@ -1,5 +1,18 @@
 Public Class cKitchenVideo
 
+    Public Enum eNumCommsType
+        eNumTCP
+        eRS232
+        eTCPIP
+        eTCPPort
+        eTypeComPort
+        eTypeGlobalPrinter
+        eTypeNetwork
+        eTypeOPOSPort
+        eTypeUSB
+        eTypeWindowsPrinter
+    End Enum
+
     Public Enum eNumKVModels
         None
         eKV2

@@ -1,2 +1,16 @@
 Public Class cLocationsRestrict
+
+    Public Enum eRestrictType
+        eSeatingArea
+        eSignOn
+        raAdjustments
+        raClerk
+        raNone
+        raPromptGroup
+        raSeatingAreas
+        raTimedEvents
+        SeatingArea
+        SeatingAreaZones
+    End Enum
+
 End Class

@@ -1,5 +1,9 @@
 Partial Public Class cLog
 
+    Public Enum eLogCodes
+        LicenseServerException
+    End Enum
+
     Public Enum SeverityLevel
         _4_JustInformation
         Crash

@@ -1,5 +1,14 @@
 Public Class cLoyaltyBonusOffer
 
+    Public Class cLoyaltyBonusOfferRec
+
+        Public Enum eFilterType
+            AdjustmentGroup
+            Media
+        End Enum
+
+    End Class
+
     Public Class cLoyaltyBonusRewardRec
     End Class
 

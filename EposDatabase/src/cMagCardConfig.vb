@@ -1,5 +1,15 @@
 Public Class cMagCardConfig
 
+    Public Class cCheckManualEntry
+
+        Public Class cRulesResult
+        End Class
+
+    End Class
+
+    Public Class cGetCardTypeResult
+    End Class
+
     Public Enum eNumCardTypes
         eNone
         eUnKnown

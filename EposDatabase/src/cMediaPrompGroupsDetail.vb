@@ -3,4 +3,11 @@ Public Class cMediaPrompGroupsDetail
     Public Class cMediaPrompGroupsDetailRec
     End Class
 
+    Public Enum ePromptType
+        Cancel
+        Disallow
+        eAMOUNT_MINUS
+        eAMOUNT_PLUS
+    End Enum
+
 End Class

@@ -1,5 +1,9 @@
 Public Class cMediaRec
 
+    Public Enum eNumMediaRounding
+        eNoRounding
+    End Enum
+
     Public Enum eNumMediaTypes
         eNone
         account_credit

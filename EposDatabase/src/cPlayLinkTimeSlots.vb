@@ -3,4 +3,7 @@ Public Class cPlayLinkTimeSlots
     Public Class cPlayLinkSlot
     End Class
 
+    Public Class cPlayLinkSlotTotal
+    End Class
+
 End Class

@@ -1,2 +1,7 @@
 Public Class cPluPricesRec
+
+    Public Enum ePriceNumbered
+        One
+    End Enum
+
 End Class

@@ -17,4 +17,7 @@ Public Class cPluStockQtyBalance
 
     End Class
 
+    Public Class cPluStockQtyBalanceRec
+    End Class
+
 End Class

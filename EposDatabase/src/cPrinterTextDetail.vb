@@ -3,4 +3,16 @@ Public Class cPrinterTextDetail
     Public Class cPrinterTextDetailRec
     End Class
 
+    Public Class cPrinterTextDetCacheRec
+    End Class
+
+    Public Enum ePrintAlign
+        Centre
+        ePrintCenter
+        ePrintLeft
+        ePrintRight
+        Left
+        Right
+    End Enum
+
 End Class

@@ -6,6 +6,14 @@ Public Class cPrinters
     Public Class cCustomEncoding
     End Class
 
+    Public Class cPrinterRec
+    End Class
+
+    ' 003 names no member of this enum: it holds only the zero value.
+    Public Enum eCodePageOption
+        None
+    End Enum
+
     Public Enum eHandShake
         eNone
         AutoSense
@@ -22,6 +30,34 @@ Public Class cPrinters
         eBackupToReceiptPrinter
         eBackupToSpecificPrinter
         eNoBackupPrinter
+    End Enum
+
+    Public Enum eNumCommsType
+        eComm_Com
+        eComm_USB
+        eCommsTypeLPT
+        eCommsTypeNone
+        eCommsTypeOPOS
+        eCommsTypeSerial
+        eCommsTypeTCPIP
+        eCommsTypeUSB
+        eCommsTypeWindows
+        eTypeComPort
+        eTypeGlobalPrinter
+        eTypeNetwork
+        eTypeOPOSPort
+        eTypeUSB
+        eTypeWindowsPrinter
+        eUSSerial
+        eWebSocket
+        iPrinterKitchenVision
+        LAN
+        LPT
+        OPOS
+        Serial
+        TCPIP
+        USB
+        WINDOWS
     End Enum
 
     Public Enum eNumPrinterModels
@@ -94,6 +130,10 @@ Public Class cPrinters
         ZEBRA_ZD420
         ZebraKR403
         ZebraTTP2030
+    End Enum
+
+    Public Enum ePrinters
+        eReceiptPrinter
     End Enum
 
 End Class

@@ -9,4 +9,8 @@ Public Class cPrintersRec
         ZZSmall
     End Enum
 
+    Public Enum eNumPrinterType
+        FiscalPrinter
+    End Enum
+
 End Class

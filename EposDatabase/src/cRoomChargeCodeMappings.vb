@@ -3,6 +3,12 @@ Public Class cRoomChargeCodeMappings
     Public Class cPosChargeCode
     End Class
 
+    Public Class cPosSeatingArea
+    End Class
+
+    Public Class cPosShiftNumbers
+    End Class
+
     Public Enum enumCodeType
         CCT_ITEM
         CCT_MEDIA

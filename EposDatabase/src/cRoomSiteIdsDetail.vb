@@ -1,5 +1,17 @@
 Public Class cRoomSiteIdsDetail
 
+    Public Enum enumCommsMode
+        CM_COMPORT
+        CM_HTTP
+        CM_TCPIP
+        DriverPassThrough
+        enSiteSetupSerialEPos
+        enSiteSetupSerialEthernet
+        enWebService
+        eWebServices1
+        SoapHttp
+    End Enum
+
     Public Enum enumRoomsSystem
         eNone
         AccuRate

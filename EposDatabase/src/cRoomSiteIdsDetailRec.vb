@@ -5,4 +5,12 @@ Public Class cRoomSiteIdsDetailRec
         eKeeps_Whole_Text
     End Enum
 
+    Public Enum eNumFlags1
+        ePostNonZeroOnly
+        ePostToGuestLineHotel
+        ePrintSigRec
+        eStoredValuePostNettOnly
+        PostItemValuesToRoomAfterDiscount
+    End Enum
+
 End Class

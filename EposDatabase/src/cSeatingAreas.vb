@@ -1,2 +1,7 @@
 Public Class cSeatingAreas
+
+    <Flags> Public Enum Flags
+        Default_Quick_Service_Keyboard = 1
+    End Enum
+
 End Class

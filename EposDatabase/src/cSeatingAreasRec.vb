@@ -1,2 +1,10 @@
 Public Class cSeatingAreasRec
+
+    Public Enum eTransactionReceiptPrint
+        ePrintAlways
+        ePrintNever
+        ePrintOnStore
+        ePrintPrompt
+    End Enum
+
 End Class

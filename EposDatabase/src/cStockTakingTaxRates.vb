@@ -1,2 +1,6 @@
 Public Class cStockTakingTaxRates
+
+    Public Class cTaxResult
+    End Class
+
 End Class

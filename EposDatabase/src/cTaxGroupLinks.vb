@@ -1,6 +1,24 @@
 Public Class cTaxGroupLinks
 
     Public Class cTaxGroupsLinksTreeRec
+
+        Public Enum eTaxGroupLinkNodeType
+            DateTypeNode
+            Description
+            LinkType
+            ltn_HEADER
+            ltn_ITEM
+            ltn_TAXGROUP
+            NODETYPE_DISPLAY_LINE
+            NODETYPE_HEADER
+            NODETYPE_LINE
+            Plu
+            SeatArea
+            TaxGroupLink
+            TimeNode
+            TypeNode
+        End Enum
+
     End Class
 
     Public Enum eLinkType

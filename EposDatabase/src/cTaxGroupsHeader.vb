@@ -1,2 +1,6 @@
 Public Class cTaxGroupsHeader
+
+    Public Class cTaxGroupsHeaderRec
+    End Class
+
 End Class

@@ -1,5 +1,8 @@
 Public Class cTransHistory
 
+    Public Class cStoreNewTransResult
+    End Class
+
     Public Class cTransHistoryRec
     End Class
 

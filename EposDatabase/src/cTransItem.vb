@@ -1,5 +1,17 @@
 Public Class cTransItem
 
+    Public Class cAddAdjustmentTotal
+    End Class
+
+    Public Class cCalcTaxValueResult
+    End Class
+
+    Public Class cEmployeeRedemption
+    End Class
+
+    Public Class cRoomPostTotals
+    End Class
+
     Public Enum eAddSource
         eNone
         eUnknown
@@ -38,6 +50,33 @@ Public Class cTransItem
     Public Enum eApiStatus
         eSettled
         Redeemed
+    End Enum
+
+    Public Enum eCardType
+        _5Loyalty
+        eCashBack
+        Ecloud5LoyaltyCard
+        eComo
+        eComoCoupon
+        eCredit
+        eDidix
+        eGiftCard
+        eGivex
+        eLoyaltyCard
+        eProcurement
+        eRenewLoyaltyCardCredit
+        eToggle
+        eToggleGiftCard
+        eVoucher
+        eYoyo
+        Givex
+        HyPay
+        LoyaltyCard
+        PlayTechNeon
+        Quartzeo
+        Room
+        StockLink
+        ThankQ
     End Enum
 
     Public Enum eComoIdentifier
@@ -174,6 +213,26 @@ Public Class cTransItem
         ToggleGiftCardTopup
         TopupCashByCard
         TorsanexCredit
+    End Enum
+
+    Public Enum eLineSalesMode
+        eSalesModeNormal
+    End Enum
+
+    Public Enum eLineSaleType
+        AccountPayment
+        eLineSoldOrRefunded
+        eLineWastage
+        eNoSale
+        eRefund
+        eSale
+        eVoid
+        Goods
+        HotelAccommodation
+        HotelPhoneCall
+        ltPickupTelephone
+        meFuel
+        Ticket
     End Enum
 
     Public Enum eLineTypes
@@ -527,6 +586,10 @@ Public Class cTransItem
         WebVoucher_LineReward
     End Enum
 
+    Public Enum ePosLinkVoucher
+        ePepper
+    End Enum
+
     Public Enum eRefundType
         eNone
         NotSet
@@ -542,6 +605,15 @@ Public Class cTransItem
         IsRefund
         NoRefund
         TreatAsRefundNoLinkText
+    End Enum
+
+    Public Enum eVerifyMethod
+        e5Loyalty
+        e5LoyaltyClub
+        eByMagStripe
+        eVerifyAssociatedLC
+        eVerifyManually
+        VerifyMethodNotVerified
     End Enum
 
     Public Enum eVerifyResult

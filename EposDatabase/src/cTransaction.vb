@@ -1,5 +1,8 @@
 Public Class cTransaction
 
+    Public Class AddDiscountResult
+    End Class
+
     Public Class cAdjustmentResult
     End Class
 
@@ -7,19 +10,58 @@ Public Class cTransaction
     End Class
 
     Public Class cBasketTotalResult
+
+        Public Class cItem
+        End Class
+
+    End Class
+
+    Public Class cEmployeeSpendLimit
     End Class
 
     Public Class cEndTransactionResult
     End Class
 
+    Public Class cGetPepperOrderJsonResult
+    End Class
+
     Public Class cPrintText
+    End Class
+
+    Public Class cRefundFlags
+
+        Public Class cMediaAllowedTotals
+        End Class
+
+        Public Enum eRefundTypes
+            None
+        End Enum
+
     End Class
 
     Public Class cRefundMediaRec
     End Class
 
+    Public Class cRemovedItemsResult
+    End Class
+
     Public Class cWritePendingSalesResult
     End Class
+
+    Public Enum eJournalAddTypes
+        eNone
+        AllItems
+        eAddToNextPrintQty
+        eJournalAdd
+        eJournalAdd_Normal
+        eNoChange
+        eNormal
+        eTopUpAddItem
+        KeepSameList
+        Normal
+        SPLIT_BILL
+        UpdateJournalItem
+    End Enum
 
     Public Enum eManualJournalTypes
         CheckDiskRunAtEOD
@@ -50,6 +92,23 @@ Public Class cTransaction
         Report
         StartOfDay
         TimeServerTimeAdjustment
+    End Enum
+
+    Public Enum enumErrorStatus
+        eError
+        eReturnError
+        [Error]
+        NotAdded
+        ResultError
+        retError
+    End Enum
+
+    Public Enum eNumOrderType
+        Delivery
+        eInstore
+        eKioskOrder
+        Kiosk
+        Normal
     End Enum
 
     Public Enum eNumResStatus
@@ -120,6 +179,12 @@ Public Class cTransaction
         eWalkIn
     End Enum
 
+    Public Enum eNumTransactionSource
+        eWebOrder
+        eWebOrders
+        WebOrders
+    End Enum
+
     Public Enum eNumWebOrderType
         CollectionOrder
         DeliveryOrder
@@ -129,6 +194,11 @@ Public Class cTransaction
         not_set
         PAT
         QSO
+    End Enum
+
+    Public Enum eTrackStatus
+        eNone
+        eOK
     End Enum
 
     Public Enum eTrackType

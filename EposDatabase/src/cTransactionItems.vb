@@ -5,6 +5,30 @@ Public Class cTransactionItems
         Public Class cCounterResult
         End Class
 
+        Public Class cPointsRewardRec
+        End Class
+
+        Public Class cStampRec
+        End Class
+
+        Public Enum eApplyTypes
+            ePrompt
+            eStart
+        End Enum
+
+        Public Enum eDateTypes
+            Days
+            eAfterLastOccurancePlus
+            eDates
+            eLastOccurance
+            ePrePurchase
+            eSinceMidnight
+            Months
+            Period
+            Weeks
+            Years
+        End Enum
+
         Public Enum eNumSchemeType
             eNone
             Unknown

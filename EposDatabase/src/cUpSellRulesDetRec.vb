@@ -5,4 +5,9 @@ Public Class cUpSellRulesDetRec
         Show
     End Enum
 
+    Public Enum eRuleType
+        PluRule
+        SalesGroupRule
+    End Enum
+
 End Class

@@ -1,2 +1,6 @@
 Public Class cWindowsPrinting
+
+    Public Class cWindowsPortResult
+    End Class
+
 End Class

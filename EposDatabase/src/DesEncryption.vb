@@ -1,0 +1,2 @@
+Public Class DesEncryption
+End Class

@@ -1,0 +1,2 @@
+Public Class DeviceDateTime
+End Class

@@ -1,0 +1,2 @@
+Public Class MemoryManagement
+End Class

@@ -1,0 +1,2 @@
+Public Class UnhandledExceptionManager
+End Class

@@ -1,0 +1,2 @@
+Public Class cAdjustMentGroupsRec
+End Class

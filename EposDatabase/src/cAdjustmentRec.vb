@@ -1,0 +1,2 @@
+Public Class cAdjustmentRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cAdjustmentsRec
+End Class

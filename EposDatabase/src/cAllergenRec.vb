@@ -1,0 +1,2 @@
+Public Class cAllergenRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cBackgroundImages
+End Class

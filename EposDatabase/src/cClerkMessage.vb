@@ -1,0 +1,2 @@
+Public Class cClerkMessage
+End Class

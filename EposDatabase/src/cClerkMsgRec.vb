@@ -1,0 +1,2 @@
+Public Class cClerkMsgRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cCurrency
+End Class

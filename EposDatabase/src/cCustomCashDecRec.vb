@@ -1,0 +1,2 @@
+Public Class cCustomCashDecRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cEFTTransactionsComplete
+End Class

@@ -1,0 +1,2 @@
+Public Class cEFTTransactionsDet
+End Class

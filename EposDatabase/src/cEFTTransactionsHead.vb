@@ -1,0 +1,2 @@
+Public Class cEFTTransactionsHead
+End Class

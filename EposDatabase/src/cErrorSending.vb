@@ -1,0 +1,6 @@
+Public Class cErrorSending
+
+    Public Class cSendErrorResult
+    End Class
+
+End Class

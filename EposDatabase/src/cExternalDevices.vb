@@ -1,0 +1,2 @@
+Public Class cExternalDevices
+End Class

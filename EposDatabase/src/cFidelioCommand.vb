@@ -1,0 +1,2 @@
+Public Class cFidelioCommand
+End Class

@@ -1,0 +1,2 @@
+Public Class cFieldInfo
+End Class

@@ -1,0 +1,2 @@
+Public Class cGlobalOptions
+End Class

@@ -1,0 +1,2 @@
+Public Class cIntervalAreasRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cJournalFile
+End Class

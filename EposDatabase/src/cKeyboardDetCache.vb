@@ -1,0 +1,2 @@
+Public Class cKeyboardDetCache
+End Class

@@ -1,0 +1,2 @@
+Public Class cKeyboardGroupsRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cLastMaster
+End Class

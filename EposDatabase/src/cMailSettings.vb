@@ -1,0 +1,2 @@
+Public Class cMailSettings
+End Class

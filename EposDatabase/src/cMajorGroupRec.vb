@@ -1,0 +1,2 @@
+Public Class cMajorGroupRec
+End Class

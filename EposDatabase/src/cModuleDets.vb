@@ -1,0 +1,7 @@
+Public Class cModuleDets
+
+    Public Enum eFunctionTypes
+        eKeyTopUpCard
+    End Enum
+
+End Class

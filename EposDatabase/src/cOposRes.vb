@@ -1,0 +1,2 @@
+Public Class cOposRes
+End Class

@@ -1,0 +1,6 @@
+Public Class cPlayLinkBookingsDet
+
+    Public Class cPlayLinkBookingsDetRec
+    End Class
+
+End Class

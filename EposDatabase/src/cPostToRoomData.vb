@@ -1,0 +1,2 @@
+Public Class cPostToRoomData
+End Class

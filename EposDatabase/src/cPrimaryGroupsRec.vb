@@ -1,0 +1,2 @@
+Public Class cPrimaryGroupsRec
+End Class

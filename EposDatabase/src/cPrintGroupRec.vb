@@ -1,0 +1,2 @@
+Public Class cPrintGroupRec
+End Class

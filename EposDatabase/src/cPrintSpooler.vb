@@ -1,0 +1,2 @@
+Public Class cPrintSpooler
+End Class

@@ -1,0 +1,2 @@
+Public Class cPrinterRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cReceiptHistory
+End Class

@@ -1,0 +1,2 @@
+Public Class cRegestry
+End Class

@@ -1,0 +1,2 @@
+Public Class cReportSummary
+End Class

@@ -1,0 +1,2 @@
+Public Class cReservation
+End Class

@@ -1,0 +1,2 @@
+Public Class cReturnVal
+End Class

@@ -1,0 +1,2 @@
+Public Class cSeatInfo
+End Class

@@ -1,0 +1,2 @@
+Public Class cStockTakingSubCategories
+End Class

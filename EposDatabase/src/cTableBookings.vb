@@ -1,0 +1,2 @@
+Public Class cTableBookings
+End Class

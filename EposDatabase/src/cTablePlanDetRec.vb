@@ -1,0 +1,2 @@
+Public Class cTablePlanDetRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cTerminalConfig
+End Class

@@ -1,0 +1,2 @@
+Public Class cTimeZoneInfo
+End Class

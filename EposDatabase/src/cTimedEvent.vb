@@ -1,0 +1,2 @@
+Public Class cTimedEvent
+End Class
