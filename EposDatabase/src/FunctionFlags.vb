@@ -1,12 +1,29 @@
 Namespace FunctionFlags
 
     Public Class cAddBarcode
+
+        <Flags> Public Enum Flags
+            eNumberSearchOnly = 1
+        End Enum
+
     End Class
 
     Public Class cAddBill
+
+        <Flags> Public Enum Flags
+            enterTrackName = 1
+        End Enum
+
     End Class
 
     Public Class cAddCustomer
+
+        <Flags> Public Enum Flags
+            DietReqData = 1
+            EnterDOB = 2
+            EnterName = 4
+        End Enum
+
     End Class
 
     Public Class cAddGiftCard
@@ -19,12 +36,22 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAllocateBioMetricDevice
+
+        <Flags> Public Enum Flags
+            IgnoreLocks = 1
+        End Enum
+
     End Class
 
     Public Class cAllocateClerkPin
     End Class
 
     Public Class cAllocateClerkSettings
+
+        <Flags> Public Enum Flags
+            eAllClerks = 1
+        End Enum
+
     End Class
 
     Public Class cAllocatePLUToKeyboardFlags
@@ -57,13 +84,44 @@ Namespace FunctionFlags
     Public Class cBuzzPager
     End Class
 
+    Public Class cCaptureCreditCardDetails
+
+        <Flags> Public Enum Flags
+            NoInitialValue = 1
+            PreAuth = 2
+        End Enum
+
+    End Class
+
     Public Class cCashDec
+
+        <Flags> Public Enum Flags
+            AllowToEndFloat = 1
+            ReportWeighments = 2
+        End Enum
+
     End Class
 
     Public Class cCashLift
+
+        <Flags> Public Enum Flags
+            ALLOW_CLERK_SELECT = 1
+            TWO_CONFIRMATIONS = 2
+        End Enum
+
     End Class
 
     Public Class cChangePrintGroup
+    End Class
+
+    Public Class cChangeTrackOwner
+
+        <Flags> Public Enum Flags
+            mChangeOnAnyTerminal = 1
+            mChangeOnThisTerminal = 2
+            mCheckNoItemPunched = 4
+        End Enum
+
     End Class
 
     Public Class cCharityDonation
@@ -99,36 +157,103 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCheckLoyaltyBalance
+
+        <Flags> Public Enum Flags
+            eShowFullPoints = 1
+        End Enum
+
     End Class
 
     Public Class cCheckRoomBalance
+
+        <Flags> Public Enum Flags
+            eShowTran = 1
+        End Enum
+
     End Class
 
     Public Class cCheckStockBalance
+
+        <Flags> Public Enum Flags
+            eCheckShowSearchByPlu = 1
+        End Enum
+
     End Class
 
     Public Class cComplimentary
+
+        Public Enum eCompValueType
+            ePercentage
+        End Enum
+
+        <Flags> Public Enum Flags
+            eAllItems = 1
+            eChangeValue = 2
+            ePrintEodReceipt = 4
+            ePromptForReason = 8
+        End Enum
+
+    End Class
+
+    Public Class cCustomerAllergens
+
+        <Flags> Public Enum Flags
+            ShowAllergenWarnings = 1
+        End Enum
+
     End Class
 
     Public Class cCustomerValidation
+
+        <Flags> Public Enum Flags
+            Logoff = 1
+        End Enum
+
     End Class
 
     Public Class cDepositTaken
+
+        <Flags> Public Enum Flags
+            PrintExtraFinancialReceipt = 1
+        End Enum
+
     End Class
 
     Public Class cDRSPaidOut
     End Class
 
     Public Class cDutchPrint
+
+        <Flags> Public Enum Flags
+            LogoffBack = 1
+        End Enum
+
     End Class
 
     Public Class cEditPluFlags
+
+        <Flags> Public Enum Flags
+            Condiments = 1
+            DisableDescription = 2
+            DisableKeyboardDesc = 4
+            DisableKitchenPrinter = 8
+            EditPlu_btn_AllowPluNoEdit = 16
+            PLUStock = 32
+            Prices = 64
+        End Enum
+
     End Class
 
     Public Class cEditTerminalConfig
     End Class
 
     Public Class cEFTBillLodging
+
+        <Flags> Public Enum Flags
+            CopySlipToReceiptPrinter = 1
+            PrintSlip = 2
+        End Enum
+
     End Class
 
     Public Class cEMailReport
@@ -151,12 +276,34 @@ Namespace FunctionFlags
     End Class
 
     Public Class cErrorCorrect
+
+        <Flags> Public Enum Flags
+            eAdminMessage = 1
+            eMixTax = 2
+            ePrintAbortReceipt = 4
+        End Enum
+
     End Class
 
     Public Class ceServiceEFTReport
     End Class
 
+    Public Class cExternalAPIFunction
+
+        Public Enum eAPIMethod
+            None
+            PepperBusyLevel
+            PepperOrderStatus
+        End Enum
+
+    End Class
+
     Public Class cExtraCharge
+
+        <Flags> Public Enum Flags
+            AutoApply = 1
+        End Enum
+
     End Class
 
     Public Class cHoldResume
@@ -184,6 +331,11 @@ Namespace FunctionFlags
     End Class
 
     Public Class cKVCourseAway
+
+        <Flags> Public Enum Flags
+            ebitLogoffClerk = 1
+        End Enum
+
     End Class
 
     Public Class cKVRedirect
@@ -203,9 +355,20 @@ Namespace FunctionFlags
             eOSKTypeSecond
         End Enum
 
+        <Flags> Public Enum Flags
+            Hide = 1
+            RunInWindow = 2
+            ShowMax = 4
+        End Enum
+
     End Class
 
     Public Class cLedgerSettlement
+
+        <Flags> Public Enum Flags
+            PrintExtraFinancialReceipt = 1
+        End Enum
+
     End Class
 
     Public Class cLinkCheckedInCustomer
@@ -235,9 +398,19 @@ Namespace FunctionFlags
             eStockLinkLoyalty
         End Enum
 
+        <Flags> Public Enum Flags
+            eLoyAlphaEntry = 1
+            eLoyCheckDigit = 2
+        End Enum
+
     End Class
 
     Public Class cLoyaltyCustomerSearch
+
+        <Flags> Public Enum Flags
+            eOverridePluFunction = 1
+        End Enum
+
     End Class
 
     Public Class cLoyaltyRewards
@@ -264,15 +437,45 @@ Namespace FunctionFlags
     End Class
 
     Public Class cMobileNumber
+
+        <Flags> Public Enum Flags
+            ebitAutoCompleteOrderEntry = 1
+            ebitAutoPrintComandeOrTill = 2
+            ebitWorkInProgress = 4
+        End Enum
+
     End Class
 
     Public Class cNextSeat
+
+        <Flags> Public Enum Flags
+            eSeatNoLoopSeatMovement = 1
+            eSeatNoReverseSeatMovement = 2
+        End Enum
+
     End Class
 
     Public Class cNOSale
+
+        <Flags> Public Enum Flags
+            EnterReasonCode = 1
+            PrintReceiptLine = 2
+        End Enum
+
     End Class
 
     Public Class cNutritionInfo
+
+        <Flags> Public Enum Flags
+            GetProductNutrition = 1
+            IncludeIngredients = 2
+            IncludeNutritionals = 4
+            PluAllergens = 8
+            PluDietarySuitability = 16
+            PrintHeaderFooter = 32
+            ShowAllergenAndDietry = 64
+        End Enum
+
     End Class
 
     Public Class cOciusOffLine
@@ -317,18 +520,40 @@ Namespace FunctionFlags
     End Class
 
     Public Class cOnAccount
+
+        <Flags> Public Enum Flags
+            PrintExtraFinancialReceipt = 1
+        End Enum
+
     End Class
 
     Public Class cOpenTable
+
+        <Flags> Public Enum Flags
+            UseDefaultSeat = 1
+        End Enum
+
     End Class
 
     Public Class cPagerNumber
     End Class
 
     Public Class cPaidIn
+
+        <Flags> Public Enum Flags
+            PrintExtraFinancialReceipt = 1
+            PromptForDetails = 2
+        End Enum
+
     End Class
 
     Public Class cPaidOut
+
+        <Flags> Public Enum Flags
+            PrintExtraFinancialReceipt = 1
+            PromptForDetails = 2
+        End Enum
+
     End Class
 
     Public Class cPaySenseReport
@@ -338,12 +563,27 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPluSearch
+
+        <Flags> Public Enum Flags
+            eNumberSearchOnly = 1
+        End Enum
+
     End Class
 
     Public Class cPluStockQtyReport
+
+        <Flags> Public Enum Flags
+            eAutoPrint = 1
+        End Enum
+
     End Class
 
     Public Class cPreBookedTransaction
+
+        <Flags> Public Enum Flags
+            SearchByBookingRef = 1
+        End Enum
+
     End Class
 
     Public Class cPreFixPLU
@@ -353,18 +593,46 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPriceCheck
+
+        <Flags> Public Enum Flags
+            PriceCheck_btn_DisabledItems = 1
+            PriceCheck_btn_KeepActive = 2
+        End Enum
+
     End Class
 
     Public Class cPriceLevels
     End Class
 
     Public Class cPrintBill
+
+        <Flags> Public Enum Flags
+            ExitMode = 1
+            standaloneDraft = 2
+        End Enum
+
     End Class
 
     Public Class cPrintLabels
+
+        <Flags> Public Enum Flags
+            BarcodeNumber = 1
+            Description = 2
+            EatWithin = 4
+            Flag2 = 8
+            HeaderInReverse = 16
+            InReverse = 32
+            Price = 64
+        End Enum
+
     End Class
 
     Public Class cPrintReceipt
+
+        <Flags> Public Enum Flags
+            eHidePrices = 1
+        End Enum
+
     End Class
 
     Public Class cPrintReceiptWithTemplate
@@ -442,9 +710,21 @@ Namespace FunctionFlags
     End Class
 
     Public Class cRefund
+
+        <Flags> Public Enum Flags
+            eExtraReceipt = 1
+            eWantReasonCode = 2
+        End Enum
+
     End Class
 
     Public Class cRefundTransaction
+
+        <Flags> Public Enum Flags
+            eLookupRefTran = 1
+            eOutOfDateLimit = 2
+        End Enum
+
     End Class
 
     Public Class cRemoteAssistance
@@ -466,12 +746,28 @@ Namespace FunctionFlags
     End Class
 
     Public Class cSeatView
+
+        <Flags> Public Enum Flags
+            DefaultFirstSeat = 1
+        End Enum
+
     End Class
 
     Public Class cSendToKPS
+
+        <Flags> Public Enum Flags
+            ePreview = 1
+        End Enum
+
     End Class
 
     Public Class cSetPLUStockQty
+
+        <Flags> Public Enum Flags
+            SetPLUStock_btn_AllowStockBelowZero = 1
+            SetPLUStock_btn_EnableCountDown = 2
+        End Enum
+
     End Class
 
     Public Class cSetTerminalKPEnabled
@@ -481,6 +777,11 @@ Namespace FunctionFlags
     End Class
 
     Public Class cShowAdjustments
+
+        <Flags> Public Enum Flags
+            bitUseManual = 1
+        End Enum
+
     End Class
 
     Public Class cShowTableInfo
@@ -501,15 +802,45 @@ Namespace FunctionFlags
     End Class
 
     Public Class cShowWebOrders
+
+        <Flags> Public Enum Flags
+            eFlagBit0 = 1
+            eFlagBit1 = 2
+            eFlagBit2 = 4
+            eFlagBit3 = 8
+        End Enum
+
     End Class
 
     Public Class cSplitBill
+
+        <Flags> Public Enum Flags
+            TransferSplitInternet = 1
+        End Enum
+
     End Class
 
     Public Class cStockNetEOD
+
+        <Flags> Public Enum Flags
+            eCheckTermCashDec = 1
+            eDontAllowIfOpenTracks = 2
+            eWarnIfClerksClockedOn = 4
+            eWarnIfOpenTracks = 8
+        End Enum
+
     End Class
 
     Public Class cStockNetEOS
+
+        <Flags> Public Enum Flags
+            eCashDec = 1
+            ePreventWhenOpenTables = 2
+            eTACheck = 4
+            eWarnWhenOpenTables = 8
+            eWastage = 16
+        End Enum
+
     End Class
 
     Public Class cStockTaking
@@ -523,6 +854,34 @@ Namespace FunctionFlags
     End Class
 
     Public Class cStoreTable
+
+        <Flags> Public Enum Flags
+            eAlwaysKPPreview = 1
+            eAutoCash = 2
+            eDontDoFreeModifiers = 4
+            eDoSplitLine = 8
+            ePrintBill = 16
+            ePrintKitchenIrrespective = 32
+            ePrintKitchenStub = 64
+            ePrintOnlyNotCashedOfItems = 128
+        End Enum
+
+    End Class
+
+    Public Class cStoreToNextTableOrTab
+
+        <Flags> Public Enum Flags
+            eUnKnown = 1
+            eBillAndSend = 2
+            eCaptureTrackName = 4
+            eKPS = 8
+            eKPSOnlyForBill = 16
+            eOverrideTerminalToForceKitchenPrint = 32
+            ePrintBillAfterStore = 64
+            ePrintStubWhenStored = 128
+            eReprintBill = 256
+        End Enum
+
     End Class
 
     Public Class cSuffixPLU
@@ -538,6 +897,12 @@ Namespace FunctionFlags
     End Class
 
     Public Class cTaxShift
+
+        <Flags> Public Enum Flags
+            eInclude = 1
+            eRequestTaxID = 2
+        End Enum
+
     End Class
 
     Public Class cTrackSpendLimit
@@ -572,9 +937,30 @@ Namespace FunctionFlags
     End Class
 
     Public Class cViewTimeAttendance
+
+        <Flags> Public Enum Flags
+            eTreat2ndFingerAsAlarm = 1
+            eUseioCaptureProxy = 2
+        End Enum
+
+    End Class
+
+    Public Class cViewTracks
+
+        <Flags> Public Enum Flags
+            CanOpenTrack = 1
+            ShowTrackDetails = 2
+        End Enum
+
     End Class
 
     Public Class cVoidTransaction
+
+        <Flags> Public Enum Flags
+            eCorrectionReason = 1
+            ePrintTransaction = 2
+        End Enum
+
     End Class
 
     Public Class cWaitingList
@@ -584,6 +970,13 @@ Namespace FunctionFlags
 
         Public Enum eWastageMethod
             eIndividual
+        End Enum
+
+        <Flags> Public Enum Flags
+            eDontShowPricesOnReceipt = 1
+            eExtraReceipt = 2
+            ePromptForComments = 4
+            eSelectReason = 8
         End Enum
 
     End Class

@@ -1,2 +1,12 @@
 Public Class cDeliveryLocationMappings
+
+    Public Class cDeliveryLocationMappingsRec
+
+        Public Enum eMappingType
+            eTable
+            ValueDeliveryTable
+        End Enum
+
+    End Class
+
 End Class

@@ -1,2 +1,6 @@
 Public Class cMembershipSchemes
+
+    Public Class cMembershipSchemesRec
+    End Class
+
 End Class

@@ -20,4 +20,9 @@ Public Class cPagerTypes
         standardCPG
     End Enum
 
+    ' 003 names no member of this enum: it holds only the zero value.
+    Public Enum ePagerMode
+        None
+    End Enum
+
 End Class

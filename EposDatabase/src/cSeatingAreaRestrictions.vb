@@ -1,2 +1,6 @@
 Public Class cSeatingAreaRestrictions
+
+    Public Class cIsAllowedResult
+    End Class
+
 End Class

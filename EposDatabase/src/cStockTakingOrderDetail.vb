@@ -3,4 +3,17 @@ Public Class cStockTakingOrderDetail
     Public Class cOrderDetRec
     End Class
 
+    Public Enum eColumnID
+        eDesc
+        eNet
+        eProduct
+        eQty
+        eSubTotal
+        eTemperature
+        eTotal
+        eUnit
+        eUnitPrice
+        eVat
+    End Enum
+
 End Class

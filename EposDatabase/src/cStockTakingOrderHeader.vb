@@ -3,4 +3,10 @@ Public Class cStockTakingOrderHeader
     Public Class cOrderHeaderRec
     End Class
 
+    Public Enum eNumOrderType
+        eDelivery
+        eInstore
+        eStockTransfer
+    End Enum
+
 End Class

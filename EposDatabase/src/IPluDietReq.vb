@@ -1,0 +1,2 @@
+Public Interface IPluDietReq
+End Interface

@@ -1,0 +1,2 @@
+Public Class cBarcodeRec
+End Class

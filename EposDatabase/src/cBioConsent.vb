@@ -1,0 +1,2 @@
+Public Class cBioConsent
+End Class

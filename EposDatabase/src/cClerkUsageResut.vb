@@ -1,0 +1,2 @@
+Public Class cClerkUsageResut
+End Class

@@ -1,0 +1,2 @@
+Public Class cCurrencyConverter
+End Class

@@ -1,0 +1,2 @@
+Public Class cCurrencyData
+End Class

@@ -1,0 +1,2 @@
+Public Class cDietaryRequirementsRec
+End Class

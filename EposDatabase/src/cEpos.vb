@@ -1,0 +1,2 @@
+Public Class cEpos
+End Class

@@ -1,0 +1,2 @@
+Public Class cFilterField
+End Class

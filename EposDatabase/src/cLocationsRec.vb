@@ -1,0 +1,2 @@
+Public Class cLocationsRec
+End Class

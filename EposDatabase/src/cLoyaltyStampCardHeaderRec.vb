@@ -1,0 +1,2 @@
+Public Class cLoyaltyStampCardHeaderRec
+End Class

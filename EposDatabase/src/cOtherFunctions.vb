@@ -1,0 +1,7 @@
+Public Class cOtherFunctions
+
+    Public Enum eOtherFunctions
+        LOGON
+    End Enum
+
+End Class

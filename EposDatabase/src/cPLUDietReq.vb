@@ -1,0 +1,6 @@
+Public Class cPLUDietReq
+
+    Public Class cPluDietReqHead
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cRearDisplayLines
+End Class

@@ -1,0 +1,2 @@
+Public Class cReceiptFieldsRec
+End Class

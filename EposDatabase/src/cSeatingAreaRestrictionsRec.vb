@@ -1,0 +1,10 @@
+Public Class cSeatingAreaRestrictionsRec
+
+    Public Enum eNumRestrictionTypes
+        eMediaSeating
+        ePromptGroups
+        MediaSeatingAreaRestriction
+        RCT_HAPPY_HOUR
+    End Enum
+
+End Class

@@ -1,0 +1,8 @@
+Public Class cSendMessage
+
+    Public Enum eApplication
+        KVConnect
+        ServerAPP
+    End Enum
+
+End Class

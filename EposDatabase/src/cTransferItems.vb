@@ -1,0 +1,2 @@
+Public Class cTransferItems
+End Class

@@ -1,0 +1,2 @@
+Public Class cUSBPortMappingsRec
+End Class
