@@ -43,6 +43,14 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cAllocateClerkDevice
+
+        <Flags> Public Enum Flags
+            ePassword = 1
+        End Enum
+
+    End Class
+
     Public Class cAllocateClerkPin
     End Class
 
@@ -81,6 +89,9 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cBrightNess
+    End Class
+
     Public Class cBuzzPager
     End Class
 
@@ -111,7 +122,26 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cChangeDefaultKeyboard
+
+        <Flags> Public Enum Flags
+            Perm = 1
+        End Enum
+
+    End Class
+
+    Public Class cChangeLanguage
+    End Class
+
     Public Class cChangePrintGroup
+    End Class
+
+    Public Class cChangeQuickServiceKeyboards
+
+        <Flags> Public Enum Flags
+            Permanent = 1
+        End Enum
+
     End Class
 
     Public Class cChangeTrackOwner
@@ -209,6 +239,9 @@ Namespace FunctionFlags
             Logoff = 1
         End Enum
 
+    End Class
+
+    Public Class cDeductEmployeeBalance
     End Class
 
     Public Class cDepositTaken
@@ -535,6 +568,9 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cOpenTrackWithPasscode
+    End Class
+
     Public Class cPagerNumber
     End Class
 
@@ -570,6 +606,14 @@ Namespace FunctionFlags
 
     End Class
 
+    Public Class cPluShift
+
+        <Flags> Public Enum Flags
+            StaysAfterItem = 1
+        End Enum
+
+    End Class
+
     Public Class cPluStockQtyReport
 
         <Flags> Public Enum Flags
@@ -590,6 +634,9 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPresetTender
+    End Class
+
+    Public Class cPresetTrackPickup
     End Class
 
     Public Class cPriceCheck
@@ -866,6 +913,9 @@ Namespace FunctionFlags
             ePrintOnlyNotCashedOfItems = 128
         End Enum
 
+    End Class
+
+    Public Class cStoreToFixedTableTab
     End Class
 
     Public Class cStoreToNextTableOrTab

@@ -4,6 +4,7 @@ Public Class cReasonCodes
         ADJUSTMENT_REASON_CODE
         AdjustmentReasonCodes
         Complimentary
+        DAY_PARTS_BREAKFAST
         e_ReasonCodeType_Coupons
         e_ReasonCodeType_Exception
         e_ReasonCodeType_GuestType

@@ -1,0 +1,6 @@
+Public Class cAdjustMentGroupsDetailCacheRec
+
+    Public Class cBasketStatus
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cAdjustment
+End Class

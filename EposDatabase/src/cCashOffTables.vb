@@ -1,0 +1,2 @@
+Public Class cCashOffTables
+End Class

@@ -1,0 +1,2 @@
+Public Class cCashOffTablesRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cLocationsRestrictRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cManagerProgOptions
+End Class

@@ -1,0 +1,2 @@
+Public Class cOptionsDet
+End Class

@@ -1,0 +1,2 @@
+Public Class cPLUCountDownGroupsDetRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cPluInfoRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cReceiptFields
+End Class

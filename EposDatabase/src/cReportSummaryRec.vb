@@ -1,0 +1,2 @@
+Public Class cReportSummaryRec
+End Class

@@ -1,0 +1,2 @@
+Public Class cStockTakingLocations
+End Class

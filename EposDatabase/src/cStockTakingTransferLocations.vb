@@ -1,0 +1,2 @@
+Public Class cStockTakingTransferLocations
+End Class

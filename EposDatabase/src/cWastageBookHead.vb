@@ -1,0 +1,6 @@
+Public Class cWastageBookHead
+
+    Public Class cWastageBookHeadRec
+    End Class
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cWebOrdersAdjustments
+End Class

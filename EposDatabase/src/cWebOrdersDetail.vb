@@ -1,0 +1,2 @@
+Public Class cWebOrdersDetail
+End Class

@@ -1,0 +1,23 @@
+Public Class cWebOrdersHead
+
+    Public Class cWebOrderHeadRec
+    End Class
+
+    Public Enum eAPIOrderStatus
+        Paid
+    End Enum
+
+    Public Enum eAPIStatus
+        eError
+        eNotSent
+        eSent
+        Failed
+        NotSent
+        Sent
+    End Enum
+
+    Public Enum eWebOrderStatus
+        eProcessingComplete
+    End Enum
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cWebOrdersKPText
+End Class

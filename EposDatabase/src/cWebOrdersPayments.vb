@@ -1,0 +1,2 @@
+Public Class cWebOrdersPayments
+End Class

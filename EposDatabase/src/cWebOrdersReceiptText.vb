@@ -1,0 +1,2 @@
+Public Class cWebOrdersReceiptText
+End Class
