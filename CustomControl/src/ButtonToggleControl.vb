@@ -1,0 +1,24 @@
+Public Class ButtonToggleControl
+    Inherits UserControl
+    Public Class ButtonToggleEventArgs
+        Inherits EventArgs
+        Public Property Button As cButtonToggleItem
+    End Class
+
+    Public Class cButtonToggleItem
+        Public m_bSelected As Boolean
+        Public m_objItemData As Boolean
+        Public m_szDescription As String
+    End Class
+
+    Public Event OnButtonSelect(ByVal sender As Object, ByVal e As ButtonToggleEventArgs)
+
+    Public Property Cols As Integer
+    Public Property FontName As String
+    Public Property FontSize As Single
+    Public Property FontStyle As FontStyle
+    Public Property OffColour As Color
+    Public Property OnColour As Color
+    Public Property SelectedItem As Object
+    Public Property Theme As fsButton.Themes
+End Class

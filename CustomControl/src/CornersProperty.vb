@@ -1,0 +1,2 @@
+Public Class CornersProperty
+End Class

@@ -1,0 +1,4 @@
+Public Class DigiView
+    Inherits UserControl
+    Public Property Digits As Integer
+End Class

@@ -1,0 +1,9 @@
+Public Class EngineEnums
+    Public Enum eNumRetCode
+        ResultError
+        ResultOK
+        OK
+        AppKill
+        Success
+    End Enum
+End Class

@@ -1,0 +1,5 @@
+Public Class MethodToInvoke
+    Public Enum eNumButtons
+        eTwoButton
+    End Enum
+End Class

@@ -1,0 +1,86 @@
+Public Class MyProgBar
+    Inherits UserControl
+    Public Enum eBarLength
+        HalfShapeWidth
+    End Enum
+
+    Public Enum eBarStyle
+        DeepEdge
+    End Enum
+
+    Public Enum eBarType
+        FillSizing
+    End Enum
+
+    Public Enum eCornersApply
+        All
+    End Enum
+
+    Public Enum eFillDirection
+        LeftToRight
+    End Enum
+
+    Public Enum eOrientation
+        Horizontal
+    End Enum
+
+    Public Enum eRotateText
+        None
+    End Enum
+
+    Public Enum eShape
+        ShapeUsingBorders
+    End Enum
+
+    Public Enum eTextPlacement
+        Inside
+    End Enum
+
+    Public Enum eTextShow
+        Percentage
+    End Enum
+
+    Public Property BarBackColor As Color
+    Public Property BarColorA As Color
+    Public Property BarColorB As Color
+    Public Property BarColorC As Color
+    Public Property BarColorCenterPoint As Single
+    Public Property BarColorCenterPtOffset As Single
+    Public Property BarLength As eBarLength
+    Public Property BarLengthValue As Short
+    Public Property BarStyle As eBarStyle
+    Public Property BarStyleHatch As Object
+    Public Property BarStyleTexture As Object
+    Public Property BarStyleWrapMode As Object
+    Public Property BarType As eBarType
+    Public Property BarTypeCylonSpeed As Integer
+    Public Property BellFocus As Single
+    Public Property BellScale As Single
+    Public Property Border As Boolean
+    Public Property BorderColor As Color
+    Public Property BorderWidth As Short
+    Public Property Corners As CornersProperty
+    Public Property CornersApply As eCornersApply
+    Public Property FillDirection As eFillDirection
+    Public Property Interval As Short
+    Public Property Max As Integer
+    Public Property Min As Integer
+    Public Property Orientation As eOrientation
+    Public Property RotateText As eRotateText
+    Public Property RunCylon As Boolean
+    Public Property Shadow As Boolean
+    Public Property ShadowColor As Color
+    Public Property Shape As eShape
+    Public Property ShapeText As String
+    Public Property ShapeTextFont As Font
+    Public Property ShapeTextRotate As eRotateText
+    Public Property ShowDesignBorder As Boolean
+    Public Property TextAlignment As Object
+    Public Property TextAlignmentVert As Object
+    Public Property TextFormat As String
+    Public Property TextPlacement As eTextPlacement
+    Public Property TextShow As eTextShow
+    Public Property TextValue As String
+    Public Property TextWrap As Boolean
+    Public Property Value As Integer
+End Class

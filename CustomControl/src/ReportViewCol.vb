@@ -1,0 +1,3 @@
+Public Class ReportViewCol
+    Public Property FontColour As Color
+End Class

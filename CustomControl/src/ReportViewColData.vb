@@ -1,0 +1,2 @@
+Public Class ReportViewColData
+End Class

@@ -1,0 +1,3 @@
+Public Class RoundedPanel
+    Inherits Panel
+End Class

@@ -1,0 +1,27 @@
+Public Class SeatView
+    Inherits UserControl
+    Public Enum eItemType
+        eNone
+        eSeat
+        eTable
+    End Enum
+
+    Public Class SeatViewEventArgs
+        Inherits EventArgs
+        Public Property ItemType As eItemType
+        Public Property Table As TablePlanDetRec
+        Public Property Seat As cSeatInfo
+    End Class
+
+    Public Class cSeatInfo
+        Public m_szName As String
+    End Class
+
+    Public Event OnSelection(ByVal sender As Object, ByVal e As SeatViewEventArgs)
+    Public Event OnSelectionDblClick(ByVal sender As Object, ByVal e As SeatViewEventArgs)
+
+    Public Property Status_BillPrintedColour As Color
+    Public Property Status_NotOpenColour As Color
+    Public Property Status_StoredColour As Color
+    Public Property Table As Object
+End Class

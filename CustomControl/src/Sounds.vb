@@ -1,0 +1,2 @@
+Public Class Sounds
+End Class

@@ -1,0 +1,2 @@
+Public Class StatusBarControlItem
+End Class

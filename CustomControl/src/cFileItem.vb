@@ -1,0 +1,5 @@
+Public Class cFileItem
+    Public Enum eFileType
+        ftUnknown
+    End Enum
+End Class

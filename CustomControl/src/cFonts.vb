@@ -1,0 +1,2 @@
+Public Class cFonts
+End Class

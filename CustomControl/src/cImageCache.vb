@@ -1,0 +1,2 @@
+Public Class cImageCache
+End Class

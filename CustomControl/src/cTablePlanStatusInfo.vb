@@ -1,0 +1,3 @@
+Public Class cTablePlanStatusInfo
+    Public m_szTrackDesc As String
+End Class

@@ -1,0 +1,166 @@
+Public Class fsButton
+    Inherits Button
+    Public Enum Themes
+        Default_Theme
+        WINDOWS7
+        Primary
+        BlueGel
+        White
+        eAuto
+        eDarkOnLight
+        Self
+        Custom
+        fsButtonTheme4
+        NavigationKey
+        BtnGreen
+        ColourSwirl1
+        None
+        eWindows10
+        Standard
+        BlackWhite
+        ThemeBlue
+        Squared_Red
+        Graphical_Red
+        Graphical_Blue
+        RegularWithoutIcon
+        eKeyButton_SideSwipeLight
+        eButton_Flat
+        System
+        K_ClubGreen
+        Blue
+        SideGradient
+        Custom9
+        GlossyRoundGradientGreen
+        Style7Monitor
+        eFlatLight
+        WhiteOnBlack
+        ButtonStyle9
+        GoldTheme
+        SystemDefault
+        eShinyWhite
+        eShinyBlack
+        WhiteBlack_AngleGradient
+        Red_Solid_Border
+        Gradient
+        [Default]
+        Highlight
+        Ice
+        Flat
+        DefaultTheme
+        WhiteTheme
+        ePurpleAmythest
+        Eight
+        AquaNoRounding
+        Georgia
+        eListContainer
+        WinLiveWhite
+        Colour9
+        ImageColor
+        Theme1
+        Theme5
+        Outlook
+        PlainBackColour
+        Green
+        LightBlue_Glass
+        NormalBlack
+        Theme9
+        Clear
+        CSSOrange
+        Theme_Green
+        Theme8
+        Black
+        Theme_Grey
+        Modern
+        eNone
+        Cancel
+        Windows2000
+        Grey
+        eStyle8
+        Navy
+        Unthemed
+        Trendy
+        eUpper
+        RoundNoColour
+        Light
+        XPRoyaleBlue
+        Colour1
+        eThemeOrange3
+        eThemeGreen3
+        Mint
+        Colorful
+        Silver
+        SilverGradient
+        EposDefault
+        WinXP
+        PaleGradients_ltGreen_Dark
+        DefaultColor
+        Info
+        MultiColour1
+        TransparentWithBorder
+        eNoTheme
+        eBlue
+        eGreen
+        eBrown
+        eSquare
+        eSquare2
+        eSquare3
+        eAqua
+        eOffice2003
+        eMacintosh
+        eSoftTouch
+        eVista
+        eOrangeSquare
+        eWindows8Square
+        eFlatRoundedTheme
+        Red
+        Style10
+        BrownGradient
+        Normal
+        OrangeForeground
+        Orange
+        Elite
+        eWhiteButton
+        eGray
+        Gradiant
+        SoftTouch
+        Office2003
+        Theme6
+        Popup
+        LiquidChrome
+        SoftGlassXP
+        WindowsXP
+        Square
+        Square2
+        Square3
+        Aqua
+        Office
+        MacOSX
+        Vista
+        ButtonMaxx
+        Windows8
+        Glass
+        Dull
+        Royal
+        Theme2
+        Theme16
+        eBlackButtonWithBlackBorder
+        Theme7
+        Transparent
+        ButtonHighlightColour_Light1Updated
+        ButtonHighlightColour_Light1
+        UnSelectedItem
+    End Enum
+
+    Public Event OnButtonClick(ByVal sender As Object, ByVal e As EventArgs)
+
+    Public Property BeepDisabled As Boolean
+    Public Property ButtonImage As Bitmap
+    Public Property ButtonTheme As Themes
+    Public Property DisableClick As Boolean
+    Public Property ImagePosition As Theme.ImagePosition
+    Public Property IsButtonDown As Boolean
+    Public Property ShowTextEffects As Boolean
+    Public Property StickyKey As Boolean
+    Public Property TextPosition As Theme.TextAlignment
+    Public Property ThemeColor As Color
+End Class

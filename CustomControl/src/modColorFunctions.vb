@@ -1,0 +1,4 @@
+Public Module modColorFunctions
+    Public Structure MeasureStringExtend_Struct
+    End Structure
+End Module
