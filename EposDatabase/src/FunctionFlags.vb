@@ -1,6 +1,7 @@
 Namespace FunctionFlags
 
     Public Class cAddBarcode
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eNumberSearchOnly = 1
@@ -9,6 +10,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAddBill
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             enterTrackName = 1
@@ -17,6 +19,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAddCustomer
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             DietReqData = 1
@@ -36,6 +39,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAllocateBioMetricDevice
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             IgnoreLocks = 1
@@ -44,6 +48,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAllocateClerkDevice
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             ePassword = 1
@@ -55,6 +60,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAllocateClerkSettings
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eAllClerks = 1
@@ -96,6 +102,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCaptureCreditCardDetails
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             NoInitialValue = 1
@@ -105,6 +112,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCashDec
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             AllowToEndFloat = 1
@@ -114,6 +122,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCashLift
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             ALLOW_CLERK_SELECT = 1
@@ -123,6 +132,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cChangeDefaultKeyboard
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             Perm = 1
@@ -134,9 +144,11 @@ Namespace FunctionFlags
     End Class
 
     Public Class cChangePrintGroup
+        Inherits cBaseFunctionFlags
     End Class
 
     Public Class cChangeQuickServiceKeyboards
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             Permanent = 1
@@ -145,6 +157,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cChangeTrackOwner
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             mChangeOnAnyTerminal = 1
@@ -187,6 +200,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCheckLoyaltyBalance
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eShowFullPoints = 1
@@ -195,6 +209,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCheckRoomBalance
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eShowTran = 1
@@ -203,6 +218,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCheckStockBalance
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eCheckShowSearchByPlu = 1
@@ -211,6 +227,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cComplimentary
+        Inherits cBaseFunctionFlags
 
         Public Enum eCompValueType
             ePercentage
@@ -226,6 +243,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCustomerAllergens
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             ShowAllergenWarnings = 1
@@ -234,6 +252,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cCustomerValidation
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             Logoff = 1
@@ -245,6 +264,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cDepositTaken
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -256,6 +276,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cDutchPrint
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             LogoffBack = 1
@@ -264,6 +285,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cEditPluFlags
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             Condiments = 1
@@ -281,6 +303,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cEFTBillLodging
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             CopySlipToReceiptPrinter = 1
@@ -309,6 +332,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cErrorCorrect
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eAdminMessage = 1
@@ -332,6 +356,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cExtraCharge
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             AutoApply = 1
@@ -343,6 +368,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cInstantKPMessage
+        Inherits cBaseFunctionFlags
 
         ' 003 names no member of this enum: it holds only the zero value.
         <Flags> Public Enum Flags
@@ -355,6 +381,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cKPRedirect
+        Inherits cBaseFunctionFlags
 
         ' 003 names no member of this enum: it holds only the zero value.
         <Flags> Public Enum Flags
@@ -364,6 +391,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cKVCourseAway
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             ebitLogoffClerk = 1
@@ -372,6 +400,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cKVRedirect
+        Inherits cBaseFunctionFlags
 
         ' 003 names no member of this enum: it holds only the zero value.
         <Flags> Public Enum Flags
@@ -381,6 +410,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cLaunchApp
+        Inherits cBaseFunctionFlags
 
         Public Enum eOSKType
             eBBOSK
@@ -397,6 +427,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cLedgerSettlement
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -411,6 +442,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cLoyalty
+        Inherits cBaseFunctionFlags
 
         Public Enum eLoyaltyType
             eAtreemoCustomer
@@ -439,6 +471,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cLoyaltyCustomerSearch
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eOverridePluFunction = 1
@@ -470,6 +503,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cMobileNumber
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             ebitAutoCompleteOrderEntry = 1
@@ -480,6 +514,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cNextSeat
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eSeatNoLoopSeatMovement = 1
@@ -489,6 +524,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cNOSale
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             EnterReasonCode = 1
@@ -498,6 +534,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cNutritionInfo
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             GetProductNutrition = 1
@@ -553,6 +590,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cOnAccount
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -561,6 +599,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cOpenTable
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             UseDefaultSeat = 1
@@ -575,6 +614,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPaidIn
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -584,6 +624,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPaidOut
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -596,9 +637,11 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPLUInfo
+        Inherits cBaseFunctionFlags
     End Class
 
     Public Class cPluSearch
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eNumberSearchOnly = 1
@@ -607,6 +650,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPluShift
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             StaysAfterItem = 1
@@ -615,6 +659,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPluStockQtyReport
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eAutoPrint = 1
@@ -623,6 +668,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPreBookedTransaction
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             SearchByBookingRef = 1
@@ -640,6 +686,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPriceCheck
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             PriceCheck_btn_DisabledItems = 1
@@ -652,6 +699,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPrintBill
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             ExitMode = 1
@@ -661,6 +709,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPrintLabels
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             BarcodeNumber = 1
@@ -675,6 +724,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPrintReceipt
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eHidePrices = 1
@@ -757,6 +807,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cRefund
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eExtraReceipt = 1
@@ -766,6 +817,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cRefundTransaction
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eLookupRefTran = 1
@@ -790,9 +842,11 @@ Namespace FunctionFlags
     End Class
 
     Public Class cSeatingAreas
+        Inherits cBaseFunctionFlags
     End Class
 
     Public Class cSeatView
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             DefaultFirstSeat = 1
@@ -801,6 +855,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cSendToKPS
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             ePreview = 1
@@ -809,6 +864,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cSetPLUStockQty
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             SetPLUStock_btn_AllowStockBelowZero = 1
@@ -818,12 +874,15 @@ Namespace FunctionFlags
     End Class
 
     Public Class cSetTerminalKPEnabled
+        Inherits cBaseFunctionFlags
     End Class
 
     Public Class cSetTerminalKVEnabled
+        Inherits cBaseFunctionFlags
     End Class
 
     Public Class cShowAdjustments
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             bitUseManual = 1
@@ -849,6 +908,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cShowWebOrders
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eFlagBit0 = 1
@@ -860,6 +920,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cSplitBill
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             TransferSplitInternet = 1
@@ -868,6 +929,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cStockNetEOD
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eCheckTermCashDec = 1
@@ -879,6 +941,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cStockNetEOS
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eCashDec = 1
@@ -901,6 +964,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cStoreTable
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eAlwaysKPPreview = 1
@@ -919,6 +983,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cStoreToNextTableOrTab
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eUnKnown = 1
@@ -947,6 +1012,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cTaxShift
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eInclude = 1
@@ -987,6 +1053,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cViewTimeAttendance
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eTreat2ndFingerAsAlarm = 1
@@ -996,6 +1063,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cViewTracks
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             CanOpenTrack = 1
@@ -1005,6 +1073,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cVoidTransaction
+        Inherits cBaseFunctionFlags
 
         <Flags> Public Enum Flags
             eCorrectionReason = 1
@@ -1017,6 +1086,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cWastage
+        Inherits cBaseFunctionFlags
 
         Public Enum eWastageMethod
             eIndividual
@@ -1032,6 +1102,7 @@ Namespace FunctionFlags
     End Class
 
     Public Class cWebBrowser
+        Inherits cBaseFunctionFlags
 
         Public Enum eOSKType
             None

@@ -1,2 +1,3 @@
 Public Class cAdjustMentGroups
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cAdjustMentGroupsDetail
+    Inherits cRecordset
 End Class

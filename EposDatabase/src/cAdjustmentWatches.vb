@@ -1,2 +1,3 @@
 Public Class cAdjustmentWatches
+    Inherits cRecordset
 End Class

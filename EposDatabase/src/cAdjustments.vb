@@ -1,4 +1,5 @@
 Public Class cAdjustments
+    Inherits cRecordset
 
     Public Class cAdjustmentSort
 

@@ -1,4 +1,5 @@
 Public Class cAllergens
+    Inherits cRecordset
 
     Public Class cAllergenRec
     End Class

@@ -1,4 +1,5 @@
 Public Class cBarcodes
+    Inherits cRecordset
 
     Public Class cPriceFromBarCodeResult
     End Class

@@ -1,2 +1,3 @@
 Public Class cBatchReportsDet
+    Inherits cRecordset
 End Class

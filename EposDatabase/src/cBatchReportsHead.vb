@@ -1,4 +1,5 @@
 Public Class cBatchReportsHead
+    Inherits cRecordset
 
     Public Enum eNumViewTypes
         CashDec

@@ -1,2 +1,3 @@
 Public Class cCIDTypes
+    Inherits cRecordset
 End Class

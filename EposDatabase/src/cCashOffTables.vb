@@ -1,2 +1,3 @@
 Public Class cCashOffTables
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cClerk
+    Inherits cRecordset
 End Class

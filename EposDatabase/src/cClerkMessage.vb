@@ -1,2 +1,3 @@
 Public Class cClerkMessage
+    Inherits cRecordset
 End Class

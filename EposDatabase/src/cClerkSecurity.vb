@@ -1,2 +1,3 @@
 Public Class cClerkSecurity
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cCondimentOptionsDetail
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cCondimentOptionsHeader
+    Inherits cRecordset
 
     Public Class cCondimentOptionsHeaderRec
     End Class

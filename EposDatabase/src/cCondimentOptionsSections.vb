@@ -1,4 +1,5 @@
 Public Class cCondimentOptionsSections
+    Inherits cRecordset
 
     Public Class cCondimentOptionsSectionsRec
     End Class

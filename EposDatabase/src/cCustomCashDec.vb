@@ -1,2 +1,3 @@
 Public Class cCustomCashDec
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cDRSValues
+    Inherits cRecordset
 End Class

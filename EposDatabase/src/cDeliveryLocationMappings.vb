@@ -1,4 +1,5 @@
 Public Class cDeliveryLocationMappings
+    Inherits cRecordset
 
     Public Class cDeliveryLocationMappingsRec
 

@@ -1,2 +1,3 @@
 Public Class cDietaryRequirements
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cDietarySuitability
+    Inherits cRecordset
 End Class

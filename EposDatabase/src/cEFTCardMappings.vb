@@ -1,4 +1,5 @@
 Public Class cEFTCardMappings
+    Inherits cRecordset
 
     Public Class CheckSwapMediaResult
     End Class

@@ -1,4 +1,5 @@
 Public Class cEFTDevices
+    Inherits cRecordset
 
     Public Enum eEftMode
         eEftModeCreditSale

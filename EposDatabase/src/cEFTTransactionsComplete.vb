@@ -1,2 +1,3 @@
 Public Class cEFTTransactionsComplete
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cEFTTransactionsDet
+    Inherits cRecordset
 End Class

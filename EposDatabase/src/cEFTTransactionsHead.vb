@@ -1,2 +1,3 @@
 Public Class cEFTTransactionsHead
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cExternalAppConfiguration
+    Inherits cRecordset
 
     Public Class cExterNalAppConfigRec
 

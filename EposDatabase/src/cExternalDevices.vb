@@ -1,2 +1,3 @@
 Public Class cExternalDevices
+    Inherits cRecordset
 End Class

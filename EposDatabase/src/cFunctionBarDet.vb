@@ -1,4 +1,5 @@
 Public Class cFunctionBarDet
+    Inherits cRecordset
 
     Public Enum eFunctionBarTypes
         eFunctionBar

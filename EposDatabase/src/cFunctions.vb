@@ -1,4 +1,5 @@
 Public Class cFunctions
+    Inherits cRecordset
 
     Public Class cFunctionKeyTypes
     End Class

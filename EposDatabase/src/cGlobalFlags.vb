@@ -1,4 +1,5 @@
 Public Class cGlobalFlags
+    Inherits cRecordset
 
     Public Enum eFlagOptions
         _028_Total_First_Continue_Menu_Choice

@@ -1,2 +1,3 @@
 Public Class cGlobalOptions
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cIRCFile
+    Inherits cRecordset
 
     Public Class cTerminalRec
     End Class

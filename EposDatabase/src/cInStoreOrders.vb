@@ -1,4 +1,5 @@
 Public Class cInStoreOrders
+    Inherits cRecordset
 
     Public Class cInStoreOrdersRec
 

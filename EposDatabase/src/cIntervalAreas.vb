@@ -1,2 +1,3 @@
 Public Class cIntervalAreas
+    Inherits cRecordset
 End Class

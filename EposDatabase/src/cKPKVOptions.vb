@@ -1,4 +1,5 @@
 Public Class cKPKVOptions
+    Inherits cRecordset
 
     Public Class cKPKVOptionsRec
 

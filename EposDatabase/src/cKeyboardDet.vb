@@ -1,2 +1,3 @@
 Public Class cKeyboardDet
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cKeyboardGroups
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cKeyboardHead
+    Inherits cRecordset
 
     Public Enum eKeyBoardType
         eKB1

@@ -1,4 +1,5 @@
 Public Class cKioskOrders
+    Inherits cRecordset
 
     Public Class cAllocateOrderResult
     End Class

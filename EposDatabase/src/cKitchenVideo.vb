@@ -1,4 +1,5 @@
 Public Class cKitchenVideo
+    Inherits cRecordset
 
     Public Enum eNumCommsType
         eNumTCP

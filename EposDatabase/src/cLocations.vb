@@ -1,2 +1,3 @@
 Public Class cLocations
+    Inherits cRecordset
 End Class

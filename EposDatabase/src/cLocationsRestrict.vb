@@ -1,4 +1,5 @@
 Public Class cLocationsRestrict
+    Inherits cRecordset
 
     Public Enum eRestrictType
         eSeatingArea

@@ -1,4 +1,5 @@
 Public Class cLoyaltyBonusOffer
+    Inherits cRecordset
 
     Public Class cLoyaltyBonusOfferRec
 

@@ -1,4 +1,5 @@
 Public Class cLoyaltyScheme
+    Inherits cRecordset
 
     Public Class cLoyaltySchemeRec
     End Class

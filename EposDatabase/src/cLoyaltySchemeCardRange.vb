@@ -1,2 +1,3 @@
 Public Class cLoyaltySchemeCardRange
+    Inherits cRecordset
 End Class

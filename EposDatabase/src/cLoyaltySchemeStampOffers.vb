@@ -1,2 +1,3 @@
 Public Class cLoyaltySchemeStampOffers
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cLoyaltyStampCardHeader
+    Inherits cRecordset
 End Class

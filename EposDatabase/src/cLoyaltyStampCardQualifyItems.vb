@@ -1,2 +1,3 @@
 Public Class cLoyaltyStampCardQualifyItems
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cLoyaltyStampCardRewards
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cMacroDet
+    Inherits cRecordset
 End Class

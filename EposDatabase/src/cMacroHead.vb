@@ -1,2 +1,3 @@
 Public Class cMacroHead
+    Inherits cRecordset
 End Class

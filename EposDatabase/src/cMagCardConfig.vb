@@ -1,4 +1,5 @@
 Public Class cMagCardConfig
+    Inherits cRecordset
 
     Public Class cCheckManualEntry
 

@@ -1,2 +1,3 @@
 Public Class cMainMenuKeybDet
+    Inherits cRecordset
 End Class

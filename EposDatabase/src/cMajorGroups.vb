@@ -1,2 +1,3 @@
 Public Class cMajorGroups
+    Inherits cRecordset
 End Class

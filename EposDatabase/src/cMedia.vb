@@ -1,2 +1,3 @@
 Public Class cMedia
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cMediaPrompGroupsDetail
+    Inherits cRecordset
 
     Public Class cMediaPrompGroupsDetailRec
     End Class

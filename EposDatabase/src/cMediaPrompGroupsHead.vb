@@ -1,4 +1,5 @@
 Public Class cMediaPrompGroupsHead
+    Inherits cRecordset
 
     Public Class cMediaPrompGroupsHeadRec
     End Class

@@ -1,4 +1,5 @@
 Public Class cMembershipSchemes
+    Inherits cRecordset
 
     Public Class cMembershipSchemesRec
     End Class

@@ -1,4 +1,5 @@
 Public Class cMembershipSchemesAdjustments
+    Inherits cRecordset
 
     Public Class cMembershipSchemesAdjustmentsRec
     End Class

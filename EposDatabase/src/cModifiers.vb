@@ -1,2 +1,3 @@
 Public Class cModifiers
+    Inherits cRecordset
 End Class

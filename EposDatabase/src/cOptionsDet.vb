@@ -1,2 +1,3 @@
 Public Class cOptionsDet
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cPLUAllergens
+    Inherits cRecordset
 
     Public Class cPluDietReqHead
 

@@ -1,2 +1,3 @@
 Public Class cPLUCountDownGroupsDet
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cPLUDietReq
+    Inherits cRecordset
 
     Public Class cPluDietReqHead
     End Class

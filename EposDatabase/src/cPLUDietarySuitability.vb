@@ -1,4 +1,5 @@
 Public Class cPLUDietarySuitability
+    Inherits cRecordset
 
     Public Class cPLUDietarySuitabilityRec
     End Class

@@ -1,4 +1,5 @@
 Public Class cPLUVariants
+    Inherits cRecordset
 
     Public Class cPLUVariantsRec
     End Class

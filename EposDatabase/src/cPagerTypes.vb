@@ -1,4 +1,5 @@
 Public Class cPagerTypes
+    Inherits cRecordset
 
     Public Class cPagerTypesRec
     End Class

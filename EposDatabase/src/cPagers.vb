@@ -1,4 +1,5 @@
 Public Class cPagers
+    Inherits cRecordset
 
     Public Class cPagersRec
     End Class

@@ -1,2 +1,3 @@
 Public Class cPaymentKeybDet
+    Inherits cRecordset
 End Class

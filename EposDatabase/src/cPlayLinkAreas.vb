@@ -1,4 +1,5 @@
 Public Class cPlayLinkAreas
+    Inherits cRecordset
 
     Public Class cPlayLinkAreasRec
     End Class

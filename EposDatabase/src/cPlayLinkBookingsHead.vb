@@ -1,4 +1,5 @@
 Public Class cPlayLinkBookingsHead
+    Inherits cRecordset
 
     Public Class cPlayLinkBookingAvailabilityRec
     End Class

@@ -1,4 +1,5 @@
 Public Class cPlayLinkGroups
+    Inherits cRecordset
 
     Public Class cPlayLinkGroupsRec
 

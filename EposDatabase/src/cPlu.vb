@@ -1,2 +1,3 @@
 Public Class cPlu
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cPluCountDownGroups
+    Inherits cRecordset
 End Class

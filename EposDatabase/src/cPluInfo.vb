@@ -1,4 +1,5 @@
 Public Class cPluInfo
+    Inherits cRecordset
 
     <Flags> Public Enum Flags
         PluNotes_btn_AllowPluImagesToBeShown = 1

@@ -1,2 +1,3 @@
 Public Class cPluPrices
+    Inherits cRecordset
 End Class

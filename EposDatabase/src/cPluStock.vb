@@ -1,2 +1,3 @@
 Public Class cPluStock
+    Inherits cRecordset
 End Class

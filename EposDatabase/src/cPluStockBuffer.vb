@@ -1,2 +1,3 @@
 Public Class cPluStockBuffer
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cPresetItemsDetail
+    Inherits cRecordset
 
     Public Class cPresetItemsDetailRec
     End Class

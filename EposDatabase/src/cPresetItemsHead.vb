@@ -1,4 +1,5 @@
 Public Class cPresetItemsHead
+    Inherits cRecordset
 
     Public Enum eNumType
         Amount

@@ -1,2 +1,3 @@
 Public Class cPricelevels
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cPrimaryGroups
+    Inherits cRecordset
 End Class

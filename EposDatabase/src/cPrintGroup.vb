@@ -1,2 +1,3 @@
 Public Class cPrintGroup
+    Inherits cRecordset
 End Class

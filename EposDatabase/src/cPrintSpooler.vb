@@ -1,2 +1,3 @@
 Public Class cPrintSpooler
+    Inherits cRecordset
 End Class

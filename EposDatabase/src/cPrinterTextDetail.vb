@@ -1,4 +1,5 @@
 Public Class cPrinterTextDetail
+    Inherits cRecordset
 
     Public Class cPrinterTextDetailRec
     End Class

@@ -1,4 +1,5 @@
 Public Class cPrinterTextHead
+    Inherits cRecordset
 
     Public Enum eNumTextType
         eNone

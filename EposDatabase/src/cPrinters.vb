@@ -1,4 +1,5 @@
 Public Class cPrinters
+    Inherits cRecordset
 
     Public Class cCodePageRec
     End Class

@@ -1,2 +1,3 @@
 Public Class cProgramKeybDet
+    Inherits cRecordset
 End Class

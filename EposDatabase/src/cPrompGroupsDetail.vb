@@ -1,4 +1,5 @@
 Public Class cPrompGroupsDetail
+    Inherits cRecordset
 
     Public Class cPrompGroupsDetailRec
     End Class

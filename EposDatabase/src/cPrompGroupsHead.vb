@@ -1,4 +1,5 @@
 Public Class cPrompGroupsHead
+    Inherits cRecordset
 
     Public Class cPrompGroupsHeadRec
     End Class

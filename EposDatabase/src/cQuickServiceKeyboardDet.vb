@@ -1,2 +1,3 @@
 Public Class cQuickServiceKeyboardDet
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cRearImagesDetail
+    Inherits cRecordset
 
     Public Class cRearImagesDetailRec
     End Class

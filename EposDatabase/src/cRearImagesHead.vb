@@ -1,2 +1,3 @@
 Public Class cRearImagesHead
+    Inherits cRecordset
 End Class

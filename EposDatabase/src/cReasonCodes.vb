@@ -1,4 +1,5 @@
 Public Class cReasonCodes
+    Inherits cRecordset
 
     Public Enum eReasonCodes
         ADJUSTMENT_REASON_CODE

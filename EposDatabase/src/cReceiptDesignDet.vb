@@ -1,2 +1,3 @@
 Public Class cReceiptDesignDet
+    Inherits cRecordset
 End Class

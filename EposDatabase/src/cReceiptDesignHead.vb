@@ -1,2 +1,3 @@
 Public Class cReceiptDesignHead
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cReceiptHistory
+    Inherits cRecordset
 End Class

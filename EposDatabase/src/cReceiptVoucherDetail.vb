@@ -1,2 +1,3 @@
 Public Class cReceiptVoucherDetail
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cReceiptVoucherHead
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cReportTotals
+    Inherits cRecordset
 
     Public Class cReports
     End Class

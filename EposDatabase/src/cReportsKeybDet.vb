@@ -1,2 +1,3 @@
 Public Class cReportsKeybDet
+    Inherits cRecordset
 End Class

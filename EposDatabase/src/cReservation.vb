@@ -1,2 +1,3 @@
 Public Class cReservation
+    Inherits cRecordset
 End Class

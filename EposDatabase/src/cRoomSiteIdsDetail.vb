@@ -1,4 +1,5 @@
 Public Class cRoomSiteIdsDetail
+    Inherits cRecordset
 
     Public Enum enumCommsMode
         CM_COMPORT

@@ -1,2 +1,3 @@
 Public Class cSalesGroups
+    Inherits cRecordset
 End Class

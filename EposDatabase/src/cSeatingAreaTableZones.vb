@@ -1,2 +1,3 @@
 Public Class cSeatingAreaTableZones
+    Inherits cRecordset
 End Class

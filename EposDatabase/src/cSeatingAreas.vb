@@ -1,4 +1,5 @@
 Public Class cSeatingAreas
+    Inherits cRecordset
 
     <Flags> Public Enum Flags
         Default_Quick_Service_Keyboard = 1

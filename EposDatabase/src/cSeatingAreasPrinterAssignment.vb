@@ -1,2 +1,3 @@
 Public Class cSeatingAreasPrinterAssignment
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cSteltronicOrdersDet
+    Inherits cRecordset
 
     Public Class cSteltronicOrdersDetRec
 

@@ -1,4 +1,5 @@
 Public Class cSteltronicOrdersHead
+    Inherits cRecordset
 
     Public Class cAddOrderResult
     End Class

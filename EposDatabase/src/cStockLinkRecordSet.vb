@@ -1,4 +1,5 @@
 Public Class cStockLinkRecordSet
+    Inherits cRecordset
 
     Public Enum enumControlType
         ControlAccountRef

@@ -1,2 +1,3 @@
 Public Class cStockTakingCountValues
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cStockTakingOrderDetail
+    Inherits cRecordset
 
     Public Class cOrderDetRec
     End Class

@@ -1,4 +1,5 @@
 Public Class cStockTakingOrderHeader
+    Inherits cRecordset
 
     Public Class cOrderHeaderRec
     End Class

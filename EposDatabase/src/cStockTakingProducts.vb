@@ -1,4 +1,5 @@
 Public Class cStockTakingProducts
+    Inherits cRecordset
 
     Public Class cProductRec
     End Class

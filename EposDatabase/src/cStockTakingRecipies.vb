@@ -1,2 +1,3 @@
 Public Class cStockTakingRecipies
+    Inherits cRecordset
 End Class

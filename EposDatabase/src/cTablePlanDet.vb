@@ -1,2 +1,3 @@
 Public Class cTablePlanDet
+    Inherits cRecordset
 End Class

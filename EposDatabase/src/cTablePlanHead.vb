@@ -1,2 +1,3 @@
 Public Class cTablePlanHead
+    Inherits cRecordset
 End Class

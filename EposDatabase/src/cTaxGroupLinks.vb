@@ -1,4 +1,5 @@
 Public Class cTaxGroupLinks
+    Inherits cRecordset
 
     Public Class cTaxGroupsLinksTreeRec
 

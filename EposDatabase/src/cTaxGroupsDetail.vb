@@ -1,2 +1,3 @@
 Public Class cTaxGroupsDetail
+    Inherits cRecordset
 End Class

@@ -1,4 +1,5 @@
 Public Class cTaxGroupsHeader
+    Inherits cRecordset
 
     Public Class cTaxGroupsHeaderRec
     End Class

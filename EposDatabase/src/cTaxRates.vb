@@ -1,2 +1,3 @@
 Public Class cTaxRates
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cTerminalConfig
+    Inherits cRecordset
 End Class

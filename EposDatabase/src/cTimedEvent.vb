@@ -1,2 +1,3 @@
 Public Class cTimedEvent
+    Inherits cRecordset
 End Class

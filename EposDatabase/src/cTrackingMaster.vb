@@ -1,4 +1,5 @@
 Public Class cTrackingMaster
+    Inherits cRecordset
 
     Public Class cDeleteTrackResult
     End Class

@@ -1,2 +1,3 @@
 Public Class cUSBPortMappings
+    Inherits cRecordset
 End Class

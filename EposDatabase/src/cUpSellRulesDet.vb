@@ -1,2 +1,3 @@
 Public Class cUpSellRulesDet
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cUpSellRulesHead
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cWIFIAccessPoints
+    Inherits cRecordset
 End Class

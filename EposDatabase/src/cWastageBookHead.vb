@@ -1,4 +1,5 @@
 Public Class cWastageBookHead
+    Inherits cRecordset
 
     Public Class cWastageBookHeadRec
     End Class

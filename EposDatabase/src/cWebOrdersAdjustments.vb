@@ -1,2 +1,3 @@
 Public Class cWebOrdersAdjustments
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cWebOrdersDetail
+    Inherits cRecordset
 End Class

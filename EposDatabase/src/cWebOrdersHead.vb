@@ -1,4 +1,5 @@
 Public Class cWebOrdersHead
+    Inherits cRecordset
 
     Public Class cWebOrderHeadRec
     End Class

@@ -1,2 +1,3 @@
 Public Class cWebOrdersKPText
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cWebOrdersPayments
+    Inherits cRecordset
 End Class

@@ -1,2 +1,3 @@
 Public Class cWebOrdersReceiptText
+    Inherits cRecordset
 End Class
