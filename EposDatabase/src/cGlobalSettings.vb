@@ -4,6 +4,7 @@ Public Class cGlobalSettings
     End Class
 
     Public Class cCashDrawerSettings
+        Inherits cBaseGlobalSettingsRec
 
         <Flags> Public Enum eCashDrawerFlags
             eOpenDrawerOnPayment = 1
@@ -15,12 +16,15 @@ Public Class cGlobalSettings
     End Class
 
     Public Class cCurrencySettings
+        Inherits cBaseGlobalSettingsRec
     End Class
 
     Public Class cRearDisplaySettings
+        Inherits cBaseGlobalSettingsRec
     End Class
 
     Public Class cScreenSaverSettings
+        Inherits cBaseGlobalSettingsRec
     End Class
 
     Public Enum eGlobalSettingsType

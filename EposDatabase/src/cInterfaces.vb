@@ -1,6 +1,7 @@
 Public Class cInterfaces
 
     Public Class c5LoyaltyInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eNumFlags1
             CanSearchForCustomer
@@ -13,6 +14,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cAcrelecKioskInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eOrderSequence
             StockNetNumber
@@ -26,6 +28,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cAtreeMoInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumFlags
             eSend_SplitCheck_DM = 1
@@ -41,12 +44,15 @@ Public Class cInterfaces
     End Class
 
     Public Class cComoInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cDrinkExchangeInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cEagleEyeInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumFlags
             eef_Reuest_Pin = 1
@@ -56,6 +62,7 @@ Public Class cInterfaces
     End Class
 
     Public Class ceMailInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eEmailFlags
             eTLS = 1
@@ -65,18 +72,23 @@ Public Class cInterfaces
     End Class
 
     Public Class cFishBowlInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cFLYPayInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cGaltatiaCubcardInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cGammaInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cGenericKioskInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eOrderSequence
             eSameAsLive
@@ -87,6 +99,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cGivexInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumGivexFlags
             eAlphaNumericNumbers = 1
@@ -95,30 +108,39 @@ Public Class cInterfaces
     End Class
 
     Public Class cGuestVoucherInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cHugggInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class ciCouponInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cKitchenBrainsInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cLiveStoreInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cLogicGroupInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cLokeInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cMenuManagerInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cNoIPInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eNoIPSystem
             eDynDNS
@@ -130,21 +152,27 @@ Public Class cInterfaces
     End Class
 
     Public Class cOLDRoomsInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cOrderGenie
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cPassBookInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cPaydiantQRScanInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cPaymentSenseCloud
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cPepperInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eNumAutoApplyMetods
             AddItem
@@ -170,9 +198,11 @@ Public Class cInterfaces
     End Class
 
     Public Class cPlaytechNeonInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cProxyInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eProxyFlags
             DisableProxy = 1
@@ -195,6 +225,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cRetailForceInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eIdentificationType
             eTaxNumber
@@ -204,9 +235,11 @@ Public Class cInterfaces
     End Class
 
     Public Class cRippleEffectInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cSMSInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eTextService
             eComAPI
@@ -217,6 +250,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cSodaVouchersInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum eEnviroment
             Live
@@ -227,9 +261,11 @@ Public Class cInterfaces
     End Class
 
     Public Class cSteltronicInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cStockLinkInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumFlags
             eEnableWebSocket = 1
@@ -247,6 +283,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cTableCodeInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum enumQRCode
             NotPrinted
@@ -255,6 +292,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cTableResInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum enumLoyaltySystem
             eNone
@@ -319,6 +357,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cTabPaymentsInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumFlags
             AutoCloseOnTabComplete = 1
@@ -328,9 +367,11 @@ Public Class cInterfaces
     End Class
 
     Public Class cThankQInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cTimeAttendanceInterface
+        Inherits cBaseInterfaceRec
 
         Public Enum enumBreakSystem
             eShowAll
@@ -358,12 +399,15 @@ Public Class cInterfaces
     End Class
 
     Public Class cTimeServerInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cToggleInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cTransactionXMLInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumFlags
             eNoCompression = 1
@@ -372,9 +416,11 @@ Public Class cInterfaces
     End Class
 
     Public Class cVivaInterface
+        Inherits cBaseInterfaceRec
     End Class
 
     Public Class cYOYOInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumYOYOFlags
             AddHistoricTransactions = 1
@@ -384,6 +430,7 @@ Public Class cInterfaces
     End Class
 
     Public Class cZapperInterface
+        Inherits cBaseInterfaceRec
 
         <Flags> Public Enum eNumZapperFlags
             DontShowReturnURL = 1
