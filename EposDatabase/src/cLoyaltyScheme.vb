@@ -5,6 +5,12 @@ Public Class cLoyaltyScheme
     End Class
 
     Public Structure RedeemStruct
+
+        Public bError As Boolean
+        Public szError As String
+        Public lPointsUsed As Long
+        Public dCashUsed As Double
+
     End Structure
 
 End Class
