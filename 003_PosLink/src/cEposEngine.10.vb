@@ -18,14 +18,7 @@ Partial Public Class cEposEngine
 #Region "Variables"
 
    Private Const BUSDATECHECK_SECONDS As Integer = 60
-   Private Property m_objTablePlanKey As TablePlanKey
-   Private Property m_objReportViewer As ReportView
-   Private Property m_ObjJournal As CustomControl.CustomJournal
 
-   Private Property m_objRearForm As frmRearScreen
-   Private Property m_objTablePlan As CustomControl.TablePlan
-   Private Property m_objCurrentProgForm As frmProgramBase
-   Private Property m_objCurrentSplitBillForm As Form
 
 #End Region
 

@@ -62,20 +62,16 @@ Partial Public Class cEposEngine
 
     Private Delegate Sub DelegateInitAdjustmentRewardsKeyboard(ByRef objJournal As CustomControl.CustomJournal, ByVal bForceRefresh As Boolean, ByVal bUseConfigPage As Boolean, ByRef objTrans As EposDatabase.cTransaction)
     Private Delegate Sub DelegateInitEmployeeRewardsKeyboard(ByRef objJournal As CustomControl.CustomJournal, ByVal bForceRefresh As Boolean, ByVal bUseConfigPage As Boolean, ByRef objTrans As EposDatabase.cTransaction)
-    Private Delegate Sub DelegateInitTableBookingsFunctionBar()
     Private Delegate Sub DelegateInitPaymentKeyboard(ByRef objJournal As CustomControl.CustomJournal, ByVal bForceRefresh As Boolean, ByVal bUseConfigPage As Boolean, ByRef objTrans As EposDatabase.cTransaction)
     Private Delegate Function DelegateLogonLogoff(ByRef objJournal As CustomControl.CustomJournal, ByVal szText As String, ByVal eType As EposDatabase.cClerkRec.eLogonType, ByVal bCheckCompulsions As Boolean, ByVal bFromSignOnCheck As Boolean, ByVal bShowCantConnectError As Boolean, ByVal bIgnoreRevertBacktoMenuCheck As Boolean, ByVal bIgnoreClerkRestrictions As Boolean, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean, ByRef objRearDisplay As EposDatabase.cRearDisplay, ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, ByRef objCCTVDevice As EposDatabase.cCCTVDevice, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objCurrentTrans As EposDatabase.cTransaction, ByVal szFromFunc As String, ByVal objThisEcr As EposDatabase.cECRRec, ByVal bFromInactiveTimer As Boolean) As Boolean
     Private Delegate Function DelegateLogonLogoffCommand(ByRef objJournal As CustomControl.CustomJournal, ByVal szText As String, ByVal eType As EposDatabase.cClerkRec.eLogonType, ByVal bCheckCompulsions As Boolean, ByVal bFromSignOnCheck As Boolean, ByVal bShowCantConnectError As Boolean, ByVal bIgnoreRevertBacktoMenuCheck As Boolean, ByVal bIgnoreClerkRestrictions As Boolean, ByVal bUnattended As Boolean, ByRef objRearDisplay As EposDatabase.cRearDisplay, ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, ByRef objCCTVDevice As EposDatabase.cCCTVDevice, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objTrans As EposDatabase.cTransaction, ByVal szFromFunc As String, ByVal objThisEcr As EposDatabase.cECRRec, ByVal bFromInactiveTimer As Boolean) As Boolean
     Private Delegate Sub DelegateInitQuickServiceKeyboard()
-    Private Delegate Sub DelegateSafeInitMainKeyboardLayoutFonts()
     Private Delegate Sub DelegateSafeInitMenuPadLayoutFonts()
     Private Delegate Sub DelegateSafeInitNewMenuPadLayoutFonts()
-    Private Delegate Sub DelegateSafeInitQuickServiceKeyboardLayoutFonts()
     Private Delegate Sub DelegateSafeInitStatusBarBottomLayoutFonts()
     Private Delegate Sub DelegateSafeInitStatusBarTopLayoutFonts()
     Private Delegate Sub DelegateSafeInitKeypadLayoutFonts()
     Private Delegate Sub DelegateSafeInitTablePlanLayoutFonts()
-    Private Delegate Sub DelegateSafeInitTablePlanKeyLayoutFonts()
     Private Delegate Sub DelegateSafeShowMenuPadButtons()
     Private Delegate Sub DelegateSafeShowNewMenuPadButtons()
     Private Delegate Sub DelegateInitRearScreen(ByRef objLabel As System.Windows.Forms.Label)
@@ -86,9 +82,6 @@ Partial Public Class cEposEngine
     Private Delegate Function DelegateSafeOpenKeyboardDevice() As cKeyboardInput.cOpenPortsResult
     Private Delegate Function DelegateInstallDemoProgram(ByVal objBase As frmBase) As Boolean
     Private Delegate Function DelegateInitNetworkCard(ByVal bFromBoot As Boolean, ByVal bShowMsg As Boolean, ByVal eLog As EposDatabase.cLog.eLogType) As cInitNetworkCardResult
-    Private Delegate Sub DelegateInitPLUStockAdvanced()
-    Private Delegate Sub DelegateSafeInitJournalLayoutFonts()
-    Private Delegate Sub DelegateSafeInitFunctionBarLayoutFonts()
     Private Delegate Function DelegateClearStockCountDowns(ByVal bEOD As Boolean) As KEYRETURN_STRUCT
 
     Private Delegate Function DelegateShowConfigScreen(ByVal bNewInstall As Boolean) As System.Windows.Forms.DialogResult

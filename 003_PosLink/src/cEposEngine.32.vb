@@ -23,7 +23,6 @@ Imports CustomControl.frmOrderDetails
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
-    Public WithEvents MoveFromTable As CustomControl.TablePlanDetRec
 
 #Region "FunctionBar FunctionEventHandlers"
 

@@ -22,7 +22,6 @@ Partial Public Class cEposEngine
     ''' One statement declares both senders, so each is WithEvents and of type cSendXMLFile; a
     ''' Handles clause must name each field separately.
     ''' </summary>
-    Private WithEvents m_objXMLSender_1, m_objXMLSender_2 As cSendXMLFile
 
 #End Region
 

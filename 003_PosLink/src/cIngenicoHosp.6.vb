@@ -109,12 +109,6 @@ Partial Public Class cIngenicoHosp
 
         End Class
 
-        Public Class cSendTransactionResult
-            Public m_bError As Boolean
-            Public m_szError As String = ""
-
-        End Class
-
         Public Class PaymentResult
             Public m_dAuthValue As Decimal
             Public m_dGratuity As Decimal
@@ -962,11 +956,6 @@ Partial Public Class cIngenicoHosp
         Public Delegate Sub OnTransactionLockEventHandler(sender As Object, args As PacketArgs)
         Public Delegate Sub OnTransactionResultEventHandler(sender As Object, args As PacketArgs)
         Public Delegate Sub StatusEventHandler(sender As Object, e As cSimpleTCPServer.TCPServerEventArgs)
-
-        Public Enum eMethod
-            ePayAtTable
-            ePayAtCounter
-        End Enum
 
         Private Enum ePacketType
             eNone

@@ -6,24 +6,6 @@ Partial Public Class cKVDocument
 #Region "Core KV Line"
     Partial Public Class cKVLine
 
-        ''' <summary>
-        ''' Values run from 0 to 9 in this order, and the message sends CInt of the member, so
-        ''' new members belong at the end.
-        ''' </summary>
-        Public Enum eKVLineType
-            eLine
-            eHeading
-            eComplete1
-            eComplete2
-            eFooter
-            eFooter2
-            eTransHrs
-            eTransDetailedHrs
-            eTranFunctionLine
-            eTransType
-
-        End Enum
-
         Public m_lPluNo As Long
         Public m_iQty As Integer
         Public m_iTillNo As Integer

@@ -6,18 +6,6 @@ Imports EposDatabase
 Partial Public Class cPrintDocLine
 
 
-    Public ReadOnly Property RefundType() As cTransItem.eRefundType
-        Get
-            Return m_eRefundType
-        End Get
-    End Property
-
-
-    Public ReadOnly Property TemplateLineType() As eTemplateLineType
-        Get
-            Return m_eTemplateLineType
-        End Get
-    End Property
 
     Public Sub AddVoucherLine(ByVal szLine As String, ByVal bBold As Boolean, ByVal bDBLWidth As Boolean, ByVal bDBLHeight As Boolean, _
                      ByVal bUnderLine As Boolean, ByVal bRed As Boolean, ByVal eJustify As StringAlignment, _

@@ -494,15 +494,6 @@ Partial Public Class cPrinting
     End Class
 
     ''' <summary>
-    ''' m_bError starts False and m_szError stays Nothing until set, so read the message only when
-    ''' m_bError is True.
-    ''' </summary>
-    Public Class cPrintTicketsResult
-        Public m_bError As Boolean
-        Public m_szError As String
-    End Class
-
-    ''' <summary>
     ''' eNone is 0, so an unset eNumPrintSection reads as eNone; the later members count up from 1
     ''' in the order listed.
     ''' </summary>

@@ -196,11 +196,6 @@ Partial Public Class cTracking
         End Property
     End Class
 
-    Private Class cRemoteLogoffClerkResult
-        Public m_bJobRan As Boolean
-        Public m_szError As String = String.Empty
-    End Class
-
     ''' <summary>
     ''' m_objWriteSalesRes starts as Nothing. Test it before reading it.
     ''' </summary>
@@ -628,14 +623,6 @@ Partial Public Class cTracking
                                                              ByVal bUnattended As Boolean,
                                                              ByVal szAppPath As String) As EposComms.cTCPClient2
 
-    Private Delegate Function DelegateVerifyTrackMaster(ByVal objJournal As CustomControl.CustomJournal,
-                                                        ByVal objBaseForm As System.Windows.Forms.Form,
-                                                        ByRef objLabel As Label,
-                                                        ByRef objCurrentClerk As cClerkRec,
-                                                        ByVal objThisEcr As cECRRec,
-                                                        ByVal bUnattended As Boolean,
-                                                        ByVal szAppPath As String) As Boolean
-
     Private Delegate Function DelegateShowClerkSecurity(
         ByVal objBaseForm As System.Windows.Forms.Form,
         ByVal szDialogPrompt As String,
@@ -644,7 +631,6 @@ Partial Public Class cTracking
         ByVal objThisEcr As cECRRec,
         ByVal bUnattended As Boolean) As cClerkSecurityRec
 
-    Private Delegate Sub DelegateUpdateControlText(ByVal objControl As Windows.Forms.Control, ByVal szText As String)
 
     Private Delegate Function DelegateShowMsgBox(ByVal szTitle As String,
                                                  ByVal szMessage As String,

@@ -26,9 +26,7 @@ Partial Public Class cTracking
     ''' through this delegate.
     ''' </summary>
     Delegate Function DelegateVerifyTrackMaster(ByVal objJournal As CustomControl.CustomJournal, ByVal objBaseForm As Form, ByRef objLabel As Label, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal objThisEcr As EposDatabase.cECRRec, ByVal bUnattended As Boolean, ByVal szAppPath As String) As Boolean
-    Delegate Sub DelegateShowMsgBox(ByVal szPrompt As String)
 
-    Delegate Sub DelegateShowClerkSecurity(ByVal bDivertReports As Boolean, ByVal objDivertControl As Control)
 
     Private Delegate Sub DelegateUpdateControlText(ByVal objControl As Control, ByVal szText As String)
 

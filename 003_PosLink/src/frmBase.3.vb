@@ -12,7 +12,6 @@ Partial Public Class frmBase
     Inherits System.Windows.Forms.Form
     Implements SingleInstancing.SingleInstancing.ISingleInstanceEnforcer
 
-    Private Property m_ProcessKeys As cEposEngine
 
     ''' <summary>
     ''' Hooked to UnhandledExceptionManager. It re-enables mouse input on every keyboard, pad and

@@ -297,7 +297,6 @@ Partial Public Class frmBase
 
 #Region " Safe Show Of Select File"
 
-    Private Delegate Function DelegateShowSelectFile(szLicenceFile As String) As SafeShowSelectFileResult
     Private Class SafeShowSelectFileResult
         Public m_bCancel As Boolean
         Public m_lCodeEntered As Long
@@ -317,8 +316,6 @@ Partial Public Class frmBase
 
 #Region "Safe Dispose Custom Journal And Dispose Touch Bars"
 
-    Private Delegate Sub DelegateDisposeCustomJournal()
-    Private Delegate Sub DelegateDisposeStatusBars()
 
 #End Region
 
@@ -326,24 +323,18 @@ Partial Public Class frmBase
 #Region " Safe Do Splash Screen Control"
 
 
-    Private Delegate Sub DelegateCloseSplashScreen()
     Private Delegate Sub DelegateClosePrinterForm()
-    Private Delegate Sub DelegateCloseForm()
 #End Region
 
 #Region " Safe Splash Screen Creation and Closure"
 
 
-    Private Delegate Sub DelegateSetWindowState(eState As FormWindowState)
     Private Delegate Sub DelegateSetBackGroundImage(value As Drawing.Image)
 
 #End Region
 
 #Region " Safe Do BringToFront and Invalidate"
 
-    Private Delegate Sub DelegateInvalidate()
-    Private Delegate Sub DelegateSafeBringToFront()
-    Private Delegate Sub DelegateSetActiveForm()
 #End Region
 
 #Region " Safe Do Main Screen Updates "

@@ -8,7 +8,6 @@ Partial Public Class frmChipAndPinProcess
     ''' <summary>
     ''' ASCII negative-acknowledge control code.
     ''' </summary>
-    Private Const NAK As Integer = 21
 
 #End Region
 

@@ -8,6 +8,9 @@ Partial Public Class frmChipAndPinProcess
 
 #Region "Properties"
 
+    ''' <summary>
+    ''' When True, DoRequest2 uses the shorter reply wait of 10 instead of 120.
+    ''' </summary>
     Public Property UnattendedMode() As Boolean
         Get
             Return m_bUnattendedMode

@@ -103,12 +103,10 @@ Partial Public Class frmGlobalFlags
     ''' <summary>
     ''' A Boolean field starts as False until the form sets it.
     ''' </summary>
-    Private m_bCacheBackOldOptions As Boolean
     ''' <summary>
     ''' This reference stays Nothing until it is assigned, so any use before then must allow for
     ''' Nothing.
     ''' </summary>
-    Private m_objFontFamily As EposDatabase.cFontFamily
 
 #End Region
 

@@ -25,9 +25,7 @@ Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
-    Private m_objGivexServ As cGivexComms
 
-    Private WithEvents m_objLogicGroupLoyalty As cLogicGroupLoyalty
 
     Private Sub ReverseToggleGiftCard(ByRef objTransItem As EposDatabase.cTransItem, ByVal eCorrectMethod As EposDatabase.cTransItem.eCorrectionType, ByRef objRetValue As KEYRETURN_STRUCT, ByVal bUnattended As Boolean, ByVal objThisEcr As EposDatabase.cECRRec)
         Dim eResponse As frmPopupBase.eButtonSelected

@@ -13,13 +13,8 @@ Partial Public Class cEposEngine
     Inherits cEngineBase
 
 
-    Private m_iWebOrdersQty As Integer
 
-    Private WithEvents m_objCurrentSplitBillForm As Form
-    Private m_objJournalSelectMode As cJournalSelectMode
 
-    Private m_objCurrentSplitBill As CurrentSplitBill_Struct
-    Private m_szLastJournalSelectedKey As String
 
 
     ''' <summary>

@@ -12,9 +12,6 @@ Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
-    Private WithEvents m_objSuspendTerminal As frmTerminalSuspended
-    Private WithEvents m_objTerminalLock As TerminalLock
-    Private WithEvents m_objBioMetricInstance As cBioMetric.cBioMetricInstance
 
     ''' <summary>
     ''' Shows a loyalty balance for the card in the keypad value, or prompts for a card when

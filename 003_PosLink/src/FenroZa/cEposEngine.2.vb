@@ -20,7 +20,6 @@ Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
-    Private Const DATADUMPCHECK_SECONDS As Integer = 10 ' Seconds
 
 
     ''' <summary>

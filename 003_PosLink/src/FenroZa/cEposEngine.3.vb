@@ -20,11 +20,6 @@ Partial Public Class cEposEngine
     Inherits cEngineBase
 
 
-    Private WithEvents m_objBillLodege As cBillLodgeProcess
-    Private WithEvents m_objTablePlan As CustomControl.TablePlan
-    Private WithEvents m_objStatusBarTop As CustomControl.StatusBarControl
-    Private WithEvents m_objStatusBarBottom As CustomControl.StatusBarControl
-    Private WithEvents m_objTabNotifications As cTabNotifications
 
 #Region "Main Functions Not All Databased"
 

@@ -11,12 +11,10 @@ Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
-    Private m_objProgPanel As Panel
 
     ''' <summary>
     ''' Raised after setup data has been fetched, so background images are reloaded.
     ''' </summary>
-    Public Event ReadBackGroundImages As ReadBackGroundImagesEventHandler
 
     ''' <summary>
     ''' Returns Nothing when neither type name exists or it cannot be created. Callers must check
@@ -142,21 +140,10 @@ Partial Public Class cEposEngine
     End Function
 
     'Program form stuff
-    Private m_objCurrentProgram As cEposEngine.CurrentProg_Struct
     ''' <summary>
     ''' These fields keep the menu's list and offset state between calls, for the life of this
     ''' engine instance.
     ''' </summary>
-    Private m_Prog_ListSortCol As Integer
-    Private m_Prog_ListSortOrder As RoundedListview.RoundedListViewItem.eSortOrder
-    Private m_Prog_ListSelectedIndex As Long
-    Private m_Prog_ListTopIndex As Long
-    Private m_Prog_OffsetSortCol As Integer
-    Private m_Prog_OffsetSortOrder As RoundedListview.RoundedListViewItem.eSortOrder
-    Private m_Prog_OffsetSelectedIndex As Long
-    Private m_Prog_OffsetTopIndex As Long
-    Private m_Prog_FilterField As String
-    Private m_Prog_FilterVal As Object
     Public Function Program_Keyaction(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal eProgNo As EposDatabase.cProgramItems.enumProgramOptions, ByRef objFromKeyboard As CustomControl.KeyboardControl, ByVal bFromMacro As Boolean, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean, ByVal objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByRef objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
         Dim vReturnVal As KEYRETURN_STRUCT
         Dim objSelectProgram As frmSelectProgram

@@ -10,13 +10,11 @@ Partial Public Class cEposEngine : Inherits cEngineBase
 
 #Region "Declarations"
 
-    Private m_rstMainKeyboardHead As cKeyboardHead
 
     ''' <summary>
     ''' This is set by the keyboard key actions, either to the current level or to the head's
     ''' NextKeyboard value.
     ''' </summary>
-    Private m_lNextKeyboard As Long
 
 #End Region
 

@@ -8,10 +8,7 @@ Partial Public Class cEposEngine
     Inherits cEngineBase
 
 
-    Private m_objFunctionBar As CustomControl.KeyboardControl
 
-    Private m_eCurrentFunctionBarType As cFunctionBarDet.eFunctionBarTypes
-    Private m_eDeviceMode As mainModule.enumDeviceMode
 
 
     ''' <summary>

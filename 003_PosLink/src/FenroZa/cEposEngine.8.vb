@@ -27,7 +27,6 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' The ButtonPanel of the main operator keyboard
     ''' </summary>
-    Private m_ObjQuickServiceKeyboard As CustomControl.KeyboardControl
 
 #End Region
 
@@ -40,8 +39,6 @@ Partial Public Class cEposEngine
     ''' Breadcrumb of the previous keyboard level and page. It is cleared when the default level's
     ''' first page is shown.
     ''' </summary>
-    Private m_collKeyboardHistory As ArrayList 'collection holding the keyboard breadcrumb
-    Private m_objTimedKeyboardBMP As Bitmap
 
 #End Region
 
@@ -49,7 +46,6 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' Reset to 0 at the start of every InitKeyboard call.
     ''' </summary>
-    Private m_lLoadedReservationKeyboard As Long
 
 #End Region
 

@@ -11,7 +11,6 @@ Namespace Global.PosLink
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
-    Private WithEvents m_ObjJournal As CustomJournal
 
     ''' <summary>
     ''' objReturn is only ever created new and never changed here, so the caller always gets a

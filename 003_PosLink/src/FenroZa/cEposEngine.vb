@@ -8,50 +8,30 @@ Namespace Global.PosLink
 Partial Public Class cEposEngine
   Inherits cEngineBase
 
-  Private Property m_objFishBowlService As cFishBowlRequests
-  Private Property m_objBillLodege As cBillLodgeProcess
 
 #Region "Enums And Variables - Part"
 
 #Region "Private Variables - Part"
 
-  Private m_iBrightnessLevel As Integer
-  Private WithEvents m_objRearForm As CustomControl.frmRearScreen
 
-  Private WithEvents m_UDPServer As EposComms.cUDPServer
-  Private WithEvents m_TCPServer As EposComms.cSimpleTCPServer
-  Private WithEvents m_objXMLSender_1 As cSendXMLFile
-  Private WithEvents m_objXMLSender_2 As cSendXMLFile
-  Private WithEvents m_objMenuManagerSender As cURLSender
 
-  Private m_objSendPassControlInfo As cKVPassControl
 
 #End Region
 
 #Region "WIFI/Battery Monitor - Part"
 
-  Private m_arrWiFiBitmaps() As Bitmap
 
   ' Battery
-  Private m_objBatteryMonitorThread As Thread
-  Private m_bBattMonitorThreadRunning As Boolean
 #End Region
 
 #Region "Sync Time Thread - Part"
 
-  Private m_objSyncTimeThread As Thread
-  Private m_bSyncTimeThreadRunning As Boolean
 #End Region
 
   ' WIFI
-  Private m_objWIFIMonitorThread As Thread
 
-  Private m_objBattStat As NativeMethods.SYSTEM_POWER_STATUS_EX
-  Private m_eStrength As cUtilities.StrengthType
 
-  Private m_objResInterface As cResTableInterface
 
-  Private m_objLiveStoreService As cLiveStore
 
 #End Region
 

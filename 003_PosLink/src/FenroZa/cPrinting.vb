@@ -833,12 +833,6 @@ Partial Public Class cPrinting
             m_szErrorMessage = String.Empty
         End Sub
 
-        Private m_bAnyAdjustmentsToTransaction As Boolean
-        Private m_bWasPrinted As Boolean
-        Private m_objPrintDoc As cPrintDocument
-        Private m_szErrorMessage As String
-        Private _EmailFailed As Boolean
-
     End Class
 End Class
 End Namespace

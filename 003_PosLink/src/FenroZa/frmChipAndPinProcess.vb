@@ -377,24 +377,13 @@ Partial Public Class frmChipAndPinProcess
     Private Delegate Sub DelegateUpdateLabel(ByVal szTitle As String, ByVal szText As String)
 
 
-    Private m_szTitle As String
-    Private m_szPrompt As String
 
-    Private m_eEFTType As cEFTDevices.eEFTSystem
 
-    Private m_objResult As cChipPinResult
-    Private m_objKeyPadResult As KeyPadDialogResult
-    Private m_bIsRefund As Boolean
-    Private m_eLogID As cLog.eLogType
 
-    Private m_objDevice As cEFTDeviceRec
-    Private m_szAppPath As String
 
-    Friend WithEvents KeyPadControl1 As CustomControl.Keypad
 
 #End Region
 
-    Private WithEvents m_objAdyenRequest As cAdyenRequests
 
 
     ''' <summary>

@@ -13,55 +13,6 @@ Namespace Global.PosLink
 Partial Public Class frmGlobalFlags
     Inherits frmProgramBase
 
-    Friend WithEvents comWebOrdersPollTerminal As CustomControl.ComboBoxEx
-    Friend WithEvents comPlayLinkDefaultArea As CustomControl.ComboBoxEx
-    Friend WithEvents comKioskJournalFontSize As CustomControl.ComboBoxEx
-    Friend WithEvents comReportFontName As CustomControl.FontCombo.FontComboBox
-    Friend WithEvents comSubTotalFontSize As CustomControl.ComboBoxEx
-    Friend WithEvents comKeyTextFontStyle As CustomControl.ComboBoxEx
-    Friend WithEvents comKeyTextFontSize As CustomControl.ComboBoxEx
-    Friend WithEvents comKeyTextFontName As CustomControl.FontCombo.FontComboBox
-    Friend WithEvents comHeaderFontStyle As CustomControl.ComboBoxEx
-    Friend WithEvents comheaderFontSize As CustomControl.ComboBoxEx
-    Friend WithEvents comHeaderFontName As CustomControl.FontCombo.FontComboBox
-    Friend WithEvents comjournalFontStyle As CustomControl.ComboBoxEx
-    Friend WithEvents comJournalFontSize As CustomControl.ComboBoxEx
-    Friend WithEvents comJournalFontName As CustomControl.FontCombo.FontComboBox
-    Friend WithEvents comFontStyle As CustomControl.ComboBoxEx
-    Friend WithEvents comFontSize As CustomControl.ComboBoxEx
-    Friend WithEvents comFontName As CustomControl.FontCombo.FontComboBox
-    Friend WithEvents comTheme As CustomControl.ComboBoxEx
-    Friend WithEvents comKioskStartKeyboard As CustomControl.ComboBoxEx
-    Friend WithEvents comKioskAdminKeyboard As CustomControl.ComboBoxEx
-    Friend WithEvents comCashBackMediaNo As CustomControl.ComboBoxEx
-    Friend WithEvents comBatchReportToRunOnEOD As CustomControl.ComboBoxEx
-    Friend WithEvents comWeight As CustomControl.ComboBoxEx
-    Friend WithEvents comReportTimeZone As CustomControl.ComboBoxEx
-    Friend WithEvents comDefaultCardType As CustomControl.ComboBoxEx
-    Friend WithEvents TreeGlobalFlags As CustomControl.TriStateTreeViewEx
-    Friend WithEvents txtWebOrdersTimeout As CustomControl.InputBox
-    Friend WithEvents txtWebOrdersURL As CustomControl.InputBox
-    Friend WithEvents txtLoyaltyWebTimeout As CustomControl.InputBox
-    Friend WithEvents txtWebServicePassword As CustomControl.InputBox
-    Friend WithEvents txtWebServiceUserName As CustomControl.InputBox
-    Friend WithEvents txtFileImportURL As CustomControl.InputBox
-    Friend WithEvents txtSalesPostingURL As CustomControl.InputBox
-    Friend WithEvents txtLocationCode As CustomControl.InputBox
-    Friend WithEvents txtWebService As CustomControl.InputBox
-    Friend WithEvents txtCompanyCode As CustomControl.InputBox
-    Friend WithEvents comUnknownprinterGroup As CustomControl.ComboBoxEx
-    Friend WithEvents comZeroPricePriceLevel As CustomControl.ComboBoxEx
-    Friend WithEvents comAtTableKP As CustomControl.ComboBoxEx
-    Friend WithEvents comCollectionsKP As CustomControl.ComboBoxEx
-    Friend WithEvents comDeliveriesKP As CustomControl.ComboBoxEx
-    Friend WithEvents comAtTableReceipt As CustomControl.ComboBoxEx
-    Friend WithEvents comCollectionsReceipt As CustomControl.ComboBoxEx
-    Friend WithEvents comDeliveriesReceipt As CustomControl.ComboBoxEx
-    Friend WithEvents comKeyGap As CustomControl.ComboBoxEx
-    Friend WithEvents comStatusBarTheme As CustomControl.ComboBoxEx
-    Friend WithEvents comKioskOrderFontSize As CustomControl.ComboBoxEx
-    Friend WithEvents comMealDealModifier As CustomControl.ComboBoxEx
-    Friend WithEvents comNonRoomSalesSiteId As CustomControl.ComboBoxEx
 
     Private m_bCacheBackOldOptions As Boolean = False
     Private m_objFontFamily As New EposDatabase.cFontFamily(gblOptions.szAppPath)
