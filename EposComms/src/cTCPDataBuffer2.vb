@@ -1,0 +1,9 @@
+Public Class cTCPDataBuffer2
+
+    Public Enum StatusTypes
+        eOK
+        eStatusOK
+        OK
+    End Enum
+
+End Class

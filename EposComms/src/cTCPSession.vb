@@ -1,0 +1,2 @@
+Public Class cTCPSession
+End Class

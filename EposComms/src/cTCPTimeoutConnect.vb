@@ -1,0 +1,2 @@
+Public Class cTCPTimeoutConnect
+End Class

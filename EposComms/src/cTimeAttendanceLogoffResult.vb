@@ -1,0 +1,7 @@
+Public Class cTimeAttendanceLogoffResult
+
+    Public Enum eReturnCode
+        eOK
+    End Enum
+
+End Class

@@ -1,0 +1,2 @@
+Public Class cUDPDataBuffer2
+End Class

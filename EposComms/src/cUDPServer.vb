@@ -1,0 +1,6 @@
+Public Class cUDPServer
+
+    Public Class cPumpQueItem
+    End Class
+
+End Class

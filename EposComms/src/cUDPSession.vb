@@ -1,0 +1,2 @@
+Public Class cUDPSession
+End Class

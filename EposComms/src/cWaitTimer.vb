@@ -1,0 +1,2 @@
+Public Class cWaitTimer
+End Class

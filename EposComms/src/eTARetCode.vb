@@ -1,0 +1,3 @@
+Public Enum eTARetCode
+    eOK
+End Enum

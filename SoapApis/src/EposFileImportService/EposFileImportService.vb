@@ -1,0 +1,9 @@
+Namespace EposFileImportService
+
+    Public Enum enumWindowsUpdateStatus
+        eDisabled
+        eEnabled
+        eUnknown
+    End Enum
+
+End Namespace

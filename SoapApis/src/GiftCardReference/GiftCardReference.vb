@@ -1,0 +1,25 @@
+Namespace GiftCardReference
+
+    Public Class cPartnerCheckBalanceResult
+    End Class
+
+    Public Class cPartnerReverseTransactionResult
+    End Class
+
+    Public Class cServiceTestResult
+    End Class
+
+    Public Enum eNumErrorStatus
+        eError
+        NoError
+    End Enum
+
+    Public Enum eNumPartnerType
+        Didix_Global
+        eDidix
+        eMcashPartner
+        ePartner
+        Prosyst
+    End Enum
+
+End Namespace

@@ -1,0 +1,17 @@
+Namespace KxRoomsReference
+
+    Public Class BedroomOccupant
+    End Class
+
+    Public Class BedroomOccupants
+    End Class
+
+    Public Enum KxError
+        NoError
+        None
+    End Enum
+
+    Public Class KxResult
+    End Class
+
+End Namespace

@@ -1,0 +1,6 @@
+Namespace PassBookReference
+
+    Public Class cVoucherResult
+    End Class
+
+End Namespace

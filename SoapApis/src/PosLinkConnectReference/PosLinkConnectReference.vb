@@ -1,0 +1,6 @@
+Namespace PosLinkConnectReference
+
+    Public Class cStatusResult
+    End Class
+
+End Namespace

@@ -1,0 +1,6 @@
+Namespace PosLinkLedgerDepositWebService
+
+    Public Class cLedgerDepositListRec
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace SoapApis
+
+    Public Class cMercuryPaymentsSoapRequests
+        Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    End Class
+
+End Namespace
