@@ -8,4 +8,12 @@ Partial Public Class frmBase
         eWait
     End Enum
 
+    ''' <summary>
+    ''' The receipt printer state shown on the status bar.
+    ''' </summary>
+    Public Enum enumPrinterStatus
+        ePrinterOK
+        ePrinterError
+    End Enum
+
 End Class

@@ -1,0 +1,9 @@
+''' <summary>
+''' A DesignMyNight venue's settings as the table-reservation interface keeps them.
+''' </summary>
+Public Class cDesignMyNightVenueRec
+
+    Public Class cTableRec
+    End Class
+
+End Class

@@ -1,0 +1,9 @@
+''' <summary>
+''' The SagePay hospitality card-payment link.
+''' </summary>
+Public Class cSagePayHosp
+
+    Public Class cStartServerResult
+    End Class
+
+End Class
