@@ -75,6 +75,9 @@ Public Class cTCPClient2
     Public Class cSetTrackOwnerResult
     End Class
 
+    Public Class cSteltronicOrdersTillRec
+    End Class
+
     Public Class cStoreTrackResult
 
         Public Enum eNumErrorCodes

@@ -69,6 +69,12 @@ Namespace EposDataImport
     Public Class cPLUNutritionRec
     End Class
 
+    Public Class cPluStockLevelBreakDown
+    End Class
+
+    Public Class cPluStockResult
+    End Class
+
     Public Class cPosLinkWastageResult
     End Class
 
@@ -103,6 +109,9 @@ Namespace EposDataImport
     End Class
 
     Public Class cReportingFiscalRec
+    End Class
+
+    Public Class cReportingPlusDiscRec
     End Class
 
     Public Class cReportingPlusTaxRec

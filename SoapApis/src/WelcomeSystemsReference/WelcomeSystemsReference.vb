@@ -1,0 +1,126 @@
+Namespace WelcomeSystemsReference
+
+    Public Class ArrayOfProfilesTypeProfileInfoProfileInfo
+    End Class
+
+    Public Class ArrayOfRoomStaysTypeRoomStayRoomStay
+    End Class
+
+    Public Class CustomerType
+    End Class
+
+    Public Class EmployeeInfoType
+    End Class
+
+    Public Class ErrorsType
+    End Class
+
+    Public Class GetConfigInfoRequest
+    End Class
+
+    Public Class GetConfigInfoRequestElement
+    End Class
+
+    Public Class GetConfigInfoResponse
+    End Class
+
+    Public Class GetTransactionRequest
+    End Class
+
+    Public Class GetTransactionResponse
+    End Class
+
+    Public Class HTNG_ChargePostingRQ
+    End Class
+
+    Public Class HTNG_ChargePostingRQPosting
+    End Class
+
+    Public Class HTNG_ChargePostingRQPostingRevenueCenter
+    End Class
+
+    Public Class HTNG_ChargePostingRQPostingRevenueCenterTerminal
+    End Class
+
+    Public Class HTNG_ChargePostingRQPostingTotalPostingAmount
+    End Class
+
+    Public Class HTNG_ChargePostingRQPostingTransaction
+    End Class
+
+    Public Class HTNG_ChargePostingRS
+    End Class
+
+    Public Class HTNG_RequestBaseTypePropertyInfo
+    End Class
+
+    Public Class HTNG_RevenueDetailItemType
+    End Class
+
+    Public Class HTNG_RevenueDetailType
+    End Class
+
+    Public Class HotelReservationType
+    End Class
+
+    Public Class MenuItemDefinition
+    End Class
+
+    Public Class OTA_PingRQ
+    End Class
+
+    Public Class OTA_PingRS
+    End Class
+
+    Public Class OTA_ReadRQ
+    End Class
+
+    Public Class OTA_ReadRQReadRequests
+    End Class
+
+    Public Class OTA_ReadRQReadRequestsHotelReadRequest
+    End Class
+
+    Public Class OTA_ResRetrieveRS
+    End Class
+
+    Public Class OTA_ResRetrieveRSReservationsList
+    End Class
+
+    Public Class PersonNameType
+    End Class
+
+    Public Class RequestHeader
+    End Class
+
+    Public Class RequestResult
+    End Class
+
+    Public Class ResGuestType
+    End Class
+
+    Public Class RoomTypeType
+    End Class
+
+    Public Class SourceType
+    End Class
+
+    Public Class SourceTypeRequestorID
+    End Class
+
+    Public Class SuccessType
+    End Class
+
+    Public Class TPA_ExtensionsType
+    End Class
+
+    Public Class TenderDefinition
+    End Class
+
+    Public Class UniqueID_Type
+    End Class
+
+    Public Class VerificationType
+    End Class
+
+End Namespace
