@@ -10,4 +10,15 @@ Partial Public Class cEPOSFileImportRequests
     Public Property Files As List(Of UpdateFileRec)
   End Class
 
+  ''' <summary>
+  ''' One update file: its batch, folder, name, size and checksum.
+  ''' </summary>
+  Public Class UpdateFileRec
+    Public Property UpdateID As Long
+    Public Property Folder As String
+    Public Property FileName As String
+    Public Property Size As Long
+    Public Property CheckSum As String
+  End Class
+
 End Class
