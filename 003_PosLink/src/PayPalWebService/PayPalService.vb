@@ -75,6 +75,12 @@ Namespace PayPalWebService
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paypalservice.example/")>  _
     Partial Public Class cLogonResult
+
+        Public m_bError As Boolean
+
+        Public m_szError As String
+
+        Public m_szToken As String
     End Class
 
     <System.SerializableAttribute(),  _
