@@ -6,8 +6,19 @@ Namespace GiftCardReference
     Public Class cPartnerReverseTransactionResult
     End Class
 
+    Public Class cPartnerTransactionResult
+    End Class
+
+    Public Class cRequestTokenResult
+    End Class
+
     Public Class cServiceTestResult
     End Class
+
+    Public Enum eGiftLineType
+        ItemIssueRefund
+        ItemIssueSale
+    End Enum
 
     Public Enum eNumErrorStatus
         eError

@@ -54,7 +54,13 @@ Namespace RezlynxReference
     Public Class cpmscfg_AnalList
     End Class
 
+    Public Class cpmscfg_AnalList_AnalItem
+    End Class
+
     Public Class cpmscfg_PayTypeList
+    End Class
+
+    Public Class cpmscfg_PayTypeList_PayTypeItem
     End Class
 
     Public Enum epmsbkg_RoomFolioInfoReq_RetrievalMethod

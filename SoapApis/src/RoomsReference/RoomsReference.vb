@@ -3,6 +3,9 @@ Namespace RoomsReference
     Public Class cAddRoomChargeBulkResult
     End Class
 
+    Public Class cAddRoomChargeResult
+    End Class
+
     Public Class cAddRoomSettleMentResult
     End Class
 
