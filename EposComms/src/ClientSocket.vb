@@ -2,6 +2,9 @@ Public Class ClientSocket
 
     Public Class TcpReply
 
+        Public m_eStatus As ClientSocket.TcpReply.StatusTypes
+        Public m_lBytesRecieved As Long
+
         Public Enum StatusTypes
             eData_OK
             eData_TIMEOUT

@@ -7,6 +7,9 @@ Public Class cHTTPListener
     End Class
 
     Public Class cStartResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
 End Class

@@ -4,15 +4,36 @@ Public Class cTCPClient2
     End Class
 
     Public Class cCashDecRequiredResult
+
+        Public m_bCashDecRequired As Boolean
     End Class
 
     Public Class cChangeTransactionGUIDResult
+
+        Public m_bCancel As Boolean
+        Public m_bError As Boolean
+        Public m_bLocal As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cGetAdvancedPLUOpeningBalances
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cGetAdvancedPLUStockQtyResult
+
+        Public m_bError As Boolean
+        Public m_dBalance As Double
+        Public m_dLastProductionQty As Double
+        Public m_dPrevBalance As Double
+        Public m_dQuantityMade As Double
+        Public m_dtLastProductionDate As Date
+        Public m_dTotalAdjustments As Double
+        Public m_dTotalSold As Double
+        Public m_dTotalWasted As Double
+        Public m_szError As String
     End Class
 
     Public Class cGetInstoreTransactionResult
@@ -22,44 +43,91 @@ Public Class cTCPClient2
     End Class
 
     Public Class cGetRandomCodesResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cGetReceiptsListResult
+
+        Public m_bError As Boolean
     End Class
 
     Public Class cGetReportFileResult
+
+        Public m_bOK As Boolean
+        Public m_szFileName As String
     End Class
 
     Public Class cGetTrackForBillPrintResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cInStoreOrdersTillRec
+
+        Public m_bError As Boolean
+        Public m_iTerminalNo As Integer
+        Public m_szError As String
     End Class
 
     Public Class cInitTerminalResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cKioskOrdersTillRec
+
+        Public m_bError As Boolean
+        Public m_iTerminalNo As Integer
+        Public m_szError As String
     End Class
 
     Public Class cOpenPortResult
+
+        Public m_eResult As cTCPClient2.eComPortStatus
+        Public m_szError As String
     End Class
 
     Public Class cPlayLinkCheckinRec
+
+        Public m_bError As Boolean
+        Public m_iTerminalNo As Integer
+        Public m_szError As String
     End Class
 
     Public Class cPostToRoomResult
+
+        Public m_bError As Boolean
+        Public m_szErrorDesc As String
+        Public m_szReference As String
     End Class
 
     Public Class cRemoveWaitingListResult
+
+        Public m_bError As Boolean
+        Public m_iTerminalNo As Integer
+        Public m_szError As String
     End Class
 
     Public Class cRoomInfoResult
+
+        Public m_szErrorDesc As String
+        Public m_szRoomNo As String
     End Class
 
     Public Class cSetAdvancedPLUStockQtyData
 
+        Public m_arrItems As cTCPClient2.cSetAdvancedPLUStockQtyData.cAdvancePLUStockItem()
+
         Public Class cAdvancePLUStockItem
+
+            Public m_dQty As Double
+            Public m_eType As cTCPClient2.cSetAdvancedPLUStockQtyData.ePLUItemType
+            Public m_lPLUNo As Long
+            Public m_lReasonCode As Long
         End Class
 
         Public Enum ePLUItemType
@@ -73,12 +141,22 @@ Public Class cTCPClient2
     End Class
 
     Public Class cSetTrackOwnerResult
+
+        Public m_bOK As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cSteltronicOrdersTillRec
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cStoreTrackResult
+
+        Public m_eErrorCode As cTCPClient2.cStoreTrackResult.eNumErrorCodes
+        Public m_lLongData As Long
+        Public m_szError As String
 
         Public Enum eNumErrorCodes
             eErrorNone
@@ -97,12 +175,23 @@ Public Class cTCPClient2
     End Class
 
     Public Class cUpdatePlayLinkRecordResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cWaitingListTillRec
+
+        Public m_bError As Boolean
+        Public m_iTerminalNo As Integer
+        Public m_szError As String
     End Class
 
     Public Class cWasteageTillRec
+
+        Public m_bError As Boolean
+        Public m_iTerminalNo As Integer
+        Public m_szError As String
     End Class
 
     Public Enum eComPortStatus

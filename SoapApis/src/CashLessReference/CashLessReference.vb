@@ -1,30 +1,71 @@
 Namespace CashLessReference
 
     Public Class cAddTransactionDetailsResult
+
+        Public m_bError As Boolean
+        Public m_bTokenExpired As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cCashLessFundRec
+
+        Public m_arrRedemptionRestrictions As cCashlessFundsReceiptionRec()
+        Public m_bAutoUseBalance As Boolean
+        Public m_dBalanceAvailableToSpend As Double
+        Public m_iFundNo As Integer
+        Public m_szDescription As String
     End Class
 
     Public Class cCashLessProfileDetRec
     End Class
 
     Public Class cCashlessFundsReceiptionRec
+
+        Public m_dSalePerc As Double
+        Public m_iAdjustmentGroup As Integer
     End Class
 
     Public Class cCreditDebitFundResult
+
+        Public m_bError As Boolean
+        Public m_bTokenExpired As Boolean
+        Public m_iFundNo As Integer
+        Public m_szError As String
+        Public m_szTransGUID As String
     End Class
 
     Public Class cCreditDebitMultiFundResult
+
+        Public m_bError As Boolean
+        Public m_bTokenExpired As Boolean
     End Class
 
     Public Class cGetCardDetailsResult
+
+        Public m_bError As Boolean
+        Public m_bTokenExpired As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cRequestCashLessTokenResult
+
+        Public m_dtIssueTime As Date
+        Public m_iDuration As Integer
+        Public m_iTerminalNo As Integer
+        Public m_szCompanyCode As String
+        Public m_szError As String
+        Public m_szIP As String
+        Public m_szLocationCode As String
+        Public m_szPassword As String
+        Public m_szToken As String
+        Public m_szUserName As String
     End Class
 
     Public Class cServiceTestResult
+
+        Public m_eCompanyError As eNumErrorStatus
+        Public m_szCompanyError As String
+        Public m_szVersion As String
     End Class
 
     Public Class cUseFundRec

@@ -1,6 +1,8 @@
 Namespace FileImport
 
     Public Class BioTemplateFile
+
+        Public m_lClerkID As Long
     End Class
 
     Public Class BioTemplateItem
@@ -10,21 +12,47 @@ Namespace FileImport
     End Class
 
     Public Class CheckForImagesUpdatesResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class CheckForUpdatesResult
+
+        Public m_bError As Boolean
+        Public m_lUpdatesFound As Long
+        Public m_szError As String
     End Class
 
     Public Class GetProgramResult
+
+        Public m_bError As Boolean
+        Public m_lLastID As Long
+        Public m_szError As String
     End Class
 
     Public Class HeaderInfo
+
+        Public m_szName As String
+        Public m_szVal As String
     End Class
 
     Public Class ProductReturnStruct
     End Class
 
     Public Class ProxyRequestResult
+
+        Public m_bConnectError As Boolean
+        Public m_bError As Boolean
+        Public m_bSSLError As Boolean
+        Public m_bTimeOut As Boolean
+        Public m_bTLSError As Boolean
+        Public m_bUnsupportedContentType As Boolean
+        Public m_bWebException As Boolean
+        Public m_dSeconds As Double
+        Public m_iStatusCode As Integer
+        Public m_szData As String
+        Public m_szError As String
     End Class
 
     Public Enum eApplicationID

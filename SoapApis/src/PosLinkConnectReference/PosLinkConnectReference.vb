@@ -10,6 +10,9 @@ Namespace PosLinkConnectReference
     End Class
 
     Public Class cStatusResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
 End Namespace

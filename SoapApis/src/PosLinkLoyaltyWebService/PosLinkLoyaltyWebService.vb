@@ -4,6 +4,9 @@ Namespace PosLinkLoyaltyWebService
     End Class
 
     Public Class cGetBopzyAdjustmentCodeResult
+
+        Public m_bError As Boolean
+        Public m_lAdjustmentNo As Long
     End Class
 
     Public Class cSmallEmployeeRec

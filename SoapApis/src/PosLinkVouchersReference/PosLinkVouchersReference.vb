@@ -1,18 +1,42 @@
 Namespace PosLinkVouchersReference
 
     Public Class cOnIssueMultiVoucherResult
+
+        Public m_bError As Boolean
     End Class
 
     Public Class cOnIssueVoucherResult
     End Class
 
     Public Class cOnIssueVoucherResult2
+
+        Public m_bError As Boolean
+        Public m_iExpireDay As Integer
+        Public m_iExpireMonth As Integer
+        Public m_iExpireYear As Integer
+        Public m_lVoucherNo As Long
+        Public m_szError As String
+        Public m_szVoucherCode As String
     End Class
 
     Public Class cOnUseVoucherResult
+
+        Public m_bError As Boolean
+        Public m_lOffset As Long
+        Public m_lVoucherNo As Long
+        Public m_szError As String
+        Public m_szRef As String
     End Class
 
     Public Class cServiceTestResult
+
+        Public m_bTillIsAuthed As Boolean
+        Public m_bWebServiceCredentialsValid As Boolean
+        Public m_eCompanyError As eNumErrorStatus
+        Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
+        Public m_szCompanyError As String
+        Public m_szLocationError As String
+        Public m_szVersion As String
     End Class
 
     Public Class cSetUpdateDateResult

@@ -1,9 +1,15 @@
 Namespace RoomsReference
 
     Public Class cAddRoomChargeBulkResult
+
+        Public m_eErrorCode As eNumRoomChargeStatus
+        Public m_szError As String
     End Class
 
     Public Class cAddRoomChargeResult
+
+        Public m_eErrorCode As eNumRoomChargeStatus
+        Public m_szError As String
     End Class
 
     Public Class cAddRoomSettleMentResult
@@ -19,9 +25,17 @@ Namespace RoomsReference
     End Class
 
     Public Class cGetRoomInfoResult
+
+        Public m_eErrorCode As eNumRoomStatus
+        Public m_szError As String
     End Class
 
     Public Class cRoomBookingInfo
+
+        Public m_dBalance As Double
+        Public m_lBookingRef As Long
+        Public m_lRoomNo As Long
+        Public m_szGuestName As String
     End Class
 
     Public Class cRoomChargeItem
@@ -31,6 +45,14 @@ Namespace RoomsReference
     End Class
 
     Public Class cServiceTestResult
+
+        Public m_bTillIsAuthed As Boolean
+        Public m_bWebServiceCredentialsValid As Boolean
+        Public m_eCompanyError As eNumErrorStatus
+        Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
+        Public m_szCompanyError As String
+        Public m_szLocationError As String
+        Public m_szVersion As String
     End Class
 
     Public Enum eNumErrorStatus

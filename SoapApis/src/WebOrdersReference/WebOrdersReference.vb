@@ -4,30 +4,87 @@ Namespace WebOrdersReference
     End Class
 
     Public Class cGetWebOrdersResult
+
+        Public m_arrRecs As cWebOrderRec()
     End Class
 
     Public Class cPollWebOrdersResult
+
+        Public m_iWebOrdersInProgress As Integer
     End Class
 
     Public Class cServiceTestResult
+
+        Public m_bTillIsAuthed As Boolean
+        Public m_bWebServiceCredentialsValid As Boolean
+        Public m_eCompanyError As Global.SoapApis.EposDataImport.eNumErrorStatus
+        Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
+        Public m_szCompanyError As String
+        Public m_szLocationError As String
+        Public m_szVersion As String
     End Class
 
     Public Class cUpdateAtStoreStatusResult
     End Class
 
     Public Class cUpdateTotalsResult
+
+        Public m_eNumAcceptStatus As eNumAcceptStatus
     End Class
 
     Public Class cWebOrderAdjustmentRec
+
+        Public m_dTotalValue As Double
+        Public m_lAdjustmentNo As Long
+        Public m_szDescription As String
     End Class
 
     Public Class cWebOrderDetailRec
+
+        Public m_dGross As Double
+        Public m_dQty As Double
+        Public m_iModifierNo As Integer
+        Public m_lLineNum As Long
+        Public m_lLinkedLineNum As Long
+        Public m_lPluNo As Long
+        Public m_szDescription As String
     End Class
 
     Public Class cWebOrderPaymentsRec
+
+        Public m_dTakings As Double
+        Public m_lMediaNo As Long
+        Public m_szCardNo As String
     End Class
 
     Public Class cWebOrderRec
+
+        Public m_arrAdjustments As cWebOrderAdjustmentRec()
+        Public m_arrDetails As cWebOrderDetailRec()
+        Public m_arrPayments As cWebOrderPaymentsRec()
+        Public m_dtDeliveryDate As Date
+        Public m_dTotalDisc As Double
+        Public m_dTotalGross As Double
+        Public m_eAcceptStatus As eNumAcceptStatus
+        Public m_eCanceledStatus As eNumCanceledStatus
+        Public m_eNumOrderStatus As eOrderStatus
+        Public m_eNumOrderType As eOrderType
+        Public m_eReceiptPrintedStatus As ePrintOrderStatus
+        Public m_iSeatingArea As Integer
+        Public m_iTillNoPolled As Integer
+        Public m_lCustomerID As Long
+        Public m_lOrderNo As Long
+        Public m_szAddress1 As String
+        Public m_szAddress2 As String
+        Public m_szAddress3 As String
+        Public m_szAddress4 As String
+        Public m_szDeliveryInstructions As String
+        Public m_szDelTimeFrom As String
+        Public m_szDisplayOrderNo As String
+        Public m_szName As String
+        Public m_szPhone As String
+        Public m_szPostCode As String
+        Public m_szRef As String
     End Class
 
     Public Enum eAtStoreStatus
