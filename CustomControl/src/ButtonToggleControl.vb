@@ -7,7 +7,10 @@ Public Class ButtonToggleControl
 
     Public Class cButtonToggleItem
         Public m_bSelected As Boolean
-        Public m_objItemData As Boolean
+        Public m_eImagePos As Object
+        Public m_iButton As Integer
+        Public m_objImage As Object
+        Public m_objItemData As Object
         Public m_szDescription As String
     End Class
 

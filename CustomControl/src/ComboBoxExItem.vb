@@ -1,9 +1,5 @@
 Public Class ComboBoxExItem
-    Public Property ItemData As Integer
-    Public Property ItemData2 As Integer
-    Public m_bSelected As Boolean
-    Public m_iButton As Integer
-    Public m_objItemData As Boolean
-    Public m_szDescription As String
+    Public Property ItemData As Object
+    Public Property ItemData2 As Object
     Public Property ToStringCol As Integer
 End Class

@@ -44,6 +44,8 @@ Public Class CustomJournal
             Public Property Value As Object
         End Class
 
+        Public Property HiLighted As Object
+        Public Property ItemHeld As Boolean
         Public Property SentToKPKV As Object
     End Class
 
@@ -86,7 +88,6 @@ Public Class CustomJournal
     Public Property HeaderSize As Integer
     Public Property HeaderTextColour As Color
     Public Property HideRunningTotals As Boolean
-    Public Property iSeatNo As Object
     Public Property IsHandHeld As Boolean
     Public Property ItemSpace As Integer
     Public Property JournalFormat As enumFormat
@@ -94,12 +95,10 @@ Public Class CustomJournal
     Public Property JournalTextColour As Color
     Public Property KioskMode As Boolean
     Public Property LocalModeText As String
-    Public m_objJournal As Object
     Public Property Mode As eJournalMode
     Public Property ModeText As String
     Public Property MultiSelectMode As Boolean
     Public Property NoTransactionText As String
-    Public Property objJournal As Object
     Public Property SeatingArea As String
     Public Property SelectionSelectsCondiments As Boolean
     Public Property SentToKPColour As Object

@@ -1,9 +1,7 @@
 Public Class EngineEnums
-    Public Enum eNumRetCode
-        ResultError
+    Public Enum eNumRetCode As Short
         ResultOK
-        OK
+        ResultError
         AppKill
-        Success
     End Enum
 End Class

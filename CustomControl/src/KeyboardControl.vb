@@ -28,21 +28,6 @@ Public Class KeyboardControl
 
     Public Enum eMode
         eProgramMode
-        eSplitBill
-        eReportMode
-        ePaymentScreen
-        ePluOptions
-        eAdjustmentRewards
-        eTablePlan
-        eMenu
-        eSalesMode
-        eCondmentMode
-        eTablePlanSignedOff
-        eShowAdjustments
-        eEmployeeRewards
-        eNONE
-        eTablePlanMode
-        eKioskMode
     End Enum
 
     Public Enum eNumCountDownType
@@ -280,33 +265,16 @@ Public Class KeyboardControl
         Public Property FontName As Object
         Public Property FontSize As Object
         Public Property FontStyle As Object
-        Public Property fsTheme As Object
-        Public Property fsThemeColour As Object
         Public Property FuncData As Object
         Public Property HiglightIfDown As Boolean
         Public Property IgnoreCondiments As Object
         Public Property ImagePosition As Theme.ImagePosition
-        Public Property KeyboardText As Object
         Public Property KeyHidden As Boolean
         Public Property KeyOffset As Integer
         Public Property KeysRight As Integer
         Public Property KeyText As String
         Public Property KeyType As enumKeyTypes
-        Public m_FontFamily As Object
-        Public m_FontSize As Object
-        Public m_FontStyle As Object
-        Public m_KeyboardNo As Object
-        Public m_KeyCol As Integer
-        Public m_KeyColour As Object
-        Public m_KeyOffset As Integer
-        Public m_KeyRow As Integer
-        Public m_KeysDown As Integer
-        Public m_KeysRight As Integer
-        Public m_KeyType As Integer
-        Public m_PageNo As Integer
-        Public m_TextColour As Object
         Public Property Modifier As Integer
-        Public Property MultiQty As Integer
         Public Property OverridePrice As Boolean
         Public Property Price As Object
         Public Property PriceLevel As Object
@@ -317,11 +285,9 @@ Public Class KeyboardControl
         Public Property RepeatKey As Boolean
         Public Property SecurityEnabled As Object
         Public Property SizeToFit As Boolean
-        Public Property StartPosition As Object
         Public Property StickyKey As Boolean
         Public Property TextAlignment As Object
         Public Property TextColour As Object
-        Public Property TopRightImages As Object
         Public Property UseItemDescription As Object
         Public Property UserID As Object
     End Class

@@ -69,6 +69,8 @@ Public Class Keypad
             eComboButton
         End Enum
 
+        Public Property fsTheme As Object
+        Public Property fsThemeColour As Object
         Public m_objItemData As Object
     End Class
 

@@ -1,9 +1,7 @@
 Public Class ListBoxEx
     Inherits ListBox
     Public Class ListBoxExItem
-        Public Property ItemData As KeyboardControl.cButton.enumKeyTypes
-        Public Property Tag As Integer
-        Public Property Text As String
+        Public Property ItemData As Object
     End Class
 
     Public Property HilightForeColour As Color

@@ -17,14 +17,12 @@ Public Class TablePlanDetRec
     Public m_bAutoSizeTable As Boolean
     Public m_bIsSeat As Boolean
     Public m_bStatusUpdated As Boolean
-    Public m_iPage As Integer
     Public m_iSeatNo As Integer
     Public m_iSeatsAccross As Integer
     Public m_iSeatsDown As Integer
     Public m_lCovers As Long
     Public m_lHeight As Long
     Public m_lJoinedToTableNo As Integer
-    Public m_lLevel As Long
     Public m_lLevelNo As Long
     Public m_lTableNo As Long
     Public m_lWidth As Long

@@ -7,7 +7,6 @@ Public Class TablePlanKey
     Public Property HeaderBackColour As Color
     Public Property HeaderHeight As Integer
     Public Property HeaderTextColour As Color
-    Public Property HeaderTheme As Object
     Public Property HilightBackColour As Color
     Public Property HilightForeColour As Color
     Public Property ItemPadding As Integer

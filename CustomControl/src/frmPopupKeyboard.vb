@@ -1,6 +1,5 @@
 Public Class frmPopupKeyboard
     Inherits Form
-    Public Property AutoCloseTimeOut As Object
     Public Property MessagesText As String
     Public Property Title As Object
 End Class
