@@ -50,6 +50,8 @@ Public Class cTCPClient2
 
     Public Class cGetReceiptsListResult
 
+        Public m_arrGotKeys As Hashtable
+        Public m_arrResults As ArrayList
         Public m_bError As Boolean
     End Class
 

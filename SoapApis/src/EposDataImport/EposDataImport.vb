@@ -87,12 +87,14 @@ Namespace EposDataImport
         Public m_arrPLUNutritionRec As cPLUNutritionRec()
         Public m_arrProductNutritionRec As cProductNutritionRec()
         Public m_bError As Boolean
+        Public m_eSystem As enumNutSystem
         Public m_szError As String
         Public m_szPluDesc As String
     End Class
 
     Public Class cGetPluStockLevelsResult
 
+        Public m_arrRecs As cPluStockResult()
         Public m_eErrorCode As eNumErrorStatus
         Public m_szError As String
     End Class
@@ -100,6 +102,7 @@ Namespace EposDataImport
     Public Class cGetPreSalesHeaderResult
 
         Public m_eErrorCode As eNumErrorStatus
+        Public m_objHeader As cPreSalesHeader
         Public m_szError As String
     End Class
 
@@ -120,6 +123,7 @@ Namespace EposDataImport
 
     Public Class cGetTARecordsResult
 
+        Public m_arrRecs As cTimeAttendanceRec()
         Public m_eErrorCode As eNumErrorStatus
         Public m_szMessage As String
     End Class
@@ -220,6 +224,7 @@ Namespace EposDataImport
 
     Public Class cPluStockResult
 
+        Public m_arrStockBreakDown As cPluStockLevelBreakDown()
         Public m_szLocationDesc As String
         Public m_szPluDesc As String
     End Class
@@ -262,6 +267,7 @@ Namespace EposDataImport
         Public m_dTotalValue As Double
         Public m_dTotalValueUsed As Double
         Public m_dUpgradeValue As Double
+        Public m_eItemType As enumPreSalesItemType
         Public m_iQty As Integer
         Public m_lID As Long
         Public m_lOffset As Long
@@ -459,6 +465,7 @@ Namespace EposDataImport
 
     Public Class cTimeAttendanceRec
 
+        Public m_arrBreaks As cBreakInBreakOutRec()
         Public m_arrJobCodes As cReasonCodesRec()
         Public m_bCommsError As Boolean
         Public m_bUpdated As Boolean

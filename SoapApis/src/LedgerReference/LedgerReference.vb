@@ -3,6 +3,7 @@ Namespace LedgerReference
     Public Class cCreateLedgerForCustomerResult
 
         Public m_eErrorCode As eNumErrorStatus
+        Public m_objRec As cLedgerDepositListRec
         Public m_szMessage As String
     End Class
 

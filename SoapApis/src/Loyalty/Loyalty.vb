@@ -97,6 +97,7 @@ Namespace Loyalty
         Public m_dMaxValue As Double
         Public m_dtDateRangeFrom As Date
         Public m_dtDateRangeTo As Date
+        Public m_ePeriodRestriction As ePeriodType
         Public m_iMaxQty As Integer
         Public m_lAdjustmentNo As Long
         Public m_lCurrentQty As Long
@@ -262,6 +263,7 @@ Namespace Loyalty
         Public m_dtEndDate As Date
         Public m_dtStartDate As Date
         Public m_dValue As Double
+        Public m_eValueType As eNumValueType
     End Class
 
     Public Class TextItem

@@ -8,6 +8,8 @@ Namespace PlayLinkReference
     End Class
 
     Public Class cGetCheckInDataResult
+
+        Public m_arrRecs As cCheckInDataRec()
     End Class
 
     Public Class cGetPlayLinkBookingResult

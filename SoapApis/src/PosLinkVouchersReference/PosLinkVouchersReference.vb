@@ -2,6 +2,7 @@ Namespace PosLinkVouchersReference
 
     Public Class cOnIssueMultiVoucherResult
 
+        Public m_arrIssuedVouchers As cOnIssueVoucherResult2()
         Public m_bError As Boolean
     End Class
 
@@ -22,6 +23,7 @@ Namespace PosLinkVouchersReference
     Public Class cOnUseVoucherResult
 
         Public m_bError As Boolean
+        Public m_eOffsetType As eVoucherOffsetType
         Public m_lOffset As Long
         Public m_lVoucherNo As Long
         Public m_szError As String

@@ -26,6 +26,7 @@ Namespace RoomsReference
 
     Public Class cGetRoomInfoResult
 
+        Public m_arrBookings As cRoomBookingInfo()
         Public m_eErrorCode As eNumRoomStatus
         Public m_szError As String
     End Class
