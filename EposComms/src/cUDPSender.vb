@@ -34,6 +34,7 @@ Public Class cUDPSender
         PassClerkDevice
         PluStockUpdate
         SendKioskRedirect
+        SetClerkPin
         SetDisabledResult
         SetPluStockQty
     End Enum
