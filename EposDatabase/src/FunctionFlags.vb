@@ -3,6 +3,8 @@ Namespace FunctionFlags
     Public Class cAddBarcode
         Inherits cBaseFunctionFlags
 
+        Public m_iSalesGroup As Integer
+
         <Flags> Public Enum Flags
             eNumberSearchOnly = 1
         End Enum
@@ -30,6 +32,9 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAddGiftCard
+
+        Public m_dValue As Double
+
     End Class
 
     Public Class cAddLoyaltyPoints
@@ -40,6 +45,8 @@ Namespace FunctionFlags
 
     Public Class cAllocateBioMetricDevice
         Inherits cBaseFunctionFlags
+
+        Public m_iFingers As Integer
 
         <Flags> Public Enum Flags
             IgnoreLocks = 1
@@ -57,10 +64,22 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAllocateClerkPin
+        Inherits cBaseFunctionFlags
+
+        Public m_iMinDigits As Integer
+
+        <Flags> Public Enum Flags
+            OnlyAllowedOnEcr = 1
+            PaymentOnlyOnECR = 2
+            SelectEvenIfSignedOn = 4
+        End Enum
+
     End Class
 
     Public Class cAllocateClerkSettings
         Inherits cBaseFunctionFlags
+
+        Public m_iOpensDrawer As Integer
 
         <Flags> Public Enum Flags
             eAllClerks = 1
@@ -69,9 +88,15 @@ Namespace FunctionFlags
     End Class
 
     Public Class cAllocatePLUToKeyboardFlags
+
+        Public m_lAdjustmentGroup As Long
+
     End Class
 
     Public Class cAutoSetPrinterGroup
+
+        Public m_lPrinterGroup As Long
+
     End Class
 
     Public Class cBaseFunctionFlags
@@ -96,13 +121,22 @@ Namespace FunctionFlags
     End Class
 
     Public Class cBrightNess
+
+        Public m_iLevel As Integer
+
     End Class
 
     Public Class cBuzzPager
+
+        Public m_lPager As Long
+
     End Class
 
     Public Class cCaptureCreditCardDetails
         Inherits cBaseFunctionFlags
+
+        Public m_dPreAuthIncrement As Double
+        Public m_dPreAuthValue As Double
 
         <Flags> Public Enum Flags
             NoInitialValue = 1
@@ -114,6 +148,8 @@ Namespace FunctionFlags
     Public Class cCashDec
         Inherits cBaseFunctionFlags
 
+        Public m_iOpensDrawer As Integer
+
         <Flags> Public Enum Flags
             AllowToEndFloat = 1
             ReportWeighments = 2
@@ -124,6 +160,8 @@ Namespace FunctionFlags
     Public Class cCashLift
         Inherits cBaseFunctionFlags
 
+        Public m_iOpensDrawer As Integer
+
         <Flags> Public Enum Flags
             ALLOW_CLERK_SELECT = 1
             TWO_CONFIRMATIONS = 2
@@ -133,6 +171,8 @@ Namespace FunctionFlags
 
     Public Class cChangeDefaultKeyboard
         Inherits cBaseFunctionFlags
+
+        Public m_lKeyboard As Long
 
         <Flags> Public Enum Flags
             Perm = 1
@@ -145,10 +185,16 @@ Namespace FunctionFlags
 
     Public Class cChangePrintGroup
         Inherits cBaseFunctionFlags
+
+        Public m_lPrintGroup As Long
+
     End Class
 
     Public Class cChangeQuickServiceKeyboards
         Inherits cBaseFunctionFlags
+
+        Public m_lBottomKeyboard As Long
+        Public m_lTopKeyboard As Long
 
         <Flags> Public Enum Flags
             Permanent = 1
@@ -220,6 +266,8 @@ Namespace FunctionFlags
     Public Class cCheckStockBalance
         Inherits cBaseFunctionFlags
 
+        Public m_iSalesGroup As Integer
+
         <Flags> Public Enum Flags
             eCheckShowSearchByPlu = 1
         End Enum
@@ -228,6 +276,8 @@ Namespace FunctionFlags
 
     Public Class cComplimentary
         Inherits cBaseFunctionFlags
+
+        Public m_iCompReason As Integer
 
         Public Enum eCompValueType
             ePercentage
@@ -261,10 +311,15 @@ Namespace FunctionFlags
     End Class
 
     Public Class cDeductEmployeeBalance
+
+        Public m_lMediaNo As Long
+
     End Class
 
     Public Class cDepositTaken
         Inherits cBaseFunctionFlags
+
+        Public m_dPresetValue As Double
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -273,6 +328,10 @@ Namespace FunctionFlags
     End Class
 
     Public Class cDRSPaidOut
+
+        Public m_dValue As Double
+        Public m_lMediaRestriction As Long
+
     End Class
 
     Public Class cDutchPrint
@@ -305,6 +364,9 @@ Namespace FunctionFlags
     Public Class cEFTBillLodging
         Inherits cBaseFunctionFlags
 
+        Public m_lMediaNo As Long
+        Public m_szServerIP As String
+
         <Flags> Public Enum Flags
             CopySlipToReceiptPrinter = 1
             PrintSlip = 2
@@ -313,6 +375,10 @@ Namespace FunctionFlags
     End Class
 
     Public Class cEMailReport
+
+        Public m_lBatchReportNo As Long
+        Public m_szEmailToAddress As String
+
     End Class
 
     Public Class cEmployeeRewards
@@ -326,9 +392,16 @@ Namespace FunctionFlags
     End Class
 
     Public Class cEnableDisableTimedEvent
+
+        Public m_iType As Integer
+        Public m_lEventNo As Long
+
     End Class
 
     Public Class cEnterFloat
+
+        Public m_iOpensDrawer As Integer
+
     End Class
 
     Public Class cErrorCorrect
@@ -358,6 +431,8 @@ Namespace FunctionFlags
     Public Class cExtraCharge
         Inherits cBaseFunctionFlags
 
+        Public m_dValue As Double
+
         <Flags> Public Enum Flags
             AutoApply = 1
         End Enum
@@ -365,10 +440,23 @@ Namespace FunctionFlags
     End Class
 
     Public Class cHoldResume
+
+        Public m_iPrinterGroup As Integer
+        Public m_iType As Integer
+
+        Public Enum eHoldType
+            eHold
+            eHoldResume
+            eResume
+        End Enum
+
     End Class
 
     Public Class cInstantKPMessage
         Inherits cBaseFunctionFlags
+
+        Public m_iKPMessageNo As Integer
+        Public m_iOverridePrinterEnablement As Integer
 
         ' 003 names no member of this enum: it holds only the zero value.
         <Flags> Public Enum Flags
@@ -378,6 +466,9 @@ Namespace FunctionFlags
     End Class
 
     Public Class cIntelligentMedia
+
+        Public m_lMediaNo As Long
+
     End Class
 
     Public Class cKPRedirect
@@ -392,6 +483,8 @@ Namespace FunctionFlags
 
     Public Class cKVCourseAway
         Inherits cBaseFunctionFlags
+
+        Public m_lPrintGroup As Long
 
         <Flags> Public Enum Flags
             ebitLogoffClerk = 1
@@ -411,6 +504,10 @@ Namespace FunctionFlags
 
     Public Class cLaunchApp
         Inherits cBaseFunctionFlags
+
+        Public m_iMethod As Integer
+        Public m_szAppPath As String
+        Public m_szArgs As String
 
         Public Enum eOSKType
             eBBOSK
@@ -500,10 +597,15 @@ Namespace FunctionFlags
     End Class
 
     Public Class cMakeBackupAMaster
+
+        Public m_szEmailTo As String
+
     End Class
 
     Public Class cMobileNumber
         Inherits cBaseFunctionFlags
+
+        Public m_lSeatingArea As Long
 
         <Flags> Public Enum Flags
             ebitAutoCompleteOrderEntry = 1
@@ -516,6 +618,8 @@ Namespace FunctionFlags
     Public Class cNextSeat
         Inherits cBaseFunctionFlags
 
+        Public m_lSeatNo As Long
+
         <Flags> Public Enum Flags
             eSeatNoLoopSeatMovement = 1
             eSeatNoReverseSeatMovement = 2
@@ -525,6 +629,8 @@ Namespace FunctionFlags
 
     Public Class cNOSale
         Inherits cBaseFunctionFlags
+
+        Public m_iOpensDrawer As Integer
 
         <Flags> Public Enum Flags
             EnterReasonCode = 1
@@ -549,6 +655,9 @@ Namespace FunctionFlags
     End Class
 
     Public Class cOciusOffLine
+
+        Public m_iOffLineMinutes As Integer
+
     End Class
 
     Public Class cOciusReport
@@ -611,10 +720,15 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPagerNumber
+
+        Public m_lSeatingArea As Long
+
     End Class
 
     Public Class cPaidIn
         Inherits cBaseFunctionFlags
+
+        Public m_dMaxValue As Double
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -625,6 +739,9 @@ Namespace FunctionFlags
 
     Public Class cPaidOut
         Inherits cBaseFunctionFlags
+
+        Public m_dMaxValue As Double
+        Public m_lMediaRestriction As Long
 
         <Flags> Public Enum Flags
             PrintExtraFinancialReceipt = 1
@@ -643,6 +760,8 @@ Namespace FunctionFlags
     Public Class cPluSearch
         Inherits cBaseFunctionFlags
 
+        Public m_iSalesGroup As Integer
+
         <Flags> Public Enum Flags
             eNumberSearchOnly = 1
         End Enum
@@ -651,6 +770,8 @@ Namespace FunctionFlags
 
     Public Class cPluShift
         Inherits cBaseFunctionFlags
+
+        Public m_lShiftBy As Long
 
         <Flags> Public Enum Flags
             StaysAfterItem = 1
@@ -670,6 +791,8 @@ Namespace FunctionFlags
     Public Class cPreBookedTransaction
         Inherits cBaseFunctionFlags
 
+        Public m_lDatesRange As Long
+
         <Flags> Public Enum Flags
             SearchByBookingRef = 1
         End Enum
@@ -680,9 +803,17 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPresetTender
+
+        Public m_dPresetAmount As Double
+        Public m_lCIDNo As Long
+        Public m_lMediaNo As Long
+
     End Class
 
     Public Class cPresetTrackPickup
+
+        Public m_lPresetNo As Long
+
     End Class
 
     Public Class cPriceCheck
@@ -701,6 +832,8 @@ Namespace FunctionFlags
     Public Class cPrintBill
         Inherits cBaseFunctionFlags
 
+        Public m_lPrinter As Long
+
         <Flags> Public Enum Flags
             ExitMode = 1
             standaloneDraft = 2
@@ -710,6 +843,10 @@ Namespace FunctionFlags
 
     Public Class cPrintLabels
         Inherits cBaseFunctionFlags
+
+        Public m_lPriceLevel As Long
+        Public m_lPrinterNo As Long
+        Public m_szLabelHeaderText As String
 
         <Flags> Public Enum Flags
             BarcodeNumber = 1
@@ -726,6 +863,8 @@ Namespace FunctionFlags
     Public Class cPrintReceipt
         Inherits cBaseFunctionFlags
 
+        Public m_lPrinter As Long
+
         <Flags> Public Enum Flags
             eHidePrices = 1
         End Enum
@@ -733,15 +872,30 @@ Namespace FunctionFlags
     End Class
 
     Public Class cPrintReceiptWithTemplate
+
+        Public m_lPrinter As Long
+        Public m_lTemplate As Long
+
     End Class
 
     Public Class cPrintReport
+
+        Public m_iNoOfCopies As Integer
+        Public m_lBatchReportNo As Long
+
     End Class
 
     Public Class cPrintStockCount
+
+        Public m_lCategory As Long
+        Public m_lLevelNum As Long
+
     End Class
 
     Public Class cPrintVoucher
+
+        Public m_lVoucherNo As Long
+
     End Class
 
     Public Class cRedeemWebVoucher
@@ -827,9 +981,24 @@ Namespace FunctionFlags
     End Class
 
     Public Class cRemoteAssistance
+
+        Public m_szEmailToAddress As String
+
     End Class
 
     Public Class cReOrder
+        Inherits cBaseFunctionFlags
+
+        Public m_iMajorGroup As Integer
+        Public m_iPrimaryGroup As Integer
+
+        <Flags> Public Enum Flags
+            FoodPrintAlthoughCourseBye = 1
+            FoodPrintAlthoughOffPrinter = 2
+            MoveAlso = 4
+            SetServiceTime = 8
+        End Enum
+
     End Class
 
     Public Class cReprintEFTReceipt
@@ -839,6 +1008,9 @@ Namespace FunctionFlags
     End Class
 
     Public Class cSeatingAreaDefaultKeyboard
+
+        Public m_iDefaultKeyboardPos As Integer
+
     End Class
 
     Public Class cSeatingAreas
@@ -922,6 +1094,8 @@ Namespace FunctionFlags
     Public Class cSplitBill
         Inherits cBaseFunctionFlags
 
+        Public m_iMaxBills As Integer
+
         <Flags> Public Enum Flags
             TransferSplitInternet = 1
         End Enum
@@ -930,6 +1104,9 @@ Namespace FunctionFlags
 
     Public Class cStockNetEOD
         Inherits cBaseFunctionFlags
+
+        Public m_iHoursTolarence As Integer
+        Public m_lBatchReportNo As Long
 
         <Flags> Public Enum Flags
             eCheckTermCashDec = 1
@@ -942,6 +1119,8 @@ Namespace FunctionFlags
 
     Public Class cStockNetEOS
         Inherits cBaseFunctionFlags
+
+        Public m_lBatchReportNo As Long
 
         <Flags> Public Enum Flags
             eCashDec = 1
@@ -1003,16 +1182,24 @@ Namespace FunctionFlags
     End Class
 
     Public Class cTablePlanLevel
+
+        Public m_lTablePlanLevel As Long
+
     End Class
 
     Public Class cTableReservationFunction
     End Class
 
     Public Class cTALogonLogoff
+
+        Public m_iType As Integer
+
     End Class
 
     Public Class cTaxShift
         Inherits cBaseFunctionFlags
+
+        Public m_iTaxShiftNo As Integer
 
         <Flags> Public Enum Flags
             eInclude = 1
@@ -1022,9 +1209,15 @@ Namespace FunctionFlags
     End Class
 
     Public Class cTrackSpendLimit
+
+        Public m_lPercentWarning As Long
+
     End Class
 
     Public Class cTransactionName
+
+        Public m_szTransactionName As String
+
     End Class
 
     Public Class cUpdateTableStatus
@@ -1041,6 +1234,8 @@ Namespace FunctionFlags
 
     Public Class cViewKitchenOrders
 
+        Public m_lSeatingArea As Long
+
         Public Enum enumShowOrders
             eInPrepOrders
             eNewOrders
@@ -1050,6 +1245,9 @@ Namespace FunctionFlags
     End Class
 
     Public Class cViewReceipts
+
+        Public m_lClerk As Long
+
     End Class
 
     Public Class cViewTimeAttendance
@@ -1103,6 +1301,8 @@ Namespace FunctionFlags
 
     Public Class cWebBrowser
         Inherits cBaseFunctionFlags
+
+        Public m_szURL As String
 
         Public Enum eOSKType
             None

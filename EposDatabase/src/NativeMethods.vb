@@ -1,6 +1,10 @@
 Partial Public Class NativeMethods
 
     Public Class FreeDiskSpaceMBResult
+
+        Public m_bError As Boolean
+        Public m_dFreeMB As Double
+
     End Class
 
     Public Class ICMPReplyStructure

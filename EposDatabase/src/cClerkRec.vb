@@ -1,5 +1,10 @@
 Public Class cClerkRec
 
+    Public m_bClerkDoesNotOpenDrawer As Boolean
+    Public m_bClockOnDisabled As Boolean
+    Public m_bJournalOnRight As Boolean
+    Public m_bNoClerkOnDisplay As Boolean
+
     Public Enum eLogonType
         AutoCashier
         eBiometric

@@ -1,2 +1,5 @@
 Public Class cClerkUsageResut
+
+    Public m_lLastClerkID As Long
+
 End Class

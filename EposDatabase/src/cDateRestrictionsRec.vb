@@ -1,5 +1,8 @@
 Public Class cDateRestrictionsRec
 
+    Public m_dtFromDate As Date
+    Public m_dtToDate As Date
+
     Public Enum eNumRestrictionTypes
         DATERESTRICT_HAPPYHOUR
         enumAdjustments

@@ -1,5 +1,14 @@
 Public Class cExternalDevicesRec
 
+    Public m_bCardTagAsHex As Boolean
+    Public m_bDTREnable As Boolean
+    Public m_bRTSEnable As Boolean
+    Public m_iBaudRate As Integer
+    Public m_iCDPort As Integer
+    Public m_iComPort As Integer
+    Public m_iDataBits As Integer
+    Public m_iUSBPort As Integer
+
     Public Enum eCommsMode
         eNone
         ASRockDriver

@@ -2,6 +2,13 @@ Public Class cFunctions
     Inherits cRecordset
 
     Public Class cFunctionKeyTypes
+
+        Public m_bIsToggleKey As Boolean
+        Public m_bNeedsCurrentTransaction As Boolean
+        Public m_bProgramming As Boolean
+        Public m_bReportsScreen As Boolean
+        Public m_szDescription As String
+
     End Class
 
     Public Enum eFileTypes

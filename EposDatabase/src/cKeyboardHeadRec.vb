@@ -1,5 +1,7 @@
 Public Class cKeyboardHeadRec
 
+    Public m_iPriceLevel As Integer
+
     Public Enum eKeyBoardType
         CONDIMENTKYBD_1
         [Default]

@@ -1,2 +1,5 @@
 Public Class cLocationsRec
+
+    Public m_szDescription As String
+
 End Class

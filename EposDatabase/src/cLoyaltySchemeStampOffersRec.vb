@@ -1,2 +1,5 @@
 Public Class cLoyaltySchemeStampOffersRec
+
+    Public m_lLoyaltyStampOffset As Long
+
 End Class

@@ -1,5 +1,8 @@
 Public Class cLoyaltyStampCardQualifyItemsRec
 
+    Public m_lItemOffset As Long
+    Public m_lOffset As Long
+
     Public Enum eNumItemType
         None
         itMajorGroup

@@ -4,11 +4,17 @@ Public Class cMagCardConfig
     Public Class cCheckManualEntry
 
         Public Class cRulesResult
+
+            Public m_szOffset As String
+
         End Class
 
     End Class
 
     Public Class cGetCardTypeResult
+
+        Public m_szRuleDesc As String
+
     End Class
 
     Public Enum eNumCardTypes

@@ -1,2 +1,5 @@
 Public Class cMailSettings
+
+    Public m_szTo As String
+
 End Class

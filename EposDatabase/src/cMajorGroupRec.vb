@@ -1,2 +1,6 @@
 Public Class cMajorGroupRec
+
+    Public m_iMajorGroup As Integer
+    Public m_lRoomChargeCode As Long
+
 End Class

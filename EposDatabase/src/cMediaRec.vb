@@ -1,5 +1,20 @@
 Public Class cMediaRec
 
+    Public m_bAllowZeroBalanceSale As Boolean
+    Public m_bDontShowInCashDec As Boolean
+    Public m_bEnforceAmountTendered As Boolean
+    Public m_bEnforceCashDec As Boolean
+    Public m_bInhibitOverTender As Boolean
+    Public m_bInhibitPartialTender As Boolean
+    Public m_bNoChangeGiven As Boolean
+    Public m_bPrintOnBill As Boolean
+    Public m_bZeroBalanceOnly As Boolean
+    Public m_dDrawerLiftValue As Double
+    Public m_dExchRate As Double
+    Public m_dtExchUpdateDate As Date
+    Public m_dtLastCashLiftWaring As Date
+    Public m_lMediaNo As Long
+
     Public Enum eNumMediaRounding
         eNoRounding
     End Enum

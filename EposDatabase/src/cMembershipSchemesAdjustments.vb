@@ -2,6 +2,10 @@ Public Class cMembershipSchemesAdjustments
     Inherits cRecordset
 
     Public Class cMembershipSchemesAdjustmentsRec
+
+        Public m_lAdjustmentNo As Long
+        Public m_lOffset As Long
+
     End Class
 
 End Class

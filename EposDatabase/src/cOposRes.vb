@@ -1,2 +1,5 @@
 Public Class cOposRes
+
+    Public m_bOK As Boolean
+
 End Class

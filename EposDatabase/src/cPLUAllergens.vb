@@ -4,6 +4,11 @@ Public Class cPLUAllergens
     Public Class cPluDietReqHead
 
         Public Class cPLUAllergensRec
+
+            Public m_lOffset As Long
+            Public m_szContainsAllergens As String
+            Public m_szIsAllergenPresent As String
+
         End Class
 
     End Class

@@ -2,6 +2,10 @@ Public Class cPLUVariants
     Inherits cRecordset
 
     Public Class cPLUVariantsRec
+
+        Public m_lPluNo As Long
+        Public m_lVariantPlu As Long
+
     End Class
 
     Public Class PluVarientCacheRec

@@ -1,5 +1,8 @@
 Public Class cPluPricesRec
 
+    Public m_iPriceLevel As Integer
+    Public m_lPluNo As Long
+
     Public Enum ePriceNumbered
         One
     End Enum

@@ -4,6 +4,10 @@ Public Class cPluStockQtyBalance
 
         Public Class cBalanceRec
 
+            Public m_bError As Boolean
+            Public m_dBalance As Double
+            Public m_szError As String
+
             Public Enum eNotifyApiState
                 None
                 Disabled
@@ -18,6 +22,9 @@ Public Class cPluStockQtyBalance
     End Class
 
     Public Class cPluStockQtyBalanceRec
+
+        Public m_lPluNo As Long
+
     End Class
 
 End Class

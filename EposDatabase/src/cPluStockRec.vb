@@ -1,5 +1,11 @@
 Public Class cPluStockRec
 
+    Public m_bEnablePluCountdown As Boolean
+    Public m_bPhohibitSaleBelowZero As Boolean
+    Public m_dPluCountDownQty As Double
+    Public m_dtExpire As Date
+    Public m_lOffset As Long
+
     Public Enum eNumCountDownType
         CountDown
         CountDownGroup

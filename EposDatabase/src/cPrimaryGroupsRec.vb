@@ -1,2 +1,6 @@
 Public Class cPrimaryGroupsRec
+
+    Public m_lPrimaryGroup As Long
+    Public m_lRoomChargeCode As Long
+
 End Class

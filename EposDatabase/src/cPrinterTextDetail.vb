@@ -2,6 +2,13 @@ Public Class cPrinterTextDetail
     Inherits cRecordset
 
     Public Class cPrinterTextDetailRec
+
+        Public m_bBold As Boolean
+        Public m_bDBLHeight As Boolean
+        Public m_bDBLWidth As Boolean
+        Public m_iLineNum As Integer
+        Public m_szText As String
+
     End Class
 
     Public Class cPrinterTextDetCacheRec

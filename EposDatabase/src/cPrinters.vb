@@ -2,6 +2,10 @@ Public Class cPrinters
     Inherits cRecordset
 
     Public Class cCodePageRec
+
+        Public m_iPCCodePageID As Integer
+        Public m_szDescription As String
+
     End Class
 
     Public Class cCustomEncoding

@@ -2,6 +2,10 @@ Public Class cPrompGroupsDetail
     Inherits cRecordset
 
     Public Class cPrompGroupsDetailRec
+
+        Public m_lOffset As Long
+        Public m_szButtonText As String
+
     End Class
 
     Public Enum ePromptType

@@ -1,2 +1,5 @@
 Public Class cReceiptDesignHeadRec
+
+    Public m_lRows As Long
+
 End Class

@@ -8,6 +8,13 @@ Public Class cReportTotals
     End Class
 
     Public Class cReturnedTotalsResult
+
+        Public m_dQty1 As Double
+        Public m_dStockQty1 As Double
+        Public m_dValue1 As Double
+        Public m_dWeight1 As Double
+        Public m_szError As String
+
     End Class
 
     Public Class cTimeBandArray

@@ -1,5 +1,9 @@
 Public Class cReservationRec
 
+    Public m_lCovers As Long
+    Public m_lDataBaseID As Long
+    Public m_szCustomerName As String
+
     Public Enum eStatus
         eNone
         eBooked

@@ -1,2 +1,5 @@
 Public Class cReturnVal
+
+    Public m_bOK As Boolean
+
 End Class

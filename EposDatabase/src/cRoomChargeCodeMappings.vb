@@ -4,9 +4,19 @@ Public Class cRoomChargeCodeMappings
     End Class
 
     Public Class cPosSeatingArea
+
+        Public m_lPosSeatingArea As Long
+        Public m_lSiteID As Long
+        Public m_szMapping As String
+
     End Class
 
     Public Class cPosShiftNumbers
+
+        Public m_lPosShiftNo As Long
+        Public m_lSiteID As Long
+        Public m_szMapping As String
+
     End Class
 
     Public Enum enumCodeType

@@ -1,2 +1,3 @@
 Public Class cRoomShiftNumbers
+    Inherits cRecordset
 End Class

@@ -1,2 +1,5 @@
 Public Class cRoomShiftNumbersRec
+
+    Public m_iShiftNumber As Integer
+
 End Class

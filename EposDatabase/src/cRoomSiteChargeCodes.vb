@@ -1,4 +1,5 @@
 Public Class cRoomSiteChargeCodes
+    Inherits cRecordset
 
     Public Enum enumCodeType
         CCT_ITEM

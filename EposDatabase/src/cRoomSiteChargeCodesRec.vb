@@ -1,2 +1,5 @@
 Public Class cRoomSiteChargeCodesRec
+
+    Public m_lSiteID As Long
+
 End Class

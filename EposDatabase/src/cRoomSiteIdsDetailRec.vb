@@ -1,5 +1,7 @@
 Public Class cRoomSiteIdsDetailRec
 
+    Public m_lSiteID As Long
+
     Public Enum eGuestlineHeaderFormat
         eAdds_Pos_Number
         eKeeps_Whole_Text

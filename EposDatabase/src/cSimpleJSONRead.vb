@@ -1,6 +1,10 @@
-Public Class cSimpleJSONRead
+Partial Public Class cSimpleJSONRead
 
-    Public Class cFieldRec
+    Partial Public Class cFieldRec
+
+        Public m_iMaxArray As Integer
+        Public m_szField As String
+
     End Class
 
 End Class

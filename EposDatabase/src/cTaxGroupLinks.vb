@@ -3,6 +3,11 @@ Public Class cTaxGroupLinks
 
     Public Class cTaxGroupsLinksTreeRec
 
+        Public m_lID As Long
+        Public m_lItemOffset As Long
+        Public m_lSeatingArea As Long
+        Public m_lTaxGroup As Long
+
         Public Enum eTaxGroupLinkNodeType
             DateTypeNode
             Description

@@ -1,5 +1,7 @@
 Public Class cTillRestrictionsRec
 
+    Public m_iTerminalNo As Integer
+
     Public Enum eNumRestrictionTypes
         ePromptGroups
         m_kiImage

@@ -1,12 +1,28 @@
 Public Class cTransItem
 
     Public Class cAddAdjustmentTotal
+
+        Public m_dValue As Double
+
     End Class
 
     Public Class cCalcTaxValueResult
+
+        Public m_dTaxRateUsed As Double
+        Public m_dTotalTax As Double
+
     End Class
 
     Public Class cEmployeeRedemption
+
+        Public m_dPointsRedemptionValue As Double
+        Public m_dSingleItemVal As Double
+        Public m_iPLUQtyUsed As Integer
+        Public m_iSinglePointsVal As Integer
+        Public m_lSchemeID As Long
+        Public m_szEmployeeID As String
+        Public m_szTransGUID As String
+
     End Class
 
     Public Class cRoomPostTotals
@@ -213,6 +229,11 @@ Public Class cTransItem
         ToggleGiftCardTopup
         TopupCashByCard
         TorsanexCredit
+    End Enum
+
+    Public Enum eItemSplitType
+        eSharedItem
+        eSplitItem
     End Enum
 
     Public Enum eLineSalesMode

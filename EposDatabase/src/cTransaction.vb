@@ -1,15 +1,27 @@
 Public Class cTransaction
 
     Public Class AddDiscountResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
+
     End Class
 
     Public Class cAdjustmentResult
     End Class
 
     Public Class cApplyDiscItem
+
+        Public m_dItemDisc As Double
+        Public m_dOriginalGross As Double
+        Public m_lLineKey As Long
+
     End Class
 
     Public Class cBasketTotalResult
+
+        Public m_dTotal As Double
+        Public m_lNoItemsSold As Long
 
         Public Class cItem
         End Class
@@ -17,20 +29,57 @@ Public Class cTransaction
     End Class
 
     Public Class cEmployeeSpendLimit
+
+        Public m_bReset As Boolean
+        Public m_dAvailable As Double
+        Public m_dLimit As Double
+        Public m_dtEndDate As Date
+        Public m_dtStartDate As Date
+        Public m_dValue As Double
+
     End Class
 
     Public Class cEndTransactionResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
+
     End Class
 
     Public Class cGetPepperOrderJsonResult
+
+        Public m_bCashedOff As Boolean
+        Public m_bFound As Boolean
+        Public m_bIsLocal As Boolean
+        Public m_bIsTraining As Boolean
+        Public m_bLocked As Boolean
+        Public m_iPosLocation As Integer
+        Public m_iTransPos As Integer
+        Public m_lBillNo As Long
+        Public m_lTrackOffset As Long
+        Public m_szUserID As String
+
     End Class
 
     Public Class cPrintText
+
+        Public m_bBold As Boolean
+        Public m_bDBLHeight As Boolean
+        Public m_bDBLWidth As Boolean
+        Public m_szText As String
+
     End Class
 
     Public Class cRefundFlags
 
         Public Class cMediaAllowedTotals
+
+            Public m_dUsedInTrans As Double
+            Public m_iVoucherSystem As Integer
+            Public m_lMediaNo As Long
+            Public m_szDescription As String
+            Public m_szVoucherCode As String
+
         End Class
 
         Public Enum eRefundTypes
@@ -40,6 +89,17 @@ Public Class cTransaction
     End Class
 
     Public Class cRefundMediaRec
+
+        Public m_dBaseValue As Double
+        Public m_dValue As Double
+        Public m_iVoucherSystem As Integer
+        Public m_lLineNo As Long
+        Public m_lMediaNo As Long
+        Public m_szCardNoHash As String
+        Public m_szDescription As String
+        Public m_szReference As String
+        Public m_szVoucherCode As String
+
     End Class
 
     Public Class cRemovedItemsResult

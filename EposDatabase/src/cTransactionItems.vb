@@ -2,13 +2,83 @@ Public Class cTransactionItems
 
     Public Class cLoyaltyInfo
 
+        Public m_bAddPointsOnRedeem As Boolean
+        Public m_bEMailValidated As Boolean
+        Public m_bOffLine As Boolean
+        Public m_bOffLineSchemeType As Boolean
+        Public m_dAmountSpent As Double
+        Public m_dAwardedCash As Double
+        Public m_dCashDailyTolerance As Double
+        Public m_dDailyDebitValue As Double
+        Public m_dMaxCreditLimit As Double
+        Public m_dMaxDailySpend As Double
+        Public m_dMinSpend As Double
+        Public m_dOpeningCash As Double
+        Public m_dPointValue As Double
+        Public m_dSpendToDateReset As Double
+        Public m_dTodaysTotalSpend As Double
+        Public m_dUsedCash As Double
+        Public m_lAdjustmentNo As Long
+        Public m_lAwardedPoints As Long
+        Public m_lBonusPoints As Long
+        Public m_lClerkID As Long
+        Public m_lCustomerNo As Long
+        Public m_lFlags1 As Long
+        Public m_lRedeemBasketNo As Long
+        Public m_lRewardUsedPoints As Long
+        Public m_lSchemeNo As Long
+        Public m_lUsedPoints As Long
+        Public m_szMessage As String
+        Public m_szSignUpMessage As String
+
         Public Class cCounterResult
+
+            Public m_bAutoApply As Boolean
+            Public m_bMulti As Boolean
+            Public m_bOnlyAllowedIfEmailValidated As Boolean
+            Public m_dtDateFrom As Date
+            Public m_dtDateTo As Date
+            Public m_dValueAllowed As Double
+            Public m_dValueUsed As Double
+            Public m_lAdjustMentNo As Long
+            Public m_lCost As Long
+            Public m_lLongData As Long
+            Public m_lQtyAllowed As Long
+            Public m_lQtyUsed As Long
+            Public m_lStampOffset As Long
+
         End Class
 
         Public Class cPointsRewardRec
+
+            Public m_bUseDates As Boolean
+            Public m_dtFromDate As Date
+            Public m_dtToDate As Date
+            Public m_iPoints As Integer
+            Public m_lAdjustmentNo As Long
+            Public m_lRewardNo As Long
+            Public m_szDetails As String
+            Public m_szTitle As String
+
         End Class
 
         Public Class cStampRec
+
+            Public m_dMinSpend As Double
+            Public m_dtRewardActiveFrom As Date
+            Public m_dtRewardActiveTo As Date
+            Public m_iFlags1 As Integer
+            Public m_iMaxRewardStartOffset As Integer
+            Public m_iMaxStampsPerQty As Integer
+            Public m_iMaxStampsPerVisit As Integer
+            Public m_iRewardVaildDays As Integer
+            Public m_iTotalStamps As Integer
+            Public m_lOffset As Long
+            Public m_lOpeningStampCount As Long
+            Public m_lPeriodStampCount As Long
+            Public m_szDescription As String
+            Public m_szStampDescription As String
+
         End Class
 
         Public Enum eApplyTypes

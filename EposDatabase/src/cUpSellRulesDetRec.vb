@@ -1,5 +1,8 @@
 Public Class cUpSellRulesDetRec
 
+    Public m_lDatabaseID As Long
+    Public m_lRuleOffset As Long
+
     Public Enum eRuleCat
         Apply
         Show

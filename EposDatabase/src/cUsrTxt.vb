@@ -1,8 +1,12 @@
-Public Class cUsrTxt
+Partial Public Class cUsrTxt
 
     Public Event onChangeText(ByVal sender As Object, ByVal szText As String)
 
     Public Class cUserTextRec
+
+        Public m_szOrigText As String
+        Public m_szTranslation As String
+
     End Class
 
     Public Enum eCountrys

@@ -2,6 +2,10 @@ Public Class cWebOrdersHead
     Inherits cRecordset
 
     Public Class cWebOrderHeadRec
+
+        Public m_lCurrentTransNo As Long
+        Public m_szTransactionGuid As String
+
     End Class
 
     Public Enum eAPIOrderStatus
