@@ -4,6 +4,9 @@ Public Class cHTTPListener
 
     Public Class HttpListenerEventArgs
         Inherits EventArgs
+
+        Public ContentType As String
+        Public DataBits As String
     End Class
 
     Public Class cStartResult

@@ -1,6 +1,20 @@
 Public Class cTCPClient2
 
     Public Class TrackResult
+
+        Public bHasASuspendedSale As Boolean
+        Public bLocalTrack As Boolean
+        Public bNewTransCreated As Boolean
+        Public EFTLockedOnECR As Integer
+        Public lFileSize As Long
+        Public lItemsOnTrack As Long
+        Public LockedOnEcr As Integer
+        Public LockedToClerk As Long
+        Public szError As String
+        Public szFileName As String
+        Public szSentToKPs As String
+        Public szSentToKVs As String
+        Public TrackDescription As String
     End Class
 
     Public Class cCashDecRequiredResult

@@ -25,12 +25,22 @@ Namespace BopzyWebService2
     End Enum
 
     Public Class EMoney
+
+        Public CurrencyCodeSpecified As Boolean
     End Class
 
     Public Class Identity
+
+        Public Token As String
     End Class
 
     Public Class Item
+
+        Public Code As String
+        Public Description As String
+        Public Group As String
+        Public Price As Integer
+        Public Quantity As Integer
     End Class
 
     Public Enum ItemType
@@ -41,12 +51,17 @@ Namespace BopzyWebService2
     End Class
 
     Public Class Points
+
+        Public ActualValue As EMoney
+        Public ConversionRatio As Double
     End Class
 
     Public Class Product
     End Class
 
     Public Class SignedTerminalIdentity
+
+        Public TimeStamp As Date
     End Class
 
     Public Class TerminalIdentity

@@ -20,6 +20,12 @@ Namespace EposDataImport
     End Class
 
     Public Class cBreakDownRec
+
+        Public m_dQuantity As Double
+        Public m_dSize As Double
+        Public m_sUnit As String
+        Public m_szAltDescription As String
+        Public m_szDescription As String
     End Class
 
     Public Class cBreakInBreakOutRec
@@ -83,9 +89,11 @@ Namespace EposDataImport
 
     Public Class cGetNutritionResult
 
+        Public m_arrBreakDownRecs As cBreakDownRec()
         Public m_arrNutRecs As cProdNutRec()
         Public m_arrPLUNutritionRec As cPLUNutritionRec()
         Public m_arrProductNutritionRec As cProductNutritionRec()
+        Public m_arrRecs As cNutritionInfoRec()
         Public m_bError As Boolean
         Public m_eSystem As enumNutSystem
         Public m_szError As String
@@ -316,6 +324,7 @@ Namespace EposDataImport
 
     Public Class cReasonCodesRec
 
+        Public Description As String
         Public m_lCodeNo As Long
         Public m_szDescription As String
         Public m_szItemData As String

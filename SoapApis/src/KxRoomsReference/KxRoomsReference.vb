@@ -1,6 +1,9 @@
 Namespace KxRoomsReference
 
     Public Class BedroomOccupant
+
+        Public EventTitle As String
+        Public PersonName As String
     End Class
 
     Public Class BedroomOccupants

@@ -4,9 +4,15 @@ Namespace PaydiantReference
     End Class
 
     Public Class PurchaseTicket
+
+        Public amount As Double
+        Public subTotal As Double
     End Class
 
     Public Class RetrieveTransactionMetadataRequest
+
+        Public checkoutToken As String
+        Public paydiantTransactionRefId As String
     End Class
 
     Public Class RetrieveTransactionMetadataResponse
@@ -20,18 +26,27 @@ Namespace PaydiantReference
     End Class
 
     Public Class UpdateTransactionRequest
+
+        Public checkoutToken As String
+        Public merchantTransactionRefId As String
+        Public paydiantTransactionRefId As String
     End Class
 
     Public Class UpdateTransactionResponse
     End Class
 
     Public Class cancelTransactionRequest
+
+        Public checkoutToken As String
+        Public paydiantTransactionRefId As String
     End Class
 
     Public Class cancelTransactionResponse
     End Class
 
     Public Class obtainCheckoutTokenRequest
+
+        Public tokenUsageTypeSpecified As Boolean
     End Class
 
     Public Class obtainCheckoutTokenResponse

@@ -23,6 +23,7 @@ Namespace PosLinkVouchersReference
     Public Class cOnUseVoucherResult
 
         Public m_bError As Boolean
+        Public m_dVal As Double
         Public m_eOffsetType As eVoucherOffsetType
         Public m_lOffset As Long
         Public m_lVoucherNo As Long

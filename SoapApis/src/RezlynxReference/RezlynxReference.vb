@@ -10,12 +10,20 @@ Namespace RezlynxReference
     End Enum
 
     Public Class FinancialTransaction
+
+        Public AnalysisCode As String
+        Public Description As String
+        Public GrossTotal As Double
+        Public Quantity As Integer
+        Public ShiftNo As Integer
     End Class
 
     Public Class FinancialTransactionHeader
     End Class
 
     Public Class ReservationBookingSearchFilters
+
+        Public returnAllGuestsInNameSearches As Boolean
     End Class
 
     Public Class ReservationBookingSearchGuestProfile
@@ -37,6 +45,8 @@ Namespace RezlynxReference
     End Class
 
     Public Class cResponse
+
+        Public ExceptionDescription As String
     End Class
 
     Public Class cpmsbkg_RoomFolioInfoV2FolioItem

@@ -16,6 +16,9 @@ Namespace WelcomeSystemsReference
     End Class
 
     Public Class GetConfigInfoRequest
+
+        Public RequestElements As GetConfigInfoRequestElement
+        Public RequestHeader As RequestHeader
     End Class
 
     Public Class GetConfigInfoRequestElement
@@ -25,15 +28,28 @@ Namespace WelcomeSystemsReference
     End Class
 
     Public Class GetTransactionRequest
+
+        Public RequestHeader As RequestHeader
+        Public TransactionGUID As String
     End Class
 
     Public Class GetTransactionResponse
     End Class
 
     Public Class HTNG_ChargePostingRQ
+
+        Public POS As SourceType
+        Public Posting As HTNG_ChargePostingRQPosting
+        Public PropertyInfo As HTNG_RequestBaseTypePropertyInfo
     End Class
 
     Public Class HTNG_ChargePostingRQPosting
+
+        Public CashierInfo As EmployeeInfoType
+        Public RevenueCenter As HTNG_ChargePostingRQPostingRevenueCenter
+        Public TotalPostingAmount As HTNG_ChargePostingRQPostingTotalPostingAmount
+        Public Transaction As HTNG_ChargePostingRQPostingTransaction
+        Public Void As Boolean
     End Class
 
     Public Class HTNG_ChargePostingRQPostingRevenueCenter
@@ -52,6 +68,8 @@ Namespace WelcomeSystemsReference
     End Class
 
     Public Class HTNG_RequestBaseTypePropertyInfo
+
+        Public HotelCodeContext As String
     End Class
 
     Public Class HTNG_RevenueDetailItemType
@@ -73,12 +91,16 @@ Namespace WelcomeSystemsReference
     End Class
 
     Public Class OTA_ReadRQ
+
+        Public POS As SourceType
     End Class
 
     Public Class OTA_ReadRQReadRequests
     End Class
 
     Public Class OTA_ReadRQReadRequestsHotelReadRequest
+
+        Public Verification As VerificationType
     End Class
 
     Public Class OTA_ResRetrieveRS
@@ -91,6 +113,8 @@ Namespace WelcomeSystemsReference
     End Class
 
     Public Class RequestHeader
+
+        Public InterfaceVersion As String
     End Class
 
     Public Class RequestResult
@@ -121,6 +145,8 @@ Namespace WelcomeSystemsReference
     End Class
 
     Public Class VerificationType
+
+        Public TPA_Extensions As TPA_ExtensionsType
     End Class
 
 End Namespace

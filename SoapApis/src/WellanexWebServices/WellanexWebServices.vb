@@ -7,9 +7,20 @@ Namespace WellanexWebServices
     End Class
 
     Public Class Authentication
+
+        Public Token As String
     End Class
 
     Public Class ChargeRoomRequest
+
+        Public Covers As String
+        Public IsVoid As Boolean
+        Public IsVoidSpecified As Boolean
+        Public PosDate As Date
+        Public PosDateSpecified As Boolean
+        Public ReservationNumber As String
+        Public TableNumber As String
+        Public TicketNumber As String
     End Class
 
     Public Class ChargeRoomResult
@@ -19,6 +30,9 @@ Namespace WellanexWebServices
     End Class
 
     Public Class VerifyRoomRequest
+
+        Public VerifyTypeSpecified As Boolean
+        Public VerifyValue As String
     End Class
 
     Public Class VerifyRoomResult
