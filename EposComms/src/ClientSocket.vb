@@ -6,10 +6,10 @@ Public Class ClientSocket
         Public m_lBytesRecieved As Long
 
         Public Enum StatusTypes
-            eData_OK
-            eData_TIMEOUT
-            NoError
-            OK
+            eData_OK = 0
+            NoError = 0
+            OK = 0
+            eData_TIMEOUT = 1
         End Enum
 
     End Class

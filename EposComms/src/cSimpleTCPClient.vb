@@ -19,15 +19,15 @@ Public Class cSimpleTCPClient
     End Class
 
     Public Enum eErrorCode
-        eConnectFailed
-        eDisconnected
-        eNOError
-        eNone
-        eNotConnected
-        eSuccess
-        eTimeOut
-        NoError
-        None
+        eNOError = 0
+        eNone = 0
+        eSuccess = 0
+        NoError = 0
+        None = 0
+        eConnectFailed = 1
+        eDisconnected = 2
+        eNotConnected = 3
+        eTimeOut = 4
     End Enum
 
 End Class

@@ -7,11 +7,11 @@ Public Class cSocket
     End Class
 
     Public Enum eErrorCodes
-        eNone
-        eOK
-        eSuccess
-        eTimeout
-        Success
+        eNone = 0
+        eOK = 0
+        eSuccess = 0
+        Success = 0
+        eTimeout = 1
     End Enum
 
 End Class

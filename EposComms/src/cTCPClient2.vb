@@ -175,11 +175,11 @@ Public Class cTCPClient2
         Public m_szError As String
 
         Public Enum eNumErrorCodes
-            eErrorNone
-            eFailed
-            eOK
-            eStoreLocalModifiedLocally
-            eSucess
+            eErrorNone = 0
+            eOK = 0
+            eSucess = 0
+            eFailed = 1
+            eStoreLocalModifiedLocally = 2
         End Enum
 
     End Class
@@ -211,57 +211,57 @@ Public Class cTCPClient2
     End Class
 
     Public Enum eComPortStatus
-        eBusy
-        eComOpen
-        eComPortOpen
-        eConnected
-        eError
-        eNoSuchPort
-        eOk
-        ePortFailedToOpen
-        ePortNotFound
-        ePortOpen
-        ePortOpened
-        ePrinterNotReady
-        eTerminalNotfound
-        NotInNetwork
-        NotInstalled
-        OK
-        OpenFailure
-        PrinterNotReady
+        eOk = 0
+        OK = 0
+        eBusy = 1
+        eComOpen = 2
+        eComPortOpen = 3
+        eConnected = 4
+        eError = 5
+        eNoSuchPort = 6
+        ePortFailedToOpen = 7
+        ePortNotFound = 8
+        ePortOpen = 9
+        ePortOpened = 10
+        ePrinterNotReady = 11
+        eTerminalNotfound = 12
+        NotInNetwork = 13
+        NotInstalled = 14
+        OpenFailure = 15
+        PrinterNotReady = 16
     End Enum
 
     Public Enum eNumTrackResultReturnCodes
-        eFound
-        eResultAlreadyOpenOnOtherECR
-        eResultCantReadFromTrackmasterFile
-        eResultGoodResult
-        eResultMultipleSuspendedSales
-        eResultNoTrackFile
-        FAIL
-        kMultiEntries
-        kTrackAlreadyOpenLocal
-        kTrackFound
-        kTrackLoginNotAllowed
-        kTrackRecordNotFound
-        OK
-        SUCESS
-        UNKNOWN
+        OK = 0
+        SUCESS = 0
+        eFound = 1
+        eResultAlreadyOpenOnOtherECR = 2
+        eResultCantReadFromTrackmasterFile = 3
+        eResultGoodResult = 4
+        eResultMultipleSuspendedSales = 5
+        eResultNoTrackFile = 6
+        FAIL = 7
+        kMultiEntries = 8
+        kTrackAlreadyOpenLocal = 9
+        kTrackFound = 10
+        kTrackLoginNotAllowed = 11
+        kTrackRecordNotFound = 12
+        UNKNOWN = 13
     End Enum
 
     Public Enum eTABreakType
-        eBreakIn
-        eBreakOut
-        eNone
+        eNone = 0
+        eBreakIn = 1
+        eBreakOut = 2
     End Enum
 
     Public Enum eTALogonType
-        eAuto
-        eClockOff
-        eClockOn
-        eLogOn
-        eLogOnChecked
-        eNone
+        eNone = 0
+        eAuto = 1
+        eClockOff = 2
+        eClockOn = 3
+        eLogOn = 4
+        eLogOnChecked = 5
     End Enum
 
 End Class

@@ -1,9 +1,9 @@
 Public Class cTCPDataBuffer2
 
     Public Enum StatusTypes
-        eOK
-        eStatusOK
-        OK
+        eOK = 0
+        eStatusOK = 0
+        OK = 0
     End Enum
 
 End Class

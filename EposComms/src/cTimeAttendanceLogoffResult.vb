@@ -1,7 +1,7 @@
 Public Class cTimeAttendanceLogoffResult
 
     Public Enum eReturnCode
-        eOK
+        eOK = 0
     End Enum
 
 End Class

@@ -1,3 +1,3 @@
 Public Enum eTARetCode
-    eOK
+    eOK = 0
 End Enum

@@ -19,9 +19,9 @@ Namespace BopzyWebService2
     End Class
 
     Public Enum DiscountType
-        DiscountPercentage
-        Free
-        None
+        None = 0
+        DiscountPercentage = 1
+        Free = 2
     End Enum
 
     Public Class EMoney
@@ -44,7 +44,7 @@ Namespace BopzyWebService2
     End Class
 
     Public Enum ItemType
-        None
+        None = 0
     End Enum
 
     Public Class LoyaltyItem

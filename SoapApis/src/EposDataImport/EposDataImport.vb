@@ -500,11 +500,11 @@ Namespace EposDataImport
     End Enum
 
     Public Enum eBreakInBreakOutMode
-        Break_In
-        Break_Out
-        eBreakIn
-        eBreakOut
-        eNone
+        eNone = 0
+        Break_In = 1
+        Break_Out = 2
+        eBreakIn = 3
+        eBreakOut = 4
     End Enum
 
     Public Enum eLogonLogOffType
@@ -515,19 +515,19 @@ Namespace EposDataImport
     End Enum
 
     Public Enum eNumCompanyResult
-        CompanyNotExistsInEpos
-        ErrorOccurred
-        IsOK
+        IsOK = 0
+        CompanyNotExistsInEpos = 1
+        ErrorOccurred = 2
     End Enum
 
     Public Enum eNumErrorStatus
-        eNoError
-        eOK
-        [Error]
-        ErrorNone
-        HandledError
-        NoError
-        OK
+        eNoError = 0
+        eOK = 0
+        ErrorNone = 0
+        NoError = 0
+        OK = 0
+        [Error] = 1
+        HandledError = 2
     End Enum
 
     Public Enum eNumPosLinkCommands
@@ -556,14 +556,14 @@ Namespace EposDataImport
     End Enum
 
     Public Enum eStockTakerFileType
-        None
+        None = 0
     End Enum
 
     Public Enum eTAMode
-        eClockOff
-        eClockOn
-        eNone
-        eStatus
+        eNone = 0
+        eClockOff = 1
+        eClockOn = 2
+        eStatus = 3
     End Enum
 
     Public Enum eTransactionQuery

@@ -51,8 +51,8 @@ Namespace GiftCardReference
     End Enum
 
     Public Enum eNumErrorStatus
-        eError
-        NoError
+        NoError = 0
+        eError = 1
     End Enum
 
     Public Enum eNumPartnerType

@@ -10,8 +10,8 @@ Namespace KxRoomsReference
     End Class
 
     Public Enum KxError
-        NoError
-        None
+        NoError = 0
+        None = 0
     End Enum
 
     Public Class KxResult

@@ -86,15 +86,15 @@ Namespace LedgerReference
     End Enum
 
     Public Enum eNumErrorStatus
-        _TXT_ERROR
-        eError
-        eNone
-        eOK
-        [Error]
-        NoError
-        NotOk
-        Status_Errors
-        Success
+        eNone = 0
+        eOK = 0
+        NoError = 0
+        Success = 0
+        _TXT_ERROR = 1
+        eError = 2
+        [Error] = 3
+        NotOk = 4
+        Status_Errors = 5
     End Enum
 
     Public Enum enumLedgerDepositListMode
@@ -113,9 +113,9 @@ Namespace LedgerReference
     End Enum
 
     Public Enum enumLedgerLimitError
-        eHitCustomerLimit
-        eHitTotalLimit
-        eOK
+        eOK = 0
+        eHitCustomerLimit = 1
+        eHitTotalLimit = 2
     End Enum
 
 End Namespace

@@ -312,10 +312,10 @@ Namespace Loyalty
     End Class
 
     Public Enum eNumErrorStatus
-        eStatusOK
-        NoError
-        NumErrOK
-        Success
+        eStatusOK = 0
+        NoError = 0
+        NumErrOK = 0
+        Success = 0
     End Enum
 
     Public Enum eNumTransLineTypes

@@ -103,16 +103,16 @@ Namespace PlayLinkReference
     End Enum
 
     Public Enum eNumErrorStatus
-        eCommsError
-        eCouldNotGetConnection
-        eNoError
-        eNumError
-        eNumSuccess
-        error_occured
-        ErrorOccurred
-        eUnknownError
-        ResultERROR
-        ResultOK
+        eNoError = 0
+        eNumSuccess = 0
+        ResultOK = 0
+        eCommsError = 1
+        eCouldNotGetConnection = 2
+        eNumError = 3
+        error_occured = 4
+        ErrorOccurred = 5
+        eUnknownError = 6
+        ResultERROR = 7
     End Enum
 
 End Namespace

@@ -41,16 +41,16 @@ Namespace PosLinkLoyaltyWebService
     End Enum
 
     Public Enum eUpdateMode
-        ADD
-        eAddNewCustomer
-        eCustomer
-        Edit
-        eEditCustomer
-        eEFTPOSUpdate
-        eFullUpdate
-        eNone
-        eNormal
-        eUpdate
+        eNone = 0
+        ADD = 1
+        eAddNewCustomer = 2
+        eCustomer = 3
+        Edit = 4
+        eEditCustomer = 5
+        eEFTPOSUpdate = 6
+        eFullUpdate = 7
+        eNormal = 8
+        eUpdate = 9
     End Enum
 
 End Namespace

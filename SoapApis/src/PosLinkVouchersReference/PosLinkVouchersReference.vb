@@ -46,8 +46,8 @@ Namespace PosLinkVouchersReference
     End Class
 
     Public Enum eNumErrorStatus
-        NoError
-        WebServiceCallFailed
+        NoError = 0
+        WebServiceCallFailed = 1
     End Enum
 
     Public Enum eVoucherOffsetType

@@ -57,19 +57,19 @@ Namespace RoomsReference
     End Class
 
     Public Enum eNumErrorStatus
-        ErrorOccurred
-        NoError
+        NoError = 0
+        ErrorOccurred = 1
     End Enum
 
     Public Enum eNumRoomChargeStatus
-        eOk
-        eRoomChargeOK
-        LocalWebServiceError
+        eOk = 0
+        eRoomChargeOK = 0
+        LocalWebServiceError = 1
     End Enum
 
     Public Enum eNumRoomStatus
-        ensNoError
-        eNumRoomSuccess
+        ensNoError = 0
+        eNumRoomSuccess = 0
     End Enum
 
 End Namespace

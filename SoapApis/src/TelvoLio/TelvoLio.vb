@@ -1,10 +1,10 @@
 Namespace TelvoLio
 
     Public Enum ErrorCode
-        AllOK
-        eRoomChargeOK
-        Failed
-        NoError
+        AllOK = 0
+        eRoomChargeOK = 0
+        NoError = 0
+        Failed = 1
     End Enum
 
     Public Class RoomAccount
