@@ -755,6 +755,12 @@ Namespace FunctionFlags
 
     Public Class cPLUInfo
         Inherits cBaseFunctionFlags
+
+        <Flags> Public Enum Flags
+            PluNotes_btn_AllowPluImagesToBeShown = 1
+            PluNotes_btn_AllowPluQrCodeToBeShown = 2
+        End Enum
+
     End Class
 
     Public Class cPluSearch
@@ -1015,6 +1021,11 @@ Namespace FunctionFlags
 
     Public Class cSeatingAreas
         Inherits cBaseFunctionFlags
+
+        <Flags> Public Enum Flags
+            Default_Quick_Service_Keyboard = 1
+        End Enum
+
     End Class
 
     Public Class cSeatView

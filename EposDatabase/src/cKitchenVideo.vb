@@ -6,12 +6,6 @@ Public Class cKitchenVideo
         eRS232
         eTCPIP
         eTCPPort
-        eTypeComPort
-        eTypeGlobalPrinter
-        eTypeNetwork
-        eTypeOPOSPort
-        eTypeUSB
-        eTypeWindowsPrinter
     End Enum
 
     Public Enum eNumKVModels

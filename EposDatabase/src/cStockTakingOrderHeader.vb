@@ -24,7 +24,6 @@ Public Class cStockTakingOrderHeader
 
     Public Enum eNumOrderType
         eDelivery
-        eInstore
         eStockTransfer
     End Enum
 

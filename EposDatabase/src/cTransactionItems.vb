@@ -108,7 +108,6 @@ Public Class cTransactionItems
             eDays
             eMultiStampSchemeType
             eNoLoyaltyScheme
-            ePMS
             ePoints
             eRewardPoints
             eSchemeCentral
