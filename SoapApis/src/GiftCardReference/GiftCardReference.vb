@@ -31,7 +31,10 @@ Namespace GiftCardReference
 
     Public Class cRequestTokenResult
 
+        Public m_dtIssueTime As Date
+        Public m_iDuration As Integer
         Public m_szError As String
+        Public m_szToken As String
     End Class
 
     Public Class cServiceTestResult

@@ -53,15 +53,23 @@ Namespace WelcomeSystemsReference
     End Class
 
     Public Class HTNG_ChargePostingRQPostingRevenueCenter
+
+        Public Terminal As HTNG_ChargePostingRQPostingRevenueCenterTerminal
     End Class
 
     Public Class HTNG_ChargePostingRQPostingRevenueCenterTerminal
     End Class
 
     Public Class HTNG_ChargePostingRQPostingTotalPostingAmount
+
+        Public Amount As Double
+        Public CurrencyCode As String
     End Class
 
     Public Class HTNG_ChargePostingRQPostingTransaction
+
+        Public Covers As Long
+        Public Table As Long
     End Class
 
     Public Class HTNG_ChargePostingRS
