@@ -45,6 +45,17 @@ Public Class cTCPTimeoutConnect
         Return bConnected
     End Function
 
+    ''' <summary>
+    ''' Ends a connect still in progress, from another thread: the socket is closed, so Connect
+    ''' gives False straight away.
+    ''' </summary>
+    Public Sub AbortConnection()
+        Try
+            m_objSocket.Close()
+        Catch ex As Exception
+        End Try
+    End Sub
+
     Public Sub CloseSocket(ByRef objSocket As Socket)
         If objSocket Is Nothing Then Exit Sub
 
