@@ -4,7 +4,7 @@ Option Explicit On
 Imports SoapServiceBase
 
 Partial Public Class cEPOSFileImportRequests
-    Inherits SoapServiceBase.cSoapServiceBase
+    Inherits cSoapServiceBase
 
     Partial Public Class EcrRecord
 

@@ -361,7 +361,7 @@ Partial Public Class cEposEngine
                 For Each szFile As String In arrFiles
                     Dim objTheme As cThemes.cThemeRec = objThemes.Load(szFile)
                     If Not objTheme Is Nothing Then
-                        Dim objWebTemplate As New EposWebComms.cEPOSFileImportRequests.WebTemplate
+                        Dim objWebTemplate As New cEPOSFileImportRequests.WebTemplate
                         objWebTemplate.m_szGUID = objTheme.GUID
                         Dim iLineCount As Integer = 0
                         ' Each line grows the array by one with ReDim Preserve. A theme with no
@@ -397,7 +397,7 @@ Partial Public Class cEposEngine
                 For Each szFile As String In arrFiles
                     Dim objTheme As cThemes.cThemeRec = objThemes.Load(szFile)
                     If Not objTheme Is Nothing Then
-                        Dim objWebTemplate As New EposWebComms.cEPOSFileImportRequests.WebTemplate
+                        Dim objWebTemplate As New cEPOSFileImportRequests.WebTemplate
                         objWebTemplate.m_szGUID = objTheme.GUID
                         Dim iLineCount As Integer = 0
                         For Each szLine As String In objTheme.m_arrLines

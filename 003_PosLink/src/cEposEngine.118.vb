@@ -1,11 +1,11 @@
 Imports EposDatabase
 Imports EposDatabase.cTransItem.eCreditType
 Imports EposComms.EventMonitor
-Imports PosLink.SoapApis.EposWebServices
-Imports PosLink.SoapApis.Loyalty
+Imports SoapApis.EposWebServices
+Imports SoapApis.Loyalty
 Imports EposDatabase.CCTV
 Imports EposDatabase.cTransaction
-Imports PosLink.SoapApis.LedgerReference
+Imports SoapApis.LedgerReference
 Imports NWML
 
 Partial Public Class cEposEngine

@@ -1,6 +1,6 @@
-Imports PosLink.EposDatabase.cUtilities
-Imports PosLink.EposDatabase.cTransaction
-Imports PosLink.EposDatabase.cUsrTxt
+Imports EposDatabase.cUtilities
+Imports EposDatabase.cTransaction
+Imports EposDatabase.cUsrTxt
 
 Partial Public Class cEposEngine
     Inherits cEngineBase

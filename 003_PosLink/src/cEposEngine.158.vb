@@ -36,7 +36,6 @@ Partial Public Class cEposEngine
     Private Delegate Function DelegateOpenBioMetrics(ByVal bCheckForOldFiles As Boolean, ByRef objLabel As System.Windows.Forms.Label) As cBioMetric.cBioMetricResult
     Private Delegate Function DelegateRestartBioMetrics(ByVal bCheckForOldFiles As Boolean, ByRef objLabel As System.Windows.Forms.Label) As cBioMetric.cBioMetricResult
     Private Delegate Sub DelegateShowWebOrdersAtTable()
-    Private Delegate Sub DelegateUpdateControlText(ByVal objControl As Windows.Forms.Control, ByVal szText As String)
     Private Delegate Sub DelegateSafeEnableKeyboards()
     Private Delegate Sub DelegateSafeDisableKeyboards()
     Private Delegate Function DelegateShowNewOrdersArrive(ByVal szTitle As String, ByVal szMessage As String) As frmPopupBase.eButtonSelected

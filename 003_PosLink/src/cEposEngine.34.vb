@@ -1,8 +1,8 @@
-Imports PosLink.CustomControl
+Imports CustomControl
 Imports PosLink.EngineEnums
-Imports PosLink.EposDatabase
+Imports EposDatabase
 Imports PosLink.mainModule
-Imports PosLink.EposComms
+Imports EposComms
 Imports System.Linq
 
 Partial Public Class cEposEngine

@@ -8,12 +8,12 @@ Imports System.IO.Ports
 Imports System.ServiceProcess
 Imports System.Runtime.InteropServices
 Imports System.Security.Cryptography
-Imports PosLink.EposDatabase.cXeroTenant
+Imports EposDatabase.cXeroTenant
 Imports Newtonsoft.Json
-Imports PosLink.EposDatabase.cStockNewLineAitemRec
-Imports PosLink.EposDatabase.cButtonRec
-Imports PosLink.EposDatabase.cFunctionsRec
-Imports PosLink.EposDatabase.FunctionFlags
+Imports EposDatabase.cStockNewLineAitemRec
+Imports EposDatabase.cButtonRec
+Imports EposDatabase.cFunctionsRec
+Imports EposDatabase.FunctionFlags
 Imports PosLink.cCommsPortFactory
 Partial Public Class cEposEngine
     Inherits cEngineBase

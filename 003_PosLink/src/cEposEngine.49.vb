@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports PosLink.Speech
+Imports Speech
 Imports EposDatabase
 Imports EposDatabase.cEposException
 Imports System.ComponentModel

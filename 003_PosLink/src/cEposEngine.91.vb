@@ -40,8 +40,8 @@ Imports EposDatabase.cGlobalFlags
 Imports CustomControl.frmEntry.eManualEntryType
 Imports CustomControl.frmScanEntry
 Imports EposDatabase.cInterfaces.c5LoyaltyInterface
-Imports SoapApis.WebRequests.c5LoyaltyRequests
-Imports SoapApis.WebRequests.cAtreemoRequests
+Imports PosLink.c5LoyaltyRequests
+Imports PosLink.cAtreemoRequests
 Imports SoapApis.WebRequests
 Imports SoapApis.WebRequests.cAtreemoRequests.cCashBalanceInfoResult
 Imports SoapApis.WebRequests.cAtreemoRequests.cMemberInfoResult
@@ -86,7 +86,7 @@ Partial Public Class cEposEngine
             Dim objInterFace As cInterfaces.c5LoyaltyInterface
             objInterFace = DirectCast(.GetInterFace(cInterfaces.eInterfaceType.e5Loyalty, gblOptions.szAppPath), cInterfaces.c5LoyaltyInterface)
             With objInterFace
-                Dim objLogic As New SoapApis.WebRequests.c5LoyaltyRequests(gblOptions.cThisECR.EcrNo, gblOptions.szAppPath, objInterFace.URL, .UserName, .Password, .TimeOut, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode, gblOptions.szVersionString)
+                Dim objLogic As New c5LoyaltyRequests(gblOptions.cThisECR.EcrNo, gblOptions.szAppPath, objInterFace.URL, .UserName, .Password, .TimeOut, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode, gblOptions.szVersionString)
                 Dim drEntry As Windows.Forms.DialogResult
                 result.m_szMsgBoxTitleText = "5 Loyalty"
 
@@ -272,7 +272,7 @@ ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, objThisEcr As cECRRec) 
             Dim objInterFace As cInterfaces.cAtreeMoInterface
             objInterFace = DirectCast(.GetInterFace(cInterfaces.eInterfaceType.eAtreemo, gblOptions.szAppPath), cInterfaces.cAtreeMoInterface)
             With objInterFace
-                Dim objLogic As New SoapApis.WebRequests.cAtreemoRequests(objThisEcr, gblOptions.szAppPath, objInterFace.URL, objInterFace.TimeOut, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode, .UserName, .Password, gblOptions.szVersionString, objInterFace.LocationID)
+                Dim objLogic As New cAtreemoRequests(objThisEcr, gblOptions.szAppPath, objInterFace.URL, objInterFace.TimeOut, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode, .UserName, .Password, gblOptions.szVersionString, objInterFace.LocationID)
                 Dim drEntry As Windows.Forms.DialogResult
 
                 If szCardNo.Length = 0 Then

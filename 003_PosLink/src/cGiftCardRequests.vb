@@ -29,7 +29,7 @@ Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements IDisposa
   End Sub
 
   ' This code added by Visual Basic to correctly implement the disposable pattern.
-  Public Sub Dispose() Implements IDisposable.Dispose
+  Public Overloads Sub Dispose() Implements IDisposable.Dispose
     ' Do not change this code.  Put cleanup code in Dispose(ByVal disposing As Boolean) above.
     Dispose(True)
     GC.SuppressFinalize(Me)

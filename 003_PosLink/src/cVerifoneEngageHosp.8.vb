@@ -272,7 +272,7 @@ Partial Public Class cVerifoneEngageHosp
         ''' m_objTransaction starts as Nothing.
         ''' </summary>
         Public Class PacketArgs
-            Public m_objTransactionResult As EposComms.cChipPinResult
+            Public m_objTransactionResult As cChipPinResult
             Public m_ePaymentType As cVerifoneEngageHosp.cSession.ePaymentTypeOptions
             Public m_objBillRec As cVerifoneEngageHosp.cSession.BillItemRec.BillRec
             Public m_szClientIP As String = String.Empty

@@ -21,7 +21,7 @@ Public Class frmCaptureCreditCardDetails
 #End Region
 
     Private m_Method As cKeyboardWedge.ReaderTypes = cKeyboardWedge.ReaderTypes.None
-    Private WithEvents m_objKeyboardInstance As New EposComms.cKeyboardInput.cKeyboardInstance
+    Private WithEvents m_objKeyboardInstance As New cKeyboardInput.cKeyboardInstance
     Private m_objCardrec As New cCreditCardDetails
     Public Property DeviceMethod As cKeyboardWedge.ReaderTypes
         Get

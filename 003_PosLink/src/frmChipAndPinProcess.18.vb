@@ -1,4 +1,4 @@
-Imports PosLink.EposDatabase
+Imports EposDatabase
 
 Partial Public Class frmChipAndPinProcess
     Inherits frmPopupBase

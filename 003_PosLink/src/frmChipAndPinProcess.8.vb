@@ -1,13 +1,13 @@
-Imports PosLink.cChipAndPin.cTCP
+Imports PosLink.cTCP
 Imports Newtonsoft.Json.Linq
 Imports Newtonsoft.Json
-Imports PosLink.EposDatabase
-Imports PosLink.EposDatabase.FunctionFlags
-Imports PosLink.EposDatabase.cEFTDevices.eEFTSystem
-Imports PosLink.EposDatabase.cDevice
-Imports PosLink.EposComms
-Imports PosLink.EposComms.SerialPorts
-Imports PosLink.EposComms.SerialPorts.cDisplayDevices
+Imports EposDatabase
+Imports EposDatabase.FunctionFlags
+Imports EposDatabase.cEFTDevices.eEFTSystem
+Imports EposDatabase.cDevice
+Imports EposComms
+Imports EposComms.SerialPorts
+Imports EposComms.SerialPorts.cDisplayDevices
 Imports PosLink.cChipAndPin
 
 Imports System.IO.Ports
@@ -482,10 +482,10 @@ Partial Public Class frmChipAndPinProcess
     ''' Sends szData and waits for the terminal's final reply. The result is returned through
     ''' objRes, which is overwritten by each reply read.
     ''' </summary>
-    Private Sub DoRequest2(ByVal bSerial As Boolean, ByVal szData As String, ByRef objSock As Socket, ByRef objRes As cChipAndPin.cTCP.TCP_REPLY_STRUCT)
+    Private Sub DoRequest2(ByVal bSerial As Boolean, ByVal szData As String, ByRef objSock As Socket, ByRef objRes As TCP_REPLY_STRUCT)
 
         Dim iWaitLimit As Integer
-        Dim objTCPRes As cChipAndPin.cTCP.cTCPWaitResult
+        Dim objTCPRes As cTCP.cTCPWaitResult
 
         cLog.Log(m_szAppPath, m_eLogID, "In DoRequest2 Data = " & szData)
 

@@ -1,4 +1,4 @@
-Imports PosLink.CustomControl
+Imports CustomControl
 Imports EposDatabase
 Imports EposDatabase.cDataSet
 Imports System.Runtime.InteropServices
@@ -58,25 +58,25 @@ Partial Public Class frmPlus
    Friend WithEvents lblModDesc10 As System.Windows.Forms.Label
    Friend WithEvents Label27 As System.Windows.Forms.Label
    Friend WithEvents Label51 As System.Windows.Forms.Label
-   Friend WithEvents txtSecondaryDescription As PosLink.CustomControl.InputBox
+   Friend WithEvents txtSecondaryDescription As CustomControl.InputBox
    Friend WithEvents Label29 As System.Windows.Forms.Label
    Friend WithEvents txtCoversQtyFactor As CustomControl.InputBox
    Friend WithEvents Label30 As System.Windows.Forms.Label
    Friend WithEvents txtEmployeePointsValue As CustomControl.InputBox
    Friend WithEvents Label31 As System.Windows.Forms.Label
-   Friend WithEvents txtModifier1Prefix As PosLink.CustomControl.InputBox
+   Friend WithEvents txtModifier1Prefix As CustomControl.InputBox
    Friend WithEvents lblModifier1Prefix As System.Windows.Forms.Label
-   Friend WithEvents txtModifier1Suffix As PosLink.CustomControl.InputBox
+   Friend WithEvents txtModifier1Suffix As CustomControl.InputBox
    Friend WithEvents Label32 As System.Windows.Forms.Label
    Friend WithEvents tabDietarySuitability As System.Windows.Forms.TabPage
-   Friend WithEvents lstDietSuitability As PosLink.CustomControl.RoundedListview
-   Friend WithEvents comContainsDeitarySuitability As PosLink.CustomControl.ComboBoxEx
+   Friend WithEvents lstDietSuitability As CustomControl.RoundedListview
+   Friend WithEvents comContainsDeitarySuitability As CustomControl.ComboBoxEx
    Friend WithEvents Label33 As System.Windows.Forms.Label
    Friend WithEvents tabAllergens As System.Windows.Forms.TabPage
-   Friend WithEvents ComboBoxEx1 As PosLink.CustomControl.ComboBoxEx
+   Friend WithEvents ComboBoxEx1 As CustomControl.ComboBoxEx
    Friend WithEvents Label34 As System.Windows.Forms.Label
    Friend WithEvents chkIsMealDeal As System.Windows.Forms.CheckBox
-   Friend WithEvents txtShelfLife As PosLink.CustomControl.InputBox
+   Friend WithEvents txtShelfLife As CustomControl.InputBox
    Friend WithEvents Label52 As System.Windows.Forms.Label
    Friend WithEvents comDRSValue As CustomControl.ComboBoxEx
    Friend WithEvents Label53 As System.Windows.Forms.Label

@@ -4,7 +4,7 @@ Imports EposDatabase.cKeyboardWedge
 Public Class frmViewTrackData
 
     Private m_Method As cKeyboardWedge.ReaderTypes = ReaderTypes.Unknown
-    Private WithEvents m_Keyhandler As New cKeyboardInstance
+    Private WithEvents m_Keyhandler As New cKeyboardInput.cKeyboardInstance
 
     Public Property DeviceMethod() As cKeyboardWedge.ReaderTypes
         Get

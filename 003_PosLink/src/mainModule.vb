@@ -22,7 +22,7 @@ Imports sq = System.Data.SqlClient
 Imports sw = System.Windows.Forms
 
 
-Module mainModule
+Public Module mainModule
 
     ''' <summary>
     ''' Till-wide settings and status, held once in gblOptions for the whole process.

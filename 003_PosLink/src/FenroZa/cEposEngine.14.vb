@@ -2,7 +2,6 @@ Imports PosLink
 Imports EposDatabase
 Imports System.Math
 Imports System.Security.Cryptography
-Imports PosLink
 Imports CustomControl
 Imports GlobalSettings
 Imports System.Threading

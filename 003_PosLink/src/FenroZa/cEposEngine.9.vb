@@ -4,7 +4,7 @@ Imports EposDatabase
 Imports EposDatabase.FunctionFlags
 Imports System.Windows.Forms
 Imports System.Threading
-Imports PosLink.EposComms.PassThroughRequests
+Imports EposComms.PassThroughRequests
 Imports BioMetricsV2
 
 Namespace Global.PosLink

@@ -733,18 +733,18 @@ Partial Public Class frmChipAndPinProcess
 #End Region
 
 #Region "Payment Sense Cloud"
-    Private Sub m_objGuestPay_OnStatus(ByVal sender As Object, ByRef e As EposWebComms.cGuestPayRequests.StatusEventArgs) Handles m_objGuestPay.OnStatus
+    Private Sub m_objGuestPay_OnStatus(ByVal sender As Object, ByRef e As cGuestPayRequests.StatusEventArgs) Handles m_objGuestPay.OnStatus
         SafeUpdateLabel(e.Title, e.Message & vbNewLine & e.Stage)
     End Sub
 
-    Private Sub m_objPaySenseConnectRequest_OnUserMessage(ByVal sender As Object, ByVal e As EposWebComms.cPaymentSenseRequests.StatusEventArgs) Handles m_objPaySenseConnectRequest.OnUserMessage
+    Private Sub m_objPaySenseConnectRequest_OnUserMessage(ByVal sender As Object, ByVal e As cPaymentSenseRequests.StatusEventArgs) Handles m_objPaySenseConnectRequest.OnUserMessage
         Dim arr As New List(Of ButtonTextAction)
         arr.Add(New ButtonTextAction("OK", eEnumButtonAction.eUserMessageOK))
 
         SafeShowDialogButton(e.m_szTitle, e.m_szMessage, 0, arr)
     End Sub
 
-    Private Sub m_objPaySenseConnectRequest_OnSignature(ByVal sender As Object, ByVal e As EposWebComms.cPaymentSenseRequests.StatusEventArgs) Handles m_objPaySenseConnectRequest.OnSignature
+    Private Sub m_objPaySenseConnectRequest_OnSignature(ByVal sender As Object, ByVal e As cPaymentSenseRequests.StatusEventArgs) Handles m_objPaySenseConnectRequest.OnSignature
         ' Staff get 65 seconds to check the signature.
         SafeShowSignatureButton("Paymentsense Cloud", 65)
     End Sub
@@ -804,7 +804,7 @@ Partial Public Class frmChipAndPinProcess
     End Sub
 
 
-    Private Sub m_objDojoApiRequest_OnSignature(ByVal sender As Object, ByVal e As EposWebComms.cDojoApiRequests.StatusEventArgs) Handles m_objDojoApiRequest.OnSignature
+    Private Sub m_objDojoApiRequest_OnSignature(ByVal sender As Object, ByVal e As cDojoApiRequests.StatusEventArgs) Handles m_objDojoApiRequest.OnSignature
         SafeShowSignatureButton("DoJo", 65)
     End Sub
 
