@@ -40,6 +40,15 @@ Public Class ReceiptDesign
         VatValue
     End Enum
 
+    Public Enum eLineType
+        eHeaderLine
+        eTransactionInfoLine
+        eItems
+        eTax
+        ePayments
+        eFooterLine
+    End Enum
+
     Public Class ObjectClass
         Public Property Col As Object
         Public Property DataBaseID As Object
@@ -62,6 +71,9 @@ Public Class ReceiptDesign
         Public Property Item As ObjectClass
         Public Property Cols As Integer
         Public Property Rows As Integer
+    End Class
+
+    Public Class SepBars
     End Class
 
     Public Event OnItemEdit(ByVal sender As Object, ByVal e As ReceiptDesignEventArgs)

@@ -151,6 +151,10 @@ Public Class fsButton
         UnSelectedItem
     End Enum
 
+    Public Enum eButtonTypes
+        FunctionButton
+    End Enum
+
     Public Event OnButtonClick(ByVal sender As Object, ByVal e As EventArgs)
 
     Public Property BeepDisabled As Boolean
