@@ -16,7 +16,7 @@ Imports EposDatabase.cStock
 Imports EposDatabase.cStock.cNote
 Imports EposDatabase.cTransaction.eTrackType
 Imports EposComms.cUDPSender
-Imports EngineEnums
+Imports PosLink.EngineEnums
 
 
 ''' <summary>

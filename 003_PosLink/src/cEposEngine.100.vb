@@ -12,7 +12,7 @@ Imports EposDatabase.cPluStockQtyBalance.cEngine.cBalanceRec
 Imports EposWebComms
 Imports EposDatabase.cFinalRecords
 Imports BiometricsV2
-Imports EngineEnums
+Imports PosLink.EngineEnums
 
 #End Region
 

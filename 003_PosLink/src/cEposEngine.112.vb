@@ -16,7 +16,7 @@ Imports EposWebComms
 Imports CustomControl
 Imports CustomControl.Keypad
 Imports CustomControl.Theme
-Imports EposWebComms.cEPOSFileImportRequests
+Imports PosLink.cEPOSFileImportRequests
 Imports System.Reflection.Emit
 
 Partial Public Class cEposEngine

@@ -1,19 +1,19 @@
 Imports EposDatabase
 Imports EposDatabase.cUtilities
-Imports EposDatabase.cRandomCodes
+Imports PosLink.cRandomCodes
 Imports EposDatabase.cFunctionKeys
 Imports EposDatabase.cApplicationFonts
-Imports EposDatabase.cEODDelayRec
+Imports PosLink.cEODDelayRec
 Imports EposComms
 Imports EposComms.cGivexComms
-Imports EposComms.cResTableInterface
+Imports PosLink.cResTableInterface
 Imports EposComms.cKVPassInterface
 Imports EposComms.cKVPassInterface.cKVPassControl
 Imports EposWebComms.cWebCrmComms
-Imports EposWebComms.cPepperRequests
+Imports PosLink.cPepperRequests
 Imports EposWebComms.cLiveStore
 Imports EposWebComms.cWebOrdersAPI
-Imports EposWebComms.cNOIPLastResponse
+Imports PosLink.cNOIPLastResponse
 Imports Speech
 Imports CustomControl
 

@@ -1,6 +1,6 @@
 Option Explicit On
 Imports EposDatabase
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports PosLink.mainModule
 #Region "    Partial class cEposEngine"
 Partial Public Class cEposEngine

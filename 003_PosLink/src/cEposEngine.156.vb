@@ -7,7 +7,7 @@ Imports EposDatabase.cTransItem
 Imports EposDatabase.cMediaSubCat
 Imports EposDatabase.cMenu
 Imports EposDatabase.cMenu.cItem
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports System.IO
 Imports EposDatabase.cCussCaller
 Imports CommsThreading

@@ -27,7 +27,7 @@ Imports EposDatabase.cMagCardConfig
 Imports EposDatabase.cPasswordMasterRec
 Imports EposDatabase.cFunctionsRec
 Imports EposDatabase.ScaleBarcodeFunctions
-Imports EposDatabase.cPrinterConfig
+Imports PosLink.cPrinterConfig
 Imports EposDatabase.cSessionRec
 Imports EposDatabase.cUserRec
 Imports PosLink.BiometricControllerV2

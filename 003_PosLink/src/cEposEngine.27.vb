@@ -1,6 +1,6 @@
 Imports EposComms.cEposUsbComms
 Imports PosLink.EnumsAndTypes
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports EposDatabase
 
 Partial Public Class cEposEngine

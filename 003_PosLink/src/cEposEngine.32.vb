@@ -15,7 +15,7 @@ Imports PosLink.CoreEngine
 Imports CustomControl.CustomKeyPad
 Imports CustomControl.FunctionBarControl
 Imports EposWebComms
-Imports EposComms.cPrinting.cKeyboardLock
+Imports PosLink.cPrinting.cKeyboardLock
 Imports EposDatabase.cTransactionLoyaltyPoints
 Imports EposDatabase.SharedEposVars
 Imports CustomControl.frmOrderDetails

@@ -5,7 +5,7 @@ Imports CustomControl
 Imports EposDatabase
 Imports EposDatabase.cGlobalOptions
 Imports EposDatabase.cTransaction
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports SoapApis
 
 Partial Public Class cEposEngine

@@ -4,9 +4,9 @@ Imports EposWebComms
 Imports EposDatabase.Extensions
 Imports EposDatabase.cRedeemWebVoucher
 Imports CustomControl.KeyboardControl
-Imports CustomControl.frmPopupBase
+Imports PosLink.frmPopupBase
 Imports CustomControl.RoundedListview
-Imports EposDatabase.EngineEnums
+Imports PosLink.EngineEnums
 Imports EposDatabase.cCBReportingFixedLine
 Imports Newtonsoft.Json
 Imports CustomControl

@@ -5,9 +5,9 @@ Imports EposDatabase.FunctionFlags.cSendChits
 Imports EposDatabase.cQualifierRec
 Imports CustomControl
 Imports EposDatabase.ePayAs
-Imports EngineEnums.eLineType
-Imports EngineEnums.eType
-Imports EngineEnums.eNumRetCode
+Imports PosLink.EngineEnums.eLineType
+Imports PosLink.EngineEnums.eType
+Imports PosLink.EngineEnums.eNumRetCode
 
 Partial Public Class cEposEngine
   Inherits cEngineBase

@@ -4,8 +4,8 @@ Imports EposDatabase
 Imports SoapApis.Speech
 
 Imports CustomControl
-Imports cKeyboardInput
-Imports cCashDraw2
+Imports PosLink.cKeyboardInput
+Imports PosLink.cCashDraw2
 Imports EposWebComms
 Imports BioMetricsV2
 

@@ -76,7 +76,7 @@ Imports EposDatabase.FunctionFlags.cHldg
 Imports EposDatabase.FunctionFlags.cMov
 Imports EposDatabase.FunctionFlags.cRedeemWebVoucher
 Imports EposDatabase.FunctionFlags.cVen
-Imports EposDatabase.mainModule
+Imports PosLink.mainModule
 Imports EposPromotions
 Imports NWMLEngine.NWMLEnums
 Imports PaymentMode.PaymentEngine

@@ -1,5 +1,5 @@
 Imports EposDatabase.cTransaction
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports EposDatabase.cGlobalOptions
 Imports EposComms
 Imports SoapApis

@@ -1,5 +1,5 @@
 Imports EposDatabase
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports CustomControl
 
 Partial Public Class cEposEngine

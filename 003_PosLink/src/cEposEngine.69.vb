@@ -2,7 +2,7 @@ Imports System.Linq
 Imports System.Security.Cryptography
 Imports System.Threading
 Imports CustomControl
-Imports CustomControl.frmPopupBase
+Imports PosLink.frmPopupBase
 Imports CustomControl.RoundedListview
 Imports EposDatabase
 Imports EposDatabase.cMediaRec

@@ -1,4 +1,4 @@
-Imports EposDatabase.mainModule
+Imports PosLink.mainModule
 Imports EposDatabase.cTransItem.eAddSource
 Imports EposDatabase.cMediaGroup.eMediaGroupType
 Imports EposDatabase.EnumerationsMod.eMediaGenericType

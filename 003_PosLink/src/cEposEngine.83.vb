@@ -2,7 +2,7 @@ Imports CommsInterface
 Imports EposDatabase
 Imports EposDatabase.FunctionFlags
 Imports CustomControl
-Imports c5LoyaltyRequests
+Imports PosLink.c5LoyaltyRequests
 Imports EposDatabase.FunctionFlags.cPopUpMessage
 Imports EposDatabase.FunctionFlags.cHolePunch
 Imports System.Threading

@@ -37,8 +37,8 @@ Imports EposDatabase.cProgMapping
 Imports EposDatabase.cTransactionItems
 Imports EposDatabase.cCustomerInfo
 Imports EposDatabase.cGlobalFlags
-Imports CustomControl.frmEntry.eManualEntryType
-Imports CustomControl.frmScanEntry
+Imports PosLink.frmEntry.eManualEntryType
+Imports PosLink.frmScanEntry
 Imports EposDatabase.cInterfaces.c5LoyaltyInterface
 Imports PosLink.c5LoyaltyRequests
 Imports PosLink.cAtreemoRequests
@@ -53,7 +53,7 @@ Imports EposDatabase.cPointsOverUse
 Imports EposDatabase.cReceiptHdrFtr
 Imports EposDatabase.cTransLine
 Imports CustomControl.frmCurrencyNotes
-Imports CustomControl.frmPopupBase
+Imports PosLink.frmPopupBase
 Imports PosLink.cVirtualGiftCard
 Imports EposComms
 Imports EposDatabase

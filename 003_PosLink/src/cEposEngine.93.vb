@@ -23,7 +23,7 @@ Imports System.Data.OleDb
 Imports CustomControl.CustDefinitions
 Imports CustomControl.CustomJournal.eLineFormat
 Imports EposDatabase.cCustAccount
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports System.Runtime.InteropServices
 Imports CustomControl.Printing
 Imports PosLink.EFTLink.Datacap

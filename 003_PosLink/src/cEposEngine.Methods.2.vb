@@ -5,24 +5,24 @@ Imports EposDatabase.FunctionFlags
 Imports EposDatabase.FunctionFlags.cRedeemWebVoucher
 Imports CustomControl.ExtensionMethods 'This needs to be at the top
 
-Imports EngineEnums
-Imports EngineEnums.Engine
-Imports EngineEnums.ControlType
-Imports EngineEnums.Keytokens
-Imports EngineEnums.HashTable
-Imports EngineEnums.JournalTypes
-Imports EngineEnums.NotificationType
-Imports EngineEnums.SecurityTokens
-Imports EngineEnums.SubTotalTypes
-Imports EngineEnums.FiscalTypes
-Imports EngineEnums.ImageResult
-Imports EngineEnums.ValidationType
-Imports EngineEnums.EventLogType
-Imports EngineEnums.EventBcTxnTypes
-Imports EngineEnums.SubTotalTxnTypes
-Imports EngineEnums.RefundTxnTypes
-Imports EngineEnums.VoidTxnTypes
-Imports EngineEnums.UpdateStatus
+Imports PosLink.EngineEnums
+Imports PosLink.EngineEnums.Engine
+Imports PosLink.EngineEnums.ControlType
+Imports PosLink.EngineEnums.Keytokens
+Imports PosLink.EngineEnums.HashTable
+Imports PosLink.EngineEnums.JournalTypes
+Imports PosLink.EngineEnums.NotificationType
+Imports PosLink.EngineEnums.SecurityTokens
+Imports PosLink.EngineEnums.SubTotalTypes
+Imports PosLink.EngineEnums.FiscalTypes
+Imports PosLink.EngineEnums.ImageResult
+Imports PosLink.EngineEnums.ValidationType
+Imports PosLink.EngineEnums.EventLogType
+Imports PosLink.EngineEnums.EventBcTxnTypes
+Imports PosLink.EngineEnums.SubTotalTxnTypes
+Imports PosLink.EngineEnums.RefundTxnTypes
+Imports PosLink.EngineEnums.VoidTxnTypes
+Imports PosLink.EngineEnums.UpdateStatus
 
 Partial Public Class cEposEngine
 	Inherits cEngineBase

@@ -324,15 +324,15 @@ Partial Public Class cEposEngine
                             szRedeem = cUsrTxt.Txt("Redeem") & " " & FormatVal(dAvailable)
                           End If
                           If (Not bUnattended) Then
-                            Dim eRes As scCoreFrms.frmPopupBase.eButtonSelected
+                            Dim eRes As frmPopupBase.eButtonSelected
                             If (dAvailable <= 0) Then
-                              eRes = SafeShowMsgBox(cUsrTxt.Txt("Error"), cUsrTxt.Txt("No Balance Available"), 30, cUsrTxt.Txt("OK"), String.empty, String.empty, String.empty, scCoreFrms.frmPopupBase.eButtonSelected.eButton1)
+                              eRes = SafeShowMsgBox(cUsrTxt.Txt("Error"), cUsrTxt.Txt("No Balance Available"), 30, cUsrTxt.Txt("OK"), String.empty, String.empty, String.empty, frmPopupBase.eButtonSelected.eButton1)
                             Else
-                              eRes = SafeShowMsgBox(cUsrTxt.Txt("Error"), cUsrTxt.Txt("You Can Only Redeem Upto #1", FormatVal(dAvailable)), 30, cUsrTxt.Txt("Cancel"), szRedeem, String.empty, String.empty, scCoreFrms.frmPopupBase.eButtonSelected.eButton1)
+                              eRes = SafeShowMsgBox(cUsrTxt.Txt("Error"), cUsrTxt.Txt("You Can Only Redeem Upto #1", FormatVal(dAvailable)), 30, cUsrTxt.Txt("Cancel"), szRedeem, String.empty, String.empty, frmPopupBase.eButtonSelected.eButton1)
                             End If
                             ' Only eButton2, the Redeem button, takes the reduced amount. Every
                             ' other result declines.
-                            If (eRes = scCoreFrms.frmPopupBase.eButtonSelected.eButton2) Then
+                            If (eRes = frmPopupBase.eButtonSelected.eButton2) Then
                               objResult.m_dValue = CDbl(dAvailable)
                               bCashLessRes = True
                             Else

@@ -1,6 +1,6 @@
 Imports EposDatabase
 Imports EposDatabase.FunctionFlags
-Imports EngineEnums
+Imports PosLink.EngineEnums
 
 ''' <summary>
 ''' Result of a media or card payment step. Most strings start empty, but m_szVoucherCode and

@@ -1,4 +1,4 @@
-Imports EngineEnums
+Imports PosLink.EngineEnums
 Imports EposDatabase
 
 Public Class cProcessMediaResult

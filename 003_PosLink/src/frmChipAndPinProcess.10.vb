@@ -1,6 +1,6 @@
 Imports EposDatabase.cTransaction
 Imports EposComms.cPayPal
-Imports EposDatabase.mainModule
+Imports PosLink.mainModule
 Imports EposDatabase.cGlobalOptions
 Imports EposDatabase
 Imports EposComms.cNetworker

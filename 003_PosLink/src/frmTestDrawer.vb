@@ -37,7 +37,7 @@ Public Class frmTestDrawer
     ''' </summary>
     Private Sub Init()
 
-        Dim enTillModel As PosLink.EposDatabase.cECRRec.eTillModels = EposDatabase.cECRRec.eTillModels.eUnknown
+        Dim enTillModel As EposDatabase.cECRRec.eTillModels = EposDatabase.cECRRec.eTillModels.eUnknown
         If (comTillModel.SelectedItemData Is Nothing = False) Then
             enTillModel = CType(comTillModel.SelectedItemData, Byte)
         End If
@@ -564,17 +564,17 @@ Public Class frmTestDrawer
     ''' </summary>
     Private Sub btnTestAll_Click(sender As Object, e As EventArgs) Handles btnTestAll.Click
         chkDrawer1.Checked = True
-        Dim eTillModel As PosLink.EposDatabase.cECRRec.eTillModels
+        Dim eTillModel As EposDatabase.cECRRec.eTillModels
         Dim eProcess As frmPopupBase.eButtonSelected
         For Each tillModelItem As CustomControl.ComboBoxExItem In comTillModel.Items
             eTillModel = CType(tillModelItem.ItemData, Byte)
             Select Case eTillModel
-                Case PosLink.EposDatabase.cECRRec.eTillModels.eUnknown
+                Case EposDatabase.cECRRec.eTillModels.eUnknown
                     Continue For
-                Case PosLink.EposDatabase.cECRRec.eTillModels.eRaspberryPi
+                Case EposDatabase.cECRRec.eTillModels.eRaspberryPi
                     Continue For
                 Case Else
-                    Dim objMsgBox As New PosLink.frmMsgBox("Test", "Test: " & PosLink.EposDatabase.cTerminalConfig.ModelDisplayString(eTillModel))
+                    Dim objMsgBox As New PosLink.frmMsgBox("Test", "Test: " & EposDatabase.cTerminalConfig.ModelDisplayString(eTillModel))
                     objMsgBox.initYesNoCancel()
                     objMsgBox.ShowDialog()
                     eProcess = objMsgBox.ButtonSelected
