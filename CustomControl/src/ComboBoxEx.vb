@@ -1,5 +1,121 @@
 Public Class ComboBoxEx
     Inherits ComboBox
-    Public Property SelectedItemData As Integer
+    Private m_objColWidths As New Dictionary(Of Integer, Integer)
+
+    ''' <summary>Sets the width of a column of the drop-down list.</summary>
+    Public Sub AddCol(ByVal iCol As Integer, ByVal iWidth As Integer)
+        m_objColWidths(iCol) = iWidth
+    End Sub
+
+    ''' <summary>The ItemData of the selected item; setting it selects the item that carries it.</summary>
+    Public Property SelectedItemData As Object
+        Get
+            Dim objItem As ComboBoxExItem = TryCast(Me.SelectedItem, ComboBoxExItem)
+            If objItem Is Nothing Then Return Nothing
+            Return objItem.ItemData
+        End Get
+        Set(ByVal value As Object)
+            Me.SelectedIndex = FindItemData(value, False)
+        End Set
+    End Property
+
     Public Property SelectedItemData2 As Object
+        Get
+            Dim objItem As ComboBoxExItem = TryCast(Me.SelectedItem, ComboBoxExItem)
+            If objItem Is Nothing Then Return Nothing
+            Return objItem.ItemData2
+        End Get
+        Set(ByVal value As Object)
+            Me.SelectedIndex = FindItemData(value, True)
+        End Set
+    End Property
+
+    Public ReadOnly Property LongSelectedItemData As Long
+        Get
+            Dim objData As Object = SelectedItemData
+            If objData Is Nothing Then Return 0
+            Return CLng(objData)
+        End Get
+    End Property
+
+    Private Function FindItemData(ByVal objData As Object, ByVal bData2 As Boolean) As Integer
+        For iLoop As Integer = 0 To Me.Items.Count - 1
+            Dim objItem As ComboBoxExItem = TryCast(Me.Items(iLoop), ComboBoxExItem)
+            If objItem Is Nothing Then Continue For
+            Dim objValue As Object = If(bData2, objItem.ItemData2, objItem.ItemData)
+            If objValue Is Nothing AndAlso objData Is Nothing Then Return iLoop
+            If objValue IsNot Nothing AndAlso objData IsNot Nothing AndAlso objValue.ToString() = objData.ToString() Then Return iLoop
+        Next
+        Return -1
+    End Function
+
+    Public Sub SelectFirstItem()
+        If Me.Items.Count > 0 Then Me.SelectedIndex = 0
+    End Sub
+
+    Private Sub AddItems(ByVal ParamArray arrItems() As Object)
+        For iLoop As Integer = 0 To arrItems.Length - 1 Step 2
+            Me.Items.Add(New ComboBoxExItem(CStr(arrItems(iLoop)), arrItems(iLoop + 1)))
+        Next
+    End Sub
+
+    ''' <summary>Lists the serial ports COM1 to COM32, after an entry for none (ItemData 0).</summary>
+    Public Sub InitComPorts(ByVal szNoneText As String)
+        Me.Items.Clear()
+        AddItems(szNoneText, 0)
+        For iPort As Integer = 1 To 32
+            AddItems("COM" & iPort, iPort)
+        Next
+    End Sub
+
+    Public Sub InitLPTPorts()
+        Me.Items.Clear()
+        For iPort As Integer = 1 To 3
+            AddItems("LPT" & iPort, iPort)
+        Next
+    End Sub
+
+    Public Sub InitBaudRates()
+        Me.Items.Clear()
+        For Each iRate As Integer In New Integer() {1200, 2400, 4800, 9600, 14400, 19200, 38400, 57600, 115200}
+            AddItems(CStr(iRate), iRate)
+        Next
+    End Sub
+
+    Public Sub InitDataBits()
+        Me.Items.Clear()
+        For iBits As Integer = 5 To 8
+            AddItems(CStr(iBits), iBits)
+        Next
+    End Sub
+
+    Public Sub InitParity()
+        Me.Items.Clear()
+        For Each eParity As IO.Ports.Parity In [Enum].GetValues(GetType(IO.Ports.Parity))
+            AddItems(eParity.ToString(), CInt(eParity))
+        Next
+    End Sub
+
+    Public Sub InitStopBits()
+        Me.Items.Clear()
+        For Each eStop As IO.Ports.StopBits In [Enum].GetValues(GetType(IO.Ports.StopBits))
+            AddItems(eStop.ToString(), CInt(eStop))
+        Next
+    End Sub
+
+    Public Sub InitHandshake()
+        Me.Items.Clear()
+        For Each eHand As IO.Ports.Handshake In [Enum].GetValues(GetType(IO.Ports.Handshake))
+            AddItems(eHand.ToString(), CInt(eHand))
+        Next
+    End Sub
+
+    ''' <summary>Lists font sizes 6 to 72 points, after an entry for the default size (ItemData 0).</summary>
+    Public Sub InitFontSize(ByVal szDefaultText As String)
+        Me.Items.Clear()
+        AddItems(szDefaultText, 0)
+        For Each iSize As Integer In New Integer() {6, 7, 8, 9, 10, 11, 12, 14, 16, 18, 20, 22, 24, 26, 28, 36, 48, 72}
+            AddItems(CStr(iSize), iSize)
+        Next
+    End Sub
 End Class

@@ -102,6 +102,7 @@ Public Class InputBox
         IntegerData
         Alpha2
         [Date]
+        eFolder
         Alpha
         poText
         poNumbers
@@ -212,4 +213,36 @@ Public Class InputBox
     Public Property SwipeCardFilterEnabled As Boolean
     Public Property Title As String
     Public Property WantButton As Boolean
+    ''' <summary>The text read as a whole number (0 when it is not a number).</summary>
+    Public ReadOnly Property LongValue As Long
+        Get
+            Return CLng(Math.Round(DoubleValue))
+        End Get
+    End Property
+
+    Public ReadOnly Property IntValue As Integer
+        Get
+            Return CInt(Math.Round(DoubleValue))
+        End Get
+    End Property
+
+    ''' <summary>The text read as a number (0 when it is not a number); currency signs and spaces are ignored.</summary>
+    Public ReadOnly Property DoubleValue As Double
+        Get
+            Dim dValue As Double = 0
+            Dim szText As String = If(Me.Text, String.Empty).Trim()
+            Dim objCulture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+            szText = szText.Replace(objCulture.NumberFormat.CurrencySymbol, String.Empty).Trim()
+            If Double.TryParse(szText, Globalization.NumberStyles.Any, objCulture, dValue) Then Return dValue
+            Return 0
+        End Get
+    End Property
+
+    Public Sub SafeUpdateText(ByVal szText As String)
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(Of String)(AddressOf SafeUpdateText), szText)
+        Else
+            Me.Text = szText
+        End If
+    End Sub
 End Class
