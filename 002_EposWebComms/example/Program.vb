@@ -22,6 +22,7 @@ Module Program
         Console.WriteLine("Server on " & szBase)
 
         Dim szAppPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "EposWebCommsExample") & IO.Path.DirectorySeparatorChar
+        If IO.Directory.Exists(szAppPath) Then IO.Directory.Delete(szAppPath, True)
         IO.Directory.CreateDirectory(szAppPath)
 
         Dim objReq As New cWebRequest(szAppPath, "1.0")
