@@ -18,7 +18,7 @@ Imports System.Security.Cryptography
 Imports EposDatabase.cStockNetRec
 Imports System.Runtime.CompilerServices
 Imports CustomControl.CustomJournal
-Imports PosLink.cWebRequest
+Imports EposWebComms.cWebRequest
 Imports EposDatabase.cTransItem
 Imports EposDatabase.FunctionFlags
 Imports EposDatabase.FunctionFlags.cRedeemWebVoucher
