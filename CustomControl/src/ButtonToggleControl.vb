@@ -22,6 +22,6 @@ Public Class ButtonToggleControl
     Public Property FontStyle As FontStyle
     Public Property OffColour As Color
     Public Property OnColour As Color
-    Public Property SelectedItem As Object
     Public Property Theme As fsButton.Themes
+    Public Property SelectedItem As cButtonToggleItem
 End Class

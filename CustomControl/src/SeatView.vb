@@ -10,7 +10,7 @@ Public Class SeatView
         Inherits EventArgs
         Public Property ItemType As eItemType
         Public Property Table As TablePlanDetRec
-        Public Property Seat As cSeatInfo
+        Public Property Seat As TablePlanDetRec
     End Class
 
     Public Class cSeatInfo
