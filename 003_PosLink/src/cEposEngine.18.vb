@@ -80,11 +80,11 @@ Partial Public Class cEposEngine
                                 DoExitModeEvent(objTrans)
                             End If
                         Else
-                            NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                            NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                             NewKeyReturn.szText = cUsrTxt.Txt("Cannot Get Next Bill Number From Master Terminal")
                         End If
                     Else
-                        NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                        NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                         NewKeyReturn.szText = objStoreTrackRes.m_szError
                     End If
                     ' Disconnect runs after both StoreTrack outcomes, but only once the operator
@@ -92,7 +92,7 @@ Partial Public Class cEposEngine
                     objTrack.Disconnect()
                 End If
             Else
-                NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                 NewKeyReturn.szText = cUsrTxt.Txt("No Table Selected")
             End If
         Else
@@ -129,7 +129,7 @@ Partial Public Class cEposEngine
                                 m_ObjBaseForm.SafeShowWaitCursor(False)
                             End If
                         Else
-                            NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                            NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                             NewKeyReturn.szText = objStoreTrackRes.m_szError
                         End If
                         objTrack.Disconnect()
@@ -171,14 +171,14 @@ Partial Public Class cEposEngine
                         End If
                     Else
                         NewKeyReturn.bResetFunctionBarPage = False
-                        NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                        NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                         NewKeyReturn.szText = objStoreTrackRes.m_szError
                     End If
                     objTrack.Disconnect()
                 End If
             Else
                 NewKeyReturn.bResetFunctionBarPage = False
-                NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                 NewKeyReturn.szText = cUsrTxt.NoTransaction
             End If
         End If
@@ -260,7 +260,7 @@ Partial Public Class cEposEngine
                                     NewKeyReturn.bResetFunctionBarPage = False
                                     NewKeyReturn.szMsgBoxTitleText = cUsrTxt.Txt("Cannot Open Table #1", SelectedTable.m_lTableNo)
                                     NewKeyReturn.szText = objGetTrackResult.m_szError
-                                    NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                                    NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                                 End If
                                 objCL.Disconnect()
                             End If
@@ -296,7 +296,7 @@ Partial Public Class cEposEngine
                                 Else
                                     NewKeyReturn.bResetFunctionBarPage = False
                                     NewKeyReturn.szText = cUsrTxt.Txt("No Items For Bill Print")
-                                    NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                                    NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                                     bExitMode = False
                                 End If
 
@@ -329,23 +329,23 @@ Partial Public Class cEposEngine
                             Else
                                 NewKeyReturn.bResetFunctionBarPage = False
                                 NewKeyReturn.szText = cUsrTxt.Txt("Cannot Open Table") & " " & SelectedTable.m_lTableNo
-                                NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                                NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                             End If
 
                         Else
                             NewKeyReturn.bResetFunctionBarPage = False
                             NewKeyReturn.szText = cUsrTxt.Txt("Table") & " " & SelectedTable.m_lTableNo & " " & cUsrTxt.Txt("Not Open")
-                            NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                            NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                         End If
                     Else
                         NewKeyReturn.bResetFunctionBarPage = False
                         NewKeyReturn.szText = cUsrTxt.Txt("No Table Selected")
-                        NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                        NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                     End If
                 Else
                     NewKeyReturn.bResetFunctionBarPage = False
                     NewKeyReturn.szText = cUsrTxt.Txt("No Table Selected")
-                    NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                    NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                 End If
             Else
                 If objTrans IsNot Nothing Then
@@ -360,23 +360,23 @@ Partial Public Class cEposEngine
                             End If
                         Else
                             NewKeyReturn.szText = objPrint.ErrorMessage
-                            NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                            NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                         End If
 
                     Else
                         NewKeyReturn.szText = cUsrTxt.Txt("No Items For Bill Print")
-                        NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                        NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                     End If
 
                 Else
                     NewKeyReturn.bResetFunctionBarPage = False
-                    NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                    NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                     NewKeyReturn.szText = cUsrTxt.NoTransaction
                 End If
             End If
         Else
             NewKeyReturn.bResetFunctionBarPage = False
-            NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+            NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
             NewKeyReturn.szText = GetPrinterResult.m_szError
         End If
 
@@ -439,9 +439,9 @@ Partial Public Class cEposEngine
                         ' When bEditReservation is set, the error code alone makes the update step
                         ' below skip. szText stays empty, so no message text is returned.
                         If bEditReservation Then
-                            NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                            NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                         End If
-                        If NewKeyReturn.iRetCode <> CustomControl.EngineEnums.eNumRetCode.ResultError Then
+                        If NewKeyReturn.iRetCode <> EngineEnums.eNumRetCode.ResultError Then
                             ' Removal sends the fetched record with True. Adding or editing sends
                             ' the dialog's record with False.
                             If bRemoveReservation Then
@@ -474,7 +474,7 @@ Partial Public Class cEposEngine
                             Call OnTablePlanTableSelected(SelectedTable, objCurrentClerk, objTrans, bUnattended)
                         End If
                     Else
-                        NewKeyReturn.iRetCode = CustomControl.EngineEnums.eNumRetCode.ResultError
+                        NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                         NewKeyReturn.szText = cUsrTxt.Txt("Cannot Connect To Master Terminal")
                     End If
                     ' The tracking connection is closed whether or not the reservations could be
