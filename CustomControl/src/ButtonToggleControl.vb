@@ -23,5 +23,13 @@ Public Class ButtonToggleControl
     Public Property OffColour As Color
     Public Property OnColour As Color
     Public Property Theme As fsButton.Themes
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal objContainer As System.ComponentModel.IContainer)
+        Me.New()
+        objContainer.Add(Me)
+    End Sub
+
     Public Property SelectedItem As cButtonToggleItem
 End Class

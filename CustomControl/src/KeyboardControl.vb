@@ -290,6 +290,49 @@ Public Class KeyboardControl
         Public Property TextColour As Object
         Public Property UseItemDescription As Object
         Public Property UserID As Object
+        Private m_szAppPath As String = String.Empty
+        Private m_szImageFileName As String = String.Empty
+
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A key of the given colour at a column and row of a page of keyboard lKeyboardNo.</summary>
+        Public Sub New(ByVal objColour As Color, ByVal iCol As Integer, ByVal iRow As Integer, ByVal iPageNo As Integer, ByVal lKeyboardNo As Long,
+                       Optional ByVal eType As eKeyBoardType = CType(0, eKeyBoardType))
+            ButtonColour = objColour
+            Col = iCol
+            Row = iRow
+            PageNo = iPageNo
+            KeyboardNo = lKeyboardNo
+            KeyBoardType = eType
+        End Sub
+
+        Public Property Col As Integer
+        Public Property Row As Integer
+        Public Property PageNo As Integer
+        Public Property KeyboardNo As Long
+        Public Property KeyBoardType As eKeyBoardType
+        Public Property KeysDown As Integer
+        Public Property KeyDisabled As Boolean
+        Public Property SecurityGroupsFlag As String = String.Empty
+        Public Property ItemData As Object
+        Public Property MultiQty As Double
+        Public Property TopRightImages As Hashtable
+        Public Property InitFromClass As Boolean
+        Public Property SingleKey As Boolean
+
+        ''' <summary>The key's picture: a file in the Images\Keyboard folder under the application's path.</summary>
+        Public ReadOnly Property ImageFileName As String
+            Get
+                Return m_szImageFileName
+            End Get
+        End Property
+
+        Public Sub SetImageFileName(ByVal szAppPath As String, ByVal szFileName As String)
+            m_szAppPath = If(szAppPath, String.Empty)
+            m_szImageFileName = If(szFileName, String.Empty)
+            ButtonImage = If(m_szImageFileName.Length = 0, Nothing, cImageCache.ImageFromFile(IO.Path.Combine(m_szAppPath, "Images", "Keyboard", m_szImageFileName), True))
+        End Sub
     End Class
 
     Public Class cKeyboardEventArgs

@@ -24,6 +24,14 @@ Public Class ListBoxEx
     Public Property LinePadding As Integer
     Public Property MultiSelectMode As Boolean
     Public Property ThemeColour As Color
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal objContainer As System.ComponentModel.IContainer)
+        Me.New()
+        objContainer.Add(Me)
+    End Sub
+
     ''' <summary>One column: its position, width and alignment.</summary>
     Public Class cColumn
         Public m_iCol As Integer

@@ -15,6 +15,12 @@ Public Class SeatView
 
     Public Class cSeatInfo
         Public m_szName As String
+        Public Sub New(ByVal iSeatNo As Integer)
+            m_iSeatNo = iSeatNo
+        End Sub
+
+        Public m_iSeatNo As Integer
+        Public Property Caption As String = String.Empty
     End Class
 
     Public Event OnSelection(ByVal sender As Object, ByVal e As SeatViewEventArgs)

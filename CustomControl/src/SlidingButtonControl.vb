@@ -12,4 +12,12 @@ Public Class SlidingButtonControl
     End Class
 
     Public Event OnButtonClick(ByVal sender As Object, ByVal e As SlidingButtonEventArgs)
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal objContainer As System.ComponentModel.IContainer)
+        Me.New()
+        objContainer.Add(Me)
+    End Sub
 End Class
