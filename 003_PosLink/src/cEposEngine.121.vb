@@ -12,7 +12,7 @@ Imports EposComms.cKVPassInterface.cKVPassControl
 Imports EposWebComms.cWebCrmComms
 Imports PosLink.cPepperRequests
 Imports EposWebComms.cLiveStore
-Imports EposWebComms.cWebOrdersAPI
+Imports PosLink.cWebOrdersAPI
 Imports PosLink.cNOIPLastResponse
 Imports Speech
 Imports CustomControl

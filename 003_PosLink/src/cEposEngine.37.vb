@@ -63,7 +63,7 @@ Partial Public Class cEposEngine
                                 szReason = CStr(objRLIReason.ItemData2)
                             End If
                         Else
-                            tRet.iRetCode = EposDatabase.EngineEnums.eNumRetCode.ResultError
+                            tRet.iRetCode = EngineEnums.eNumRetCode.ResultError
                             tRet.bResetFunctionBarPage = False
                         End If
 
@@ -231,7 +231,7 @@ Partial Public Class cEposEngine
                                 szReason = CStr(objRLIReason.ItemData2)
                             End If
                         Else
-                            tRet.iRetCode = EposDatabase.EngineEnums.eNumRetCode.ResultError
+                            tRet.iRetCode = EngineEnums.eNumRetCode.ResultError
                             tRet.bResetFunctionBarPage = False
                         End If
 

@@ -178,7 +178,7 @@ Partial Public Class cEposEngine
     Private Function HandleEmployeeCashMedia(ByVal objThisEcr As EposDatabase.cECRRec, ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByVal dValue As Double, ByVal objMediaRec As EposDatabase.cMediaRec, ByVal bErrorOnInsuffienctBalance As Boolean, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean) As cMediaCardResult
 
         Dim objRetValue As cMediaCardResult = HandleEmployeeCashMedia_Check(objThisEcr, objJournal, objTrans, dValue, objMediaRec, bErrorOnInsuffienctBalance, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended)
-        If objRetValue.m_iRetCode = EposDatabase.EngineEnums.eNumRetCode.ResultOK Then
+        If objRetValue.m_iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             'Do It
             HandleEmployeeCashMedia_Commit(objRetValue, objThisEcr, objCurrentClerk)
         End If

@@ -58,7 +58,7 @@ Partial Public Class cEposEngine
         Dim eNumSendType As cPrinting.eNumSendType
         Dim szSendData As String
         Dim objSeatingAreasRec As EposDatabase.cSeatingAreasRec
-        Dim objCPrintDoc As EposDatabase.cPrintDocument
+        Dim objCPrintDoc As cPrintDocument
         Dim objExtraRooms As System.Collections.Hashtable
         Dim objRoomsUsed As cGetTotalsResult.cRoomsUsed
         Dim objERPEN As IDictionaryEnumerator

@@ -123,7 +123,7 @@ Partial Public Class cEposEngine
                                 If Not Vouchers Is Nothing Then
                                     If Vouchers.Length > 0 Then
                                         Dim cItem As RoundedListview.RoundedListViewItem
-                                        Dim cListForm As CustomControl.frmListSelection
+                                        Dim cListForm As frmListSelection
                                         Dim objSelectedVoucher As cLogicGroupLoyalty.Reward
 
                                         objSelectedVoucher = Nothing
@@ -132,7 +132,7 @@ Partial Public Class cEposEngine
                                         ' code that just failed VoucherValid. An empty code is
                                         ' turned into an error with no message further down.
                                         szVoucherNo = String.Empty
-                                        cListForm = New CustomControl.frmListSelection
+                                        cListForm = New frmListSelection
                                         cListForm.Title = cUsrTxt.Txt("Select A Valid Voucher")
                                         cListForm.AddCol(1, "XXXXXXXXXXXXXXXXXXXXXXXX", cUsrTxt.Txt("Code"))
                                         cListForm.AddCol(2, "XXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX", cUsrTxt.Txt("Description"))
