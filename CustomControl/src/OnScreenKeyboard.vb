@@ -18,6 +18,15 @@ Public Class OnScreenKeyboard
     End Class
 
     Public Class sKeyDef
+        Public m_eKeyType As eKeyTypes
+        Public m_szKeyText As String = String.Empty
+
+        ''' <summary>True for the keys the screen defines itself (the user keys), not letters or editing keys.</summary>
+        Public ReadOnly Property IsUserKey As Boolean
+            Get
+                Return m_eKeyType.ToString().StartsWith("eUser", StringComparison.OrdinalIgnoreCase)
+            End Get
+        End Property
     End Class
 
     Public Event AfterOnButton(ByVal sender As Object, ByVal e As OnButtonEventArgs)
