@@ -6,7 +6,7 @@ Public Class cCashLessRequests
     Inherits cSoapServiceBase
     Implements IDisposable
 
-    Private m_objService As SoapApis.SoapApis.cPosLinkCashLessSoapRequests = Nothing
+    Private m_objService As cPosLinkCashLessSoapRequests = Nothing
     Private m_objThisEcr As cECRRec = Nothing
 
     Private Const ENQKEY As String = "<ENQKEY>"
@@ -60,7 +60,7 @@ Public Class cCashLessRequests
 
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkCashLessSoapRequests
+                m_objService = New cPosLinkCashLessSoapRequests
             Catch ex As System.Exception
                 MyBase.LastException = ex.Message
                 objResult.m_bResult = False
@@ -107,7 +107,7 @@ Public Class cCashLessRequests
 
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkCashLessSoapRequests
+                m_objService = New cPosLinkCashLessSoapRequests
             Catch ex As System.Exception
                 MyBase.LastException = ex.Message
                 objResult.m_bResult = False

@@ -20,7 +20,7 @@ Public Class cPaydiantRequests
         Public m_arrItems() As System.Collections.ArrayList
     End Class
 
-    Private m_objService As SoapApis.SoapApis.cPaydiantSoapRequests = Nothing
+    Private m_objService As cPaydiantSoapRequests = Nothing
     Private m_objThisEcr As EposDatabase.cECRRec = Nothing
     Private m_szMerchantID As String
     Private m_szStoreLocationID As String
@@ -40,7 +40,7 @@ Public Class cPaydiantRequests
         If m_objService Is Nothing Then
 
             Try
-                m_objService = New SoapApis.SoapApis.cPaydiantSoapRequests
+                m_objService = New cPaydiantSoapRequests
             Catch ex As Exception
                 'Fatal - could not create Ecr object
                 LastException = ex.Message

@@ -3,7 +3,7 @@ Imports System.Security.Cryptography
 Imports System.Windows.Forms
 Imports EposDatabase
 Imports SoapApis.SoapApis
-Imports SoapApis.SoapApis.cPosLinkConnectSoapRequests
+Imports PosLink.cPosLinkConnectSoapRequests
 Imports SoapApis.PosLinkConnectReference
 Imports EposComms
 

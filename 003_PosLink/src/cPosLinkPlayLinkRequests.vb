@@ -3,7 +3,7 @@ Public Class cPosLinkPlayLinkRequests
 
     Implements IDisposable
 
-    Private m_objService As SoapApis.SoapApis.cPosLinkPlayLinkSoapRequests = Nothing
+    Private m_objService As cPosLinkPlayLinkSoapRequests = Nothing
     Private m_objThisEcr As EposDatabase.cECRRec = Nothing
 
     Private m_szKey As String = String.Empty
@@ -47,7 +47,7 @@ Public Class cPosLinkPlayLinkRequests
 
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkPlayLinkSoapRequests
+                m_objService = New cPosLinkPlayLinkSoapRequests
             Catch ex As Exception
                 LastException = ex.Message
                 objReturn.m_bResult = False
@@ -101,7 +101,7 @@ Public Class cPosLinkPlayLinkRequests
 
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkPlayLinkSoapRequests
+                m_objService = New cPosLinkPlayLinkSoapRequests
             Catch ex As Exception
                 LastException = ex.Message
                 objReturn.m_bResult = False

@@ -184,7 +184,7 @@ Public Class cPosLinkRoomRequests
 
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkRoomSoapRequests
+                m_objService = New cPosLinkRoomSoapRequests
             Catch ex As Exception
                 LastException = ex.Message
                 objReturn.m_bResult = False
@@ -265,7 +265,7 @@ Public Class cPosLinkRoomRequests
 
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkRoomSoapRequests
+                m_objService = New cPosLinkRoomSoapRequests
             Catch ex As Exception
                 LastException = ex.Message
                 objReturn.m_bResult = False

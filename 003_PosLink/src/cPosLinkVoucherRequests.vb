@@ -4,7 +4,7 @@ Imports EposDatabase
 Public Class cPosLinkVoucherRequests
     Inherits cSoapServiceBase
     Implements IDisposable
-    Private m_objService As SoapApis.SoapApis.cPosLinkVoucherSoapRequests = Nothing
+    Private m_objService As cPosLinkVoucherSoapRequests = Nothing
     Private m_objThisEcr As EposDatabase.cECRRec = Nothing
     Private m_szKey As String = String.Empty
 
@@ -20,7 +20,7 @@ Public Class cPosLinkVoucherRequests
         '-------------------------------------------------------------------------------------------
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkVoucherSoapRequests
+                m_objService = New cPosLinkVoucherSoapRequests
             Catch ex As Exception
                 LastException = ex.Message
                 objResult.m_bResult = False
@@ -68,7 +68,7 @@ Public Class cPosLinkVoucherRequests
         '-------------------------------------------------------------------------------------------
         If m_objService Is Nothing Then
             Try
-                m_objService = New SoapApis.SoapApis.cPosLinkVoucherSoapRequests
+                m_objService = New cPosLinkVoucherSoapRequests
             Catch ex As Exception
                 LastException = ex.Message
                 objResult.m_bResult = False

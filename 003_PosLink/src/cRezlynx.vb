@@ -74,7 +74,7 @@ Public Class cRezlynx
 
 #Region " Declarations "
 
-    Private m_objService As SoapApis.SoapApis.cRezlynxSoapRequests = Nothing
+    Private m_objService As cRezlynxSoapRequests = Nothing
     Private m_objThisEcr As cECRRec = Nothing
 
 #End Region
@@ -97,7 +97,7 @@ Public Class cRezlynx
         If m_objService Is Nothing Then
             Try
                 ' If creation throws, m_objService stays Nothing and the next call tries again.
-                m_objService = New SoapApis.SoapApis.cRezlynxSoapRequests()
+                m_objService = New cRezlynxSoapRequests()
             Catch ex As Exception
                 LastException = ex.Message()
                 objSetupRes.m_bResult = False
