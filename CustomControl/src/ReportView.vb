@@ -11,4 +11,189 @@ Public Class ReportView
     Public Property PageKeysTriggerEvents As Boolean
     Public Property ReportVisible As Boolean
     Public Property ShowScrollKeys As Boolean
+    Private m_objCols As New SortedDictionary(Of Integer, ReportViewCol)
+    Private m_arrLines As New List(Of ReportViewLine)
+
+    ''' <summary>Sets column iCol (1 = the first).</summary>
+    Public Sub ColInfo(ByVal iCol As Integer, ByVal objCol As ReportViewCol)
+        m_objCols(iCol) = objCol
+    End Sub
+
+    Public Sub ClearCols()
+        m_objCols.Clear()
+    End Sub
+
+    Public ReadOnly Property ViewWidth As Single
+        Get
+            Return Math.Max(0, Me.ClientSize.Width - 2)
+        End Get
+    End Property
+
+    ''' <summary>The width the text takes in the report font (fFontSize -1 = the control's font size).</summary>
+    Public Function GetCharWidth(ByVal szText As String, ByVal fFontSize As Single, ByVal eStyle As FontStyle) As Single
+        Dim objFont As Font = cFonts.GetFont(Me.Font.Name, If(fFontSize <= 0, Me.Font.Size, fFontSize), eStyle)
+        Using objGraphics As Graphics = Me.CreateGraphics()
+            Return objGraphics.MeasureString(If(szText, String.Empty), objFont).Width
+        End Using
+    End Function
+
+    Private Shared Function ToColumns(ByVal objCols As Object) As String()
+        If objCols Is Nothing Then Return New String() {}
+        If TypeOf objCols Is String() Then Return CType(objCols, String())
+        If TypeOf objCols Is ICollection Then
+            Dim arrText As New List(Of String)
+            For Each objText As Object In CType(objCols, ICollection)
+                arrText.Add(If(objText Is Nothing, String.Empty, objText.ToString()))
+            Next
+            Return arrText.ToArray()
+        End If
+        Return New String() {objCols.ToString()}
+    End Function
+
+    Private Function Add(ByVal objLine As ReportViewLine) As Long
+        m_arrLines.Add(objLine)
+        SafeInvalidate()
+        Return m_arrLines.Count
+    End Function
+
+    ''' <summary>Adds a line of column texts (a string, an array or a list); returns its line number.</summary>
+    Public Function AddLine(ByVal objCols As Object, Optional ByVal szFontName As String = "", Optional ByVal fFontSize As Single = -1,
+                            Optional ByVal eStyle As FontStyle = FontStyle.Regular, Optional ByVal objColour As Color = Nothing,
+                            Optional ByVal eType As ReportViewLine.enumPrinterLineTypes = ReportViewLine.enumPrinterLineTypes.eNormal,
+                            Optional ByVal bWrap As Boolean = False) As Long
+        Return AddLine(objCols, Nothing, szFontName, fFontSize, eStyle, objColour, eType, bWrap)
+    End Function
+
+    Public Function AddLine(ByVal objCols As Object, ByVal eType As ReportViewLine.enumPrinterLineTypes) As Long
+        Return AddLine(objCols, Nothing, String.Empty, -1, FontStyle.Regular, Nothing, eType, False)
+    End Function
+
+    Public Function AddLine(ByVal objCols As Object, ByVal szFontName As String, ByVal fFontSize As Single, ByVal eStyle As FontStyle,
+                            ByVal eType As ReportViewLine.enumPrinterLineTypes) As Long
+        Return AddLine(objCols, Nothing, szFontName, fFontSize, eStyle, Nothing, eType, False)
+    End Function
+
+    Public Function AddLine(ByVal objCols As Object, ByVal arrAlign As StringAlignment(), ByVal szFontName As String, ByVal fFontSize As Single,
+                            ByVal eStyle As FontStyle, Optional ByVal objColour As Color = Nothing,
+                            Optional ByVal eType As ReportViewLine.enumPrinterLineTypes = ReportViewLine.enumPrinterLineTypes.eNormal,
+                            Optional ByVal bWrap As Boolean = False) As Long
+        Dim objLine As New ReportViewLine
+        objLine.Columns = ToColumns(objCols)
+        objLine.Alignments = arrAlign
+        objLine.FontName = If(szFontName, String.Empty)
+        objLine.FontSize = fFontSize
+        objLine.FontStyle = eStyle
+        objLine.Colour = objColour
+        objLine.PrinterLineType = eType
+        Return Add(objLine)
+    End Function
+
+    Public Function AddHeading(ByVal szText As String, ByVal szFontName As String) As Long
+        Dim objLine As New ReportViewLine
+        objLine.Columns = New String() {szText}
+        objLine.FontName = If(szFontName, String.Empty)
+        objLine.FontStyle = FontStyle.Bold
+        objLine.IsHeading = True
+        Return Add(objLine)
+    End Function
+
+    ''' <summary>Adds a line that underlines the columns objCols marks.</summary>
+    Public Function AddUnderLine(ByVal objCols As Object, ByVal szFontName As String, ByVal fFontSize As Single, ByVal eStyle As FontStyle,
+                                 ByVal bWrap As Boolean) As Long
+        Dim objLine As New ReportViewLine
+        objLine.Underline = objCols
+        objLine.FontName = If(szFontName, String.Empty)
+        objLine.FontSize = fFontSize
+        objLine.FontStyle = eStyle
+        Return Add(objLine)
+    End Function
+
+    Public Function AddImage(ByVal objImage As Image, ByVal iCol As Integer, ByVal objRect As Rectangle) As Long
+        Dim objLine As New ReportViewLine
+        objLine.Image = objImage
+        objLine.ImageCol = iCol
+        objLine.ImageRect = objRect
+        Return Add(objLine)
+    End Function
+
+    ''' <summary>Puts an image in column iCol of line lLine (1 = the first line).</summary>
+    Public Sub SetImage(ByVal lLine As Long, ByVal iCol As Integer, ByVal objImage As Image)
+        If lLine < 1 OrElse lLine > m_arrLines.Count Then Exit Sub
+        m_arrLines(CInt(lLine) - 1).Image = objImage
+        m_arrLines(CInt(lLine) - 1).ImageCol = iCol
+        SafeInvalidate()
+    End Sub
+
+    Public Sub ClearReport()
+        m_arrLines.Clear()
+        SafeInvalidate()
+    End Sub
+
+    Public ReadOnly Property Lines As Integer
+        Get
+            Return m_arrLines.Count
+        End Get
+    End Property
+
+    Private Function LinesOf(ByVal bHeading As Boolean) As List(Of ReportViewLine)
+        Return m_arrLines.FindAll(Function(objLine) objLine.IsHeading = bHeading)
+    End Function
+
+    Public ReadOnly Property HeadingLines As Integer
+        Get
+            Return LinesOf(True).Count
+        End Get
+    End Property
+
+    Public ReadOnly Property DetailLines As Integer
+        Get
+            Return LinesOf(False).Count
+        End Get
+    End Property
+
+    Private Function CellsOf(ByVal objLine As ReportViewLine) As ReportViewColData()
+        Dim arrCells As New List(Of ReportViewColData)
+        For iLoop As Integer = 0 To objLine.Columns.Length - 1
+            Dim objCol As ReportViewCol = Nothing
+            If Not m_objCols.TryGetValue(iLoop + 1, objCol) Then objCol = New ReportViewCol(-1, ViewWidth)
+            arrCells.Add(New ReportViewColData(objLine.Columns(iLoop), objCol))
+        Next
+        Return arrCells.ToArray()
+    End Function
+
+    ''' <summary>The cells of heading line iLine (1 = the first heading).</summary>
+    Public Function GetHeadings(ByVal iLine As Integer) As ReportViewColData()
+        Return CellsOf(LinesOf(True)(iLine - 1))
+    End Function
+
+    ''' <summary>The cells of detail line iLine (1 = the first line that is not a heading).</summary>
+    Public Function GetDetails(ByVal iLine As Integer) As ReportViewColData()
+        Return CellsOf(LinesOf(False)(iLine - 1))
+    End Function
+
+    Public Function GetLineType(ByVal iLine As Integer) As ReportViewLine
+        Return LinesOf(False)(iLine - 1)
+    End Function
+
+    Public Sub ScrollToTop()
+        Me.AutoScrollPosition = Point.Empty
+        SafeInvalidate()
+    End Sub
+
+    Public Sub SafeInvalidate()
+        If Me.IsDisposed Then Exit Sub
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
+        Else
+            Me.Invalidate()
+        End If
+    End Sub
+
+    Public Sub SafeSetVisible(ByVal bVisible As Boolean)
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(Of Boolean)(AddressOf SafeSetVisible), bVisible)
+        Else
+            Me.Visible = bVisible
+        End If
+    End Sub
 End Class

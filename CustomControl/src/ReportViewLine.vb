@@ -91,4 +91,21 @@ Public Class ReportViewLine
         todo
         eBold
     End Enum
+
+    Public Property PrinterLineType As enumPrinterLineTypes
+    Public Property LineType As enumLineTypes
+    Public Property OverrideCurrencySymbol As String = String.Empty
+    ''' <summary>The texts of the columns, first column first.</summary>
+    Public Property Columns As String() = New String() {}
+    ''' <summary>How each column is aligned; a column without one uses its ReportViewCol's alignment.</summary>
+    Public Property Alignments As StringAlignment()
+    Public Property FontName As String = String.Empty
+    Public Property FontSize As Single = -1
+    Public Property FontStyle As FontStyle = FontStyle.Regular
+    Public Property Colour As Color = Color.Empty
+    Public Property IsHeading As Boolean
+    Public Property Underline As Object
+    Public Property Image As Image
+    Public Property ImageCol As Integer
+    Public Property ImageRect As Rectangle
 End Class
