@@ -64,4 +64,55 @@ Public Class StatusBarControl
     Public Property ShortDate As Boolean
     Public Property StatusTheme As Object
     Public Property WinDblBuffer As Boolean
+    Private m_objItems As New Dictionary(Of eStatusTypes, StatusBarControlItem)
+
+    Public Sub AddItem(ByVal eType As eStatusTypes, ByVal objItem As StatusBarControlItem)
+        objItem.StatusType = eType
+        m_objItems(eType) = objItem
+        SafeInvalidate()
+    End Sub
+
+    Public Function HasItem(ByVal eType As eStatusTypes) As Boolean
+        Return m_objItems.ContainsKey(eType)
+    End Function
+
+    ''' <summary>The pane of the given type, or Nothing when the bar has none.</summary>
+    Public Function Item(ByVal eType As eStatusTypes) As StatusBarControlItem
+        Dim objItem As StatusBarControlItem = Nothing
+        m_objItems.TryGetValue(eType, objItem)
+        Return objItem
+    End Function
+
+    Public Sub SetPosition(ByVal eType As eStatusTypes, ByVal iPosition As Integer)
+        If HasItem(eType) Then m_objItems(eType).Position = iPosition : SafeInvalidate()
+    End Sub
+
+    Public Sub SetItemWidth(ByVal eType As eStatusTypes, ByVal iWidth As Integer)
+        If HasItem(eType) Then m_objItems(eType).Width = iWidth : SafeInvalidate()
+    End Sub
+
+    Public Sub SetPaneText(ByVal eType As eStatusTypes, ByVal szText As String)
+        If HasItem(eType) Then m_objItems(eType).Text = szText : SafeInvalidate()
+    End Sub
+
+    Public Sub SetAltPaneText(ByVal eType As eStatusTypes, ByVal szText As String)
+        If HasItem(eType) Then m_objItems(eType).AltText = szText : SafeInvalidate()
+    End Sub
+
+    Public Sub SetPaneBitMap(ByVal eType As eStatusTypes, ByVal objImage As Image)
+        If HasItem(eType) Then m_objItems(eType).Image = objImage : SafeInvalidate()
+    End Sub
+
+    Public Sub SetFlashImage(ByVal eType As eStatusTypes, ByVal bFlash As Boolean)
+        If HasItem(eType) Then m_objItems(eType).FlashImage = bFlash : SafeInvalidate()
+    End Sub
+
+    Public Sub SafeInvalidate()
+        If Me.IsDisposed Then Exit Sub
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
+        Else
+            Me.Invalidate()
+        End If
+    End Sub
 End Class
