@@ -129,6 +129,17 @@ Public Class KeyboardControl
             eFunctionBar
         End Enum
 
+        Public Enum enumExtendedKeyTypes
+            eMediaKey
+            eAdjustment
+            eKeyboardKey
+            ePageOrKeyboardKey
+            eModifier
+            eSpecialFunction
+            eKeyboardFunctions
+            eIdleScreen
+        End Enum
+
         Public Enum enumKeyTypes
             ePlu
             PLU
