@@ -100,4 +100,18 @@ Public Module modColorFunctions
         If iBase < 128 Then Return (2 * iBase * iTop) \ 255
         Return 255 - (2 * (255 - iBase) * (255 - iTop)) \ 255
     End Function
+
+    ''' <summary>Fills a rectangle whose corners are rounded with the given radius.</summary>
+    Public Sub FillRoundedRectangle(ByVal objBrush As Brush, ByVal iRadius As Integer, ByVal objRect As Rectangle, ByVal e As PaintEventArgs)
+        If objRect.Width <= 0 OrElse objRect.Height <= 0 Then Exit Sub
+        Dim iDiameter As Integer = Math.Max(1, Math.Min(iRadius * 2, Math.Min(objRect.Width, objRect.Height)))
+        Using objPath As New Drawing2D.GraphicsPath()
+            objPath.AddArc(objRect.Left, objRect.Top, iDiameter, iDiameter, 180, 90)
+            objPath.AddArc(objRect.Right - iDiameter, objRect.Top, iDiameter, iDiameter, 270, 90)
+            objPath.AddArc(objRect.Right - iDiameter, objRect.Bottom - iDiameter, iDiameter, iDiameter, 0, 90)
+            objPath.AddArc(objRect.Left, objRect.Bottom - iDiameter, iDiameter, iDiameter, 90, 90)
+            objPath.CloseFigure()
+            e.Graphics.FillPath(objBrush, objPath)
+        End Using
+    End Sub
 End Module
