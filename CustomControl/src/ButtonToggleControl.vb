@@ -31,5 +31,25 @@ Public Class ButtonToggleControl
         objContainer.Add(Me)
     End Sub
 
+    Private m_arrButtons As New List(Of cButtonToggleItem)
+
+    Public Sub AddButton(ByVal objItem As cButtonToggleItem)
+        objItem.m_iButton = m_arrButtons.Count + 1
+        m_arrButtons.Add(objItem)
+        Me.Invalidate()
+    End Sub
+
+    Public Sub ClearButtons()
+        m_arrButtons.Clear()
+        SelectedItem = Nothing
+        Me.Invalidate()
+    End Sub
+
+    ''' <summary>Button iButton (1 = the first added).</summary>
+    Public Function Button(ByVal iButton As Integer) As cButtonToggleItem
+        If iButton < 1 OrElse iButton > m_arrButtons.Count Then Return Nothing
+        Return m_arrButtons(iButton - 1)
+    End Function
+
     Public Property SelectedItem As cButtonToggleItem
 End Class

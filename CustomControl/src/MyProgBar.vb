@@ -83,4 +83,14 @@ Public Class MyProgBar
     Public Property TextValue As String
     Public Property TextWrap As Boolean
     Public Property Value As Integer
+    Public Sub Increment(ByVal iStep As Integer)
+        Value = Math.Min(Max, Value + iStep)
+        Me.Invalidate()
+    End Sub
+
+    ''' <summary>Puts the bar back to its lowest value.</summary>
+    Public Sub ResetBar(ByVal bRedraw As Boolean)
+        Value = Min
+        If bRedraw Then Me.Invalidate()
+    End Sub
 End Class

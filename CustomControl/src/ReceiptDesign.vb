@@ -74,6 +74,8 @@ Public Class ReceiptDesign
     End Class
 
     Public Class SepBars
+        Public Property Row As Integer
+        Public Property Height As Integer
     End Class
 
     Public Event OnItemEdit(ByVal sender As Object, ByVal e As ReceiptDesignEventArgs)

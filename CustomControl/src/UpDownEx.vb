@@ -22,4 +22,20 @@ Public Class UpDownEx
     Public Property ButtonTheme As fsButton.Themes
     Public Property MaxDropItems As Integer
     Public Property Value As Long
+    Private m_lMin As Long = 0
+    Private m_lMax As Long = 0
+
+    ''' <summary>The values the control steps through, lowest and highest included.</summary>
+    Public Sub InitRange(ByVal lMin As Long, ByVal lMax As Long)
+        m_lMin = lMin
+        m_lMax = lMax
+        If Value < m_lMin Then Value = m_lMin
+        If Value > m_lMax Then Value = m_lMax
+    End Sub
+
+    ''' <summary>A range of years around this one, set to this year.</summary>
+    Public Sub InitYears()
+        InitRange(Date.Today.Year - 10, Date.Today.Year + 10)
+        Value = Date.Today.Year
+    End Sub
 End Class
