@@ -278,7 +278,7 @@ Public Class KeyboardControl
         Public Property FontStyle As Object
         Public Property FuncData As Object
         Public Property HiglightIfDown As Boolean
-        Public Property IgnoreCondiments As Object
+        Public Property IgnoreCondiments As Boolean
         Public Property ImagePosition As Theme.ImagePosition
         Public Property KeyHidden As Boolean
         Public Property KeyOffset As Integer
@@ -287,9 +287,9 @@ Public Class KeyboardControl
         Public Property KeyType As enumKeyTypes
         Public Property Modifier As Integer
         Public Property OverridePrice As Boolean
-        Public Property Price As Object
-        Public Property PriceLevel As Object
-        Public Property PrintGroup As Object
+        Public Property Price As Double
+        Public Property PriceLevel As Integer
+        Public Property PrintGroup As Long
         Public Property PromptGroup As Integer
         Public Property PushKey As Boolean
         Public Property PushKeyGroup As Integer
@@ -357,7 +357,7 @@ Public Class KeyboardControl
 
     Public Class cStockQty
         Public m_bEnabled As Boolean
-        Public m_dQty As Integer
+        Public m_dQty As Double
     End Class
 
     Public Event OnButtonUp(ByVal sender As Object, ByVal e As cKeyboardEventArgs)

@@ -10,7 +10,7 @@ Public Class TablePlanDetRec
     End Enum
 
     Public Property Caption As Object
-    Public Property CustomerName As Object
+    Public Property CustomerName As String
     Public Property DeliveryCode As Object
     Public Property DeliveryLocation As Object
     Public Property InTransferMode As Boolean
@@ -22,7 +22,7 @@ Public Class TablePlanDetRec
     Public m_iSeatsDown As Integer
     Public m_lCovers As Long
     Public m_lHeight As Long
-    Public m_lJoinedToTableNo As Integer
+    Public m_lJoinedToTableNo As Long
     Public m_lLevelNo As Long
     Public m_lTableNo As Long
     Public m_lWidth As Long

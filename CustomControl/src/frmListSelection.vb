@@ -1,5 +1,5 @@
 Public Class frmListSelection
     Inherits Form
     Public Property ShowHeaders As Boolean
-    Public Property Title As Object
+    Public Property Title As String
 End Class

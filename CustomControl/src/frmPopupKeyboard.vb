@@ -1,5 +1,5 @@
 Public Class frmPopupKeyboard
     Inherits Form
     Public Property MessagesText As String
-    Public Property Title As Object
+    Public Property Title As String
 End Class
