@@ -2,7 +2,7 @@ Public Class ReportView
     Inherits UserControl
     Public Event OnPageDownPressed(ByVal sender As Object, ByVal e As EventArgs)
     Public Event OnPageUpPressed(ByVal sender As Object, ByVal e As EventArgs)
-    Public Event OnScroll(ByVal sender As Object, ByVal e As EventArgs)
+    Public Shadows Event OnScroll(ByVal sender As Object, ByVal e As EventArgs)
 
     Public Property BeepDisabled As Boolean
     Public Property BlockSelectMode As Boolean
