@@ -13,7 +13,12 @@ Public Class ButtonOptionsList
 
     Public Class cButtonOptionsGroup
         Public Class cGroup
+            Public m_arrButtons As New ArrayList
+            Public m_szGUID As String
+            Public m_objSelected As Object
         End Class
+
+        Public m_objSection As Object
     End Class
 
     Public Class cButtonOptionsListSection
@@ -37,7 +42,12 @@ Public Class ButtonOptionsList
                 Public m_TextColor As Object
                 Public Property OptionsGroup As Object
                 Public Property OverridePLUPrice As Object
+                Public m_szImageFileName As String
+                Public m_bSelected As Boolean
+                Public m_lButtonNo As Long
             End Class
+
+            Public m_arrCols As New ArrayList
         End Class
 
         Public Property BackColour As Object
@@ -50,9 +60,12 @@ Public Class ButtonOptionsList
         Public Property OutPutNoWhenChanging As Object
         Public Property TextColor As Object
         Public Property UseSectionCounters As Object
+        Public m_arrRows As New ArrayList
     End Class
 
     Public Class cGetSelectedResult
+        Public m_arrSelected As New ArrayList
+        Public m_objSelectedSection As Object
     End Class
 
     Public Property BackGroundColour As Color

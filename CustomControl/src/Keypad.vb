@@ -72,6 +72,7 @@ Public Class Keypad
         Public Property fsTheme As Object
         Public Property fsThemeColour As Object
         Public m_objItemData As Object
+        Public m_objItemData2 As Object
     End Class
 
     Public Event OnButton(ByVal sender As Object, ByVal e As KeypadEventArgs)

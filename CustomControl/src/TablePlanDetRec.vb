@@ -34,4 +34,6 @@ Public Class TablePlanDetRec
     Public m_Y2 As Object
     Public Property ResTableRef As Object
     Public Property StatusInfo As Object
+    Public m_bHiLight As Boolean
+    Public m_bTableDisabled As Boolean
 End Class

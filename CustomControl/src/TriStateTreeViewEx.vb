@@ -1,5 +1,35 @@
 Public Class TriStateTreeViewEx
     Inherits TreeView
+    Public Class TriStateTreeTagData
+        Private m_objColText As New Dictionary(Of Integer, String)
+        Private m_objColData As New Dictionary(Of Integer, Object)
+
+        ''' <summary>What the node stands for.</summary>
+        Public Property ItemData As Object
+
+        ''' <summary>The text shown in column iCol beside the node's own text.</summary>
+        Public Sub SetColText(ByVal iCol As Integer, ByVal szText As String)
+            m_objColText(iCol) = szText
+        End Sub
+
+        Public Function ColText(ByVal iCol As Integer) As String
+            Dim szText As String = String.Empty
+            m_objColText.TryGetValue(iCol, szText)
+            Return szText
+        End Function
+
+        ''' <summary>The value column iCol stands for.</summary>
+        Public Sub SetColData(ByVal iCol As Integer, ByVal objData As Object)
+            m_objColData(iCol) = objData
+        End Sub
+
+        Public Function ColData(ByVal iCol As Integer) As Object
+            Dim objData As Object = Nothing
+            m_objColData.TryGetValue(iCol, objData)
+            Return objData
+        End Function
+    End Class
+
     Public Property ColStartPosition As Integer
     Public Property ToggleChecks As Boolean
     Private m_objStates As New Dictionary(Of TreeNode, CheckBoxState)
