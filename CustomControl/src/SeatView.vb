@@ -29,5 +29,6 @@ Public Class SeatView
     Public Property Status_BillPrintedColour As Color
     Public Property Status_NotOpenColour As Color
     Public Property Status_StoredColour As Color
-    Public Property Table As Object
+    ''' <summary>The table whose seats are shown.</summary>
+    Public Property Table As TablePlanDetRec
 End Class
