@@ -372,7 +372,7 @@ Partial Public Class cCashDraw2
                     iClosedVal = MergeBits(DrawerClosedBits(1), DrawerClosedBits(2), DrawerClosedBits(3), _
                                                       bWaitForIOPort(1), bWaitForIOPort(2), bWaitForIOPort(3))
 
-                    Dim sWinBondDrv As cWinBond = InitWinBond()
+                    Dim sWinBondDrv As cInitWinBondResult = InitWinBond()
                     ' On a driver error no polling happens and bCloseOk stays False. ExitWinBond
                     ' still runs.
                     If Not sWinBondDrv.m_bError Then

@@ -381,7 +381,7 @@ Public Class cDrinksExchangeSending
             If objSales.m_arrSales.Count > 0 Then
                 'Call the service
                 Dim objDrinks As New cDrinksExchange(m_szAppPath, m_objInterface.URL, m_objInterface.TimeOut, m_objInterface.Token, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, gblOptions.cThisECR, gblOptions.szVersionString)
-                Dim objResult As cResult = objDrinks.SendSales(objSales)
+                Dim objResult As cDrinksExchange.cResult = objDrinks.SendSales(objSales)
                 If objResult.m_bError = False Then
                     bResult = True
                 End If

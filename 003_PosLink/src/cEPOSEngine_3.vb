@@ -439,7 +439,7 @@ Partial Public Class cEposEngine
         ' Starts at 1 so the loop is entered. If the timer is already due on entry, 1 is returned
         ' without looking at the folder.
         Dim iReturn As Integer = 1
-        Dim objTimer As New cTimer(iTimeOutSeconds)
+        Dim objTimer As New EposComms.cWaitTimer(iTimeOutSeconds)
         While (iReturn > 0 AndAlso objTimer.TimerNowDue = False)
             szFiles = cUtilities.GetFilesEx(szRunTotalsDir, "*.txt")
             ' A null file list counts as nothing pending.

@@ -600,7 +600,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
                                             ' preview that returns an error refuses the open. The
                                             ' original transaction stays current.
                                             If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.DisplayAllocationRegionOnKitchenPrinter) Then
-                                                Dim objPreRecallReturnVal As cPreRecall = ShowKPPreview(cTrans, objCurrentClerk)
+                                                Dim objPreRecallReturnVal As KEYRETURN_STRUCT = ShowKPPreview(cTrans, objCurrentClerk)
                                                 If objPreRecallReturnVal.iRetCode = EngineEnums.eNumRetCode.ResultError Then
                                                     objTrans = cTrans
                                                     bDontOpen = True

@@ -193,7 +193,7 @@ Partial Public Class cEposEngine
                     Dim Rec As cTransactionItems.cLoyaltyInfo.cCounterResult
                     Dim objInt As New cInterfaces
                     ' The interface is fetched once and reused for every line.
-                    Dim objPeppper As cPepperInterface = CType(objInt.GetInterFace(cInterfaces.eInterfaceType.enumPepper, gblOptions.szAppPath), cPepperInterface)
+                    Dim objPeppper As cInterfaces.cPepperInterface = CType(objInt.GetInterFace(cInterfaces.eInterfaceType.enumPepper, gblOptions.szAppPath), cInterfaces.cPepperInterface)
                     For Each olLine As cTransItem In arrItems
                         Dim arrAdjusts() As cTransactionItems.cLoyaltyInfo.cCounterResult = olLine.GetLoyaltyRewards
                         If arrAdjusts Is Nothing = False AndAlso arrAdjusts.Length > 0 Then

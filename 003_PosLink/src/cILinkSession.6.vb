@@ -121,7 +121,7 @@ Partial Public Class cILinkSession
 
         Dim lLen As Long
         Dim bBuffer() As Byte
-        Dim objTimer As cTimer
+        Dim objTimer As EposComms.cWaitTimer
         Dim iAvai As Integer
         Dim bConnected As Boolean
 
@@ -141,7 +141,7 @@ Partial Public Class cILinkSession
         ' VB array bounds are upper indexes, so a buffer size of 8192 gives 8193 bytes.
         bBuffer = New Byte(lRecvBufferSize) {}
 
-        objTimer = New cTimer(0)
+        objTimer = New EposComms.cWaitTimer(0)
         iAvai = 0
         bConnected = True
         lTotalBytesRec = 0
@@ -262,7 +262,7 @@ Partial Public Class cILinkSession
 
         Dim lLen As Long
         Dim bBuffer() As Byte
-        Dim objTimer As cTimer
+        Dim objTimer As EposComms.cWaitTimer
         Dim iAvai As Integer
         Dim bConnected As Boolean
 
@@ -281,7 +281,7 @@ Partial Public Class cILinkSession
 
         bBuffer = New Byte(lRecvBufferSize) {}
 
-        objTimer = New cTimer(0)
+        objTimer = New EposComms.cWaitTimer(0)
         iAvai = 0
         bConnected = True
         lTotalBytesRec = 0

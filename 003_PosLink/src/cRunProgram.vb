@@ -523,11 +523,11 @@ Public Class cRunProgram
 
     ''' <summary>
     ''' Polls every 500 ms and calls DoEvents so the calling UI thread keeps handling messages. For
-    ''' example, 5 gives cTimer(300). Returns True only if the Exited handler ran before the timer
+    ''' example, 5 gives cWaitTimer(300). Returns True only if the Exited handler ran before the timer
     ''' fell due.
     ''' </summary>
     Public Function WaitForClose(ByVal iTimeOutMins As Integer) As Boolean
-        Dim oTimer As New cTimer(iTimeOutMins * 60)
+        Dim oTimer As New EposComms.cWaitTimer(iTimeOutMins * 60)
 
         Do Until oTimer.TimerNowDue = True
             If m_bProgramExited = True Then Exit Do

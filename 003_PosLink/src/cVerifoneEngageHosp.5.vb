@@ -740,7 +740,7 @@ Partial Public Class cVerifoneEngageHosp
             While Date.Now < dtTimeOut
                 Dim objClient As New EposComms.cSimpleTCPClient
 
-                Dim objConnect As cConnectResult = ConnectSocket(objClient)
+                Dim objConnect As EposComms.cSimpleTCPClient.ConnectResult = ConnectSocket(objClient)
 
                 If objConnect.m_bError = False Then
                     If objClient.Send(objTRecordNew.LastTransactionString & vbCrLf) > 0 Then

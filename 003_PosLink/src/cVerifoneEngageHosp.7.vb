@@ -116,7 +116,7 @@ Partial Public Class cVerifoneEngageHosp
                           ' A different user is signed in, so that user is logged off and the
                           ' session goes on only if the new sign-on succeeds.
                           If (m_objEFTDeviceRec.UserID <> szUserName) Then 'different user to device?
-                            Dim objSaleMgrResult As DoSupervisorLoginResult = DoLogoffProc()
+                            Dim objSaleMgrResult As LogonResult = DoLogoffProc()
 
                             If (objSaleMgrResult.Code = eResultCode.eSuccess) Then
                               bOk = False

@@ -355,7 +355,7 @@ Partial Public Class cVerifoneEngageHosp
                 Else
                     cLog.Log(m_szAppPath, m_eLogID, "ProgressClient Status: " & szRec)
 
-                    Dim objOciusStatus As New cVerifoneEngageHosp.cOciusStatusRec
+                    Dim objOciusStatus As New cOciusStatusRec
 
                     objOciusStatus.DecodeReply(szRec)
 
@@ -367,53 +367,53 @@ Partial Public Class cVerifoneEngageHosp
                         ' e.g. 120 while a PIN is entered and 220 once a card is presented or an
                         ' auth result arrives.
                         Select Case objOciusStatus.StatusID
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eOutOfPaperConfirmationRequired
+                            Case cOciusStatusRec.eStatusIDs.eOutOfPaperConfirmationRequired
                                 Call SetTransTimeout(60)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eAuthorisingTxn
+                            Case cOciusStatusRec.eStatusIDs.eAuthorisingTxn
                                 Call SetTransTimeout(60)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eRegisterForAccountOnFileDecision
+                            Case cOciusStatusRec.eStatusIDs.eRegisterForAccountOnFileDecision
                                 Call SetTransTimeout(60)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eGratuityBeingEntered
+                            Case cOciusStatusRec.eStatusIDs.eGratuityBeingEntered
                                 Call SetTransTimeout(60)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eCardInserted
+                            Case cOciusStatusRec.eStatusIDs.eCardInserted
                                 Call SetTransTimeout(120)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eCardRemoved
+                            Case cOciusStatusRec.eStatusIDs.eCardRemoved
                                 Call SetTransTimeout(30)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eRemoveCard
+                            Case cOciusStatusRec.eStatusIDs.eRemoveCard
                                 Call SetTransTimeout(120)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.ePinEntry
+                            Case cOciusStatusRec.eStatusIDs.ePinEntry
                                 Call SetTransTimeout(120)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eAuthResultReceived
+                            Case cOciusStatusRec.eStatusIDs.eAuthResultReceived
                                 Call SetTransTimeout(220)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eCardPresented
+                            Case cOciusStatusRec.eStatusIDs.eCardPresented
                                 Call SetTransTimeout(220)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.ePrintingCustomerReceipt
+                            Case cOciusStatusRec.eStatusIDs.ePrintingCustomerReceipt
                                 ' The receipt flags are only ever set to True here, never cleared.
                                 m_bCustomerReceiptPrinted = True
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.ePrintingMerchantReceipt
+                            Case cOciusStatusRec.eStatusIDs.ePrintingMerchantReceipt
                                 m_bMerchantReceiptPrinted = True
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eStartingTransaction
+                            Case cOciusStatusRec.eStatusIDs.eStartingTransaction
                                 Call SetTransTimeout(30)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.ePresentCard
+                            Case cOciusStatusRec.eStatusIDs.ePresentCard
                                 Call SetTransTimeout(30)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.ePINEntered
+                            Case cOciusStatusRec.eStatusIDs.ePINEntered
                                 Call SetTransTimeout(30)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eSwipeCard
+                            Case cOciusStatusRec.eStatusIDs.eSwipeCard
                                 Call SetTransTimeout(30)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eCardAppSelection
+                            Case cOciusStatusRec.eStatusIDs.eCardAppSelection
                                 Call SetTransTimeout(30)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eCardNotAccepted
+                            Case cOciusStatusRec.eStatusIDs.eCardNotAccepted
                                 Call SetTransTimeout(30)
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eCardSwiped
+                            Case cOciusStatusRec.eStatusIDs.eCardSwiped
                                 Call SetTransTimeout(30)
 
                             ' These statuses leave the timeout unchanged on purpose. Removing them
                             ' would send them to Case Else, which logs them and forces the timeout
                             ' to 30.
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eInputCapture
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eDisplayCapture
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eReady
-                            Case cVerifoneEngageHosp.cOciusStatusRec.eStatusIDs.eLoginRequired
+                            Case cOciusStatusRec.eStatusIDs.eInputCapture
+                            Case cOciusStatusRec.eStatusIDs.eDisplayCapture
+                            Case cOciusStatusRec.eStatusIDs.eReady
+                            Case cOciusStatusRec.eStatusIDs.eLoginRequired
                             ' Any status not listed is logged with its numeric ID and given the
                             ' short timeout of 30.
                             Case Else

@@ -47,7 +47,7 @@ Public Class cWellanexService
 					m_objService.Timeout = (WebServiceTimeout * 1000)
 
 					' Set proxy
-					Dim objGetProxyResult As PosLink.cProxy.cGetProxyResult = cProxy.GetProxy(m_objThisEcr)
+					Dim objGetProxyResult As cProxy.cGetProxyResult = cProxy.GetProxy(m_objThisEcr)
 					' The proxy is only replaced when GetProxy succeeds. Otherwise the service
 					' keeps its current proxy.
 					If (objGetProxyResult.m_bOK) Then

@@ -82,7 +82,7 @@ Partial Public Class frmChipAndPinProcess
                 ' LoadApp launches the bridge on ILINK_PORT. Only one retry follows, and only if
                 ' the load reports success. A second failure falls through to the error branch
                 ' further down.
-                Dim objLoadResult As cChipAndPin.cLoadResult = cChipAndPin.LoadApp(Me, m_objDevice, ILINK_PORT, m_szAppPath)
+                Dim objLoadResult As cChipAndPin.cLoadAppResult = cChipAndPin.LoadApp(Me, m_objDevice, ILINK_PORT, m_szAppPath)
                 If objLoadResult.m_bLoaded Then
                     objConnectResult = m_objEFTConnectv3Transaction.Connect("127.0.0.1", ILINK_PORT)
                     If objConnectResult.m_bError = True Then

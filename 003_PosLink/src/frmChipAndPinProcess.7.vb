@@ -594,7 +594,7 @@ Partial Public Class frmChipAndPinProcess
                                          ByVal eLogType As cLog.eLogType, ByVal iTermChar As Integer) As cTCP.cTCPWaitResult
 
         Dim bGotReply As Boolean = False
-        Dim objTimeOut As New cTimer(6)
+        Dim objTimeOut As New EposComms.cWaitTimer(6)
 
         Dim objResult As New cTCP.cTCPWaitResult
         objResult.m_szError = String.Empty

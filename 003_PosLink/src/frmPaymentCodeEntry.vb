@@ -102,15 +102,15 @@ Public Class frmPaymentCodeEntry
     End Sub
 
     Private Sub CheckServer()
-        Dim objRequests As EposDatabase.cEPOSFileImportRequests
-        Dim objResult As EposDatabase.cEPOSFileImportRequests.CheckLicenceResult = Nothing
-        Dim eLicenceStatus As EposDatabase.cEPOSFileImportRequests.CheckLicenceResult.LicenceStatus = EposDatabase.cEPOSFileImportRequests.CheckLicenceResult.LicenceStatus.InternalError
+        Dim objRequests As cEPOSFileImportRequests
+        Dim objResult As cEPOSFileImportRequests.CheckLicenceResult = Nothing
+        Dim eLicenceStatus As cEPOSFileImportRequests.LicenceStatus = cEPOSFileImportRequests.LicenceStatus.InternalError
         Dim bCloseForm As Boolean = False
 
         ' If a stop comes during this wait, the loop never runs, but objRequests is still created
         ' and disposed.
         Threading.Thread.Sleep(5000)    '' Wait 5 seconds before first check
-        objRequests = New EposDatabase.cEPOSFileImportRequests(cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.cThisECR, gblOptions.szAppPath, gblOptions.szVersionString, gblOptions.objProxyDetails)
+        objRequests = New cEPOSFileImportRequests(cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.cThisECR, gblOptions.szAppPath, gblOptions.szVersionString, gblOptions.objProxyDetails)
         While m_bCheckServerRunning
             objResult = Nothing
             ' Until options and licence info are loaded, no request is sent and the light stays
@@ -130,7 +130,7 @@ Public Class frmPaymentCodeEntry
                 eLicenceStatus = objResult.Status
                 ' The running-flag test keeps a disabled result from being overwritten by a paid
                 ' key in the same pass.
-                If gblOptions.objLicenceInfo.m_bPayCodeEntered = False AndAlso eLicenceStatus = cEPOSFileImportRequests.CheckLicenceResult.LicenceStatus.PaymentCodeEntered AndAlso objResult.Disabled = False AndAlso m_bCheckServerRunning Then
+                If gblOptions.objLicenceInfo.m_bPayCodeEntered = False AndAlso eLicenceStatus = cEPOSFileImportRequests.LicenceStatus.PaymentCodeEntered AndAlso objResult.Disabled = False AndAlso m_bCheckServerRunning Then
                     Me.ReturnString = gblOptions.objLicenceInfo.CreateKey(gblOptions.objLicenceInfo.PcSerialNo)
                     m_bCheckServerRunning = False
                     bCloseForm = True

@@ -174,7 +174,7 @@ Public Class frmSetPluStockQtyAdvanced
         Title = cUsrTxt.Txt("Plu Stock For") & ": " & m_szPLUDescription
         AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
 
-        Dim eTheme As Themes
+        Dim eTheme As fsButton.Themes
         Dim bDisableBeep As Boolean
 
         ' With no ECR record, the default theme is used and bDisableBeep stays False, so the

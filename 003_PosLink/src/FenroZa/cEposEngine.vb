@@ -483,7 +483,7 @@ Partial Public Class cEposEngine
                                                                                 cGlobalOptions.GetOption.WebServiceUserName,
                                                                                 cGlobalOptions.GetOption.WebServicePassword, gblOptions.cThisECR, gblOptions.szAppPath, gblOptions.szVersionString, gblOptions.objProxyDetails)
 
-    Dim objResult As cEPOSFileImportRequests.ApiCheckResult = Nothing
+    Dim objResult As CoreAPI.ApiCheckResult = Nothing
     ' A failed API check is swallowed and treated like an error result, so the cached result below
     ' is used.
     Try
@@ -508,7 +508,7 @@ Partial Public Class cEposEngine
       ' If there is no server answer and no readable cache, bUseNetCoreApi keeps whatever value it
       ' already had.
       If Not String.IsNullOrEmpty(szData) Then
-        objResult = cSimpleJSONRead.DeserializeJsonObject(Of cEPOSFileImportRequests.ApiCheckResult)(szData)
+        objResult = cSimpleJSONRead.DeserializeJsonObject(Of CoreAPI.ApiCheckResult)(szData)
         If objResult IsNot Nothing Then
           gblOptions.bUseNetCoreApi = objResult.UseNewAPI
           If Not String.IsNullOrEmpty(objResult.ApplicationInsightsConnectionString) Then
