@@ -30,12 +30,6 @@ Public Class FlagsControl
         Me.Invalidate()
     End Sub
 
-    Public Function FlagText(ByVal iBit As Integer) As String
-        Dim szText As String = String.Empty
-        m_objDescriptions.TryGetValue(iBit, szText)
-        Return szText
-    End Function
-
     Public Sub ClearFlagDescriptions()
         m_objDescriptions.Clear()
         Me.Invalidate()

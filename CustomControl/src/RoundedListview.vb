@@ -56,21 +56,9 @@ Public Class RoundedListview
             m_objRowColours(iLine) = objColour
         End Sub
 
-        Public Function RowColour(ByVal iLine As Integer) As Color
-            Dim objColour As Color = Color.Empty
-            m_objRowColours.TryGetValue(iLine, objColour)
-            Return objColour
-        End Function
-
         Public Sub SetRowBold(ByVal iLine As Integer, ByVal bBold As Boolean)
             m_objRowBold(iLine) = bBold
         End Sub
-
-        Public Function RowBold(ByVal iLine As Integer) As Boolean
-            Dim bBold As Boolean = False
-            m_objRowBold.TryGetValue(iLine, bBold)
-            Return bBold
-        End Function
 
         ''' <summary>The highest value a spin cell may be set to.</summary>
         Public Sub SetMaxVal(ByVal iCol As Integer, ByVal iLine As Integer, ByVal objValue As Object)
