@@ -50,6 +50,13 @@ Public Class ReceiptDesign
     End Enum
 
     Public Class ObjectClass
+        ''' <summary>The alignments a field offers, as the StringAlignment stored in Justification.</summary>
+        Public Enum eJustification
+            Left = StringAlignment.Near
+            Centre = StringAlignment.Center
+            Right = StringAlignment.Far
+        End Enum
+
         Public Property Col As Object
         Public Property DataBaseID As Object
         Public Property Deleted As Boolean
@@ -64,6 +71,11 @@ Public Class ReceiptDesign
         Public Property Row As Object
         Public Property Text As Object
         Public Property Zone As Object
+
+        ''' <summary>A copy of the field as it is now (the values it holds, not the objects they point to).</summary>
+        Public Function Clone() As ObjectClass
+            Return CType(Me.MemberwiseClone(), ObjectClass)
+        End Function
     End Class
 
     Public Class ReceiptDesignEventArgs

@@ -30,8 +30,8 @@ Public Class ReportView
     End Property
 
     ''' <summary>The width the text takes in the report font (fFontSize -1 = the control's font size).</summary>
-    Public Function GetCharWidth(ByVal szText As String, ByVal fFontSize As Single, ByVal eStyle As FontStyle) As Single
-        Dim objFont As Font = cFonts.GetFont(Me.Font.Name, If(fFontSize <= 0, Me.Font.Size, fFontSize), eStyle)
+    Public Function GetCharWidth(ByVal szText As String, Optional ByVal fFontSize As Single = -1, Optional ByVal objFontStyle As FontStyle = FontStyle.Regular) As Single
+        Dim objFont As Font = cFonts.GetFont(Me.Font.Name, If(fFontSize <= 0, Me.Font.Size, fFontSize), objFontStyle)
         Using objGraphics As Graphics = Me.CreateGraphics()
             Return objGraphics.MeasureString(If(szText, String.Empty), objFont).Width
         End Using

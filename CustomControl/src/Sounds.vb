@@ -19,6 +19,46 @@ Public Class Sounds
             End Sub)
     End Sub
 
+    Private Shared m_objClick As IO.MemoryStream
+    Private Shared m_objClickPlayer As Media.SoundPlayer
+
+    ''' <summary>
+    ''' The sound a key press makes, as a WAV stream in memory (a short 1 kHz tone: the till ships
+    ''' no sound file for it). It is made once, on the first call, and kept for KeyClick.
+    ''' </summary>
+    Public Shared Function GetSoundStream() As IO.Stream
+        SyncLock GetType(Sounds)
+            If m_objClick Is Nothing Then
+                Const RATE As Integer = 22050
+                Dim iSamples As Integer = RATE * 30 \ 1000
+                m_objClick = New IO.MemoryStream()
+                Dim objWriter As New IO.BinaryWriter(m_objClick)
+                objWriter.Write(Text.Encoding.ASCII.GetBytes("RIFF")) : objWriter.Write(36 + iSamples * 2)
+                objWriter.Write(Text.Encoding.ASCII.GetBytes("WAVEfmt ")) : objWriter.Write(16) : objWriter.Write(CShort(1)) : objWriter.Write(CShort(1))
+                objWriter.Write(RATE) : objWriter.Write(RATE * 2) : objWriter.Write(CShort(2)) : objWriter.Write(CShort(16))
+                objWriter.Write(Text.Encoding.ASCII.GetBytes("data")) : objWriter.Write(iSamples * 2)
+                For iSample As Integer = 0 To iSamples - 1
+                    objWriter.Write(CShort(Math.Sin(2 * Math.PI * 1000 * iSample / RATE) * 8000))
+                Next
+                objWriter.Flush()
+                m_objClick.Position = 0
+                m_objClickPlayer = New Media.SoundPlayer(m_objClick)
+            End If
+            Return m_objClick
+        End SyncLock
+    End Function
+
+    ''' <summary>Plays the key press sound (see GetSoundStream); with no sound device it is skipped.</summary>
+    Friend Shared Sub KeyClick()
+        GetSoundStream()
+        Try
+            m_objClick.Position = 0
+            m_objClickPlayer.Play()
+        Catch ex As Exception
+            ' No sound device on this machine: the click is skipped.
+        End Try
+    End Sub
+
     Private Shared Sub Beep(ByVal iFrequency As Integer, ByVal iDuration As Integer)
         Try
             Console.Beep(Math.Max(37, Math.Min(32767, iFrequency)), Math.Max(1, iDuration))

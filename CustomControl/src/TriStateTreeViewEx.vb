@@ -52,6 +52,31 @@ Public Class TriStateTreeViewEx
         Return eState
     End Function
 
+    Private m_arrCols As New List(Of TriStateTreeCol)
+
+    ''' <summary>
+    ''' Adds a text column: each node then shows, at the column's position, the text its
+    ''' TriStateTreeTagData holds for that column.
+    ''' </summary>
+    Public Sub AddCol(ByVal objCol As TriStateTreeCol)
+        m_arrCols.Add(objCol)
+        Me.DrawMode = TreeViewDrawMode.OwnerDrawText
+        Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnDrawNode(ByVal e As DrawTreeNodeEventArgs)
+        e.DrawDefault = True
+        MyBase.OnDrawNode(e)
+        Dim objData As TriStateTreeTagData = TryCast(e.Node.Tag, TriStateTreeTagData)
+        If objData Is Nothing Then Exit Sub
+        For Each objCol As TriStateTreeCol In m_arrCols
+            If objCol.m_bVisible AndAlso objCol.m_iPosition > e.Bounds.Left Then
+                TextRenderer.DrawText(e.Graphics, objData.ColText(objCol.m_iCol), If(e.Node.NodeFont, Me.Font),
+                                      New Point(objCol.m_iPosition, e.Bounds.Top), Me.ForeColor)
+            End If
+        Next
+    End Sub
+
     Public Sub Clear()
         Me.Nodes.Clear()
         m_objStates.Clear()

@@ -167,4 +167,11 @@ Public Class fsButton
     Public Property StickyKey As Boolean
     Public Property TextPosition As Theme.TextAlignment
     Public Property ThemeColor As Color
+
+    ''' <summary>Shows the cancel picture on the button, left of its text (the art is the blank placeholder).</summary>
+    Public Sub SetCancelImage()
+        ButtonImage = New Bitmap(1, 1)
+        ImagePosition = Theme.ImagePosition.LeftOfText
+        Invalidate()
+    End Sub
 End Class

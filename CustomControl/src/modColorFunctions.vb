@@ -102,7 +102,7 @@ Public Module modColorFunctions
     End Function
 
     ''' <summary>Fills a rectangle whose corners are rounded with the given radius.</summary>
-    Public Sub FillRoundedRectangle(ByVal objBrush As Brush, ByVal iRadius As Integer, ByVal objRect As Rectangle, ByVal e As PaintEventArgs)
+    Public Sub FillRoundedRectangle(ByVal objBrush As Brush, ByVal iRadius As Integer, ByVal objRect As Rectangle, ByVal objGraphics As Graphics)
         If objRect.Width <= 0 OrElse objRect.Height <= 0 Then Exit Sub
         Dim iDiameter As Integer = Math.Max(1, Math.Min(iRadius * 2, Math.Min(objRect.Width, objRect.Height)))
         Using objPath As New Drawing2D.GraphicsPath()
@@ -111,7 +111,7 @@ Public Module modColorFunctions
             objPath.AddArc(objRect.Right - iDiameter, objRect.Bottom - iDiameter, iDiameter, iDiameter, 0, 90)
             objPath.AddArc(objRect.Left, objRect.Bottom - iDiameter, iDiameter, iDiameter, 90, 90)
             objPath.CloseFigure()
-            e.Graphics.FillPath(objBrush, objPath)
+            objGraphics.FillPath(objBrush, objPath)
         End Using
     End Sub
 End Module
