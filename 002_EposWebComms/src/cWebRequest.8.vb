@@ -9,7 +9,7 @@ Partial Public Class cWebRequest
     ''' encoding, whereas DoGETRequest starts timing on entry. A 301 resends the same body to the
     ''' new Location.
     ''' </summary>
-    Public Function DoPostRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, ByVal szAccept As String) As cWebRequestResult
+    Public Function DoPostRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, Optional ByVal szAccept As String = "") As cWebRequestResult
 
         Dim objRet As New cWebRequestResult
         Dim objResp As System.Net.HttpWebResponse = Nothing

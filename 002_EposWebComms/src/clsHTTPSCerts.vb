@@ -26,6 +26,27 @@ Public Class cHttpsCerts
         Public m_bAlreadyHandled As Boolean
         Public m_lProtocols As Long
         Public m_bChanged As Boolean
+
+        Public ReadOnly Property IsError() As Boolean
+            Get
+                Return m_bError
+            End Get
+        End Property
+
+        Public ReadOnly Property ErrorMessage() As String
+            Get
+                Return m_szError
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The protocols in force once HandleTLS has run (m_lProtocols keeps the ones before).
+        ''' </summary>
+        Public ReadOnly Property NewProtocols() As Long
+            Get
+                Return SecurityProtocol()
+            End Get
+        End Property
     End Class
 
     Public Shared Sub DontHandleTLS()

@@ -94,7 +94,7 @@ Public Class c5LoyaltyRequests
                 ' Only WebReqError counts as a failure. Any other code is treated as a response
                 ' and its body is logged. For this call the body is not otherwise used, so a
                 ' server-side rejection is not reported in the result.
-                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.WebReqError Then
+                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     objRet.m_bError = True
                     FormatError(objRet.m_szError, objWebRet)
                     cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "Use Voucher Error: " & objWebRet.m_szError)
@@ -365,7 +365,7 @@ Public Class c5LoyaltyRequests
                             Return objRet
                         End If
                     End If
-                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.WebReqError Then
+                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                         objRet.m_bError = True
                         FormatError(objRet.m_szError, objWebRet)
                         cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "RedeemPoints Error: " & objWebRet.m_szError)
@@ -489,7 +489,7 @@ Public Class c5LoyaltyRequests
         cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "PostTransactionJSON POST: " & szDataToPost)
         Dim objWebRet As cWebRequest.cWebRequestResult = Me.m_objWebRequests.DoPostRequest(MakeURL("save_transaction"), objHeadersToSend, szDataToPost, "application/json", "application/json")
 
-        If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.WebReqError Then
+        If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objRet.m_bError = True
             FormatError(objRet.m_szError, objWebRet)
             cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "PostTransactionJSON Error: " & objWebRet.m_szError)
@@ -772,7 +772,7 @@ Public Class c5LoyaltyRequests
         cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "UpdateVerifyResult POST: " & szJSON)
         Dim objWebRet As cWebRequest.cWebRequestResult = Me.m_objWebRequests.DoPostRequest(MakeURL("user_profile"), objHeadersToSend, szJSON, "application/json", "application/json")
 
-        If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.WebReqError Then
+        If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objRet.m_bError = True
             ' This result has no m_szError, so transport errors are written into m_szStatus.
             FormatError(objRet.m_szStatus, objWebRet)
@@ -798,7 +798,7 @@ Public Class c5LoyaltyRequests
 
         cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "UpdateOrder POST: " & szOrderJSON)
         Dim objWebRet As cWebRequest.cWebRequestResult = Me.m_objWebRequests.DoPostRequest(MakeURL("update_transaction"), objHeadersToSend, szOrderJSON, "application/json", "application/json")
-        If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.WebReqError Then
+        If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objRet.m_bError = True
             FormatError(objRet.m_szError, objWebRet)
             cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "UpdateOrder Error: " & objWebRet.m_szError)
@@ -857,7 +857,7 @@ Public Class c5LoyaltyRequests
                     objWebRet = Me.m_objWebRequests.DoPostRequest(MakeURL("charge"), objHeadersToSend, szPostData, "application/json", "application/json")
                 End If
 
-                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.WebReqError Then
+                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     objRet.m_bError = True
                     FormatError(objRet.m_szError, objWebRet)
                     cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "MakePayment Error: " & objWebRet.m_szError)
@@ -899,7 +899,7 @@ Public Class c5LoyaltyRequests
                     cLog.Log(m_szAppPath, cLog.eLogType.Loyalty, "UserProfile POST: " & szURL & " Data: " & szPostData)
                     Dim objWebRet As cWebRequest.cWebRequestResult = m_objWebRequests.DoPUTRequest(szURL, objHeadersToSend, szPostData, "application/json", "application/json")
 
-                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.WebReqError Then
+                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                         objRet.m_bError = True
                         FormatError(objRet.m_szError, objWebRet)
                         'main point of failure is here where the web request fails before sending anything.

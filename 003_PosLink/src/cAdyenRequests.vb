@@ -197,7 +197,7 @@ Public Class cAdyenRequests
         ' A reply that carries an EventNotification instead of a PaymentResponse is treated as a
         ' failure, alongside a transport error and a Result of "Failure".
         Dim szTransactionEndResponse As String = JSON.GetString("SaleToPOIRequest.EventNotification.EventDetails")
-        If (objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eConnectionError) _
+        If (objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError) _
             OrElse (objRet.m_szTransactionResult = "Failure") _
             OrElse (szTransactionEndResponse.Length > 0) Then
 
@@ -434,7 +434,7 @@ Public Class cAdyenRequests
 
         ' Any reply other than a connection error counts as cancelled, even if the terminal
         ' refused the abort.
-        If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eConnectionError Then
+        If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objRet.m_bError = True
             objRet.m_szError = objRes.m_szError
             cLog.Log(m_szAppPath, m_eLogType, "Adyen CancelTransaction Error: " & objRes.m_szError)

@@ -1047,7 +1047,7 @@ Public Class cAtreemoRequests
             objRes = objFileReq.ProxyRequest(objRes.m_szMethodUsed, objRes.m_szURLUsed, objRes.m_objHeaders, objRes.m_szDataToPostUsed, objRes.m_szContentTypeUsed, objRes.m_szAccecptUsed)
             objFileReq.Dispose()
             objFileReq = Nothing
-            If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 ' Set only on a proxy success. A failed proxy attempt leaves the flag as it
                 ' was and logs the proxy's own error.
                 m_bProxyFallBackOn = True
@@ -1089,7 +1089,7 @@ Public Class cAtreemoRequests
             ' This must run before the error code is tested. On a TLS failure it replaces
             ' objWebRes with the result of the same request sent through the proxy.
             FallBackToProxy(objWebRes)
-            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 objRes.m_szData = objWebRes.m_szData
                 If objWebRes.m_szData.Length > 0 Then
                     Dim objJSON As New cSimpleJSONRead(objWebRes.m_szData)
@@ -1170,7 +1170,7 @@ Public Class cAtreemoRequests
             Dim szURL As String = MakeURL(szURLPart)
             cLog.Log(m_szAppPath, m_eLogId, "GET Sending: To: " & szURL)
             objWebRes = m_objWebRequests.DoGETRequest(szURL, objHeader, "application/json", "application/json")
-            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 cLog.Log(m_szAppPath, m_eLogId, "GET Response: " & objWebRes.m_szData)
             Else
                 cLog.Log(m_szAppPath, m_eLogId, "GET Error: " & CInt(objWebRes.m_iStatusCode))
@@ -1180,7 +1180,7 @@ Public Class cAtreemoRequests
             FallBackToProxy(objWebRes)
         Else
             objWebRes = New cWebRequest.cWebRequestResult
-            objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eRequest
+            objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objWebRes.m_szError = DecodeError(objToken.m_szError)
         End If
         Return objWebRes
@@ -1202,7 +1202,7 @@ Public Class cAtreemoRequests
             cLog.Log(m_szAppPath, m_eLogId, "POST Sending: To: " & szURL)
             cLog.Log(m_szAppPath, m_eLogId, "POST Data: " & szData)
             objWebRes = m_objWebRequests.DoPostRequest(szURL, objHeader, szData, "application/json", "application/json")
-            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 cLog.Log(m_szAppPath, m_eLogId, "POST Response: " & objWebRes.m_szData)
             Else
                 cLog.Log(m_szAppPath, m_eLogId, "POST Error: " & CInt(objWebRes.m_iStatusCode))
@@ -1212,7 +1212,7 @@ Public Class cAtreemoRequests
             FallBackToProxy(objWebRes)
         Else
             objWebRes = New cWebRequest.cWebRequestResult
-            objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eRequest
+            objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objWebRes.m_szError = DecodeError(objToken.m_szError)
         End If
         Return objWebRes
@@ -1231,7 +1231,7 @@ Public Class cAtreemoRequests
             szAddPart = "api/Transaction/Post"
         End If
         Dim objWebRes As cWebRequest.cWebRequestResult = MakePostRequest(szAddPart, objToken, szJson)
-        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             Dim objJSON As New cSimpleJSONRead(objWebRes.m_szData)
             Dim bGoodResponse As Boolean
             ' The two endpoints answer in different shapes. A top-level response field marks
@@ -1920,7 +1920,7 @@ Public Class cAtreemoRequests
 
         Dim objToken As cGetAccessTokenResult = Nothing
         objWebRes = Me.MakeGetRequest("api/User/GetAllowedBrands", objToken)
-        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             Dim objJSON As New cSimpleJSONRead(objWebRes.m_szData)
             Dim bGoodResponse As Boolean = objJSON.GetBool("ResponseStatus")
             If bGoodResponse Then
@@ -1973,7 +1973,7 @@ Public Class cAtreemoRequests
         Dim lLocationID As Long = cUtilities.StringToLong(szLocationID)
 
         objWebRes = MakeGetRequest("api/Loyalty/GetBalance?customerid=" & lCustomerID, objToken)
-        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             objJSON = New cSimpleJSONRead(objWebRes.m_szData)
             objRes.m_lInitialPointBalance = objJSON.GetLong("PointBalance")
             objRes.m_dInitialCashBalance = CDec(objJSON.GetDouble("CashBalance"))
@@ -2031,7 +2031,7 @@ Public Class cAtreemoRequests
                     objWebRes = MakePostRequest("api/Loyalty/RefundByAmount", objToken, szData)
             End Select
             If objWebRes IsNot Nothing Then
-                If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                     ' The post-transaction balances are stored next to the initial ones, so
                     ' PointsUsed, CashUsed and CashGained can be derived from the difference.
@@ -2080,13 +2080,13 @@ Public Class cAtreemoRequests
         objWebRes = MakeGetRequest("api/contact/findcontactbymembernumber?MemberNumber=" & szCardNo, objToken)
 
 
-        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             objJSON = New cSimpleJSONRead(objWebRes.m_szData)
             objRes.m_bResponse = objJSON.GetBool("response")
             If objRes.m_bResponse Then
                 objRes.m_lCtcID = objJSON.GetLong("CtcID")
                 objWebRes = MakeGetRequest("api/Contact/Get/" & objRes.m_lCtcID, objToken)
-                If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                     objRes.m_szLastName = objJSON.GetString("LastName")
                     objRes.m_lCpyID = objJSON.GetLong("CpyID")
@@ -2126,7 +2126,7 @@ Public Class cAtreemoRequests
                     ' contact record.
                     objRes.m_lLocationID = LocationID
                     objWebRes = MakeGetRequest("api/Loyalty/GetBalance?customerid=" & objRes.m_lCtcID, objToken)
-                    If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                    If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                         objRes.m_iResponseCode = 0
                         objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                         objRes.m_lPointBalance = objJSON.GetLong("PointBalance")
@@ -2171,7 +2171,7 @@ Public Class cAtreemoRequests
         Dim objToken As cGetAccessTokenResult = Nothing
         Dim szNewJson As String = GetSearchJson(lBrandId, "MemberNumber", szCardNo)
         objWebRes = MakePostRequest("api/Customer/FindCustomerDetails", objToken, szNewJson)
-        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             Dim objJSON As New cSimpleJSONRead(objWebRes.m_szData)
             objRes.m_bResponse = objJSON.GetBool("ResponseStatus")
             ' Read whether or not ResponseStatus is true, so callers can see the service's
@@ -2223,7 +2223,7 @@ Public Class cAtreemoRequests
                         ' The balance read reuses the token from the search. If it fails, the
                         ' customer details stay filled in, but m_bError is set.
                         objWebRes = MakeGetRequest("api/Loyalty/GetBalance?customerid=" & objRes.m_lCtcID, objToken)
-                        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                             objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                             objRes.m_lPointBalance = objJSON.GetLong("PointBalance")
                             objRes.m_dCashBalance = objJSON.GetDouble("CashBalance")
@@ -2268,7 +2268,7 @@ Public Class cAtreemoRequests
         Select Case szSearchField.ToLower
             Case "vouchercode"
                 objWebRes = MakeGetRequest("api/Contact/FindByVoucherCode?VoucherCode=" & szSearchText, objToken)
-                If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                     objRes.m_bResponse = objJSON.GetBool("response")
                     If objRes.m_bResponse Then
@@ -2305,7 +2305,7 @@ Public Class cAtreemoRequests
         Dim objToken As cGetAccessTokenResult = Nothing
         Dim szNewJson As String = GetSearchJson(lBrandId, szSearchField, szSearchText)
         objWebRes = MakePostRequest("api/Customer/FindCtcID", objToken, szNewJson)
-        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             objJSON = New cSimpleJSONRead(objWebRes.m_szData)
             objRes.m_bResponse = objJSON.GetBool("ResponseStatus")
             If objRes.m_bResponse Then
@@ -2373,7 +2373,7 @@ Public Class cAtreemoRequests
             szData &= cUtilities.AddJSONField("RedemptionID", szRedemptionID, True, False)
             szData &= "}"
             objWebRes = MakePostRequest("api/Voucher/ConfirmRedeemvoucher", objToken, szData)
-            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                 objRes.m_bResponse = objJSON.GetBool("response")
                 If objRes.m_bResponse Then
@@ -2407,7 +2407,7 @@ Public Class cAtreemoRequests
             szData &= cUtilities.AddJSONField("Comments", "Correction From POS", True, False)
             szData &= "}"
             objWebRes = MakePostRequest("api/Voucher/Reactivate", objToken, szData)
-            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                 objRes.m_bResponse = objJSON.GetBool("response")
                 If objRes.m_bResponse Then
@@ -2442,7 +2442,7 @@ Public Class cAtreemoRequests
             szData &= cUtilities.AddJSONField("LocationID", LocationID, False, False)
             szData &= "}"
             objWebRes = MakePostRequest("api/voucher/validatevoucher", objToken, szData)
-            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                 objRes.m_bResponse = objJSON.GetBool("response")
                 If objRes.m_bResponse Then
@@ -2486,7 +2486,7 @@ Public Class cAtreemoRequests
             ' The token is fetched before the request so a token failure can be reported with
             ' its own decoded message.
             objWebRes = MakeGetRequest("api/Location/GetByUserID?Generic=Generic-value", objToken)
-            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+            If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 objJSON = New cSimpleJSONRead(objWebRes.m_szData)
                 objRes.m_bResponse = objJSON.GetBool("Response")
                 If objRes.m_bResponse Then

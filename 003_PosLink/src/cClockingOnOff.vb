@@ -530,7 +530,7 @@ Public Class cClockingOnOff
 
             ' Only eCommsError stops here. Any other error code from the GET request still goes on
             ' to open the page.
-            If objRequest.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eCommsError Then
+            If objRequest.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 objRetvalue.ReturnCode = cClockOnResult.eNumRetCode.ResultError
                 objRetvalue.Text = objRequest.m_szError
                 objRetvalue.m_eNewStatus = EposComms.cTAClerkStatus.cTAClerkStatusRec.eStatus.eUnknown

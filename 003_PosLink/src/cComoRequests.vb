@@ -1088,7 +1088,7 @@ Public Class cComoRequests
                 ' so the body is wrapped here.
                 szData = "{" & szData & "}" & CR
                 Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/getBenefits?expand=discountByDiscount", szData, True)
-                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                     Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
                     objRet.m_szStatus = objReader.GetString("Status")
                     ' totalDiscountsSum is stored as read, in the service's cents, while the
@@ -1185,7 +1185,7 @@ Public Class cComoRequests
                 szData &= "}" & CR
 
                 Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/cancelPayment", szData, True)
-                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                     Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
                     objRet.m_szStatus = objReader.GetString("Status")
                     objRet.m_szType = objReader.GetString("type")
@@ -1222,7 +1222,7 @@ Public Class cComoRequests
         ' URL comes back from DoPOSTRequest as "No URL Set". The reply body is not read; only the
         ' error fields are filled.
         Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/payment", szData, True)
-        If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+        If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
             Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
 
         Else
@@ -1245,7 +1245,7 @@ Public Class cComoRequests
                 ' payment, with amount 0 and no purchase.
                 szData = Me.MakePayMentData(szComoCardNo, Nothing, 0, szGiftCardNo, eComoIdentifier)
                 Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/payment?mode=query", szData, True)
-                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                     Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
                     objRet.m_szStatus = objReader.GetString("Status")
                     objRet.m_dNewBalance = (CType(objReader.GetInteger("updatedBalance.monetary"), Double) / 100)
@@ -1295,7 +1295,7 @@ Public Class cComoRequests
                 Dim szData As String
                 szData = Me.MakePayMentData(szCardNo, objPurchase, dAmount, szVerificationCode, eComoIdentifier)
                 Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/payment?mode=pay", szData, True)
-                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                     Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
                     objRet.m_szStatus = objReader.GetString("Status")
                     objRet.m_szConfirmation = objReader.GetString("confirmation")
@@ -1378,7 +1378,7 @@ Public Class cComoRequests
                 szData = Me.MakePayMentData(szPhoneNo, objPurcahse, dAmount, szVerificationCode, eComoIdentifier)
                 ' szMode is appended to the query string as given, without encoding.
                 Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/payment?mode=" & szMode, szData, True)
-                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                     Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
                     objRet.m_szStatus = objReader.GetString("Status")
                     objRet.m_szConfirmation = objReader.GetString("confirmation")
@@ -1493,7 +1493,7 @@ Public Class cComoRequests
     ''' </summary>
     Public Sub SubmitPurchase(ByVal szJson As String, ByRef objRet As cSubmitPurchaseResult)
         Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/submitPurchase", szJson, True)
-        If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+        If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
             Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
             objRet.m_szStatus = objReader.GetString("Status")
             objRet.m_szConfirmation = objReader.GetString("confirmation")
@@ -1565,7 +1565,7 @@ Public Class cComoRequests
                 szData &= Me.AddJSONField("confirmation", szConfirmation, True) & CR
                 szData &= "}" & CR
                 Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = Me.DoPOSTRequest("api/v4/cancelPurchase", szData, True)
-                If (objReqRes.m_eErrorCode <> EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+                If (objReqRes.m_eErrorCode <> EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                     Dim objErr As cErrorResult = Me.DecodeError(objReqRes.m_szError)
                     objRet.m_bError = True
                     objRet.m_szError = objErr.m_szError
@@ -1671,7 +1671,7 @@ Public Class cComoRequests
                     objReqRes = Me.DoPOSTRequest("api/v4/getMemberDetails", szData, True)
                 End If
 
-                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None) Then
+                If (objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                     Dim objReader As New EposDatabase.cSimpleJSONRead(objReqRes.m_szData)
                     objRet.m_szStatus = objReader.GetString("Status")
                     Me.ReadMemberNotes(objReader, objRet.m_objMemberNotes)
@@ -1767,13 +1767,13 @@ Public Class cComoRequests
             ' bLog is set. All callers here pass True.
             Dim objRet As EposWebComms.cWebRequest.cWebRequestResult = Me.m_objWebRequests.DoPostRequest(szWholeURL, objHeaders, szData, "application/json", "application/json")
             Select Case objRet.m_eErrorCode
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.JSONDecodeFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.SendRequestFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.SetHeaderFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Timeout
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.UnknownURLTypeFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.URLFormatFailure
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             End Select
             If bLog Then
                 EposDatabase.cLog.Log(Me.m_szAppPath, EposDatabase.cLog.eLogType.PosLink, "Response ->> " & objRet.m_szData & " Stat: " & CType(objRet.m_iStatusCode, Integer) & " Err: " & objRet.m_szError)
@@ -1784,7 +1784,7 @@ Public Class cComoRequests
             Dim objRet As New EposWebComms.cWebRequest.cWebRequestResult
             ' Callers see a missing URL as UnknownURLTypeFailure with "No URL Set". The public
             ' methods check the URL first and report "No URL Configured" instead.
-            objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.UnknownURLTypeFailure
+            objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objRet.m_szError = "No URL Set"
             Return objRet
         End If
@@ -1801,13 +1801,13 @@ Public Class cComoRequests
             End If
             Dim objRet As EposWebComms.cWebRequest.cWebRequestResult = Me.m_objWebRequests.DoPUTRequest(szWholeURL, objHeaders, szData, "application/json", "application/json")
             Select Case objRet.m_eErrorCode
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.None
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.JSONDecodeFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.SendRequestFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.SetHeaderFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Timeout
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.UnknownURLTypeFailure
-                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.URLFormatFailure
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
+                Case EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             End Select
             If bLog Then
                 EposDatabase.cLog.Log(Me.m_szAppPath, EposDatabase.cLog.eLogType.PosLink, "Response ->> " & objRet.m_szData & " Stat: " & CType(objRet.m_iStatusCode, Integer) & " Err: " & objRet.m_szError)
@@ -1815,7 +1815,7 @@ Public Class cComoRequests
             Return objRet
         Else
             Dim objRet As New EposWebComms.cWebRequest.cWebRequestResult
-            objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.UnknownURLTypeFailure
+            objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objRet.m_szError = "No URL Set"
             Return objRet
         End If
@@ -1853,7 +1853,7 @@ Public Class cComoRequests
             Me.ConstructHeaders(objHeaders)
             EposDatabase.cLog.Log(Me.m_szAppPath, eLogType, "GET ->> " & szWholeURL)
             Dim objRet As EposWebComms.cWebRequest.cWebRequestResult = Me.m_objWebRequests.DoGETRequest(szWholeURL, objHeaders, "application/json", "application/json")
-            If (objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.UnknownURLTypeFailure) Then
+            If (objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError) Then
                 EposDatabase.cLog.Log(Me.m_szAppPath, eLogType, "Response ->> " & objRet.m_szData & " Stat: " & CType(objRet.m_iStatusCode, Integer) & " Err: " & objRet.m_szError)
             Else
                 EposDatabase.cLog.Log(Me.m_szAppPath, eLogType, "Response ->> " & objRet.m_szData & " Stat: " & CType(objRet.m_iStatusCode, Integer) & " Err: " & objRet.m_szError)
@@ -1862,7 +1862,7 @@ Public Class cComoRequests
             Return objRet
         Else
             Dim objRet As New EposWebComms.cWebRequest.cWebRequestResult
-            objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.UnknownURLTypeFailure
+            objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objRet.m_szError = "No URL Set"
             Return objRet
         End If

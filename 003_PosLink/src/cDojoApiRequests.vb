@@ -201,7 +201,7 @@ Public Class cDojoApiRequests
         End Select
         cLog.Log(m_szAppPath, m_eLogType, "ChargePreAuth URL: " & szURL & " Json: " & szSend)
         objWebResult = m_objWebRequests.DoPostRequest(szURL, objHeader, szSend, "application/json", AcceptString)
-        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objResult.m_bError = True
             objResult.m_szError = DecodeError(objWebResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "ChargePreAuth Error: " & objWebResult.m_szError & " Resp: " & objWebResult.m_iStatusCode)
@@ -236,7 +236,7 @@ Public Class cDojoApiRequests
         ' Uses the id of the current terminal session, so this is only meaningful while
         ' DoTransaction is polling.
         objWebResult = m_objWebRequests.DoPUTRequest(MakeURL("terminal-sessions/" & m_objDoTransactionResult.m_objTerminalSession.m_szId & "/signature", String.Empty), objHeader, szSend, "application/json", AcceptString)
-        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objResult.m_bError = True
             objResult.m_szError = DecodeError(objWebResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "Confirm signature Error: " & objWebResult.m_szError & " Resp: " & objWebResult.m_iStatusCode)
@@ -270,7 +270,7 @@ Public Class cDojoApiRequests
         ' Only requests cancellation. Polling continues until the service reports a final status
         ' such as Canceled.
         objWebResult = m_objWebRequests.DoPUTRequest(MakeURL("terminal-sessions/" & m_objDoTransactionResult.m_objTerminalSession.m_szId & "/cancel", String.Empty), objHeader, "", "application/json", AcceptString)
-        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objResult.m_bError = True
             objResult.m_szError = DecodeError(objWebResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "CancelTransaction Error: " & objWebResult.m_szError & " Resp: " & objWebResult.m_iStatusCode)
@@ -308,7 +308,7 @@ Public Class cDojoApiRequests
             Dim objHeader As cWebRequest.cHeaderInfo = MakeRequestHeaders()
 
             Dim objWebResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoDELETERequest(MakeURL("payment-intents/" & objPaymentIntent.m_szId, String.Empty), objHeader, "application/json", AcceptString)
-            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 objResult.DecodeResponse(objWebResult.m_szData)
             Else
                 objResult.m_bError = True
@@ -332,7 +332,7 @@ Public Class cDojoApiRequests
             cLog.Log(m_szAppPath, m_eLogType, "In GetPaymentIntent URL: " & szURL)
             Dim objHeader As cWebRequest.cHeaderInfo = MakeRequestHeaders()
             Dim objWebResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoGETRequest(szURL, objHeader, "application/json", AcceptString)
-            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 cLog.Log(m_szAppPath, m_eLogType, "GOT ->> & " & objWebResult.m_szData)
                 objResult.DecodeResponse(objWebResult.m_szData)
             Else
@@ -366,7 +366,7 @@ Public Class cDojoApiRequests
         Dim objHeader As cWebRequest.cHeaderInfo = MakeRequestHeaders()
         Dim objWebResult As cWebRequest.cWebRequestResult = Nothing
         objWebResult = m_objWebRequests.DoPostRequest(MakeURL("payment-intents", String.Empty), objHeader, szJSON, "application/json", AcceptString)
-        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogType, "GOT ->> " & objWebResult.m_szData)
             objResult.DecodeResponse(objWebResult.m_szData)
         Else
@@ -400,7 +400,7 @@ Public Class cDojoApiRequests
             Dim objHeader As cWebRequest.cHeaderInfo = MakeRequestHeaders()
 
             Dim objWebResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(MakeURL("terminal-sessions", String.Empty), objHeader, syJSON, "application/json", AcceptString)
-            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 cLog.Log(m_szAppPath, m_eLogType, "GOT ->> " & objWebResult.m_szData)
                 Dim objJSON As New cSimpleJSONRead(objWebResult.m_szData)
                 objResult.DecodeResponse("", objJSON)
@@ -1831,7 +1831,7 @@ Public Class cDojoApiRequests
                 ' Polling uses its own request object, apart from m_objWebRequests, which
                 ' ConfirmSignature and CancelTransaction use while a session is running.
                 objWebResult = m_objPollWebRequests.DoGETRequest(MakeURL("terminal-sessions/" & m_objDoTransactionResult.m_objTerminalSession.m_szId, ""), objHeader, "application/json", AcceptString)
-                If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+                If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     iErrCounter += 1
                     ' Up to three HTTP errors in a row are tolerated, and the fourth ends the
                     ' session with an error. Errors retry at once without the 500 ms pause, and
@@ -1919,7 +1919,7 @@ Public Class cDojoApiRequests
             szCode &= "\" & sztid
         End If
         objResp = m_objWebRequests.DoGETRequest(MakeURL(szCode, ""), objHeader, "application/json", AcceptString)
-        If objResp.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+        If objResp.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objResult.m_bError = True
             objResult.m_szError = DecodeError(objResp.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "In GetTerminals Error: " & objResp.m_szError)

@@ -66,7 +66,7 @@ Public Class cDrinksExchange
         ' This may replace objRet with the proxy's result, so the check below sees the final
         ' outcome.
         FallBackToProxy(objRet)
-        If objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+        If objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "ERROR: " & objRet.m_szError)
 
         Else
@@ -86,7 +86,7 @@ Public Class cDrinksExchange
         EposDatabase.cLog.Log(m_szAppPath, m_eLogId, MaskToken(szUrl))
         Dim objRet As EposWebComms.cWebRequest.cWebRequestResult = m_objWebRequest.DoGETRequest(szUrl, Nothing, "text/html; charset=UTF-8", "")
         FallBackToProxy(objRet)
-        If objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+        If objRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "ERROR: " & objRet.m_szError)
 
         Else
@@ -120,7 +120,7 @@ Public Class cDrinksExchange
             objRes = objFile.ProxyRequest(objRes.m_szMethodUsed, objRes.m_szURLUsed, objRes.m_objHeaders, objRes.m_szDataToPostUsed, objRes.m_szContentTypeUsed, objRes.m_szAccecptUsed)
             objFile.Dispose()
             objFile = Nothing
-            If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.OK Then
+            If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "Falling Back OK")
             Else
                 EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "Falling Back Error " & objRes.m_szError)
@@ -155,7 +155,7 @@ Public Class cDrinksExchange
                 arr.Add(New cParam("Format", "2"))
                 arr.Add(New cParam("PriceFactor", "1"))
                 Dim objReq As EposWebComms.cWebRequest.cWebRequestResult = MakeRequest(eMode.eGetPrices, arr)
-                If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+                If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     ret.m_bError = True
                     ret.m_szError = objReq.m_szError
                 Else
@@ -222,7 +222,7 @@ Public Class cDrinksExchange
             arr.Add(New cParam("POSItemsArray", EposDatabase.cUtilities.UrlEncode3(szJson)))
             RaiseEvent onSendBlock(Me, "Sending Block " & ibLockNo)
             Dim objReq As EposWebComms.cWebRequest.cWebRequestResult = MakeImportRequest(eImportMode.eImportPlus, arr)
-            If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+            If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 objRet.m_bError = True
                 objRet.m_szError = objReq.m_szError
             Else
@@ -254,7 +254,7 @@ Public Class cDrinksExchange
             arr.Add(New cParam("POSCategoriesArray", EposDatabase.cUtilities.UrlEncode3(szJson)))
             RaiseEvent onSendBlock(Me, "Sending Block " & ibLockNo)
             Dim objReq As EposWebComms.cWebRequest.cWebRequestResult = MakeImportRequest(eImportMode.eImportCategories, arr)
-            If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+            If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 objRet.m_bError = True
                 objRet.m_szError = objReq.m_szError
             Else
@@ -465,7 +465,7 @@ Public Class cDrinksExchange
                                     Dim objReq As EposWebComms.cWebRequest.cWebRequestResult = MakeRequest(eMode.eSendSalesMulti, arr)
                                     ' Only the request's error code marks a failure here. The
                                     ' response body is logged by MakeRequest but is not examined.
-                                    If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+                                    If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                         objRet.m_bError = True
                                         objRet.m_szError = objReq.m_szError
                                     End If
@@ -482,7 +482,7 @@ Public Class cDrinksExchange
                                 arr.Add(New cParam("ItemNrArray", szArrayPLU.ToString))
                                 arr.Add(New cParam("ItemQtyArray", szArrayQTY.ToString))
                                 Dim objReq As EposWebComms.cWebRequest.cWebRequestResult = MakeRequest(eMode.eSendSalesMulti, arr)
-                                If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+                                If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                     objRet.m_bError = True
                                     objRet.m_szError = objReq.m_szError
                                 End If

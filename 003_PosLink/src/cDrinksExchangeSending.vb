@@ -222,7 +222,7 @@ Public Class cDrinksExchangeSending
                     Dim obj As New cWebRequest(m_szAppPath, "")
                     obj.TimeOutSeconds = 30
                     Dim objResult As cWebRequestResult = obj.DoGETRequest(szSocketURL, Nothing, "application/json", "application/json")
-                    If objResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.OK Then
+                    If objResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
                         Dim objSocketStatus As cWebSocket.SocketStatus = cSimpleJSONRead.DeserializeJsonObject(Of cWebSocket.SocketStatus)(objResult.m_szData)
                         ' The socket is closed only when the server explicitly reports it is not
                         ' connected. A failed or unreadable status check leaves it open.

@@ -44,7 +44,7 @@ Partial Public Class cEPOSFileImportRequests
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szCatURL, m_objToken, objServiceSetup)
 
-                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ResponseOk Then
+                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     Try
                         objReturnData = cSimpleJSONRead.DeserializeJsonObject(Of CategoryResult)(objResult.m_szData)
                     Catch ex As Exception
@@ -132,7 +132,7 @@ Partial Public Class cEPOSFileImportRequests
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szProductURL, m_objToken, objServiceSetup)
 
-                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ResponseOk Then
+                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     Try
                         objReturnData = cSimpleJSONRead.DeserializeJsonObject(Of StockItemResult)(objResult.m_szData)
                     Catch ex As Exception
@@ -215,7 +215,7 @@ Partial Public Class cEPOSFileImportRequests
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szGetProgURL, m_objToken, objServiceSetup)
 
-                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ResponseOk Then
+                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     Try
                         objReturnData = cSimpleJSONRead.DeserializeJsonObject(Of GetProgramResult)(objResult.m_szData)
                     Catch ex As Exception
@@ -306,7 +306,7 @@ Partial Public Class cEPOSFileImportRequests
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szImageURL, m_objToken, objServiceSetup)
 
-                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ResponseOk Then
+                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     Try
                         objReturnData = cSimpleJSONRead.DeserializeJsonObject(Of ImageResult)(objResult.m_szData)
                     Catch ex As Exception
@@ -401,7 +401,7 @@ Partial Public Class cEPOSFileImportRequests
 
             Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakePOSTRequest(szURL, szData, m_objToken, objServiceSetup)
 
-            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ResponseOk Then
+            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 ' The status code is copied on both branches; detail is filled only when the
                 ' request failed.
                 objReturnData.status = objResult.m_iStatusCode
@@ -470,16 +470,16 @@ Partial Public Class cEPOSFileImportRequests
                         ' are copied either way, so a non-2xx status with m_bError False still
                         ' counts as ResponseOk.
                         If objData.m_bError = True Then
-                            objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.SystemError
+                            objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
                         Else
-                            objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ResponseOk
+                            objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError
                         End If
 
                         objReturnData.m_iStatusCode = objData.m_iStatusCode
                         objReturnData.m_szData = objData.m_szData
                         objReturnData.m_szError = objData.m_szError
                     Else
-                        objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.SystemError
+                        objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
                         ' A Nothing reply from the service is reported as SystemError with "No
                         ' Response".
                         objReturnData.m_szError = "No Response"
@@ -487,13 +487,13 @@ Partial Public Class cEPOSFileImportRequests
 
                 Catch ex As Exception
                     Me.HandleException(ex, 8330)
-                    objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.SystemError
+                    objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
                     objReturnData.m_szError = ex.Message
                 End Try
 
             End If
         Else
-            objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.SystemError
+            objReturnData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             ' Reports whatever LastException currently holds when CheckVars fails.
             objReturnData.m_szError = LastException
         End If
@@ -518,7 +518,7 @@ Partial Public Class cEPOSFileImportRequests
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szUpdatesURL, m_objToken, objServiceSetup)
 
-                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ResponseOk Then
+                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     Try
                         objReturnData = cSimpleJSONRead.DeserializeJsonObject(Of PendingUpdatesResult)(objResult.m_szData)
                     Catch ex As Exception

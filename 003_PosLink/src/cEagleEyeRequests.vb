@@ -532,7 +532,7 @@ Public Class cEagleEyeRequests
             Dim objHeaders As cHeaderInfo = MakeHeaders(szUrl, szBody)
             Dim objWebResult = DoPostRequest(szUrl, objHeaders, szBody)
 
-            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotError Then
+            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 Dim objErrorReader As New cSimpleJSONRead(objWebResult.m_szError)
 
                 objResult.m_bError = True
@@ -636,7 +636,7 @@ Public Class cEagleEyeRequests
             objHeaders.AddHeader("X-CUSTOM-KEY-TRANSNO", lTransNo)
             Dim objWebResult As cWebRequest.cWebRequestResult = DoPostRequest(szUrl, objHeaders, szjsonBody.ToString)
 
-            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotError Then
+            If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 Dim objErrorReader As New cSimpleJSONRead(objWebResult.m_szError)
                 objResult.m_bError = True
                 objResult.m_bConnectionError = objWebResult.m_bConnectError
@@ -722,7 +722,7 @@ Public Class cEagleEyeRequests
 
                         objWebResult = DoPostRequest(szUrl, objHeaders, szBody.ToString)
 
-                        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotError Then
+                        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                             Dim objErrorReader As New cSimpleJSONRead(objWebResult.m_szError)
 
                             objResult.m_bError = True
@@ -941,7 +941,7 @@ Public Class cEagleEyeRequests
                     objResult.m_bDontReleaseLock = True
                 End If
 
-                If objResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotData Then
+                If objResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     If objResponse.m_szData.Length > 0 Then
                         cLog.Log(m_szAppPath, m_eLogId, "VOUCHERGOT: " & objResponse.m_szData)
                         Dim xmlDoc As New Xml.XmlDocument
@@ -1185,7 +1185,7 @@ Public Class cEagleEyeRequests
                     End If
 
 
-                    If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotError Then
+                    If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                         Dim objErrorReader As New cSimpleJSONRead(objWebResult.m_szError)
                         objResult.m_bError = True
                         objResult.m_szResponseCode = objErrorReader.GetString("error.code")
@@ -1242,7 +1242,7 @@ Public Class cEagleEyeRequests
         cLog.Log(m_szAppPath, m_eLogId, "DATA ->>: " & szBody)
         Dim objWebResult = m_objWebRequests.DoPostRequest(szURL, objHeaders, szBody, "application/json", "*/*")
 
-        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotError Then
+        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 
             cLog.Log(m_szAppPath, m_eLogId, "GOT ERROR ->>: " & objWebResult.m_szError & " STATUS: " & objWebResult.m_iStatusCode)
         Else
@@ -1272,7 +1272,7 @@ Public Class cEagleEyeRequests
         cLog.Log(m_szAppPath, m_eLogId, "DATA ->>: " & szBody.ToString)
         Dim objWebResult = m_objWebRequests.DoPATCHRequest(szURL, objHeaders, szBody.ToString, "application/json", "*/*")
 
-        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotError Then
+        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 
             cLog.Log(m_szAppPath, m_eLogId, "GOT ERROR ->>: " & objWebResult.m_szError & " STATUS: " & objWebResult.m_iStatusCode)
         Else
@@ -1399,7 +1399,7 @@ Public Class cEagleEyeRequests
         objResponse = m_objWebRequests.DoPostRequest(szPOSTUrl, Nothing, szDataToSend, "application/x-www-form-urlencoded", "")
         objResult.m_szData = objResponse.m_szData
 
-        If objResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eGotData Then
+        If objResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             If objResponse.m_szData.Length > 0 Then
                 cLog.Log(m_szAppPath, m_eLogId, "GIFTGOT: " & objResponse.m_szData)
                 Dim xmlDoc As New Xml.XmlDocument

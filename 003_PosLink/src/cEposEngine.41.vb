@@ -97,7 +97,7 @@ Partial Public Class cEposEngine
 
         ' Only RequestError counts as the service being unreachable. Any other outcome is treated
         ' as a reply and must carry an OK checkOffer response.
-        If objWebRequestResult.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.RequestError Then
+        If objWebRequestResult.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             'stage 1 will query the discount record for given user, and can be used to verify the voucher.Here no discount is applied to the bill, that is handled by the stage 2 process
             szResponse = cUtilities.GetXMLValue(objWebRequestResult.m_objXML, "ns1:checkOfferResponse")
             ' The comparison ignores case. Any other text, including empty, is shown to staff as
@@ -566,7 +566,7 @@ Partial Public Class cEposEngine
 
         ' Only RequestError is treated as unreachable. Any other reply must decode as JSON with a
         ' status field.
-        If objWebRequestResult.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.RequestError Then
+        If objWebRequestResult.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             'stage 1 will query the discount record for given user, and can be used to verify the voucher.Here no discount is applied to the bill, that is handled by the stage 2 process
             cLog.Log(gblOptions.szAppPath, cLog.eLogType.FlyPay, "VALIDATE GOT: " & objWebRequestResult.m_szData)
 

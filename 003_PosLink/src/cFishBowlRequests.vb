@@ -719,7 +719,7 @@ Public Class cFishBowlRequests
                 Dim objRequestResult As EposWebComms.cWebRequest.cWebRequestResult
                 objRequestResult = m_objWebRequests.DoPostRequest(m_szURL, objHeaderInfo, szRequest, "application/json", "application/json")
                 Dim Decoder As cSimpleJSONRead
-                If objRequestResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+                If objRequestResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     Decoder = New cSimpleJSONRead(objRequestResult.m_szError)
                     DecodeError(Decoder, objRequestResult, m_objRet.m_szDescription, m_objRet.m_iStatusCode)
                 Else
@@ -822,7 +822,7 @@ Public Class cFishBowlRequests
                     "application/json")
 
                 Dim objJSON As cSimpleJSONRead
-                If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+                If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     objJSON = New cSimpleJSONRead(objreq.m_szError)
                     DecodeError(objJSON, objreq, objRet.m_objResult.m_szDescription, objRet.m_objResult.m_iStatusCode)
                 Else
@@ -975,7 +975,7 @@ Public Class cFishBowlRequests
             objreq = m_objWebRequests.DoPostRequest("https://promotionsmanagerapi.fishbowl.com/promotion/getstorecredentialsbybrand", objheader, tmp1, "application/json", "application/json")
 
             Dim objJSON As cSimpleJSONRead
-            If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+            If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 cLog.Log(m_szAppPath, cLog.eLogType.eFishbowl, "Error: " & objreq.m_szError)
                 objJSON = New cSimpleJSONRead(objreq.m_szError)
                 objRet.m_bError = True
@@ -1125,7 +1125,7 @@ Public Class cFishBowlRequests
                 objreq = m_objWebRequests.DoPostRequest(MakeURL("posSupportAPI/promotion/redeem"), objHeader, tmp1, "application/json", "application/json")
 
                 Dim objJSON As cSimpleJSONRead
-                If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+                If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cLog.Log(m_szAppPath, cLog.eLogType.eFishbowl, "Error: " & objreq.m_szError)
                     objJSON = New cSimpleJSONRead(objreq.m_szError)
                     DecodeError(objJSON, objreq, objRet.m_objResult.m_szDescription, objRet.m_objResult.m_iStatusCode)
@@ -1294,7 +1294,7 @@ Public Class cFishBowlRequests
         Dim objJSON As cSimpleJSONRead
         ' Only an HTTP error fills the description and status. On success, objRet keeps its
         ' defaults.
-        If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+        If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objJSON = New cSimpleJSONRead(objreq.m_szError)
             DecodeError(objJSON, objreq, objRet.m_szDescription, objRet.m_iStatusCode)
         Else
@@ -1322,7 +1322,7 @@ Public Class cFishBowlRequests
         objreq = m_objWebRequests.DoPostRequest(MakeURL("posSupportAPI/promotion/void"), objHeader, szStringOut, "application/json", "application/json")
 
         Dim objJSON As cSimpleJSONRead
-        If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+        If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objJSON = New cSimpleJSONRead(objreq.m_szError)
             DecodeError(objJSON, objreq, objRet.m_szDescription, objRet.m_iStatusCode)
         Else
@@ -1350,7 +1350,7 @@ Public Class cFishBowlRequests
         objreq = m_objWebRequests.DoPostRequest(MakeURL("posSupportAPI/promotion/commit"), objHeader, szStringOut, "application/json", "application/json")
 
         Dim objJSON As cSimpleJSONRead
-        If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eHTTPError Then
+        If objreq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objJSON = New cSimpleJSONRead(objreq.m_szError)
             DecodeError(objJSON, objreq, objRet.m_szDescription, objRet.m_iStatusCode)
         Else

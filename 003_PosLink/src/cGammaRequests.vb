@@ -672,7 +672,7 @@ Public Class cGammaRequests
         objWebRes = m_objWebRequests.DoPostRequest(szURL, objOtherHeaders, szRequest, "application/json",
                                                        String.Empty)
 
-        If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+        If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             cLog.Log(m_szAppPath, m_eLogID, "POST ERROR: " & objWebRes.m_szError & " CODE: " & objWebRes.m_iStatusCode)
         Else
             ' The reply to a token request holds the access token, so it is not logged.
@@ -707,7 +707,7 @@ Public Class cGammaRequests
         objWebRes = m_objWebRequests.DoPUTRequest(szURL, objOtherHeaders, szRequest, "application/json",
                                                        String.Empty)
 
-        If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+        If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             cLog.Log(m_szAppPath, m_eLogID, "PUT ERROR: " & objWebRes.m_szError & " CODE: " & objWebRes.m_iStatusCode)
         Else
             cLog.Log(m_szAppPath, m_eLogID, "PUT OK: " & objWebRes.m_szData & " CODE: " & objWebRes.m_iStatusCode)
@@ -784,7 +784,7 @@ Public Class cGammaRequests
 
             Dim objWebRes As New EposWebComms.cWebRequest.cWebRequestResult
 
-            objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error
+            objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objWebRes.m_szError = m_objAuthTokenResult.m_szError
 
             Return objWebRes
@@ -800,7 +800,7 @@ Public Class cGammaRequests
             objWebRes = m_objWebRequests.DoGETRequest(szURL, objOtherHeaders, "application/json",
                                                    "*/*")
 
-            If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+            If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 cLog.Log(m_szAppPath, m_eLogID, "GET ERROR: " & objWebRes.m_szError & " CODE: " & objWebRes.m_iStatusCode)
             Else
                 cLog.Log(m_szAppPath, m_eLogID, "GET OK: " & objWebRes.m_szData & " CODE: " & objWebRes.m_iStatusCode)

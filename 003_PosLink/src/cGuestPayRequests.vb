@@ -328,7 +328,7 @@ Public Class cGuestPayRequests : Implements IDisposable
         ' parser, and a parse failure is reported through m_szError.
         objWebRet = m_objWebRequests.DoGETRequest(MakeURL("Config/" + m_szLocation + "/devices"), objHeadersInfo, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
 
-        If objWebRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eWebError Then
+        If objWebRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             cLog.Log(m_szAppPath, m_eLogType, "Response Error: " & objWebRet.m_szError & " Status: " & objWebRet.m_iStatusCode)
             objRet.m_bError = True
             objRet.m_szError = GetError(objWebRet)
@@ -399,7 +399,7 @@ Public Class cGuestPayRequests : Implements IDisposable
                 End Try
                 ' A reply that parses but carries either an ErrorCode or an ErrorDescription
                 ' counts as a failure even though the HTTP request succeeded.
-                If objWebRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eWebError OrElse (objRet.m_objGuestPayPaymentResult IsNot Nothing AndAlso ((objRet.m_objGuestPayPaymentResult.ErrorCode IsNot Nothing) OrElse (objRet.m_objGuestPayPaymentResult.ErrorDescription IsNot Nothing))) Then
+                If objWebRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError OrElse (objRet.m_objGuestPayPaymentResult IsNot Nothing AndAlso ((objRet.m_objGuestPayPaymentResult.ErrorCode IsNot Nothing) OrElse (objRet.m_objGuestPayPaymentResult.ErrorDescription IsNot Nothing))) Then
                     objRet.m_bError = True
                     objRet.m_szError = objRet.m_objGuestPayPaymentResult.ErrorDescription
                 End If
@@ -440,7 +440,7 @@ Public Class cGuestPayRequests : Implements IDisposable
         While m_bPolling
             objWebRet = m_objWebRequests.DoGETRequest(MakeURL("Transactions/" + m_szLocation + "/" + szTransId), objHeadersInfo, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
 
-            If objWebRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eWebError Then
+            If objWebRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 cLog.Log(m_szAppPath, m_eLogType, "Response Error: " & objWebRet.m_szError & " Status: " & objWebRet.m_iStatusCode)
                 objRet.m_bError = True
                 objRet.m_szError = GetError(objWebRet)
@@ -505,7 +505,7 @@ Public Class cGuestPayRequests : Implements IDisposable
             objWebRet = m_objWebRequests.DoGETRequest(MakeURL("Refunds/" + m_szLocation + "/getMaxRefundAmount"), objHeadersInfo, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
         End If
 
-        If objWebRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eWebError Then
+        If objWebRet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             cLog.Log(m_szAppPath, m_eLogType, "Response Error: " & objWebRet.m_szError & " Status: " & objWebRet.m_iStatusCode)
             objRet.m_bError = True
             objRet.m_szError = GetError(objWebRet)
@@ -566,7 +566,7 @@ Public Class cGuestPayRequests : Implements IDisposable
                     objRet.m_bError = True
                     objRet.m_szError = ex.Message
                 End Try
-                If objWebRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eWebError OrElse (objRet.m_objGuestPayPaymentResult IsNot Nothing AndAlso ((objRet.m_objGuestPayPaymentResult.ErrorCode IsNot Nothing) OrElse (objRet.m_objGuestPayPaymentResult.ErrorDescription IsNot Nothing))) Then
+                If objWebRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError OrElse (objRet.m_objGuestPayPaymentResult IsNot Nothing AndAlso ((objRet.m_objGuestPayPaymentResult.ErrorCode IsNot Nothing) OrElse (objRet.m_objGuestPayPaymentResult.ErrorDescription IsNot Nothing))) Then
                     objRet.m_bError = True
                     objRet.m_szError = objRet.m_objGuestPayPaymentResult.ErrorDescription
                 End If

@@ -151,7 +151,7 @@ Public Class cGuestVoucherRequests
                 If m_szBaseURL.Length > 0 Then
                     objRet.m_szUrl = MakeURL(m_szLocation & "/vouchers/redeem/monetary")
                     objWebRet = m_objWebRequests.DoPostRequest(objRet.m_szUrl, objHeaders, szPayLoad, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ENone Then
+                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                         Dim objResponse As cSimpleJSONRead
                         objResponse = New cSimpleJSONRead(objWebRet.m_szData)
                         ' A response without a requestId raises here; it is turned into an error
@@ -210,7 +210,7 @@ Public Class cGuestVoucherRequests
                 If m_szBaseURL.Length > 0 Then
                     objRet.m_szUrl = MakeURL(m_szLocation & "/vouchers/redeem/experience")
                     objWebRet = m_objWebRequests.DoPostRequest(objRet.m_szUrl, objHeaders, szPayLoad, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ENone Then
+                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                         Dim objResponse As cSimpleJSONRead
                         objResponse = New cSimpleJSONRead(objWebRet.m_szData)
                         Try
@@ -265,7 +265,7 @@ Public Class cGuestVoucherRequests
         objHeaders = MakeRequestHeaders()
         If m_szBaseURL.Length > 0 Then
             objWebRet = m_objWebRequests.DoPostRequest(MakeURL(m_szLocation & "/vouchers/check"), objHeaders, szPayLoad, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-            If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ENone Then
+            If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 Dim objResponse As cSimpleJSONRead
                 objResponse = New cSimpleJSONRead(objWebRet.m_szData)
                 Try
@@ -310,7 +310,7 @@ Public Class cGuestVoucherRequests
         objHeaders = MakeRequestHeaders()
         If m_szBaseURL.Length > 0 Then
             objWebRet = m_objWebRequests.DoGETRequest(MakeURL(m_szLocation & "/config"), objHeaders, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-            If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ENone Then
+            If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 Dim objResponse As cSimpleJSONRead
                 objResponse = New cSimpleJSONRead(objWebRet.m_szData)
                 Try
@@ -365,7 +365,7 @@ Public Class cGuestVoucherRequests
                 If m_szBaseURL.Length > 0 Then
                     objRet.m_szUrl = MakeURL(m_szLocation & "/vouchers/reverse/monetary")
                     objWebRet = m_objWebRequests.DoPostRequest(objRet.m_szUrl, objHeaders, szPayLoad, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ENone Then
+                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                         Dim objResponse As cSimpleJSONRead
                         objResponse = New cSimpleJSONRead(objWebRet.m_szData)
                         Try
@@ -399,7 +399,7 @@ Public Class cGuestVoucherRequests
                 If m_szBaseURL.Length > 0 Then
                     objRet.m_szUrl = MakeURL(m_szLocation & "/vouchers/reverse/experience")
                     objWebRet = m_objWebRequests.DoPostRequest(objRet.m_szUrl, objHeaders, szPayLoad, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ENone Then
+                    If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                         Dim objResponse As cSimpleJSONRead
                         objResponse = New cSimpleJSONRead(objWebRet.m_szData)
                         Try
@@ -453,7 +453,7 @@ Public Class cGuestVoucherRequests
                 ' example, is polled at its redeem/monetary URL followed by "/requests/" and the
                 ' request id.
                 objWebRet = m_objWebRequests.DoGETRequest(objRet.m_szUrl & "/requests/" & objRet.m_szRequestId, objHeaders, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.EResponse Then
+                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cLog.Log(m_szAppPath, m_eLogType, "Response Error: " & objWebRet.m_szError & " Status: " & objWebRet.m_iStatusCode)
                     objRet.m_bError = True
                     Dim objErrorResponse As cSimpleJSONRead
@@ -516,7 +516,7 @@ Public Class cGuestVoucherRequests
                 ' Unlike the redeem and reverse polling, this builds its address from the location
                 ' rather than from a stored URL, because a check result carries no URL field.
                 objWebRet = m_objWebRequests.DoGETRequest(MakeURL(m_szLocation & "/vouchers/check/requests/" & objRet.m_szRequestId), objHeaders, "application/json;charset=UTF-8", "application/json;charset=UTF-8")
-                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.EResponse Then
+                If objWebRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cLog.Log(m_szAppPath, m_eLogType, "Response Error: " & objWebRet.m_szError & " Status: " & objWebRet.m_iStatusCode)
                     objRet.m_bError = True
                     Dim objErrorResponse As cSimpleJSONRead

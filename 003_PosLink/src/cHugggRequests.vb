@@ -168,7 +168,7 @@ Public Class cHugggRequests
     ' The client credentials travel in the body, so no headers are sent.
     objWebResult = m_objWebRequests.DoPostRequest(szURL, Nothing, szPostData, "application/json")
 
-    If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+    If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
       If objWebResult.m_szData.Length > 0 Then
         objTokenResult.m_szClientID = m_szClientID
         objTokenResult.m_szClientSecret = m_szClientSecret
@@ -270,7 +270,7 @@ Public Class cHugggRequests
 
         objWebResult = m_objWebRequests.DoPostRequest(szURL, objHeaderInfo, szPostData, "application/json")
 
-        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+        If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
           If objWebResult.m_szData.Length > 0 Then
             ' Storing the client token here ties the cached user token to it; see the reuse check
             ' above.
@@ -412,7 +412,7 @@ Public Class cHugggRequests
 
       objWebResult = m_objWebRequests.DoPostRequest(szURL, objHeaders, szPostData, "application/json", "application/json")
 
-      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 
         Dim objReadJSON As cSimpleJSONRead = New cSimpleJSONRead(objWebResult.m_szData)
 
@@ -497,7 +497,7 @@ Public Class cHugggRequests
 
       objWebResult = m_objWebRequests.DoPATCHRequest(szURL, objHeaders, szPostData, "application/json", "application/json")
 
-      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 
         Dim objReadJSON As cSimpleJSONRead = New cSimpleJSONRead(objWebResult.m_szData)
 
@@ -566,7 +566,7 @@ Public Class cHugggRequests
 
       objWebResult = m_objWebRequests.DoGETRequest(szURL, objHeaders, "application/json", "application/json")
 
-      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 
         cLog.Log(m_szAppPath, m_eLogID, "Response: " & objWebResult.m_szData)
 
@@ -627,7 +627,7 @@ Public Class cHugggRequests
 
       objWebResult = m_objWebRequests.DoGETRequest(szURL, objHeaders, "application/json", "application/json")
 
-      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+      If objWebResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 
         cLog.Log(m_szAppPath, m_eLogID, "Data: " & objWebResult.m_szData)
 

@@ -326,7 +326,7 @@ Public Class cICouponRequests
 		' Only the client ID is logged; the secret in the payload is kept out of the log.
 		EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.ICOUPONWEB, "URL: " & szURL & " POST -> grant_type=client_credentials ID " & m_szClientID)
 		objWebResult = m_objWebRequests.DoPostRequest(szURL, Nothing, szPayload, "application/x-www-form-urlencoded", "")
-		If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+		If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 			EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.ICOUPONWEB, "RESPONSE OK")
 
 			Dim objReader As New EposDatabase.cSimpleJSONRead(objWebResult.m_szData)
@@ -424,7 +424,7 @@ Public Class cICouponRequests
 			Dim dtStart As DateTime = DateTime.Now
 			objWebResult = m_objWebRequests.DoPUTRequest(szURL, objHeaders, szJSON, "application/json", "application/json")
 
-			If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+			If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 				EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.ICOUPONWEB, "RESPONSE OK-> " & objWebResult.m_szData)
 				objReturn.m_bError = False	'OK
 				objReturn.m_szError = String.Empty
@@ -1006,7 +1006,7 @@ Public Class cICouponRequests
 
 			objWebResult = m_objWebRequests.DoPostRequest(szURL, objHeaders, szJSON, "application/json", "application/json")
 
-			If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+			If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 				EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.ICOUPONWEB, "RESPONSE OK-> " & objWebResult.m_szData)
 
 				Dim objResults As New EposDatabase.cSimpleJSONRead(objWebResult.m_szData)
@@ -1090,7 +1090,7 @@ Public Class cICouponRequests
 
 			objWebResult = m_objWebRequests.DoPUTRequest(szURL, objHeaders, szJSON, "application/json", "application/json")
 
-			If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+			If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 				EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.ICOUPONWEB, "RESPONSE OK-> " & objWebResult.m_szData)
 
 				Dim objResults As New EposDatabase.cSimpleJSONRead(objWebResult.m_szData)

@@ -40,7 +40,7 @@ Public Class cInstallHDDPatch
         Dim ListBatch As New ArrayList
         WebRequest.TimeOutSeconds = 20
         Result = WebRequest.GetFile("https://updates.example/poslink/Win32/", szFile, m_szAppPath, Nothing, String.Empty)
-        If Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NO_ERROR Then
+        If Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.DebugLog, "Got File: " & szFile)
             If EposDatabase.cUtilities.FileExists(m_szAppPath & szFile) Then
                 Dim ResultSR As IO.StreamReader = EposDatabase.cUtilities.OpenFileStreamReader(m_szAppPath & szFile)
@@ -87,7 +87,7 @@ Public Class cInstallHDDPatch
                     If bStart Then
                         WebRequest.TimeOutSeconds = 20
                         Result = WebRequest.GetFile("https://updates.example/poslink/Win32/", GotFile.m_szFile, m_szAppPath, Nothing, String.Empty)
-                        If Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NO_ERROR Then
+                        If Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                             EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.DebugLog, "Got File: " & szFullFileName)
                         Else
                             EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.DebugLog, "Failed To Get File: " & szFullFileName & " " & Result.m_szError)

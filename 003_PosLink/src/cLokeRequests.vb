@@ -515,7 +515,7 @@ Public Class cLokeRequests
         cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "GET Call: " & szURL)
 
         objResult = m_objWebRequests.DoGETRequest(szURL, objHeader, "application/json", "application/json")
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "Response OK: " & objResult.m_szData & " Time: " & objResult.m_dSeconds)
             ' A ping only passes if the body contains "pong", in any case. An OK response with
             ' any other body is reported as an error, with the body as the message.
@@ -570,7 +570,7 @@ Public Class cLokeRequests
         cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "PATCH Call: " & szURL)
 
         objResult = m_objWebRequests.DoPATCHRequest(szURL, objHeader, szJSON, "application/json", "application/json")
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "Response OK: " & objResult.m_szData & " Time: " & objResult.m_dSeconds)
             Dim objJson As New cSimpleJSONRead(objResult.m_szData)
             objTrans.Decode(objJson)
@@ -661,7 +661,7 @@ Public Class cLokeRequests
         cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "GET Call: " & szURL)
 
         objResult = m_objWebRequests.DoGETRequest(szURL, objHeader, "application/json", "application/json")
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "Response OK: " & objResult.m_szData & " Time: " & objResult.m_dSeconds)
             Dim objJson As New cSimpleJSONRead(objResult.m_szData)
             objTrans.Decode(objJson)
@@ -851,7 +851,7 @@ Public Class cLokeRequests
         cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "POST Call: " & szURL)
 
         objResult = m_objWebRequests.DoPostRequest(szURL, objHeader, szJSON, "application/json", "application/json")
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "Response OK: " & objResult.m_szData & " Time: " & objResult.m_dSeconds)
             Dim objJson As New cSimpleJSONRead(objResult.m_szData)
             objTransResult.Decode(objJson)
@@ -890,7 +890,7 @@ Public Class cLokeRequests
         cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "GET Call: " & szURL)
 
         objResult = m_objWebRequests.DoGETRequest(szURL, objHeader, "application/json", "application/json")
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eOK Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, cLog.eLogType.eLokeDebug, "Response OK: " & objResult.m_szData & " Time: " & objResult.m_dSeconds)
 
             Dim objJson As New cSimpleJSONRead(objResult.m_szData)

@@ -109,7 +109,7 @@ Public Class cMenuManagerRequests
             Log(m_szAppPath, EposDatabase.cLog.eLogType.PosLink, "POST Call: " + szURL)
             Log(m_szAppPath, EposDatabase.cLog.eLogType.PosLink, "PayLoad: " + res)
             objResults = m_objWebRequests.DoPostRequest(szURL, arrHeaders, res, "text/plain", "")
-            If (objResults.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNumNoError) Then
+            If (objResults.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError) Then
                 Log(m_szAppPath, EposDatabase.cLog.eLogType.PosLink, "Response OK: " + objResults.m_szData + " Time: " + CStr(objResults.m_dSeconds) + " Status: " + CStr(CInt(objResults.m_iStatusCode)))
                 objFinalResults.m_bError = False
                 objFinalResults.m_szError = ""

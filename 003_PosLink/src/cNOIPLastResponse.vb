@@ -174,7 +174,7 @@ Public Class cNOIPLastResponse
                                         ' Only a successful request records the settings and
                                         ' decodes the reply. On failure the old values stay, so a
                                         ' changed setting still forces the next call.
-                                        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                                        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                                             LastUser = szUser
                                             LastPass = szPass
                                             LastDomain = szDomain

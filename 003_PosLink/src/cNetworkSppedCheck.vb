@@ -47,7 +47,7 @@ Public Class cNetworkSppedCheck
         Dim objResult = objWebRequest.DoGETRequest("https://www.google.com", Nothing, String.Empty, String.Empty)
         objWatch.Stop()
 
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone AndAlso objResult.m_arrBytes IsNot Nothing Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError AndAlso objResult.m_arrBytes IsNot Nothing Then
             If objWatch.Elapsed.TotalSeconds > 0.0 Then
                 Dim objPayload As New SppedEventArgs
                 ' The result is in thousands of bytes per second, rounded to two places: 50,000

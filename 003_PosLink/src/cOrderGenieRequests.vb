@@ -105,7 +105,7 @@ Public Class cOrderGenieRequests
                 Dim requestHeaders As EposWebComms.cWebRequest.cHeaderInfo = MakeRequestHeaders()
                 Dim objReq As EposWebComms.cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(MakeURL("ExportMenus"), requestHeaders, szData, "application/json; charset=utf-8", "application/json; charset=utf-8")
 
-                If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Error Then
+                If objReq.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     ret.m_bError = True
                     ' Error bodies can be JSON or an HTML error page, so they are decoded before
                     ' being shown.

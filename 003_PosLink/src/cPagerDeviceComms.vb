@@ -383,7 +383,7 @@ Public Class cPagerDeviceComms
 
 				objWebReturn = m_objWebRequest.DoDELETERequest(szURL, objOptions, "application/json", "application/json")
 
-				If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecNumNone Then
+				If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 					objJSON = New cSimpleJSONRead(objWebReturn.m_szData)
 					' Request Completed order cleared
 				Else
@@ -540,7 +540,7 @@ Public Class cPagerDeviceComms
 					cLog.Log(m_szAppPath, cLog.eLogType.Pager, "Data -> " & szData)
 
 					objWebReturn = m_objWebRequest.DoPostRequest(szURL, objOptions, szData, "application/json", "application/json")
-					If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecNumNone Then
+					If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 						cLog.Log(m_szAppPath, cLog.eLogType.Pager, "GOT Data -> " & objWebReturn.m_szData & " Status: " & objWebReturn.m_iStatusCode)
 						objJSON = New cSimpleJSONRead(objWebReturn.m_szData)
 						' Request Completed ordercreated
@@ -599,7 +599,7 @@ Public Class cPagerDeviceComms
 				cLog.Log(m_szAppPath, cLog.eLogType.Pager, "Making GET Request -> " & szURL)
 
 				objWebReturn = m_objWebRequest.DoGETRequest(szURL, objOptions, "application/json", "application/json")
-				If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecNumNone Then
+				If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 					cLog.Log(m_szAppPath, cLog.eLogType.Pager, "GOT Data -> " & objWebReturn.m_szData & " Status: " & objWebReturn.m_iStatusCode)
 					objJSON = New cSimpleJSONRead(objWebReturn.m_szData)
 					objF = objJSON.GetValue("items")
@@ -678,7 +678,7 @@ Public Class cPagerDeviceComms
 
 					objRet.m_szError = String.Empty
 					objRet.m_szSessionGUID = String.Empty
-					If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecNumNone Then
+					If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 						cLog.Log(m_szAppPath, cLog.eLogType.Pager, "GOT Token Response Status: " & objWebReturn.m_iStatusCode)
 						objData = New cSimpleJSONRead(objWebReturn.m_szData)
 						objRet.m_szSessionGUID = objData.GetString("token.token")
@@ -892,7 +892,7 @@ Public Class cPagerDeviceComms
 										cLog.Log(m_szAppPath, cLog.eLogType.Pager, "Data -> " & szPageData)
 
 										objWebReturn = m_objWebRequest.DoPostRequest(szURL, objOptions, szPageData, "application/json", "application/json")
-										If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecNumNone Then
+										If objWebReturn.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 											cLog.Log(m_szAppPath, cLog.eLogType.Pager, "GOT Data -> " & objWebReturn.m_szData & " Status: " & objWebReturn.m_iStatusCode)
 											objJSON = New cSimpleJSONRead(objWebReturn.m_szData)
 										Else

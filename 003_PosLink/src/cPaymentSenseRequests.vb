@@ -123,7 +123,7 @@ Public Class cPaymentSenseRequests
         ' Targets the transaction last saved by DoTransaction or DuplicateTransaction. At least
         ' one of them must have run first.
         objResult = m_objWebRequests.DoPUTRequest(MakeURL("pac/terminals/" + m_objDoTransactionResult.m_szTID + "/transactions/" + m_objDoTransactionResult.m_szRequestID + "/signature", String.Empty), objHeaderInfo, szJSON, "application/json", AcceptString)
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objOut.m_bError = True
             objOut.m_szError = DecodeError(objResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "Confirm signature Error: " & objResult.m_szError & " Resp: " & objResult.m_iStatusCode)
@@ -510,7 +510,7 @@ Public Class cPaymentSenseRequests
         ' Cancels the request last saved by DoTransaction or DuplicateTransaction. A running poll
         ' is not stopped here; it ends when the service reports the transaction finished.
         objResult = m_objWebRequests.DoDELETERequest(MakeURL("pac/terminals/" + m_objDoTransactionResult.m_szTID + "/transactions/" + m_objDoTransactionResult.m_szRequestID, String.Empty), objHeaderInfo, "application/json", AcceptString)
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objOut.m_bError = True
             objOut.m_szError = DecodeError(objResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "CancelTransaction Error: " & objResult.m_szError & " Resp: " & objResult.m_iStatusCode)
@@ -532,7 +532,7 @@ Public Class cPaymentSenseRequests
 
         objHeaderInfo = MakeRequestHeaders()
         objResult = m_objWebRequests.DoPostRequest(MakeURL("pac/terminals/" + szTID + "/reports", String.Empty), objHeaderInfo, szJSON, "application/json", AcceptString)
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objOut.m_bError = True
             objOut.m_szError = DecodeError(objResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "In DoReport Error: " & objResult.m_szError)
@@ -588,7 +588,7 @@ Public Class cPaymentSenseRequests
 
         objHeaderInfo = MakeRequestHeaders()
         objResult = m_objWebRequests.DoPostRequest(MakeURL("pac/terminals/" + m_objDoTransactionResult.m_szTID + "/transactions ", String.Empty), objHeaderInfo, szJSON, "application/json", AcceptString)
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objOut.m_bError = True
             objOut.m_szError = DecodeError(objResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "In DuplicateTransaction Error: " & objResult.m_szError)
@@ -709,7 +709,7 @@ Public Class cPaymentSenseRequests
             cLog.Log(m_szAppPath, m_eLogType, "Making POST Request to API: " & szURL & " Timeout: " & iTimeOut & " Data: " & szJSON)
             m_objWebRequests.TimeOutSeconds = iTimeOut
             objResult = m_objWebRequests.DoPostRequest(szURL, objHeaderInfo, szJSON, "application/json", AcceptString)
-            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 If objResult.m_bServerBreakConnection Then
                     ' Server dropped the connection so try again with a shorter timeout
                     RaiseEvent OnUpdateStatus(Me, New StatusEventArgs("Paymentsense Cloud", "Retrying Attempt " & iAttempt & " of " & iMaxRetries))
@@ -730,7 +730,7 @@ Public Class cPaymentSenseRequests
         m_objWebRequests.TimeOutSeconds = m_iTimeOut
 
         If objResult Is Nothing = False Then
-            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 objOut.m_bError = True
                 objOut.m_szError = DecodeError(objResult.m_szError)
                 cLog.Log(m_szAppPath, m_eLogType, "In DoTransaction Error: " & objResult.m_szError)
@@ -802,7 +802,7 @@ Public Class cPaymentSenseRequests
         objHeaderInfo = MakeRequestHeaders()
         While m_bReportPollRunning
             objResult = m_objPollWebRequests.DoGETRequest(m_objDoReportResult.m_szLocation, objHeaderInfo, "application/json", AcceptString)
-            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 'Poll error
                 iRetries = iRetries + 1
                 ' As for transactions: four consecutive failed GETs end the report with TIMED_OUT.
@@ -865,7 +865,7 @@ Public Class cPaymentSenseRequests
         objHeaderInfo = MakeRequestHeaders()
         While m_bTransactionPollRunning
             objResult = m_objPollWebRequests.DoGETRequest(m_objDoTransactionResult.m_szLocation, objHeaderInfo, "application/json", AcceptString)
-            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 'Poll error
                 iRetries = iRetries + 1
                 ' Gives up only after four consecutive failed GETs, because a successful poll
@@ -988,7 +988,7 @@ Public Class cPaymentSenseRequests
 
         objHeaderInfo = MakeRequestHeaders()
         objResult = m_objWebRequests.DoGETRequest(MakeURL("pac/terminals", sztid), objHeaderInfo, "application/json", AcceptString)
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NET_ERROR Then
+        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objOut.m_bError = True
             objOut.m_szError = DecodeError(objResult.m_szError)
             cLog.Log(m_szAppPath, m_eLogType, "In GetTerminals Error: " & objResult.m_szError)

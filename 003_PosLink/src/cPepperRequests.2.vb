@@ -56,7 +56,7 @@ Partial Public Class cPepperRequests
 
             eResult = DoPepperPOSTRequest("users/" & szUserID & "/orders", szData, EposDatabase.cLog.eLogType.ePepperLog)
 
-            If eResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+            If eResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
 
                 Dim objR As New EposDatabase.cSimpleJSONRead(eResult.m_szData)
                 Dim objField As EposDatabase.cSimpleJSONRead.cFieldRec
@@ -113,7 +113,7 @@ Partial Public Class cPepperRequests
 
             eResult = DoPepperPOSTRequest("users/" & szUserID & "/transactions", szData, EposDatabase.cLog.eLogType.ePepperLog)
 
-            If eResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+            If eResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
 
                 Dim objReader As New EposDatabase.cSimpleJSONRead(eResult.m_szData)
                 Dim objField As EposDatabase.cSimpleJSONRead.cFieldRec
@@ -297,7 +297,7 @@ Partial Public Class cPepperRequests
 
         ' On failure, the error text is reduced to the reply's message by GetJsonError. Any
         ' response from the follow-up GET is not used.
-        If eResult.m_eErrorCode <> cWebRequestResult.eNumErrorCodes.eNone Then
+        If eResult.m_eErrorCode <> cWebRequestResult.eNumErrorCodes.eNoError Then
 
             Dim eRes As cWebRequestResult
             eRes = DoPepperGetRequest("orders/" & szOrderID, EposDatabase.cLog.eLogType.ePepperLog)
@@ -439,7 +439,7 @@ Partial Public Class cPepperRequests
             If objPostDataRes.m_bError = False Then
 
                 eRES = DoPepperPOSTRequest("users/" & szUserID & "/transactions", objPostDataRes.m_szData, EposDatabase.cLog.eLogType.ePepperLog)
-                If eRES.m_eErrorCode <> cWebRequestResult.eNumErrorCodes.eNone Then
+                If eRES.m_eErrorCode <> cWebRequestResult.eNumErrorCodes.eNoError Then
                     objRes.m_bError = True
                     objRes.m_szError = GetJsonError(eRES.m_szError)
                 End If
@@ -461,7 +461,7 @@ Partial Public Class cPepperRequests
         Dim eRes As cWebRequestResult
 
         eRes = DoPepperGetRequest("locations/" & LocationID & "/settings?settingIds=orderingEnabled", EposDatabase.cLog.eLogType.ePepperLog)
-        If eRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+        If eRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
 
             Dim objR As New EposDatabase.cSimpleJSONRead(eRes.m_szData)
             Dim objF As EposDatabase.cSimpleJSONRead.cFieldRec
@@ -503,7 +503,7 @@ Partial Public Class cPepperRequests
         ' above sends an empty body.
         eRES = DoPepperPUTRequest("locations/" & LocationID & "/settings/orderingEnabled?update=false", szData, EposDatabase.cLog.eLogType.ePepperLog)
 
-        If eRES.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+        If eRES.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
             objRes.m_eStatus = eStatus
         Else
             objRes.m_bError = True
@@ -520,7 +520,7 @@ Partial Public Class cPepperRequests
         Dim eRES As cWebRequestResult
 
         eRES = DoPepperGetRequest("locations/" & LocationID & "/settings?settingIds=busyness", EposDatabase.cLog.eLogType.ePepperLog)
-        If eRES.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+        If eRES.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
 
             Dim objR As New EposDatabase.cSimpleJSONRead(eRES.m_szData)
             Dim objF As EposDatabase.cSimpleJSONRead.cFieldRec
@@ -570,7 +570,7 @@ Partial Public Class cPepperRequests
         ' eNONE, or any level not handled above, sends an empty body.
         eRes = DoPepperPUTRequest("locations/" & LocationID & "/settings/busyness?update=false", szData, EposDatabase.cLog.eLogType.ePepperLog)
 
-        If eRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+        If eRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
             objRes.m_eLevel = eLevel
         Else
             objRes.m_bError = True
@@ -611,7 +611,7 @@ Partial Public Class cPepperRequests
 
         eRES = DoPepperPOSTRequest("users/" & szUserID & "/credits", szData, EposDatabase.cLog.eLogType.ePepperLog)
 
-        If eRES.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+        If eRES.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
             Dim objR As New EposDatabase.cSimpleJSONRead(eRES.m_szData)
             Dim objF As EposDatabase.cSimpleJSONRead.cFieldRec
 
@@ -672,7 +672,7 @@ Partial Public Class cPepperRequests
         ' Image replies are not logged as data. Their body is only written to the log when the
         ' request failed with eOther.
         If szHTTPReq.EndsWith(".jpg") Then
-            If objWebRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eOther Then
+            If objWebRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError Then
                 EposDatabase.cLog.Log(m_szAppPath, eLogType, "Response ->> " & objWebRes.m_szData & " Stat: " & objWebRes.m_iStatusCode & " Err: " & objWebRes.m_szError)
             Else
                 EposDatabase.cLog.Log(m_szAppPath, eLogType, "Response ->> <IMAGE> Stat: " & objWebRes.m_iStatusCode & " Time: " & objWebRes.m_dSeconds)
@@ -710,7 +710,7 @@ Partial Public Class cPepperRequests
             ' When no URL is configured, no request is made and the caller gets an eOther result
             ' carrying the "No URL Set" text.
             objRes = New cWebRequestResult
-            objRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eOther
+            objRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
             objRes.m_szError = "No URL Set"
         End If
 
@@ -795,7 +795,7 @@ Partial Public Class cPepperRequests
         If objResult.m_arrPhotoBytes Is Nothing Then
 
             eResult = DoGetRequestWithTimeout(PepperURL & "users/" & szUSERID & "/avatar.jpg", Nothing, eLog, iTimeout)
-            If eResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNone Then
+            If eResult.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eNoError Then
                 ' A reply with no error but a status other than 200 returns no error, an empty URL
                 ' and no photo bytes.
                 If eResult.m_iStatusCode = Net.HttpStatusCode.OK Then
@@ -846,7 +846,7 @@ Partial Public Class cPepperRequests
 
                         ' Only eOther is treated as a failure. Any other result code goes on to
                         ' decoding whatever data came back.
-                        If objWebRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eOther Then
+                        If objWebRes.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError Then
 
                             objOrder.m_szError = objWebRes.m_szError
                             objOrder.m_bError = True

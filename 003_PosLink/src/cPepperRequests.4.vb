@@ -33,7 +33,7 @@ Partial Public Class cPepperRequests
 
       ' The refund is a PUT to the transaction itself, with refund=true in the query string.
       objResp = DoPepperPUTRequest("transactions/" & szTxnNo & "?refund=true", szData, cLog.eLogType.ePepper)
-      If objResp.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+      If objResp.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
         Dim objSR As New cSimpleJSONRead(objResp.m_szData)
         Dim objField As cSimpleJSONRead.cFieldRec = objSR.GetValue("tenantid")
         If Not objField Is Nothing Then objResult.m_szTenantId = objField.StringValue

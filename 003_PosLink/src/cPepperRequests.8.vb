@@ -410,7 +410,7 @@ Partial Public Class cPepperRequests
         ''' extracted message.
         ''' </summary>
         Private Sub LogResult(ByRef objRes As EposWebComms.cWebRequest.cWebRequestResult, eLogType As cLog.eLogType)
-            If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eOtherError Then
+            If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 cLog.Log(m_szAppPath, eLogType, "Response ->> " & objRes.m_szData & " Stat: " & objRes.m_iStatusCode & " Err: " & objRes.m_szError)
                 objRes.m_szError = GetJsonError(objRes.m_szError)
             Else
@@ -469,7 +469,7 @@ Partial Public Class cPepperRequests
             ' The base URL must end with a slash, because orders/ is appended directly.
             Dim szHTTP As String = szNotificationURL & "orders/" & szOrderID
             Dim objRes As EposWebComms.cWebRequest.cWebRequestResult = DoGetRequest(szHTTP, objHeader, cLog.eLogType.eCLogTypePepper)
-            If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eOtherError Then
+            If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                 objRet.m_szError = objRes.m_szError
                 objRet.m_bError = True
                 Return objRet
@@ -499,7 +499,7 @@ Partial Public Class cPepperRequests
             While Date.Now < dtEndPoll
                 'go fetch
                 objRes = DoGetRequest(m_objTask.m_szHRef, m_objHeader, cLog.eLogType.eCLogTypePepper)
-                If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eOtherError Then
+                If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     'time out ?
                     If objRes.m_bTimeOut = True Then
                         m_objRet.m_eErrorType = cUpdatePepperOrderResult.enumErrorType.eTimeOut

@@ -159,14 +159,14 @@ Partial Public Class cPepperRequests
             LogResult(objRes, eLogType)
         Else
             objRes = New cWebRequest.cWebRequestResult
-            objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFailed
+            objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objRes.m_szError = "No URL Set"
         End If
         Return objRes
     End Function
 
     Private Sub LogResult(ByRef objRes As cWebRequest.cWebRequestResult, ByVal eLogType As cLog.eLogType)
-        If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFailed Then
+        If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             If Not objRes.m_objHeaders Is Nothing Then
                 For Each objRec As cWebRequest.cHeaderInfo.cHeaderInfoRec In objRes.m_objHeaders.m_arrHeaders
                     cLog.Log(m_szAppPath, eLogType, objRec.HeaderName & " : " & objRec.HeaderValue)
@@ -208,7 +208,7 @@ Partial Public Class cPepperRequests
             LogResult(objRes, eLogType)
         Else
             objRes = New cWebRequest.cWebRequestResult
-            objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFailed
+            objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objRes.m_szError = "No URL Set"
         End If
         Return objRes
@@ -218,7 +218,7 @@ Partial Public Class cPepperRequests
         Dim objRes As New cGetPepperTransactionsResult
         Me.FixUserId(szUserID)
         Dim objTranRes As cWebRequest.cWebRequestResult = Me.DoPepperGetRequest("users/" & szUserID & "/transactions", cLog.eLogType.ePepperAPI)
-        If objTranRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eSuccess Then
+        If objTranRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             Dim objJSON As New cSimpleJSONRead(objTranRes.m_szData)
             Dim objField As cSimpleJSONRead.cFieldRec = objJSON.GetValue("transactions")
             ' m_iMaxArray is the last index, and -1 means the array is empty or absent. In
@@ -274,7 +274,7 @@ Partial Public Class cPepperRequests
                     ' The ID has already had FixUserId applied, so the path uses the shortened
                     ' form.
                     Dim objRESPE As cWebRequest.cWebRequestResult = Me.DoPepperPOSTRequest("users/" & szUserID & "/" & "transactions", objPostRes.m_szData, cLog.eLogType.ePepperAPI)
-                    If objRESPE.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eSuccess Then
+                    If objRESPE.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 
                         Dim objJSON As New cSimpleJSONRead(objRESPE.m_szData)
                         ' Each field is optional, and a missing key leaves the matching member
@@ -383,7 +383,7 @@ Partial Public Class cPepperRequests
             ' are decoded from it below.
             Dim objWR As cWebRequest.cWebRequestResult = Me.DoGetRequestWithTimeout(Me.PepperURL & "users/" & szUserID & "?awards_summary=true", objHeaders, cLog.eLogType.ePepperAPI, iTimeout)
             If Not objWR Is Nothing Then
-                If objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eSuccess Then
+                If objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 
                     Dim objJSON As New cSimpleJSONRead(objWR.m_szData)
                     Dim objField As cSimpleJSONRead.cFieldRec = objJSON.GetValue("fullName")
@@ -454,7 +454,7 @@ Partial Public Class cPepperRequests
                     If objJSON.UnReadFields > 0 Then
                         Threading.Thread.Sleep(0)
                     End If
-                    If Not objWR Is Nothing AndAlso objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eSuccess Then
+                    If Not objWR Is Nothing AndAlso objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                         ' Awards are taken from the same response body as the user fields, so
                         ' no second request is made. m_arrAwards is replaced only when at
                         ' least one award was decoded.
@@ -499,13 +499,13 @@ Partial Public Class cPepperRequests
             Me.LogResult(objWR, cLog.eLogType.ePepperAPI)
         Else
             objWR = New cWebRequest.cWebRequestResult
-            objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFailed
+            objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objWR.m_szError = "No URL Set"
         End If
 
         ' Any code other than eFailed is treated as a usable response and parsed. This differs
         ' from the eSuccess checks used elsewhere in this class.
-        If objWR.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.eFailed Then
+        If objWR.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             Dim objJSON As New cSimpleJSONRead(objWR.m_szData)
             Dim objField As cSimpleJSONRead.cFieldRec = objJSON.GetValue("items")
             If Not objField Is Nothing AndAlso objField.m_iMaxArray > -1 Then
@@ -567,7 +567,7 @@ Partial Public Class cPepperRequests
             szEndPoint = szNotificationURL & "ibs/orders/" & szOrderOrderID
             objRes = Me.DoPUTRequest(szEndPoint, objHeaders, szOrderJSON, cLog.eLogType.ePepperAPI)
         End If
-        If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFailed Then
+        If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objFinalRes.ErrorMessage = objRes.m_szError
             objFinalRes.m_bError = True
         Else
@@ -653,7 +653,7 @@ Partial Public Class cPepperRequests
                             ' appended to it directly.
                             Dim szEndPoint As String = szNotificationURL & "orders/" & szOrderID & "/Refunds"
                             Dim objWR As cWebRequest.cWebRequestResult = Me.DoPOSTRequest(szEndPoint, objHeaders, szJSON, cLog.eLogType.ePepperAPI)
-                            If objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFailed Then
+                            If objWR.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                 objRes.m_szError = objWR.m_szError
                                 objRes.m_bError = True
                             Else

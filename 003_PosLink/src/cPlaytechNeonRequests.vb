@@ -302,7 +302,7 @@ Public Class cPlaytechNeonRequests
         ' With no items, m_szError stays empty, because GetResponse cleared it on the success
         ' path.
         If objResult.Items Is Nothing Then
-            objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestFailure
+            objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objResult.m_bSuccess = False
             objResult.Items = Nothing
             Return objResult
@@ -391,7 +391,7 @@ Public Class cPlaytechNeonRequests
         End If
 
         If objResult.Items Is Nothing Then
-            objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestFailure
+            objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
             objResult.m_bSuccess = False
             objResult.Items = Nothing
             Return objResult
@@ -995,7 +995,7 @@ Public Class cPlaytechNeonRequests
             End Try
 
             If objResult.m_arrImage Is Nothing Then
-                objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestFailure
+                objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
                 objResult.m_bSuccess = False
                 objResult.m_arrImage = Nothing
                 Return objResult
@@ -1038,7 +1038,7 @@ Public Class cPlaytechNeonRequests
 
         ' text/xml with UTF-8 and a SOAPAction header is the form SOAP 1.1 expects.
         Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = Me.m_objWebRequests.DoPostRequest(m_szWebServiceURL, objHeaders, szRequest, "text/xml;charset=UTF-8", String.Empty)
-        If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestFailure) Then
+        If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError) Then
             EposDatabase.cLog.Log(m_szAppPath, m_eLogID, "POST ERROR: " & objResult.m_szError & " CODE: " & objResult.m_iStatusCode)
         Else
             EposDatabase.cLog.Log(m_szAppPath, m_eLogID, "POST OK: " & objResult.m_szData & " CODE: " & objResult.m_iStatusCode)

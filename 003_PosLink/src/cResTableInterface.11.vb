@@ -610,7 +610,7 @@ Partial Public Class cResTableInterface
 				' A timed-out request is retried once with the same body. Only the second
 				' result is logged.
 				If objResult.m_bTimeOut = True Then objResult = m_objOAuth.MakePUTRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & m_szTableLocation & "/Booking/" & m_szResCheckID & szQuery, szPostData, m_eLogType)
-				If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eResultError Then
+				If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 					cLog.Log(m_szAppPath, m_eLogType, "UpdateBookingObject " & szCall & " Error: " & objResult.m_szError)
 				Else
 					cLog.Log(m_szAppPath, m_eLogType, "UpdateBookingObject " & szCall & " Success")

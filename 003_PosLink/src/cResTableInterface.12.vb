@@ -242,7 +242,7 @@ Partial Public Class cResTableInterface
                                 ' The booking is read first so that its duration, visit time and
                                 ' type can be sent back with the new spend.
                                 Dim objResult = m_objOAuth.MakeGetRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & m_szTableLocation & "/Booking/" & m_szResCheckID, "", m_eLogType)
-                                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eSuccess Then
+                                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                                     Dim objJSON As New cJSONDecoderEx(objResult.m_szData)
                                     objJSON.Decode()
                                     Dim lOriginalDuration As Long = objJSON.GetLong("Duration")
@@ -283,7 +283,7 @@ Partial Public Class cResTableInterface
                                 objResult = m_objOAuth.MakePOSTRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & m_szTableLocation & "/Booking/" & m_szResCheckID & "/Receipt", m_szReceiptXML, "text/xml", m_eLogType)
                                 ' Only eFail is reported back through m_objResult. Other outcomes
                                 ' are neither logged nor flagged.
-                                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFail Then
+                                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                     cLog.Log(m_szAppPath, m_eLogType, "CreateResSendFile Err2: " & objResult.m_szError)
                                     m_objResult.m_bError = True
                                     m_objResult.m_szError = objResult.m_szError
@@ -295,7 +295,7 @@ Partial Public Class cResTableInterface
                                 ' Storing a parked sale keeps the booking's original duration and
                                 ' posts no receipt.
                                 Dim objResult = m_objOAuth.MakeGetRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & m_szTableLocation & "/Booking/" & m_szResCheckID, "", m_eLogType)
-                                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eSuccess Then
+                                If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                                     Dim objJSON As New cJSONDecoderEx(objResult.m_szData)
                                     objJSON.Decode()
                                     Dim lOriginalDuration As Long = objJSON.GetLong("Duration")
@@ -351,7 +351,7 @@ Partial Public Class cResTableInterface
                             objReq.TimeOutSeconds = m_iTimeout
                             cLog.Log(m_szAppPath, m_eLogType, "POST: " & szURL & "v4/bookings/" & szID & " Data: " & szPostData)
                             objResult = objReq.DoPostRequest(szURL & "v4/bookings/" & szID, objHeaderInfo, szPostData, "application/json", "application/json")
-                            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eFail Then
+                            If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                 cLog.Log(m_szAppPath, m_eLogType, "UpdateStatus Err: " & objResult.m_szError)
                             Else
                                 'Success so we don't actually need to do anything - but parse the data as a test...

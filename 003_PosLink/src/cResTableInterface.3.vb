@@ -103,7 +103,7 @@ Partial Public Class cResTableInterface
                 m_objWebRequests.TimeOutSeconds = m_iTimeout
                 objWebResult = m_objWebRequests.DoGETRequest(szDomain & "v4/bookings" & szParams, objHeaders, "application/json", "application/json")
                 ' Only Failed counts as a comms error. Any other code goes on to parse m_szData.
-                If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Failed Then
+                If objWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     'web comms error
                     me_ret.m_bError = True
                     me_ret.m_szError = objWebResult.m_szError
@@ -164,7 +164,7 @@ Partial Public Class cResTableInterface
                             objSecondaryCustomerWebResult = m_objWebRequests.DoGETRequest(szDomain & "v4/users/" & objCustomer.m_szUser_id, objHeaders, "application/json", "application/json")
                             ' A failed user lookup is ignored, and the booking found so far is
                             ' still returned.
-                            If objSecondaryCustomerWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Failed Then
+                            If objSecondaryCustomerWebResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                 'web comms error, just ignore and proceed
                             Else
                                 Dim objSecondaryCustJson As New EposDatabase.cSimpleJSONRead(objSecondaryCustomerWebResult.m_szData)
@@ -256,7 +256,7 @@ Partial Public Class cResTableInterface
                 objWebResults = m_objOAuth.MakeGetRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & TableLocation & "/Booking/" & szResCheckID, "", m_eLogType)
                 ' Only Success is parsed. Every other code copies the request's error text into
                 ' the result.
-                If objWebResults.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.Success Then
+                If objWebResults.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     Dim objJSON As New EposDatabase.cSimpleJSONRead(objWebResults.m_szData)
                     Dim objValue As EposDatabase.cSimpleJSONRead.cFieldRec
                     objValue = objJSON.GetValue("Covers")

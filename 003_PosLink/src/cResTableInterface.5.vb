@@ -152,7 +152,7 @@ Partial Public Class cResTableInterface
                 Result = m_objWebRequests.DoPostRequest(szURL, objHeader, szData, "application/json", "application/json")
                 ' Only eGeneralError counts as failure here. Any other code goes on to parse
                 ' m_szData.
-                If (Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eGeneralError) Then
+                If (Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError) Then
                     objRes.m_szError = Result.m_szError
                     objRes.m_eErrorState = eNumErrorState.eError
                 Else
@@ -477,7 +477,7 @@ Partial Public Class cResTableInterface
 
                 ' Only eGeneralError is failure. On failure m_eResState is left as it was, so the
                 ' caller keeps its previous status.
-                If (Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eGeneralError) Then
+                If (Result.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError) Then
                     EposDatabase.cLog.Log(m_szAppPath, Me.m_eLogType, "UpdateStatus Err: " & Result.m_szError)
                     objRes.m_eErrorState = eNumErrorState.eError
                     objRes.m_szError = Result.m_szError

@@ -128,7 +128,7 @@ Partial Public Class cResTableInterface
                 ' leaves the Select. The result keeps the copied booking fields, and no error
                 ' state is set on this path.
                 objWebResponse = m_objOAuth.MakeGetRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & TableLocation & "/Booking/" & objBooking.ResCheckID, String.Empty, m_eLogType)
-                If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.GeneralError Then
+                If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cLog.Log(m_szAppPath, m_eLogType, "MoveTable Err: " & objWebResponse.m_szError)
                     Exit Select
                 End If
@@ -164,7 +164,7 @@ Partial Public Class cResTableInterface
                     ' TableID of 12 gives "[12]", so the booking ends up on that one table alone.
                     szJSON = "[" & objTableInfoTo.TableID & "]"
                     objWebResponse = m_objOAuth.MakePUTRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & TableLocation & "/Booking/" & objBooking.ResCheckID & "/Tables", szJSON, m_eLogType)
-                    If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.GeneralError Then
+                    If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                         cLog.Log(m_szAppPath, m_eLogType, "MoveTable Err: " & objWebResponse.m_szError)
                         objResult.ErrorState = eNumErrorState.eError
                         objResult.ErrorMessage = objWebResponse.m_szError
@@ -226,13 +226,13 @@ Partial Public Class cResTableInterface
                         cLog.Log(m_szAppPath, m_eLogType, "MoveTable POST: " & szDMNURL & "v4/bookings/" & szID & " Data: " & szJSONData)
 
                         objWebResponse = objC.DoPostRequest(szDMNURL & "v4/bookings/" & szID, objHeaderInfo, szJSONData, "application/json", "application/json")
-                        If objWebResponse.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.GeneralError Then
+                        If objWebResponse.m_eErrorCode <> cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                             cLog.Log(m_szAppPath, m_eLogType, "MoveTable Data: " & objWebResponse.m_szData)
                             Dim objJSon As New cJSONDecoderEx(objWebResponse.m_szData)
                             objJSon.Decode()
                             Exit Select
                         Else
-                            If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.GeneralError Then
+                            If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                 cLog.Log(m_szAppPath, m_eLogType, "MoveTable Err: " & objWebResponse.m_szError)
                                 Exit Select
                             End If

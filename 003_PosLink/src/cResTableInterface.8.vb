@@ -506,7 +506,7 @@ Partial Public Class cResTableInterface
                                 objResult = m_objWebRequests.DoGETRequest(szURL & "v4/venues/" & szVENUEID, objHeader, "application/json", "application/json")
                             End If
                             '
-                            If objResult.m_eErrorCode <> EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                            If objResult.m_eErrorCode <> EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                                 objReply.ErrorMessage = cUtilities.GetJsonError(objResult.m_szError)
                                 objReply.ErrorState = cResTableInterface.eNumErrorState.eError
                                 cLog.Log(m_szAppPath, m_eLogType, "Openinterface ERROR: " & objResult.m_szError & " Data: " & objResult.m_szData & " STATUS: " & CInt(objResult.m_iStatusCode))

@@ -457,7 +457,7 @@ Public Class cRetailForceRequests
 		EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "HTTP GET -> " & MaskSecrets(szURL))
 		Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = objWebRequest.DoGETRequest(szURL, objHeaderData, "application/json", "text/plain")
 
-		If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNumErrorCodes_NoError Then
+		If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 			EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "GOT -> " & objResult.m_szData & " Status: " & CInt(objResult.m_iStatusCode))
 		Else
 			EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "ERROR -> " & objResult.m_szError & " Status: " & CInt(objResult.m_iStatusCode))
@@ -480,7 +480,7 @@ Public Class cRetailForceRequests
 
 		Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = objWebRequest.DoPUTRequest(szURL, objHeaderData, szData, "application/json-patch+json", "text/plain")
 
-		If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNumErrorCodes_NoError Then
+		If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 			EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "GOT -> " & objResult.m_szData & " Status: " & CInt(objResult.m_iStatusCode))
 		Else
 			EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "ERROR -> " & objResult.m_szError & " Status: " & CInt(objResult.m_iStatusCode))
@@ -522,7 +522,7 @@ Public Class cRetailForceRequests
 
 		Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = objWebRequest.DoPostRequest(szURL, objHeaderData, szData, szContentType, "text/plain")
 
-		If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNumErrorCodes_NoError Then
+		If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
 			EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "GOT -> " & objResult.m_szData & " Status: " & CInt(objResult.m_iStatusCode))
 		Else
 			EposDatabase.cLog.Log(m_szAppPath, m_eLogId, "ERROR -> " & objResult.m_szError & " Status: " & CInt(objResult.m_iStatusCode))
@@ -614,7 +614,7 @@ Public Class cRetailForceRequests
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoGETRequest(szURL)
 			' Only a network-level error is decoded as a service error. Any other outcome is
 			' judged by the HTTP status.
-			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 				' it's an error
 				Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 				objVatIdRec.m_bError = True
@@ -652,7 +652,7 @@ Public Class cRetailForceRequests
 			objVaidateResult.m_szClientId = ClientId
 			Dim szURL As String = MakeURL("transactions/validateDocument?cancelledDocument=false&reprintDocument=false")
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoPOSTRequest(szURL, szData, "application/json")
-			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 				' it's an error
 				Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 				objVaidateResult.m_bError = True
@@ -690,7 +690,7 @@ Public Class cRetailForceRequests
 			objStoreResult.m_szClientId = ClientId
 			Dim szURL As String = MakeURL("transactions/storeDocument")
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoPOSTRequest(szURL, szData, "application/json")
-			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 				' it's an error
 				Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 				objStoreResult.m_bError = True
@@ -727,7 +727,7 @@ Public Class cRetailForceRequests
 			objStoreResult.m_szClientId = ClientId
 			Dim szURL As String = MakeURL("transactions/cancelDocument")
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoPOSTRequest(szURL, szData, "application/json")
-			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 				' it's an error
 				Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 				objStoreResult.m_bError = True
@@ -764,7 +764,7 @@ Public Class cRetailForceRequests
 			Dim szURL As String = MakeURL("closing/" & EposDatabase.cUtilities.UrlEncode(ClientId) & "/endofdayDocument")
 			szURL &= "?closeMonth=false"
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoGETRequest(szURL)
-			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 				' it's an error
 				Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 				objGetEod.m_bError = True
@@ -798,7 +798,7 @@ Public Class cRetailForceRequests
 			szURL &= "?uniqueClientId=" & EposDatabase.cUtilities.UrlEncode(ClientId)
 			szURL &= "&documentType=" & CInt(eDocType)
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoPUTRequest(szURL, szData)
-			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 				' it's an error
 				Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 				objCreateDoc.m_bError = True
@@ -903,7 +903,7 @@ Public Class cRetailForceRequests
 			If Not m_objClientId.m_bTssInit Then
 				Dim szURL As String = MakeURL("transactions/document/") & ClientId & "/start"
 				Dim objGet As EposWebComms.cWebRequest.cWebRequestResult = DoGETRequest(szURL)
-				If objGet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+				If objGet.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 					' it's an error
 					Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objGet.m_szError)
 
@@ -915,7 +915,7 @@ Public Class cRetailForceRequests
 
 					szURL = MakeURL("management/clients/initialize")
 					Dim objPut As EposWebComms.cWebRequest.cWebRequestResult = DoPOSTRequest(szURL, szData, "application/json-patch+json")
-					If objPut.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+					If objPut.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 						' it's an error
 						Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objPut.m_szError)
 
@@ -958,7 +958,7 @@ Public Class cRetailForceRequests
 				' matched against the start of each identification's Type.
 				Dim szIdentification As String = "[" & CStr(m_eIdSearchType) & "]"
 
-				If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+				If objRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 					Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objRes.m_szError)
 					objInit.m_bError = True
 					DecodeError(objJson, objRes, objInit.m_szError, objRes.m_iStatusCode)
@@ -1060,7 +1060,7 @@ Public Class cRetailForceRequests
 				szData &= "'" & ApiSecret & "'"
 			End If
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoPOSTRequest(szURL, szData, "application/json")
-			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+			If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 				' it's an error
 				Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 
@@ -1113,7 +1113,7 @@ Public Class cRetailForceRequests
 		End If
 
 		Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoPUTRequest(szURL, szData)
-		If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+		If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 			' it's an error
 			Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 
@@ -1170,7 +1170,7 @@ Public Class cRetailForceRequests
 
 		Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoGETRequest(szURL)
 		Dim szIdentification As String = "[" & CStr(eType) & "]"
-		If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eErrorNetwork Then
+		If objReqRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
 			' it's an error
 			Dim objJson As EposDatabase.cSimpleJSONRead = New EposDatabase.cSimpleJSONRead(objReqRes.m_szError)
 			objRes.m_bError = True

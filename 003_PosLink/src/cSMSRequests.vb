@@ -150,7 +150,7 @@ Public Class cSMSRequests
 
                 ' Only eRequestNotAllowed is treated as a failed call. Every other result has its
                 ' m_szData parsed as JSON.
-                If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestNotAllowed Then
+                If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     objRet.m_bError = True
                     objRet.m_szError = cUtilities.getHTTPElement("H1", oResult.m_szError, True)
 
@@ -225,7 +225,7 @@ Public Class cSMSRequests
                 End If
                 oResult = m_objWebRequests.DoGETRequest(Me.MakeURL("apispaces/" & Me.m_szAPIKey & "/messages/" & objRet.m_szMessageID), oHead, "application/json", "application/json")
 
-                If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestNotAllowed Then
+                If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     objRet.m_bError = True
                     objRet.m_szError = cUtilities.getHTTPElement("H1", oResult.m_szError, True)
 
@@ -352,7 +352,7 @@ Public Class cSMSRequests
         RaiseEvent onStatus(Me, New SMSEventArgs("Status", "Sending Message", False, False))
         oResult = m_objWebRequests.DoPostRequest(Me.MakeURL("send/" & szRequest), Nothing, String.Empty, "application/json", "application/json")
 
-        If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestNotAllowed Then
+        If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             objRet.m_bError = True
             objRet.m_szError = cUtilities.getHTTPElement("H1", oResult.m_szError, True)
 
@@ -484,7 +484,7 @@ Public Class cSMSRequests
                 oResult = m_objWebRequests.DoPostRequest(Me.MakeURL("apispaces/" & Me.m_szAPIKey & "/messages"), oHead, szInput, "application/json", "application/json")
 
 
-                If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eRequestNotAllowed Then
+                If oResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     objRet.m_bError = True
 
                     ' A rejected ComAPI request is reported with the first validation failure

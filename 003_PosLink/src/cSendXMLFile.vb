@@ -49,7 +49,7 @@ Public Class cSendXMLFile
                 objRes = objSend.ProxyRequest(objRes.m_szMethodUsed, objRes.m_szURLUsed, objRes.m_objHeaders, objRes.m_szDataToPostUsed, objRes.m_szContentTypeUsed, objRes.m_szAccecptUsed)
                 objSend.Dispose()
                 objSend = Nothing
-                If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.None Then
+                If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                     m_bProxyFallBackOn = True
                     EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.SendTransXML, "Falling Back OK")
                 Else
@@ -105,7 +105,7 @@ Public Class cSendXMLFile
                             'Try To proxy
                             FallBackToProxy(objRes)
 
-                            If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.None Then
+                            If objRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                                 bSetToSent = True
                             Else
                                 EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.SendTransXML_Debug, "Sending Failed XML File Result ERROR = " & objRes.m_iStatusCode & " Error: " & objRes.m_szError)

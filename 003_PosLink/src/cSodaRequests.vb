@@ -178,7 +178,7 @@ Public Class cSodaRequests
 
         objReq = Me.m_objWebRequests.DoPostRequest(szURL, Nothing, szJSON, "application/json", "application/json")
 
-        If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+        If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             EposDatabase.cLog.Log(m_szAppPath, Me.m_eLogID, "RESPONSE OK-> " & CType(objReq.m_iStatusCode, Integer))
             Dim szAnswer As String = objReq.m_szData
 
@@ -267,7 +267,7 @@ Public Class cSodaRequests
 
             objReq = Me.m_objWebRequests.DoGETRequest(szURL, objToken.m_objHeaders, "application/json", "application/json")
 
-            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 EposDatabase.cLog.Log(m_szAppPath, Me.m_eLogID, "RESPONSE OK-> " & CType(objReq.m_iStatusCode, Integer) & " Data: " & objReq.m_szData)
                 Dim szAnswer As String = objReq.m_szData
 
@@ -341,7 +341,7 @@ Public Class cSodaRequests
 
             objReq = Me.m_objWebRequests.DoDELETERequest(szURL, objToken.m_objHeaders, "application/json", "application/json")
 
-            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 EposDatabase.cLog.Log(m_szAppPath, Me.m_eLogID, "RESPONSE OK-> " & CType(objReq.m_iStatusCode, Integer) & " Data: " & objReq.m_szData)
             Else
                 Me.DecodeErrorResponse(objReq, objRes.m_bError, objRes.m_szError, szVoucherCode)
@@ -385,7 +385,7 @@ Public Class cSodaRequests
 
             objReq = Me.m_objWebRequests.DoPostRequest(szURL, objToken.m_objHeaders, szJSON, "application/json", "application/json")
 
-            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 EposDatabase.cLog.Log(m_szAppPath, Me.m_eLogID, "RESPONSE OK-> " & CType(objReq.m_iStatusCode, Integer) & " Data: " & objReq.m_szData)
 
                 Dim objDecode As New EposDatabase.cSimpleJSONRead(objReq.m_szData)
@@ -435,7 +435,7 @@ Public Class cSodaRequests
 
             objReq = Me.m_objWebRequests.DoPostRequest(szURL, objToken.m_objHeaders, szJSON, "application/json", "application/json")
 
-            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+            If objReq.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 EposDatabase.cLog.Log(m_szAppPath, Me.m_eLogID, "RESPONSE OK-> " & CType(objReq.m_iStatusCode, Integer) & " Data: " & objReq.m_szData)
 
                 Dim objDecode As New EposDatabase.cSimpleJSONRead(objReq.m_szData)

@@ -211,7 +211,7 @@ Public Class cStockNetAPIRequests
 
         ' Any code other than ecNone counts as failure here, while the request helpers only log
         ' ecError as an error.
-        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecNone Then
+        If objWebRes.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             bError = False
             szErrorVal = ""
         Else
@@ -443,7 +443,7 @@ Public Class cStockNetAPIRequests
                                                      "application/json-patch+json", _
                                                      String.Empty)
 
-        If WebReqData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecError Then
+        If WebReqData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             cLog.Log(m_szAppPath, m_eLogID, "POST ERROR: " & WebReqData.m_szError & " CODE: " & WebReqData.m_iStatusCode)
         Else
             cLog.Log(m_szAppPath, m_eLogID, "POST OK: " & WebReqData.m_szData & " CODE: " & WebReqData.m_iStatusCode)
@@ -469,7 +469,7 @@ Public Class cStockNetAPIRequests
                                                      "application/json-patch+json", _
                                                      String.Empty)
 
-        If WebReqData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecError Then
+        If WebReqData.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             cLog.Log(m_szAppPath, m_eLogID, "PUT ERROR: " & WebReqData.m_szError & " CODE: " & WebReqData.m_iStatusCode)
         Else
             cLog.Log(m_szAppPath, m_eLogID, "PUT OK: " & WebReqData.m_szData & " CODE: " & WebReqData.m_iStatusCode)
@@ -498,7 +498,7 @@ Public Class cStockNetAPIRequests
                                                      "application/json-patch+json", _
                                                      String.Empty)
 
-        If WebReqResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ecError Then
+        If WebReqResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
             cLog.Log(m_szAppPath, m_eLogID, "GET ERROR: " & WebReqResult.m_szError & " CODE: " & WebReqResult.m_iStatusCode)
         Else
             cLog.Log(m_szAppPath, m_eLogID, "GET OK: " & WebReqResult.m_szData & " CODE: " & WebReqResult.m_iStatusCode)

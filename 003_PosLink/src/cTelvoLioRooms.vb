@@ -156,7 +156,7 @@ Public Class cTelvoLioRooms
             Dim szURL As String = MakeURL("api/v2/roombilling/getroominfo/" & iSiteID & "/" & iRoomNo)
             Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = DoGETRequest(szURL)
 
-            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NoError) Then
+            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                 ' An empty body with no transport error is reported as Failed with "No Response".
                 ' Otherwise the errorcode in the body is taken as the result.
                 If (objResult.m_szData.Length > 0) Then
@@ -223,7 +223,7 @@ Public Class cTelvoLioRooms
         End If
 
         Dim objResult As New EposWebComms.cWebRequest.cWebRequestResult
-        objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.ConnectionFailure
+        objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
         objResult.m_szError = objToken.m_szError
         Return objResult
     End Function
@@ -238,7 +238,7 @@ Public Class cTelvoLioRooms
         End If
 
         Dim objResult As New EposWebComms.cWebRequest.cWebRequestResult
-        objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.ConnectionFailure
+        objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError
         objResult.m_szError = objToken.m_szError
         Return objResult
     End Function
@@ -253,7 +253,7 @@ Public Class cTelvoLioRooms
             Dim szURL As String = MakeURL("api/v2/roombilling/getroominfo/" & iSiteID & "/" & iRoomNo)
             Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = DoGETRequest(szURL)
 
-            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NoError) Then
+            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                 If (objResult.m_szData.Length > 0) Then
                     Dim objCard As cSimpleJSONRead = New cSimpleJSONRead(objResult.m_szData)
 
@@ -310,7 +310,7 @@ Public Class cTelvoLioRooms
 
             Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = DoPostRequest(szURL, szDataToPost)
 
-            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NoError) Then
+            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                 If (objResult.m_szData.Length > 0) Then
                     Dim objCard As cSimpleJSONRead = New cSimpleJSONRead(objResult.m_szData)
 
@@ -390,7 +390,7 @@ Public Class cTelvoLioRooms
                                                                                               Nothing, szDataToPost,
                                                                                               "application/x-www-form-urlencoded", String.Empty)
 
-        If (objGetResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NoError) Then
+        If (objGetResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
             If (objGetResult.m_szData.Length > 0) Then
                 objResult.m_szUserName = m_szUserName
                 objResult.m_szPassWord = m_szPassword
@@ -504,7 +504,7 @@ Public Class cTelvoLioRooms
 
             Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = DoPostRequest(szURL, szDataToPost)
 
-            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NoError) Then
+            If (objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                 If (objResult.m_szData.Length > 0) Then
                     Dim objCard As cSimpleJSONRead = New cSimpleJSONRead(objResult.m_szData)
 

@@ -177,7 +177,7 @@ Public Class cVivaRequests
         cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & objStringBuilder.ToString.Replace("<APassword>" & szPasswordXml & "</APassword>", "<APassword>***</APassword>") & " ID " & m_szUserName & " Key ***")
         Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=Nothing, soapEnvlope:=objStringBuilder.ToString, szContentType:="application/xml", szEventType:=String.Empty)
 
-        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
 
             If objWebRequestResult.m_szData.Length > 0 Then
@@ -333,7 +333,7 @@ Public Class cVivaRequests
         ' ===================================================================================
         Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, soapEnvlope:=objStringBuilder.ToString, szContentType:="application/xml", szEventType:=String.Empty)
 
-        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
             ' An empty reply body gives no error and leaves the balance at zero.
             If objWebRequestResult.m_szData.Length > 0 Then
@@ -404,7 +404,7 @@ Public Class cVivaRequests
         cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & szRequest & " Bearer " & objToken.m_szToken)
         Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, soapEnvlope:=szRequest, szContentType:="application/xml", szEventType:=String.Empty)
 
-        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
             If objWebRequestResult.m_szData.Length > 0 Then
                 Dim objDoc As New Xml.XmlDocument
@@ -470,7 +470,7 @@ Public Class cVivaRequests
         cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & szRequest & " Bearer " & objToken.m_szToken)
         Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, soapEnvlope:=szRequest, szContentType:="application/xml", szEventType:=String.Empty)
 
-        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+        If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
             If objWebRequestResult.m_szData.Length > 0 Then
                 Dim objDoc As New Xml.XmlDocument

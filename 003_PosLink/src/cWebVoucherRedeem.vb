@@ -456,7 +456,7 @@ Public Class cWebVoucherRedeem
                 cWebRequestResult = cWebRequests.SendSOAPAction(cRippleRetDetails.URL, szSendXML)
                 ' Only a connection problem is checked. Other error codes and the response body
                 ' are not examined, so they are returned with no error set.
-                If cWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ConnectionProblem Then
+                If cWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cRet.m_bInternetError = True
                     cRet.m_szError = cWebRequestResult.m_szError
                 End If
@@ -483,7 +483,7 @@ Public Class cWebVoucherRedeem
                 ' The query string begins with "?", so the configured URL must not already contain
                 ' a query string.
                 cWebRequestResult = cWebRequests.DoPostRequest(cFlyPayDetails.URL & cQuery, cHeaderInfo, String.Empty, String.Empty, String.Empty)
-                If cWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.ConnectionProblem Then
+                If cWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cLog.Log(gblOptions.szAppPath, cLog.eLogType.Comms, "ERROR: " & cWebRequestResult.m_szError)
                     cRet.m_bInternetError = True
                     cRet.m_szError = cWebRequestResult.m_szError

@@ -242,7 +242,7 @@ Public Class frmListLokeCheckins
                                 objcloudResult = New EposWebComms.cWebRequest(gblOptions.szAppPath, gblOptions.szVersionString).DoGETRequest(objCheckIn.m_szPhotoURL, Nothing, String.Empty, String.Empty)
                                 ' The download is kept only when the status is not 404 and no
                                 ' error code is set. Otherwise the row is shown without a photo.
-                                If objcloudResult.m_iStatusCode <> Net.HttpStatusCode.NotFound AndAlso objcloudResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.NoError Then
+                                If objcloudResult.m_iStatusCode <> Net.HttpStatusCode.NotFound AndAlso objcloudResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                                     objCheckIn.m_arrPhotoBytes = objcloudResult.m_arrBytes
                                 End If
                             End If

@@ -283,7 +283,7 @@ Public Class frmListPepperCheckins
 
                             ' A 404 or any request error leaves the photo empty. The row is still
                             ' added without an image.
-                            If objRet.m_iStatusCode <> Net.HttpStatusCode.NotFound AndAlso objRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNone Then
+                            If objRet.m_iStatusCode <> Net.HttpStatusCode.NotFound AndAlso objRet.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                                 objValue.m_arrPhotoBytes = objRet.m_arrBytes
                             End If
                         End If
