@@ -1,3 +1,23 @@
+''' <summary>The dietary requirements (offset, description, image, in use, applies to all items).</summary>
 Public Class cDietaryRequirements
     Inherits cRecordset
+
+    Private Shared ReadOnly m_objCache As New cTableCache(Of cDietaryRequirementsRec)(Function() New cDietaryRequirements, Function(objRec) objRec.m_lOffset, Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
+
+    Public Sub New()
+        MyBase.New("DietaryRequirements")
+    End Sub
+
+    Public Function FindCache(ByVal lOffset As Long) As cDietaryRequirementsRec
+        Return m_objCache.Find(lOffset)
+    End Function
+
+    Public Function SortedCache() As SortedList
+        Return m_objCache.Sorted()
+    End Function
+
+    Public Sub RemoveCacheRec(ByVal objKey As Object)
+        m_objCache.Clear()
+    End Sub
+
 End Class

@@ -1,6 +1,69 @@
 Public Class cGlobalFlags
     Inherits cRecordset
 
+    ' The GlobalFlags table holds one row a flag that is on, by its eFlagOptions name.
+
+    ''' <summary>The columns of keys across the main keyboard and the function bar beside it.</summary>
+    Public Const KeyboardCols As Integer = 6
+    Public Const FunctionCols As Integer = 2
+
+    Private Shared m_colFlags As HashSet(Of String)
+
+    Public Sub New()
+        MyBase.New("GlobalFlags")
+    End Sub
+
+    Private Shared Function Load() As HashSet(Of String)
+        Dim colFlags As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Dim objRs As New cGlobalFlags
+        If objRs.Find(String.Empty, True) Then
+            Do While Not objRs.EOF
+                colFlags.Add(objRs.StringValue("FlagName"))
+                objRs.MoveNext()
+            Loop
+        End If
+        objRs.Close()
+        m_colFlags = colFlags
+        Return colFlags
+    End Function
+
+    ''' <summary>Reads the flags again, dropping changes not saved.</summary>
+    Public Sub Cache()
+        Load()
+    End Sub
+
+    ''' <summary>True when the flag is on.</summary>
+    Public Shared Function GetOption(ByVal eFlag As eFlagOptions) As Boolean
+        Dim colFlags As HashSet(Of String) = m_colFlags
+        If colFlags Is Nothing Then colFlags = Load()
+        Return colFlags.Contains(eFlag.ToString())
+    End Function
+
+    ''' <summary>Lists every flag in the tree, ticked when it is on; each node's Tag is its flag.</summary>
+    Public Shared Sub BuildTree(ByVal objTree As CustomControl.TriStateTreeViewEx)
+        objTree.Clear()
+        For Each eFlag As eFlagOptions In [Enum].GetValues(GetType(eFlagOptions))
+            objTree.AddTreeNode(objTree.Nodes, EnumText(eFlag), 0, If(GetOption(eFlag), CustomControl.CheckBoxState.CheckedCheckBox, CustomControl.CheckBoxState.UnCheckedCheckBox), eFlag)
+        Next
+    End Sub
+
+    ''' <summary>Takes the flags from the tree's ticks; with bSave they are also written to the table.</summary>
+    Public Sub SaveTree(ByVal objTree As CustomControl.TriStateTreeViewEx, ByVal bSave As Boolean)
+        Dim colFlags As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        For Each objNode As TreeNode In objTree.Nodes
+            If TypeOf objNode.Tag Is eFlagOptions AndAlso (objTree.GetTreeNodeState(objNode) = CustomControl.CheckBoxState.CheckedCheckBox OrElse objTree.GetTreeNodeState(objNode) = CustomControl.CheckBoxState.Checked) Then colFlags.Add(objNode.Tag.ToString())
+        Next
+        m_colFlags = colFlags
+        If Not bSave Then Return
+        DeleteALL(String.Empty)
+        For Each szFlag As String In colFlags
+            AddNew()
+            SetFields("FlagName", szFlag)
+            Update()
+        Next
+        Close()
+    End Sub
+
     Public Enum eFlagOptions
         _028_Total_First_Continue_Menu_Choice
         AllowAmendedTranToBeStartedIfBonuskeyCodeIsPressed
