@@ -1,8 +1,473 @@
 Public Class cTransItem
 
+    Public Property AdHocCondiment As Boolean
+    Public Property AddSource As eAddSource
+    Public Property AddToSubTotal As Boolean
+    Public Property AdjustedTimes As Integer
+    Public Property AdjustmentRewardType As enumAdjustmentRewardType
+    Public Property AllowErrorCorrect As Boolean = True
+    Public Property AltDescription As String = String.Empty
+    Public Property AltDescription2 As String = String.Empty
+    Public Property AltDescription3 As String = String.Empty
+    Public Property ApiStatus As eApiStatus
+    Public Property AssignedBaskets As List(Of Integer)
+    Public Property AuthCode As String = String.Empty
+    Public Property AutoAddedLine As Boolean
+    Public Property BackColour As Color
+    Public Property BillNo As Long
+    Public Property BonusPoints As Long
+    Public Property BookingRef As String = String.Empty
+    Public Property BrandId As Long
+    Public Property BusDateSold As Date
+    Public Property CardBalance As Double
+    Public Property CardCashUsed As Double
+    Public Property CardEnabled As Boolean
+    Public Property CardExpireDate As Date
+    Public Property CardIssuedDate As Date
+    Public Property CardNoHash As String = String.Empty
+    Public Property CardNoUsed As String = String.Empty
+    Public Property CardPointsGained As Long
+    Public Property CardPointsUsed As Long
+    Public Property CardTypeUsed As eCardType
+    Public Property CashBackMedia As Boolean
+    Public Property CashLessTransGUID As String = String.Empty
+    Public Property ChangeValue As Double
+    Public Property CheckedInName As String = String.Empty
+    Public Property ClerkManagerOverride As Long
+    Public Property ClerkSoldItem As Long
+    Public Property ComoSource As eComoIdentifier
+    Public Property CompCode As Long
+    Public Property CompValue As Double
+    Public Property CompedItem As Boolean
+    Public Property CondimentListPositionUsed As Integer
+    Public Property CondimentValue As Double
+    Public Property CondimentsGrouped As Boolean
+    Public Property CookingTimeMins As Double
+    Public Property CorrectedStatus As eCorrectionType
+    Public Property CorrectionPrinted As Boolean
+    Public Property CountDownGroup As Long
+    Public Property CoversAppliedAdjustment As Boolean
+    Public Property CoversFactor As Double
+    Public Property CreditLimit As Double
+    Public Property CreditType As eCreditType
+    Public Property CurrencySymbol As String = String.Empty
+    Public Property CustomerNo As Long
+    Public Property DateTimeSold As Date
+    Public Property Description As String = String.Empty
+    Public Property DoesNotEffectQty As Boolean
+    Public Property DontShowOnReceiptIfZeroValue As Boolean
+    Public Property DrawerFired As Boolean
+    Public Property EcrLocationSoldAt As Long
+    Public Property EcrSoldItem As Long
+    Public Property EmployeeCardNoUsed As String = String.Empty
+    Public Property EmployeeMedia As Boolean
+    Public Property EmployeeRewardID As String = String.Empty
+    Public Property EmployeeSpendLimits As String = String.Empty
+    Public Property ErrorCorrectReason As Long
+    Public Property ErrorCorrected As Boolean
+    Public Property ExchRate As Double
+    Public Property FiscalDocRef As cDocumentReference
+    Public Property FontColour As Color
+    Public Property FontName As String = String.Empty
+    Public Property FontSize As Single
+    Public Property FormatValueAsLong As Boolean
+    Public Property GarlarexPrinted As Boolean
+    Public Property GivexAddPointsReplyString As String = String.Empty
+    Public Property GivexExpireDate As String = String.Empty
+    Public Property GivexReplyData As String = String.Empty
+    Public Property HasCondiments As Boolean
+    Public Property HiddenOnJournal As Boolean
+    Public Property HiddenOnReceipt As Boolean
+    Public Property HotelID As Long
+    Public Property IgnoreQtyForReports As Boolean
+    Public Property IntData1 As Integer
+    Public Property IntervalBillNumber As Long
+    Public Property IntervalNumber As Long
+    Public Property IsServiceCharge As Boolean
+    Public Property ItemFlag1 As Long
+    Public Property ItemHeld As Boolean
+    Public Property ItemPrice As Double
+    Public Property ItemSplitType As eItemSplitType
+    Public Property JournalWritten As Boolean
+    Public Property KPDescription As String = String.Empty
+    Public Property KPSendNo As Integer
+    Public Property KVDocID As Long
+    Public Property KVDocSeqNo As Long
+    Public Property Key As String = String.Empty
+    Public Property LastBillPrintTime As Date
+    Public Property LastChecksum As String = String.Empty
+    Public Property LastPassControlSendQty As Integer
+    Public Property LastSentKitchenBrainQty As Integer
+    Public Property LastTopUpValue As Double
+    Public Property LineKey As Long
+    Public Property LineSalesMode As eLineSalesMode
+    Public Property LineSalesType As eLineSaleType
+    Public Property LineType As eLineTypes
+    Public Property LinkedItemKey As String = String.Empty
+    Public Property LinkedLineKey As Long
+    Public Property LinkedPluModGUID As String = String.Empty
+    Public Property LinkedPluModKey As String = String.Empty
+    Public Property LinkedReference As String = String.Empty
+    Public Property LongData1 As Long
+    Public Property LoyaltyTransID As Long
+    Public Property MainPlu As cTransItem
+    Public Property MajorGroup As Long
+    Public Property ManualCardEntry As Boolean
+    Public Property ManualMessage As Boolean
+    Public Property ManualWeightEntry As Boolean
+    Public Property MediaBaseValue As Double
+    Public Property MediaRestriction As Long
+    Public Property MembershipType As String = String.Empty
+    Public Property ModifierNo As Integer
+    Public Property MultiUseDiscount As Boolean
+    Public Property NeedRedemption As Boolean
+    Public Property NeonPlaytechCompBalance As Double
+    Public Property NeonPlaytechLoyaltyBalance As Double
+    Public Property NewMember As Boolean
+    Public Property OffLine As Boolean
+    Public Property OffLineSchemeType As Boolean
+    Public Property Offset As Long
+    Public Property OnLineCode As String = String.Empty
+    Public Property OnePointWorth As Double
+    Public Property OpeningBalance As Double
+    Public Property OrderID As String = String.Empty
+    Public Property OriginalLineNum As Long
+    Public Property OtherCurrencyCode As String = String.Empty
+    Public Property PLUPrefix As String = String.Empty
+    Public Property PLUSuffix As String = String.Empty
+    Public Property PassCode As String = String.Empty
+    Public Property PassPhrase As String = String.Empty
+    Public Property PendingCallBack As Integer
+    Public Property PepperLineKey As String = String.Empty
+    Public Property PepperLocationID As String = String.Empty
+    Public Property PepperReference As String = String.Empty
+    Public Property PepperRefundLineID As Long
+    Public Property PepperRewardID As String = String.Empty
+    Public Property PlayLinkBookingRef As Long
+    Public Property PlayLinkGroup As Long
+    Public Property PluModGUID As String = String.Empty
+    Public Property PluWeight As Double
+    Public Property PointsDescription As String = String.Empty
+    Public Property PostedToRoom As String = String.Empty
+    Public Property PreAuthIncrement As Double
+    Public Property PriceLevel As Integer
+    Public Property PriceWasOverride As Boolean
+    Public Property PrimaryGroup As Long
+    Public Property PrintGroupModified As Boolean
+    Public Property PrintRececiptDescUnderDesc As Boolean
+    Public Property PrintText1 As String = String.Empty
+    Public Property PrintText2 As String = String.Empty
+    Public Property PrinterGroup As Long
+    Public Property PrinterGroupKVLineNo As Integer
+    Public Property ProfileID As Integer
+    Public Property QSRCheckNo As Long
+    Public Property QSRCourseNo As Long
+    Public Property QSRItemNumber As Long
+    Public Property QSRItemType As Integer
+    Public Property QSRParentItemNumber As Long
+    Public Property QtyMultiplyer As Integer
+    Public Property Quantity As Integer
+    Public Property QuantityColoumHidden As Boolean
+    Public Property ReaderType As cKeyboardWedge.ReaderTypes
+    Public Property ReasonCode As Long
+    Public Property ReceiptDescription As String = String.Empty
+    Public Property RedeemVoucherAtEnd As Boolean
+    Public Property Reference As String = String.Empty
+    Public Property RefundType As eRefundType
+    Public Property Refunded As Boolean
+    Public Property ReservationID As Long
+    Public Property RoomDescription As String = String.Empty
+    Public Property RoomFolioID As String = String.Empty
+    Public Property RoomNo As String = String.Empty
+    Public Property RoomPostedValue As Double
+    Public Property RoomSiteIdOffset As Long
+    Public Property RoomsAreaID As String = String.Empty
+    Public Property RoomsEventModuleID As Integer
+    Public Property RoomsExtraPrinter As Integer
+    Public Property RoomsPersonID As Integer
+    Public Property RoomsSiteID As String = String.Empty
+    Public Property SalesGroup As Long
+    Public Property SchemeNoUsed As Long
+    Public Property SeatNo As Integer
+    Public Property SeatingArea As Integer
+    Public Property SecondaryDesc As String = String.Empty
+    Public Property SentToKPKV As Boolean
+    Public Property SetMenuAdjustments As Double
+    Public Property SetMenuDeductionValueForCondiment As Double
+    Public Property SizeDescriptionOnJournal As Boolean
+    Public Property SoldAsCondiment As Boolean
+    Public Property SoldFrom_GroupsKeyboard As Boolean
+    Public Property SoldFrom_KeyboardNo As Long
+    Public Property SoldFrom_KeyboardPageNo As Integer
+    Public Property SoldFrom_QuickServiceKeyboardNo As Long
+    Public Property StockModifier As Double
+    Public Property StockQuantity As Double
+    Public Property Stored As Boolean
+    Public Property StringData1 As String = String.Empty
+    Public Property StringData2 As String = String.Empty
+    Public Property SubTotalAppliedAdjustment As Boolean
+    Public Property SubTotalAtTime As Double
+    Public Property SubTotalPerformed As Boolean
+    Public Property TabID As String = String.Empty
+    Public Property TaxRateUsed As Double
+    Public Property TicketsPrinted As Integer
+    Public Property TicketsToPrint As Integer
+    Public Property TrackStoreGUID As String = String.Empty
+    Public Property TransactionRef As String = String.Empty
+    Public Property UpSoldFromPLU As Long
+    Public Property Updated As Boolean
+    Public Property UserID As String = String.Empty
+    Public Property ValueColoumHidden As Boolean
+    Public Property ValueDescription As String = String.Empty
+    Public Property ValueSentToYOYO As Double
+    Public Property VerifyMethod As eVerifyMethod
+    Public Property VerifyResult As eVerifyResult
+    Public Property VoucherBurned As Boolean
+    Public Property VoucherCodeUsed As String = String.Empty
+    Public Property VoucherSystem As Integer
+    Public Property WalletId As String = String.Empty
+    Public Property WantNotifications As Boolean
+
+    ' Each new line gets its own journal key and a line key above every key handed out before it.
+    Private Shared s_lLastLineKey As Long = Date.Now.Ticks \ TimeSpan.TicksPerSecond
+    ' What was last sent to each kitchen printer and video (slots 1 to 16), and where the line
+    ' goes; a corrected line records its quantity negated.
+    <Newtonsoft.Json.JsonProperty> Private m_arrLastSentKPQty(16) As Integer
+    <Newtonsoft.Json.JsonProperty> Private m_arrLastSentKVQty(16) As Integer
+    <Newtonsoft.Json.JsonProperty> Private m_arrWantKPSend(16) As Boolean
+    <Newtonsoft.Json.JsonProperty> Private m_arrWantKVSend(16) As Boolean
+    <Newtonsoft.Json.JsonProperty> Private m_arrRedemptions As New List(Of cEmployeeRedemption)
+    <Newtonsoft.Json.JsonProperty> Private m_arrLoyaltyRewards As New List(Of cTransactionItems.cLoyaltyInfo.cCounterResult)
+    ' The line's value as set, comps included; TotalValue is what is left after the comp.
+    <Newtonsoft.Json.JsonProperty> Private m_dTotalValue As Double
+
+    Public Sub New()
+        SetNewKey()
+        LineKey = Threading.Interlocked.Increment(s_lLastLineKey)
+        DateTimeSold = Date.Now
+    End Sub
+
+    <Newtonsoft.Json.JsonIgnore> Public Property TotalValue As Double
+        Get
+            Return m_dTotalValue - CompValue
+        End Get
+        Set(ByVal value As Double)
+            m_dTotalValue = value
+        End Set
+    End Property
+
+    Public ReadOnly Property TotalValueIgnoreComps As Double
+        Get
+            Return m_dTotalValue
+        End Get
+    End Property
+
+    ' The value before this condiment's set-menu deduction came off it.
+    Public ReadOnly Property TotalValueIgnoreSetMenu As Double
+        Get
+            Return TotalValue + SetMenuDeductionValueForCondiment
+        End Get
+    End Property
+
+    Public ReadOnly Property DateSold As String
+        Get
+            Return DateTimeSold.ToString("dd/MM/yyyy")
+        End Get
+    End Property
+
+    Public ReadOnly Property TimeSold As String
+        Get
+            Return DateTimeSold.ToString("HH:mm:ss")
+        End Get
+    End Property
+
+    Public ReadOnly Property XMLFriendlyDescription As String
+        Get
+            Return Security.SecurityElement.Escape(Description)
+        End Get
+    End Property
+
+    ' The kitchen is sent the line's quantity; GetLastSent... holds what each slot already has.
+    Public ReadOnly Property KPSendQty As Integer
+        Get
+            Return Quantity
+        End Get
+    End Property
+
+    Public ReadOnly Property KVSendQty As Integer
+        Get
+            Return Quantity
+        End Get
+    End Property
+
+    Public Property WantKPSend(ByVal iSlot As Integer) As Boolean
+        Get
+            Return m_arrWantKPSend(iSlot)
+        End Get
+        Set(ByVal value As Boolean)
+            m_arrWantKPSend(iSlot) = value
+        End Set
+    End Property
+
+    Public Property WantKVSend(ByVal iSlot As Integer) As Boolean
+        Get
+            Return m_arrWantKVSend(iSlot)
+        End Get
+        Set(ByVal value As Boolean)
+            m_arrWantKVSend(iSlot) = value
+        End Set
+    End Property
+
+    Public Function GetLastSentKPQty(ByVal iSlot As Integer) As Integer
+        Return m_arrLastSentKPQty(iSlot)
+    End Function
+
+    Public Sub SetLastSentKPQty(ByVal iSlot As Integer, ByVal iQty As Integer)
+        m_arrLastSentKPQty(iSlot) = iQty
+    End Sub
+
+    Public Function GetLastSentKVQty(ByVal iSlot As Integer) As Integer
+        Return m_arrLastSentKVQty(iSlot)
+    End Function
+
+    Public Sub SetLastSentKVQty(ByVal iSlot As Integer, ByVal iQty As Integer)
+        m_arrLastSentKVQty(iSlot) = iQty
+    End Sub
+
+    ' The quantity a slot holds once this line has been sent to it.
+    Private ReadOnly Property SentQty As Integer
+        Get
+            Return If(ErrorCorrected, -Quantity, Quantity)
+        End Get
+    End Property
+
+    Private Function NeedSend(ByVal arrWant() As Boolean, ByVal arrSent() As Integer) As Boolean
+        For i As Integer = 1 To 16
+            If arrWant(i) AndAlso arrSent(i) <> SentQty Then Return True
+        Next
+        Return False
+    End Function
+
+    Public ReadOnly Property NeedKPSend As Boolean
+        Get
+            Return NeedSend(m_arrWantKPSend, m_arrLastSentKPQty)
+        End Get
+    End Property
+
+    Public ReadOnly Property NeedKVSend As Boolean
+        Get
+            Return NeedSend(m_arrWantKVSend, m_arrLastSentKVQty)
+        End Get
+    End Property
+
+    Public ReadOnly Property NeedKitchenBrainsSend As Boolean
+        Get
+            Return Quantity <> LastSentKitchenBrainQty
+        End Get
+    End Property
+
+    ' A split line counts as sent at its new quantity wherever the whole line had been sent.
+    Public Sub ResetKPKVSendQty()
+        For i As Integer = 1 To 16
+            If m_arrLastSentKPQty(i) <> 0 Then m_arrLastSentKPQty(i) = SentQty
+            If m_arrLastSentKVQty(i) <> 0 Then m_arrLastSentKVQty(i) = SentQty
+        Next
+    End Sub
+
+    Public Sub ClearKPKVSendQty()
+        Array.Clear(m_arrLastSentKPQty, 0, m_arrLastSentKPQty.Length)
+        Array.Clear(m_arrLastSentKVQty, 0, m_arrLastSentKVQty.Length)
+    End Sub
+
+    Public Sub SetNewKey()
+        Key = Guid.NewGuid.ToString("N")
+    End Sub
+
+    Public Sub ReduceQty(ByVal iQty As Integer, ByVal dStockQty As Double)
+        Quantity -= iQty
+        StockQuantity -= dStockQty
+    End Sub
+
+    Public Function HasUserId(ByVal szUserId As String) As Boolean
+        Return szUserId.Length > 0 AndAlso String.Equals(UserID, szUserId, StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    ' A copy of the line with the same keys; its sent quantities, redemptions and rewards are its own.
+    Public Function Clone() As cTransItem
+        Dim objCopy As cTransItem = CType(MemberwiseClone(), cTransItem)
+        objCopy.m_arrLastSentKPQty = CType(m_arrLastSentKPQty.Clone, Integer())
+        objCopy.m_arrLastSentKVQty = CType(m_arrLastSentKVQty.Clone, Integer())
+        objCopy.m_arrWantKPSend = CType(m_arrWantKPSend.Clone, Boolean())
+        objCopy.m_arrWantKVSend = CType(m_arrWantKVSend.Clone, Boolean())
+        objCopy.m_arrRedemptions = New List(Of cEmployeeRedemption)(m_arrRedemptions)
+        objCopy.m_arrLoyaltyRewards = New List(Of cTransactionItems.cLoyaltyInfo.cCounterResult)(m_arrLoyaltyRewards)
+        If AssignedBaskets IsNot Nothing Then objCopy.AssignedBaskets = New List(Of Integer)(AssignedBaskets)
+        Return objCopy
+    End Function
+
+    Public ReadOnly Property StockQtyForOne As Double
+        Get
+            Return If(Quantity = 0, 0, StockQuantity / Quantity)
+        End Get
+    End Property
+
+    Public Function GetRedemptions() As ArrayList
+        Return New ArrayList(m_arrRedemptions)
+    End Function
+
+    Public Function RemoveRedemptionItem(ByVal szTransGUID As String) As cEmployeeRedemption
+        Dim objRedemption As cEmployeeRedemption = GetRedemptionItem(szTransGUID)
+        If objRedemption IsNot Nothing Then m_arrRedemptions.Remove(objRedemption)
+        Return objRedemption
+    End Function
+
+    Public Function CreateCopy() As cTransItem
+        Return Clone()
+    End Function
+
+    Public Function AddEmployeeRedemption(ByVal szTransGUID As String, ByVal iSinglePointsVal As Integer, ByVal iPLUQtyUsed As Integer,
+                                          ByVal dSingleItemVal As Double, ByVal dPointsRedemptionValue As Double,
+                                          ByVal szEmployeeID As String, ByVal lSchemeID As Long) As cEmployeeRedemption
+        Dim objRedemption As New cEmployeeRedemption With {.m_szTransGUID = szTransGUID, .m_iSinglePointsVal = iSinglePointsVal,
+            .m_iPLUQtyUsed = iPLUQtyUsed, .m_dSingleItemVal = dSingleItemVal, .m_dPointsRedemptionValue = dPointsRedemptionValue,
+            .m_szEmployeeID = szEmployeeID, .m_lSchemeID = lSchemeID}
+        m_arrRedemptions.Add(objRedemption)
+        Return objRedemption
+    End Function
+
+    Public Function GetRedemptionItem(ByVal szTransGUID As String) As cEmployeeRedemption
+        Return m_arrRedemptions.Find(Function(o) o.m_szTransGUID = szTransGUID)
+    End Function
+
+    Public ReadOnly Property EmployeeRedemptionQty As Integer
+        Get
+            Return m_arrRedemptions.Sum(Function(o) o.m_iPLUQtyUsed)
+        End Get
+    End Property
+
+    Public Sub AddLoyaltyReward(ByVal lAdjustmentNo As Long, ByVal dtDateFrom As Date, ByVal dtDateTo As Date, ByVal lQtyUsed As Long,
+                                ByVal dValueUsed As Double, ByVal eDateType As cTransactionItems.cLoyaltyInfo.eDateTypes, ByVal szID As String,
+                                ByVal lQtyAllowed As Long, ByVal dValueAllowed As Double, ByVal szDescription As String,
+                                ByVal szRewardType As String, ByVal lCost As Long, ByVal bMulti As Boolean)
+        m_arrLoyaltyRewards.Add(New cTransactionItems.cLoyaltyInfo.cCounterResult With {.m_lAdjustMentNo = lAdjustmentNo,
+            .m_dtDateFrom = dtDateFrom, .m_dtDateTo = dtDateTo, .m_lQtyUsed = lQtyUsed, .m_dValueUsed = dValueUsed,
+            .m_eNumDateTypes = eDateType, .ID = szID, .m_lQtyAllowed = lQtyAllowed, .m_dValueAllowed = dValueAllowed,
+            .Description = szDescription, .RewardType = szRewardType, .m_lCost = lCost, .m_bMulti = bMulti})
+    End Sub
+
+    Public Function GetLoyaltyRewards() As cTransactionItems.cLoyaltyInfo.cCounterResult()
+        Return m_arrLoyaltyRewards.ToArray
+    End Function
+
+    Public Function GetLoyaltyRewardFromID(ByVal szID As String) As cTransactionItems.cLoyaltyInfo.cCounterResult
+        Return m_arrLoyaltyRewards.Find(Function(o) o.ID = szID)
+    End Function
+
+
     Public Class cAddAdjustmentTotal
 
         Public m_dValue As Double
+        Public m_objTransItem As cTransItem
 
     End Class
 
@@ -26,6 +491,19 @@ Public Class cTransItem
     End Class
 
     Public Class cRoomPostTotals
+
+        Public bAddLine As Boolean
+        Public bIsMediaType As Boolean
+        Public IsChange As Boolean
+        Public dAddOnTaxTotal As Double
+        Public dAdjustedVal As Double
+        Public dDiscountTotal As Double
+        Public dNonAddOnTaxTotal As Double
+        Public dPostVal As Double
+        Public dServiceTotal As Double
+        Public eLineType As eLineTypes
+        Public lOffset As Long
+
     End Class
 
     Public Enum eAddSource
@@ -626,6 +1104,11 @@ Public Class cTransItem
         IsRefund
         NoRefund
         TreatAsRefundNoLinkText
+    End Enum
+
+    Public Enum LineTypes
+        SALE
+        REFUND
     End Enum
 
     Public Enum eVerifyMethod

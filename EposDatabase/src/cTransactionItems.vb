@@ -33,6 +33,12 @@ Public Class cTransactionItems
 
         Public Class cCounterResult
 
+            Public Property Description As String = String.Empty
+            Public Property ID As String = String.Empty
+            Public Property RedemptionType As String = String.Empty
+            Public Property RewardType As String = String.Empty
+            Public m_eNumApplyTypes As eApplyTypes
+            Public m_eNumDateTypes As eDateTypes
             Public m_bAutoApply As Boolean
             Public m_bMulti As Boolean
             Public m_bOnlyAllowedIfEmailValidated As Boolean
