@@ -13,7 +13,28 @@ Public Class cRecordset
 
     End Class
 
+    ''' <summary>A program (a set of rows the till edits, sends and restores as one): what a table class offers through AddProgInfo.</summary>
     Public Class cProgInfo
+
+        Public Property ProgramNo As cProgramItems.enumProgramOptions
+        Public Property Description As String = String.Empty
+        ''' <summary>The name of the form that edits the program's rows.</summary>
+        Public Property SetupForm As String = String.Empty
+        ''' <summary>A program listed under another table's entry (sent with it, not on its own).</summary>
+        Public Property LinkedItem As Boolean
+        ''' <summary>Its rows are picked one at a time by the table's OffsetField.</summary>
+        Public Property HasOffsets As Boolean
+        ''' <summary>The highest offset allowed, 0 for no limit.</summary>
+        Public Property MaxEntrys As Long
+        Public Property CanSend As Boolean
+        Public Property CanDelete As Boolean
+        Public Property CanAddTo As Boolean
+        Public Property CanSendToStockNet As Boolean
+        Public Property IsImageProgram As Boolean
+        Public Property StockNetWhereClause As String = String.Empty
+        ''' <summary>Picks the program's rows out of the table ("" for all).</summary>
+        Public szWhereClause As String = String.Empty
+
     End Class
 
     Public Class cStockNetSendFileResult
@@ -38,9 +59,11 @@ Public Class cRecordset
 
     Private Const CONFIG_FILE As String = "dbconfig.txt"
     Private Const DATABASE_EXTENSION As String = ".db"
+    Private Const DEFAULT_DATABASE As String = "PosLink"
 
     Private Shared m_szAppPath As String = String.Empty
-    Private Shared m_szDatabaseName As String = "PosLink"
+    Private Shared m_szDatabaseName As String = DEFAULT_DATABASE
+    Private Shared m_bShowDatabaseSelection As Boolean
     Private Shared m_objConnection As Mono.Data.Sqlite.SqliteConnection
     Protected Shared ReadOnly m_objDbLock As New Object
 
@@ -102,16 +125,20 @@ Public Class cRecordset
         End Get
     End Property
 
-    ''' <summary>Reads the database name from dbconfig.txt under the app path ("DatabaseName=..." lines).</summary>
+    ''' <summary>Reads dbconfig.txt under the app path: "DatabaseName=..." and "ShowDatabaseSelection=1" lines.</summary>
     Public Shared Sub LoadConfig()
         Dim szFile As String = System.IO.Path.Combine(AppPath, CONFIG_FILE)
         If Not System.IO.File.Exists(szFile) Then Return
         For Each szLine As String In System.IO.File.ReadAllLines(szFile)
             Dim iPos As Integer = szLine.IndexOf("="c)
-            If iPos > 0 AndAlso szLine.Substring(0, iPos).Trim().Equals("DatabaseName", StringComparison.OrdinalIgnoreCase) Then
-                Dim szName As String = szLine.Substring(iPos + 1).Trim()
-                If szName.Length > 0 Then m_szDatabaseName = szName
-            End If
+            If iPos < 1 Then Continue For
+            Dim szValue As String = szLine.Substring(iPos + 1).Trim()
+            Select Case szLine.Substring(0, iPos).Trim().ToUpperInvariant()
+                Case "DATABASENAME"
+                    If szValue.Length > 0 Then m_szDatabaseName = szValue
+                Case "SHOWDATABASESELECTION"
+                    m_bShowDatabaseSelection = (szValue = "1" OrElse szValue.Equals("True", StringComparison.OrdinalIgnoreCase))
+            End Select
         Next
     End Sub
 
@@ -125,6 +152,7 @@ Public Class cRecordset
                 If szFolder.Length > 0 AndAlso Not System.IO.Directory.Exists(szFolder) Then System.IO.Directory.CreateDirectory(szFolder)
                 Dim objConn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & szFile & ";Version=3;Default Timeout=30")
                 objConn.Open()
+                RunSql(objConn, "PRAGMA journal_mode=WAL")
                 If bNew Then
                     Try
                         For Each objTable As KeyValuePair(Of String, String) In Schema()
@@ -140,6 +168,11 @@ Public Class cRecordset
             End If
             Return m_objConnection
         End SyncLock
+    End Function
+
+    ''' <summary>The connection this recordset reads and writes through (the till's database; cStockLinkRecordSet's is its own file).</summary>
+    Protected Overridable Function GetConnection() As Mono.Data.Sqlite.SqliteConnection
+        Return Connection()
     End Function
 
     Private Shared m_colSchema As Dictionary(Of String, String)
@@ -202,6 +235,112 @@ Public Class cRecordset
         Return dtValue.ToString("yyyy-MM-dd HH:mm:ss.fff", Globalization.CultureInfo.InvariantCulture)
     End Function
 
+    ''' <summary>Writes the database name to dbconfig.txt under szAppPath, where LoadConfig reads it.</summary>
+    Public Shared Sub UpdateDatabaseConfig(ByVal szAppPath As String)
+        System.IO.File.WriteAllText(System.IO.Path.Combine(szAppPath, CONFIG_FILE), "DatabaseName=" & m_szDatabaseName & vbCrLf & "ShowDatabaseSelection=" & If(m_bShowDatabaseSelection, "1", "0") & vbCrLf)
+    End Sub
+
+    ''' <summary>Deletes dbconfig.txt: the till goes back to the default database.</summary>
+    Public Shared Sub DeleteConfig()
+        Dim szFile As String = System.IO.Path.Combine(AppPath, CONFIG_FILE)
+        If System.IO.File.Exists(szFile) Then System.IO.File.Delete(szFile)
+        m_szDatabaseName = DEFAULT_DATABASE
+        m_bShowDatabaseSelection = False
+    End Sub
+
+    ''' <summary>Whether start-up asks which database to use ("ShowDatabaseSelection=1" in dbconfig.txt).</summary>
+    Public Shared ReadOnly Property ShowDatabaseSelection() As Boolean
+        Get
+            Return m_bShowDatabaseSelection
+        End Get
+    End Property
+
+    ''' <summary>Closes the database; the next use opens DatabaseName again. bLog notes it in the log under szAppPath.</summary>
+    Public Shared Sub CloseDatabase(ByVal bLog As Boolean, ByVal szAppPath As String)
+        SyncLock m_objDbLock
+            If m_objConnection IsNot Nothing Then
+                m_objConnection.Close()
+                m_objConnection = Nothing
+                If bLog Then cLog.Log(szAppPath, cLog.eLogType.GlobalError, "Database closed: " & m_szDatabaseName)
+            End If
+            m_arrTables = Nothing
+        End SyncLock
+    End Sub
+
+    ''' <summary>The databases under the app path (their file names without ".db").</summary>
+    Public Function ListDatabases() As ArrayList
+        Dim arrNames As New ArrayList
+        For Each szFile As String In System.IO.Directory.GetFiles(AppPath, "*" & DATABASE_EXTENSION)
+            arrNames.Add(System.IO.Path.GetFileNameWithoutExtension(szFile))
+        Next
+        arrNames.Sort()
+        Return arrNames
+    End Function
+
+    ''' <summary>Deletes the database szName (closing it first when it is the one in use).</summary>
+    Public Function DropDatabase(ByVal szName As String) As Boolean
+        Try
+            If szName.Equals(m_szDatabaseName, StringComparison.OrdinalIgnoreCase) Then CloseDatabase(False, AppPath)
+            Dim szFile As String = System.IO.Path.Combine(AppPath, szName & DATABASE_EXTENSION)
+            If Not System.IO.File.Exists(szFile) Then
+                SetError("No database " & szName)
+                Return False
+            End If
+            System.IO.File.Delete(szFile)
+            For Each szExtra As String In New String() {"-wal", "-shm", "-journal"}
+                If System.IO.File.Exists(szFile & szExtra) Then System.IO.File.Delete(szFile & szExtra)
+            Next
+            Return True
+        Catch ex As Exception
+            SetError(ex.Message)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>The file that holds the program version the tables were last checked for.</summary>
+    Public Shared Function LastVerisonFile(ByVal szAppPath As String) As String
+        Return System.IO.Path.Combine(szAppPath, m_szDatabaseName & ".version")
+    End Function
+
+    ''' <summary>Empties the write-ahead log into the database file.</summary>
+    Public Function ShrinkLog() As Boolean
+        Return Execute("PRAGMA wal_checkpoint(TRUNCATE)")
+    End Function
+
+    ''' <summary>Rebuilds the database file without its free pages.</summary>
+    Public Function ShrinkDatabase() As Boolean
+        Return Execute("VACUUM")
+    End Function
+
+    ''' <summary>Rebuilds every index of the database.</summary>
+    Public Function RebuildIndexes() As Boolean
+        Return Execute("REINDEX")
+    End Function
+
+    ''' <summary>Rebuilds the indexes of this recordset's table.</summary>
+    Public Function RebuildIndex() As Boolean
+        Return Execute("REINDEX " & WriteTable)
+    End Function
+
+    ''' <summary>Checks the database file; False, with SQLite's findings as the error, when it is damaged.</summary>
+    Public Function CheckDB() As Boolean
+        Dim objValue As Object = Scalar("PRAGMA integrity_check")
+        If objValue Is Nothing Then Return False
+        If Not CStr(objValue).Equals("ok", StringComparison.OrdinalIgnoreCase) Then
+            SetError(CStr(objValue))
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>Repairs a damaged database as far as SQLite can (indexes rebuilt, file rewritten); True when it then checks clean.</summary>
+    Public Function FixSuspect() As Boolean
+        If CheckDB() Then Return True
+        RebuildIndexes()
+        ShrinkDatabase()
+        Return CheckDB()
+    End Function
+
 #End Region
 
 #Region " Reading "
@@ -238,7 +377,7 @@ Public Class cRecordset
         m_szOpenTable = If(objFrom.Success, objFrom.Groups(1).Value, String.Empty)
         Try
             SyncLock m_objDbLock
-                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(Connection(), szSql, New Object() {})
+                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, New Object() {})
                     Using objReader As Mono.Data.Sqlite.SqliteDataReader = objCmd.ExecuteReader()
                         Dim arrIndex(objReader.FieldCount - 1) As Integer
                         For iCol As Integer = 0 To objReader.FieldCount - 1
@@ -417,7 +556,7 @@ Public Class cRecordset
     Private Function Scalar(ByVal szSql As String) As Object
         Try
             SyncLock m_objDbLock
-                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(Connection(), szSql, New Object() {})
+                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, New Object() {})
                     Return objCmd.ExecuteScalar()
                 End Using
             End SyncLock
@@ -464,7 +603,7 @@ Public Class cRecordset
         Next
         Try
             SyncLock m_objDbLock
-                Dim objConn As Mono.Data.Sqlite.SqliteConnection = Connection()
+                Dim objConn As Mono.Data.Sqlite.SqliteConnection = GetConnection()
                 If m_bAdding Then
                     Dim arrParams As New List(Of String)
                     For iLoop As Integer = 0 To arrNames.Count - 1
@@ -561,7 +700,7 @@ Public Class cRecordset
     Public Function Execute(ByVal szSql As String, Optional ByVal bLogError As Boolean = False) As Boolean
         Try
             SyncLock m_objDbLock
-                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(Connection(), szSql, New Object() {})
+                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, New Object() {})
                     objCmd.ExecuteNonQuery()
                 End Using
             End SyncLock
@@ -582,6 +721,447 @@ Public Class cRecordset
         m_colPending = Nothing
         m_bAdding = False
     End Sub
+
+#End Region
+
+#Region " Tables "
+
+    Public Enum eCreateTableResult
+        eTableError
+        eTableCreated
+        eTableExists
+    End Enum
+
+    Private Shared m_arrTables As ArrayList
+
+    ''' <summary>Forgets the list of tables read, so the next check reads it again from the database.</summary>
+    Public Sub ResetFirstTime()
+        SyncLock m_objDbLock
+            m_arrTables = Nothing
+        End SyncLock
+    End Sub
+
+    ''' <summary>Reads the names of the tables the database holds (kept for CreateTable and OpenTables).</summary>
+    Public Function GetTablesList() As ArrayList
+        Dim arrTables As New ArrayList
+        Try
+            SyncLock m_objDbLock
+                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), "SELECT name FROM sqlite_master WHERE type='table' ORDER BY name", New Object() {})
+                    Using objReader As Mono.Data.Sqlite.SqliteDataReader = objCmd.ExecuteReader()
+                        Do While objReader.Read()
+                            arrTables.Add(objReader.GetString(0))
+                        Loop
+                    End Using
+                End Using
+                m_arrTables = arrTables
+            End SyncLock
+        Catch ex As Exception
+            SetError(ex.Message)
+        End Try
+        Return arrTables
+    End Function
+
+    ''' <summary>The tables of the open database, as GetTablesList last read them.</summary>
+    Public Function OpenTables() As ArrayList
+        Dim arrTables As ArrayList = m_arrTables
+        If arrTables Is Nothing Then arrTables = GetTablesList()
+        Return arrTables
+    End Function
+
+    Private Function TableExists(ByVal szTable As String) As Boolean
+        For Each szName As String In OpenTables()
+            If szName.Equals(szTable, StringComparison.OrdinalIgnoreCase) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>Creates this recordset's table from the schema when the database lacks it.</summary>
+    Public Function CreateTable() As eCreateTableResult
+        SetError(String.Empty)
+        If TableExists(m_szTableName) Then Return eCreateTableResult.eTableExists
+        Dim szCreate As String = Nothing
+        If Not Schema().TryGetValue(m_szTableName, szCreate) Then
+            SetError("The schema has no table " & m_szTableName)
+            Return eCreateTableResult.eTableError
+        End If
+        If Not Execute(szCreate, True) Then Return eCreateTableResult.eTableError
+        SyncLock m_objDbLock
+            If m_arrTables IsNot Nothing Then m_arrTables.Add(m_szTableName)
+        End SyncLock
+        Return eCreateTableResult.eTableCreated
+    End Function
+
+    ''' <summary>The column definitions ("Name TYPE ...") the schema gives a table, by column name.</summary>
+    Private Shared Function SchemaColumns(ByVal szTable As String) As Dictionary(Of String, String)
+        Dim colColumns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Dim szCreate As String = Nothing
+        If Not Schema().TryGetValue(szTable, szCreate) Then Return colColumns
+        Dim szBody As String = szCreate.Substring(szCreate.IndexOf("("c) + 1)
+        szBody = szBody.Substring(0, szBody.LastIndexOf(")"c))
+        For Each szLine As String In szBody.Split(New Char() {ControlChars.Lf, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
+            Dim szDef As String = szLine.Trim().TrimEnd(","c).Trim()
+            If szDef.Length = 0 OrElse szDef.StartsWith("--") Then Continue For
+            Dim szName As String = szDef.Split(" "c)(0)
+            If Not System.Text.RegularExpressions.Regex.IsMatch(szName, "^(PRIMARY|UNIQUE|CONSTRAINT|FOREIGN|CHECK)$", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+                colColumns(szName) = szDef
+            End If
+        Next
+        Return colColumns
+    End Function
+
+    ''' <summary>The columns the table holds in the database.</summary>
+    Private Function TableColumns(ByVal szTable As String) As List(Of String)
+        Dim arrColumns As New List(Of String)
+        SyncLock m_objDbLock
+            Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), "PRAGMA table_info(" & szTable & ")", New Object() {})
+                Using objReader As Mono.Data.Sqlite.SqliteDataReader = objCmd.ExecuteReader()
+                    Do While objReader.Read()
+                        arrColumns.Add(CStr(objReader("name")))
+                    Loop
+                End Using
+            End Using
+        End SyncLock
+        Return arrColumns
+    End Function
+
+    ''' <summary>Adds to the table the columns the schema gives it and it lacks, showing each on objLabel.</summary>
+    Public Function CheckColumns(ByVal objLabel As Label) As Boolean
+        Try
+            Dim arrHave As List(Of String) = TableColumns(m_szTableName)
+            Dim bOk As Boolean = True
+            For Each objColumn As KeyValuePair(Of String, String) In SchemaColumns(m_szTableName)
+                If arrHave.Exists(Function(szName) szName.Equals(objColumn.Key, StringComparison.OrdinalIgnoreCase)) Then Continue For
+                ShowText(objLabel, m_szTableName & ": " & objColumn.Key)
+                bOk = Execute("ALTER TABLE " & m_szTableName & " ADD COLUMN " & objColumn.Value.Replace("PRIMARY KEY", String.Empty).Replace("AUTOINCREMENT", String.Empty), True) AndAlso bOk
+            Next
+            Return bOk
+        Catch ex As Exception
+            SetError(ex.Message)
+            Return False
+        End Try
+    End Function
+
+    Private Shared Sub ShowText(ByVal objLabel As Control, ByVal szText As String)
+        If objLabel Is Nothing Then Return
+        If objLabel.InvokeRequired Then
+            objLabel.BeginInvoke(New Action(Of Control, String)(AddressOf ShowText), objLabel, szText)
+        Else
+            objLabel.Text = szText
+            objLabel.Refresh()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds the table from the schema and copies its rows back (the columns both have); first, when
+    ''' bExport, writes the rows to szExportFile as a dump. Progress shows on objLabel.
+    ''' </summary>
+    Public Function ExportAndRedump(ByVal objLabel As Label, ByVal bExport As Boolean, ByVal szExportFile As String) As Boolean
+        Try
+            ShowText(objLabel, m_szTableName)
+            If bExport Then
+                Dim szFolder As String = System.IO.Path.GetDirectoryName(szExportFile)
+                If szFolder.Length > 0 AndAlso Not System.IO.Directory.Exists(szFolder) Then System.IO.Directory.CreateDirectory(szFolder)
+                Using objStream As New System.IO.FileStream(szExportFile, System.IO.FileMode.Create)
+                    If Not WriteDump(objStream, String.Empty) Then Return False
+                End Using
+            End If
+            Dim szCreate As String = Nothing
+            If Not Schema().TryGetValue(m_szTableName, szCreate) Then
+                SetError("The schema has no table " & m_szTableName)
+                Return False
+            End If
+            Dim szTemp As String = m_szTableName & "_Redump"
+            Dim colNew As Dictionary(Of String, String) = SchemaColumns(m_szTableName)
+            Dim szColumns As String = String.Join(",", TableColumns(m_szTableName).FindAll(Function(szName) colNew.ContainsKey(szName)))
+            SyncLock m_objDbLock
+                Dim objConn As Mono.Data.Sqlite.SqliteConnection = GetConnection()
+                Using objTrans As Mono.Data.Sqlite.SqliteTransaction = CType(objConn.BeginTransaction(), Mono.Data.Sqlite.SqliteTransaction)
+                    RunSql(objConn, "DROP TABLE IF EXISTS " & szTemp)
+                    RunSql(objConn, "CREATE TABLE " & szTemp & szCreate.Substring(szCreate.IndexOf(" (")))
+                    If szColumns.Length > 0 Then RunSql(objConn, "INSERT INTO " & szTemp & " (" & szColumns & ") SELECT " & szColumns & " FROM " & m_szTableName)
+                    RunSql(objConn, "DROP TABLE " & m_szTableName)
+                    RunSql(objConn, "ALTER TABLE " & szTemp & " RENAME TO " & m_szTableName)
+                    objTrans.Commit()
+                End Using
+            End SyncLock
+            Return True
+        Catch ex As Exception
+            SetError(ex.Message)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>Checks one table of the database; when SQLite finds faults its indexes are rebuilt. True when it then checks clean.</summary>
+    Public Function ExecuteFixTable(ByVal szTable As String) As Boolean
+        For iTry As Integer = 1 To 2
+            Dim objValue As Object = Scalar("PRAGMA integrity_check(" & szTable & ")")
+            If objValue IsNot Nothing AndAlso CStr(objValue).Equals("ok", StringComparison.OrdinalIgnoreCase) Then Return True
+            If objValue IsNot Nothing Then SetError(CStr(objValue))
+            If iTry = 1 Then Execute("REINDEX " & szTable)
+        Next
+        Return False
+    End Function
+
+    ''' <summary>The last error's description (as GetLastError).</summary>
+    Public ReadOnly Property ErrorDescription() As String
+        Get
+            Return m_objLastError.Description
+        End Get
+    End Property
+
+    ''' <summary>A table that keeps its rows in memory reads them again here; a table without a cache has none to fill.</summary>
+    Public Overridable Sub Cache()
+    End Sub
+
+    ''' <summary>A table that keeps a cache drops the record of objKey (or marks the cache stale) here.</summary>
+    Public Overridable Sub RemoveCacheRec(ByVal objKey As Object)
+    End Sub
+
+    ''' <summary>Called once CreateTable has created the table; a table that needs more than its columns sets it up here.</summary>
+    Public Overridable Sub NewTableCreated()
+    End Sub
+
+    ''' <summary>Called after NewTableCreated: a table with fixed rows adds them here.</summary>
+    Public Overridable Sub InitStaticEntrys()
+    End Sub
+
+    ''' <summary>Called at start-up and after a restore: a table drops the rows it no longer needs here.</summary>
+    Public Overridable Sub CleanUpRecords(ByVal szAppPath As String)
+    End Sub
+
+    ''' <summary>Called on every table after a program restore.</summary>
+    Public Overridable Sub OnAfterRestore(ByVal szAppPath As String)
+    End Sub
+
+#End Region
+
+#Region " Dumps "
+
+    ''' <summary>What ReadDump read: the tables it wrote to (Nothing when the file could not be read), the statements that failed and the last failure.</summary>
+    Public Class cDumpResult
+
+        Public arrClasses As ArrayList
+        Public lErrors As Long
+        Public szLastErr As String = String.Empty
+
+    End Class
+
+    ''' <summary>A value as an SQL literal for a dump line: text quoted (line breaks as char()), numbers invariant, NULL.</summary>
+    Private Shared Function SqlLiteral(ByVal objValue As Object) As String
+        If objValue Is Nothing OrElse IsDBNull(objValue) Then Return "NULL"
+        Dim objDb As Object = ToDbValue(objValue)
+        If TypeOf objDb Is String Then
+            Dim szText As String = "'" & CStr(objDb).Replace("'", "''") & "'"
+            Return szText.Replace(vbCr, "'||char(13)||'").Replace(vbLf, "'||char(10)||'")
+        End If
+        If TypeOf objDb Is Byte() Then Return "X'" & BitConverter.ToString(CType(objDb, Byte())).Replace("-", String.Empty) & "'"
+        Return Convert.ToString(objDb, Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' Writes the table's rows that match szWhere (all when empty) to objStream as a dump: one SQL
+    ''' statement a line, a DELETE of those rows and then an INSERT OR REPLACE for each.
+    ''' </summary>
+    Protected Function WriteDump(ByVal objStream As System.IO.Stream, ByVal szWhere As String) As Boolean
+        Dim objDump As New cRecordset
+        If Not objDump.Open("SELECT * FROM " & m_szTableName & WhereClause(szWhere), True) Then
+            SetError(objDump.GetLastError.Description)
+            Return False
+        End If
+        Dim objWriter As New System.IO.StreamWriter(objStream, New System.Text.UTF8Encoding(False))
+        objWriter.WriteLine("DELETE FROM " & m_szTableName & WhereClause(szWhere) & ";")
+        Dim szInsert As String = "INSERT OR REPLACE INTO " & m_szTableName & " (" & String.Join(",", objDump.m_arrColumns) & ") VALUES ("
+        For Each arrRow() As Object In objDump.m_arrRows
+            Dim arrValues As New List(Of String)
+            For iCol As Integer = 0 To objDump.m_arrColumns.Count - 1
+                arrValues.Add(SqlLiteral(If(iCol < arrRow.Length, arrRow(iCol), Nothing)))
+            Next
+            objWriter.WriteLine(szInsert & String.Join(",", arrValues) & ");")
+        Next
+        objWriter.Flush()
+        objDump.Close()
+        Return True
+    End Function
+
+    ''' <summary>Writes a program's rows (all, or those of offset lOffset when lOffset is 0 or more) to objStream as a dump.</summary>
+    Public Function CreateProgramSQL(ByVal objStream As System.IO.FileStream, ByVal lOffset As Long, ByVal objProgInfo As cProgInfo) As Boolean
+        Dim szWhere As String = objProgInfo.szWhereClause
+        If lOffset >= 0 AndAlso m_szOffsetField.Length > 0 Then
+            szWhere = If(String.IsNullOrEmpty(szWhere), String.Empty, "(" & szWhere & ") AND ") & m_szOffsetField & "=" & lOffset
+        End If
+        Return WriteDump(objStream, szWhere)
+    End Function
+
+    ''' <summary>
+    ''' Runs a dump file's statements, showing progress on objProgress and objLabel. Each table it names is
+    ''' first created or brought up to the schema through the type in arrTypes that holds it. bLogErrors logs
+    ''' each failing statement with this till's number; bOneTransaction runs the whole file as one transaction.
+    ''' </summary>
+    Public Function ReadDump(ByVal szFile As String, ByVal objProgress As ProgressBar, ByVal objLabel As Label, ByVal arrTypes As ArrayList,
+                             ByVal bLogErrors As Boolean, ByVal objThisEcr As cECRRec, ByVal bOneTransaction As Boolean) As cDumpResult
+        Dim objResult As New cDumpResult
+        Dim arrLines() As String
+        Try
+            arrLines = System.IO.File.ReadAllLines(szFile)
+        Catch ex As Exception
+            objResult.szLastErr = ex.Message
+            SetError(ex.Message)
+            Return objResult
+        End Try
+        objResult.arrClasses = New ArrayList
+        Dim objTable As New System.Text.RegularExpressions.Regex("^\s*(?:DELETE\s+FROM|INSERT(?:\s+OR\s+\w+)?\s+INTO|UPDATE)\s+(\w+)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If objProgress IsNot Nothing Then
+            objProgress.Minimum = 0
+            objProgress.Maximum = Math.Max(arrLines.Length, 1)
+        End If
+        Dim objTrans As System.Data.Common.DbTransaction = Nothing
+        If bOneTransaction Then
+            SyncLock m_objDbLock
+                objTrans = GetConnection().BeginTransaction()
+            End SyncLock
+        End If
+        For iLine As Integer = 0 To arrLines.Length - 1
+            Dim szLine As String = arrLines(iLine).Trim()
+            If szLine.Length = 0 OrElse szLine.StartsWith("--") Then Continue For
+            Dim objMatch As System.Text.RegularExpressions.Match = objTable.Match(szLine)
+            If objMatch.Success AndAlso Not objResult.arrClasses.Contains(objMatch.Groups(1).Value) Then
+                objResult.arrClasses.Add(objMatch.Groups(1).Value)
+                ShowText(objLabel, objMatch.Groups(1).Value)
+                PrepareTable(objMatch.Groups(1).Value, arrTypes)
+            End If
+            If Not Execute(szLine) Then
+                objResult.lErrors += 1
+                objResult.szLastErr = m_objLastError.Description
+                If bLogErrors Then cLog.Log(AppPath, cLog.eLogType.GlobalError, szFile & ": " & m_objLastError.Description & " " & szLine)
+            End If
+            If objProgress IsNot Nothing Then objProgress.Value = Math.Min(iLine + 1, objProgress.Maximum)
+        Next
+        If objTrans IsNot Nothing Then
+            SyncLock m_objDbLock
+                objTrans.Commit()
+            End SyncLock
+        End If
+        Return objResult
+    End Function
+
+    ''' <summary>Creates a table a dump writes to, or adds the columns it lacks, through the type in arrTypes whose table it is.</summary>
+    Private Shared Sub PrepareTable(ByVal szTable As String, ByVal arrTypes As ArrayList)
+        If arrTypes Is Nothing Then Return
+        For Each objType As Type In arrTypes
+            Dim objRecordset As cRecordset = TryCast(Activator.CreateInstance(objType), cRecordset)
+            If objRecordset Is Nothing OrElse Not objRecordset.TableName.Equals(szTable, StringComparison.OrdinalIgnoreCase) Then Continue For
+            If objRecordset.CreateTable() = eCreateTableResult.eTableExists Then objRecordset.CheckColumns(Nothing)
+            Return
+        Next
+    End Sub
+
+#End Region
+
+#Region " Programs "
+
+    Private ReadOnly m_arrProgInfo As New List(Of cProgInfo)
+    Protected m_szOffsetField As String = String.Empty
+    Protected m_arrFilterFields As ArrayList
+
+    ''' <summary>A table class lists each program its rows make up (in its constructor).</summary>
+    Protected Sub AddProgInfo(ByVal objProgInfo As cProgInfo)
+        m_arrProgInfo.Add(objProgInfo)
+    End Sub
+
+    ''' <summary>The column that numbers a program's rows ("" when its rows are not picked one at a time).</summary>
+    Public ReadOnly Property OffsetField() As String
+        Get
+            Return m_szOffsetField
+        End Get
+    End Property
+
+    ''' <summary>The fields a program's rows can be filtered on (cFilterField), Nothing when none.</summary>
+    Public ReadOnly Property FilterFields() As ArrayList
+        Get
+            Return m_arrFilterFields
+        End Get
+    End Property
+
+    ''' <summary>The table's program eProgNo, not counting programs linked under another; Nothing when it has none.</summary>
+    Public Function HasProgram(ByVal eProgNo As cProgramItems.enumProgramOptions) As cProgInfo
+        Return m_arrProgInfo.Find(Function(objInfo) Not objInfo.LinkedItem AndAlso objInfo.ProgramNo = eProgNo)
+    End Function
+
+    ''' <summary>The table's program eProgNo, linked or not; Nothing when it has none.</summary>
+    Public Function HasProgramIncLinked(ByVal eProgNo As cProgramItems.enumProgramOptions) As cProgInfo
+        Return m_arrProgInfo.Find(Function(objInfo) objInfo.ProgramNo = eProgNo)
+    End Function
+
+    ''' <summary>Every program of the table (cProgInfo), linked ones included.</summary>
+    Public Function GetPrograms() As ArrayList
+        Return New ArrayList(m_arrProgInfo)
+    End Function
+
+#End Region
+
+#Region " SQL helpers "
+
+    ''' <summary>A date as an SQL literal: the start of its day, or (bStartOfDay False) its last moment.</summary>
+    Public Shared Function MakeSqlDate(ByVal dtDate As Date, Optional ByVal bStartOfDay As Boolean = True) As String
+        If bStartOfDay Then Return "'" & DateToText(dtDate.Date) & "'"
+        Return "'" & DateToText(dtDate.Date.AddDays(1).AddMilliseconds(-1)) & "'"
+    End Function
+
+    ''' <summary>A date and time as an SQL literal, to the second (bWithSeconds False: to the minute).</summary>
+    Public Shared Function MakeSqlDateTime(ByVal dtDate As Date, Optional ByVal bWithSeconds As Boolean = True) As String
+        Dim dtValue As New Date(dtDate.Year, dtDate.Month, dtDate.Day, dtDate.Hour, dtDate.Minute, If(bWithSeconds, dtDate.Second, 0))
+        Return "'" & DateToText(dtValue) & "'"
+    End Function
+
+    ''' <summary>"BETWEEN" the start of dtFrom's day "AND" the end of dtTo's, for a WHERE on a date column.</summary>
+    Public Shared Function MakeSqlRange(ByVal dtFrom As Date, ByVal dtTo As Date) As String
+        Return " BETWEEN " & MakeSqlDate(dtFrom, True) & " AND " & MakeSqlDate(dtTo, False)
+    End Function
+
+    ''' <summary>A Boolean as the database keeps it: 1 or 0.</summary>
+    Public Shared Function BoolToInt(ByVal bValue As Boolean) As Integer
+        Return If(bValue, 1, 0)
+    End Function
+
+    ''' <summary>Sixteen flags as one number: the first is bit 0 (1), the sixteenth bit 15 (32768).</summary>
+    Public Shared Function ConvertFlagToDecimal(Optional ByVal b1 As Boolean = False, Optional ByVal b2 As Boolean = False, Optional ByVal b3 As Boolean = False, Optional ByVal b4 As Boolean = False,
+                                                Optional ByVal b5 As Boolean = False, Optional ByVal b6 As Boolean = False, Optional ByVal b7 As Boolean = False, Optional ByVal b8 As Boolean = False,
+                                                Optional ByVal b9 As Boolean = False, Optional ByVal b10 As Boolean = False, Optional ByVal b11 As Boolean = False, Optional ByVal b12 As Boolean = False,
+                                                Optional ByVal b13 As Boolean = False, Optional ByVal b14 As Boolean = False, Optional ByVal b15 As Boolean = False, Optional ByVal b16 As Boolean = False) As Long
+        Dim arrFlags() As Boolean = {b1, b2, b3, b4, b5, b6, b7, b8, b9, b10, b11, b12, b13, b14, b15, b16}
+        Dim lValue As Long = 0
+        For iBit As Integer = 0 To arrFlags.Length - 1
+            If arrFlags(iBit) Then lValue = lValue Or (1L << iBit)
+        Next
+        Return lValue
+    End Function
+
+    ''' <summary>The sixteen flags of a number made by ConvertFlagToDecimal (bit 0 into the first).</summary>
+    Public Shared Sub ConvertDecimalToFlag(ByVal lValue As Long, Optional ByRef b1 As Boolean = False, Optional ByRef b2 As Boolean = False, Optional ByRef b3 As Boolean = False, Optional ByRef b4 As Boolean = False,
+                                           Optional ByRef b5 As Boolean = False, Optional ByRef b6 As Boolean = False, Optional ByRef b7 As Boolean = False, Optional ByRef b8 As Boolean = False,
+                                           Optional ByRef b9 As Boolean = False, Optional ByRef b10 As Boolean = False, Optional ByRef b11 As Boolean = False, Optional ByRef b12 As Boolean = False,
+                                           Optional ByRef b13 As Boolean = False, Optional ByRef b14 As Boolean = False, Optional ByRef b15 As Boolean = False, Optional ByRef b16 As Boolean = False)
+        b1 = (lValue And 1L) <> 0 : b2 = (lValue And 2L) <> 0 : b3 = (lValue And 4L) <> 0 : b4 = (lValue And 8L) <> 0
+        b5 = (lValue And 16L) <> 0 : b6 = (lValue And 32L) <> 0 : b7 = (lValue And 64L) <> 0 : b8 = (lValue And 128L) <> 0
+        b9 = (lValue And 256L) <> 0 : b10 = (lValue And 512L) <> 0 : b11 = (lValue And 1024L) <> 0 : b12 = (lValue And 2048L) <> 0
+        b13 = (lValue And 4096L) <> 0 : b14 = (lValue And 8192L) <> 0 : b15 = (lValue And 16384L) <> 0 : b16 = (lValue And 32768L) <> 0
+    End Sub
+
+    ''' <summary>The clerk other than lClerkID whose sign-on code is lPin, or -1 when none holds it.</summary>
+    Public Function ClerkHasPin(ByVal lClerkID As Long, ByVal lPin As Long) As Long
+        Try
+            SyncLock m_objDbLock
+                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), "SELECT ClerkID FROM " & m_szTableName & " WHERE SignOnCode=@p0 AND ClerkID<>@p1", New Object() {lPin, lClerkID})
+                    Dim objValue As Object = objCmd.ExecuteScalar()
+                    If objValue Is Nothing OrElse IsDBNull(objValue) Then Return -1
+                    Return Convert.ToInt64(objValue)
+                End Using
+            End SyncLock
+        Catch ex As Exception
+            SetError(ex.Message)
+            Return -1
+        End Try
+    End Function
 
 #End Region
 
