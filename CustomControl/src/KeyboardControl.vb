@@ -493,7 +493,7 @@ Public Class KeyboardControl
     Private m_objHomeButton As cButton
     Private m_objPressed As cButton
     Private m_objDownPoint As Point
-    Private m_iDownCol, m_iDownRow As Integer
+    Private m_iDownCol, m_iDownRow, m_iDownClicks As Integer
     Private m_bFlashOn As Boolean
     Private m_objAnimated As New List(Of Image)
     Private WithEvents m_objRepeatTimer As New Timer With {.Interval = 400}
@@ -1468,6 +1468,7 @@ Public Class KeyboardControl
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         MyBase.OnMouseDown(e)
         m_objDownPoint = e.Location
+        m_iDownClicks = e.Clicks
         Dim objStrip As Rectangle = ScrollStrip
         If objStrip.Contains(e.Location) Then
             CurrentPage = If(e.X < objStrip.Width \ 2, PrevPage, NextPage)
@@ -1507,7 +1508,8 @@ Public Class KeyboardControl
         Dim objKey As cButton = HitKey(e.Location, iCol, iRow)
         If m_bProgramMode Then
             If m_iDownCol < 1 OrElse iCol < 1 Then Exit Sub
-            ProgramSelect(m_iDownCol, m_iDownRow, iCol, iRow)
+            ' The second press of a double click (which opens the key's editor) leaves the selection as it is.
+            If m_iDownClicks < 2 Then ProgramSelect(m_iDownCol, m_iDownRow, iCol, iRow)
             RaiseEvent OnButtonUp(Me, New cKeyboardEventArgs With {.Key = KeyAtCell(m_iCurrentPage, m_iDownCol, m_iDownRow),
                                   .StartCol = Math.Min(m_iDownCol, iCol), .EndCol = Math.Max(m_iDownCol, iCol),
                                   .StartRow = Math.Min(m_iDownRow, iRow), .EndRow = Math.Max(m_iDownRow, iRow)})

@@ -17,10 +17,12 @@ Public Class ReportView
     ''' <summary>Sets column iCol (1 = the first).</summary>
     Public Sub ColInfo(ByVal iCol As Integer, ByVal objCol As ReportViewCol)
         m_objCols(iCol) = objCol
+        m_bPageDirty = True
     End Sub
 
     Public Sub ClearCols()
         m_objCols.Clear()
+        m_bPageDirty = True
     End Sub
 
     Public ReadOnly Property ViewWidth As Single
@@ -52,6 +54,7 @@ Public Class ReportView
 
     Private Function Add(ByVal objLine As ReportViewLine) As Long
         m_arrLines.Add(objLine)
+        m_bPageDirty = True
         SafeInvalidate()
         Return m_arrLines.Count
     End Function
@@ -121,11 +124,13 @@ Public Class ReportView
         If lLine < 1 OrElse lLine > m_arrLines.Count Then Exit Sub
         m_arrLines(CInt(lLine) - 1).Image = objImage
         m_arrLines(CInt(lLine) - 1).ImageCol = iCol
+        m_bPageDirty = True
         SafeInvalidate()
     End Sub
 
     Public Sub ClearReport()
         m_arrLines.Clear()
+        m_bPageDirty = True
         SafeInvalidate()
     End Sub
 
@@ -195,5 +200,77 @@ Public Class ReportView
         Else
             Me.Visible = bVisible
         End If
+    End Sub
+
+    Private m_objPage As Bitmap
+    Private m_bPageDirty As Boolean = True
+
+    ''' <summary>Drops the drawn report the view keeps; it is drawn afresh when next shown.</summary>
+    Public Sub CleanMemory()
+        If m_objPage IsNot Nothing Then m_objPage.Dispose()
+        m_objPage = Nothing
+        m_bPageDirty = True
+    End Sub
+
+    Private Function LineFont(ByVal objLine As ReportViewLine, ByVal objCol As ReportViewCol) As Font
+        Dim objBase As Font = If(objCol IsNot Nothing AndAlso objCol.Font IsNot Nothing, objCol.Font, Me.Font)
+        Return cFonts.GetFont(If(objLine.FontName.Length > 0, objLine.FontName, objBase.Name), If(objLine.FontSize > 0, objLine.FontSize, objBase.Size),
+                              objLine.FontStyle Or If(objCol IsNot Nothing AndAlso objCol.FontBold, FontStyle.Bold, FontStyle.Regular))
+    End Function
+
+    ''' <summary>Draws every line of the report, top to bottom, into the page kept for painting and scrolling.</summary>
+    Private Sub DrawPage()
+        CleanMemory()
+        Dim iWidth As Integer = Math.Max(1, Me.ClientSize.Width)
+        Dim arrHeights As New List(Of Integer)
+        Using g As Graphics = Me.CreateGraphics()
+            For Each objLine As ReportViewLine In m_arrLines
+                Dim iHeight As Integer = CInt(LineFont(objLine, Nothing).GetHeight(g)) + 2
+                If objLine.Image IsNot Nothing AndAlso Not objLine.ImageRect.IsEmpty Then iHeight = Math.Max(iHeight, objLine.ImageRect.Height)
+                arrHeights.Add(iHeight)
+            Next
+        End Using
+        Dim iTotal As Integer = Math.Max(1, arrHeights.Sum())
+        m_objPage = New Bitmap(iWidth, iTotal)
+        Using g As Graphics = Graphics.FromImage(m_objPage), objFormat As New StringFormat With {.Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.NoWrap}
+            g.Clear(If(Me.BackColor.A = 0, Color.White, Me.BackColor))
+            Dim iTop As Integer = 0
+            For iLine As Integer = 0 To m_arrLines.Count - 1
+                Dim objLine As ReportViewLine = m_arrLines(iLine)
+                Dim sLeft As Single = 0
+                Dim objDefault As Color = If(TypeOf DefaultTextColor Is Color, CType(DefaultTextColor, Color), Me.ForeColor)
+                For iCol As Integer = 0 To Math.Max(objLine.Columns.Length, If(objLine.Image IsNot Nothing, objLine.ImageCol, 0)) - 1
+                    Dim objCol As ReportViewCol = Nothing
+                    If Not m_objCols.TryGetValue(iCol + 1, objCol) Then objCol = New ReportViewCol(-1, If(objLine.Columns.Length <= 1, iWidth, iWidth \ Math.Max(1, objLine.Columns.Length)))
+                    If objCol.Left >= 0 Then sLeft = objCol.Left
+                    Dim objRect As New RectangleF(sLeft, iTop, objCol.Width, arrHeights(iLine))
+                    If objLine.Image IsNot Nothing AndAlso objLine.ImageCol = iCol + 1 Then
+                        DrawImageScale(objLine.Image, If(objLine.ImageRect.IsEmpty, Rectangle.Round(objRect), New Rectangle(CInt(sLeft) + objLine.ImageRect.X, iTop + objLine.ImageRect.Y, objLine.ImageRect.Width, objLine.ImageRect.Height)), g)
+                    ElseIf iCol < objLine.Columns.Length Then
+                        objFormat.Alignment = If(objLine.Alignments IsNot Nothing AndAlso iCol < objLine.Alignments.Length, objLine.Alignments(iCol), objCol.StringAlignment)
+                        Using objBrush As New SolidBrush(If(Not objLine.Colour.IsEmpty, objLine.Colour, If(objCol.FontColour.IsEmpty, objDefault, objCol.FontColour)))
+                            g.DrawString(objLine.Columns(iCol), LineFont(objLine, objCol), objBrush, objRect, objFormat)
+                        End Using
+                    End If
+                    sLeft += objCol.Width
+                Next
+                If objLine.Underline IsNot Nothing Then g.DrawLine(Pens.Gray, 0, iTop + arrHeights(iLine) \ 2, iWidth, iTop + arrHeights(iLine) \ 2)
+                iTop += arrHeights(iLine)
+            Next
+        End Using
+        Me.AutoScrollMinSize = New Size(0, iTotal)
+        m_bPageDirty = False
+    End Sub
+
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        MyBase.OnPaint(e)
+        If m_arrLines.Count = 0 Then Exit Sub
+        If m_bPageDirty OrElse m_objPage Is Nothing Then DrawPage()
+        e.Graphics.DrawImageUnscaled(m_objPage, 0, Me.AutoScrollPosition.Y)
+    End Sub
+
+    Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
+        m_bPageDirty = True
     End Sub
 End Class

@@ -8,6 +8,12 @@ Public Class RoundedListview
         eFonticBox
     End Enum
 
+    ''' <summary>How a list shows its items: plain, or as pictures 500 by 75 one across.</summary>
+    Public Enum eListViewType
+        eNone
+        ePic500_75_1Hor
+    End Enum
+
     Public Enum enumDataType
         eString
         eValue
