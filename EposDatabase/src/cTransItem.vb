@@ -3,7 +3,6 @@ Public Class cTransItem
     Public Property AdHocCondiment As Boolean
     Public Property AddSource As eAddSource
     Public Property AddToSubTotal As Boolean
-    Public Property AdjustedTimes As Integer
     Public Property AdjustmentRewardType As enumAdjustmentRewardType
     Public Property AllowErrorCorrect As Boolean = True
     Public Property AltDescription As String = String.Empty
@@ -194,7 +193,7 @@ Public Class cTransItem
     Public Property SentToKPKV As Boolean
     Public Property SetMenuAdjustments As Double
     Public Property SetMenuDeductionValueForCondiment As Double
-    Public Property SizeDescriptionOnJournal As Boolean
+    Public Property SizeDescriptionOnJournal As String = String.Empty
     Public Property SoldAsCondiment As Boolean
     Public Property SoldFrom_GroupsKeyboard As Boolean
     Public Property SoldFrom_KeyboardNo As Long
@@ -240,6 +239,11 @@ Public Class cTransItem
     <Newtonsoft.Json.JsonProperty> Private m_arrLoyaltyRewards As New List(Of cTransactionItems.cLoyaltyInfo.cCounterResult)
     ' The line's value as set, comps included; TotalValue is what is left after the comp.
     <Newtonsoft.Json.JsonProperty> Private m_dTotalValue As Double
+
+    ' The adjustments on the line, the media voucher shares paid on it, and its taxes by rate.
+    <Newtonsoft.Json.JsonProperty> Private m_arrAdjustments As New List(Of cAdjustmentTotal)
+    <Newtonsoft.Json.JsonProperty> Private m_arrMediaShares As New List(Of cAddAdjustmentTotal)
+    <Newtonsoft.Json.JsonProperty> Private m_arrTaxes As New List(Of cTaxRatesRec)
 
     Public Sub New()
         SetNewKey()
@@ -401,6 +405,9 @@ Public Class cTransItem
         objCopy.m_arrWantKVSend = CType(m_arrWantKVSend.Clone, Boolean())
         objCopy.m_arrRedemptions = New List(Of cEmployeeRedemption)(m_arrRedemptions)
         objCopy.m_arrLoyaltyRewards = New List(Of cTransactionItems.cLoyaltyInfo.cCounterResult)(m_arrLoyaltyRewards)
+        objCopy.m_arrAdjustments = New List(Of cAdjustmentTotal)(m_arrAdjustments)
+        objCopy.m_arrMediaShares = New List(Of cAddAdjustmentTotal)(m_arrMediaShares)
+        objCopy.m_arrTaxes = New List(Of cTaxRatesRec)(m_arrTaxes)
         If AssignedBaskets IsNot Nothing Then objCopy.AssignedBaskets = New List(Of Integer)(AssignedBaskets)
         Return objCopy
     End Function
@@ -420,6 +427,96 @@ Public Class cTransItem
         If objRedemption IsNot Nothing Then m_arrRedemptions.Remove(objRedemption)
         Return objRedemption
     End Function
+
+#Region "Adjustments and taxes"
+    Friend ReadOnly Property AdjustmentList As List(Of cAdjustmentTotal)
+        Get
+            Return m_arrAdjustments
+        End Get
+    End Property
+
+    Friend ReadOnly Property TaxList As List(Of cTaxRatesRec)
+        Get
+            Return m_arrTaxes
+        End Get
+    End Property
+
+    Private Function LiveAdjustments() As IEnumerable(Of cAdjustmentTotal)
+        Return m_arrAdjustments.Where(Function(o) Not o.bCorrected)
+    End Function
+
+    Public ReadOnly Property ItemHasBeenAdjusted As Boolean
+        Get
+            Return LiveAdjustments.Any
+        End Get
+    End Property
+
+    Public ReadOnly Property AdjustedTimes As Integer
+        Get
+            Return LiveAdjustments.Count
+        End Get
+    End Property
+
+    ' The discounts on the line (negative), service charges too when asked.
+    Public Function Discount(ByVal bWithServiceCharge As Boolean) As Double
+        Return Math.Round(LiveAdjustments.Where(Function(o) bWithServiceCharge OrElse Not o.bServiceCharge).Sum(Function(o) o.dValue), 2)
+    End Function
+
+    ' The share of the line's discounts that came from one voucher system.
+    Public Function Discount(ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem) As Double
+        Return Math.Round(LiveAdjustments.Where(Function(o) Not o.bServiceCharge AndAlso o.iVoucherSystem = eVoucherSystem).Sum(Function(o) o.dValue), 2)
+    End Function
+
+    Public ReadOnly Property ServiceCharge As Double
+        Get
+            Return Math.Round(LiveAdjustments.Where(Function(o) o.bServiceCharge).Sum(Function(o) o.dValue), 2)
+        End Get
+    End Property
+
+    ' The line's value after its discounts, service charges too when asked.
+    Public Function AdjustedValue(ByVal bWithServiceCharge As Boolean) As Double
+        Return Math.Round(TotalValue + Discount(bWithServiceCharge), 2)
+    End Function
+
+    Public Function HasAdjustment(ByVal szKey As String) As cAdjustmentTotal
+        Return LiveAdjustments.FirstOrDefault(Function(o) o.szKey = szKey)
+    End Function
+
+    Friend Sub AddAdjustment(ByVal objTotal As cAdjustmentTotal)
+        m_arrAdjustments.Add(objTotal)
+    End Sub
+
+    ' The line no longer carries any adjustment (a split copy gets its own later).
+    Public Sub ClearAdjustmentLinks()
+        m_arrAdjustments.Clear()
+        m_arrMediaShares.Clear()
+    End Sub
+
+    ' A share of a media voucher paid on this line.
+    Public Sub AddMedia(ByVal objMediaLine As cTransItem, ByVal dValue As Double)
+        m_arrMediaShares.Add(New cAddAdjustmentTotal With {.m_objTransItem = objMediaLine, .m_dValue = dValue})
+    End Sub
+
+    ' The adjustment and media lines of one voucher system on this line.
+    Public Function GetVouchersUsed(ByVal objTrans As cTransaction, ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem) As ArrayList
+        Dim arrRet As New ArrayList
+        For Each objTotal As cAdjustmentTotal In LiveAdjustments()
+            Dim objLine As cTransItem = objTrans.FindItem(objTotal.szKey)
+            If objLine IsNot Nothing AndAlso objLine.VoucherSystem = eVoucherSystem AndAlso Not arrRet.Contains(objLine) Then arrRet.Add(objLine)
+        Next
+        For Each objShare As cAddAdjustmentTotal In m_arrMediaShares
+            If objShare.m_objTransItem.VoucherSystem = eVoucherSystem AndAlso Not arrRet.Contains(objShare.m_objTransItem) Then arrRet.Add(objShare.m_objTransItem)
+        Next
+        Return arrRet
+    End Function
+
+    ' The tax on the line, over its rates.
+    Public ReadOnly Property TotalTax As Double
+        Get
+            Return Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalAddOnTax + o.m_dTotalNonAddOnTax), 2)
+        End Get
+    End Property
+#End Region
 
     Public Function CreateCopy() As cTransItem
         Return Clone()
@@ -736,51 +833,34 @@ Public Class cTransItem
 
     Public Enum eLineTypes
         eNone
+        eDeposit
         _AddLoyalty
-        _Adjustment
-        _Media
         _PawsPointsCustomer
-        _Plu
         _POPMedia
         _TableServiceBill
-        _TrackSpendLimit
         ABOTyp
         Account
         AddLedgerSettlement
         AddLoyaltyCustomer
-        AddPLU
         AddReasonCode
-        AddTableCode
         AddToDeposit
-        Adjustment
-        AtreemoCustomer
         AutoGratuity
         Cashback
-        Change
         ChargeToRoom
-        Charity
-        CharityDonation
         ClubDiscount
         Column23
         Como
         Condiment
         CorrectItem
         creditLine
-        Deposit
-        Discount
         DiscountCard
-        DiscountItem
-        DiscountTyp
         DRSItem
         DRSPaidOut
         e5Loyalty
         e5LoyaltyCustomer
         e5LoyaltyGroupcard
         e5LoyaltyRewardProposition
-        eAdjust
         eAdjustment
-        eAdjustMentLine
-        eAdjustments
         eAgeCheck
         eAgeVerification
         eAgeVerifyFail
@@ -810,16 +890,12 @@ Public Class cTransItem
         eComoCustomer
         eComoLoyaltyItem_B
         eCorrection
-        ecrChange
         eCredit
         eCreditScheme
         ecrInternalItem
-        ecrMediaItem
-        ecrPluItem
         eCustFavourite
         eCustomer
         eDepositTakenLine
-        eDiscount
         eDiscountItem_B
         eDRSPaidOut
         eDRSTotal
@@ -827,7 +903,6 @@ Public Class cTransItem
         eEagleEyeRewardCustomer
         eEagleEyeStampCard
         eEagleEyeStampCustomer
-        eEFTCharityDonation
         eEFTPayment
         eEmployee
         eEmployeeCard
@@ -847,13 +922,9 @@ Public Class cTransItem
         eHiddenInfo
         eInfoString
         eItem
-        eitemLine
         eItemTransfer
-        eItemWithPrices
         eKioskItem
         eKPKVTextMessage
-        eLinePayment
-        eLineProduct
         eLineType_BusDateCheck
         eLineType_BusDateTakenCheck
         eLineType_GiftCardUp
@@ -883,13 +954,10 @@ Public Class cTransItem
         eMediaInternal
         eMediaReward
         eMediaRound
-        eMediaSale
-        eMediaType
         eMobileNumber
         Employee
         eNamedGuest
         eNewspaperReturn
-        eNormalItem
         enumClearRoomData
         enumHolepunch
         enumPepperItem
@@ -902,7 +970,6 @@ Public Class cTransItem
         ePaidOut1
         ePaidOut2
         ePaidOut3
-        ePayment
         ePepperCustomer
         ePepperMenuItem
         ePepperPresentUser
@@ -910,9 +977,6 @@ Public Class cTransItem
         ePepperVoucherRewardCode
         ePinCode
         ePlaytechNeonCustomer
-        ePlu
-        ePluLine
-        EposSale
         ePostToRoom
         ePreAuth
         ePreAuthRes
@@ -923,17 +987,12 @@ Public Class cTransItem
         eRooms
         eRoomSale
         eRoomSettlement
-        eSaleItem
-        eSales
         eSeperator
         eServiceCharge
-        eSold
         eStock
         eSuspendOptions
-        eSvcCharge
         eTableCode
         eTaxSubLine
-        eTender
         eThankQCustomer
         eTip
         eTip1
@@ -954,10 +1013,8 @@ Public Class cTransItem
         IN_STORE_TOp_UP
         Instalment
         IsCredit
-        Item
         LedgerTopUp
         LineComment
-        LineItem
         LogicGroupDetails
         Loyalty
         LoyaltyBonusReward
@@ -967,49 +1024,24 @@ Public Class cTransItem
         LoyaltySchemeNoUsed
         LoyaltyStampGained
         LoyaltyStampUsed
-        ltChangeTender
         ltCharges
         ltLoyaltyInfoText
-        ltMobileNumEntered
         ltNoSale
-        ltPagerNo
         ltPelviVioLoyalty
-        ltPepperCustomer
-        ltPlu
-        ltTender
-        ltTip
-        Media
-        MediaSalesItem
-        MobileNo
         MoniesPaid
         Neg
         NeonMemberLineItem
         NODISPLAY
-        Normal
-        NoSale
         OnAccount
         OptionalFOC
-        OtherMedia
-        PaidIn
-        PaidOut
-        PaidOutTyp
-        Pay
         PayAtTableCharge
         PayCrdStampCardPoints
-        PayIntyp
-        PayLineTyp
-        Payment
-        Pepper
         PepperCheckIn
         PepperItemTotal
         PepperReward
         PickupCard
         Playtech_Statement
-        PlaytechNeon
         PLBooking
-        PLU
-        PLUItem
-        PluLine
         PriceLevel1
         Print_Message
         PrinterText
@@ -1022,36 +1054,23 @@ Public Class cTransItem
         Room
         RoomCharge
         RoomSettlement
-        RootItem
-        Sale
-        SALEITEM
-        salesItem
         SecurityLine
         SendToPager
-        SERVICE_CHARGE
-        ServiceCharge
-        SERVICEITEM
         SERVICETOTAKEAWAY
         SubTotal
         SubtotalLine
-        TableCode
-        TableCodeLine
         TakeawayDeposit
         Tax
         TaxID
         TaxLine
         TaxShift
-        TaxSubLine
-        Tender
         Text
         ThankQ
-        Tip
         TipChargeOrGratuity
         TipTransfer
         TOp_UP
         Total
         TotalTender
-        TradingPLU
         TransactionBarcodeLine
         TransactionCodeLine
         ttCardName
@@ -1060,9 +1079,89 @@ Public Class cTransItem
         Voucher
         VoucherLine
         VoucherSettlement
-        XDeposit
-        XPaidOut
-        XPayIn
+        ' The same kind of line under the other names the till uses for it.
+        _Adjustment = eAdjustment
+        _Media = eMedia
+        _Plu = eItem
+        _TrackSpendLimit = eTrackSpendLimit
+        AddPLU = eItem
+        AddTableCode = eTableCode
+        Adjustment = eAdjustment
+        AtreemoCustomer = eAtreemoCustomer
+        Change = eChange
+        Charity = eCharityDonation
+        CharityDonation = eCharityDonation
+        Deposit = eDeposit
+        Discount = eAdjustment
+        DiscountItem = eAdjustment
+        DiscountTyp = eAdjustment
+        eAdjust = eAdjustment
+        eAdjustMentLine = eAdjustment
+        eAdjustments = eAdjustment
+        ecrChange = eChange
+        ecrMediaItem = eMedia
+        ecrPluItem = eItem
+        eDiscount = eAdjustment
+        eEFTCharityDonation = eCharityDonation
+        eitemLine = eItem
+        eItemWithPrices = eItem
+        eLinePayment = eMedia
+        eLineProduct = eItem
+        eMediaSale = eMedia
+        eMediaType = eMedia
+        eNormalItem = eItem
+        ePayment = eMedia
+        ePlu = eItem
+        ePluLine = eItem
+        EposSale = eItem
+        eSaleItem = eItem
+        eSales = eItem
+        eSold = eItem
+        eSvcCharge = eServiceCharge
+        eTender = eMedia
+        Item = eItem
+        LineItem = eItem
+        ltChangeTender = eChange
+        ltMobileNumEntered = eMobileNumber
+        ltPagerNo = ePagerNumber
+        ltPepperCustomer = ePepperCustomer
+        ltPlu = eItem
+        ltTender = eMedia
+        ltTip = eTip
+        Media = eMedia
+        MediaSalesItem = eMedia
+        MobileNo = eMobileNumber
+        Normal = eItem
+        NoSale = ltNoSale
+        OtherMedia = eMedia
+        PaidIn = ePaidIn
+        PaidOut = ePaidOut
+        PaidOutTyp = ePaidOut
+        Pay = eMedia
+        PayIntyp = ePaidIn
+        PayLineTyp = eMedia
+        Payment = eMedia
+        Pepper = ePepperCustomer
+        PlaytechNeon = ePlaytechNeonCustomer
+        PLU = eItem
+        PLUItem = eItem
+        PluLine = eItem
+        RootItem = eItem
+        Sale = eItem
+        SALEITEM = eItem
+        salesItem = eItem
+        SERVICE_CHARGE = eServiceCharge
+        ServiceCharge = eServiceCharge
+        SERVICEITEM = eServiceCharge
+        TableCode = eTableCode
+        TableCodeLine = eTableCode
+        TaxSubLine = eTaxSubLine
+        Tender = eMedia
+        Tip = eTip
+        TradingPLU = eItem
+        XDeposit = eDeposit
+        XPaidOut = ePaidOut
+        XPayIn = ePaidIn
     End Enum
 
     Public Enum enumAdjustmentRewardType

@@ -4,11 +4,106 @@ Public Class cTransaction
 
         Public m_bError As Boolean
         Public m_szError As String
+        Public m_objDiscitem As cTransItem
 
     End Class
 
     Public Class cAdjustmentResult
+
+        Public Property ReturnCode As enumErrorStatus = enumErrorStatus.NotAdded
+        Public Property ErrorText As String = String.Empty
+        Public Property MsgBoxTitle As String = String.Empty
+        Public Property AdjustmentGiven As Double
+        Public Property AdjustmentLines As New ArrayList
+
     End Class
+
+    ' The item whose condiments are being chosen, and the keyboard it was sold from.
+    Public Class cActiveCondiment
+
+        Public Property MainPluKey As String = String.Empty
+        Public Property LastJournalKey As String = String.Empty
+        Public Property EditLastJournalKey As String = String.Empty
+        Public Property SoldFrom_KeyboardNo As Long
+        Public Property SoldFrom_KeyboardPageNo As Integer
+        Public Property SoldFrom_GroupsKeyboard As Boolean
+        Public Property SoldFrom_NextKeyboardNo As Long
+        Public Property SoldFrom_QuickServiceKeyboardNo As Long
+        Public Property SetPriceFromCondiments As Boolean
+        Public Property NonLoopCondiment As Boolean
+        Public Property TotalItems As Double
+        Public Property ItemsSold As Integer
+
+        ' Condiment mode ends: nothing is being chosen any more.
+        Public Sub Reset()
+            MainPluKey = String.Empty
+            LastJournalKey = String.Empty
+            EditLastJournalKey = String.Empty
+            SoldFrom_KeyboardNo = 0
+            SoldFrom_KeyboardPageNo = 0
+            SoldFrom_GroupsKeyboard = False
+            SoldFrom_NextKeyboardNo = 0
+            SoldFrom_QuickServiceKeyboardNo = 0
+            SetPriceFromCondiments = False
+            NonLoopCondiment = False
+            TotalItems = 0
+            ItemsSold = 0
+        End Sub
+
+    End Class
+
+    ' The modifier the next item is sold with, and whether a key press chose it.
+    Public Class cCurrentModifier
+
+        Public Property ModifierNo As Long
+        Public Property UserKeyPress As Boolean
+
+    End Class
+
+    ' The interval (course) the sale is on, and where its items go instead of their own printers.
+    Public Class cIntervalFlags
+
+        Public Property Interval As Long
+        <Newtonsoft.Json.JsonProperty> Private m_arrSendToKP(16) As Boolean
+        <Newtonsoft.Json.JsonProperty> Private m_arrSendToKV(16) As Boolean
+        <Newtonsoft.Json.JsonProperty> Private m_bKPRedirect As Boolean
+        <Newtonsoft.Json.JsonProperty> Private m_bKVRedirect As Boolean
+
+        Public Sub SetSendToKP(ByVal iSlot As Integer, ByVal bSend As Boolean)
+            m_arrSendToKP(iSlot) = bSend
+            m_bKPRedirect = True
+        End Sub
+
+        Public Sub SetSendToKV(ByVal iSlot As Integer, ByVal bSend As Boolean)
+            m_arrSendToKV(iSlot) = bSend
+            m_bKVRedirect = True
+        End Sub
+
+        ' A new item of the interval goes where the interval sends it.
+        Friend Sub Apply(ByVal objItem As cTransItem)
+            objItem.IntervalNumber = Interval
+            For i As Integer = 1 To 16
+                If m_bKPRedirect Then objItem.WantKPSend(i) = m_arrSendToKP(i)
+                If m_bKVRedirect Then objItem.WantKVSend(i) = m_arrSendToKV(i)
+            Next
+        End Sub
+
+    End Class
+
+    ' The seating area a pressed area key goes back to, and how often that has happened.
+    Public Class cRevertBackSeatingArea
+
+        Public Property BackToOffset As Long
+        Public Property TimesTriggerd As Integer
+
+    End Class
+
+    Public Enum OrderKPStatuses
+        eNotSet
+        eSendToKP
+        eSentToKP
+        eHeld
+    End Enum
 
     Public Class cApplyDiscItem
 
@@ -22,8 +117,16 @@ Public Class cTransaction
 
         Public m_dTotal As Double
         Public m_lNoItemsSold As Long
+        Public m_arrItems As New ArrayList
+
+        ' The basket's total with the deposit return charges on its items.
+        Public Property TotalIncDrs As Double
 
         Public Class cItem
+
+            Public m_objItem As cTransItem
+            Public Property TotalIncDrs As Double
+
         End Class
 
     End Class
@@ -36,6 +139,26 @@ Public Class cTransaction
         Public m_dtEndDate As Date
         Public m_dtStartDate As Date
         Public m_dValue As Double
+        Public m_eRuleType As Integer
+        Public m_eValueType As Integer
+
+        ' One limit as the text a sale line keeps (EmployeeSpendLimits), its values split by ChrW(31).
+        Friend Function DataString() As String
+            Return String.Join(ChrW(31), m_bReset, m_dAvailable, m_dLimit, m_dtEndDate.Ticks, m_dtStartDate.Ticks, m_dValue, m_eRuleType, m_eValueType)
+        End Function
+
+        Public Sub DecodeDataString(ByVal szData As String)
+            Dim arr() As String = szData.Split(ChrW(31))
+            If arr.Length < 8 Then Exit Sub
+            m_bReset = CBool(arr(0))
+            m_dAvailable = Val(arr(1))
+            m_dLimit = Val(arr(2))
+            m_dtEndDate = New Date(CLng(arr(3)))
+            m_dtStartDate = New Date(CLng(arr(4)))
+            m_dValue = Val(arr(5))
+            m_eRuleType = CInt(arr(6))
+            m_eValueType = CInt(arr(7))
+        End Sub
 
     End Class
 
@@ -58,6 +181,9 @@ Public Class cTransaction
         Public m_lBillNo As Long
         Public m_lTrackOffset As Long
         Public m_szUserID As String
+        Public m_szibsOrderID As String = String.Empty
+        Public m_eTrackType As eTrackType
+        Public m_objTrans As cTransaction
 
     End Class
 
@@ -67,6 +193,25 @@ Public Class cTransaction
         Public m_bDBLHeight As Boolean
         Public m_bDBLWidth As Boolean
         Public m_szText As String
+        Public m_eJustify As Drawing.StringAlignment
+
+        ' One printed line as the text a sale line keeps (PrintText1), its values split by ChrW(31).
+        Friend Function DataString() As String
+            Return String.Join(ChrW(31), m_bBold, m_bDBLHeight, m_bDBLWidth, CInt(m_eJustify), m_szText)
+        End Function
+
+        Public Sub DecodeDataString(ByVal szData As String)
+            Dim arr() As String = szData.Split(New Char() {ChrW(31)}, 5)
+            If arr.Length < 5 Then
+                m_szText = szData
+                Exit Sub
+            End If
+            m_bBold = CBool(arr(0))
+            m_bDBLHeight = CBool(arr(1))
+            m_bDBLWidth = CBool(arr(2))
+            m_eJustify = CType(CInt(arr(3)), Drawing.StringAlignment)
+            m_szText = arr(4)
+        End Sub
 
     End Class
 
@@ -79,12 +224,104 @@ Public Class cTransaction
             Public m_lMediaNo As Long
             Public m_szDescription As String
             Public m_szVoucherCode As String
+            Public m_eMediaType As cMediaRec.eNumMediaTypes
+            ' What the original sale took on this media.
+            Public m_dValue As Double
+
+            Public ReadOnly Property Available As Decimal
+                Get
+                    Return CDec(m_dValue - m_dUsedInTrans)
+                End Get
+            End Property
 
         End Class
 
         Public Enum eRefundTypes
             None
         End Enum
+
+        Public Property IsRefund As Boolean
+        Public Property IsAdHocRefund As Boolean
+        Public Property RefundType As cTransItem.eRefundType
+        Public Property OriginalTransGuid As String = String.Empty
+        ' The media the original sale was paid with: a refund by transaction goes back to them.
+        Public Property AllowedMedias As ArrayList
+        Public m_lSelectedReason As Long
+        Public m_bRefundnByTransaction As Boolean
+        Public m_lClerkManagerOverride As Long
+        Public m_bExtraReceipt As Boolean
+
+        Public ReadOnly Property JournalText As String
+            Get
+                If Not IsRefund Then Return String.Empty
+                Return cUsrTxt.Txt(If(RefundType = cTransItem.eRefundType.eVoid, "VOID", "REFUND"))
+            End Get
+        End Property
+
+        Public Sub SetRefundType(ByVal eType As cTransItem.eRefundType)
+            RefundType = eType
+            Select Case eType
+                Case cTransItem.eRefundType.eNone, cTransItem.eRefundType.NotSet, cTransItem.eRefundType.NoRefund, cTransItem.eRefundType.eSale, cTransItem.eRefundType.enumNone
+                    IsRefund = False
+                Case Else
+                    IsRefund = True
+            End Select
+        End Sub
+
+        Public Sub AddMedia(ByVal lMediaNo As Long, ByVal szDescription As String, ByVal iVoucherSystem As Integer, ByVal szVoucherCode As String,
+                            ByVal dValue As Double, ByVal dBaseValue As Double, ByVal lLineNo As Long, ByVal eLineType As cTransItem.eLineTypes,
+                            ByVal szCardNoHash As String, ByVal szReference As String, ByVal szLinkedReference As String, ByVal eMediaType As cMediaRec.eNumMediaTypes)
+            If AllowedMedias Is Nothing Then AllowedMedias = New ArrayList
+            AllowedMedias.Add(New cRefundMediaRec With {.m_lMediaNo = lMediaNo, .m_szDescription = szDescription, .m_iVoucherSystem = iVoucherSystem,
+                .m_szVoucherCode = szVoucherCode, .m_dValue = dValue, .m_dBaseValue = dBaseValue, .m_lLineNo = lLineNo, .m_eLineType = eLineType,
+                .m_szCardNoHash = szCardNoHash, .m_szReference = szReference, .m_szLinkedReference = szLinkedReference, .m_eMediaType = eMediaType})
+        End Sub
+
+        ' A media is allowed when no media were kept from the original sale or it is one of them.
+        Public Function MediaOK(ByVal lMediaNo As Long) As Boolean
+            If AllowedMedias Is Nothing OrElse AllowedMedias.Count = 0 Then Return True
+            For Each objRec As cRefundMediaRec In AllowedMedias
+                If objRec.m_lMediaNo = lMediaNo Then Return True
+            Next
+            Return False
+        End Function
+
+        Public Function GetVouchers(ByVal eSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem) As ArrayList
+            Dim arrRet As New ArrayList
+            If AllowedMedias IsNot Nothing Then
+                For Each objRec As cRefundMediaRec In AllowedMedias
+                    If objRec.m_iVoucherSystem = eSystem Then arrRet.Add(objRec)
+                Next
+            End If
+            Return arrRet
+        End Function
+
+        Public Function FindMediaRec(ByVal eMediaType As cMediaRec.eNumMediaTypes, ByVal dValue As Double) As cRefundMediaRec
+            If AllowedMedias IsNot Nothing Then
+                For Each objRec As cRefundMediaRec In AllowedMedias
+                    If objRec.m_eMediaType = eMediaType AndAlso Math.Round(objRec.m_dValue - dValue, 2) = 0 Then Return objRec
+                Next
+            End If
+            Return Nothing
+        End Function
+
+        ' What the original sale took on each media and voucher, keyed by media number and voucher code.
+        Public Function GetMediaAllowedTotals() As SortedList
+            Dim arrRet As New SortedList
+            If AllowedMedias IsNot Nothing Then
+                For Each objRec As cRefundMediaRec In AllowedMedias
+                    Dim szKey As String = objRec.m_lMediaNo.ToString("D9") & ":" & objRec.m_iVoucherSystem & ":" & objRec.m_szVoucherCode
+                    Dim objTotal As cMediaAllowedTotals = CType(arrRet(szKey), cMediaAllowedTotals)
+                    If objTotal Is Nothing Then
+                        objTotal = New cMediaAllowedTotals With {.m_lMediaNo = objRec.m_lMediaNo, .m_szDescription = objRec.m_szDescription,
+                            .m_iVoucherSystem = objRec.m_iVoucherSystem, .m_szVoucherCode = objRec.m_szVoucherCode, .m_eMediaType = objRec.m_eMediaType}
+                        arrRet.Add(szKey, objTotal)
+                    End If
+                    objTotal.m_dValue += objRec.m_dValue
+                Next
+            End If
+            Return arrRet
+        End Function
 
     End Class
 
@@ -99,13 +336,32 @@ Public Class cTransaction
         Public m_szDescription As String
         Public m_szReference As String
         Public m_szVoucherCode As String
+        Public m_szLinkedReference As String
+        Public m_eLineType As cTransItem.eLineTypes
+        Public m_eMediaType As cMediaRec.eNumMediaTypes
 
     End Class
 
+    ' A line the split took out of the bill, or the part of its quantity it took.
     Public Class cRemovedItemsResult
+
+        Public m_objItem As cTransItem
+        Public m_iQtyRemoved As Integer
+
     End Class
 
     Public Class cWritePendingSalesResult
+
+        Public m_arrPlusProcessed As New ArrayList
+        Public m_arrItemsWritten As New ArrayList
+        Public m_szError As String = String.Empty
+
+        Public ReadOnly Property AnyError As Boolean
+            Get
+                Return m_szError.Length > 0
+            End Get
+        End Property
+
     End Class
 
     Public Enum eJournalAddTypes

@@ -1,4 +1,36 @@
+''' <summary>
+''' One bill of a sale: its lines in sale order. A sale has one bill until it is split.
+''' </summary>
 Public Class cTransactionItems
+
+    <Newtonsoft.Json.JsonProperty> Friend m_arrLines As New List(Of cTransItem)
+
+    Public Property TransPos As Integer
+    Public Property CashedOff As Boolean
+    Public Property MediaSeqNo As Long
+    Public Property PayAtTableRef As String = String.Empty
+    Public Property TrackName As String = String.Empty
+    Public Property FiscalPrintMessage As String = String.Empty
+    Public Property FiscalQrCodeDataString As String = String.Empty
+    Public Property Basketref As String = String.Empty
+    Public Property NeedSubAdjustmentRecalc As Boolean
+    Public Property LastBillPrintTime As Date
+
+    ' What is still to pay on this bill: sales and adjustments less the media, change given back.
+    Public ReadOnly Property SubTotal As Double
+        Get
+            Dim dTotal As Double = 0
+            For Each objLine As cTransItem In m_arrLines
+                If objLine.ErrorCorrected Then Continue For
+                Select Case objLine.LineType
+                    Case cTransItem.eLineTypes.eMedia : dTotal -= objLine.TotalValue
+                    Case cTransItem.eLineTypes.eChange : dTotal += objLine.TotalValue
+                    Case Else : If objLine.AddToSubTotal Then dTotal += objLine.TotalValue
+                End Select
+            Next
+            Return Math.Round(dTotal, 2)
+        End Get
+    End Property
 
     Public Class cLoyaltyInfo
 
