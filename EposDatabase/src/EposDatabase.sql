@@ -247,6 +247,8 @@ CREATE TABLE GlobalFlags (
 );
 
 CREATE TABLE IRC (
+    DefaultKeyboardLevel INTEGER,
+    DefaultPriceLevel INTEGER,
     Description TEXT,
     EcrNo INTEGER,
     EcrOnLine BIT,
@@ -257,8 +259,11 @@ CREATE TABLE IRC (
     LastTrackStoredTime DATETIME,
     LicenceNo INTEGER,
     Location INTEGER,
+    Platform INTEGER,
     PosLinkVersion TEXT,
+    PosMode INTEGER,
     ReceiptPrinter INTEGER,
+    SoftwareFrameWork INTEGER,
     VLanNo INTEGER,
 );
 

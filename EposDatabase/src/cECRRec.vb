@@ -1,4 +1,4 @@
-Public Class cECRRec
+Partial Public Class cECRRec
 
     Public Enum eBillMgrClerkType
         eAlwaysUseLastKeyed

@@ -290,10 +290,19 @@ Partial Public Class cLog
 
     Private Shared ReadOnly m_objLock As New Object
 
-    Public Shared Sub Log(ByVal szAppPath As String, ByVal eType As eLogType, ByVal szText As String)
+    ''' <summary>
+    ''' A host ("192.168.1.20", or "host:port") that each entry is also sent to as a syslog UDP
+    ''' message (port 514 unless given); empty sends nothing.
+    ''' </summary>
+    Public Shared Property LogToIP As String = String.Empty
+
+    ''' <summary>Log files are kept this many days after they were last written.</summary>
+    Private Const LOG_KEEP_DAYS As Integer = 30
+
+    Public Shared Sub Log(ByVal szAppPath As String, ByVal eType As eLogType, ByVal szText As String, Optional ByVal eSeverity As SeverityLevel = SeverityLevel.Information)
 
         Dim szFolder As String = szAppPath + "LogFiles"
-        Dim szLine As String = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss.fff") + " " + szText + vbCrLf
+        Dim szLine As String = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss.fff") + " " + If(eSeverity = SeverityLevel.Information, "", "[" + eSeverity.ToString() + "] ") + szText + vbCrLf
 
         ' Background requests log from their own threads, so writes are taken one at a time.
         SyncLock m_objLock
@@ -307,6 +316,34 @@ Partial Public Class cLog
             End Try
         End SyncLock
 
+        If String.IsNullOrEmpty(LogToIP) = False Then SendToIP(eType.ToString() + ": " + szLine.TrimEnd())
+
+    End Sub
+
+    ''' <summary>As Log, with the text's line breaks turned into spaces so the entry stays on one line.</summary>
+    Public Shared Sub LogWithoutLineFeeds(ByVal szAppPath As String, ByVal eType As eLogType, ByVal szText As String)
+        Log(szAppPath, eType, If(szText, String.Empty).Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " "))
+    End Sub
+
+    ''' <summary>Deletes log files not written to for LOG_KEEP_DAYS days.</summary>
+    Public Shared Sub ClearOldLogFiles(ByVal szAppPath As String)
+        Dim dtBefore As Date = Date.Now.AddDays(-LOG_KEEP_DAYS)
+        For Each szFile As String In cUtilities.GetFiles(szAppPath + "LogFiles", "*.log")
+            If System.IO.File.GetLastWriteTime(szFile) < dtBefore Then cUtilities.DeleteFile(szFile)
+        Next
+    End Sub
+
+    Private Shared Sub SendToIP(ByVal szText As String)
+        Try
+            Dim arrParts() As String = LogToIP.Split(":"c)
+            Dim iPort As Integer = If(arrParts.Length > 1, cUtilities.StringToInt(arrParts(1)), 514)
+            Using objClient As New System.Net.Sockets.UdpClient
+                Dim arrBytes() As Byte = System.Text.Encoding.UTF8.GetBytes("<14>" + szText)
+                objClient.Send(arrBytes, arrBytes.Length, arrParts(0), iPort)
+            End Using
+        Catch ex As Exception
+
+        End Try
     End Sub
 
 End Class

@@ -1,4 +1,5 @@
 Partial Public Class cUsrTxt
+    Inherits cRecordset
 
     Public Event onChangeText(ByVal sender As Object, ByVal szText As String)
 

@@ -2,11 +2,15 @@ Partial Public Class cUtilities
 
     Public Class cCompressByteArrayResult
 
+        Public m_arrRet() As Byte
         Public m_iCompressType As Integer
 
     End Class
 
     Public Class cDecompressBytesResult
+
+        Public m_arrRet() As Byte
+
     End Class
 
     Public Class cMonitorBrightnessLevel
