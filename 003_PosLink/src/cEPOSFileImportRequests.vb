@@ -211,7 +211,7 @@ Partial Public Class cEPOSFileImportRequests
             If m_bNewAPI = True Then
                 GetToken(objServiceSetup)
 
-                Dim szGetProgURL As String = objServiceSetup.m_szBaseURL & "stocklink/getprogram/" & CompanyCode & "/" & LocationCode & "/" & m_objThisEcr.EcrNo & "?table=" & szTable & "&where=" & szWhere & "&recordlimit=" & iRecordLimit & "&lastid=" & lLastID & "&apptype=" & eApplicationType.SalesPOS & "&encoding=" & szEncoding
+                Dim szGetProgURL As String = objServiceSetup.m_szBaseURL & "stocklink/getprogram/" & CompanyCode & "/" & LocationCode & "/" & m_objThisEcr.EcrNo & "?table=" & szTable & "&where=" & szWhere & "&recordlimit=" & iRecordLimit & "&lastid=" & lLastID & "&apptype=" & FileImport.eApplicationType.SalesPOS & "&encoding=" & szEncoding
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szGetProgURL, m_objToken, objServiceSetup)
 
@@ -302,7 +302,7 @@ Partial Public Class cEPOSFileImportRequests
             If m_bNewAPI = True Then
                 GetToken(objServiceSetup)
 
-                Dim szImageURL As String = objServiceSetup.m_szBaseURL & "images/getupdates/" & CompanyCode & "/" & LocationCode & "/" & m_objThisEcr.EcrNo & "?apptype=" & eApplicationType.SalesPOS
+                Dim szImageURL As String = objServiceSetup.m_szBaseURL & "images/getupdates/" & CompanyCode & "/" & LocationCode & "/" & m_objThisEcr.EcrNo & "?apptype=" & FileImport.eApplicationType.SalesPOS
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szImageURL, m_objToken, objServiceSetup)
 
@@ -514,7 +514,7 @@ Partial Public Class cEPOSFileImportRequests
             If m_bNewAPI = True Then
                 GetToken(objServiceSetup)
 
-                Dim szUpdatesURL As String = objServiceSetup.m_szBaseURL & "posupdates/getupdates/" & CompanyCode & "/" & LocationCode & "/" & m_objThisEcr.EcrNo & "?apptype=" & eApplicationType.SalesPOS
+                Dim szUpdatesURL As String = objServiceSetup.m_szBaseURL & "posupdates/getupdates/" & CompanyCode & "/" & LocationCode & "/" & m_objThisEcr.EcrNo & "?apptype=" & FileImport.eApplicationType.SalesPOS
 
                 Dim objResult As EposWebComms.cWebRequest.cWebRequestResult = MakeGetRequest(szUpdatesURL, m_objToken, objServiceSetup)
 

@@ -20,7 +20,7 @@ Partial Public Class cFileImportSoapRequests
     ''' LogOffSession, DeleteFile and GetFile identify the session by a token string, while this
     ''' call and most others use company, location and till.
     ''' </summary>
-    Public Function LogonSession(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal iLicenceNo As Integer, ByVal eJobCode As EposFileImportService.eLoginJobCodes, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cLoginResult
+    Public Function LogonSession(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal iLicenceNo As Integer, ByVal eJobCode As SoapApis.FileImport.eLoginJobCodes, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cLoginResult
         Return m_objService.LogonSession(szCompanyCode, szLocation, iTillNo, iLicenceNo, eJobCode, eAppType)
     End Function
 
@@ -28,26 +28,26 @@ Partial Public Class cFileImportSoapRequests
     ''' szTills is a single string; any list format inside it is agreed between the caller and the
     ''' service.
     ''' </summary>
-    Public Function UnflagRepatch(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal eAppType As EposFileImportService.eApplicationType, ByVal szTills As String) As EposFileImportService.cUnflagRepatch
+    Public Function UnflagRepatch(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal szTills As String) As EposFileImportService.cUnflagRepatch
         Return m_objService.UnflagRepatch(szCompanyCode, szLocation, iTerminalNo, eAppType, szTills)
     End Function
 
     ''' <summary>
     ''' The token is forwarded as given; an empty or stale token is not checked here.
     ''' </summary>
-    Public Function LogOffSession(ByVal szToken As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cLoginResult
+    Public Function LogOffSession(ByVal szToken As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cLoginResult
         Return m_objService.LogOffSession(szToken, eAppType)
     End Function
 
-    Public Function DeleteFile(ByVal szToken As String, ByVal szFileName As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cRemoveUpdateFileResult
+    Public Function DeleteFile(ByVal szToken As String, ByVal szFileName As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cRemoveUpdateFileResult
         Return m_objService.DeleteFile(szToken, szFileName, eAppType)
     End Function
 
-    Public Function UpdatePosCmdStatus(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal szFileName As String, ByVal szPosResponse As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cRemoveUpdateFileResult
+    Public Function UpdatePosCmdStatus(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal szFileName As String, ByVal szPosResponse As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cRemoveUpdateFileResult
         Return m_objService.UpdatePosCmdStatus(szCompanyCode, szLocation, iTillNo, szFileName, szPosResponse, eAppType)
     End Function
 
-    Public Function GetFile(ByVal szToken As String, ByVal szFileName As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cGetUpdateFileResult
+    Public Function GetFile(ByVal szToken As String, ByVal szFileName As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cGetUpdateFileResult
         Return m_objService.GetFile(szToken, szFileName, eAppType)
     End Function
 
@@ -83,7 +83,7 @@ Partial Public Class cFileImportSoapRequests
     ''' The whole file comes back in one response, which must arrive within Timeout. With bCompress
     ''' set, the data is returned as the service sends it, with no decompression here.
     ''' </summary>
-    Public Function GetApplicationFile(ByVal szPath As String, ByVal szFileName As String, ByVal eAppType As EposFileImportService.eApplicationType, ByVal bBeta As Boolean, ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal bCompress As Boolean) As EposFileImportService.cGetApplicationFileResult
+    Public Function GetApplicationFile(ByVal szPath As String, ByVal szFileName As String, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal bBeta As Boolean, ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal bCompress As Boolean) As EposFileImportService.cGetApplicationFileResult
         Return m_objService.GetApplicationFile(szPath, szFileName, eAppType, bBeta, szCompanyCode, szLocation, iTerminalNo, bCompress)
     End Function
 
@@ -99,19 +99,19 @@ Partial Public Class cFileImportSoapRequests
         Return m_objService.AddTemplate(szCompanyCode, objTemplate, bDelete)
     End Function
 
-    Public Function GetSupportFile(ByVal szKey As String, ByVal szCompanyCode As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cGetWebUpdateFileResult
+    Public Function GetSupportFile(ByVal szKey As String, ByVal szCompanyCode As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cGetWebUpdateFileResult
         Return m_objService.GetSupportFile(szKey, szCompanyCode, eAppType)
     End Function
 
-    Public Function GetFileFromStockNetData(ByVal szKey As String, ByVal szCompanyCode As String, ByVal szFileName As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cGetWebUpdateFileResult
+    Public Function GetFileFromStockNetData(ByVal szKey As String, ByVal szCompanyCode As String, ByVal szFileName As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cGetWebUpdateFileResult
         Return m_objService.GetFileFromStockNetData(szKey, szCompanyCode, szFileName, eAppType)
     End Function
 
-    Public Function GetFileFromServer(ByVal szKey As String, ByVal szPath As String, ByVal szFileName As String, ByVal eAppType As EposFileImportService.eApplicationType, ByVal bBeta As Boolean) As EposFileImportService.cGetWebUpdateFileResult
+    Public Function GetFileFromServer(ByVal szKey As String, ByVal szPath As String, ByVal szFileName As String, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal bBeta As Boolean) As EposFileImportService.cGetWebUpdateFileResult
         Return m_objService.GetFileFromServer(szKey, szPath, szFileName, eAppType, bBeta)
     End Function
 
-    Public Function GetFileListFromServer(ByVal szKey As String, ByVal szPath As String, ByVal eAppType As EposFileImportService.eApplicationType, ByVal bBeta As Boolean) As EposFileImportService.cServerFilesResult
+    Public Function GetFileListFromServer(ByVal szKey As String, ByVal szPath As String, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal bBeta As Boolean) As EposFileImportService.cServerFilesResult
         Return m_objService.GetFileListFromServer(szKey, szPath, eAppType, bBeta)
     End Function
 
@@ -120,7 +120,7 @@ Partial Public Class cFileImportSoapRequests
     ''' the caller. The continuation flag and offset are forwarded unchanged; nothing here tracks
     ''' them between calls.
     ''' </summary>
-    Public Function ImportPosLinkFilev2(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal bIsContinueFile As Boolean, ByVal lOffset As Long, ByVal szOffsetField As String, ByVal eAppType As EposFileImportService.eApplicationType, ByVal iLocationsAllowedType As Integer) As EposFileImportService.Import_Result
+    Public Function ImportPosLinkFilev2(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal bIsContinueFile As Boolean, ByVal lOffset As Long, ByVal szOffsetField As String, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal iLocationsAllowedType As Integer) As EposFileImportService.Import_Result
         Return m_objService.ImportPosLinkFilev2(sCompanyCode, sLocation, lTerminalNo, arrBuff, lDataLength, bIsContinueFile, lOffset, szOffsetField, eAppType, iLocationsAllowedType)
     End Function
 
@@ -128,14 +128,14 @@ Partial Public Class cFileImportSoapRequests
     ''' As with ImportPosLinkFilev2, the byte count is passed apart from the buffer and is not
     ''' checked against it.
     ''' </summary>
-    Public Function ImportPosLinkImageFile(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal szPathFromCompanyPosLink As String, ByVal szFileName As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.Import_Result
+    Public Function ImportPosLinkImageFile(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal szPathFromCompanyPosLink As String, ByVal szFileName As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.Import_Result
         Return m_objService.ImportPosLinkImageFile(sCompanyCode, sLocation, lTerminalNo, arrBuff, lDataLength, szPathFromCompanyPosLink, szFileName, eAppType)
     End Function
 
     ''' <summary>
     ''' Returns nothing, so a failure shows only as an exception.
     ''' </summary>
-    Public Sub RemoveBeatRequest(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal lTillNo As Long, ByVal eAppType As EposFileImportService.eApplicationType)
+    Public Sub RemoveBeatRequest(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal lTillNo As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType)
         m_objService.RemoveBeatRequest(szCompanyCode, szLocation, lTillNo, eAppType)
     End Sub
 
@@ -143,7 +143,7 @@ Partial Public Class cFileImportSoapRequests
     ''' Also returns nothing. The file bytes and the error flag and text go up together in this one
     ''' call.
     ''' </summary>
-    Public Sub RemoteAssistanceLoaded(ByVal szKey As String, ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal eNumAppType As EposFileImportService.eApplicationType, ByVal arrFileBytes() As Byte, ByVal szCode As String, ByVal bError As Boolean, ByVal szError As String)
+    Public Sub RemoteAssistanceLoaded(ByVal szKey As String, ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal eNumAppType As SoapApis.FileImport.eApplicationType, ByVal arrFileBytes() As Byte, ByVal szCode As String, ByVal bError As Boolean, ByVal szError As String)
         m_objService.RemoteAssistanceLoaded(szKey, szCompanyCode, szLocation, iTerminalNo, eNumAppType, arrFileBytes, szCode, bError, szError)
     End Sub
 
@@ -151,25 +151,25 @@ Partial Public Class cFileImportSoapRequests
     ''' These calls carry a user name and password in the message body, in addition to any Basic
     ''' header set on the service.
     ''' </summary>
-    Public Function CheckSuspendedStatus(ByVal eNumAppType As EposFileImportService.eApplicationType, ByVal szUserName As String, ByVal szPassword As String, ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer) As EposFileImportService.cCheckSuspendedStatusResult
+    Public Function CheckSuspendedStatus(ByVal eNumAppType As SoapApis.FileImport.eApplicationType, ByVal szUserName As String, ByVal szPassword As String, ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer) As EposFileImportService.cCheckSuspendedStatusResult
         Return m_objService.CheckSuspendedStatus(eNumAppType, szUserName, szPassword, szCompanyCode, szLocation, iTerminalNo)
     End Function
 
-    Public Function HeartBeatv4(ByVal objBeatRec As EposFileImportService.cEcrInfo4, ByVal eNumAppType As EposFileImportService.eApplicationType, ByVal szComputerID As String, ByVal szLatestFramework As String, ByVal szOSVersion As String, ByVal eWindowsUpdStatus As EposFileImportService.enumWindowsUpdateStatus, ByVal bDotNet4Compatable As Boolean, ByVal iTLS12Status As Integer) As EposFileImportService.cHeartBeatv4Result
+    Public Function HeartBeatv4(ByVal objBeatRec As EposFileImportService.cEcrInfo4, ByVal eNumAppType As SoapApis.FileImport.eApplicationType, ByVal szComputerID As String, ByVal szLatestFramework As String, ByVal szOSVersion As String, ByVal eWindowsUpdStatus As EposFileImportService.enumWindowsUpdateStatus, ByVal bDotNet4Compatable As Boolean, ByVal iTLS12Status As Integer) As EposFileImportService.cHeartBeatv4Result
         Return m_objService.HeartBeatv4(objBeatRec, eNumAppType, szComputerID, szLatestFramework, szOSVersion, eWindowsUpdStatus, bDotNet4Compatable, iTLS12Status)
     End Function
 
     ''' <summary>
     ''' All template files travel in one message; an empty array is forwarded as is.
     ''' </summary>
-    Public Function RequestBioTemplates(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal arrTemplateFiles() As EposFileImportService.BioTemplateFile) As EposFileImportService.RequestBioTemplatesResult
+    Public Function RequestBioTemplates(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal arrTemplateFiles() As SoapApis.FileImport.BioTemplateFile) As EposFileImportService.RequestBioTemplatesResult
         Return m_objService.RequestBioTemplates(sCompanyCode, szLocation, iTerminalNo, szUserName, szPassword, arrTemplateFiles)
     End Function
 
     ''' <summary>
     ''' No decompression or hash comparison happens here; the result is handed back as received.
     ''' </summary>
-    Public Function GetImageFileV2(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szFileName As String, ByVal szPathFromCompanyPosLink As String, ByVal eAppType As EposFileImportService.eApplicationType, ByVal bCompress As Boolean, ByVal szExistingHash As String) As EposFileImportService.cGetImageFileResult
+    Public Function GetImageFileV2(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szFileName As String, ByVal szPathFromCompanyPosLink As String, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal bCompress As Boolean, ByVal szExistingHash As String) As EposFileImportService.cGetImageFileResult
         Return m_objService.GetImageFileV2(sCompanyCode, szLocation, iTerminalNo, szFileName, szPathFromCompanyPosLink, eAppType, bCompress, szExistingHash)
     End Function
 
@@ -193,42 +193,42 @@ Partial Public Class cFileImportSoapRequests
     ''' Returns an enum value rather than a result object, so there is no message text to show the
     ''' user.
     ''' </summary>
-    Public Function PosLinkVersionValidv3(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szCurrentVersion As String, ByVal szVersion As String, ByVal eAppType As EposFileImportService.eApplicationType, ByVal bBeta As Boolean) As EposFileImportService.eNumPosLinkVersionValid
+    Public Function PosLinkVersionValidv3(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szCurrentVersion As String, ByVal szVersion As String, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal bBeta As Boolean) As EposFileImportService.eNumPosLinkVersionValid
         Return m_objService.PosLinkVersionValidv3(szCompanyCode, szLocation, iTerminalNo, szCurrentVersion, szVersion, eAppType, bBeta)
     End Function
 
-    Public Function GetUpdateFileV2(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTillNo As Long, ByVal szUpdateFile As String, ByVal szFolder As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cGetUpdateFileResult
+    Public Function GetUpdateFileV2(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTillNo As Long, ByVal szUpdateFile As String, ByVal szFolder As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cGetUpdateFileResult
         Return m_objService.GetUpdateFileV2(sCompanyCode, szLocation, lTillNo, szUpdateFile, szFolder, eAppType)
     End Function
 
     ''' <summary>
     ''' Only a Boolean comes back; any detail about a failure is not returned.
     ''' </summary>
-    Public Function SetPosLinkImageFileUpdated(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTerminalNo As Long, ByVal szUserName As String, ByVal szPassword As String, ByVal objFileInfo As EposFileImportService.cImageFileList, ByVal eAppType As EposFileImportService.eApplicationType) As Boolean
+    Public Function SetPosLinkImageFileUpdated(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTerminalNo As Long, ByVal szUserName As String, ByVal szPassword As String, ByVal objFileInfo As EposFileImportService.cImageFileList, ByVal eAppType As SoapApis.FileImport.eApplicationType) As Boolean
         Return m_objService.SetPosLinkImageFileUpdated(sCompanyCode, szLocation, lTerminalNo, szUserName, szPassword, objFileInfo, eAppType)
     End Function
 
-    Public Function GetPosLinkImageFile(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTerminalNo As Long, ByVal szUserName As String, ByVal szPassword As String, ByVal objFileInfo As EposFileImportService.cImageFileList, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cGetUpdateFileResult
+    Public Function GetPosLinkImageFile(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTerminalNo As Long, ByVal szUserName As String, ByVal szPassword As String, ByVal objFileInfo As EposFileImportService.cImageFileList, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cGetUpdateFileResult
         Return m_objService.GetPosLinkImageFile(sCompanyCode, szLocation, lTerminalNo, szUserName, szPassword, objFileInfo, eAppType)
     End Function
 
-    Public Function RemoveUpdateFileV2(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTillNo As Long, ByVal szUpdateFile As String, ByVal szFolder As String, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cRemoveUpdateFileResult
+    Public Function RemoveUpdateFileV2(ByVal sCompanyCode As String, ByVal szLocation As String, ByVal lTillNo As Long, ByVal szUpdateFile As String, ByVal szFolder As String, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cRemoveUpdateFileResult
         Return m_objService.RemoveUpdateFileV2(sCompanyCode, szLocation, lTillNo, szUpdateFile, szFolder, eAppType)
     End Function
 
-    Public Function GetCategory(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lCategory As Long) As EposFileImportService.CategoryReturnStruct
+    Public Function GetCategory(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lCategory As Long) As SoapApis.FileImport.CategoryReturnStruct
         Return m_objService.GetCategory(sCompanyCode, sLocation, lCategory)
     End Function
 
-    Public Function GetStockItems(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lAfterID As Long, ByVal lGetCount As Long, ByVal bInUseOnly As Boolean, ByVal lCategory As Long, ByVal lLevelNum As Long) As EposFileImportService.ProductReturnStruct
+    Public Function GetStockItems(ByVal sCompanyCode As String, ByVal sLocation As String, ByVal lAfterID As Long, ByVal lGetCount As Long, ByVal bInUseOnly As Boolean, ByVal lCategory As Long, ByVal lLevelNum As Long) As SoapApis.FileImport.ProductReturnStruct
         Return m_objService.GetStockItems(sCompanyCode, sLocation, lAfterID, lGetCount, bInUseOnly, lCategory, lLevelNum)
     End Function
 
-    Public Function GetProgram(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal szTable As String, ByVal szWhere As String, ByVal iRecordLimit As Integer, ByVal iLastID As Long, ByVal eAppType As EposFileImportService.eApplicationType, ByVal szEncoding As String) As EposFileImportService.cGetProgramResult
+    Public Function GetProgram(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal szTable As String, ByVal szWhere As String, ByVal iRecordLimit As Integer, ByVal iLastID As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal szEncoding As String) As EposFileImportService.cGetProgramResult
         Return m_objService.GetProgram(szCompanyCode, szLocation, iTerminalNo, szUserName, szPassword, szTable, szWhere, iRecordLimit, iLastID, eAppType, szEncoding)
     End Function
 
-    Public Function CheckForImageUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cCheckForImagesUpdatesResult
+    Public Function CheckForImageUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cCheckForImagesUpdatesResult
         Return m_objService.CheckForImageUpdates(sCompanyCode, szUserName, szPassword, sLocation, lTerminalNo, eAppType)
     End Function
 
@@ -242,7 +242,7 @@ Partial Public Class cFileImportSoapRequests
 
     End Function
 
-    Public Function CheckForUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As EposFileImportService.eApplicationType) As EposFileImportService.cCheckForUpdatesResult
+    Public Function CheckForUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cCheckForUpdatesResult
         Return m_objService.CheckForUpdates(sCompanyCode, szUserName, szPassword, sLocation, lTerminalNo, eAppType)
     End Function
 

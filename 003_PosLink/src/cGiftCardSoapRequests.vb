@@ -422,7 +422,7 @@ Public Class cGiftCardSoapRequests
     ''' Must not be called after Dispose. Unlike the properties, the calls below use the client
     ''' without a null check.
     ''' </summary>
-    Public Function ServiceTest(ByVal szKey As String, ByVal szData As String, ByVal iEcm As Integer) As PosLink.GiftCardWebService.cServiceTestResult
+    Public Function ServiceTest(ByVal szKey As String, ByVal szData As String, ByVal iEcm As Integer) As SoapApis.GiftCardReference.cServiceTestResult
         Return m_objService.ServiceTest(szKey, szData, iEcm)
     End Function
 
@@ -434,20 +434,20 @@ Public Class cGiftCardSoapRequests
         Return m_objService.GiftCardProc(eGiftCardProcType, szKey, szData, iEcm)
     End Function
 
-    Public Function RequestToken(ByVal szData As String, ByVal iEcm As Integer) As GiftCardWebService.cRequestTokenResult
+    Public Function RequestToken(ByVal szData As String, ByVal iEcm As Integer) As SoapApis.GiftCardReference.cRequestTokenResult
 
         Return m_objService.RequestToken(szData, iEcm)
     End Function
 
-    Public Function PartnerCheckBalance(ByVal szKey As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal ePartnerType As PosLink.GiftCardWebService.eNumPartnerType, ByVal szCardNo As String, ByVal szCardPin As String, ByVal lClerkID As Long) As PosLink.GiftCardWebService.cPartnerCheckBalanceResult
+    Public Function PartnerCheckBalance(ByVal szKey As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal ePartnerType As SoapApis.GiftCardReference.eNumPartnerType, ByVal szCardNo As String, ByVal szCardPin As String, ByVal lClerkID As Long) As SoapApis.GiftCardReference.cPartnerCheckBalanceResult
         Return m_objService.PartnerCheckBalance(szKey, szLocation, iTerminalNo, ePartnerType, szCardNo, szCardPin, lClerkID)
     End Function
 
-    Public Function PartnerTransaction(ByVal szKey As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal ePartnerType As PosLink.GiftCardWebService.eNumPartnerType, ByVal eTransLineType As PosLink.GiftCardWebService.eGiftLineType, ByVal szCardNo As String, ByVal dValue As Double, ByVal szCardPin As String, ByVal lClerkID As Long, ByVal szBaseCurrency As String, ByVal szUPC As String) As PosLink.GiftCardWebService.cPartnerTransactionResult
+    Public Function PartnerTransaction(ByVal szKey As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal ePartnerType As SoapApis.GiftCardReference.eNumPartnerType, ByVal eTransLineType As SoapApis.GiftCardReference.eGiftLineType, ByVal szCardNo As String, ByVal dValue As Double, ByVal szCardPin As String, ByVal lClerkID As Long, ByVal szBaseCurrency As String, ByVal szUPC As String) As SoapApis.GiftCardReference.cPartnerTransactionResult
         Return m_objService.PartnerTransaction(szKey, szLocation, iTerminalNo, ePartnerType, eTransLineType, szCardNo, dValue, szCardPin, lClerkID, szBaseCurrency, szUPC)
     End Function
 
-    Public Function PartnerReverseTransaction(ByVal szKey As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal ePartnerType As PosLink.GiftCardWebService.eNumPartnerType, ByVal szCardNo As String, ByVal dValue As Double, ByVal szCardPin As String, ByVal szTransRef1 As String, ByVal szTransRef2 As String, ByVal lClerkID As Long, ByVal szBaseCurrency As String) As PosLink.GiftCardWebService.cPartnerReverseTransactionResult
+    Public Function PartnerReverseTransaction(ByVal szKey As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal ePartnerType As SoapApis.GiftCardReference.eNumPartnerType, ByVal szCardNo As String, ByVal dValue As Double, ByVal szCardPin As String, ByVal szTransRef1 As String, ByVal szTransRef2 As String, ByVal lClerkID As Long, ByVal szBaseCurrency As String) As SoapApis.GiftCardReference.cPartnerReverseTransactionResult
         Return m_objService.PartnerReverseTransaction(szKey, szLocation, iTerminalNo, ePartnerType, szCardNo, dValue, szCardPin, szTransRef1, szTransRef2, lClerkID, szBaseCurrency)
     End Function
 

@@ -365,22 +365,22 @@ Public Class cPaydiantSoapRequests
     ''' After Dispose these calls raise a NullReferenceException, because the service field is
     ''' Nothing.
     ''' </summary>
-    Public Function cancelTransaction(ByVal cancelTransactionRequest As PaydiantWebService.cancelTransactionRequest) As PaydiantWebService.cancelTransactionResponse
+    Public Function cancelTransaction(ByVal cancelTransactionRequest As SoapApis.PaydiantReference.cancelTransactionRequest) As SoapApis.PaydiantReference.cancelTransactionResponse
         Return m_objService.cancelTransaction(cancelTransactionRequest)
     End Function
 
 
-    Public Function RetrieveTransactionMetadata(ByVal RetrieveTransactionMetadataRequest As PaydiantWebService.RetrieveTransactionMetadataRequest) As PaydiantWebService.RetrieveTransactionMetadataResponse
+    Public Function RetrieveTransactionMetadata(ByVal RetrieveTransactionMetadataRequest As SoapApis.PaydiantReference.RetrieveTransactionMetadataRequest) As SoapApis.PaydiantReference.RetrieveTransactionMetadataResponse
         Return m_objService.RetrieveTransactionMetadata(RetrieveTransactionMetadataRequest)
     End Function
 
 
-    Public Function UpdateTransaction(ByVal UpdateTransactionRequest As PaydiantWebService.UpdateTransactionRequest) As PaydiantWebService.UpdateTransactionResponse
+    Public Function UpdateTransaction(ByVal UpdateTransactionRequest As SoapApis.PaydiantReference.UpdateTransactionRequest) As SoapApis.PaydiantReference.UpdateTransactionResponse
         Return m_objService.UpdateTransaction(UpdateTransactionRequest)
     End Function
 
 
-    Public Function obtainCheckoutToken(ByVal obtainCheckoutTokenRequest As PaydiantWebService.obtainCheckoutTokenRequest) As PaydiantWebService.obtainCheckoutTokenResponse
+    Public Function obtainCheckoutToken(ByVal obtainCheckoutTokenRequest As SoapApis.PaydiantReference.obtainCheckoutTokenRequest) As SoapApis.PaydiantReference.obtainCheckoutTokenResponse
         Return m_objService.obtainCheckoutToken(obtainCheckoutTokenRequest)
 
     End Function

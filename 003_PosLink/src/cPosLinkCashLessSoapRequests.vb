@@ -1,4 +1,5 @@
 Imports PosLink.PosLinkCashLessService
+Imports SoapApis.CashLessReference
 Imports System.Web.Services.Protocols
 Imports System.Net
 Imports System.Threading
@@ -427,12 +428,12 @@ Public Class cPosLinkCashLessSoapRequests
     ''' Like the other service calls below, this is not guarded and raises NullReferenceException
     ''' after Dispose. Arguments are passed through unchanged.
     ''' </summary>
-    Public Function ServiceTest(ByVal szToken As String, ByVal szUserName As String, ByVal szPassword As String) As PosLink.PosLinkCashLessService.cServiceTestResult
+    Public Function ServiceTest(ByVal szToken As String, ByVal szUserName As String, ByVal szPassword As String) As SoapApis.CashLessReference.cServiceTestResult
 
         Return m_objService.ServiceTest(szToken, szUserName, szPassword)
     End Function
 
-    Public Function RequestToken(ByVal szData As String) As PosLink.PosLinkCashLessService.cRequestCashLessTokenResult
+    Public Function RequestToken(ByVal szData As String) As SoapApis.CashLessReference.cRequestCashLessTokenResult
 
         Return m_objService.RequestToken(szData)
     End Function
@@ -440,7 +441,7 @@ Public Class cPosLinkCashLessSoapRequests
     ''' <summary>
     ''' The business date goes as separate day, month and year numbers. No range check is made here.
     ''' </summary>
-    Public Function GetCardDetails(ByVal szToken As String, ByVal szCardNo As String, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer) As PosLink.PosLinkCashLessService.cGetCardDetailsResult
+    Public Function GetCardDetails(ByVal szToken As String, ByVal szCardNo As String, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer) As SoapApis.CashLessReference.cGetCardDetailsResult
 
         Return m_objService.GetCardDetails(szToken, szCardNo, iBusDay, iBusMonth, iBusYear)
     End Function
@@ -449,7 +450,7 @@ Public Class cPosLinkCashLessSoapRequests
     ''' The transaction time is sent only to the minute. The linked GUID and the value are forwarded
     ''' as given.
     ''' </summary>
-    Public Function CreditDebitFund(ByVal szToken As String, ByVal szTransGUID As String, ByVal iSubTransNo As Integer, ByVal iFundNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal lSubCustomerNo As Long, ByVal eTransType As PosLinkCashLessService.enumTransType, ByVal eTransSource As PosLinkCashLessService.enumTransSource, ByVal iReasonCode As Integer, ByVal dValue As Double, ByVal lMediaNo As Long, ByVal szLinkedTransGUID As String) As PosLinkCashLessService.cCreditDebitFundResult
+    Public Function CreditDebitFund(ByVal szToken As String, ByVal szTransGUID As String, ByVal iSubTransNo As Integer, ByVal iFundNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal lSubCustomerNo As Long, ByVal eTransType As SoapApis.CashLessReference.enumTransType, ByVal eTransSource As SoapApis.CashLessReference.enumTransSource, ByVal iReasonCode As Integer, ByVal dValue As Double, ByVal lMediaNo As Long, ByVal szLinkedTransGUID As String) As SoapApis.CashLessReference.cCreditDebitFundResult
 
         Return m_objService.CreditDebitFund(szToken, szTransGUID, iSubTransNo, iFundNo, iDay, iMonth, iYear, iHour, iMin, lCustomerNo, lSubCustomerNo, eTransType, eTransSource, iReasonCode, dValue, lMediaNo, szLinkedTransGUID)
     End Function
@@ -457,7 +458,7 @@ Public Class cPosLinkCashLessSoapRequests
     ''' <summary>
     ''' lDataLength is forwarded as given and is not compared with the length of arrBuff.
     ''' </summary>
-    Public Function AddTransactionDetails(ByVal szToken As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long) As PosLink.PosLinkCashLessService.cAddTransactionDetailsResult
+    Public Function AddTransactionDetails(ByVal szToken As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long) As SoapApis.CashLessReference.cAddTransactionDetailsResult
 
         Return m_objService.AddTransactionDetails(szToken, iDay, iMonth, iYear, sFileName, arrBuff, lDataLength)
     End Function
@@ -465,7 +466,7 @@ Public Class cPosLinkCashLessSoapRequests
     ''' <summary>
     ''' dValue is forwarded alongside arrFunds with no check here against the fund records.
     ''' </summary>
-    Public Function CreditDebitMultiFund(ByVal szToken As String, ByVal szTransGUID As String, ByVal iSubTransNo As Integer, ByVal arrFunds() As PosLinkCashLessService.cUseFundRec, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal lSubCustomerNo As Long, ByVal eTransType As PosLinkCashLessService.enumTransType, ByVal eTransSource As PosLinkCashLessService.enumTransSource, ByVal iReasonCode As Integer, ByVal dValue As Double, ByVal szLinkedTransGUID As String) As PosLinkCashLessService.cCreditDebitMultiFundResult
+    Public Function CreditDebitMultiFund(ByVal szToken As String, ByVal szTransGUID As String, ByVal iSubTransNo As Integer, ByVal arrFunds() As SoapApis.CashLessReference.cUseFundRec, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal lSubCustomerNo As Long, ByVal eTransType As SoapApis.CashLessReference.enumTransType, ByVal eTransSource As SoapApis.CashLessReference.enumTransSource, ByVal iReasonCode As Integer, ByVal dValue As Double, ByVal szLinkedTransGUID As String) As SoapApis.CashLessReference.cCreditDebitMultiFundResult
 
         Return m_objService.CreditDebitMultiFund(szToken, szTransGUID, iSubTransNo, arrFunds, iDay, iMonth, iYear, iHour, iMin, lCustomerNo, lSubCustomerNo, eTransType, eTransSource, iReasonCode, dValue, szLinkedTransGUID)
     End Function
@@ -474,7 +475,7 @@ Public Class cPosLinkCashLessSoapRequests
     ''' Identifies the account by card number instead of customer and sub-customer numbers.
     ''' Otherwise it takes the same values as CreditDebitFund.
     ''' </summary>
-    Public Function CreditDebitFundByCard(ByVal szToken As String, ByVal szTransGUID As String, ByVal iSubTransID As Integer, ByVal iFundNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal szCardno As String, ByVal eTransType As PosLinkCashLessService.enumTransType, ByVal eTransSource As PosLinkCashLessService.enumTransSource, ByVal iReasonCode As Integer, ByVal dValue As Double, ByVal lMediaNo As Long, ByVal szLinkedTransGUID As String) As PosLinkCashLessService.cCreditDebitFundResult
+    Public Function CreditDebitFundByCard(ByVal szToken As String, ByVal szTransGUID As String, ByVal iSubTransID As Integer, ByVal iFundNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal szCardno As String, ByVal eTransType As SoapApis.CashLessReference.enumTransType, ByVal eTransSource As SoapApis.CashLessReference.enumTransSource, ByVal iReasonCode As Integer, ByVal dValue As Double, ByVal lMediaNo As Long, ByVal szLinkedTransGUID As String) As SoapApis.CashLessReference.cCreditDebitFundResult
 
         Return m_objService.CreditDebitFundByCard(szToken, szTransGUID, iSubTransID, iFundNo, iDay, iMonth, iYear, iHour, iMin, szCardno, eTransType, eTransSource, iReasonCode, dValue, lMediaNo, szLinkedTransGUID)
     End Function

@@ -427,11 +427,11 @@ Public Class cPosLinkLedgerSoapRequests
     ''' Date and time go as separate day, month, year, hour and minute integers, passed straight to
     ''' the proxy.
     ''' </summary>
-    Public Function GetLedgerDepositList(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal eLedgerListMode As PosLinkLedgerDepositWebService.enumLedgerDepositListMode, ByVal eEnabledOnPos As PosLinkLedgerDepositWebService.eNumEnabledOnPosSelection, ByVal eShowComplete As PosLinkLedgerDepositWebService.eNumShowCompleteSelection) As PosLinkLedgerDepositWebService.cGetLedgerDepositListResult
+    Public Function GetLedgerDepositList(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal eLedgerListMode As SoapApis.LedgerReference.enumLedgerDepositListMode, ByVal eEnabledOnPos As PosLinkLedgerDepositWebService.eNumEnabledOnPosSelection, ByVal eShowComplete As PosLinkLedgerDepositWebService.eNumShowCompleteSelection) As SoapApis.LedgerReference.cGetLedgerDepositListResult
         Return m_objService.GetLedgerDepositList(szKey, iDay, iMonth, iYear, iHour, iMin, eLedgerListMode, eEnabledOnPos, eShowComplete)
     End Function
 
-    Public Function GetLedgerDepositListByCustomer(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal eLedgerListMode As PosLinkLedgerDepositWebService.enumLedgerDepositListMode, ByVal eEnabledOnPos As PosLinkLedgerDepositWebService.eNumEnabledOnPosSelection, ByVal eShowComplete As PosLinkLedgerDepositWebService.eNumShowCompleteSelection) As PosLinkLedgerDepositWebService.cGetLedgerDepositListResult
+    Public Function GetLedgerDepositListByCustomer(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal eLedgerListMode As SoapApis.LedgerReference.enumLedgerDepositListMode, ByVal eEnabledOnPos As PosLinkLedgerDepositWebService.eNumEnabledOnPosSelection, ByVal eShowComplete As PosLinkLedgerDepositWebService.eNumShowCompleteSelection) As SoapApis.LedgerReference.cGetLedgerDepositListResult
         Return m_objService.GetLedgerDepositListByCustomer(szKey, iDay, iMonth, iYear, iHour, iMin, lCustomerNo, eLedgerListMode, eEnabledOnPos, eShowComplete)
     End Function
 
@@ -439,29 +439,29 @@ Public Class cPosLinkLedgerSoapRequests
     ''' Parameter order here is year, month, day, unlike the day, month, year order of the other
     ''' webmethods.
     ''' </summary>
-    Public Function CreateLedgerForCustomer(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal iYear As Integer, ByVal iMonth As Integer, ByVal iDay As Integer) As PosLinkLedgerDepositWebService.cCreateLedgerForCustomerResult
+    Public Function CreateLedgerForCustomer(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal iYear As Integer, ByVal iMonth As Integer, ByVal iDay As Integer) As SoapApis.LedgerReference.cCreateLedgerForCustomerResult
         Return m_objService.CreateLedgerForCustomer(szKey, lCustomerNo, iYear, iMonth, iDay)
     End Function
 
-    Public Function ServiceTest(ByVal szKey As String) As PosLinkLedgerDepositWebService.cServiceTestResult
+    Public Function ServiceTest(ByVal szKey As String) As SoapApis.LedgerReference.cServiceTestResult
         Return m_objService.ServiceTest(szKey)
     End Function
 
     ''' <summary>
     ''' lDataLength is passed separately and is not worked out from arrBuff here.
     ''' </summary>
-    Public Function PosLinkAddTransactionDetails(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long) As PosLinkLedgerDepositWebService.cServiceCallResult
+    Public Function PosLinkAddTransactionDetails(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long) As SoapApis.LedgerReference.cServiceCallResult
         Return m_objService.PosLinkAddTransactionDetails(szKey, iDay, iMonth, iYear, sFileName, arrBuff, lDataLength)
     End Function
 
     ''' <summary>
     ''' All values go to the service unchanged; nothing is checked or converted in this wrapper.
     ''' </summary>
-    Public Function AddNewLedgerDeposit(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lClerkID As Long, ByVal szClerkDesc As String, ByVal dValue As Double, ByVal objRec As PosLinkLedgerDepositWebService.cLedgerDepositListRec, ByVal eUseType As PosLinkLedgerDepositWebService.eLedgerDepositTakeUseType, ByVal iMediaNo As Integer, ByVal bFromPos As Boolean, ByVal bRefund As Boolean, ByVal szCurrency As String) As PosLinkLedgerDepositWebService.cLedgerDepositResult
+    Public Function AddNewLedgerDeposit(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lClerkID As Long, ByVal szClerkDesc As String, ByVal dValue As Double, ByVal objRec As SoapApis.LedgerReference.cLedgerDepositListRec, ByVal eUseType As SoapApis.LedgerReference.eLedgerDepositTakeUseType, ByVal iMediaNo As Integer, ByVal bFromPos As Boolean, ByVal bRefund As Boolean, ByVal szCurrency As String) As SoapApis.LedgerReference.cLedgerDepositResult
         Return m_objService.AddNewLedgerDeposit(szKey, iDay, iMonth, iYear, iHour, iMin, lClerkID, szClerkDesc, dValue, objRec, eUseType, iMediaNo, bFromPos, bRefund, szCurrency)
     End Function
 
-    Public Function RemoveLedgerDeposit(ByVal szKey As String, ByVal lDetID As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal szCurrency As String) As PosLinkLedgerDepositWebService.cLedgerDepositResult
+    Public Function RemoveLedgerDeposit(ByVal szKey As String, ByVal lDetID As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal szCurrency As String) As SoapApis.LedgerReference.cLedgerDepositResult
         Return m_objService.RemoveLedgerDeposit(szKey, lDetID, iDay, iMonth, iYear, iHour, iMin, szCurrency)
     End Function
 

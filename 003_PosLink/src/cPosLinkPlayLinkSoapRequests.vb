@@ -429,33 +429,33 @@ Public Class cPosLinkPlayLinkSoapRequests
     ''' Each webmethod passes straight through to the proxy, with dates sent as separate day, month
     ''' and year integers.
     ''' </summary>
-    Public Function ServiceTest(ByVal szKey As String) As PosLinkPlayLinkWebService.cServiceTestResult
+    Public Function ServiceTest(ByVal szKey As String) As SoapApis.PlayLinkReference.cServiceTestResult
         Return m_objService.ServiceTest(szKey)
     End Function
 
-    Public Function GetPlayLinkBookings(ByVal szKey As String, ByVal iBookingArea As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal eStatus As PosLinkPlayLinkWebService.eBookingStatus) As PosLinkPlayLinkWebService.cGetPlayLinkBookingsResult
+    Public Function GetPlayLinkBookings(ByVal szKey As String, ByVal iBookingArea As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal eStatus As SoapApis.PlayLinkReference.eBookingStatus) As SoapApis.PlayLinkReference.cGetPlayLinkBookingsResult
         Return m_objService.GetPlayLinkBookings(szKey, iBookingArea, iDay, iMonth, iYear, eStatus)
     End Function
 
-    Public Function GetCheckInData(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer) As PosLinkPlayLinkWebService.cGetCheckInDataResult
+    Public Function GetCheckInData(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer) As SoapApis.PlayLinkReference.cGetCheckInDataResult
         Return m_objService.GetCheckInData(szKey, iDay, iMonth, iYear)
     End Function
 
-    Public Function GetPlayLinkBooking(ByVal szKey As String, ByVal lBookingRef As Long) As PosLinkPlayLinkWebService.cGetPlayLinkBookingResult
+    Public Function GetPlayLinkBooking(ByVal szKey As String, ByVal lBookingRef As Long) As SoapApis.PlayLinkReference.cGetPlayLinkBookingResult
         Return m_objService.GetPlayLinkBooking(szKey, lBookingRef)
     End Function
-    Public Function GetPlayLinkBookingsDetail(ByVal szKey As String, ByVal lHeadID As Long) As PosLinkPlayLinkWebService.cGetPlayLinkBookingsDetailResult
+    Public Function GetPlayLinkBookingsDetail(ByVal szKey As String, ByVal lHeadID As Long) As SoapApis.PlayLinkReference.cGetPlayLinkBookingsDetailResult
         Return m_objService.GetPlayLinkBookingsDetail(szKey, lHeadID)
     End Function
 
     ''' <summary>
     ''' lDataLength is sent alongside arrBuff rather than derived from it here.
     ''' </summary>
-    Public Function HandlePlayLinkCheckInCheckOut(ByVal szKey As String, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal eCheckMode As PosLinkPlayLinkWebService.eBookingStatus) As PosLinkPlayLinkWebService.cHandlePlayLinkCheckInCheckOutResult
+    Public Function HandlePlayLinkCheckInCheckOut(ByVal szKey As String, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal eCheckMode As SoapApis.PlayLinkReference.eBookingStatus) As SoapApis.PlayLinkReference.cHandlePlayLinkCheckInCheckOutResult
         Return m_objService.HandlePlayLinkCheckInCheckOut(szKey, sFileName, arrBuff, lDataLength, eCheckMode)
     End Function
 
-    Public Function UpdatePlayLinkBooking(ByVal szKey As String, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long) As PosLinkPlayLinkWebService.cUpdatePlayLinkBookingResult
+    Public Function UpdatePlayLinkBooking(ByVal szKey As String, ByVal sFileName As String, ByVal arrBuff() As Byte, ByVal lDataLength As Long) As SoapApis.PlayLinkReference.cUpdatePlayLinkBookingResult
         Return m_objService.UpdatePlayLinkBooking(szKey, sFileName, arrBuff, lDataLength)
     End Function
 

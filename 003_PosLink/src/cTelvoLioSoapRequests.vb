@@ -198,21 +198,21 @@ Public Class cTelvoLioSoapRequests
     ''' <summary>
     ''' Unlike the properties, these calls do not check for Nothing. Call them only before Dispose.
     ''' </summary>
-    Public Function GetRoomAccounts(roomNumber As Integer, siteId As Integer) As telvolioRoomsPostingService.RoomAccount
+    Public Function GetRoomAccounts(roomNumber As Integer, siteId As Integer) As SoapApis.TelvoLio.RoomAccount
         Return m_objService.GetRoomAccounts(roomNumber, siteId)
     End Function
     ''' <summary>
     ''' value and mediaNumber are passed through unchanged. No range or sign checks are made here.
     ''' </summary>
-    Public Function RoomSettlement(roomNumber As Integer, siteId As Integer, value As Decimal, mediaNumber As Long) As telvolioRoomsPostingService.RoomInfo
+    Public Function RoomSettlement(roomNumber As Integer, siteId As Integer, value As Decimal, mediaNumber As Long) As SoapApis.TelvoLio.RoomInfo
         Return m_objService.RoomSettlement(roomNumber, siteId, value, mediaNumber)
     End Function
 
-    Public Function GetRoomInfo(roomNumber As Integer, siteId As Integer) As telvolioRoomsPostingService.RoomInfo
+    Public Function GetRoomInfo(roomNumber As Integer, siteId As Integer) As SoapApis.TelvoLio.RoomInfo
         Return m_objService.GetRoomInfo(roomNumber, siteId)
     End Function
 
-    Public Function PostToRoom(roomNumber As Integer, siteId As Integer, description As String, value As Decimal) As telvolioRoomsPostingService.RoomInfo
+    Public Function PostToRoom(roomNumber As Integer, siteId As Integer, description As String, value As Decimal) As SoapApis.TelvoLio.RoomInfo
         Return m_objService.PostToRoom(roomNumber, siteId, description, value)
     End Function
 

@@ -178,28 +178,28 @@ Public Class cPosLinkRoomSoapRequests
     ''' The service calls have no null guard, so none of them may be called after Dispose. All
     ''' arguments are passed to the service unchanged.
     ''' </summary>
-    Public Function AddRoomSettleMent(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal lBookingRef As Long, ByVal dTotalVal As Decimal, ByVal iClerkID As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lMediaNo As Long, ByVal szMediaDesc As String) As PosLinkRoomWebService.cAddRoomSettleMentResult
+    Public Function AddRoomSettleMent(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal lBookingRef As Long, ByVal dTotalVal As Decimal, ByVal iClerkID As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lMediaNo As Long, ByVal szMediaDesc As String) As SoapApis.RoomsReference.cAddRoomSettleMentResult
         Return m_objService.AddRoomSettleMent(szKey, iSiteID, lRoomNo, lBookingRef, dTotalVal, iClerkID, iDay, iMonth, iYear, iHour, iMin, lMediaNo, szMediaDesc)
     End Function
-    Public Function CheckOutRoom(ByVal szKey As String, ByVal iSiteID As Long, ByVal lBookingRef As Long, ByVal iClerkID As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer) As PosLinkRoomWebService.cCheckOutRoomResult
+    Public Function CheckOutRoom(ByVal szKey As String, ByVal iSiteID As Long, ByVal lBookingRef As Long, ByVal iClerkID As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer) As SoapApis.RoomsReference.cCheckOutRoomResult
         Return m_objService.CheckOutRoom(szKey, iSiteID, lBookingRef, iClerkID, iDay, iMonth, iYear, iHour, iMin)
     End Function
-    Public Function GetRoomInfo(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long) As PosLinkRoomWebService.cGetRoomInfoResult
+    Public Function GetRoomInfo(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long) As SoapApis.RoomsReference.cGetRoomInfoResult
         Return m_objService.GetRoomInfo(szKey, iSiteID, lRoomNo)
     End Function
-    Public Function AddRoomCharge(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal lBookingRef As Long, ByVal iItemType As Integer, ByVal lOffset As Long, ByVal iQty As Integer, ByVal szDescription As String, ByVal dTotalVal As Decimal, ByVal iClerkID As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iModifier As Integer, ByVal iPriceLevel As Integer) As PosLinkRoomWebService.cAddRoomChargeResult
+    Public Function AddRoomCharge(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal lBookingRef As Long, ByVal iItemType As Integer, ByVal lOffset As Long, ByVal iQty As Integer, ByVal szDescription As String, ByVal dTotalVal As Decimal, ByVal iClerkID As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iModifier As Integer, ByVal iPriceLevel As Integer) As SoapApis.RoomsReference.cAddRoomChargeResult
         Return m_objService.AddRoomCharge(szKey, iSiteID, lRoomNo, lBookingRef, iItemType, lOffset, iQty, szDescription, dTotalVal, iClerkID, iDay, iMonth, iYear, iHour, iMin, iModifier, iPriceLevel)
     End Function
-    Public Function AddRoomChargeBulk(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal lBookingRef As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal lClerkID As Long, ByVal arrItems As PosLinkRoomWebService.cRoomChargeItem()) As PosLinkRoomWebService.cAddRoomChargeBulkResult
+    Public Function AddRoomChargeBulk(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal lBookingRef As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal lClerkID As Long, ByVal arrItems As SoapApis.RoomsReference.cRoomChargeItem()) As SoapApis.RoomsReference.cAddRoomChargeBulkResult
         Return m_objService.AddRoomChargeBulk(szKey, iSiteID, lRoomNo, lBookingRef, iDay, iMonth, iYear, lClerkID, arrItems)
     End Function
-    Public Function GetCheckedInRooms(ByVal szKey As String, ByVal iSiteID As Long) As PosLinkRoomWebService.cGetCheckedInRoomsResult
+    Public Function GetCheckedInRooms(ByVal szKey As String, ByVal iSiteID As Long) As SoapApis.RoomsReference.cGetCheckedInRoomsResult
         Return m_objService.GetCheckedInRooms(szKey, iSiteID)
     End Function
-    Public Function GetRoomAccounts(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal bItemLevel As Boolean, ByVal lBookingRef As Long) As PosLinkRoomWebService.cGetRoomAccountsResult
+    Public Function GetRoomAccounts(ByVal szKey As String, ByVal iSiteID As Long, ByVal lRoomNo As Long, ByVal bItemLevel As Boolean, ByVal lBookingRef As Long) As SoapApis.RoomsReference.cGetRoomAccountsResult
         Return m_objService.GetRoomAccounts(szKey, iSiteID, lRoomNo, bItemLevel, lBookingRef)
     End Function
-    Public Function ServiceTest(ByVal szKey As String) As PosLinkRoomWebService.cServiceTestResult
+    Public Function ServiceTest(ByVal szKey As String) As SoapApis.RoomsReference.cServiceTestResult
         Return m_objService.ServiceTest(szKey)
     End Function
 
@@ -591,23 +591,23 @@ Public Class cPosLinkConnectSoapRequests
     ''' <summary>
     ''' As with the room calls, there is no null guard, so do not call after Dispose.
     ''' </summary>
-    Public Function Status(szCompanyCode As String, szSessionKey As String) As PosLinkConnectService.cStatusResult
+    Public Function Status(szCompanyCode As String, szSessionKey As String) As SoapApis.PosLinkConnectReference.cStatusResult
         Return m_objService.Status(szCompanyCode, szSessionKey)
     End Function
-    Public Function Status2(szCompanyCode As String, szSessionKey As String, szLocationCode As String, iTerminalNo As Integer, iPosLocation As Integer) As PosLinkConnectService.cStatusResult
+    Public Function Status2(szCompanyCode As String, szSessionKey As String, szLocationCode As String, iTerminalNo As Integer, iPosLocation As Integer) As SoapApis.PosLinkConnectReference.cStatusResult
         Return m_objService.Status2(szCompanyCode, szSessionKey, szLocationCode, iTerminalNo, iPosLocation)
     End Function
-    Public Function Init(ByVal szCompanyCode As String, ByVal szExistingSession As String, ByVal szLocation As String, ByVal iTerminalNo As Integer) As PosLinkConnectService.cInitResult
+    Public Function Init(ByVal szCompanyCode As String, ByVal szExistingSession As String, ByVal szLocation As String, ByVal iTerminalNo As Integer) As SoapApis.PosLinkConnectReference.cInitResult
         Return m_objService.Init(szCompanyCode, szExistingSession, szLocation, iTerminalNo)
     End Function
     ''' <summary>
     ''' The proxy's Timeout is in milliseconds while iTimeOutSeconds is in seconds. If the server
     ''' holds the poll open that long, Timeout must be larger or the client abandons the call first.
     ''' </summary>
-    Public Function LongPollRequest(ByVal szCompanyCode As String, szLocationCode As String, iTerminalNo As Integer, iPosLocation As Integer, iTimeOutSeconds As Integer, szUserName As String, szPassword As String) As PosLinkConnectService.cLongPollRequestResult
+    Public Function LongPollRequest(ByVal szCompanyCode As String, szLocationCode As String, iTerminalNo As Integer, iPosLocation As Integer, iTimeOutSeconds As Integer, szUserName As String, szPassword As String) As SoapApis.PosLinkConnectReference.cLongPollRequestResult
         Return m_objService.LongPollRequest(szCompanyCode, szLocationCode, iTerminalNo, iPosLocation, iTimeOutSeconds, szUserName, szPassword)
     End Function
-    Public Function LongPollResponse(ByVal objPollInfo As PosLinkConnectService.cPollInfo) As PosLinkConnectService.cLongPollRequestResult
+    Public Function LongPollResponse(ByVal objPollInfo As SoapApis.PosLinkConnectReference.cPollInfo) As SoapApis.PosLinkConnectReference.cLongPollRequestResult
         Return m_objService.LongPollResponse(objPollInfo)
     End Function
 

@@ -384,46 +384,46 @@ Public Class cWebOrdersAPISoapRequests
     ''' Arguments pass through unchanged. After Dispose the service field is Nothing, so these
     ''' calls raise a NullReferenceException.
     ''' </summary>
-    Public Function ServiceTest(ByVal szToken As String, ByVal szLocation As String, ByVal iTerminalNo As Integer) As WebOrdersAPI.cServiceTestResult
+    Public Function ServiceTest(ByVal szToken As String, ByVal szLocation As String, ByVal iTerminalNo As Integer) As SoapApis.WebOrdersReference.cServiceTestResult
         Return m_objService.ServiceTest(szToken, szLocation, iTerminalNo)
 
     End Function
-    Public Function UpdateAtStoreStatus(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lOrderNo As Long, ByVal arrItems As WebOrdersAPI.cWebTransItem(), ByVal eStatus As WebOrdersAPI.eAtStoreStatus, ByVal dPayTotal As Double) As WebOrdersAPI.cUpdateAtStoreStatusResult
+    Public Function UpdateAtStoreStatus(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lOrderNo As Long, ByVal arrItems As WebOrdersAPI.cWebTransItem(), ByVal eStatus As SoapApis.WebOrdersReference.eAtStoreStatus, ByVal dPayTotal As Double) As SoapApis.WebOrdersReference.cUpdateAtStoreStatusResult
         Return m_objService.UpdateAtStoreStatus(szToken, sLocation, iTerminalNo, lOrderNo, arrItems, eStatus, dPayTotal)
 
     End Function
 
-    Public Function UpdatePluStockLevel(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lPluNo As Long, ByVal eNumInuse As WebOrdersAPI.eInuse) As WebOrdersAPI.cUpdateTotalsResult
+    Public Function UpdatePluStockLevel(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lPluNo As Long, ByVal eNumInuse As SoapApis.WebOrdersReference.eInuse) As SoapApis.WebOrdersReference.cUpdateTotalsResult
         Return m_objService.UpdatePluStockLevel(szToken, sLocation, iTerminalNo, lPluNo, eNumInuse)
 
     End Function
     ''' <summary>
     ''' Date and time are sent as separate integer parts and are not checked here.
     ''' </summary>
-    Public Function UpdateWebOrdersStatus(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lOrderNo As Long, ByVal eNewOrderStatus As WebOrdersAPI.eOrderStatus, ByVal iday As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal bOffline As Boolean) As WebOrdersAPI.cUpdateTotalsResult
+    Public Function UpdateWebOrdersStatus(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lOrderNo As Long, ByVal eNewOrderStatus As SoapApis.WebOrdersReference.eOrderStatus, ByVal iday As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal bOffline As Boolean) As SoapApis.WebOrdersReference.cUpdateTotalsResult
         Return m_objService.UpdateWebOrdersStatus(szToken, sLocation, iTerminalNo, lOrderNo, eNewOrderStatus, iday, iMonth, iYear, iHour, iMin, iSec, bOffline)
 
 
     End Function
 
-    Public Function UpdateMultiPluStockLevel(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal szPLUS As String, ByVal eNumInuse As WebOrdersAPI.eInuse, ByVal bFromEOD As Boolean) As WebOrdersAPI.cUpdateTotalsResult
+    Public Function UpdateMultiPluStockLevel(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal szPLUS As String, ByVal eNumInuse As SoapApis.WebOrdersReference.eInuse, ByVal bFromEOD As Boolean) As SoapApis.WebOrdersReference.cUpdateTotalsResult
         Return m_objService.UpdateMultiPluStockLevel(szToken, sLocation, iTerminalNo, szPLUS, eNumInuse, bFromEOD)
     End Function
 
 
-    Public Function UpdatePluKeyboardAllocation(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lKeyboardNo As Long, ByVal iPageNo As Integer, ByVal iRow As Integer, ByVal iCol As Integer, ByVal szKeyText As String, ByVal lPluNo As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal lOldPLU As Long) As WebOrdersAPI.cUpdateTotalsResult
+    Public Function UpdatePluKeyboardAllocation(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lKeyboardNo As Long, ByVal iPageNo As Integer, ByVal iRow As Integer, ByVal iCol As Integer, ByVal szKeyText As String, ByVal lPluNo As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal lOldPLU As Long) As SoapApis.WebOrdersReference.cUpdateTotalsResult
         Return m_objService.UpdatePluKeyboardAllocation(szToken, sLocation, iTerminalNo, lKeyboardNo, iPageNo, iRow, iCol, szKeyText, lPluNo, iDay, iMonth, iYear, lOldPLU)
     End Function
 
 
-    Public Function UpdateReceiptPrintedStatus(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lOrderNo As Long, ByVal eNewPrintedStatus As WebOrdersAPI.ePrintOrderStatus) As WebOrdersAPI.cUpdateTotalsResult
+    Public Function UpdateReceiptPrintedStatus(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal lOrderNo As Long, ByVal eNewPrintedStatus As SoapApis.WebOrdersReference.ePrintOrderStatus) As SoapApis.WebOrdersReference.cUpdateTotalsResult
         Return m_objService.UpdateReceiptPrintedStatus(szToken, sLocation, iTerminalNo, lOrderNo, eNewPrintedStatus)
 
 
     End Function
 
 
-    Public Function GetWebOrders(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iDaysSpan As Integer, ByVal eNumOrderType As WebOrdersAPI.eOrderType, ByVal eNumOrderStatus As WebOrdersAPI.eOrderStatus, ByVal lOrderNo As Long, ByVal bIgnoreOrderStatus As Boolean) As WebOrdersAPI.cGetWebOrdersResult
+    Public Function GetWebOrders(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iDaysSpan As Integer, ByVal eNumOrderType As SoapApis.WebOrdersReference.eOrderType, ByVal eNumOrderStatus As SoapApis.WebOrdersReference.eOrderStatus, ByVal lOrderNo As Long, ByVal bIgnoreOrderStatus As Boolean) As SoapApis.WebOrdersReference.cGetWebOrdersResult
         Return m_objService.GetWebOrders(szToken, sLocation, iTerminalNo, iDay, iMonth, iYear, iDaysSpan, eNumOrderType, eNumOrderStatus, lOrderNo, bIgnoreOrderStatus)
 
 
@@ -434,12 +434,12 @@ Public Class cWebOrdersAPISoapRequests
         Return m_objService.SetPollMode(szToken, szLocation, iTerminalNo, bStart)
 
     End Function
-    Public Function AddPayment(ByVal szToken As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal lCustomerNo As Long, ByVal lOrderNo As Long, ByVal lMediaNo As Long, ByVal dValue As Double) As WebOrdersAPI.cAddPaymentResult
+    Public Function AddPayment(ByVal szToken As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal lCustomerNo As Long, ByVal lOrderNo As Long, ByVal lMediaNo As Long, ByVal dValue As Double) As SoapApis.WebOrdersReference.cAddPaymentResult
         Return m_objService.AddPayment(szToken, szLocation, iTerminalNo, lCustomerNo, lOrderNo, lMediaNo, dValue)
 
     End Function
 
-    Public Function PollWebOrders(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iDaysSpan As Integer, ByVal eNumOrderType As WebOrdersAPI.eOrderType, ByVal eNumOrderStatus As WebOrdersAPI.eOrderStatus, ByVal iWaitSeconds As Integer, ByVal szLastPosError As String, ByVal szPosGUID As String) As WebOrdersAPI.cPollWebOrdersResult
+    Public Function PollWebOrders(ByVal szToken As String, ByVal sLocation As String, ByVal iTerminalNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iDaysSpan As Integer, ByVal eNumOrderType As SoapApis.WebOrdersReference.eOrderType, ByVal eNumOrderStatus As SoapApis.WebOrdersReference.eOrderStatus, ByVal iWaitSeconds As Integer, ByVal szLastPosError As String, ByVal szPosGUID As String) As SoapApis.WebOrdersReference.cPollWebOrdersResult
         Return m_objService.PollWebOrders(szToken, sLocation, iTerminalNo, iDay, iMonth, iYear, iDaysSpan, eNumOrderType, eNumOrderStatus, iWaitSeconds, szLastPosError, szPosGUID)
 
 

@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.FileImport
 
 Namespace EposFileImportService
 
@@ -267,20 +268,6 @@ Namespace EposFileImportService
 
     End Class
 
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Public Enum eApplicationType
-        ePosLink
-        SalesPOS
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Public Enum eLoginJobCodes
-        ClerkMessages
-    End Enum
-
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
     Public Enum eNumPosLinkVersionValid
@@ -388,11 +375,6 @@ Namespace EposFileImportService
 
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class BioTemplateFile
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
     Partial Public Class RequestBioTemplatesResult
     End Class
 
@@ -414,16 +396,6 @@ Namespace EposFileImportService
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
     Partial Public Class cImageFileList
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class CategoryReturnStruct
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class ProductReturnStruct
     End Class
 
     <System.SerializableAttribute(),  _

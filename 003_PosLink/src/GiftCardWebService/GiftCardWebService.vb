@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.GiftCardReference
 
 Namespace GiftCardWebService
 
@@ -65,32 +66,6 @@ Namespace GiftCardWebService
 
     End Class
 
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
-    Partial Public Class cPartnerCheckBalanceResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
-    Partial Public Class cPartnerReverseTransactionResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
-    Partial Public Class cPartnerTransactionResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
-    Partial Public Class cRequestTokenResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
-    Partial Public Class cServiceTestResult
-    End Class
-
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
     Partial Public Class cWebServiceResult
@@ -98,25 +73,8 @@ Namespace GiftCardWebService
 
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
-    Public Enum eGiftLineType
-        ItemIssueRefund
-        ItemIssueSale
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
     Public Enum eNumGiftCardProcType
         eNone
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
-    Public Enum eNumPartnerType
-        Didix_Global
-        Prosyst
-        eDidix
-        eMcashPartner
-        ePartner
     End Enum
 
 End Namespace

@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.PaydiantReference
 
 Namespace PaydiantWebService
 
@@ -45,47 +46,6 @@ Namespace PaydiantWebService
             Return CType(results(0), obtainCheckoutTokenResponse)
         End Function
 
-    End Class
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class RetrieveTransactionMetadataRequest
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class RetrieveTransactionMetadataResponse
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class UpdateTransactionRequest
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class UpdateTransactionResponse
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class cancelTransactionRequest
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class cancelTransactionResponse
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class obtainCheckoutTokenRequest
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://paydiantwebservice.example/")>  _
-    Partial Public Class obtainCheckoutTokenResponse
     End Class
 
 End Namespace

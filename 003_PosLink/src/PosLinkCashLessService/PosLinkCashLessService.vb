@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.CashLessReference
 
 Namespace PosLinkCashLessService
 
@@ -64,55 +65,5 @@ Namespace PosLinkCashLessService
         End Function
 
     End Class
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Partial Public Class cAddTransactionDetailsResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Partial Public Class cCreditDebitFundResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Partial Public Class cCreditDebitMultiFundResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Partial Public Class cGetCardDetailsResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Partial Public Class cRequestCashLessTokenResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Partial Public Class cServiceTestResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Partial Public Class cUseFundRec
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Public Enum enumTransSource
-        ePOINT_OF_SALE
-        enumPOS
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkcashlessservice.example/")>  _
-    Public Enum enumTransType
-        eRefund
-        enumSale
-    End Enum
 
 End Namespace

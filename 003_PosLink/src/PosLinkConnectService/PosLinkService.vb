@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.PosLinkConnectReference
 
 Namespace PosLinkConnectService
 
@@ -51,27 +52,6 @@ Namespace PosLinkConnectService
             Return CType(results(0), cLongPollRequestResult)
         End Function
 
-    End Class
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkconnectservice.example/")>  _
-    Partial Public Class cStatusResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkconnectservice.example/")>  _
-    Partial Public Class cInitResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkconnectservice.example/")>  _
-    Partial Public Class cLongPollRequestResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkconnectservice.example/")>  _
-    Partial Public Class cPollInfo
     End Class
 
     <System.SerializableAttribute(),  _

@@ -1,3 +1,4 @@
+Imports SoapApis.PosLinkConnectReference
 Namespace PosLinkConnectService
 
     ''' <summary>

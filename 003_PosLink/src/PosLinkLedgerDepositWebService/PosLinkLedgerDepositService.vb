@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.LedgerReference
 
 Namespace PosLinkLedgerDepositWebService
 
@@ -65,54 +66,6 @@ Namespace PosLinkLedgerDepositWebService
 
     End Class
 
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Partial Public Class cGetLedgerDepositListResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Partial Public Class cCreateLedgerForCustomerResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Partial Public Class cServiceTestResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Partial Public Class cServiceCallResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Partial Public Class cLedgerDepositListRec
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Partial Public Class cLedgerDepositResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Public Enum enumLedgerDepositListMode
-        eAll
-        eAllDeposits
-        eDateAndAll
-        eDepositsTaken
-        eSettlements
-        eTodays
-        eboth
-        ListWithBalance
-        OPEN_DEPOSITS_ONLY
-        Top5Details
-        eMTMIngredientListMode
-        eLookupAll
-    End Enum
-
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
     Public Enum eNumEnabledOnPosSelection
@@ -123,16 +76,6 @@ Namespace PosLinkLedgerDepositWebService
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
     Public Enum eNumShowCompleteSelection
         _TXT_YES
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Public Enum eLedgerDepositTakeUseType
-        eTaken
-        eDepositTaken
-        eDepositSettlement
-        eTopUp
-        eDEP_TUSE_USE
     End Enum
 
 End Namespace

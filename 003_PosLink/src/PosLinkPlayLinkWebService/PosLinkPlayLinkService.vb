@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.PlayLinkReference
 
 Namespace PosLinkPlayLinkWebService
 
@@ -64,51 +65,5 @@ Namespace PosLinkPlayLinkWebService
         End Function
 
     End Class
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Partial Public Class cGetCheckInDataResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Partial Public Class cGetPlayLinkBookingResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Partial Public Class cGetPlayLinkBookingsDetailResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Partial Public Class cGetPlayLinkBookingsResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Partial Public Class cHandlePlayLinkCheckInCheckOutResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Partial Public Class cServiceTestResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Partial Public Class cUpdatePlayLinkBookingResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkplaylinkwebservice.example/")>  _
-    Public Enum eBookingStatus
-        await_arrival
-        eAll
-        eBooked
-        eCheckInSold
-        eCheckOutVoid
-    End Enum
 
 End Namespace

@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.RoomsReference
 
 Namespace PosLinkRoomWebService
 
@@ -69,52 +70,6 @@ Namespace PosLinkRoomWebService
             Return CType(results(0), cServiceTestResult)
         End Function
 
-    End Class
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cAddRoomSettleMentResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cCheckOutRoomResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cGetRoomInfoResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cAddRoomChargeResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cAddRoomChargeBulkResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cRoomChargeItem
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cGetCheckedInRoomsResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cGetRoomAccountsResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkroomservice.example/")>  _
-    Partial Public Class cServiceTestResult
     End Class
 
 End Namespace

@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.PosLinkVouchersReference
 
 Namespace PosLinkVoucherWebService
 
@@ -65,30 +66,9 @@ Namespace PosLinkVoucherWebService
 
     End Class
 
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
-    Partial Public Class cSetUpdateDateResult
-    End Class
-
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
     Partial Public Class cPollReceiptVouchersResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
-    Partial Public Class cOnUseVoucherResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
-    Partial Public Class cOnIssueMultiVoucherResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
-    Partial Public Class cOnIssueVoucherResult
     End Class
 
     <System.SerializableAttribute(),  _
@@ -100,12 +80,5 @@ Namespace PosLinkVoucherWebService
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
     Partial Public Class cGetSurveysResult
     End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
-    Public Enum eNumErrorStatus
-        NoError
-        WebServiceCallFailed
-    End Enum
 
 End Namespace

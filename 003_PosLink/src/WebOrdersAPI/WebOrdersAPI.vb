@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.WebOrdersReference
 
 Namespace WebOrdersAPI
 
@@ -95,30 +96,9 @@ Namespace WebOrdersAPI
 
     End Class
 
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Partial Public Class cAddPaymentResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Partial Public Class cGetWebOrdersResult
-    End Class
-
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
     Partial Public Class cPollResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Partial Public Class cPollWebOrdersResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Partial Public Class cServiceTestResult
     End Class
 
     <System.SerializableAttribute(),  _
@@ -128,83 +108,7 @@ Namespace WebOrdersAPI
 
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Partial Public Class cUpdateAtStoreStatusResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Partial Public Class cUpdateTotalsResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
     Partial Public Class cWebTransItem
     End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Public Enum eAtStoreStatus
-        eAccept
-        eReject
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Public Enum eInuse
-        Disabled
-        Enabled
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Public Enum eOrderStatus
-        New_Order
-        Picked_On_Till
-        eCancelled
-        eCancelledAtKP
-        eCollected
-        eDelivered
-        eDeliveryCollected
-        eInPreparation
-        eNone
-        ePaid
-        eReady
-        eReadyForCollection
-        eReadyFordelivery
-        eReadyToCollect
-        eReadyToSendToKP
-        eReceivedByClerk
-        eReturnedFromKP
-        eSentToKP
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Public Enum eOrderType
-        Collection
-        Delivery
-        InStore
-        Kiosk
-        PayAtTable
-        eAtTable
-        eBoth
-        eCollect
-        eCollection
-        eDelivery
-        eEatAtTable
-        eEatIn
-        eEpos
-        ePickUp
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://webordersapi.example/")>  _
-    Public Enum ePrintOrderStatus
-        eOrderAcknowledgedNotPrinted
-        eOrderAcknowledgedPrinted
-        ePrintFailed
-        ePrintRejected
-        ePrinted
-    End Enum
 
 End Namespace

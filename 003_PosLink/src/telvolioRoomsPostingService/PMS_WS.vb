@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.TelvoLio
 
 Namespace telvolioRoomsPostingService
 
@@ -45,17 +46,6 @@ Namespace telvolioRoomsPostingService
             Return CType(results(0), RoomInfo)
         End Function
 
-    End Class
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://telvolioroomspostingservice.example/")>  _
-    Partial Public Class RoomAccount
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://telvolioroomspostingservice.example/")>  _
-    Partial Public Class RoomInfo
     End Class
 
 End Namespace

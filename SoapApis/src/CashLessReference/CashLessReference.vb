@@ -17,6 +17,8 @@ Namespace CashLessReference
     End Class
 
     Public Class cCashLessProfileDetRec
+
+        Public m_objCashLessFund As cCashLessFundRec
     End Class
 
     Public Class cCashlessFundsReceiptionRec

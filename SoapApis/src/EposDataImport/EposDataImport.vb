@@ -53,6 +53,7 @@ Namespace EposDataImport
     Public Class cClockOffByIDResult
 
         Public m_eErrorCode As eNumErrorStatus
+        Public m_objRec As cTimeAttendanceRec
         Public m_szMessage As String
     End Class
 
@@ -122,6 +123,7 @@ Namespace EposDataImport
 
     Public Class cGetReceiptsListResult
 
+        Public m_arrTransactions As cReportingTransRec()
         Public m_bError As Boolean
         Public m_szError As String
     End Class
@@ -373,7 +375,9 @@ Namespace EposDataImport
 
     Public Class cReportingTransRec
 
+        Public m_iTransPos As Integer
         Public m_lTransID As Long
+        Public m_szTransactionGUID As String
     End Class
 
     Public Class cSendBillTransactionResult
@@ -406,6 +410,7 @@ Namespace EposDataImport
         Public m_dRUSize As Double
         Public m_dSKCount As Double
         Public m_dSKSize As Double
+        Public m_eLineType As eStockLineType
         Public m_iCat As Integer
         Public m_iLineNo As Integer
         Public m_iSubCat As Integer
@@ -416,6 +421,7 @@ Namespace EposDataImport
 
     Public Class cStockTakerLogonResult
 
+        Public m_eErrorCode As eNumStockTakerErrorCodes
         Public m_szError As String
         Public m_szToken As String
     End Class
@@ -482,6 +488,7 @@ Namespace EposDataImport
         Public m_dtTimeOff As Date
         Public m_dtTimeOn As Date
         Public m_eCurrentType As eLogonLogOffType
+        Public m_ID As Long
         Public m_iOnEcr As Integer
         Public m_lClerkID As Long
         Public m_lDataBaseID As Long
@@ -592,6 +599,10 @@ Namespace EposDataImport
         ePreSalesPayment
         eSvcCharge
         eTaxCode
+    End Enum
+
+    Public Enum eNumStockTakerErrorCodes
+        eNone = 0
     End Enum
 
 End Namespace

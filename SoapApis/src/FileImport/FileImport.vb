@@ -13,12 +13,14 @@ Namespace FileImport
 
     Public Class CheckForImagesUpdatesResult
 
+        Public m_arrFiles As ImageFileInfo()
         Public m_bError As Boolean
         Public m_szError As String
     End Class
 
     Public Class CheckForUpdatesResult
 
+        Public m_arrFiles As UpdateFileInfo()
         Public m_bError As Boolean
         Public m_lUpdatesFound As Long
         Public m_szError As String
@@ -42,6 +44,7 @@ Namespace FileImport
 
     Public Class ProxyRequestResult
 
+        Public m_arrBytes As Byte()
         Public m_bConnectError As Boolean
         Public m_bError As Boolean
         Public m_bSSLError As Boolean
@@ -66,6 +69,33 @@ Namespace FileImport
 
     Public Enum eLoginJobCodes
         ClerkMessages
+    End Enum
+
+    Public Class ImageFileInfo
+
+        Public m_eImageType As eImageFileType
+        Public m_eUpdateType As eImageUpdateType
+        Public m_lFileSize As Long
+        Public m_szCheckSum As String
+        Public m_szFileName As String
+    End Class
+
+    Public Class UpdateFileInfo
+
+        Public m_lFileSize As Long
+        Public m_lUpdateID As Long
+        Public m_szFileName As String
+        Public m_szUpdateFolder As String
+    End Class
+
+    Public Enum eImageFileType
+        None = 0
+    End Enum
+
+    Public Enum eImageUpdateType
+        None = 0
+        Update = 1
+        Delete = 2
     End Enum
 
 End Namespace

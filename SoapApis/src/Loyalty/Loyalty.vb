@@ -22,13 +22,22 @@ Namespace Loyalty
 
     Public Class AddressResult
 
+        Public m_arrAddress As String()
+        Public m_dlat As Double
+        Public m_dlng As Double
         Public m_szStatus As String
     End Class
 
     Public Class CardRec
 
+        Public m_arrSignUpMessage As String()
+        Public m_bEnabled As Boolean
         Public m_bError As Boolean
         Public m_bFound As Boolean
+        Public m_CustomerDetails As CustomerSearchRec
+        Public m_dtDateExpired As Date
+        Public m_dtDateIssued As Date
+        Public m_SchemeDetails As SchemeRec
         Public m_szActivationCode As String
         Public m_szErrorText As String
     End Class
@@ -63,6 +72,7 @@ Namespace Loyalty
     Public Class CustomerSearchResult
 
         Public m_arrRecords As CustomerSearchRec()
+        Public m_eErrorCode As eNumErrorStatus
     End Class
 
     Public Class CustomerTransactionDetail
@@ -102,6 +112,33 @@ Namespace Loyalty
         Public m_lAdjustmentNo As Long
         Public m_lCurrentQty As Long
         Public m_szRuleGUID As String
+    End Class
+
+    Public Class EmployeeRec
+
+        Public m_iEndDate_Day As Integer
+        Public m_iEndDate_Month As Integer
+        Public m_iEndDate_Year As Integer
+        Public m_szFirstName As String
+        Public m_szLastName As String
+        Public m_szTitle As String
+    End Class
+
+    Public Class EmployeeSchemeRec
+
+        Public m_arrAdjustmentRules As EmployeeAdjustmentRulesRec()
+        Public m_arrCashText As TextItem()
+        Public m_arrMediaRestrictions As MediaRestrictionRec()
+        Public m_arrPointsText As TextItem()
+        Public m_lPromptLeaveDays As Long
+        Public m_lSchemeNo As Long
+        Public m_szPointsDescription As String
+        Public m_szValueDescription As String
+    End Class
+
+    Public Class SchemeRec
+
+        Public m_lFlags1 As Long
     End Class
 
     Public Class EmployeeSearchField
@@ -151,6 +188,18 @@ Namespace Loyalty
     End Class
 
     Public Class GetEmployeeDetailsResult
+
+        Public m_arrSpendLimits As SpendResult()
+        Public m_bCashMaxSpendEnforced As Boolean
+        Public m_bError As Boolean
+        Public m_bPointsMaxSpendEnforced As Boolean
+        Public m_dCashBalance As Double
+        Public m_dCashMaxSpend As Double
+        Public m_lPointsBalance As Long
+        Public m_lPointsMaxSpend As Long
+        Public m_objEmployeeRec As EmployeeRec
+        Public m_objScheme As EmployeeSchemeRec
+        Public m_szError As String
     End Class
 
     Public Class GetGivexPromoCodesResult
@@ -162,6 +211,7 @@ Namespace Loyalty
 
     Public Class GetMandatoryFieldsResult
 
+        Public m_arrRecs As MandatoryFieldsRec()
         Public m_bError As Boolean
     End Class
 
@@ -177,6 +227,8 @@ Namespace Loyalty
         Public m_dBaseCashValue As Double
         Public m_dCashValue As Double
         Public m_dRewardFactor As Double
+        Public m_eFilterType As eBonusFilterType
+        Public m_eType As eBonusRewardType
         Public m_lBasketCount As Long
         Public m_lBonusOffset As Long
         Public m_lBonusPoints As Long
@@ -213,6 +265,7 @@ Namespace Loyalty
         Public m_iRenewMonth As Integer
         Public m_iRenewYear As Integer
         Public m_lSchemeNo As Long
+        Public m_objCardRec As CardRec
         Public m_szError As String
     End Class
 
@@ -224,6 +277,7 @@ Namespace Loyalty
 
     Public Class SearchOptions
 
+        Public m_eFormat As eSearchFormat
         Public m_iDP As Integer
         Public m_szFieldName As String
         Public m_szSearchVal As String
@@ -263,6 +317,7 @@ Namespace Loyalty
         Public m_dtEndDate As Date
         Public m_dtStartDate As Date
         Public m_dValue As Double
+        Public m_eRuleType As eSpendRuleType
         Public m_eValueType As eNumValueType
     End Class
 
@@ -280,6 +335,7 @@ Namespace Loyalty
         Public m_dQuantity As Double
         Public m_dSalValue As Double
         Public m_dStockQty As Double
+        Public m_eLineType As eNumTransLineTypes
         Public m_iSeatingArea As Integer
         Public m_lMajorGroup As Long
         Public m_lOffset As Long
@@ -335,6 +391,22 @@ Namespace Loyalty
         ePreAndPostPurchase
         ePrePurchase
         eSinceMidnight
+    End Enum
+
+    Public Enum eBonusFilterType
+        eNone = 0
+    End Enum
+
+    Public Enum eBonusRewardType
+        eNone = 0
+    End Enum
+
+    Public Enum eSearchFormat
+        eNone = 0
+    End Enum
+
+    Public Enum eSpendRuleType
+        eNone = 0
     End Enum
 
 End Namespace

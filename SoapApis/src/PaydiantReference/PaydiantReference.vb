@@ -6,7 +6,10 @@ Namespace PaydiantReference
     Public Class PurchaseTicket
 
         Public amount As Double
+        Public discountAmount As Decimal
         Public subTotal As Double
+        Public taxAmount As Decimal
+        Public terminalId As String
     End Class
 
     Public Class RetrieveTransactionMetadataRequest

@@ -61,6 +61,7 @@ Namespace PlayLinkReference
         Public m_dtBookingMadeOn As Date
         Public m_dtBusDate As Date
         Public m_dTotalCost As Double
+        Public m_eStatus As eBookingStatus
         Public m_iBookingArea As Integer
         Public m_iPlayDurationMin As Integer
         Public m_iStartTimeBand As Integer

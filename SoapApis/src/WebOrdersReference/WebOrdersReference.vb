@@ -133,6 +133,10 @@ Namespace WebOrdersReference
         eSentToKP
         New_Order
         Picked_On_Till
+        eCollected
+        eInPreparation
+        eNone
+        eReadyToCollect
     End Enum
 
     Public Enum eOrderType
@@ -145,6 +149,11 @@ Namespace WebOrdersReference
         eEatIn
         eEpos
         ePickUp
+        Collection
+        Delivery
+        InStore
+        Kiosk
+        PayAtTable
     End Enum
 
     Public Enum ePrintOrderStatus

@@ -1,6 +1,8 @@
 Namespace WellanexWebServices
 
     Public Class AuthenticateRequest
+        Public PassWord As String
+        Public UserName As String
     End Class
 
     Public Class AuthenticateResult
@@ -19,8 +21,11 @@ Namespace WellanexWebServices
         Public PosDate As Date
         Public PosDateSpecified As Boolean
         Public ReservationNumber As String
+        Public RevenueCenter As String
         Public TableNumber As String
+        Public TicketDetails As TicketDetail()
         Public TicketNumber As String
+        Public Waiter As String
     End Class
 
     Public Class ChargeRoomResult
@@ -31,6 +36,7 @@ Namespace WellanexWebServices
 
     Public Class VerifyRoomRequest
 
+        Public VerifyType As VerifyType
         Public VerifyTypeSpecified As Boolean
         Public VerifyValue As String
     End Class
