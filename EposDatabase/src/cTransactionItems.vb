@@ -62,6 +62,86 @@ Public Class cTransactionItems
         Public m_lUsedPoints As Long
         Public m_szMessage As String
         Public m_szSignUpMessage As String
+        Public m_dpercOfSaleAllowedToRedeem As Double
+        Public m_eLoyaltySchemeType As eNumSchemeType
+        Public m_arrAdjustments() As cCounterResult
+        Public m_arrLoyaltyRewards() As cCounterResult
+        Public m_arrStampRewards() As cCounterResult
+        Public m_arrPointsRewardRecs() As cPointsRewardRec
+        Public m_arrStampRecs() As cStampRec
+
+        Public Property CardNo As String = String.Empty
+        Public Property ActivationCode As String = String.Empty
+        Public Property Title As String = String.Empty
+        Public Property FirstName As String = String.Empty
+        Public Property LastName As String = String.Empty
+        Public Property PhoneNo As String = String.Empty
+        Public Property DietReqData As String = String.Empty
+        Public Property SignUpDate As Date
+        Public Property CustomerAddedTime As Date = Date.Now
+        Public Property OpeningPoints As Long
+        Public Property MaxPointsPerTrans As Long
+        Public Property MaxRedeemPerTrans As Double
+        Public Property CashDailyLimit As Double
+        Public Property CashPeriod As Integer
+        Public Property DailyCreditValue As Double
+        Public Property IgnoreDailyCreditValue As Boolean
+        Public Property OnlyRedeemIfSignedUp As Boolean
+        Public Property PeriodAllowancePlu As Long
+        Public Property PeriodAllowanceFromTime As Date
+        Public Property PeriodAllowanceToTime As Date
+
+        Public ReadOnly Property Name As String
+            Get
+                Return String.Join(" ", {Title, FirstName, LastName}.Where(Function(s) s.Length > 0))
+            End Get
+        End Property
+
+        Public ReadOnly Property NoActivationDetails As Boolean
+            Get
+                Return ActivationCode.Length = 0
+            End Get
+        End Property
+
+        Public ReadOnly Property CashGained As Double
+            Get
+                Return m_dAwardedCash
+            End Get
+        End Property
+
+        ' The cash on the card: what it opened with, gained and used in this sale.
+        Public ReadOnly Property CashAvailable As Double
+            Get
+                Return Math.Round(m_dOpeningCash + m_dAwardedCash - m_dUsedCash, 2)
+            End Get
+        End Property
+
+        Public ReadOnly Property PointsAvailable As Long
+            Get
+                Return OpeningPoints + m_lAwardedPoints - m_lUsedPoints - m_lRewardUsedPoints
+            End Get
+        End Property
+
+        ' Whether the card can pay the value: its cash and credit limit, and its daily credit unless ignored.
+        Public Function HasEnoughBalance(ByVal dValue As Double) As Boolean
+            If CashAvailable + m_dMaxCreditLimit < dValue Then Return False
+            If Not IgnoreDailyCreditValue AndAlso DailyCreditValue > 0 AndAlso m_dDailyDebitValue + dValue > DailyCreditValue Then Return False
+            Return True
+        End Function
+
+        Public Sub AddReward(ByVal objReward As cPointsRewardRec)
+            m_arrPointsRewardRecs = Add(m_arrPointsRewardRecs, objReward)
+        End Sub
+
+        Public Sub AddStamp(ByVal objStamp As cStampRec)
+            m_arrStampRecs = Add(m_arrStampRecs, objStamp)
+        End Sub
+
+        Private Shared Function Add(Of T)(ByVal arr() As T, ByVal objItem As T) As T()
+            Dim arrList As New List(Of T)(If(arr, New T() {}))
+            arrList.Add(objItem)
+            Return arrList.ToArray
+        End Function
 
         Public Class cCounterResult
 
@@ -116,6 +196,47 @@ Public Class cTransactionItems
             Public m_lPeriodStampCount As Long
             Public m_szDescription As String
             Public m_szStampDescription As String
+            Public m_eQualifyMethod As Integer
+            Public m_eMaxRewardMethod As Integer
+            ' The items that earn a stamp: item type (cLoyaltyStampCardQualifyItemsRec.eNumItemType) and its number.
+            Public m_arrQualifyItems As New List(Of KeyValuePair(Of Integer, Long))
+
+            Public Sub AddQualifyItem(ByVal eItemType As Integer, ByVal lItemOffset As Long)
+                m_arrQualifyItems.Add(New KeyValuePair(Of Integer, Long)(eItemType, lItemOffset))
+            End Sub
+
+            Private Function Qualifies(ByVal objItem As cTransItem) As Boolean
+                For Each objQualify As KeyValuePair(Of Integer, Long) In m_arrQualifyItems
+                    Select Case CType(objQualify.Key, cLoyaltyStampCardQualifyItemsRec.eNumItemType)
+                        Case cLoyaltyStampCardQualifyItemsRec.eNumItemType.itPlu : If objItem.Offset = objQualify.Value Then Return True
+                        Case cLoyaltyStampCardQualifyItemsRec.eNumItemType.itSalesGroup : If objItem.SalesGroup = objQualify.Value Then Return True
+                        Case cLoyaltyStampCardQualifyItemsRec.eNumItemType.itMajorGroup : If objItem.MajorGroup = objQualify.Value Then Return True
+                        Case cLoyaltyStampCardQualifyItemsRec.eNumItemType.itPrimaryGroup : If objItem.PrimaryGroup = objQualify.Value Then Return True
+                    End Select
+                Next
+                Return False
+            End Function
+
+            ' The stamps the sale earns on this card: a stamp per qualifying item (or one for the visit
+            ' when the card qualifies by visit), none under the minimum spend, at most the card's
+            ' stamps per visit. bFinishStampAfterUse tells that the card is then full.
+            Public Sub CalcStamps(ByVal dtBusinessDate As Date, ByVal objTrans As cTransaction, ByVal lPeriodStampCount As Long, ByVal lOpeningStampCount As Long,
+                                  ByRef bFinishStampAfterUse As Boolean, ByVal szSQLCriteria As String, ByRef iStampsGained As Integer)
+                iStampsGained = 0
+                bFinishStampAfterUse = False
+                If m_dtRewardActiveTo.Year > 1900 AndAlso dtBusinessDate.Date > m_dtRewardActiveTo.Date Then Exit Sub
+                If m_dtRewardActiveFrom.Year > 1900 AndAlso dtBusinessDate.Date < m_dtRewardActiveFrom.Date Then Exit Sub
+                If m_dMinSpend > 0 AndAlso objTrans.SaleTotal(True) < m_dMinSpend Then Exit Sub
+                Dim iQty As Integer = 0
+                For Each objItem As cTransItem In objTrans.GetLineItemsNotCorrectedWithALLTransPOS(cTransItem.eLineTypes.eItem)
+                    If Qualifies(objItem) Then iQty += objItem.Quantity
+                Next
+                If iQty <= 0 Then Exit Sub
+                iStampsGained = If(m_eQualifyMethod = 0, iQty, 1)
+                If m_iMaxStampsPerQty > 0 Then iStampsGained = Math.Min(iStampsGained, m_iMaxStampsPerQty * iQty)
+                If m_iMaxStampsPerVisit > 0 Then iStampsGained = Math.Min(iStampsGained, m_iMaxStampsPerVisit)
+                bFinishStampAfterUse = m_iTotalStamps > 0 AndAlso lOpeningStampCount + lPeriodStampCount + iStampsGained >= m_iTotalStamps
+            End Sub
 
         End Class
 
