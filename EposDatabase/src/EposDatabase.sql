@@ -115,18 +115,38 @@ CREATE TABLE BatchReportsHead (
 );
 
 CREATE TABLE CashOffTables (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
+    Covers INTEGER,
+    Ecr INTEGER,
+    FinalClerkID INTEGER,
+    ItemCount INTEGER,
+    OpenedClerkID INTEGER,
+    TableNo INTEGER,
+    TimeOff DATETIME,
+    TimeOn DATETIME,
+    TotalMinutes INTEGER,
+    TotalSale DOUBLE,
+    TrackDesc TEXT,
     TransGUID TEXT,
+);
+
+CREATE TABLE CIDTypes (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CIDNo INTEGER,
+    CurrencySymbol TEXT,
+    Description TEXT,
 );
 
 CREATE TABLE ClerkMessages (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     ClerkNo INTEGER,
     FileName TEXT,
-    FromStockNet NUMERIC,
+    FromStockNet BIT,
     FromUser TEXT,
     HasRead BIT,
-    Received NUMERIC,
-    Subject NUMERIC,
+    Received DATETIME,
+    Subject TEXT,
 );
 
 CREATE TABLE Clerks (
@@ -158,12 +178,81 @@ CREATE TABLE Clerks (
     TrainingClerk BIT,
 );
 
+CREATE TABLE ClerkSecurity (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Flags1 INTEGER,
+    Flags2 INTEGER,
+    Flags3 INTEGER,
+    Flags4 INTEGER,
+    FloorPlan INTEGER,
+    KeyboardLevel INTEGER,
+    PriceLevel INTEGER,
+    SecurityLevel INTEGER,
+);
+
+CREATE TABLE CondimentOptionsDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BtnImagePos INTEGER,
+    ButtonNo INTEGER,
+    Factor INTEGER,
+    FactorPrice DOUBLE,
+    Flags1 INTEGER,
+    FontBold BIT,
+    FontFamily TEXT,
+    FontSize INTEGER,
+    GroupGUID TEXT,
+    ImageFileName TEXT,
+    IsDefault BIT,
+    KeyColour INTEGER,
+    KeyOffset INTEGER,
+    KeysRight INTEGER,
+    KeyText TEXT,
+    Modifier INTEGER,
+    Offset INTEGER,
+    RowNo INTEGER,
+    SectionNo INTEGER,
+    TextColour INTEGER,
+);
+
+CREATE TABLE CondimentOptionsHeader (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Offset INTEGER,
+);
+
+CREATE TABLE CondimentOptionsSections (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BackColour INTEGER,
+    BtnImagePos INTEGER,
+    Description TEXT,
+    Flags1 INTEGER,
+    FontBold BIT,
+    FontFamily TEXT,
+    FontSize INTEGER,
+    FreeItems INTEGER,
+    ImageFileName TEXT,
+    Offset INTEGER,
+    SectionNo INTEGER,
+    TextColour INTEGER,
+);
+
 CREATE TABLE CustomCashDec (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     CustomCashNo INTEGER,
     Description TEXT,
     EnterByValue BIT,
     Factor TEXT,
     MediaNo INTEGER,
+);
+
+CREATE TABLE DeliveryLocationMappings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Code TEXT,
+    DeliveryLocation TEXT,
+    MappingOffset INTEGER,
+    MappingType INTEGER,
+    Offset INTEGER,
 );
 
 CREATE TABLE DietaryRequirements (

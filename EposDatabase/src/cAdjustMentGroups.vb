@@ -12,7 +12,7 @@ Public Class cAdjustMentGroups
         Return m_objCache.Find(lAdjustMentNo)
     End Function
 
-    Public Sub RemoveCacheRec(ByVal objKey As Object)
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
         m_objCache.Clear()
     End Sub
 

@@ -39,7 +39,7 @@ Public Class cAdjustMentGroupsDetail
         Return objRec
     End Function
 
-    Public Sub RemoveCacheRec(ByVal objKey As Object)
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
         m_colGroups = Nothing
     End Sub
 

@@ -39,7 +39,7 @@ Public Class cAllergens
         Return m_objCache.Sorted()
     End Function
 
-    Public Sub RemoveCacheRec(ByVal objKey As Object)
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
         m_objCache.Clear()
     End Sub
 

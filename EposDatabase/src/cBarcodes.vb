@@ -15,7 +15,7 @@ Public Class cBarcodes
     End Sub
 
     ''' <summary>Reads the barcodes again into the cache.</summary>
-    Public Sub Cache()
+    Public Overrides Sub Cache()
         m_objCache.Load()
     End Sub
 

@@ -1,3 +1,14 @@
+''' <summary>The buttons of the PLU option lists: each by list, section, row and button number, with the PLU it sells and its look.</summary>
 Public Class cCondimentOptionsDetail
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("CondimentOptionsDetail")
+    End Sub
+
+    ''' <summary>A colour column of the current row (kept as its ARGB number).</summary>
+    Public Function ColourValue(ByVal szField As String) As Color
+        Return Color.FromArgb(IntValue(szField))
+    End Function
+
 End Class

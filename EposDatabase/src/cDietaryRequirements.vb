@@ -16,7 +16,7 @@ Public Class cDietaryRequirements
         Return m_objCache.Sorted()
     End Function
 
-    Public Sub RemoveCacheRec(ByVal objKey As Object)
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
         m_objCache.Clear()
     End Sub
 

@@ -28,7 +28,7 @@ Public Class cGlobalFlags
     End Function
 
     ''' <summary>Reads the flags again, dropping changes not saved.</summary>
-    Public Sub Cache()
+    Public Overrides Sub Cache()
         Load()
     End Sub
 

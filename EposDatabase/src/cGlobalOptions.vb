@@ -40,7 +40,7 @@ Public Class cGlobalOptions
     End Function
 
     ''' <summary>Reads the options again, dropping changes not saved.</summary>
-    Public Sub Cache()
+    Public Overrides Sub Cache()
         Load()
     End Sub
 

@@ -58,6 +58,20 @@ Friend Module modTableControls
         End If
     End Sub
 
+    ''' <summary>
+    ''' Opens every row of the recordset's table and makes current the first whose szField holds objValue
+    ''' (compared as text, case ignored); False, past the last row, when none does.
+    ''' </summary>
+    Public Function MoveToRow(ByVal objRs As cRecordset, ByVal szField As String, ByVal objValue As Object, Optional ByVal bReadOnly As Boolean = False) As Boolean
+        Dim szValue As String = If(objValue Is Nothing, String.Empty, objValue.ToString())
+        If Not objRs.Find(String.Empty, bReadOnly) Then Return False
+        Do While Not objRs.EOF
+            If String.Equals(objRs.GetField(szField, String.Empty).ToString(), szValue, StringComparison.OrdinalIgnoreCase) Then Return True
+            objRs.MoveNext()
+        Loop
+        Return False
+    End Function
+
     ''' <summary>Bit iBit (1 = lowest) of a flags value.</summary>
     Public Function BitSet(ByVal lFlags As Long, ByVal iBit As Integer) As Boolean
         Return (lFlags And (1L << (iBit - 1))) <> 0
