@@ -336,6 +336,8 @@ CREATE TABLE GlobalFlags (
 );
 
 CREATE TABLE IRC (
+    DefaultKeyboardLevel INTEGER,
+    DefaultPriceLevel INTEGER,
     Description TEXT,
     EcrNo INTEGER,
     EcrOnLine BIT,
@@ -346,8 +348,11 @@ CREATE TABLE IRC (
     LastTrackStoredTime DATETIME,
     LicenceNo INTEGER,
     Location INTEGER,
+    Platform INTEGER,
     PosLinkVersion TEXT,
+    PosMode INTEGER,
     ReceiptPrinter INTEGER,
+    SoftwareFrameWork INTEGER,
     VLanNo INTEGER,
 );
 
