@@ -371,13 +371,18 @@ Public Class cRecordset
 
     ''' <summary>Runs a query and holds its rows, the first one current. False, with the error kept, when it fails.</summary>
     Public Function Open(ByVal szSql As String, Optional ByVal bReadOnly As Boolean = False) As Boolean
+        Return Query(szSql, bReadOnly)
+    End Function
+
+    ''' <summary>Open with values for the "@p0", "@p1" ... of szSql.</summary>
+    Protected Function Query(ByVal szSql As String, ByVal bReadOnly As Boolean, ByVal ParamArray arrValues() As Object) As Boolean
         Close()
         m_bReadOnly = bReadOnly
         Dim objFrom As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(szSql, "\bFROM\s+\[?(\w+)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         m_szOpenTable = If(objFrom.Success, objFrom.Groups(1).Value, String.Empty)
         Try
             SyncLock m_objDbLock
-                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, New Object() {})
+                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, arrValues)
                     Using objReader As Mono.Data.Sqlite.SqliteDataReader = objCmd.ExecuteReader()
                         Dim arrIndex(objReader.FieldCount - 1) As Integer
                         For iCol As Integer = 0 To objReader.FieldCount - 1
@@ -1162,6 +1167,288 @@ Public Class cRecordset
             Return -1
         End Try
     End Function
+
+#End Region
+
+#Region " Fields and StockNet "
+
+    Private Const STOCKNET_SEPARATOR As Char = ChrW(31)
+    Private Const STOCKNET_BLOCK_ROWS As Integer = 500
+
+    Protected m_szStockNetTableName As String = String.Empty
+    ''' <summary>StockNet's name of a column, by the local name, where the two differ (a table class fills it).</summary>
+    Protected m_colStockNetFields As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>The name StockNet (head office) gives this table; "" when the table is not exchanged with it.</summary>
+    Public ReadOnly Property StockNetTableName() As String
+        Get
+            Return m_szStockNetTableName
+        End Get
+    End Property
+
+    ''' <summary>The table's columns (cFieldInfo) as the database holds them; Nothing when it has no table.</summary>
+    Public ReadOnly Property FieldInfo() As ArrayList
+        Get
+            If m_szTableName.Length = 0 Then Return Nothing
+            Dim arrFields As New ArrayList
+            Try
+                SyncLock m_objDbLock
+                    Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), "PRAGMA table_info(" & m_szTableName & ")", New Object() {})
+                        Using objReader As Mono.Data.Sqlite.SqliteDataReader = objCmd.ExecuteReader()
+                            Do While objReader.Read()
+                                arrFields.Add(New cFieldInfo(CStr(objReader("name")), Convert.ToString(objReader("type"))))
+                            Loop
+                        End Using
+                    End Using
+                End SyncLock
+            Catch ex As Exception
+                SetError(ex.Message)
+                Return Nothing
+            End Try
+            If arrFields.Count = 0 Then Return Nothing
+            Return arrFields
+        End Get
+    End Property
+
+    ''' <summary>The column szField of the table; Nothing when it has none.</summary>
+    Public Function GetFieldInfo(ByVal szField As String) As cFieldInfo
+        Dim arrFields As ArrayList = FieldInfo
+        If arrFields Is Nothing Then Return Nothing
+        For Each objInfo As cFieldInfo In arrFields
+            If objInfo.FieldName.Equals(szField, StringComparison.OrdinalIgnoreCase) Then Return objInfo
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The local column that StockNet's field szStockNetField fills; Nothing when the table has none.</summary>
+    Public Function GetFieldInfoFromStockNet(ByVal szStockNetField As String) As cFieldInfo
+        For Each objName As KeyValuePair(Of String, String) In m_colStockNetFields
+            If objName.Value.Equals(szStockNetField, StringComparison.OrdinalIgnoreCase) Then Return GetFieldInfo(objName.Key)
+        Next
+        If m_colStockNetFields.ContainsKey(szStockNetField) Then Return Nothing
+        Return GetFieldInfo(szStockNetField)
+    End Function
+
+    ''' <summary>The local column of StockNet's field szStockNetField (as GetFieldInfoFromStockNet).</summary>
+    Public Function GetStockNetFieldInfo(ByVal szStockNetField As String) As cFieldInfo
+        Return GetFieldInfoFromStockNet(szStockNetField)
+    End Function
+
+    Private Function StockNetFieldName(ByVal szField As String) As String
+        Dim szName As String = Nothing
+        If m_colStockNetFields.TryGetValue(szField, szName) Then Return szName
+        Return szField
+    End Function
+
+    ''' <summary>Before a program's rows are downloaded from StockNet: deletes the rows they replace. False when that fails.</summary>
+    Public Function StockNetGetDataPreFetch(ByVal objProgInfo As cProgInfo) As Boolean
+        Return DeleteALL(objProgInfo.szWhereClause)
+    End Function
+
+    ''' <summary>Adds one downloaded row: szLine's values (split on ChrW(31)) go to the columns of arrFields (cFieldInfo, Nothing to skip) in turn.</summary>
+    Public Function DecodeStockNetLine(ByVal arrFields As ArrayList, ByVal objProgInfo As cProgInfo, ByVal szLine As String) As Boolean
+        Dim arrValues() As String = szLine.TrimEnd(ControlChars.Cr, ControlChars.Lf).Split(STOCKNET_SEPARATOR)
+        AddNew()
+        For iLoop As Integer = 0 To Math.Min(arrValues.Length, arrFields.Count) - 1
+            Dim objInfo As cFieldInfo = TryCast(arrFields(iLoop), cFieldInfo)
+            If objInfo IsNot Nothing Then SetFields(objInfo.FieldName, objInfo.FromText(arrValues(iLoop)))
+        Next
+        Return Update()
+    End Function
+
+    ''' <summary>
+    ''' Fills the row of an update-file line (arrLine: its type, then values in the order of the StockNet fields
+    ''' arrFields): the row szKeySql finds, or a new one when none matches. The caller sets more fields and
+    ''' calls Update.
+    ''' </summary>
+    Public Function ExtractWithKey(ByVal szAppPath As String, ByVal arrLine() As String, ByVal szKeySql As String, ByVal arrFields() As String) As Boolean
+        If Not String.IsNullOrEmpty(szKeySql) AndAlso Find(szKeySql, False) Then
+            Edit()
+        Else
+            AddNew()
+        End If
+        Return SetStockNetValues(szAppPath, arrLine, arrFields)
+    End Function
+
+    ''' <summary>Starts a new row from an update-file line (as ExtractWithKey, without looking for one).</summary>
+    Public Function ExtractWithAddNoFind(ByVal szAppPath As String, ByVal arrLine() As String, ByVal arrFields() As String) As Boolean
+        AddNew()
+        Return SetStockNetValues(szAppPath, arrLine, arrFields)
+    End Function
+
+    Private Function SetStockNetValues(ByVal szAppPath As String, ByVal arrLine() As String, ByVal arrFields() As String) As Boolean
+        If arrFields Is Nothing Then Return False
+        For iLoop As Integer = 0 To arrFields.Length - 1
+            If iLoop + 1 >= arrLine.Length Then Exit For
+            Dim objInfo As cFieldInfo = GetFieldInfoFromStockNet(arrFields(iLoop))
+            If objInfo Is Nothing Then
+                cLog.Log(szAppPath, cLog.eLogType.JustFileAppend, m_szTableName & " has no field for StockNet's " & arrFields(iLoop))
+            Else
+                SetFields(objInfo.FieldName, objInfo.FromText(arrLine(iLoop + 1)))
+            End If
+        Next
+        Return True
+    End Function
+
+    ''' <summary>Before an update file deletes the rows szKeySql finds (all when empty): drops them from the table's cache (Nothing: all of it, when the table has no OffsetField).</summary>
+    Public Sub ExtractUpdate_Delete(ByVal szKeySql As String)
+        If m_szOffsetField.Length = 0 Then
+            RemoveCacheRec(Nothing)
+            Return
+        End If
+        Dim objRows As New cRecordset
+        If objRows.Open("SELECT " & m_szOffsetField & " FROM " & m_szTableName & WhereClause(szKeySql), True) Then
+            Do Until objRows.EOF
+                RemoveCacheRec(objRows.Fields(m_szOffsetField))
+                objRows.MoveNext()
+            Loop
+        End If
+        objRows.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Writes a program's rows (all, or offset lOffset's when 0 or more) as StockNet update files under
+    ''' szAppPath, STOCKNET_BLOCK_ROWS rows a file: a header line with the table and field names, a key
+    ''' line, then an update line a row, fields split by ChrW(31). Nothing when it fails.
+    ''' </summary>
+    Public Function CreateStockNetProgData(ByVal szAppPath As String, ByVal objProgInfo As cProgInfo, ByVal lOffset As Long, ByVal iEcrNo As Integer) As ArrayList
+        Dim szWhere As String = objProgInfo.szWhereClause
+        If lOffset >= 0 AndAlso m_szOffsetField.Length > 0 Then
+            szWhere = If(String.IsNullOrEmpty(szWhere), String.Empty, "(" & szWhere & ") AND ") & m_szOffsetField & "=" & lOffset
+        End If
+        Dim objRows As New cRecordset
+        If Not objRows.Open("SELECT * FROM " & m_szTableName & WhereClause(szWhere), True) Then
+            SetError(objRows.GetLastError.Description)
+            Return Nothing
+        End If
+        Dim arrColumns As List(Of String) = objRows.m_arrColumns.FindAll(Function(szName) Not szName.Equals("ID", StringComparison.OrdinalIgnoreCase))
+        Dim szHeader As String = "H" & STOCKNET_SEPARATOR & m_szStockNetTableName & STOCKNET_SEPARATOR & String.Join(STOCKNET_SEPARATOR, arrColumns.ConvertAll(Function(szName) StockNetFieldName(szName)))
+        Dim szKey As String = "K"
+        If m_szOffsetField.Length > 0 Then szKey &= STOCKNET_SEPARATOR & StockNetFieldName(m_szOffsetField)
+        Dim arrFiles As New ArrayList
+        Dim objWriter As System.IO.StreamWriter = Nothing
+        Try
+            Dim iRow As Integer = 0
+            Do
+                If objRows.EOF AndAlso arrFiles.Count > 0 Then Exit Do
+                If iRow Mod STOCKNET_BLOCK_ROWS = 0 Then
+                    If objWriter IsNot Nothing Then objWriter.Close()
+                    Dim objFile As New cStockNetSendFileResult
+                    objFile.m_szFileName = System.IO.Path.Combine(szAppPath, m_szStockNetTableName & "-" & iEcrNo & "-" & (arrFiles.Count + 1) & ".txt")
+                    objFile.m_bIsContinue = arrFiles.Count > 0
+                    objFile.m_szOffsetField = StockNetFieldName(m_szOffsetField)
+                    arrFiles.Add(objFile)
+                    objWriter = New System.IO.StreamWriter(objFile.m_szFileName, False, New System.Text.UTF8Encoding(False))
+                    objWriter.WriteLine(szHeader)
+                    objWriter.WriteLine(szKey)
+                End If
+                If objRows.EOF Then Exit Do
+                Dim arrValues As New List(Of String)
+                For Each szName As String In arrColumns
+                    arrValues.Add(objRows.StockNetText(szName))
+                Next
+                objWriter.WriteLine("1" & STOCKNET_SEPARATOR & String.Join(STOCKNET_SEPARATOR, arrValues))
+                objRows.MoveNext()
+                iRow += 1
+            Loop
+            Return arrFiles
+        Catch ex As Exception
+            SetError(ex.Message)
+            Return Nothing
+        Finally
+            If objWriter IsNot Nothing Then objWriter.Close()
+            objRows.Close()
+        End Try
+    End Function
+
+    ''' <summary>A column of the current row as a StockNet line holds it: booleans 1/0, numbers and dates invariant, text without separators.</summary>
+    Private Function StockNetText(ByVal szField As String) As String
+        Dim objValue As Object = Fields(szField)
+        If IsDBNull(objValue) Then Return String.Empty
+        If TypeOf objValue Is Boolean Then Return If(CBool(objValue), "1", "0")
+        If TypeOf objValue Is Date Then Return DateToText(CDate(objValue))
+        Return Convert.ToString(objValue, Globalization.CultureInfo.InvariantCulture).Replace(STOCKNET_SEPARATOR, " "c).Replace(vbCr, " ").Replace(vbLf, " ")
+    End Function
+
+#End Region
+
+#Region " Program lists "
+
+    ''' <summary>
+    ''' Adds to colList a list row for each of the table's own programs (all, or those it can send when
+    ''' bSendable), keyed by program number: column 1 the number, 2 the description, ItemData the cProgInfo,
+    ''' ItemData2 lOffset. A number already in the list is left as it is.
+    ''' </summary>
+    Public Sub AddProgItem(ByVal colList As IDictionary, ByVal bSendable As Boolean, ByVal lOffset As Long)
+        For Each objInfo As cProgInfo In m_arrProgInfo
+            If objInfo.LinkedItem OrElse (bSendable AndAlso Not objInfo.CanSend) Then Continue For
+            AddProgRow(colList, objInfo, lOffset)
+        Next
+    End Sub
+
+    ''' <summary>As AddProgItem, for the programs the table sends to StockNet (none when it has no StockNet table).</summary>
+    Public Sub StockNetAddProgItem(ByVal colList As IDictionary, ByVal bSendable As Boolean, ByVal lOffset As Long)
+        If m_szStockNetTableName.Length = 0 Then Return
+        For Each objInfo As cProgInfo In m_arrProgInfo
+            If objInfo.LinkedItem OrElse Not objInfo.CanSendToStockNet OrElse (bSendable AndAlso Not objInfo.CanSend) Then Continue For
+            AddProgRow(colList, objInfo, lOffset)
+        Next
+    End Sub
+
+    Private Shared Sub AddProgRow(ByVal colList As IDictionary, ByVal objInfo As cProgInfo, ByVal lOffset As Long)
+        Dim iKey As Integer = CInt(objInfo.ProgramNo)
+        If colList.Contains(iKey) Then Return
+        Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+        objItem.SetItem(1, 1, iKey)
+        objItem.SetItem(2, 1, objInfo.Description)
+        objItem.ItemData = objInfo
+        objItem.ItemData2 = lOffset
+        colList.Add(iKey, objItem)
+    End Sub
+
+    ''' <summary>
+    ''' Lists in objList the rows of program eProgNo (those whose szFilterField is szFilterValue when a filter
+    ''' is given), in OffsetField order: column 1 the offset, 2 the Description, ItemData the offset.
+    ''' </summary>
+    Public Overridable Sub InitProgramView(ByVal objList As CustomControl.RoundedListview, ByVal eProgNo As cProgramItems.enumProgramOptions,
+                                           ByVal szFilterField As String, ByVal szFilterValue As String, ByVal szAppPath As String)
+        objList.ClearItems()
+        Dim objInfo As cProgInfo = HasProgramIncLinked(eProgNo)
+        Dim arrWhere As New List(Of String)
+        If objInfo IsNot Nothing AndAlso Not String.IsNullOrEmpty(objInfo.szWhereClause) Then arrWhere.Add("(" & objInfo.szWhereClause & ")")
+        If Not String.IsNullOrEmpty(szFilterField) Then arrWhere.Add(szFilterField & "=@p0")
+        Dim szSql As String = "SELECT * FROM " & m_szTableName & WhereClause(String.Join(" AND ", arrWhere))
+        If m_szOffsetField.Length > 0 Then szSql &= " ORDER BY " & m_szOffsetField
+        If Not Query(szSql, True, szFilterValue) Then
+            cLog.Log(szAppPath, cLog.eLogType.GlobalError, "Program view of " & m_szTableName & ": " & m_objLastError.Description)
+            Return
+        End If
+        Do Until EOF
+            Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+            Dim objOffset As Object = If(m_szOffsetField.Length > 0, Fields(m_szOffsetField), CObj(m_iRow + 1))
+            objItem.SetItem(1, 1, objOffset)
+            objItem.SetItem(2, 1, StringValue("Description"))
+            objItem.ItemData = objOffset
+            objList.AddItem(objItem)
+            MoveNext()
+        Loop
+        Close()
+    End Sub
+
+    ''' <summary>Lists in objCombo each value the table holds in the filter's field (text and ItemData the value).</summary>
+    Public Sub InitDistinctValues(ByVal objFilterField As cFilterField, ByVal objCombo As CustomControl.ComboBoxEx)
+        objCombo.Items.Clear()
+        Dim objValues As New cRecordset
+        If objValues.Open("SELECT DISTINCT " & objFilterField.m_szFieldName & " FROM " & m_szTableName & " ORDER BY " & objFilterField.m_szFieldName, True) Then
+            Do Until objValues.EOF
+                objCombo.Items.Add(New CustomControl.ComboBoxExItem(objValues.StringValue(objFilterField.m_szFieldName), objValues.Fields(objFilterField.m_szFieldName)))
+                objValues.MoveNext()
+            Loop
+        Else
+            SetError(objValues.GetLastError.Description)
+        End If
+        objValues.Close()
+    End Sub
 
 #End Region
 
