@@ -23,7 +23,7 @@ CREATE TABLE AdjustMentGroupsDetail (
 CREATE TABLE Adjustments (
     AdjustmentNo INTEGER,
     ApplysToTrack INTEGER,
-    AutoApplyMethod BIT,
+    AutoApplyMethod INTEGER,
     Description TEXT,
     Disabled BIT,
     DiscountUsing INTEGER,
@@ -31,7 +31,7 @@ CREATE TABLE Adjustments (
     Flags1 INTEGER,
     Flags3 INTEGER,
     LinkedAdjustment INTEGER,
-    LoyaltyScheme NUMERIC,
+    LoyaltyScheme INTEGER,
     MaxAdjustmentQty INTEGER,
     MaxCovers INTEGER,
     MaxSubTotal DOUBLE,
@@ -39,17 +39,34 @@ CREATE TABLE Adjustments (
     MinSubTotal DOUBLE,
     PrintFlag INTEGER,
     Priority INTEGER,
-    ReasonCode TEXT,
+    ReasonCode INTEGER,
     ReceiptDescription TEXT,
     RewardMaxValue DOUBLE,
     RewardMethod INTEGER,
     RewardMinValue DOUBLE,
-    RewardValue TEXT,
-    RoomChargeCode TEXT,
-    RoundMethod NUMERIC,
+    RewardValue DOUBLE,
+    RoomChargeCode INTEGER,
+    RoundMethod INTEGER,
     StartDate DATETIME,
     UseDates BIT,
     ValidationCode TEXT,
+);
+
+CREATE TABLE AdjustmentWatches (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AdjustMentGroupNumber INTEGER,
+    AdjustMentNo INTEGER,
+    ChargeExtraOver DOUBLE,
+    Description TEXT,
+    LineNum INTEGER,
+    RequireMentMaxValue DOUBLE,
+    RequireMentMethod INTEGER,
+    RequireMentMinValue DOUBLE,
+    RequireMentValue DOUBLE,
+    RewardMaxValue DOUBLE,
+    RewardMethod INTEGER,
+    RewardMinValue DOUBLE,
+    RewardValue DOUBLE,
 );
 
 CREATE TABLE Allergens (
@@ -115,18 +132,38 @@ CREATE TABLE BatchReportsHead (
 );
 
 CREATE TABLE CashOffTables (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
+    Covers INTEGER,
+    Ecr INTEGER,
+    FinalClerkID INTEGER,
+    ItemCount INTEGER,
+    OpenedClerkID INTEGER,
+    TableNo INTEGER,
+    TimeOff DATETIME,
+    TimeOn DATETIME,
+    TotalMinutes INTEGER,
+    TotalSale DOUBLE,
+    TrackDesc TEXT,
     TransGUID TEXT,
+);
+
+CREATE TABLE CIDTypes (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CIDNo INTEGER,
+    CurrencySymbol TEXT,
+    Description TEXT,
 );
 
 CREATE TABLE ClerkMessages (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     ClerkNo INTEGER,
     FileName TEXT,
-    FromStockNet NUMERIC,
+    FromStockNet BIT,
     FromUser TEXT,
     HasRead BIT,
-    Received NUMERIC,
-    Subject NUMERIC,
+    Received DATETIME,
+    Subject TEXT,
 );
 
 CREATE TABLE Clerks (
@@ -158,12 +195,81 @@ CREATE TABLE Clerks (
     TrainingClerk BIT,
 );
 
+CREATE TABLE ClerkSecurity (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Flags1 INTEGER,
+    Flags2 INTEGER,
+    Flags3 INTEGER,
+    Flags4 INTEGER,
+    FloorPlan INTEGER,
+    KeyboardLevel INTEGER,
+    PriceLevel INTEGER,
+    SecurityLevel INTEGER,
+);
+
+CREATE TABLE CondimentOptionsDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BtnImagePos INTEGER,
+    ButtonNo INTEGER,
+    Factor INTEGER,
+    FactorPrice DOUBLE,
+    Flags1 INTEGER,
+    FontBold BIT,
+    FontFamily TEXT,
+    FontSize INTEGER,
+    GroupGUID TEXT,
+    ImageFileName TEXT,
+    IsDefault BIT,
+    KeyColour INTEGER,
+    KeyOffset INTEGER,
+    KeysRight INTEGER,
+    KeyText TEXT,
+    Modifier INTEGER,
+    Offset INTEGER,
+    RowNo INTEGER,
+    SectionNo INTEGER,
+    TextColour INTEGER,
+);
+
+CREATE TABLE CondimentOptionsHeader (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Offset INTEGER,
+);
+
+CREATE TABLE CondimentOptionsSections (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BackColour INTEGER,
+    BtnImagePos INTEGER,
+    Description TEXT,
+    Flags1 INTEGER,
+    FontBold BIT,
+    FontFamily TEXT,
+    FontSize INTEGER,
+    FreeItems INTEGER,
+    ImageFileName TEXT,
+    Offset INTEGER,
+    SectionNo INTEGER,
+    TextColour INTEGER,
+);
+
 CREATE TABLE CustomCashDec (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     CustomCashNo INTEGER,
     Description TEXT,
     EnterByValue BIT,
     Factor TEXT,
     MediaNo INTEGER,
+);
+
+CREATE TABLE DeliveryLocationMappings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Code TEXT,
+    DeliveryLocation TEXT,
+    MappingOffset INTEGER,
+    MappingType INTEGER,
+    Offset INTEGER,
 );
 
 CREATE TABLE DietaryRequirements (
@@ -247,6 +353,8 @@ CREATE TABLE GlobalFlags (
 );
 
 CREATE TABLE IRC (
+    DefaultKeyboardLevel INTEGER,
+    DefaultPriceLevel INTEGER,
     Description TEXT,
     EcrNo INTEGER,
     EcrOnLine BIT,
@@ -257,8 +365,11 @@ CREATE TABLE IRC (
     LastTrackStoredTime DATETIME,
     LicenceNo INTEGER,
     Location INTEGER,
+    Platform INTEGER,
     PosLinkVersion TEXT,
+    PosMode INTEGER,
     ReceiptPrinter INTEGER,
+    SoftwareFrameWork INTEGER,
     VLanNo INTEGER,
 );
 
