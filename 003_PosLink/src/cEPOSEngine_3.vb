@@ -35,6 +35,25 @@ Partial Public Class cEposEngine
             m_iSessionNo = Nothing
             m_bNonSalesFile = Nothing
         End Sub
+
+        ' The business date's parts, as the file senders pass them to the web services.
+        Public ReadOnly Property Day() As Integer
+            Get
+                Return m_dtBusDate.Day
+            End Get
+        End Property
+
+        Public ReadOnly Property Month() As Integer
+            Get
+                Return m_dtBusDate.Month
+            End Get
+        End Property
+
+        Public ReadOnly Property Year() As Integer
+            Get
+                Return m_dtBusDate.Year
+            End Get
+        End Property
     End Class
 #End Region
 

@@ -156,7 +156,7 @@ Public Class cEngineBase
         If bUnattended = False Then If m_ObjKeyPad Is Nothing = False Then ResetKeypadValue()
     End Sub
 
-    Public Function SafeShowMsgBox(ByVal szTitle As String, ByVal szMessage As String, ByVal iTimeOut As Integer, ByVal szButton1Txt As String, ByVal szButton2Txt As String, ByVal szButton3Txt As String, ByVal szButton4Txt As String, ByVal eDefaultButton As frmPopupBase.eButtonSelected) As frmPopupBase.eButtonSelected
+    Public Function SafeShowMsgBox(ByVal szTitle As String, ByVal szMessage As String, ByVal iTimeOut As Integer, Optional ByVal szButton1Txt As String = "", Optional ByVal szButton2Txt As String = "", Optional ByVal szButton3Txt As String = "", Optional ByVal szButton4Txt As String = "", Optional ByVal eDefaultButton As frmPopupBase.eButtonSelected = frmPopupBase.eButtonSelected.eButton1) As frmPopupBase.eButtonSelected
         Dim eRet As frmPopupBase.eButtonSelected
         If Me.m_ObjBaseForm Is Nothing = False Then
             If Me.InvokeRequired() Then

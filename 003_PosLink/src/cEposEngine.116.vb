@@ -178,7 +178,7 @@ Partial Public Class cEposEngine
                                     Dim objTrackingRes = objTracking.StoreTrack(objJournal, objTrans, lCurrentClerk, GetOption(cGlobalFlags.eFlagOptions.eTrackChange), GetOption(cGlobalFlags.eFlagOptions.eSoundOnTrackChange), True, False, True, False, bShowCantConnectError, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, GetOption(cGlobalFlags.eFlagOptions.eUseBillLodge), GetOption(cGlobalFlags.eFlagOptions.eUseBillLodgeOff), m_objBillLodege, gblOptions.cThisECR, m_objPosError, "LogonLogoff", bUnattended, m_objTabNotifications, gblOptions.szAppPath,
                                                                            objRearDisplay, objCCTVDevice, objSalesBroadcast, GetCurrentSession)
 
-                                    If objTrackingRes.m_eStatus = eStoreTrackRes.eOK Then
+                                    If objTrackingRes.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
 
                                         If m_objJournalSelectMode.m_eMode <> EnumJournalSelectMode.None Then HandleJournalSelectModeChange(objJournal, EnumJournalSelectMode.None, objTrans)
 
@@ -548,7 +548,7 @@ Partial Public Class cEposEngine
 
                                     With objTrackingRes
 
-                                        If .m_eStatus = eStoreTrackRes.eOK Then
+                                        If .m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
 
                                             If m_objJournalSelectMode.m_eMode <> EnumJournalSelectMode.None Then HandleJournalSelectModeChange(objJournal, EnumJournalSelectMode.None, objTrans)
 

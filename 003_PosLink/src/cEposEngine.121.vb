@@ -165,6 +165,9 @@ Partial Public Class cEposEngine
     Private m_objProcessingKeyboardInputLock As New Object
     Private m_iStaggerDayMin As Integer = 0
     Private m_objAdjustmentsRewardKeyboard As New cAdjustmentsRewardKeyboard
+    ' The payment keyboard's page per keyboard level, read when the payment screen is not forced
+    ' to refresh.
+    Private tpLevelInt As Dictionary(Of Long, Integer)
     Private m_bInactiveTimerEnabled As Boolean = True
     Private m_bPrinterErrorsShown As Boolean = False
     Private m_objPluSelectMode As New cPluSelectMode

@@ -94,7 +94,7 @@ Partial Public Class cEposEngine
 
             ' Files are sent in ascending name order. Any failure ends the pass, so a later
             ' file is never sent before an earlier one that failed.
-            colLoyaltyFiles = cUtilities.GetFiles(szPath, "*.*", clsCompareFileInfo.eSortOrder.eNameAsc)
+            colLoyaltyFiles = EposDatabase.cUtilities.GetFiles(szPath, "*.*", clsCompareFileInfo.eSortOrder.eNameAsc)
             ' This count is published before any sending, so it still includes files that end
             ' up skipped or unsent in this pass.
             gblOptions.iLoyaltyFilesToSendCount = colLoyaltyFiles.Count
@@ -118,13 +118,13 @@ Partial Public Class cEposEngine
                     ' loop. They are still included in iLoyaltyFilesToSendCount.
                     If szExtOnly.ToUpper <> ".{D}" Then
                         ' If the file cannot be opened, the pass stops with False.
-                        sr = cUtilities.OpenFileStream(szFileName)
+                        sr = EposDatabase.cUtilities.OpenFileStream(szFileName)
                         If sr IsNot Nothing Then
                             ' The stream is closed straight after reading. This keeps the file
                             ' from being held open during the web call, and lets it be deleted
                             ' afterwards.
                             ReadInBuffer(sr, arrBufferToSend, lDataLen, bDataCompressed)
-                            cUtilities.CloseFileStream(sr)
+                            EposDatabase.cUtilities.CloseFileStream(sr)
 
                             ' A file that yields no data (lDataLen of 0) is marked processed
                             ' and deleted at the end of the loop without any call being made.
@@ -220,20 +220,20 @@ Partial Public Class cEposEngine
 
                                             If br IsNot Nothing Then
 
-                                                Dim cResult As cUtilities.cCompressByteArrayResult
+                                                Dim cResult As EposDatabase.cUtilities.cCompressByteArrayResult
                                                 ' With compression on, the compressed bytes and
                                                 ' their compress type are sent. With it off, type 0
                                                 ' and the original buffer are sent, so the service
                                                 ' can always tell which form it received.
                                                 If bCompress Then
-                                                    cResult = cUtilities.CompressByteArray(arrBufferToSend)
-                                                    Dim pResult As cUtilities.cDecompressBytesResult = cUtilities.DecompressBytes(cResult.m_arrRet)
+                                                    cResult = EposDatabase.cUtilities.CompressByteArray(arrBufferToSend)
+                                                    Dim pResult As EposDatabase.cUtilities.cDecompressBytesResult = EposDatabase.cUtilities.DecompressBytes(cResult.m_arrRet)
                                                     If pResult.m_arrRet IsNot Nothing Then
                                                         If pResult.m_arrRet.Length <> arrBufferToSend.Length Then
                                                         End If
                                                     End If
                                                 Else
-                                                    cResult = New cUtilities.cCompressByteArrayResult()
+                                                    cResult = New EposDatabase.cUtilities.cCompressByteArrayResult()
                                                     cResult.m_iCompressType = 0
                                                     cResult.m_arrRet = arrBufferToSend
                                                 End If
@@ -266,19 +266,19 @@ Partial Public Class cEposEngine
                                             End If
 
                                             If br IsNot Nothing Then
-                                                Dim cResult As cUtilities.cCompressByteArrayResult
+                                                Dim cResult As EposDatabase.cUtilities.cCompressByteArrayResult
 
 
                                                 If bCompress Then
-                                                    cResult = cUtilities.CompressByteArray(arrBufferToSend)
+                                                    cResult = EposDatabase.cUtilities.CompressByteArray(arrBufferToSend)
 
-                                                    Dim pResult As cUtilities.cDecompressBytesResult = cUtilities.DecompressBytes(cResult.m_arrRet)
+                                                    Dim pResult As EposDatabase.cUtilities.cDecompressBytesResult = EposDatabase.cUtilities.DecompressBytes(cResult.m_arrRet)
                                                     If pResult.m_arrRet IsNot Nothing Then
                                                         If pResult.m_arrRet.Length <> arrBufferToSend.Length Then
                                                         End If
                                                     End If
                                                 Else
-                                                    cResult = New cUtilities.cCompressByteArrayResult()
+                                                    cResult = New EposDatabase.cUtilities.cCompressByteArrayResult()
                                                     cResult.m_iCompressType = 0
                                                     cResult.m_arrRet = arrBufferToSend
                                                 End If
@@ -311,11 +311,11 @@ Partial Public Class cEposEngine
                                                 ' .STU) are reopened as text. Only the first line is
                                                 ' used, and its fields are separated by
                                                 ' strArray_Seperator_ASCII_31.
-                                                Dim asIn As StreamReader = cUtilities.OpenFileStreamReader(szFileName)
+                                                Dim asIn As StreamReader = EposDatabase.cUtilities.OpenFileStreamReader(szFileName)
                                                 If asIn IsNot Nothing Then
                                                     Dim szThisLine1 As String = asIn.ReadLine
 
-                                                    cUtilities.CloseStreamReader(asIn)
+                                                    EposDatabase.cUtilities.CloseStreamReader(asIn)
 
                                                     ' A file with no first line is treated as processed
                                                     ' and deleted without a call.
@@ -418,10 +418,10 @@ Partial Public Class cEposEngine
                                             End If
 
                                             If br IsNot Nothing Then
-                                                Dim asIn As StreamReader = cUtilities.OpenFileStreamReader(szFileName)
+                                                Dim asIn As StreamReader = EposDatabase.cUtilities.OpenFileStreamReader(szFileName)
                                                 If asIn IsNot Nothing Then
                                                     Dim szThisLine1 As String = asIn.ReadLine
-                                                    cUtilities.CloseStreamReader(asIn)
+                                                    EposDatabase.cUtilities.CloseStreamReader(asIn)
                                                     If szThisLine1 IsNot Nothing Then
                                                         Dim arrStamp As String() = szThisLine1.Split(strArray_Seperator_ASCII_31)
                                                         ' Customer lines with fewer than 9 fields are
@@ -510,12 +510,12 @@ Partial Public Class cEposEngine
 
                                                             ' The date of birth comes from fields 13, 14 and 15,
                                                             ' taken as day, month and year.
-                                                            objCustomerInfo.m_dtDOB = cUtilities.MakeDate(iCustomerDOB, iCustomerDOBMM, iCustomerDOBYY)
-                                                            Dim dtLastVisit As Date = cUtilities.MakeDate(iLastVisitDD, iLastVisitMM, iLastVisitYY)
+                                                            objCustomerInfo.m_dtDOB = EposDatabase.cUtilities.MakeDate(iCustomerDOB, iCustomerDOBMM, iCustomerDOBYY)
+                                                            Dim dtLastVisit As Date = EposDatabase.cUtilities.MakeDate(iLastVisitDD, iLastVisitMM, iLastVisitYY)
 
                                                             ' Any last-visit date before the year 2000 is
                                                             ' replaced with today's date before sending.
-                                                            If dtLastVisit.Year < 2000 Then dtLastVisit = cUtilities.MakeDate(Date.Now.Day, Date.Now.Month, Date.Now.Year)
+                                                            If dtLastVisit.Year < 2000 Then dtLastVisit = EposDatabase.cUtilities.MakeDate(Date.Now.Day, Date.Now.Month, Date.Now.Year)
 
 
                                                             ' The customer is sent as a new customer, looked up
@@ -552,10 +552,10 @@ Partial Public Class cEposEngine
                                             End If
 
                                             If br IsNot Nothing Then
-                                                Dim asIn As StreamReader = cUtilities.OpenFileStreamReader(szFileName)
+                                                Dim asIn As StreamReader = EposDatabase.cUtilities.OpenFileStreamReader(szFileName)
                                                 If asIn IsNot Nothing Then
                                                     Dim szThisLine1 As String = asIn.ReadLine
-                                                    cUtilities.CloseStreamReader(asIn)
+                                                    EposDatabase.cUtilities.CloseStreamReader(asIn)
                                                     If szThisLine1 IsNot Nothing Then
                                                         Dim arrStamp As String() = szThisLine1.Split(strArray_Seperator_ASCII_31)
                                                         ' Lines with fewer than 9 fields are deleted unsent.
@@ -628,10 +628,10 @@ Partial Public Class cEposEngine
                                             End If
 
                                             If br IsNot Nothing Then
-                                                Dim asIn As StreamReader = cUtilities.OpenFileStreamReader(szFileName)
+                                                Dim asIn As StreamReader = EposDatabase.cUtilities.OpenFileStreamReader(szFileName)
                                                 If asIn IsNot Nothing Then
                                                     Dim szThisLine1 As String = asIn.ReadLine
-                                                    cUtilities.CloseStreamReader(asIn)
+                                                    EposDatabase.cUtilities.CloseStreamReader(asIn)
                                                     If szThisLine1 IsNot Nothing Then
                                                         Dim arrStamp As String() = szThisLine1.Split(strArray_Seperator_ASCII_31)
                                                         ' A line shorter than 9 fields is resized to
@@ -704,10 +704,10 @@ Partial Public Class cEposEngine
                                             End If
 
                                             If br IsNot Nothing Then
-                                                Dim asIn As StreamReader = cUtilities.OpenFileStreamReader(szFileName)
+                                                Dim asIn As StreamReader = EposDatabase.cUtilities.OpenFileStreamReader(szFileName)
                                                 If asIn IsNot Nothing Then
                                                     Dim szThisLine1 As String = asIn.ReadLine
-                                                    cUtilities.CloseStreamReader(asIn)
+                                                    EposDatabase.cUtilities.CloseStreamReader(asIn)
                                                     If szThisLine1 IsNot Nothing Then
                                                         Dim arrStamp As String() = szThisLine1.Split(strArray_Seperator_ASCII_31)
                                                         Dim iVAT1 As Integer
@@ -790,10 +790,10 @@ Partial Public Class cEposEngine
                                             End If
 
                                             If br IsNot Nothing Then
-                                                Dim asIn As StreamReader = cUtilities.OpenFileStreamReader(szFileName)
+                                                Dim asIn As StreamReader = EposDatabase.cUtilities.OpenFileStreamReader(szFileName)
                                                 If asIn IsNot Nothing Then
                                                     Dim szThisLine1 As String = asIn.ReadLine
-                                                    cUtilities.CloseStreamReader(asIn)
+                                                    EposDatabase.cUtilities.CloseStreamReader(asIn)
                                                     If szThisLine1 IsNot Nothing Then
                                                         Dim arrStamp As String() = szThisLine1.Split(strArray_Seperator_ASCII_31)
                                                         Dim iVAT1 As Integer
@@ -882,7 +882,7 @@ Partial Public Class cEposEngine
                         ' so it would be sent again on a later pass.
                         If bProcessed Then
 
-                            If cUtilities.DeleteFile(szFileName) = False Then
+                            If EposDatabase.cUtilities.DeleteFile(szFileName) = False Then
                                 bSentOK = False
                                 Exit For
                             End If

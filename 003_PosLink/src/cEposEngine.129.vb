@@ -50,12 +50,12 @@ Partial Public Class cEposEngine
         ' the current code and no confirmation is ever shown. Only a call with False can reach the
         ' prompt.
         If bJustSet = True Then
-            cUtilities.DeleteFile(szFilename)
+            EposDatabase.cUtilities.DeleteFile(szFilename)
         End If
 
-        If cUtilities.FileExists(szFilename) Then
+        If EposDatabase.cUtilities.FileExists(szFilename) Then
 
-            objStreamReader = cUtilities.OpenFileStreamReader(szFilename)
+            objStreamReader = EposDatabase.cUtilities.OpenFileStreamReader(szFilename)
             If objStreamReader IsNot Nothing Then
 
                 szCompanyCode = String.Empty
@@ -67,7 +67,7 @@ Partial Public Class cEposEngine
                     DoAssert(ex)
                 End Try
 
-                cUtilities.CloseStreamReader(objStreamReader)
+                EposDatabase.cUtilities.CloseStreamReader(objStreamReader)
                 If szCompanyCode <> cGlobalOptions.GetOption.CompanyCode Then
                     ' A changed code that is non-empty needs the user's confirmation. A blank
                     ' current code skips the prompt and overwrites the file with an empty line.
@@ -88,10 +88,10 @@ Partial Public Class cEposEngine
                         ' OK keeps the new code and records it. Cancel puts the stored code back
                         ' into the options and saves them, so the change is undone.
                         If eRes = frmPopupBase.eButtonSelected.eButton1 Then
-                            objFileStream = cUtilities.OpenStreamWriter(szFilename, False, False)
+                            objFileStream = EposDatabase.cUtilities.OpenStreamWriter(szFilename, False, False)
                             If objFileStream IsNot Nothing Then
                                 objFileStream.WriteLine(cGlobalOptions.GetOption.CompanyCode)
-                                cUtilities.CloseStreamWriter(objFileStream)
+                                EposDatabase.cUtilities.CloseStreamWriter(objFileStream)
                             End If
                         Else
                             cGlobalOptions.GetOption.CompanyCode = szCompanyCode
@@ -99,19 +99,19 @@ Partial Public Class cEposEngine
                         End If
 
                     Else
-                        objFileStream = cUtilities.OpenStreamWriter(szFilename, False, False)
+                        objFileStream = EposDatabase.cUtilities.OpenStreamWriter(szFilename, False, False)
                         If objFileStream IsNot Nothing Then
                             objFileStream.WriteLine(cGlobalOptions.GetOption.CompanyCode)
-                            cUtilities.CloseStreamWriter(objFileStream)
+                            EposDatabase.cUtilities.CloseStreamWriter(objFileStream)
                         End If
                     End If
                 End If
             End If
         Else
-            objFileStream = cUtilities.OpenStreamWriter(szFilename, False, False)
+            objFileStream = EposDatabase.cUtilities.OpenStreamWriter(szFilename, False, False)
             If objFileStream IsNot Nothing Then
                 objFileStream.WriteLine(cGlobalOptions.GetOption.CompanyCode)
-                cUtilities.CloseStreamWriter(objFileStream)
+                EposDatabase.cUtilities.CloseStreamWriter(objFileStream)
             End If
         End If
     End Sub
@@ -187,7 +187,7 @@ Partial Public Class cEposEngine
 
                 ' The timestamp is written before the stock-link exit, so edits arriving through
                 ' the stock link still mark the PLU data as changed.
-                cUtilities.WriteToFile(szLastPLUEditFile, CStr(dateNow.Ticks), False)
+                EposDatabase.cUtilities.WriteToFile(szLastPLUEditFile, CStr(dateNow.Ticks), False)
 
                 If bFromStockLink = True Then
                     Exit Sub
@@ -253,7 +253,7 @@ Partial Public Class cEposEngine
                     oS.Start()
 
                     Dim objBioConsent As New cBioConsent
-                    objBioConsent.LogConsent(lOffset, cUtilities.MakeDate(1, 1, 1900))
+                    objBioConsent.LogConsent(lOffset, EposDatabase.cUtilities.MakeDate(1, 1, 1900))
 
                     SendData(lOffset, cProgramItems.enumProgramOptions.eProgramClerks)
                 Else
@@ -433,7 +433,7 @@ Partial Public Class cEposEngine
 
                 szFilename = gblOptions.szAppPath & "KVConnect.exe"
 
-                If cUtilities.FileExists(szFilename) = False Then
+                If EposDatabase.cUtilities.FileExists(szFilename) = False Then
                     Exit Sub
                 End If
 

@@ -256,7 +256,7 @@ Partial Public Class cEposEngine
                         End If
                         ' Cancel is the default button, so any answer other than OK blocks the
                         ' payment with an empty message.
-                        If SafeShowMsgBox("Confirm Media", szText, modPublic.m_ButtonStyle.OKCancel,
+                        If SafeShowMsgBox("Confirm Media", szText, eDefaultButtonTimeout.SomeUserInput,
                                       Txt("OK"), Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
                             objRetValue.bResetFunctionBarPage = False
                             objRetValue.iRetCode = EngineEnums.eNumRetCode.ResultError

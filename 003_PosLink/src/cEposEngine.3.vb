@@ -96,7 +96,7 @@ Partial Public Class cEposEngine
                                            ByRef objCurrentClerk As cClerkRec, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objRearForm As frmRearScreen,
                                            objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, objThisEcr As cECRRec,
                                            ByRef objKeyEventArgs As PosLinkKeyEventArgs, bUnattended As Boolean, eCurrentMode As EngineEnums.eMode,
-                                           bIgnoreCorrectedAtPayment As Boolean, eLogID As cLog.eLogType, bDontCalcServiceCharge As Boolean)
+                                           bIgnoreCorrectedAtPayment As Boolean, Optional eLogID As cLog.eLogType = cLog.eLogType.eSubTotal, Optional bDontCalcServiceCharge As Boolean = False)
 
         Process5LoyaltySubTotal(objJournal, objCurrentClerk, objTrans, objKeyEventArgs, objRearForm, bUnattended, objSalesBroadcast, objRearDisplay, objCCTVDevice, objThisEcr, String.Empty, True, objThisEcr)
         ProcessPepperSubTotal(objJournal, objCurrentClerk, objTrans, objKeyEventArgs, objRearForm, bUnattended, objSalesBroadcast, objRearDisplay, objCCTVDevice, objThisEcr, cInterfaces.cPepperInterface.eNumAutoApplyMetods.SubTotal, String.Empty)
@@ -128,6 +128,44 @@ Partial Public Class cEposEngine
         End If
 
         objTrans.CalcSubtotalAdjustments(szAppPath, eLogID, objJournal, CurrencySymbolFormatted, objCurrentClerk, objThisEcr, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride, bUnattended, bIgnoreCorrectedAtPayment, bDontCalcServiceCharge)
+    End Sub
+
+    ''' <summary>
+    ''' Takes the sale's subtotal. The loyalty and subtotal adjustments are worked out again when
+    ''' bCalcSubTotalAdjustments is set (callers that kept the adjustment lines pass False), the
+    ''' prompt rewards are offered when asked, and the subtotal line is added. Unless bNoPreview is
+    ''' set, the journal then shows the amount to pay.
+    ''' </summary>
+    Public Sub PrepareSubTotal(Optional ByRef objJournal As CustomJournal = Nothing, Optional ByVal szAppPath As String = "", Optional ByVal bNoPreview As Boolean = False,
+                               Optional ByRef objTrans As cTransaction = Nothing, Optional ByRef objCurrentClerk As cClerkRec = Nothing,
+                               Optional ByRef objSalesBroadcast As cSalesBroadcast = Nothing, Optional ByRef objRearForm As frmRearScreen = Nothing,
+                               Optional ByRef objRearDisplay As cRearDisplay = Nothing, Optional ByRef objCCTVDevice As cCCTVDevice = Nothing,
+                               Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByRef objKeyEventArgs As PosLinkKeyEventArgs = Nothing,
+                               Optional ByVal bUnattended As Boolean = False, Optional ByVal bDisplayPromptAdjustments As Boolean = False,
+                               Optional ByVal bCalcSubTotalAdjustments As Boolean = True, Optional ByVal bIgnoreCorrectedAtPayment As Boolean = False,
+                               Optional ByVal eLogID As cLog.eLogType = cLog.eLogType.PrepareSubtotal)
+        If objTrans Is Nothing Then Exit Sub
+        If szAppPath.Length = 0 Then szAppPath = gblOptions.szAppPath
+        If objThisEcr Is Nothing Then objThisEcr = gblOptions.cThisECR
+        If objKeyEventArgs Is Nothing Then objKeyEventArgs = New PosLinkKeyEventArgs
+
+        cLog.Log(szAppPath, eLogID, "PrepareSubTotal " & objTrans.TransactionGUID)
+
+        If bCalcSubTotalAdjustments Then
+            CalcSubTotalAdjustmentsProc(objJournal, szAppPath, objTrans, objCurrentClerk, objSalesBroadcast, objRearForm, objRearDisplay, objCCTVDevice, objThisEcr,
+                                        objKeyEventArgs, bUnattended, CurrentMode, bIgnoreCorrectedAtPayment, eLogID, False)
+        End If
+
+        If bDisplayPromptAdjustments Then
+            DisplayPromptAdjustments(objJournal, objTrans, objCurrentClerk, objSalesBroadcast, objRearForm, objRearDisplay, objCCTVDevice, objThisEcr, objKeyEventArgs, bUnattended)
+        End If
+
+        objTrans.AddSubTotal(szAppPath, eLogID, objJournal, CurrencySymbolFormatted, objCurrentClerk, objThisEcr, objSalesBroadcast, objRearForm, objRearDisplay, objCCTVDevice)
+
+        If bNoPreview = False AndAlso objJournal IsNot Nothing Then
+            objJournal.SubTotalAsChange = False
+            objJournal.SubTotal = objTrans.TotalToPay(False)
+        End If
     End Sub
 
     Public Function Adjustment_KeyAction(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, lAdjustmentNo As Long, objFromKeybard As KeyboardControl, bFromMacro As Boolean, szVoucherCode As String, eVoucherSystem As cRedeemWebVoucher.enumVoucherSystem, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, bUnattended As Boolean, ByRef objAdjustmentResult As cTransaction.cAdjustmentResult, bRedeemVoucherAtEnd As Boolean,

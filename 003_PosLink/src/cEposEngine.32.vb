@@ -200,7 +200,7 @@ Partial Public Class cEposEngine
                                         End If
                                     End If
 
-                                    cLog.Log(mainModule.gblOptions.szAppPath, eLogType.eEngine, "StoreToNextTableTab Start " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
+                                    cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eEngine, "StoreToNextTableTab Start " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
                                     ' The number is chosen by the tracking store, not by the
                                     ' clerk.
                                     objStoreTrackResult = objTrack.StoreToNextTableOrTab(objJournal, objTrans, False, False, False,
@@ -212,13 +212,13 @@ Partial Public Class cEposEngine
                                     ' handled.
                                     ProcessWriteSalesResult(objStoreTrackResult.m_objWriteSalesRes)
 
-                                    If objStoreTrackResult.m_eStatus = eStoreTrackStatus.eOK Then
+                                    If objStoreTrackResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                         ' The in-memory transaction is given the stored type and
                                         ' the number returned by the store before any bill,
                                         ' kitchen send or journal refill below uses it.
                                         objTrans.TrackType = objStoreToNextTableTab.m_eTrackType
                                         objTrans.Offset = objStoreTrackResult.m_lLongValue
-                                        cLog.Log(mainModule.gblOptions.szAppPath, eLogType.eEngine, "StoreToNextTableTab OK " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
+                                        cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eEngine, "StoreToNextTableTab OK " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
 
                                         If objStoreToNextTableTab.GetFlag(cStoreToNextTableOrTab.Flags.ePrintBillAfterStore) Then
                                             Dim bAtLeastOneItem As Boolean = False
@@ -292,24 +292,24 @@ Partial Public Class cEposEngine
                                         ' The journal is refilled after printing so it shows the
                                         ' order as stored on its new table or tab.
                                         objTrans.FillJournal(objJournal, False, mainModule.gblOptions.cThisECR, True, cTransaction.eJournalAddTypes.eJournalAdd, objRearForm)
-                                        cLog.Log(mainModule.gblOptions.szAppPath, eLogType.eEngine, "StoreToNextTableTab Bill Code Done " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
+                                        cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eEngine, "StoreToNextTableTab Bill Code Done " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
 
-                                        If objStoreTrackResult.m_eStatus = eStoreTrackStatus.eOK Then
+                                        If objStoreTrackResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                             ' Bill-and-send stores the track a second time. Only
                                             ' if that also succeeds is the transaction cleared and
                                             ' the clerk moved on; otherwise its error text is
                                             ' returned and the order stays on screen.
                                             If objStoreToNextTableTab.GetFlag(cStoreToNextTableOrTab.Flags.eBillAndSend) Then
-                                                cLog.Log(mainModule.gblOptions.szAppPath, eLogType.eEngine, "StoreToNextTableTab Bill StoreSend Start " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
+                                                cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eEngine, "StoreToNextTableTab Bill StoreSend Start " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
                                                 objStoreTrackResult = StoreTrack(objTrack, objJournal, objTrans, -1, False, False, False, False,
                                                                                             False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False,
                                                                                             m_objBillLodege, mainModule.gblOptions.cThisECR, m_objPosError, "StoreToNextTableOrTab_Function",
                                                                                       bUnattended, m_objTabNotifications, mainModule.gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, GetCurrentSession)
 
-                                                If objStoreTrackResult.m_eStatus = eStoreTrackStatus.eOK Then
+                                                If objStoreTrackResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                                     ' Logged before SetTransToNULL because objTrans
                                                     ' cannot be described once it has been cleared.
-                                                    cLog.Log(mainModule.gblOptions.szAppPath, eLogType.eEngine, "StoreToNextTableTab SetTransToNULL " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
+                                                    cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eEngine, "StoreToNextTableTab SetTransToNULL " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
                                                     SetTransToNULL(mainModule.gblOptions.szAppPath, objTrans, "StoreToNextTableOrTab_Function")
 
 
@@ -401,7 +401,7 @@ Partial Public Class cEposEngine
                                                                                         m_objBillLodege, mainModule.gblOptions.cThisECR, m_objPosError, "StoreToNextTableOrTab_Function2",
                                                                               bUnattended, m_objTabNotifications, mainModule.gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, GetCurrentSession)
 
-                                If objStoreTrackResultNew.m_eStatus = eStoreTrackStatus.eOK Then
+                                If objStoreTrackResultNew.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                     SetTransToNULL(mainModule.gblOptions.szAppPath, objTrans, "StoreToNextTableOrTab_Function")
 
                                     If TablePlanMode Then
@@ -463,9 +463,9 @@ Partial Public Class cEposEngine
         ' objTrans may have been cleared by a store-send above, so the closing log line has a form
         ' without transaction details.
         If objTrans Is Nothing = False Then
-            cLog.Log(mainModule.gblOptions.szAppPath, eLogType.eEngine, "StoreToNextTableTab End " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
+            cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eEngine, "StoreToNextTableTab End " & objTrans.TrackDescription & " Val: " & CStr(objTrans.TotalToPay))
         Else
-            cLog.Log(mainModule.gblOptions.szAppPath, eLogType.eEngine, "StoreToNextTableTab End No Trans")
+            cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eEngine, "StoreToNextTableTab End No Trans")
         End If
         Return objKeyRet
 

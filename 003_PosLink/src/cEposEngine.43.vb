@@ -308,6 +308,58 @@ Partial Public Class cEposEngine
         End If
     End Sub
 
+    ''' <summary>
+    ''' Lays the base form out for the current mode, on the form's thread. eLastMode is the mode
+    ''' being left.
+    ''' </summary>
+    Public Sub SafeDoLayout(ByVal eLastMode As EngineEnums.eMode, ByRef objTrans As EposDatabase.cTransaction)
+        If (m_ObjBaseForm Is Nothing) Then Exit Sub
+
+        If (InvokeRequired) Then
+            Try
+                m_ObjBaseForm.Invoke(InvokeDoLayout, New Object() {eLastMode, objTrans})
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+        Else
+            DoTheLayout(eLastMode, objTrans)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Sizes the base form's controls for the device mode, on the form's thread.
+    ''' </summary>
+    Public Sub SafeSizeControls()
+        If (m_ObjBaseForm Is Nothing) Then Exit Sub
+
+        If (InvokeRequired) Then
+            Try
+                m_ObjBaseForm.Invoke(InvokeSizeControls)
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+        Else
+            DoSizeControls()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Redraws a control on its own thread.
+    ''' </summary>
+    Public Sub SafeRefreshControl(ByVal objControl As Windows.Forms.Control)
+        If (objControl Is Nothing) Then Exit Sub
+
+        If (objControl.InvokeRequired) Then
+            Try
+                objControl.Invoke(New DelegateSafeRefreshContol(AddressOf SafeRefreshControl), New Object() {objControl})
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+        Else
+            objControl.Refresh()
+        End If
+    End Sub
+
     Private Sub SafeInitReportsKeyboard(ByVal bForceRefresh As Boolean)
         If (m_objMainKeyboard Is Nothing) Then Exit Sub
 

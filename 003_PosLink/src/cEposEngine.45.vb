@@ -151,7 +151,7 @@ Partial Public Class cEposEngine
                         objReturn.LoyaltyCard.SchemeDetails.RedeemBasketNo = CInt(objLoyaltyScheme.LongValue("RedeemBasketNo"))
                         ' The expiry check further down skips any year of 1900 or earlier, so
                         ' this date means an offline card never expires.
-                        objReturn.LoyaltyCard.DateExpired = cUtilities.MakeDate(1, 1, 1900)
+                        objReturn.LoyaltyCard.DateExpired = EposDatabase.cUtilities.MakeDate(1, 1, 1900)
                         ' There is no customer name offline, so %NAME% is replaced with an
                         ' empty string.
                         Dim szName As String = String.Empty

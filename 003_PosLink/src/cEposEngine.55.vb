@@ -524,7 +524,7 @@ Partial Public Class cEposEngine
                     ' keys.
                     objNewKey.m_KeyOffset = 2
                     objNewKey.m_KeyboardNo = lKeyboardNo
-                    m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
+                    m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, KeyboardControl.cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
                     bNeedArrowBack = False
                     iStartCol += 1
                     If iStartCol > m_objMainKeyboard.KeysAccross Then
@@ -550,7 +550,7 @@ Partial Public Class cEposEngine
                     objNewKey.KeyText = String.Empty
                     objNewKey.m_szImageFileName = "RightArrow.bmp"
                     objNewKey.m_BtnImagePos = CustomControl.Theme.ImagePosition.BkGround
-                    m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
+                    m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, KeyboardControl.cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
                     bNeedArrowForward = False
                     iStartCol += 1
                     If iStartCol > m_objMainKeyboard.KeysAccross Then
@@ -572,7 +572,7 @@ Partial Public Class cEposEngine
                 objNewKey.m_KeyRow = iStartRow
 
 
-                Dim objKey As KeyboardControl.cButton = m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
+                Dim objKey As KeyboardControl.cButton = m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, KeyboardControl.cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
                 If objKey IsNot Nothing Then
 
 
@@ -623,7 +623,7 @@ Partial Public Class cEposEngine
                 objNewKey.m_BtnImagePos = CustomControl.Theme.ImagePosition.BkGround
                 objNewKey.m_KeyOffset = 2
                 objNewKey.m_KeyboardNo = lKeyboardNo
-                m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
+                m_objMainKeyboard.Init(gblOptions.szAppPath, objNewKey.m_KeyboardNo, objNewKey.m_PageNo, objNewKey.m_KeyCol, objNewKey.m_KeyRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, objNewKey.KeyText, objNewKey.m_KeyOffset, objNewKey.m_KeysRight, objNewKey.m_KeysDown, objNewKey.m_SecurityEnabled, objNewKey.m_SecurityGroups, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objNewKey.m_FontFamily, objNewKey.m_FontSize, objNewKey.m_FontStyle, objNewKey.m_UseItemDescription, objNewKey.CountDownGroup, objNewKey.ItemData, KeyboardControl.cButton.eKeyBoardType.eKeyBoardButton, String.Empty, objNewKey.m_eTextAlignment, objNewKey.m_iModifier, objNewKey.m_iPromptGroup)
                 bNeedArrowBack = False
                 iStartCol += 1
                 If iStartCol > m_objMainKeyboard.KeysAccross Then

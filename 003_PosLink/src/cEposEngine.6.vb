@@ -55,6 +55,37 @@ Partial Public Class cEposEngine
         End Set
     End Property
 
+    ' The keyboards that frmBase hands the engine when it is created.
+    Public ReadOnly Property MainKeyboard() As CustomControl.KeyboardControl
+        Get
+            Return Me.m_objMainKeyboard
+        End Get
+    End Property
+
+    Public ReadOnly Property NumericKeyboard() As CustomControl.KeyboardControl
+        Get
+            Return Me.m_ObjKeyPad
+        End Get
+    End Property
+
+    Public ReadOnly Property QuickServiceKeyboard() As CustomControl.KeyboardControl
+        Get
+            Return Me.m_ObjQuickServiceKeyboard
+        End Get
+    End Property
+
+    Public ReadOnly Property FunctionBar() As CustomControl.KeyboardControl
+        Get
+            Return Me.m_objFunctionBar
+        End Get
+    End Property
+
+    Public ReadOnly Property JournalControl() As CustomControl.CustomJournal
+        Get
+            Return Me.m_ObjJournal
+        End Get
+    End Property
+
 #End Region
 
 #Region "Methods"

@@ -24,12 +24,12 @@ Partial Public Class cEposEngine
                     ' The Givex client is created once and kept in m_objGivexServ. The settings
                     ' below are applied again on every call, so changes to the interface or
                     ' options take effect without a new client.
-                    If m_objGivexServ Is Nothing Then m_objGivexServ = New cGivexComms(objIface.UserID, objIface.Password, cGivexComms.eLanguage.English, objIface.GiftCardDescription, objIface.LoyaltyDescription, GetOption(cGlobalFlags.eFlagOptions.eEposIgnoreSSLErrors), gblOptions.szAppPath, gblOptions.szVersionString)
-                    m_objGivexServ.IgnoreSSLErrors = GetOption(cGlobalFlags.eFlagOptions.eEposIgnoreSSLErrors)
+                    If m_objGivexServ Is Nothing Then m_objGivexServ = New cGivexComms(objIface.UserID, objIface.Password, cGivexComms.eLanguage.English, objIface.GiftCardDescription, objIface.LoyaltyDescription, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eEposIgnoreSSLErrors), gblOptions.szAppPath, gblOptions.szVersionString)
+                    m_objGivexServ.IgnoreSSLErrors = cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eEposIgnoreSSLErrors)
                     m_objGivexServ.AppPath = gblOptions.szAppPath
-                    m_objGivexServ.LocationCode = GetOption.LocationCode
+                    m_objGivexServ.LocationCode = cGlobalOptions.GetOption.LocationCode
 
-                    m_objGivexServ.CompanyCode = GetOption.CompanyCode
+                    m_objGivexServ.CompanyCode = cGlobalOptions.GetOption.CompanyCode
                     m_objGivexServ.UserID = objIface.UserID
                     m_objGivexServ.Password = objIface.Password
                     ' Connections are cleared before the configured addresses are added again. The
@@ -82,7 +82,7 @@ Partial Public Class cEposEngine
 
         If objItem.OnLineCode.Length = 0 Then
 
-            Dim objLoyalty As New cPosLinkLoyaltyRequests(objThisEcr, gblOptions.szAppPath, GetOption.CompanyCode, GetOption.LocationCode, GetOption.WebServiceUserName, GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
+            Dim objLoyalty As New cPosLinkLoyaltyRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
 
             ' The card is registered under the till's business date, not the clock date.
             Dim objDetails As SoapApis.Loyalty.CardRec = objLoyalty.AddNewCard(objCurrentClerk.ClerkID, -1, objItem.CardNoUsed, objItem.TotalValue, objItem.SchemeNoUsed, String.Empty, objThisEcr.BusinessDate.Day, objThisEcr.BusinessDate.Month, objThisEcr.BusinessDate.Year)
@@ -558,9 +558,9 @@ GoonDude:
             'Card scan
 
             If bUnattended = False Then
-                Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter") & " " & GetOption.GiftCardDescription & " " & cUsrTxt.Txt("Number"), cMagCardConfig.eNumCardTypes.eStockLinkGiftCard, 0, False, False, String.Empty)
-                If GetOption(cGlobalFlags.eFlagOptions.eHide_Swipe) = True Then
-                    objEntry.KeyPadHiddenText = cUsrTxt.Txt("Swipe") & " " & GetOption.GiftCardDescription
+                Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter") & " " & cGlobalOptions.GetOption.GiftCardDescription & " " & cUsrTxt.Txt("Number"), cMagCardConfig.eNumCardTypes.eStockLinkGiftCard, 0, False, False, String.Empty)
+                If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eHide_Swipe) = True Then
+                    objEntry.KeyPadHiddenText = cUsrTxt.Txt("Swipe") & " " & cGlobalOptions.GetOption.GiftCardDescription
                 End If
                 objEntry.ShowDialog(m_ObjBaseForm)
                 If objEntry.DialogResult = System.Windows.Forms.DialogResult.OK Then
@@ -576,7 +576,7 @@ GoonDude:
 
         If szSwipeNo.Length > 0 Then
             Dim objResult As cGiftCardRequests.cGiftCardCreditDebitResult
-            Dim objREquests As New cGiftCardRequests(gblOptions.szAppPath, GetOption.CompanyCode, GetOption.LocationCode, GetOption.WebServiceUserName, GetOption.WebServicePassword, objThisEcr.EcrNo, GetOption.LoyaltyWebServiceURL, GetOption.LoyaltyWebServiceTimeout, gblOptions.objProxyDetails)
+            Dim objREquests As New cGiftCardRequests(gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, objThisEcr.EcrNo, cGlobalOptions.GetOption.LoyaltyWebServiceURL, cGlobalOptions.GetOption.LoyaltyWebServiceTimeout, gblOptions.objProxyDetails)
             Dim lClerkID As Long
             ' With no clerk, the debit is sent with a clerk ID of 0.
             If objCurrentClerk IsNot Nothing Then
@@ -616,7 +616,7 @@ GoonDude:
                             End If
 
                             If bUnattended = False Then
-                                If SafeShowMsgBox(GetOption.GiftCardDescription & " " & cUsrTxt.Txt("Error"), cUsrTxt.Txt("Insufficient Funds") & vbCrLf & cUsrTxt.Txt("Current Balance") & ": " & FormatVal(objResult.m_dNewBalance), 30,
+                                If SafeShowMsgBox(cGlobalOptions.GetOption.GiftCardDescription & " " & cUsrTxt.Txt("Error"), cUsrTxt.Txt("Insufficient Funds") & vbCrLf & cUsrTxt.Txt("Current Balance") & ": " & FormatVal(objResult.m_dNewBalance), 30,
                                                   cUsrTxt.Txt("Cancel"), cUsrTxt.Txt("Use") & " " & FormatVal(dBalance), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1) = frmPopupBase.eButtonSelected.eButton2 Then
                                     sReturn.m_dValue = dBalance
 

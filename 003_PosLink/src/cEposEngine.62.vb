@@ -173,7 +173,7 @@ Partial Public Class cEposEngine
             ' not 1.13.
             dModifiedValue = Math.Round(dModifiedValue, 2)
 
-            dUseValue = cUtilities.FormatDouble(dModifiedValue)
+            dUseValue = EposDatabase.cUtilities.FormatDouble(dModifiedValue)
         End If
 
         ' A refund basket total is negative, so it is negated before the cap. A basket of -8.00
@@ -270,7 +270,7 @@ Partial Public Class cEposEngine
                                     Dim objItem As New RoundedListview.RoundedListViewItem
                                     objItem.ItemData = refundMedia
                                     objItem.SetItem(1, 1, refundMedia.m_szVoucherCode)
-                                    objItem.SetItem(2, 1, cUtilities.FormatVal(refundMedia.m_dValue))
+                                    objItem.SetItem(2, 1, EposDatabase.cUtilities.FormatVal(refundMedia.m_dValue))
                                     arrItems.Add(objItem)
                                 End If
                             End If
@@ -487,11 +487,11 @@ Partial Public Class cEposEngine
                                                 For i As Integer = 0 To szVals.Length - 1
                                                     Select Case i
                                                         Case 0
-                                                            eApplyType = CType(cUtilities.StringToInt(szVals(i)), cICouponRequests.eApplyType)
+                                                            eApplyType = CType(EposDatabase.cUtilities.StringToInt(szVals(i)), cICouponRequests.eApplyType)
                                                         Case 1
-                                                            lMediaNo = cUtilities.StringToLong(szVals(i))
+                                                            lMediaNo = EposDatabase.cUtilities.StringToLong(szVals(i))
                                                         Case 2
-                                                            lMediaOffSet = cUtilities.StringToLong(szVals(i))
+                                                            lMediaOffSet = EposDatabase.cUtilities.StringToLong(szVals(i))
                                                     End Select
 
                                                 Next

@@ -50,7 +50,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
         Dim lBrandId As Long = 0
         Dim pepperLocationId As String = ""
         Dim keyRet As KEYRETURN_STRUCT = CheckNormalTransaction(objTrans, True)
-        If keyRet.iRetCode = ApiEnums.eRetCodes.GOOD_RETURN Then
+        If keyRet.iRetCode = eNumRetCode.ResultOK Then
             Dim objAtreemoLoyaltyResult As cEnterLoyaltyDetailsResult = Nothing
             Dim objLineItem As cTransItem = Nothing
             ' With no swipe number, the most recent customer line is used. With a swipe number,
@@ -254,7 +254,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
         objResult.m_dValue = dValue
         objResult.m_szJournalText = String.Empty
         Dim keyRet As KEYRETURN_STRUCT = CheckNormalTransaction(objTrans, True)
-        If keyRet.iRetCode = ApiEnums.eRetCodes.GOOD_RETURN Then
+        If keyRet.iRetCode = eNumRetCode.ResultOK Then
             ' When no loyalty card is on the transaction, the cashier must scan one before any
             ' check runs.
             If objTrans.LoyaltyCardNo.Length = 0 Then

@@ -129,7 +129,7 @@ Partial Public Class cEposEngine
             If objTrans.TrainingTrack Then
                 objResult.m_szText = cUsrTxt.NotAllowedInTrainingMode
                 objResult.m_bError = True
-            ElseIf gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
+            ElseIf cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
                 Dim oItems = objTrans.GetLineItemsNotCorrected(cTransItem.eLineTypes.ePlaytechNeonCustomer)
                 If oItems.Count > 0 Then
                     Dim oTransitem As cTransItem
@@ -178,7 +178,7 @@ Partial Public Class cEposEngine
                         ' Interface settings are read again on every lookup, so configuration
                         ' changes take effect without a restart.
                         Dim oPlaytechNeonOptions As cInterfaces.cPlaytechNeonInterface = (New cInterfaces).GetInterFace(cInterfaces.eInterfaceType.ePlaytechNeon)
-                        Dim objPlaytechNeon = New cPlaytechNeonRequests(objThisEcr, gblOptions.szAppPath, oPlaytechNeonOptions.URL, oPlaytechNeonOptions.TimeOut, gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eUseRedirect), gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ePlaytechNeonDoNotAccessDB), oPlaytechNeonOptions.UserName, oPlaytechNeonOptions.Password, cGlobalOptions.GetOption.LocationCode, oPlaytechNeonOptions.CasinoID)
+                        Dim objPlaytechNeon = New cPlaytechNeonRequests(objThisEcr, gblOptions.szAppPath, oPlaytechNeonOptions.URL, oPlaytechNeonOptions.TimeOut, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eUseRedirect), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ePlaytechNeonDoNotAccessDB), oPlaytechNeonOptions.UserName, oPlaytechNeonOptions.Password, cGlobalOptions.GetOption.LocationCode, oPlaytechNeonOptions.CasinoID)
                         Dim objCardInfo = objPlaytechNeon.GetCustomer(szCardNo)
                         ' A failed call and a successful call that returns no customer are
                         ' reported the same way, using the service's error text.
@@ -323,7 +323,7 @@ Partial Public Class cEposEngine
             If objTrans.TrainingTrack = True Then
                 objResult.m_szText = cUsrTxt.NotAllowedInTrainingMode
                 objResult.m_bError = True
-            ElseIf gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
+            ElseIf cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
                 ' Same rule as the other schemes: with redeeming twice off, an existing
                 ' uncorrected ThankQ line blocks another card. Only the last card number is kept,
                 ' for the message.
@@ -344,7 +344,7 @@ Partial Public Class cEposEngine
                     ResetKeyPad(bUnattended)
                 Else
                     Dim oThankQOptions As cInterfaces.cThankQInterface = (New cInterfaces).GetInterFace(cInterfaces.eInterfaceType.eThankQ, gblOptions.szAppPath)
-                    Dim oThankQRequests = New cThankQRequests(gblOptions.cThisECR, gblOptions.szAppPath, oThankQOptions.URL, oThankQOptions.TimeOut, gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eUseRedirect), gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ePlaytechNeonDoNotAccessDB), oThankQOptions.APIKey, oThankQOptions.UserName, oThankQOptions.Password, cGlobalOptions.GetOption.LocationCode)
+                    Dim oThankQRequests = New cThankQRequests(gblOptions.cThisECR, gblOptions.szAppPath, oThankQOptions.URL, oThankQOptions.TimeOut, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eUseRedirect), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ePlaytechNeonDoNotAccessDB), oThankQOptions.APIKey, oThankQOptions.UserName, oThankQOptions.Password, cGlobalOptions.GetOption.LocationCode)
                     Dim eDialogResult As DialogResult
 
                     ' With no card supplied, attended tills show a scan dialog. Unattended tills
@@ -404,7 +404,7 @@ Partial Public Class cEposEngine
                                     End If
                                     ' The card stored on the line is the one returned by the
                                     ' service, not the text that was entered.
-                                    objResult.m_objCustomer = objTrans.AddThankQCustomer(objJournal, CurrencySymbolFormatted, objMemberDetailsResult.m_szMembershipCardNumber, objMemberDetailsResult.DisplayName, objThisEcr, objCurrentClerk, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride, gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowTransactionRewind), objMemberDetailsResult.m_szSerialNumber, objMemberDetailsResult.m_szSchemeId)
+                                    objResult.m_objCustomer = objTrans.AddThankQCustomer(objJournal, CurrencySymbolFormatted, objMemberDetailsResult.m_szMembershipCardNumber, objMemberDetailsResult.DisplayName, objThisEcr, objCurrentClerk, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowTransactionRewind), objMemberDetailsResult.m_szSerialNumber, objMemberDetailsResult.m_szSchemeId)
                                     If bOK Then
                                         PrepareSubTotal(objJournal, gblOptions.szAppPath, False, objTrans, objCurrentClerk, objSalesBroadcast, objRearForm, objRearDisplay, objCCTVDevice, objThisEcr, objKeyEventArgs, bUnattended, False, True, False, cLog.eLogType.eNone)
                                     End If
@@ -452,7 +452,7 @@ Partial Public Class cEposEngine
             If objTrans.TrainingTrack Then
                 objResult.m_szText = cUsrTxt.NotAllowedInTrainingMode
                 objResult.m_bError = True
-            ElseIf gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
+            ElseIf cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
                 ' With redeeming twice off, an existing uncorrected 5Loyalty line blocks another
                 ' card. The last card number is kept for the message.
                 Dim oItems = objTrans.GetLineItemsNotCorrected(cTransItem.eLineTypes.e5LoyaltyCustomer)
@@ -500,7 +500,7 @@ Partial Public Class cEposEngine
             If objTrans.TrainingTrack = True Then
                 objResult.m_szText = cUsrTxt.NotAllowedInTrainingMode
                 objResult.m_bError = True
-            ElseIf gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
+            ElseIf cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False Then
                 ' With redeeming twice off, an existing uncorrected Atreemo line blocks another
                 ' card. The last card number is kept for the message.
                 Dim oItems = objTrans.GetLineItemsNotCorrected(cTransItem.eLineTypes.eAtreemoCustomer)
@@ -542,7 +542,7 @@ Partial Public Class cEposEngine
                 ' customer fields above are still returned to the caller.
                 If objResult.m_bError = False Then
                     If bAddToTransaction AndAlso Not objTrans Is Nothing Then ' Atreemo does not have an add customer option, just wish to see if the customer with this card number exist
-                        objResult.m_objCustomer = objTrans.AddAtreemoLoyaltyCustomer(objJournal, CurrencySymbolFormatted, objResult.m_szCardNo, objResult.m_szName, objThisEcr, objCurrentClerk, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride, gblGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowTransactionRewind), objResult.m_lPointsBalance, CDbl(objResult.m_dCashBalance), objResult.m_lCustomerNo, objResult.m_lLocationID, objResult.m_lBrandId, objResult.m_szCardNoHash, objResult.m_szExternalId, objResult.m_szExternalSource)
+                        objResult.m_objCustomer = objTrans.AddAtreemoLoyaltyCustomer(objJournal, CurrencySymbolFormatted, objResult.m_szCardNo, objResult.m_szName, objThisEcr, objCurrentClerk, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowTransactionRewind), objResult.m_lPointsBalance, CDbl(objResult.m_dCashBalance), objResult.m_lCustomerNo, objResult.m_lLocationID, objResult.m_lBrandId, objResult.m_szCardNoHash, objResult.m_szExternalId, objResult.m_szExternalSource)
                     End If
                 End If
             End If

@@ -170,7 +170,7 @@ Partial Public Class cEposEngine
                     If objTransItem.TotalValue <> 0 AndAlso objTransItem.LongData1 > 0 Then
                         ' The value date is taken from the till's business date, but the hour and
                         ' minute come from the current clock.
-                        Dim dtLedgerValueDate As Date = cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
+                        Dim dtLedgerValueDate As Date = EposDatabase.cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
                         Dim objLedgerDeposits As New cPosLinkLedgerDepositRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
                         Dim objLedgerDepositResult As SoapApis.LedgerReference.cLedgerDepositResult = objLedgerDeposits.RemoveLedgerDeposit(objTransItem.LongData1, dtLedgerValueDate.Day, dtLedgerValueDate.Month, dtLedgerValueDate.Year, Date.Now.Hour, Date.Now.Minute, currencyCode)
                         ' A null result means the request itself failed, so LastException is
@@ -194,7 +194,7 @@ Partial Public Class cEposEngine
                 If objTransItem.CreditType = cTransItem.eCreditType.eLedgerSettlement Then
                     If objTransItem.TotalValue <> 0 AndAlso objTransItem.LongData1 > 0 Then
                         Dim objLedgerDeposits As New cPosLinkLedgerDepositRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
-                        Dim dtLedgerValueDate As Date = cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
+                        Dim dtLedgerValueDate As Date = EposDatabase.cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
                         Dim objLedgerDepositResult As SoapApis.LedgerReference.cLedgerDepositResult = objLedgerDeposits.RemoveLedgerDeposit(objTransItem.LongData1, dtLedgerValueDate.Day, dtLedgerValueDate.Month, dtLedgerValueDate.Year, Date.Now.Hour, Date.Now.Minute, currencyCode)
                         If objLedgerDepositResult IsNot Nothing Then
                             If objLedgerDepositResult.m_eErrorCode = SoapApis.LedgerReference.eNumErrorStatus.Error Then
@@ -251,10 +251,10 @@ Partial Public Class cEposEngine
                             ' reversal without an error.
                             Dim objFields As String() = objTransItem.StringData1.Split(New Char() {","c})
                             If objFields.Length > 3 Then
-                                Dim lLedgerOffset As Long = cUtilities.StringToLong(objFields(1))
+                                Dim lLedgerOffset As Long = EposDatabase.cUtilities.StringToLong(objFields(1))
                                 If lLedgerOffset > 0 Then
                                     Dim objLedgerDeposits As New cPosLinkLedgerDepositRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
-                                    Dim dtLedgerValueDate As Date = cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
+                                    Dim dtLedgerValueDate As Date = EposDatabase.cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
                                     Dim objLedgerDepositResult As SoapApis.LedgerReference.cLedgerDepositResult = objLedgerDeposits.RemoveLedgerDeposit(lLedgerOffset, dtLedgerValueDate.Day, dtLedgerValueDate.Month, dtLedgerValueDate.Year, Date.Now.Hour, Date.Now.Minute, currencyCode)
                                     If objLedgerDepositResult IsNot Nothing Then
                                         If objLedgerDepositResult.m_eErrorCode = SoapApis.LedgerReference.eNumErrorStatus.Error Then
@@ -276,10 +276,10 @@ Partial Public Class cEposEngine
                         If objTransItem.StringData1.Length > 0 Then
                             Dim objFields As String() = objTransItem.StringData1.Split(New Char() {","c})
                             If objFields.Length > 3 Then
-                                Dim lLedgerOffset As Long = cUtilities.StringToLong(objFields(1))
+                                Dim lLedgerOffset As Long = EposDatabase.cUtilities.StringToLong(objFields(1))
                                 If lLedgerOffset > 0 Then
                                     Dim objLedgerDeposits As New cPosLinkLedgerDepositRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
-                                    Dim dtLedgerValueDate As Date = cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
+                                    Dim dtLedgerValueDate As Date = EposDatabase.cUtilities.MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year)
                                     Dim objLedgerDepositResult As SoapApis.LedgerReference.cLedgerDepositResult = objLedgerDeposits.RemoveLedgerDeposit(lLedgerOffset, dtLedgerValueDate.Day, dtLedgerValueDate.Month, dtLedgerValueDate.Year, Date.Now.Hour, Date.Now.Minute, currencyCode)
                                     If objLedgerDepositResult IsNot Nothing Then
                                         If objLedgerDepositResult.m_eErrorCode = SoapApis.LedgerReference.eNumErrorStatus.Error Then
@@ -369,12 +369,12 @@ Partial Public Class cEposEngine
                                         objRet.szText = objReverseResult.m_szError
                                         ' The card number is masked before it goes into the error
                                         ' title.
-                                        objRet.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", cUtilities.MaskCard(objTransItem.CardNoUsed))
+                                        objRet.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", EposDatabase.cUtilities.MaskCard(objTransItem.CardNoUsed))
                                     End If
                                 Else
                                     objRet.iRetCode = eNumRetCode.ResultError
                                     objRet.szText = objCardServer.LastException
-                                    objRet.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", cUtilities.MaskCard(objTransItem.CardNoUsed))
+                                    objRet.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", EposDatabase.cUtilities.MaskCard(objTransItem.CardNoUsed))
                                 End If
                                 objCardServer.Dispose()
                                 objCardServer = Nothing

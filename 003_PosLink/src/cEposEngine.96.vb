@@ -182,6 +182,28 @@ Partial Public Class cEposEngine
     End Sub
 
     ''' <summary>
+    ''' Leaves the current mode for the one above it and lays the screen out again: the payment,
+    ''' condiment, option and split bill screens go back to sales mode, the reward screens to the
+    ''' mode they were opened from, and every other mode to the main menu.
+    ''' </summary>
+    Public Sub DoExitModeEvent(ByRef objTrans As cTransaction)
+        Dim eLastMode As eMode = CurrentMode
+
+        Select Case CurrentMode
+            Case eMode.eMenu, eMode.eNONE
+                Exit Sub
+            Case eMode.ePaymentScreen, eMode.eCondmentMode, eMode.ePluOptions, eMode.eSplitBill
+                CurrentMode = eMode.eSalesMode
+            Case eMode.eAdjustmentRewards, eMode.eEmployeeRewards, eMode.eShowAdjustments
+                CurrentMode = m_objAdjustmentsRewardKeyboard.m_eExitToMode
+            Case Else
+                CurrentMode = eMode.eMenu
+        End Select
+
+        SafeDoLayout(eLastMode, objTrans)
+    End Sub
+
+    ''' <summary>
     ''' Restores the home keyboard for the current mode. In sales mode nothing changes while a
     ''' condiment is in progress, which shows as a non-empty main PLU key on the active condiment.
     ''' </summary>

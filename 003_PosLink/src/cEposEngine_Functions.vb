@@ -104,7 +104,7 @@ Partial Public Class cEposEngine
 
             If dValue = -1D Then
                 ' Up to 6 characters with 2 decimal places.
-                Dim objEnterValue As New frmEntry("Enter Pre-Auth Value", enumAccessType.eNone, 6, False, False, String.Empty)
+                Dim objEnterValue As New frmEntry("Enter Pre-Auth Value", cMagCardConfig.eNumCardTypes.eNone, 6, False, False, String.Empty)
                 objEnterValue.DecimalPlaces = 2
                 objEnterValue.ShowDialog(m_ObjBaseForm)
                 If objEnterValue.DialogResult = Windows.Forms.DialogResult.OK Then
@@ -357,7 +357,7 @@ Partial Public Class cEposEngine
 
             ' Up to 7 characters with 2 decimal places. Cancelling returns the default structure
             ' with no error and no limit set.
-            Dim objEnterValue As New frmEntry(cUsrTxt.Txt("Enter Max Spend"), enumAccessType.eNone, 7, False, False, String.Empty)
+            Dim objEnterValue As New frmEntry(cUsrTxt.Txt("Enter Max Spend"), cMagCardConfig.eNumCardTypes.eNone, 7, False, False, String.Empty)
             objEnterValue.DecimalPlaces = 2
             objEnterValue.ShowDialog(m_ObjBaseForm)
             If objEnterValue.DialogResult = Windows.Forms.DialogResult.OK Then

@@ -2,6 +2,40 @@ Imports EposDatabase
 Partial Public Class cEposEngine
     Inherits cEngineBase
 
+    ''' <summary>
+    ''' What a reward key built for the rewards keyboard redeems. The key's database ID carries it,
+    ''' and UseLoyaltyReward_Keyaction reads it back as an eUseRewardType, so the shared kinds take
+    ''' the same values. Hole punch and web lookup rewards have no eUseRewardType of their own.
+    ''' </summary>
+    Public Enum enumKey_Types
+        AdjustRewardPoints = eUseRewardType.eRedeemPoints
+        AdjustReward = eUseRewardType.eRedeemLoyaltyReward
+        AdjustStampReward = eUseRewardType.eRedeemStamp
+        AdjustRewardLoyaltyAdjustment = eUseRewardType.eRedeemLoyaltyAdjustment
+        AdjustRewardHolePunch = eUseRewardType.eRedeemEagleEyeReward + 1
+        AdjustRewardWebLookuup
+    End Enum
+
+    ''' <summary>
+    ''' How the Como entry dialogs format what is typed.
+    ''' </summary>
+    Public Enum eTextFormat
+        eSingles
+        eComoNo
+    End Enum
+
+    ''' <summary>
+    ''' Seconds a message box waits before it closes on its default button.
+    ''' </summary>
+    Public Enum eDefaultButtonTimeout
+        SomeUserInput = 30
+    End Enum
+
+    ''' <summary>
+    ''' The unit separator (ASCII 31) between the fields of a line in the loyalty files.
+    ''' </summary>
+    Private Shared ReadOnly strArray_Seperator_ASCII_31 As Char() = {ChrW(31)}
+
 
     Public Sub OnCompleteOrderProc(ByVal bDeductStock As Boolean, ByVal arrPLUS As ArrayList, ByVal objTransaction As EposDatabase.cTransaction, ByVal szCallingProc As String, ByVal objWebOrderTill As cECRRec, ByVal szDefaultClerkDesc As String)
         ' With no transaction, nothing happens.

@@ -66,7 +66,7 @@ Partial Public Class cEposEngine
         End If
 
         If eRes = frmPopupBase.eButtonSelected.eButton1 Then
-            Dim lTransactionID As Long = cUtilities.StringToLong(objTransItem.TransactionRef)
+            Dim lTransactionID As Long = EposDatabase.cUtilities.StringToLong(objTransItem.TransactionRef)
             ' If the reference yields zero or less, nothing is sent and no error is set. The line
             ' keeps its TransactionRef.
             If lTransactionID > 0 Then

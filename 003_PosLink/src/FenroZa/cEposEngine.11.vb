@@ -345,7 +345,7 @@ Partial Public Class cEposEngine
                     ' UserID matches the event's are sent with it.
                     Dim arrTransItems As ArrayList = objTrans.GetLineItemsNotCorrectedWithTransPOS(EposDatabase.cTransItem.eLineTypes.eLoyaltyVoucher_B, iTransPOS)
                     For Each objEvoucher As EposDatabase.cTransItem In arrTransItems
-                        If objEvoucher.VoucherSystem = CInt(cCheckLoyalty.eLoyaltySystemType.eEagleEyePOSConnect) AndAlso objEvoucher.UserID = objTranEvent.UserID Then
+                        If objEvoucher.VoucherSystem = EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.EagleEye AndAlso objEvoucher.UserID = objTranEvent.UserID Then
                             Dim objAccount As New cEagleEyeRequests.accountsRec
                             objAccount.m_szAccountId = objEvoucher.VoucherCodeUsed
                             objAccount.m_szWalletId = objEvoucher.WalletId
@@ -376,7 +376,7 @@ Partial Public Class cEposEngine
                 For Each objTransItem As EposDatabase.cTransItem In arrItems
                     ' Only vouchers still flagged NeedRedemption on the EagleEye voucher system
                     ' are redeemed.
-                    If objTransItem.NeedRedemption AndAlso objTransItem.VoucherSystem = cCheckLoyalty.eLoyaltySystemType.eEagleEyeVoucher Then
+                    If objTransItem.NeedRedemption AndAlso objTransItem.VoucherSystem = EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eVoucherSystemEagleEye Then
                         objJsonRequests10k.CheckVoucher(objTransItem.VoucherCodeUsed, objCurrentClerk, objTransItem.ReaderType, cEagleEyeRequests.eNumMessageType.eRedeem, objTransItem.TransactionRef, objTrans.RefundFlags.IsRefund, BaseCurrency)
                     End If
                 Next

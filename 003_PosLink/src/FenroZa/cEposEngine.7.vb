@@ -689,7 +689,7 @@ Partial Public Class cEposEngine
                   sImageFile = mainModule.gblOptions.szAppPath & "Images\Keyboard\" & rstAllergenRec.ImageFileName
                   ' A missing image file, like a record with no image name, falls back to the
                   ' single shared alert icon so the allergen is still flagged.
-                  If cUtilities.FileExists(sImageFile) Then
+                  If EposDatabase.cUtilities.FileExists(sImageFile) Then
                     If htImages.ContainsKey(sImageFile) = False Then
                       htImages.Add(sImageFile, sImageFile)
                     End If
@@ -722,7 +722,7 @@ Partial Public Class cEposEngine
                 If Not rstAllergenRec Is Nothing Then
                   If rstAllergenRec.ImageFileName.Length > 0 Then
                     Dim sImage As String = mainModule.gblOptions.szAppPath & "Images\Keyboard\" & rstAllergenRec.ImageFileName
-                    If cUtilities.FileExists(sImage) Then
+                    If EposDatabase.cUtilities.FileExists(sImage) Then
                       If htImages.ContainsKey(sImage) = False Then
                         htImages.Add(sImage, sImage)
                       End If

@@ -405,13 +405,13 @@ Partial Public Class cEposEngine
                                     If objDidixCredit.m_bError = True Then
                                         objKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                                         objKeyReturn.szText = objDidixCredit.m_szError
-                                        objKeyReturn.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", cUtilities.MaskCard(objTransItem.CardNoUsed))
+                                        objKeyReturn.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", EposDatabase.cUtilities.MaskCard(objTransItem.CardNoUsed))
 
                                     End If
                                 Else
                                     objKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                                     objKeyReturn.szText = objFusion.LastException
-                                    objKeyReturn.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", cUtilities.MaskCard(objTransItem.CardNoUsed))
+                                    objKeyReturn.szMsgBoxTitleText = cUsrTxt.Txt("Didix Error Card #1", EposDatabase.cUtilities.MaskCard(objTransItem.CardNoUsed))
 
                                 End If
 
