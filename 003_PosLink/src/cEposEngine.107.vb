@@ -11,23 +11,23 @@ Partial Public Class cEposEngine : Inherits cEngineBase
     ''' </summary>
     Private Function OpenTable(ByRef objJournal As CustomJournal, _
                                ByRef objTrans As cTransaction, _
-                               ByVal eType As cTransaction.eTrackType, _
-                               ByVal bShowMoveItems As Boolean, _
-                               ByVal lTableNo As Long, _
-                               ByVal bCheckTablePlan As Boolean, _
-                               ByVal bCheckLogoffOnTableXFerFlag As Boolean, _
-                               ByVal bIfTableCurrentlyOpenReturnTrue As Boolean, _
-                               ByRef objCurrentClerk As cClerkRec, _
-                               ByRef objKeyEventArgs As PosLinkKeyEventArgs, _
-                               ByRef objRearForm As CustomControl.frmRearScreen, _
-                               ByVal bUnattended As Boolean, _
-                               ByVal bIgnoreReservationPrompt As Boolean, _
-                               ByVal szReservationCheckID As String, _
-                               ByVal szTableReservationRef As String, _
-                               ByVal objFromTablePlanRec As CustomControl.TablePlanDetRec, _
-                               ByRef objRearDisplay As cRearDisplay, _
-                               ByRef objSalesBroadcast As cSalesBroadcast, _
-                               ByRef objCCTVDevice As cCCTVDevice) As Boolean
+                               Optional ByVal eType As cTransaction.eTrackType = cTransaction.eTrackType.eTab, _
+                               Optional ByVal bShowMoveItems As Boolean = True, _
+                               Optional ByVal lTableNo As Long = 0, _
+                               Optional ByVal bCheckTablePlan As Boolean = False, _
+                               Optional ByVal bCheckLogoffOnTableXFerFlag As Boolean = False, _
+                               Optional ByVal bIfTableCurrentlyOpenReturnTrue As Boolean = False, _
+                               Optional ByRef objCurrentClerk As cClerkRec = Nothing, _
+                               Optional ByRef objKeyEventArgs As PosLinkKeyEventArgs = Nothing, _
+                               Optional ByRef objRearForm As CustomControl.frmRearScreen = Nothing, _
+                               Optional ByVal bUnattended As Boolean = False, _
+                               Optional ByVal bIgnoreReservationPrompt As Boolean = False, _
+                               Optional ByVal szReservationCheckID As String = "", _
+                               Optional ByVal szTableReservationRef As String = "", _
+                               Optional ByVal objFromTablePlanRec As CustomControl.TablePlanDetRec = Nothing, _
+                               Optional ByRef objRearDisplay As cRearDisplay = Nothing, _
+                               Optional ByRef objSalesBroadcast As cSalesBroadcast = Nothing, _
+                               Optional ByRef objCCTVDevice As cCCTVDevice = Nothing) As Boolean
 
         Dim lTable As Long
         Dim objTracking As New cTracking

@@ -92,7 +92,7 @@ Partial Public Class cEposEngine
                 objTracking.Close()
                 If arrTracks.Count > 0 Then
                     For Each objTrackMaster In arrTracks
-                        Log(gblOptions.szAppPath, cLog.eLogType.ProgressLog, "Delete Track Type: " & objTrackMaster.TrackTypeString & " GUID: " & objTrackMaster.FileName & " In SendOpenTracksToStockNet", cLog.SeverityLevel.Information)
+                        cLog.Log(gblOptions.szAppPath, cLog.eLogType.ProgressLog, "Delete Track Type: " & objTrackMaster.TrackTypeString & " GUID: " & objTrackMaster.FileName & " In SendOpenTracksToStockNet", cLog.SeverityLevel.Information)
                         objTrackMaster.DeleteTrack(gblOptions.szAppPath, objThisEcr)
                     Next
                 End If
@@ -199,7 +199,7 @@ Partial Public Class cEposEngine
             End If
             If Date.Compare(dtNow, dtNextBusDate) < 0 Then Exit Do
 
-            Log(gblOptions.szAppPath, eLog, "In GetBusDates Adding Date: " & FormatDateString(dtCurrentBusDate, True) & " Because " & FormatDateTime(dtNow) & " >= " & FormatDateTime(dtNextBusDate))
+            cLog.Log(gblOptions.szAppPath, eLog, "In GetBusDates Adding Date: " & FormatDateString(dtCurrentBusDate, True) & " Because " & FormatDateTime(dtNow) & " >= " & FormatDateTime(dtNextBusDate))
 
             arrBusDates.Add(dtCurrentBusDate)
             dtCurrentBusDate = dtCurrentBusDate.AddDays(1)
@@ -238,7 +238,7 @@ ByRef objThisECR As cECRRec _
                 End If
 
                 Dim dtCurrentBusDate As DateTime = MakeDate(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year, cGlobalOptions.GetOption.BusDayStartHour, cGlobalOptions.GetOption.BusDayStartMin, 0)
-                Log(gblOptions.szAppPath, cLog.eLogType.TransactionLog, "In CheckBusDateProcess Got " & arrBusDates.Count & " BusDateStartHour = " & cGlobalOptions.GetOption.BusDayStartHour & " Current BusDate = " & dtCurrentBusDate.Year & "/" & dtCurrentBusDate.Month & "/" & dtCurrentBusDate.Day & " " & dtCurrentBusDate.Hour & ":" & dtCurrentBusDate.Minute & ":" & dtCurrentBusDate.Second)
+                cLog.Log(gblOptions.szAppPath, cLog.eLogType.TransactionLog, "In CheckBusDateProcess Got " & arrBusDates.Count & " BusDateStartHour = " & cGlobalOptions.GetOption.BusDayStartHour & " Current BusDate = " & dtCurrentBusDate.Year & "/" & dtCurrentBusDate.Month & "/" & dtCurrentBusDate.Day & " " & dtCurrentBusDate.Hour & ":" & dtCurrentBusDate.Minute & ":" & dtCurrentBusDate.Second)
 
                 ' The last entry is the most recent ended day. With a single entry it equals the
                 ' current bus date, so only the first end-of-day pass below runs.
@@ -292,7 +292,7 @@ ByRef objThisECR As cECRRec _
 
                     DoEndOfDayProc(objLabel, gblOptions.objCurrentTransaction, bFromBoot, dtNewBusDate, False, Nothing, objKeyEventArgs, bUnattended, True, objRearDisplay, GetCurrentSession(), objThisECR)
                 End If
-                Log(gblOptions.szAppPath, cLog.eLogType.TransactionLog, "Out CheckBusDateProcess New Bus Date: " & FormatDateString(gblOptions.cThisECR.BusinessDate, True))
+                cLog.Log(gblOptions.szAppPath, cLog.eLogType.TransactionLog, "Out CheckBusDateProcess New Bus Date: " & FormatDateString(gblOptions.cThisECR.BusinessDate, True))
 
             Else
                 UpdateControlText(objLabel, "Current Business Date OK")
@@ -313,7 +313,7 @@ ByRef objThisECR As cECRRec _
                         If m_iLastIncorrectBusDateErrorDay <> Date.Now.Day Then    'Only pop the message up once a day
                             m_iLastIncorrectBusDateErrorDay = Date.Now.Day
                             If bUnattended = False Then
-                                SafeShowMsgBox(cUsrTxt.Txt("Business Date Error"), cUsrTxt.Txt("Please Check Your Business Date/Ecr Time As It Looks Incorrect"), eMsgBoxType.msgOk, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+                                SafeShowMsgBox(cUsrTxt.Txt("Business Date Error"), cUsrTxt.Txt("Please Check Your Business Date/Ecr Time As It Looks Incorrect"), eDefaultButtonTimeout.SomeUserInput, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
                             End If
                         End If
                     End If

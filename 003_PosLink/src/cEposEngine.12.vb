@@ -233,7 +233,7 @@ Partial Public Class cEposEngine
 
                                                                     ' The help call is raised only when
                                                                     ' ProcessMediaFinal succeeds.
-                                                                    If cProcessMediaFinalResult.m_iRetCode = ReturnCodes.eSuccess Then
+                                                                    If cProcessMediaFinalResult.m_iRetCode = eNumRetCode.ResultOK Then
                                                                         'Throw local B2B HelpRequest
                                                                         SendUDPHelpCall(Guid.NewGuid.ToString(), szTrackDescription & " " & szRet & " " & FormatVal("", dPaid), cUsrTxt.Txt("Customer Paid"), True, True, cTransItem.eAddSource.eZapperAdd)
                                                                     End If

@@ -467,7 +467,7 @@ Partial Public Class cEposEngine
     ''' </summary>
     Private Function ClerkSecurityOverride(ByVal objCurrentClerk As EposDatabase.cClerkRec, _
                                  ByVal szDialogPrompt As String, _
-                                 ByVal bUnattended As Boolean, ByRef objTrans As EposDatabase.cTransaction, ByVal bShowPreWarningDialog As Boolean) As cClerkSecurityOverrideResult
+                                 ByVal bUnattended As Boolean, ByRef objTrans As EposDatabase.cTransaction, Optional ByVal bShowPreWarningDialog As Boolean = False) As cClerkSecurityOverrideResult
 
         Dim objResult As New cClerkSecurityOverrideResult
         ' Dialogs must run on the base form's thread, so a call from another thread re-enters this

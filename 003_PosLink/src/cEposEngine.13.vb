@@ -537,12 +537,12 @@ Partial Public Class cEposEngine
             Select Case SafeShowMsgBox("New Install", "Install WorldPay ?", 30, "Fixed PED", "Pay At Table", "Cancel", "", frmPopupBase.eButtonSelected.eButton3)
                 Case frmPopupBase.eButtonSelected.eButton1
                     With New frmInstallSoftware(frmInstallSoftware.eInstallType.eWorldPayFixedPed, True, False)
-                        .ShowDialog(m_ObjBaseForm())
+                        .ShowDialog(m_ObjBaseForm)
                         .Dispose()
                     End With
                 Case frmPopupBase.eButtonSelected.eButton2
                     With New frmInstallSoftware(frmInstallSoftware.eInstallType.eWorldPayAtTable, True, False)
-                        .ShowDialog(m_ObjBaseForm())
+                        .ShowDialog(m_ObjBaseForm)
                         .Dispose()
                     End With
                 Case frmPopupBase.eButtonSelected.eButton3

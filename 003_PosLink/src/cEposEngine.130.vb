@@ -620,4 +620,43 @@ Partial Public Class cEposEngine
     End Property
 
 #End Region
+
+    ''' <summary>
+    ''' Sets the journal's currency: the base currency symbol for the subtotal, and the first
+    ''' other-currency media, when it has a rate, as the alternative subtotal. With lMediaNo above
+    ''' zero only a change to that media's rate is shown.
+    ''' </summary>
+    Private Sub InitJournalCurrency(ByVal lMediaNo As Long)
+        If m_ObjJournal Is Nothing Then Exit Sub
+
+        If m_ObjJournal.InvokeRequired Then
+            Try
+                m_ObjJournal.Invoke(New Action(Of Long)(AddressOf InitJournalCurrency), lMediaNo)
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            Exit Sub
+        End If
+
+        Dim objAltMedia As cMediaRec = Nothing
+        Dim objMedia As New cMedia
+        If objMedia.Open("Select * From Medias Where OtherCurrency = 1 Order By MediaNo", False) Then
+            If Not objMedia.EOF Then
+                objAltMedia = New cMediaRec
+                objAltMedia.InitFromDatabase(objMedia)
+            End If
+        End If
+        objMedia.Close()
+
+        If lMediaNo > 0 AndAlso (objAltMedia Is Nothing OrElse objAltMedia.m_lMediaNo <> lMediaNo) Then Exit Sub
+
+        m_ObjJournal.SubTotalCurrencyString = CurrencySymbolFormatted
+        If objAltMedia IsNot Nothing AndAlso objAltMedia.m_dExchRate > 0 Then
+            m_ObjJournal.AltSubTotalCurrencyString = objAltMedia.OtherCurrencyType
+            m_ObjJournal.AltSubTotalExchRate = objAltMedia.m_dExchRate
+            m_ObjJournal.ShowAltSubTotal = True
+        Else
+            m_ObjJournal.ShowAltSubTotal = False
+        End If
+    End Sub
 End Class

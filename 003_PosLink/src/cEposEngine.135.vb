@@ -320,7 +320,7 @@ Partial Public Class cEposEngine
         If objTrans IsNot Nothing Then
             If iAreaNo > 0 Then
                 If objTrans.SeatingArea <> iAreaNo Then
-                    Dim objPrinterArea As cSeatingAreasRec = New cSeatingAreas().FindCache(iAreaNo)
+                    Dim objPrinterArea As cSeatingAreasRec = New EposDatabase.cSeatingAreas().FindCache(iAreaNo)
                     If Not objPrinterArea Is Nothing Then
                         Dim objCurrencySettings As cGlobalSettings.cCurrencySettings = CType((New cGlobalSettings).GetInterFace(cGlobalSettings.eGlobalSettingsType.eCurrencySettings), cGlobalSettings.cCurrencySettings)
                         objTrans.ChangeSeatingArea(objJournal, objPrinterArea, objCurrencySettings.CurrencySymbol, objCurrentClerk, objThisEcr, Nothing, Nothing, False, Nothing, False)

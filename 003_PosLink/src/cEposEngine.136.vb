@@ -387,4 +387,20 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Writes the transaction to its track file and reads it back, up to five times, until the
+    ''' file reads back whole.
+    ''' </summary>
+    Private Function SerializeWithVerify(ByVal objTrans As cTransaction, ByVal szFileNameForTrack As String) As Boolean
+        If objTrans Is Nothing Then Return False
+
+        For iTry As Integer = 1 To 5
+            Dim szErr As String = String.Empty
+            If objTrans.Serialize(szFileNameForTrack, szErr) >= 1 Then
+                If cTransaction.Deserialize(szFileNameForTrack, False, Nothing) IsNot Nothing Then Return True
+            End If
+        Next
+        Return False
+    End Function
 End Class

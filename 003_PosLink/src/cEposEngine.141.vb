@@ -423,25 +423,25 @@ Partial Public Class cEposEngine
                                                      , ByRef objFromKeyboard As CustomControl.KeyboardControl _
                                                      , ByVal dUseQty As Double _
                                                      , ByVal bIgnoreCondiments As Boolean _
-                                                     , bFromChain As Boolean _
-                                                     , bFromMacro As Boolean _
-                                                     , dPrice As Decimal _
-                                                     , bPriceOverride As Boolean _
-                                                     , dWeight As Decimal _
-                                                     , bWeightOverride As Boolean _
-                                                     , ByRef objKeyEventArgs As PosLinkKeyEventArgs _
-                                                     , ByRef objRearForm As CustomControl.frmRearScreen _
-                                                     , ByVal bUnattended As Boolean _
-                                                     , ByVal lPreSalesDetID As Long _
-                                                     , ByRef objCurrentClerk As EposDatabase.cClerkRec _
-                                                     , ByRef objRearDisplay As EposDatabase.cRearDisplay _
-                                                     , ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast _
-                                                     , ByRef objCCTVDevice As EposDatabase.cCCTVDevice _
-                                                     , ByVal szKeypadValue As String _
-                                                     , ByVal iUseModifier As Integer _
-                                                     , ByVal iUsePromptGroup As Integer _
-                                                     , ByVal iUsePriceLevel As Integer _
-                                                     , ByVal lUsePrintGroup As Long) As KEYRETURN_STRUCT
+                                                     , Optional bFromChain As Boolean = False _
+                                                     , Optional bFromMacro As Boolean = False _
+                                                     , Optional dPrice As Decimal = 0 _
+                                                     , Optional bPriceOverride As Boolean = False _
+                                                     , Optional dWeight As Decimal = 0 _
+                                                     , Optional bWeightOverride As Boolean = False _
+                                                     , Optional ByRef objKeyEventArgs As PosLinkKeyEventArgs = Nothing _
+                                                     , Optional ByRef objRearForm As CustomControl.frmRearScreen = Nothing _
+                                                     , Optional ByVal bUnattended As Boolean = False _
+                                                     , Optional ByVal lPreSalesDetID As Long = 0 _
+                                                     , Optional ByRef objCurrentClerk As EposDatabase.cClerkRec = Nothing _
+                                                     , Optional ByRef objRearDisplay As EposDatabase.cRearDisplay = Nothing _
+                                                     , Optional ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast = Nothing _
+                                                     , Optional ByRef objCCTVDevice As EposDatabase.cCCTVDevice = Nothing _
+                                                     , Optional ByVal szKeypadValue As String = "" _
+                                                     , Optional ByVal iUseModifier As Integer = 0 _
+                                                     , Optional ByVal iUsePromptGroup As Integer = 0 _
+                                                     , Optional ByVal iUsePriceLevel As Integer = 0 _
+                                                     , Optional ByVal lUsePrintGroup As Long = 0) As KEYRETURN_STRUCT
 
         PLU_Keyaction = New KEYRETURN_STRUCT
 

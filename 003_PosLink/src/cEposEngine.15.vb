@@ -443,10 +443,10 @@ Partial Public Class cEposEngine
     End Function
 
     Private Function RemoveTrack(ByVal objTracking As cTracking, ByRef objTrans As EposDatabase.cTransaction,
-                                 ByVal bLogoffClerk As Boolean, ByRef ObjBaseForm As Form, lTransactionNo As Long,
-                                 ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal bFinal As Boolean, lFinalMedia As Long, bUserPressedMedia As Boolean, objJournal As CustomControl.CustomJournal,
-                                 objBillLodge As cBillLodgeProcess, ByRef objPosError As EposDatabase.cPosError, objThisEcr As EposDatabase.cECRRec,
-                                 objPepperNotifications As cTabNotifications, szAppPath As String, bUnattended As Boolean, iSessionNo As Integer) As cTracking.cStoreTrackResult
+                                 Optional ByVal bLogoffClerk As Boolean = False, Optional ByRef ObjBaseForm As Form = Nothing, Optional lTransactionNo As Long = 0,
+                                 Optional ByRef objCurrentClerk As EposDatabase.cClerkRec = Nothing, Optional ByVal bFinal As Boolean = False, Optional lFinalMedia As Long = 0, Optional bUserPressedMedia As Boolean = False, Optional objJournal As CustomControl.CustomJournal = Nothing,
+                                 Optional objBillLodge As cBillLodgeProcess = Nothing, Optional ByRef objPosError As EposDatabase.cPosError = Nothing, Optional objThisEcr As EposDatabase.cECRRec = Nothing,
+                                 Optional objPepperNotifications As cTabNotifications = Nothing, Optional szAppPath As String = "", Optional bUnattended As Boolean = False, Optional iSessionNo As Integer = 0) As cTracking.cStoreTrackResult
         Dim objRes As cTracking.cStoreTrackResult = Nothing
         ' Returns Nothing when no tracking object is given, and kitchen handling is skipped in
         ' that case.

@@ -199,7 +199,7 @@ Partial Public Class cEposEngine
                         objInstoreOrders.SetFields("Training", objKioskTrans.TrainingTrack)
 
                         If Not (objKioskTrans Is Nothing) Then
-                            objKioskTrans.OrderType = eNumOrderType.eInstore
+                            objKioskTrans.OrderType = cTransaction.eNumOrderType.eInstore
                             cTracking.InitPriceLevel(Nothing, Nothing, objKioskTrans, Nothing, objKioskClerk, objEcr, Nothing, Nothing, Nothing)
                             ' The terminal's default seat area is applied only when the new
                             ' transaction has none. The order's own seating area is applied later,
@@ -473,7 +473,7 @@ Partial Public Class cEposEngine
                                                 ' when finalisation returned some. Otherwise the
                                                 ' bill code is printed only when finalisation gave
                                                 ' no receipt text.
-                                                If (objPosLinkOrder.PrintOption <> cKioskBase.ePrintoptions.eNoPrint) Then
+                                                If (objPosLinkOrder.PrintOption <> cPepperRequests.ePrintOption.eNone) Then
                                                     If (szReceiptText.Length = 0) Then
                                                         szReceiptText = DoPrintBillCode(objPosLinkOrder, objKioskTrans, objKioskClerk, objEcr)
                                                     End If

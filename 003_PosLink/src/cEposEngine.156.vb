@@ -712,7 +712,7 @@ Partial Public Class cEposEngine
 												' Receipt text is only returned when a print option
 												' was requested. The bill code is printed if payment
 												' produced no receipt text.
-												If objPosLinkOrder.PrintOption <> ePrintOption.NotSet Then
+												If objPosLinkOrder.PrintOption <> cPepperRequests.ePrintOption.eNone Then
 
 													If szKioskOrderReceiptText.Length = 0 Then
 														szKioskOrderReceiptText = DoPrintBillCode(objPosLinkOrder, objTrans, objKioskClerk, objEcr)

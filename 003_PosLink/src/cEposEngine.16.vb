@@ -70,12 +70,12 @@ Partial Public Class cEposEngine
     ''' </summary>
     ''' <returns>Store Result</returns>
     ''' <remarks></remarks>
-    Private Function StoreTrack(objTrack As cTracking, ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, lClerkToRelease As Long,
-                                bSendToKPsIfTable As Boolean, bSendToKPsIfTab As Boolean, bAddTrackStoreMarker As Boolean, bBillRelease As Boolean, bHoldClerkToTable As Boolean, bAddShutDownMessage As Boolean,
-                                bShowCantConnectError As Boolean, bResetTrackNumber As Boolean, bSetEFTLock As Boolean, objResInterface As cResTableInterface, ByRef objBaseForm As Form,
-                                bPrintKPItemsToLocalReceipt As Boolean, ByRef objCurrentClerk As cClerkRec, ByRef objRearForm As CustomControl.frmRearScreen, bReleaseClerkLockOnLogoffForTables As Boolean, bReleaseClerkLockOnLogoffForTabs As Boolean,
-                                objBillLodge As cBillLodgeProcess, objThisEcr As cECRRec, ByRef objPosError As cPosError, szFromFunction As String, bUnattended As Boolean, objPepperNotifications As cTabNotifications, szAppPath As String,
-                                ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, iSessionNo As Integer) As cTracking.cStoreTrackResult
+    Private Function StoreTrack(objTrack As cTracking, ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, Optional lClerkToRelease As Long = -1,
+                                Optional bSendToKPsIfTable As Boolean = False, Optional bSendToKPsIfTab As Boolean = False, Optional bAddTrackStoreMarker As Boolean = False, Optional bBillRelease As Boolean = False, Optional bHoldClerkToTable As Boolean = False, Optional bAddShutDownMessage As Boolean = False,
+                                Optional bShowCantConnectError As Boolean = False, Optional bResetTrackNumber As Boolean = False, Optional bSetEFTLock As Boolean = False, Optional objResInterface As cResTableInterface = Nothing, Optional ByRef objBaseForm As Form = Nothing,
+                                Optional bPrintKPItemsToLocalReceipt As Boolean = False, Optional ByRef objCurrentClerk As cClerkRec = Nothing, Optional ByRef objRearForm As CustomControl.frmRearScreen = Nothing, Optional bReleaseClerkLockOnLogoffForTables As Boolean = False, Optional bReleaseClerkLockOnLogoffForTabs As Boolean = False,
+                                Optional objBillLodge As cBillLodgeProcess = Nothing, Optional objThisEcr As cECRRec = Nothing, Optional ByRef objPosError As cPosError = Nothing, Optional szFromFunction As String = "", Optional bUnattended As Boolean = False, Optional objPepperNotifications As cTabNotifications = Nothing, Optional szAppPath As String = "",
+                                Optional ByRef objRearDisplay As cRearDisplay = Nothing, Optional ByRef objCCTVDevice As cCCTVDevice = Nothing, Optional ByRef objSalesBroadcast As cSalesBroadcast = Nothing, Optional iSessionNo As Integer = 0) As cTracking.cStoreTrackResult
         Dim objRet As cTracking.cStoreTrackResult = Nothing
         If Not objTrack Is Nothing Then
             If Not objTrans Is Nothing Then

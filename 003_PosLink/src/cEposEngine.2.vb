@@ -157,8 +157,8 @@ Partial Public Class cEposEngine
             ' An unfinished order is totalled without completing it, and no tax lines are
             ' returned.
             Dim objTotals As cGetTotalsResult = e.m_objKioskOrderResult.m_objTransaction.GetTotals(False)
-            e.AmountPaid = objTotals.m_dTotalTakings
-            e.AmountDue = objTotals.m_dSaleTotal - e.AmountPaid
+            e.AmountPaid = CDec(objTotals.m_dTotalTakings)
+            e.AmountDue = CDec(objTotals.m_dSaleTotal) - e.AmountPaid
             e.TaxLines = Nothing
             If Not e.m_objKioskOrderResult.m_szTrackFile Is Nothing AndAlso e.m_objKioskOrderResult.m_szTrackFile.Length > 0 AndAlso Not e.m_objKioskOrderResult.m_objTransaction Is Nothing Then
                 ' Cleared before printing, so the printed bill and the serialized transaction both

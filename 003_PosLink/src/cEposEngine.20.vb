@@ -111,7 +111,7 @@ Partial Public Class cEposEngine
                   Dim objUpdateStatusResult As cResTableInterface.cUpdateStatusResult
                   objUpdateStatusResult = m_objResInterface.UpdateStatus(objOpenTrans, objCurrentClerk, eStatus, True)
 
-                  If objUpdateStatusResult.m_eErrorState = eNumErrorState.OK Then
+                  If objUpdateStatusResult.m_eErrorState = cResTableInterface.eNumErrorState.eNoError Then
 
                     objReturn.szText = "Reservation Status Set To " & objUpdateStatusResult.m_szStatusDescription
                     objReturn.szMsgBoxTitleText = "Status"
@@ -172,7 +172,7 @@ Partial Public Class cEposEngine
               Dim objUpdateStatusResult As cResTableInterface.cUpdateStatusResult
               objUpdateStatusResult = m_objResInterface.UpdateStatus(objTrans, objCurrentClerk, eStatus, True)
 
-              If objUpdateStatusResult.m_eErrorState = eNumErrorState.OK Then
+              If objUpdateStatusResult.m_eErrorState = cResTableInterface.eNumErrorState.eNoError Then
 
                 objReturn.szText = "Reservation Status Set To " & objUpdateStatusResult.m_szStatusDescription
                 objReturn.szMsgBoxTitleText = "Status"

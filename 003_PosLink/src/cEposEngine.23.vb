@@ -641,7 +641,7 @@ Partial Public Class cEposEngine
                                                                         bUnattended, m_objTabNotifications, PosLink.mainModule.gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, _
                                                                         GetCurrentSession)
 
-            If bStoreTrack.m_eStatus = StatusEnums.eNumStatus.NoError Then
+            If bStoreTrack.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
 
                 ' After storing the track we must move to the newly opened track for further processing of key events
                 SetTransToNULL(PosLink.mainModule.gblOptions.szAppPath, objTrans, "OpenTrackFromFunction")

@@ -24,10 +24,10 @@ Partial Public Class cEposEngine
                                         ByRef objRearForm As CustomControl.frmRearScreen, _
                                         ByRef objCurrentClerk As EposDatabase.cClerkRec, _
                                         ByVal bUnattended As Boolean, _
-                                        ByRef objRearDisplay As EposDatabase.cRearDisplay, _
-                                        ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, _
-                                        ByRef objCCTVDevice As EposDatabase.cCCTVDevice, _
-                                        ByVal objThisEcr As EposDatabase.cECRRec) As KEYRETURN_STRUCT
+                                        Optional ByRef objRearDisplay As EposDatabase.cRearDisplay = Nothing, _
+                                        Optional ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast = Nothing, _
+                                        Optional ByRef objCCTVDevice As EposDatabase.cCCTVDevice = Nothing, _
+                                        Optional ByVal objThisEcr As EposDatabase.cECRRec = Nothing) As KEYRETURN_STRUCT
 
         Dim Result As KEYRETURN_STRUCT
 

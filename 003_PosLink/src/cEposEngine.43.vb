@@ -240,7 +240,7 @@ Partial Public Class cEposEngine
 
     End Sub
 
-    Public Sub SafeInitMainKeyboard(ByVal lLevel As Long, ByVal bForceRefresh As Boolean, ByVal bAddToHistoryList As Boolean, ByVal bSpeak As Boolean, ByRef objTrans As EposDatabase.cTransaction, ByVal iPageNo As Integer)
+    Public Sub SafeInitMainKeyboard(ByVal lLevel As Long, Optional ByVal bForceRefresh As Boolean = False, Optional ByVal bAddToHistoryList As Boolean = False, Optional ByVal bSpeak As Boolean = False, Optional ByRef objTrans As EposDatabase.cTransaction = Nothing, Optional ByVal iPageNo As Integer = 1)
         If (m_objMainKeyboard Is Nothing) Then Exit Sub
 
         If (m_objMainKeyboard.InvokeRequired) Then
@@ -533,6 +533,112 @@ Partial Public Class cEposEngine
                 m_objStatusBarTop.SetAltPaneText(iPane, String.Empty)
             End If
         End If
+    End Sub
+
+    Public Sub StatusBarBottomText(ByVal iPane As CustomControl.StatusBarControl.eStatusTypes, ByVal szMsg As String)
+        If (m_objStatusBarBottom Is Nothing) Then Exit Sub
+
+        If m_objStatusBarBottom.InvokeRequired Then
+            Try
+                m_objStatusBarBottom.Invoke(InvokeStatusBarBottomText, New Object() {iPane, szMsg})
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+        Else
+            If (szMsg Is Nothing) Then
+                szMsg = String.Empty
+            End If
+
+            m_objStatusBarBottom.SetPaneText(iPane, szMsg)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Sets the alternate text of a pane of the bottom status bar.
+    ''' </summary>
+    Public Sub StatusBarAltBottomText(ByVal iPane As CustomControl.StatusBarControl.eStatusTypes, ByVal szMsg As String)
+        If (m_objStatusBarBottom Is Nothing) Then Exit Sub
+
+        If m_objStatusBarBottom.InvokeRequired Then
+            Try
+                m_objStatusBarBottom.Invoke(InvokeStatusBarAltBottomText, New Object() {iPane, szMsg})
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+        Else
+            If (szMsg Is Nothing) Then
+                szMsg = String.Empty
+            End If
+
+            m_objStatusBarBottom.SetAltPaneText(iPane, szMsg)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows the terminal's business date on the bottom status bar.
+    ''' </summary>
+    Private Sub UpdateBusinessDate()
+        If gblOptions.cThisECR Is Nothing Then Exit Sub
+        StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eLeftCustomable, gblOptions.cThisECR.BusinessDate.ToShortDateString)
+    End Sub
+
+    ''' <summary>
+    ''' Shows this terminal's number and description on the bottom status bar.
+    ''' </summary>
+    Private Sub UpdateThisTerminal()
+        If gblOptions.cThisECR Is Nothing Then Exit Sub
+        StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eConnectionStatus, cUsrTxt.Txt("Terminal") & " " & gblOptions.cThisECR.EcrNo & " " & gblOptions.cThisECR.Description)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the tracking master on the bottom status bar, or local mode when there is none.
+    ''' </summary>
+    Private Sub UpdateMasterTerminal()
+        If cTracking.MasterTerminal.EcrNo < 1 Then
+            StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.NormalText, cUsrTxt.Txt("Local Mode"))
+        Else
+            StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.NormalText, cUsrTxt.Txt("Master") & " " & cTracking.MasterTerminal.EcrNo)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows whether receipts print on the bottom status bar.
+    ''' </summary>
+    Private Sub UpdateReceiptStatus()
+        If RecieptOn Then
+            StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eRightCustomable, cUsrTxt.Txt("Receipt On"))
+        Else
+            StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eRightCustomable, cUsrTxt.Txt("Receipt Off"))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows the company and location this terminal reports under on the bottom status bar.
+    ''' </summary>
+    Private Sub UpdateIRCLocation()
+        StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eConnectionInfo, (CompanyDescription & " " & LocationDescription).Trim)
+    End Sub
+
+    ''' <summary>
+    ''' Finds this location's tracking master in the terminal file. With none, the till works in
+    ''' local mode, and bWantNoMasterMessage tells the clerk so.
+    ''' </summary>
+    Private Sub InitMasterTerminal(ByVal bWantNoMasterMessage As Boolean)
+        If gblOptions.cThisECR Is Nothing Then Exit Sub
+
+        Dim objMaster As cECRRec = New cIRCFile().FindMasterTerminal(gblOptions.cThisECR.EcrLocation)
+        If objMaster Is Nothing Then
+            cTracking.m_objMasterTerminal = New cECRRec
+            gblOptions.cThisECR.IsMaster = False
+            If bWantNoMasterMessage Then
+                SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("No Tracking Master Found"), DATADUMPCHECK_SECONDS, cUsrTxt.Txt("OK"))
+            End If
+        Else
+            cTracking.MasterTerminal.InitFromEcrRec(objMaster)
+            gblOptions.cThisECR.IsMaster = (objMaster.EcrNo = gblOptions.cThisECR.EcrNo)
+        End If
+
+        UpdateMasterTerminal()
     End Sub
 
 #End Region

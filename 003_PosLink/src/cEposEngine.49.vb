@@ -368,4 +368,45 @@ Partial Public Class cEposEngine
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' Reads the licence file again after it was rewritten (a pay code, a grace code or licence
+    ''' data from the server), so the licence details the till checks are the new ones.
+    ''' </summary>
+    Private Sub UpdateSerial()
+        gblOptions.objLicenceInfo.PopulateMembers(gblOptions.szAppPath & "Licence.Lic")
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.ErrorMsg, "Licence Reread: " & gblOptions.objLicenceInfo.m_lLicenceNo & " Days: " & gblOptions.objLicenceInfo.RemainingDays)
+    End Sub
+
+    ''' <summary>
+    ''' Asks the file import service about this till's licence. Licence data the service sends is
+    ''' written to the licence file and read again. With bAutoDiscover the service also names the
+    ''' web services' address, and the four service URLs are set from it and saved. The next
+    ''' automatic check is put an hour ahead.
+    ''' </summary>
+    Private Sub CheckLicenceFile(ByVal bAutoDiscover As Boolean)
+        m_dtLastAutoDiscoverCheck = Date.Now.AddHours(1)
+        If cGlobalOptions.OptionsInitalized = False OrElse gblOptions.cThisECR Is Nothing OrElse gblOptions.objLicenceInfo Is Nothing Then Exit Sub
+
+        Dim objRequests As New cEPOSFileImportRequests(cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.cThisECR, gblOptions.szAppPath, gblOptions.szVersionString, gblOptions.objProxyDetails)
+        Dim objResult As cEPOSFileImportRequests.CheckLicenceResult = objRequests.CheckLicenceFile(cFunctions.eFileTypes.eAutoDis, gblOptions.objLicenceInfo.m_lLicenceNo, gblOptions.objLicenceInfo.PcSerialNo, gblOptions.objLicenceInfo.m_bPayCodeEntered,
+                            gblOptions.objLicenceInfo.Paycode, gblOptions.szVersionString, gblOptions.objLicenceInfo.DaysToExpire, gblOptions.objLicenceInfo.m_bExtraCodeEntered, CInt(gblOptions.objLicenceInfo.PCSerialNoGenMethod), gblOptions.objLicenceInfo.RemainingDays, gblOptions.bDotNet4Compatable, gblOptions.eTLS12Status)
+        objRequests.Dispose()
+        If objResult Is Nothing Then Exit Sub
+
+        If objResult.FileLength > 0 AndAlso objResult.Data IsNot Nothing Then
+            If gblOptions.objLicenceInfo.WriteDataFromServer(gblOptions.szAppPath, objResult.Data) Then UpdateSerial()
+        End If
+
+        If bAutoDiscover AndAlso objResult.WebServiceURL IsNot Nothing AndAlso objResult.WebServiceURL.Length > 0 Then
+            Dim szURL As String = objResult.WebServiceURL
+            If Not szURL.EndsWith("/") Then szURL &= "/"
+            cGlobalOptions.GetOption.FileImportServiceURL = szURL & "FileImportService"
+            cGlobalOptions.GetOption.SalesPostingServiceURL = szURL & "EposDataImport"
+            cGlobalOptions.GetOption.LoyaltyWebServiceURL = szURL & "LoyaltyWebService"
+            cGlobalOptions.GetOption.WebOrdersServiceURL = szURL & "StockNetAPI"
+            cGlobalOptions.SaveOptions()
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.Interfaces, "AutoDiscovery " & szURL)
+        End If
+    End Sub
 End Class

@@ -337,8 +337,8 @@ Partial Public Class cEposEngine
         If Not FunctionBar Is Nothing Then FunctionBar.MouseEventsDisabled = bDisable
         If Not NumericKeyboard Is Nothing Then NumericKeyboard.MouseEventsDisabled = bDisable
         If Not QuickServiceKeyboard Is Nothing Then QuickServiceKeyboard.MouseEventsDisabled = bDisable
-        If Not TablePlan Is Nothing Then TablePlan.MouseEventsDisabled = bDisable
-        If Not TablePlanKey Is Nothing Then TablePlanKey.MouseEventsDisabled = bDisable
+        If Not m_objTablePlan Is Nothing Then m_objTablePlan.MouseEventsDisabled = bDisable
+        If Not m_objTablePlanKey Is Nothing Then m_objTablePlanKey.MouseEventsDisabled = bDisable
     End Sub
 
     Public Sub EnableKeyboards()
@@ -631,4 +631,26 @@ Partial Public Class cEposEngine
 #End Region
 
 
+
+    ''' <summary>
+    ''' Asks for a clerk by sign-on code, card or finger, titled szTitle when it is not empty. The
+    ''' code entered, the way it was entered and the dialog result come back through the ByRef
+    ''' arguments; the clerk is returned only when the dialog ended with OK.
+    ''' </summary>
+    Private Function GetClerkID(ByRef lClerkNo As Long, ByRef eLogonType As cClerkRec.eLogonType, ByRef eResult As System.Windows.Forms.DialogResult, ByVal szTitle As String) As cClerkRec
+        Dim objClerk As cClerkRec = Nothing
+        Dim objClerkEntry As New frmClerkEntry
+
+        If szTitle IsNot Nothing AndAlso szTitle.Length > 0 Then objClerkEntry.Title = szTitle
+        objClerkEntry.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
+        objClerkEntry.ShowDialog(m_ObjBaseForm)
+
+        eResult = objClerkEntry.DialogResult
+        lClerkNo = objClerkEntry.ClerkID
+        eLogonType = cClerkRec.eLogonType.eClerkNumber
+        If eResult = System.Windows.Forms.DialogResult.OK Then objClerk = objClerkEntry.ClerkEntered
+
+        objClerkEntry.Dispose()
+        Return objClerk
+    End Function
 End Class

@@ -32,8 +32,8 @@ Partial Public Class cEposEngine
             Else
                 arrRemoveAdjustmentLines.Clear()
             End If
-            Dim objPriceLevel As cPricelevels
-            objPriceLevel = New cPricelevels
+            Dim objPriceLevel As EposDatabase.cPricelevels
+            objPriceLevel = New EposDatabase.cPricelevels
             Dim objPriceLevelRec As cPriceLevelsRec
             objPriceLevelRec = objPriceLevel.FindCache(iPriceLevel)
             If objPriceLevelRec Is Nothing = False Then

@@ -7,7 +7,7 @@ Partial Public Class cEposEngine
     ''' for refunds, and may be lowered or replaced. On failure m_iRetCode is ResultError, and
     ''' m_szText may be empty after a cancel.
     ''' </summary>
-    Private Function HandleStockNetDeposit(ByVal dValue As Double, ByVal iMediaNo As Integer, ByRef objTrans As EposDatabase.cTransaction, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal bUnattended As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs, objEcrRec As EposDatabase.cECRRec, ByVal szDescriptionRef As String, ByVal RefLookupType As EngineEnums.eRefLookupType, szCurrency As String, bUseFullDepositBalance As Boolean) As cMediaCardResult
+    Private Function HandleStockNetDeposit(ByVal dValue As Double, ByVal iMediaNo As Integer, ByRef objTrans As EposDatabase.cTransaction, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal bUnattended As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs, objEcrRec As EposDatabase.cECRRec, ByVal szDescriptionRef As String, ByVal RefLookupType As EngineEnums.eRefLookupType, Optional szCurrency As String = "", Optional bUseFullDepositBalance As Boolean = False) As cMediaCardResult
         Dim objResult As New cMediaCardResult
         objResult.m_szText = String.Empty
         objResult.m_iRetCode = EngineEnums.eNumRetCode.ResultOK

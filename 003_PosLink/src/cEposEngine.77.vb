@@ -165,7 +165,7 @@ Partial Public Class cEposEngine
         If gblOptions.cThisECR.PosMode = EposDatabase.cECRRec.eNumPosMode.eKiosk Then
             ' This only acts when the key was processed and event dispatch was not suppressed. A
             ' KioskStartKeyboard of 0 turns off the return to the home keyboard.
-            If objRetValue.iRetCode = eKeyReturnCodes.eKeyProcessed AndAlso objRetValue.bIgnoreEventsDispatch = False Then
+            If objRetValue.iRetCode = eNumRetCode.ResultOK AndAlso objRetValue.bIgnoreEventsDispatch = False Then
                 If Not objTrans Is Nothing Then
                     ' The first processed key marks the start screen as passed. Every branch,
                     ' including one with no transaction, still leaves the start keyboard for the
@@ -195,4 +195,59 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Loads every table plan level and its tables into the table plan, on the plan's thread.
+    ''' </summary>
+    Private Sub SafeInitPlan(ByRef objLabel As Windows.Forms.Label)
+        If m_objTablePlan Is Nothing Then Exit Sub
+
+        If m_objTablePlan.InvokeRequired Then
+            Try
+                m_objTablePlan.Invoke(New DelegateInitTablePlan(AddressOf SafeInitPlan), New Object() {objLabel})
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            Exit Sub
+        End If
+
+        SyncLock m_objInitTablePlanLock
+            UpdateControlText(objLabel, "Initializing Table Plan")
+
+            Dim rstTableHead As New cTablePlanHead
+            If rstTableHead.Open("SELECT * From TablePlanHead Order By LevelNo", True) Then
+                While Not rstTableHead.EOF
+                    Dim objTableHeadRec As New cTablePlanHeadRec
+                    rstTableHead.InitHeadRec(objTableHeadRec)
+                    m_objTablePlan.AddHeader(gblOptions.szAppPath, CInt(objTableHeadRec.m_Level), objTableHeadRec.m_ScreenHeight, objTableHeadRec.m_ScreenWidth,
+                                             objTableHeadRec.BackImage, objTableHeadRec.Description, objTableHeadRec.m_bIgnoreTableReservations)
+                    rstTableHead.MoveNext()
+                End While
+            End If
+            rstTableHead.Close()
+
+            Dim rstTablePlanDet As New cTablePlanDet
+            If rstTablePlanDet.Open("SELECT * From TablePlanDet Order By LevelNo, TableNo", True) Then
+                While Not rstTablePlanDet.EOF
+                    Dim objTable As New TablePlanDetRec
+                    objTable.m_lTableNo = rstTablePlanDet.LongValue("TableNo")
+                    objTable.m_lLevelNo = rstTablePlanDet.LongValue("LevelNo")
+                    objTable.m_X1 = rstTablePlanDet.IntValue("xPos")
+                    objTable.m_Y1 = rstTablePlanDet.IntValue("yPos")
+                    objTable.m_lHeight = rstTablePlanDet.IntValue("Height")
+                    objTable.m_lWidth = rstTablePlanDet.IntValue("Width")
+                    objTable.m_TblType = rstTablePlanDet.IntValue("TableType")
+                    objTable.Caption = rstTablePlanDet.StringValue("Description")
+                    objTable.m_iSeatsAccross = rstTablePlanDet.IntValue("SeatsAccross")
+                    objTable.m_iSeatsDown = rstTablePlanDet.IntValue("SeatsDown")
+                    objTable.m_bAutoSizeTable = rstTablePlanDet.BoolValue("AutoSizeTable")
+                    objTable.m_lJoinedToTableNo = rstTablePlanDet.LongValue("TableJoinNo")
+                    objTable.ResTableRef = rstTablePlanDet.StringValue("ResTableRef")
+                    m_objTablePlan.SetTable(objTable.m_lLevelNo, objTable.m_lTableNo, 0, objTable)
+                    rstTablePlanDet.MoveNext()
+                End While
+            End If
+            rstTablePlanDet.Close()
+        End SyncLock
+    End Sub
 End Class

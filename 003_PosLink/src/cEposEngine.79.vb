@@ -20,7 +20,7 @@ Partial Public Class cEposEngine
     ''' transaction fetched for the clerk. The order of the steps below decides which numbers,
     ''' receipts and partner calls see the finished sale.
     ''' </summary>
-    Public Function ProcessMediaFinal(ByVal objThisECR As EposDatabase.cECRRec, ByVal szAppPath As String, ByRef objJournal As CustomControl.CustomJournal, ByRef objTransaction As EposDatabase.cTransaction, ByVal objMediaRec As EposDatabase.cMediaRec, ByVal bFromPaymentScreen As Boolean, ByVal lCIDTotal As Long, ByVal objMediaItem As cTransItem, ByVal bUnattended As Boolean, ByRef objCurrentClerk As cClerkRec, ByVal dCompMediaTendered As Decimal, ByVal iReceiptPrinterNo As Integer, ByVal objClerkSecurity As cClerkSecurityRec, ByVal bValueWasAutoCalc As Boolean, ByVal bManualValueEntry As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUserPressedMedia As Boolean, ByVal bPaymentFromWebOrder As Boolean, ByVal ObjBaseForm As frmBase, ByVal lEcrLocation As Long, ByVal eFromSource As cTransItem.eAddSource, ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByVal bFromVoid As Boolean, ByVal bIgnoreKPKVSending As Boolean, ByVal bPrintReceipt As Boolean, ByRef objNotifications As cTabNotifications, ByVal bIgnoreCompulsoryReceipt As Boolean, ByVal eOrderType As cStockNetConnection.enumOrderType, ByVal ePrintTextPrinterType As cPrinters.eNumPrinterModels, ByVal eOrderPrintMode As cPepperRequests.ePrintOption) As cProcessMediaFinalResult
+    Public Function ProcessMediaFinal(ByVal objThisECR As EposDatabase.cECRRec, ByVal szAppPath As String, ByRef objJournal As CustomControl.CustomJournal, ByRef objTransaction As EposDatabase.cTransaction, Optional ByVal objMediaRec As EposDatabase.cMediaRec = Nothing, Optional ByVal bFromPaymentScreen As Boolean = False, Optional ByVal lCIDTotal As Long = -1, Optional ByVal objMediaItem As cTransItem = Nothing, Optional ByVal bUnattended As Boolean = False, Optional ByRef objCurrentClerk As cClerkRec = Nothing, Optional ByVal dCompMediaTendered As Decimal = 0, Optional ByVal iReceiptPrinterNo As Integer = 0, Optional ByVal objClerkSecurity As cClerkSecurityRec = Nothing, Optional ByVal bValueWasAutoCalc As Boolean = False, Optional ByVal bManualValueEntry As Boolean = False, Optional ByRef objKeyEventArgs As PosLinkKeyEventArgs = Nothing, Optional ByRef objRearForm As CustomControl.frmRearScreen = Nothing, Optional ByVal bUserPressedMedia As Boolean = False, Optional ByVal bPaymentFromWebOrder As Boolean = False, Optional ByVal ObjBaseForm As frmBase = Nothing, Optional ByVal lEcrLocation As Long = 0, Optional ByVal eFromSource As cTransItem.eAddSource = cTransItem.eAddSource.Unknown, Optional ByRef objRearDisplay As cRearDisplay = Nothing, Optional ByRef objSalesBroadcast As cSalesBroadcast = Nothing, Optional ByRef objCCTVDevice As cCCTVDevice = Nothing, Optional ByVal bFromVoid As Boolean = False, Optional ByVal bIgnoreKPKVSending As Boolean = False, Optional ByVal bPrintReceipt As Boolean = False, Optional ByRef objNotifications As cTabNotifications = Nothing, Optional ByVal bIgnoreCompulsoryReceipt As Boolean = False, Optional ByVal eOrderType As cStockNetConnection.enumOrderType = cStockNetConnection.enumOrderType.eUnknown, Optional ByVal ePrintTextPrinterType As cPrinters.eNumPrinterModels = cPrinters.eNumPrinterModels.eUnknown, Optional ByVal eOrderPrintMode As cPepperRequests.ePrintOption = cPepperRequests.ePrintOption.eNone) As cProcessMediaFinalResult
 
         Dim objExternalDevices As EposDatabase.cExternalDevices
         Dim dCashTendered As Decimal = Nothing
@@ -330,7 +330,7 @@ Partial Public Class cEposEngine
                                 If dChange <> 0 Then
                                     'await a response
                                     cLog.Log(szAppPath, cLog.eLogType.eKeyLog, "In ProcessMediaFinal TransGUID = " & szTransactionGUID & " In ShowChangeDialog")
-                                    m_frmChangeDlg = New frmMsgBox(String.Empty, cUsrTxt.Txt("Change") & ": " & cEposEngine.FormatVal(szChangeCurrencySymbol, dChange))
+                                    m_frmChangeDlg = New frmMsgBox(String.Empty, cUsrTxt.Txt("Change") & ": " & FormatVal(szChangeCurrencySymbol, dChange))
                                     m_frmChangeDlg.initOK()
                                     m_frmChangeDlg.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
                                     m_frmChangeDlg.StartPosition = FormStartPosition.CenterScreen
@@ -1315,4 +1315,12 @@ Partial Public Class cEposEngine
     End Function
 #End Region
 
+
+    ''' <summary>
+    ''' Shows an error that stops the till working, with no time-out, and logs it as severe.
+    ''' </summary>
+    Private Sub ShowPosHaltError(ByVal szTitle As String, ByVal szError As String)
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eError, szTitle & ": " & szError, cLog.SeverityLevel.Severe)
+        SafeShowMsgBox(cUsrTxt.Txt(szTitle), szError & vbNewLine & cUsrTxt.Txt("POS Halted - Contact Support"), 0, cUsrTxt.Txt("OK"))
+    End Sub
 End Class

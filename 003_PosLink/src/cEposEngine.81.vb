@@ -112,7 +112,7 @@ Partial Public Class cEposEngine
             If objTrans.SeatingArea > 0 Then
                 Dim objSeatAreaRec As cSeatingAreasRec
 
-                objSeatAreaRec = New cSeatingAreas().FindCache(objTrans.SeatingArea)
+                objSeatAreaRec = New EposDatabase.cSeatingAreas().FindCache(objTrans.SeatingArea)
 
                 If objSeatAreaRec IsNot Nothing Then
 
@@ -133,7 +133,7 @@ Partial Public Class cEposEngine
 
                         ' The loyalty prompt appears only before any uncorrected order line
                         ' exists.
-                        If objTrans.GetLineItemsNotCorrected(eLineTypes.eOrder).Count = 0 Then
+                        If objTrans.GetLineItemsNotCorrected(cTransItem.eLineTypes.eOrder).Count = 0 Then
                             bPromptLoy = True
                         End If
 
@@ -343,11 +343,11 @@ Partial Public Class cEposEngine
         objReturn.iRetCode = eNumRetCode.ResultOK
 
         If objTrans IsNot Nothing Then
-            Dim objSeatAreaTable As cSeatingAreas
+            Dim objSeatAreaTable As EposDatabase.cSeatingAreas
             Dim lSelectedArea As Long = 0
             Dim objSeatAreaRec As cSeatingAreasRec = Nothing
 
-            objSeatAreaTable = New cSeatingAreas()
+            objSeatAreaTable = New EposDatabase.cSeatingAreas()
             objReturn.iRetCode = eNumRetCode.ResultOK
             objReturn.bResetFunctionBarPage = True
 

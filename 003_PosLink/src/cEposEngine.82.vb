@@ -18,7 +18,7 @@ Partial Public Class cEposEngine
     ''' Builds the condiment keyboard for objcond.ListNo and draws the given page. It returns True
     ''' only if at least one visible PLU button was placed.
     ''' </summary>
-    Public Function InitCondimentKeyboard(ByRef objJournal As CustomControl.CustomJournal, ByVal objcond As EposDatabase.cCondiment, ByVal iPage As Integer, ByVal bForceRefresh As Boolean, ByVal bSetEditPlu As Boolean, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef objTrans As EposDatabase.cTransaction) As Boolean
+    Public Function InitCondimentKeyboard(ByRef objJournal As CustomControl.CustomJournal, ByVal objcond As EposDatabase.cCondiment, Optional ByVal iPage As Integer = 1, Optional ByVal bForceRefresh As Boolean = False, Optional ByVal bSetEditPlu As Boolean = False, Optional ByRef objCurrentClerk As EposDatabase.cClerkRec = Nothing, Optional ByRef objTrans As EposDatabase.cTransaction = Nothing) As Boolean
         Dim eOldMode As EngineEnums.eMode = Me.CurrentMode
         CurrentMode = EngineEnums.eMode.eCondmentMode
         ' Redraws stay suspended while the buttons are built. Every normal path reaches the reset

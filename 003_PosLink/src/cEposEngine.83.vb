@@ -36,7 +36,7 @@ Partial Public Class cEposEngine
     ''' loyalty card (card rewards, points, stamps, card adjustments). With objTrans Nothing, only
     ''' the Exit key can be returned.
     ''' </summary>
-    Private Function GetAllowedAdjustments(ByRef objTrans As cTransaction, ByVal bAddExit As Boolean, ByVal eShowType As cLoyaltyRewards.eLoyaltyType) As cGetAllowedAdjustmentsResult
+    Private Function GetAllowedAdjustments(ByRef objTrans As cTransaction, Optional ByVal bAddExit As Boolean = False, Optional ByVal eShowType As cLoyaltyRewards.eLoyaltyType = Nothing) As cGetAllowedAdjustmentsResult
         Dim objReturnInfo As New cGetAllowedAdjustmentsResult
         If objTrans Is Nothing = False Then
             Dim arrAutoAdjustments As New ArrayList

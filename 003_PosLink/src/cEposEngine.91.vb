@@ -122,7 +122,7 @@ Partial Public Class cEposEngine
                         result.m_szText = cUsrTxt.Txt("No Card Number")
                     End If
                 Else
-                    drEntry = DialogResult.OK
+                    drEntry = System.Windows.Forms.DialogResult.OK
                 End If
 
                 If drEntry = Windows.Forms.DialogResult.OK Then
@@ -293,7 +293,7 @@ ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, objThisEcr As cECRRec) 
                         result.m_szError = cUsrTxt.Txt("No Card Number")
                     End If
                 Else
-                    drEntry = DialogResult.OK
+                    drEntry = System.Windows.Forms.DialogResult.OK
                 End If
 
                 If drEntry = Windows.Forms.DialogResult.OK Then

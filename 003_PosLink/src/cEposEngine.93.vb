@@ -474,7 +474,7 @@ Partial Class cEposEngine
                         ' minus paid-outs. For example, 10.00 to pay with a 12.00 line and no
                         ' paid-outs leaves -2.00 and is refused as negative.
                         Dim lSandCTotal As Decimal = objTotals.m_dTotalToPay - lLineTotal - objTotals.m_dDrsPaidOut
-                        Dim dLineTotal As Double = Convert.ToDouble(lLineTotal)
+                        Dim dLineTotal As Double = System.Convert.ToDouble(lLineTotal)
 
                         ' In a refund the line value is negated before the tests, so a -4.00
                         ' refund line counts as 4.00. With -3.00 to pay, -3.00 - (-4.00) = 1.00,

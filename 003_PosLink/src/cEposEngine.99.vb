@@ -102,7 +102,7 @@ Partial Public Class cEposEngine
       frm.Size = camSize
       frm.ShowDialog(m_ObjBaseForm)
       If frm.DialogResult = Windows.Forms.DialogResult.OK Then
-         Dim objPlu As cPlu = frm.SelectedPlu
+         Dim objPlu As Long = frm.SelectedPlu
       Else
          ' Cancelling keeps the function bar on its current page.
          objKeyReturn.bResetFunctionBarPage = False

@@ -455,7 +455,7 @@ Partial Public Class cEposEngine
     ''' True the keypad is reset after its text is read, so a second call returns 0. With no keypad
     ''' the text is "0", giving 0. Nothing text also gives 0.
     ''' </summary>
-    Public Function KeyPadValue(ByVal bClearVal As Boolean) As Double
+    Public Function KeyPadValue(Optional ByVal bClearVal As Boolean = False) As Double
 
         'Returns a double value from keypad entry.
         'This allows for the quantity to have to decimal point

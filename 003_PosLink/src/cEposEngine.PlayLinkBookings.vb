@@ -158,9 +158,9 @@ Partial Public Class cEposEngine
 
                                     objBookingRec = objFrmAvailability.ReturnData
 
-                                    lArea = objFrmAvailability.SelectedArea
+                                    lArea = objFrmAvailability.SelectedArea.m_iOffset
                                     iQty = objFrmAvailability.Quantity
-                                    dtSlot = objFrmAvailability.SelectedSlot
+                                    dtSlot = objFrmAvailability.SelectedSlot.m_dtStartTime
 
                             End Select
 

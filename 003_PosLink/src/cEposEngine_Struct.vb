@@ -36,6 +36,28 @@ Partial Public Class cEposEngine
     ''' </summary>
     Private Shared ReadOnly strArray_Seperator_ASCII_31 As Char() = {ChrW(31)}
 
+    ''' <summary>
+    ''' The picture list layout a list dialog opens with; the dialog reads it as the least number of
+    ''' entries that are shown as buttons.
+    ''' </summary>
+    Public Enum eListViewType
+        ePic500_75_1Hor = 1
+    End Enum
+
+    ''' <summary>
+    ''' What an entry dialog takes; frmEntry reads it as its longest entry, and a numerical entry
+    ''' has no set length.
+    ''' </summary>
+    Public Enum EntryType
+        eNumerical = 0
+    End Enum
+
+    ' The logs the loyalty file senders write to.
+    Private Const LOGTYPE_THANKQ_FILE_SEND As cLog.eLogType = cLog.eLogType.eLoyalty
+    Private Const LOGTYPE_PLAYTECH_NEON_FILE_SENDER As cLog.eLogType = cLog.eLogType.eLoyalty
+    Private Const LOGTYPE_EAGLE_EYE_FILE_SETNDER As cLog.eLogType = cLog.eLogType.EAGLEEYE
+    Private Const LOGTYPE_ATREEMO_FILE_SENDER As cLog.eLogType = cLog.eLogType.eLoyalty
+
 
     Public Sub OnCompleteOrderProc(ByVal bDeductStock As Boolean, ByVal arrPLUS As ArrayList, ByVal objTransaction As EposDatabase.cTransaction, ByVal szCallingProc As String, ByVal objWebOrderTill As cECRRec, ByVal szDefaultClerkDesc As String)
         ' With no transaction, nothing happens.

@@ -504,5 +504,65 @@ Partial Public Class cEposEngine
         objChargeItem.m_dValue += dValue
     End Sub
 
+
+    ''' <summary>
+    ''' Opens the customer's rear screen on the second monitor, when there is one. A small device
+    ''' has no rear screen.
+    ''' </summary>
+    Private Sub InitRearScreen(ByRef objLabel As Windows.Forms.Label)
+        If m_eDeviceMode = enumDeviceMode.eSmallDevice Then Exit Sub
+
+        If m_ObjBaseForm IsNot Nothing AndAlso m_ObjBaseForm.InvokeRequired Then
+            Try
+                m_ObjBaseForm.Invoke(New DelegateInitRearScreen(AddressOf InitRearScreen), New Object() {objLabel})
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            Exit Sub
+        End If
+
+        If Windows.Forms.Screen.AllScreens.Length < 2 Then
+            CloseRearScreen()
+            Exit Sub
+        End If
+
+        UpdateControlText(objLabel, "Initializing Rear Screen")
+        If m_objRearForm Is Nothing Then m_objRearForm = New CustomControl.frmRearScreen
+        InitRearScreenProperties()
+        m_objRearForm.Show()
+    End Sub
+
+    ''' <summary>
+    ''' Fits the rear screen to the second monitor and applies its picture delay and journal fonts.
+    ''' </summary>
+    Private Sub InitRearScreenProperties()
+        If m_objRearForm Is Nothing Then Exit Sub
+
+        Dim arrScreens As Windows.Forms.Screen() = Windows.Forms.Screen.AllScreens
+        If arrScreens.Length > 1 Then
+            m_objRearForm.StartPosition = Windows.Forms.FormStartPosition.Manual
+            m_objRearForm.Bounds = arrScreens(1).Bounds
+        End If
+
+        Dim objRearDisplaySettings As EposDatabase.cGlobalSettings.cRearDisplaySettings = CType(m_rstGlobalSettings.GetInterFace(EposDatabase.cGlobalSettings.eGlobalSettingsType.eRearDisplaySettings), EposDatabase.cGlobalSettings.cRearDisplaySettings)
+        If objRearDisplaySettings IsNot Nothing Then m_objRearForm.PictureDelay = objRearDisplaySettings.RearScreenPictureDelay
+        If m_ObjJournal IsNot Nothing AndAlso gblOptions.cThisECR IsNot Nothing Then m_objRearForm.InitJournalFonts(m_ObjJournal, gblOptions.cThisECR.RearJournalFontSize)
+    End Sub
+
+    ''' <summary>
+    ''' Closes the rear screen, if one is open.
+    ''' </summary>
+    Private Sub CloseRearScreen()
+        If m_objRearForm Is Nothing Then Exit Sub
+
+        Dim objRearForm As CustomControl.frmRearScreen = m_objRearForm
+        m_objRearForm = Nothing
+        Try
+            objRearForm.Close()
+            objRearForm.Dispose()
+        Catch ex As Exception
+            DoAssert(ex)
+        End Try
+    End Sub
 End Class
 End Namespace

@@ -385,9 +385,9 @@ Partial Public Class cEposEngine : Inherits cEngineBase
     ''' </summary>
     Private Function PaymentScreen(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction,
                                    ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
-                                   ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean,
-                                   ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice,
-                                   ByVal objSalesBroadcast As cSalesBroadcast, ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
+                                   ByRef objRearForm As CustomControl.frmRearScreen, Optional ByVal bUnattended As Boolean = False,
+                                   Optional ByRef objRearDisplay As cRearDisplay = Nothing, Optional ByRef objCCTVDevice As cCCTVDevice = Nothing,
+                                   Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing) As KEYRETURN_STRUCT
 
         Dim theReturnInfo As KEYRETURN_STRUCT = New KEYRETURN_STRUCT
 

@@ -532,5 +532,14 @@ Partial Public Class cEposEngine
         Return res
     End Function
 
+
+    ''' <summary>
+    ''' Speaks a kiosk keyboard's text to the customer. Empty text says nothing.
+    ''' </summary>
+    Private Sub Speekit(ByVal szText As String)
+        If szText Is Nothing OrElse szText.Length = 0 Then Exit Sub
+        If m_objSpeech Is Nothing Then m_objSpeech = New Speech.cSpeech
+        m_objSpeech.Speak(szText)
+    End Sub
 End Class
 End Namespace

@@ -315,8 +315,8 @@ Partial Public Class cEposEngine
         cEngineBase.DoAssert(ex)
       End Try
 
-      cEposEngine.StopSendFailedVouchersThread()
-      cEposEngine.StopSendFailedHTTPThread()
+      StopSendFailedVouchersThread()
+      StopSendFailedHTTPThread()
 
       Me.StopFileSendThreads()
 
