@@ -1,4 +1,4 @@
-Public Class cTCPClient2
+Partial Public Class cTCPClient2
 
     Public Class TrackResult
 
@@ -6,20 +6,29 @@ Public Class cTCPClient2
         Public bLocalTrack As Boolean
         Public bNewTransCreated As Boolean
         Public EFTLockedOnECR As Integer
+        Public eReturn As cTCPClient2.eNumTrackResultReturnCodes
         Public lFileSize As Long
         Public lItemsOnTrack As Long
         Public LockedOnEcr As Integer
         Public LockedToClerk As Long
+        Public objTrans As cTransaction
         Public szError As String
         Public szFileName As String
         Public szSentToKPs As String
         Public szSentToKVs As String
         Public TrackDescription As String
+
+        Public ReadOnly Property TrackLockedToClerk() As Long
+            Get
+                Return LockedToClerk
+            End Get
+        End Property
     End Class
 
     Public Class cCashDecRequiredResult
 
         Public m_bCashDecRequired As Boolean
+        Public m_objEcrRec As cECRRec
     End Class
 
     Public Class cChangeTransactionGUIDResult
@@ -32,6 +41,7 @@ Public Class cTCPClient2
 
     Public Class cGetAdvancedPLUOpeningBalances
 
+        Public m_arrItems As cPluStockQtyBalance.cPluStockQtyBalanceRec()
         Public m_bError As Boolean
         Public m_szError As String
     End Class
@@ -48,16 +58,31 @@ Public Class cTCPClient2
         Public m_dTotalSold As Double
         Public m_dTotalWasted As Double
         Public m_szError As String
+
+        Public ReadOnly Property TotalBalance() As Double
+            Get
+                Return m_dBalance
+            End Get
+        End Property
     End Class
 
     Public Class cGetInstoreTransactionResult
+
+        Public m_bError As Boolean
+        Public m_objTransaction As cTransaction
+        Public m_szError As String
     End Class
 
     Public Class cGetKioskTransactionResult
+
+        Public m_bError As Boolean
+        Public m_objTransaction As cTransaction
+        Public m_szError As String
     End Class
 
     Public Class cGetRandomCodesResult
 
+        Public m_arrCodes As String()
         Public m_bError As Boolean
         Public m_szError As String
     End Class
@@ -78,11 +103,13 @@ Public Class cTCPClient2
     Public Class cGetTrackForBillPrintResult
 
         Public m_bError As Boolean
+        Public m_objTrans As cTransaction
         Public m_szError As String
     End Class
 
     Public Class cInStoreOrdersTillRec
 
+        Public m_arrRecords As cInStoreOrders.cInStoreOrdersRec()
         Public m_bError As Boolean
         Public m_iTerminalNo As Integer
         Public m_szError As String
@@ -96,6 +123,7 @@ Public Class cTCPClient2
 
     Public Class cKioskOrdersTillRec
 
+        Public m_arrRecords As cKioskOrders.cKioskOrdersRec()
         Public m_bError As Boolean
         Public m_iTerminalNo As Integer
         Public m_szError As String
@@ -103,13 +131,16 @@ Public Class cTCPClient2
 
     Public Class cOpenPortResult
 
+        Public m_ePaperStatus As Integer
         Public m_eResult As cTCPClient2.eComPortStatus
         Public m_szError As String
     End Class
 
     Public Class cPlayLinkCheckinRec
 
+        Public m_arrRecords As cPlayLinkBookingsHead.cPlayLinkBookingsHeadRec()
         Public m_bError As Boolean
+        Public m_eStatus As cPlayLinkBookingsHead.eStatus
         Public m_iTerminalNo As Integer
         Public m_szError As String
     End Class
@@ -119,10 +150,18 @@ Public Class cTCPClient2
         Public m_bError As Boolean
         Public m_szErrorDesc As String
         Public m_szReference As String
+        Public m_arrFolios As cExternalDeviceRoomComms.cPostToRoomResult.cFolioResult()
+
+        ''' <summary>The folios the posting went to.</summary>
+        Public Function GetFolios() As cExternalDeviceRoomComms.cPostToRoomResult.cFolioResult()
+            Return m_arrFolios
+        End Function
     End Class
 
     Public Class cRemoveWaitingListResult
 
+        Public m_arrRecords As cRemoveWaitingListResult()
+        Public m_bDeleted As Boolean
         Public m_bError As Boolean
         Public m_iTerminalNo As Integer
         Public m_szError As String
@@ -130,17 +169,47 @@ Public Class cTCPClient2
 
     Public Class cRoomInfoResult
 
+        Public m_arrGuestInfo As cExternalDeviceRoomComms.cRoomResult.cRoomGuest()
+        Public m_bError As Boolean
         Public m_szErrorDesc As String
         Public m_szRoomNo As String
+    End Class
+
+    Public Class cSaveReceiptResult
+
+        Public m_bSent As Boolean
     End Class
 
     Public Class cSetAdvancedPLUStockQtyData
 
         Public m_arrItems As cTCPClient2.cSetAdvancedPLUStockQtyData.cAdvancePLUStockItem()
 
+        Public ReadOnly Property HasData() As Boolean
+            Get
+                Return m_arrItems IsNot Nothing AndAlso m_arrItems.Length > 0
+            End Get
+        End Property
+
+        Public Sub AddItem(ByVal eType As ePLUItemType, ByVal dtDate As Date, ByVal lPLUNo As Long, ByVal dQty As Double, ByVal lReasonCode As Long, ByVal dBuffer As Double, Optional ByVal eKeyboardChange As Integer = 0)
+            Dim objItem As New cAdvancePLUStockItem
+            objItem.m_eType = eType
+            objItem.m_dtDate = dtDate
+            objItem.m_lPLUNo = lPLUNo
+            objItem.m_dQty = dQty
+            objItem.m_lReasonCode = lReasonCode
+            objItem.m_dBuffer = dBuffer
+            objItem.m_eKeyboardChange = eKeyboardChange
+            Dim iCount As Integer = If(m_arrItems Is Nothing, 0, m_arrItems.Length)
+            ReDim Preserve m_arrItems(iCount)
+            m_arrItems(iCount) = objItem
+        End Sub
+
         Public Class cAdvancePLUStockItem
 
+            Public m_dBuffer As Double
             Public m_dQty As Double
+            Public m_dtDate As Date
+            Public m_eKeyboardChange As Integer
             Public m_eType As cTCPClient2.cSetAdvancedPLUStockQtyData.ePLUItemType
             Public m_lPLUNo As Long
             Public m_lReasonCode As Long
@@ -164,6 +233,7 @@ Public Class cTCPClient2
 
     Public Class cSteltronicOrdersTillRec
 
+        Public m_arrRecords As cSteltronicOrdersHead.cSteltronicOrdersHeadRec()
         Public m_bError As Boolean
         Public m_szError As String
     End Class
@@ -185,9 +255,15 @@ Public Class cTCPClient2
     End Class
 
     Public Class cUpdateInStoreOrderResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cUpdateKioskOrderResult
+
+        Public m_bError As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cUpdatePlayLinkRecordResult
@@ -198,6 +274,7 @@ Public Class cTCPClient2
 
     Public Class cWaitingListTillRec
 
+        Public m_arrRecords As cWaitingList.cWaitingListRec()
         Public m_bError As Boolean
         Public m_iTerminalNo As Integer
         Public m_szError As String
@@ -205,6 +282,7 @@ Public Class cTCPClient2
 
     Public Class cWasteageTillRec
 
+        Public m_arrRecords As Hashtable()
         Public m_bError As Boolean
         Public m_iTerminalNo As Integer
         Public m_szError As String
