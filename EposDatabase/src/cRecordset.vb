@@ -377,6 +377,7 @@ Public Class cRecordset
     ''' <summary>Open with values for the "@p0", "@p1" ... of szSql.</summary>
     Protected Function Query(ByVal szSql As String, ByVal bReadOnly As Boolean, ByVal ParamArray arrValues() As Object) As Boolean
         Close()
+        SetError(String.Empty)
         m_bReadOnly = bReadOnly
         Dim objFrom As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(szSql, "\bFROM\s+\[?(\w+)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         m_szOpenTable = If(objFrom.Success, objFrom.Groups(1).Value, String.Empty)
@@ -559,6 +560,7 @@ Public Class cRecordset
     End Function
 
     Private Function Scalar(ByVal szSql As String) As Object
+        SetError(String.Empty)
         Try
             SyncLock m_objDbLock
                 Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, New Object() {})
@@ -595,6 +597,7 @@ Public Class cRecordset
 
     ''' <summary>Writes the row being added or changed to the table; the row stays current.</summary>
     Public Function Update() As Boolean
+        SetError(String.Empty)
         If m_colPending Is Nothing Then Return True
         If m_bReadOnly Then
             SetError("The recordset is read-only")
@@ -703,6 +706,7 @@ Public Class cRecordset
 
     ''' <summary>Runs SQL that returns no rows; False, with the error kept (and logged when bLogError), when it fails.</summary>
     Public Function Execute(ByVal szSql As String, Optional ByVal bLogError As Boolean = False) As Boolean
+        SetError(String.Empty)
         Try
             SyncLock m_objDbLock
                 Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, New Object() {})
@@ -833,13 +837,16 @@ Public Class cRecordset
     Public Function CheckColumns(ByVal objLabel As Label) As Boolean
         Try
             Dim arrHave As List(Of String) = TableColumns(m_szTableName)
-            Dim bOk As Boolean = True
+            Dim szFailed As String = String.Empty
             For Each objColumn As KeyValuePair(Of String, String) In SchemaColumns(m_szTableName)
                 If arrHave.Exists(Function(szName) szName.Equals(objColumn.Key, StringComparison.OrdinalIgnoreCase)) Then Continue For
                 ShowText(objLabel, m_szTableName & ": " & objColumn.Key)
-                bOk = Execute("ALTER TABLE " & m_szTableName & " ADD COLUMN " & objColumn.Value.Replace("PRIMARY KEY", String.Empty).Replace("AUTOINCREMENT", String.Empty), True) AndAlso bOk
+                If Not Execute("ALTER TABLE " & m_szTableName & " ADD COLUMN " & objColumn.Value.Replace("PRIMARY KEY", String.Empty).Replace("AUTOINCREMENT", String.Empty), True) Then
+                    szFailed = m_objLastError.Description
+                End If
             Next
-            Return bOk
+            SetError(szFailed)
+            Return szFailed.Length = 0
         Catch ex As Exception
             SetError(ex.Message)
             Return False
@@ -1459,7 +1466,7 @@ Public Class cRecordset
         m_objLastError.Description = szDescription
     End Sub
 
-    ''' <summary>The last error this recordset met (an empty Description when none).</summary>
+    ''' <summary>The error of the last query, write or statement (an empty Description when it succeeded).</summary>
     Public Function GetLastError() As cLastError
         Return m_objLastError
     End Function
