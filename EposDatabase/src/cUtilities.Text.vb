@@ -257,6 +257,11 @@ Partial Public Class cUtilities
         szValue = StringtoString(szValue).Replace(" ", String.Empty)
     End Sub
 
+    ''' <summary>Replaces every occurrence of the placeholder in the text with the value (case-insensitive).</summary>
+    Public Shared Sub ReplaceString2(ByRef szText As String, ByVal szFind As String, ByVal objValue As Object)
+        szText = Replace(StringtoString(szText), szFind, ObjectToString(objValue), 1, -1, CompareMethod.Text)
+    End Sub
+
     Public Shared Function RemoveVBCRLf(ByVal szValue As String) As String
         Return StringtoString(szValue).Replace(vbCr, String.Empty).Replace(vbLf, String.Empty)
     End Function
