@@ -272,10 +272,19 @@ CREATE TABLE DietarySuitability (
     Tooltip TEXT,
 );
 
+CREATE TABLE EFTCardMappings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Flags1 INTEGER,
+    MappingNo INTEGER,
+    MediaNo INTEGER,
+    MediaString TEXT,
+);
+
 CREATE TABLE EFTDevices (
-    BaudRate DOUBLE,
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BaudRate INTEGER,
     CommsType INTEGER,
-    ComPort NUMERIC,
+    ComPort INTEGER,
     Description TEXT,
     DeviceLocked BIT,
     DontShowInDeviceSelection BIT,
@@ -316,9 +325,30 @@ CREATE TABLE EFTTransactionsHead (
 );
 
 CREATE TABLE ExternalAppConfig (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AppType INTEGER,
     EnabledKps INTEGER,
     EnabledKvs INTEGER,
+);
+
+CREATE TABLE ExternalDevices (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BaudRate INTEGER,
+    CardTagAsHex BIT,
+    CDPort INTEGER,
+    CommsMode INTEGER,
+    ComPort INTEGER,
+    DataBits INTEGER,
+    DeviceType INTEGER,
+    DtrEnable BIT,
+    IPAddress TEXT,
+    IPPort INTEGER,
+    OPOSPort TEXT,
+    Parity INTEGER,
+    RTSEnable BIT,
+    StopBits INTEGER,
+    StringData1 TEXT,
+    USBPort INTEGER,
 );
 
 CREATE TABLE FunctionBarDet (
@@ -329,6 +359,20 @@ CREATE TABLE FunctionBarDet (
     KeyText TEXT,
     KeyType INTEGER,
     PageNo INTEGER,
+);
+
+CREATE TABLE Functions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    DoubleValue1 DOUBLE,
+    DoubleValue2 DOUBLE,
+    DropDownValue1 INTEGER,
+    DropDownValue2 INTEGER,
+    Flag1 INTEGER,
+    FunctionNo INTEGER,
+    FunctionType INTEGER,
+    StringValue1 TEXT,
+    StringValue2 TEXT,
 );
 
 CREATE TABLE GlobalFlags (

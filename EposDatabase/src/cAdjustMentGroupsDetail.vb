@@ -47,4 +47,9 @@ Public Class cAdjustMentGroupsDetail
         RemoveCacheRec(iAdjustMentNo)
     End Sub
 
+    ''' <summary>Makes current the group's line of that link type and offset; False when there is none.</summary>
+    Public Function FindLine(ByVal objAdjustMentNo As Object, ByVal eType As cAdjustMentGroupsDetailRec.enumLinkType, ByVal lLinkOffset As Long) As Boolean
+        Return MoveToMatch(Me, Function(objRs) objRs.LongValue("AdjustMentNo") = CLng(objAdjustMentNo) AndAlso objRs.IntValue("LinkType") = eType AndAlso objRs.LongValue("LinkOffset") = lLinkOffset)
+    End Function
+
 End Class

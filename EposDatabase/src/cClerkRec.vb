@@ -78,6 +78,11 @@ Public Class cClerkRec
         Return m_lSecurityLevel
     End Function
 
+    ''' <summary>The clerk's security level on the terminal (hand-held or not).</summary>
+    Public Function SecurityLevel(ByVal objEcr As cECRRec) As Long
+        Return GetSecurityLevel(objEcr IsNot Nothing AndAlso objEcr.IsHandHeld)
+    End Function
+
     ''' <summary>
     ''' Whether a sale by the clerk opens cash drawer iDrawer: the drawer's bit of CashDrawer (drawer 1 the
     ''' value 2, drawer 2 the value 4, as DrawerFlags numbers them), never for a clerk that opens no drawer.

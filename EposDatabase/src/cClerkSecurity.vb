@@ -34,6 +34,12 @@ Public Class cClerkSecurity
         Return m_objCache.Find(lSecurityLevel)
     End Function
 
+    ''' <summary>The security level of the clerk on the terminal, Nothing without a clerk.</summary>
+    Public Function GetClerkSecurity(ByVal objClerk As cClerkRec, ByVal objEcr As cECRRec) As cClerkSecurityRec
+        If objClerk Is Nothing Then Return Nothing
+        Return FindCache(objClerk.SecurityLevel(objEcr))
+    End Function
+
     Public Sub InitCombo(ByVal objCombo As CustomControl.ComboBoxEx, ByVal szNoneText As String)
         StartCombo(objCombo.Items, szNoneText)
         For Each objRec As cClerkSecurityRec In m_objCache.Items.Values

@@ -1,3 +1,8 @@
 Public Class cEFTTransactionsComplete
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("EFTTransactionsComplete")
+    End Sub
+
 End Class

@@ -1,3 +1,8 @@
 Public Class cEFTTransactionsDet
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("EFTTransactionsDet")
+    End Sub
+
 End Class

@@ -1,3 +1,8 @@
 Public Class cEFTTransactionsHead
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("EFTTransactionsHead")
+    End Sub
+
 End Class

@@ -8,6 +8,62 @@ Public Class cExternalDevicesRec
     Public m_iComPort As Integer
     Public m_iDataBits As Integer
     Public m_iUSBPort As Integer
+    Public m_eDeviceType As eDeviceType
+    Public m_eCommsMode As eCommsMode
+    Public m_eParity As IO.Ports.Parity
+    Public m_eStopBits As IO.Ports.StopBits = IO.Ports.StopBits.One
+    Public m_szIPAddress As String = String.Empty
+    Public m_iIPPort As Integer
+    Public Property OPOSPort As String = String.Empty
+    Public Property StringData1 As String = String.Empty
+
+    ''' <summary>Reads the device's row of the ExternalDevices table (one row a device type).</summary>
+    Public Sub InitFromDatabase(ByVal objRs As cRecordset)
+        m_eDeviceType = CType(objRs.IntValue("DeviceType"), eDeviceType)
+        m_eCommsMode = CType(objRs.IntValue("CommsMode"), eCommsMode)
+        m_iComPort = objRs.IntValue("ComPort")
+        m_iBaudRate = objRs.IntValue("BaudRate")
+        m_iDataBits = objRs.IntValue("DataBits")
+        m_eParity = CType(objRs.IntValue("Parity"), IO.Ports.Parity)
+        m_eStopBits = CType(objRs.IntValue("StopBits"), IO.Ports.StopBits)
+        m_bDTREnable = objRs.BoolValue("DtrEnable")
+        m_bRTSEnable = objRs.BoolValue("RTSEnable")
+        m_iCDPort = objRs.IntValue("CDPort")
+        m_iUSBPort = objRs.IntValue("USBPort")
+        m_szIPAddress = objRs.StringValue("IPAddress")
+        m_iIPPort = objRs.IntValue("IPPort")
+        m_bCardTagAsHex = objRs.BoolValue("CardTagAsHex")
+        OPOSPort = objRs.StringValue("OPOSPort")
+        StringData1 = objRs.StringValue("StringData1")
+    End Sub
+
+    ''' <summary>The port the device is on, the same text for two devices on one port: "COM3", "USB1", "192.168.1.5:9100" or the OPOS name.</summary>
+    Public ReadOnly Property PortKey() As String
+        Get
+            If OPOSPort.Length > 0 Then Return "OPOS:" & OPOSPort
+            If m_szIPAddress.Length > 0 Then Return m_szIPAddress & ":" & m_iIPPort
+            If m_iUSBPort > 0 Then Return "USB" & m_iUSBPort
+            Return "COM" & m_iComPort
+        End Get
+    End Property
+
+    Private Shared Function AllFields() As Reflection.FieldInfo()
+        Return GetType(cExternalDevicesRec).GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+    End Function
+
+    ''' <summary>True when any setting of objRec differs from this device's (Nothing always differs).</summary>
+    Public Function IsDifferent(ByVal objRec As cExternalDevicesRec) As Boolean
+        If objRec Is Nothing Then Return True
+        Return AllFields().Any(Function(objField) Not Object.Equals(objField.GetValue(Me), objField.GetValue(objRec)))
+    End Function
+
+    ''' <summary>Takes every setting of objRec.</summary>
+    Public Sub CopyFromRec(ByVal objRec As cExternalDevicesRec)
+        If objRec Is Nothing Then Return
+        For Each objField As Reflection.FieldInfo In AllFields()
+            objField.SetValue(Me, objField.GetValue(objRec))
+        Next
+    End Sub
 
     Public Enum eCommsMode
         eNone

@@ -1,15 +1,153 @@
 Public Class cFunctions
     Inherits cRecordset
 
+    ''' <summary>Function types a clerk need not be signed on for.</summary>
+    Private Shared ReadOnly m_arrNoSignOn() As FunctionKey = {FunctionKey.eNoFunction, FunctionKey.eClerkLogon, FunctionKey.eExit, FunctionKey.kcExitMode,
+        FunctionKey.eTerminalLock, FunctionKey.eLockTerm, FunctionKey.frkLockTerminal, FunctionKey.eLocksCreen, FunctionKey.eTimeAttendance,
+        FunctionKey.eTALogonLogoff, FunctionKey.eTABreakInBreakOut, FunctionKey.eEmployeeClocking, FunctionKey.eBreakInOut, FunctionKey.eBackspace,
+        FunctionKey.eNumber0, FunctionKey.eNumber00, FunctionKey.eNumber1, FunctionKey.eNumber2, FunctionKey.eNumber3, FunctionKey.eNumber4,
+        FunctionKey.eNumber5, FunctionKey.eNumber6, FunctionKey.eNumber7, FunctionKey.eNumber8, FunctionKey.eNumber9, FunctionKey.eShutDownPC,
+        FunctionKey.ePCReboot, FunctionKey.eHelpCall, FunctionKey.eMinimizeApp, FunctionKey.eRemoteSupport, FunctionKey.eRemoteAssistance,
+        FunctionKey.eMag_Dallas_Key, FunctionKey.eChangeLanguage, FunctionKey.eBrightness, FunctionKey.eEcrStatusView}
+
+    ''' <summary>Function types that may be used while a wastage entry is open.</summary>
+    Private Shared ReadOnly m_arrWastage() As FunctionKey = {FunctionKey.eEnterWastage, FunctionKey.eViewWastageRecord, FunctionKey.eEnterQty,
+        FunctionKey.eErrorCorrect, FunctionKey.eVoidTran, FunctionKey.eBackspace, FunctionKey.eKeyboard, FunctionKey.ePageSelectKeyboard, FunctionKey.eKBBack,
+        FunctionKey.ePLUInfo, FunctionKey.ePluSearch, FunctionKey.eManualPluEntry, FunctionKey.eManualBarCodeEntry, FunctionKey.ePrefixPLU,
+        FunctionKey.eSuffixPLU, FunctionKey.eCondListNext, FunctionKey.eCondListOK, FunctionKey.eCondListPrev, FunctionKey.eExit, FunctionKey.kcExitMode,
+        FunctionKey.eOperatorLogoff, FunctionKey.eClerkLogon, FunctionKey.eNumber0, FunctionKey.eNumber00, FunctionKey.eNumber1, FunctionKey.eNumber2,
+        FunctionKey.eNumber3, FunctionKey.eNumber4, FunctionKey.eNumber5, FunctionKey.eNumber6, FunctionKey.eNumber7, FunctionKey.eNumber8, FunctionKey.eNumber9}
+
+    ''' <summary>The condiment list keys, whose key offset is the function type itself.</summary>
+    Private Shared ReadOnly m_arrCondimentKeys() As FunctionKey = {FunctionKey.eCondListPrev, FunctionKey.eCondListNext, FunctionKey.eCondListOK}
+
+    Private Shared ReadOnly m_objCache As New cTableCache(Of cFunctionsRec)(Function() New cFunctions, Function(objRec) objRec.m_lFunctionNo, Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
+
+    Public Sub New()
+        MyBase.New("Functions")
+    End Sub
+
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
+        m_objCache.Clear()
+    End Sub
+
+    ''' <summary>The function record of a function key's number, Nothing when there is none.</summary>
+    Public Function FindCache(ByVal lFunctionNo As Long) As cFunctionsRec
+        Return m_objCache.Find(lFunctionNo)
+    End Function
+
+    ''' <summary>Every function record of the type, by number.</summary>
+    Public Function GetFunctionsFromType(ByVal eType As FunctionKey) As ArrayList
+        Return New ArrayList(m_objCache.Items.Values.Cast(Of cFunctionsRec).Where(Function(objRec) objRec.m_eFunctionType = eType).ToList())
+    End Function
+
+    ''' <summary>The first function record of the type, Nothing when there is none.</summary>
+    Public Function FindFunctionByType(ByVal eType As FunctionKey) As cFunctionsRec
+        Return m_objCache.Items.Values.Cast(Of cFunctionsRec).FirstOrDefault(Function(objRec) objRec.m_eFunctionType = eType)
+    End Function
+
+    ''' <summary>
+    ''' What a function type is: its description (its name in words) and its key-flag class, the
+    ''' FunctionFlags class named after it. Every type may be used on the programming and reports screens.
+    ''' </summary>
+    Public Function GetFunction(ByVal eType As FunctionKey) As cFunctionKeyTypes
+        Dim objType As New cFunctionKeyTypes
+        objType.m_eFunction = eType
+        objType.m_szDescription = EnumText(eType)
+        objType.m_bProgramming = True
+        objType.m_bReportsScreen = True
+        Dim szName As String = "c" & System.Text.RegularExpressions.Regex.Replace(eType.ToString(), "^e(?=[A-Z])", String.Empty)
+        Dim objClass As Type = GetType(FunctionFlags.cBaseFunctionFlags).Assembly.GetTypes().FirstOrDefault(Function(objT) objT.IsSubclassOf(GetType(FunctionFlags.cBaseFunctionFlags)) AndAlso String.Equals(objT.Name, szName, StringComparison.OrdinalIgnoreCase))
+        If objClass IsNot Nothing Then objType.m_objFlagClass = CType(Activator.CreateInstance(objClass), FunctionFlags.cBaseFunctionFlags)
+        Return objType
+    End Function
+
+    ''' <summary>What the function of a function key's number is, Nothing when the number has no function.</summary>
+    Public Function GetFunctionFromOffset(ByVal lFunctionNo As Long) As cFunctionKeyTypes
+        Dim objRec As cFunctionsRec = FindCache(lFunctionNo)
+        If objRec Is Nothing Then Return Nothing
+        Return GetFunction(objRec.m_eFunctionType)
+    End Function
+
+    ''' <summary>True unless the function key's function needs a clerk signed on (a number with no function needs none).</summary>
+    Public Function MustBeSignedOn(ByVal lFunctionNo As Long) As Boolean
+        Dim objRec As cFunctionsRec = FindCache(lFunctionNo)
+        Return objRec IsNot Nothing AndAlso Not m_arrNoSignOn.Contains(objRec.m_eFunctionType)
+    End Function
+
+    ''' <summary>Whether a key may be used during a wastage entry: PLUs and other keys may, function keys only of the wastage types.</summary>
+    Public Function AllowedInWastageMode(ByVal objKey As CustomControl.KeyboardControl.cButton) As Boolean
+        If objKey.KeyType <> CustomControl.KeyboardControl.cButton.enumKeyTypes.eFunctionKey Then Return True
+        Dim objRec As cFunctionsRec = FindCache(objKey.KeyOffset)
+        Return objRec IsNot Nothing AndAlso m_arrWastage.Contains(objRec.m_eFunctionType)
+    End Function
+
+    ''' <summary>Lists the function keys (number, description) in a ListView or ListBoxEx; every function key may go on any screen.</summary>
+    Public Sub InitListView(ByVal objList As Object, ByVal eScreenType As ScreenType)
+        StartList(objList)
+        For Each objRec As cFunctionsRec In m_objCache.Items.Values
+            AddListItem(objList, objRec.m_lFunctionNo, objRec.m_szDescription)
+        Next
+    End Sub
+
+    Public Sub InitCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        For Each objRec As cFunctionsRec In m_objCache.Items.Values
+            AddComboItem(objCombo.Items, objRec.m_szDescription, objRec.m_lFunctionNo)
+        Next
+    End Sub
+
+    ''' <summary>Lists every function type (ItemData its value, ItemData2 its cFunctionKeyTypes) for the function screen.</summary>
+    Public Sub InitFunctionTypesListView(ByVal objList As CustomControl.RoundedListview)
+        objList.ClearItems()
+        For Each eType As FunctionKey In [Enum].GetValues(GetType(FunctionKey))
+            Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+            Dim objType As cFunctionKeyTypes = GetFunction(eType)
+            objItem.SetItem(1, 1, objType.m_szDescription)
+            objItem.ItemData = CInt(eType)
+            objItem.ItemData2 = objType
+            objList.AddItem(objItem)
+        Next
+    End Sub
+
+    ''' <summary>Lists the page keys (their ePageKeys value, named) in a ListView or ListBoxEx.</summary>
+    Public Sub InitPageKeys(ByVal objList As Object)
+        StartList(objList)
+        For Each eKey As ePageKeys In [Enum].GetValues(GetType(ePageKeys))
+            AddListItem(objList, eKey, EnumText(eKey))
+        Next
+    End Sub
+
+    Public Sub InitPageKeysCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        AddEnumItems(objCombo.Items, GetType(ePageKeys))
+    End Sub
+
+    ''' <summary>Lists the condiment list keys (their function type, named) in a ListView or ListBoxEx.</summary>
+    Public Sub InitCondimentKeys(ByVal objList As Object)
+        StartList(objList)
+        For Each eKey As FunctionKey In m_arrCondimentKeys
+            AddListItem(objList, eKey, EnumText(eKey))
+        Next
+    End Sub
+
     Public Class cFunctionKeyTypes
 
         Public m_bIsToggleKey As Boolean
         Public m_bNeedsCurrentTransaction As Boolean
         Public m_bProgramming As Boolean
         Public m_bReportsScreen As Boolean
-        Public m_szDescription As String
+        Public m_szDescription As String = String.Empty
+        Public m_eFunction As FunctionKey
+        ''' <summary>The key-flag class of the function type (its options on the function screen), Nothing when it has none.</summary>
+        Public m_objFlagClass As FunctionFlags.cBaseFunctionFlags
 
     End Class
+
+    Public Enum FunctionErrorTypes
+        ResultOK
+        ResultError
+    End Enum
 
     Public Enum eFileTypes
         eAutoDis
@@ -47,8 +185,293 @@ Public Class cFunctions
         PrevPage
     End Enum
 
-    Public Class FunctionKey
-    End Class
+    ''' <summary>The kinds of function key (a function record's FunctionType); eNoFunction is none.</summary>
+    Public Enum FunctionKey
+        eNoFunction
+        FK_EXTRA_CHARGE
+        OPTION_138
+        OPT_141
+        PageDown
+        PageUp
+        PluNote_btn
+        SetTerminalKPsEnabled
+        SetTerminalKVsEnabled
+        StoreTableorTab
+        eAccessTeamviewer
+        eAddBarCode
+        eAddCustomer
+        eAddGiftCard
+        eAddLoyaltyPoints
+        eAddMember
+        eAdjustmentsSelect
+        eAllocateBiometricDevice
+        eAllocateClerkPin
+        eAllocatePLUToKeyboard
+        eAllocateTrackPickupCard
+        eAutoSetPrinterGroup
+        eBackspace
+        eBackupProgram
+        eBackupSQLDatabase
+        eBillNumber
+        eBillPayments
+        eBreakInOut
+        eBrightness
+        eBuzzPager
+        eCaptureCreditCardDetails
+        eCashDeclaration
+        eCashback
+        eChangeDefaultKeyboard
+        eChangeLanguage
+        eChangePrintGroup
+        eChangeQuickServiceLayout
+        eChangeTrackOwner
+        eCharityDonation
+        eCheckCashLessBalance
+        eCheckGiftCardBalance
+        eCheckLoyaltyPoints
+        eCheckStockBalance
+        eClearAllSalesData
+        eClearAllTracks
+        eClerkLogon
+        eClerkMessages
+        eCommideaLogOut
+        eCommideaReport
+        eCommideaStayOffline
+        eCommideaUpdateApp
+        eComp
+        eCondListNext
+        eCondListOK
+        eCondListPrev
+        eCustomerTransactions
+        eCustomerValidation
+        eDRSPaidOut
+        eDeductEmployeeBalance
+        eDeleteAllPlus
+        eDepositTaken
+        eDisableTimedEvents
+        eDisplayItem
+        eDisplayNewOrdersCount
+        eDoNotAllowPast12am
+        eDutchBill
+        eEFTInfo
+        eEcrStatusView
+        eEditPLU
+        eEditSeatingAreaPrinterRedirect
+        eEditTablePlan
+        eEditTerminalConfig
+        eEmailReport
+        eEmployeeClocking
+        eEmployeeInfo
+        eEmployeeRewards
+        eEnableDisableTable
+        eEndOfDay
+        eEndOfSession
+        eEnterCashLift
+        eEnterCovers
+        eEnterFloatAmount
+        eEnterPaymentCode
+        eEnterQty
+        eEnterWastage
+        eErrorCorrect
+        eExit
+        eExternalAPIFunction
+        eExternalAllergens
+        eExternalOrder
+        eExtraCharge
+        eGetProgramFromStockNet
+        eGetStockNetTillUpdates
+        eHelpCall
+        eHideItem
+        eHoldResume
+        eHoldTable
+        eHotelCheckRoomBalance
+        eHotelEnterRoomNo
+        eInitRemoteConnection
+        eInstantKPMessage
+        eIntelligentMedia
+        eIntervalDrinks
+        eJoinTables
+        eJournalItemInfo
+        eKBBack
+        eKPRedirect
+        eKVCourseAway
+        eKVRedirect
+        eKVTicketInfo
+        eKeyboard
+        eKioskAdmin
+        eLaunchApplication
+        eLedgerSettlement
+        eLinkCheckedCustomer
+        eListPlayLinkCheckins
+        eLoadBusinessSheet
+        eLockTerm
+        eLocksCreen
+        eLoyalty
+        eLoyaltyCustomerSearch
+        eMag_Dallas_Key
+        eMakeBackupAMaster
+        eManualBarCodeEntry
+        eManualPluEntry
+        eMediaIntelligent
+        eMinimizeApp
+        eMobileNumber
+        eMoveTable
+        eNextSeat
+        eNextTable
+        eNoSale
+        eNoServiceChange
+        eNumber0
+        eNumber00
+        eNumber1
+        eNumber2
+        eNumber3
+        eNumber4
+        eNumber5
+        eNumber6
+        eNumber7
+        eNumber8
+        eNumber9
+        eNutritionInfo
+        eOnAccount
+        eOpenTab
+        eOpenTable
+        eOpenTrackWithCode
+        eOperatorLogoff
+        ePAXReport
+        ePCReboot
+        ePLUDisabled
+        ePLUInfo
+        ePLUOptions
+        ePLUShift
+        ePLUStockQty
+        ePageSelectKeyboard
+        ePagerNumber
+        ePaidIn
+        ePaidOut
+        ePaperFeed
+        ePaySenseReport
+        ePaymentScreen
+        ePlayLinkTimeBookings
+        ePluSearch
+        ePreBookedTransaction
+        ePrefixPLU
+        ePresetMedia
+        ePresetTender
+        ePresetTrackPickup
+        ePriceCheck
+        ePriceLevelChange
+        ePriceOverride
+        ePrintBill
+        ePrintLabels
+        ePrintProgram
+        ePrintReceipt
+        ePrintReceiptWithTemplate
+        ePrintReport
+        ePrintSpooler
+        ePrintStockCount
+        ePrintVoucher
+        ePriorityOrder
+        eQuickKPSend
+        eQuickTicketPrint
+        eReOrder
+        eRecallTransaction
+        eReceiptHistory
+        eReceiptOnOff
+        eRedeemLogicGroupVoucher
+        eRedeemReceiptVoucher
+        eRedeemWebVoucher
+        eRefund
+        eRefundTransaction
+        eRemoteAssistance
+        eRemoteSupport
+        eReprintEFTReceipt
+        eResBookingInfo
+        eResendFourthExport
+        eReservationWalkIn
+        eResetStockCountDown
+        eResetTrackLocks
+        eRestoreProgram
+        eResumeSale
+        eSagePayReport
+        eSeatView
+        eSeatingArea
+        eSeatingAreaDefaultKeyboard
+        eSellOneOfEachPLU
+        eSendLogo
+        eSendOffLineTransactions
+        eSendProgramToStockNet
+        eSendTransferSales
+        eServiceEFTReport
+        eSetClerkSettings
+        eSetDateAndTime
+        eSetExchangeRates
+        eSetLogicGroupLoyaltyID
+        eSetPluStockQty
+        eSetTerminalKDSEnabled
+        eSetTerminalKPKVEnabled
+        eShowAdjustments
+        eShowEmployeeRewards
+        eShowRewards
+        eShowVariants
+        eShowWebOrders
+        eShutDownPC
+        eSplitBill
+        eStockLinkEndOfDay
+        eStockLinkEndOfSession
+        eStockTaking
+        eStoreControlledTable
+        eStoreTableorTab
+        eStoreTransactionCode
+        eSuffixPLU
+        eSuspendSale
+        eTABreakInBreakOut
+        eTALogonLogoff
+        eTableFoodWaitingTime
+        eTableInfo
+        eTablePlan
+        eTablePlanLevel
+        eTablePlanNextLevel
+        eTablePlanPrevLevel
+        eTableReservationKeyboard
+        eTaxShift
+        eTerminalLock
+        eTerminalRestrictions
+        eTimeAttendance
+        eTips
+        eTrackInfo
+        eTrackNumber
+        eTrackSpend
+        eTrackSpendLimit
+        eTransactionName
+        eTransferClerkLock
+        eTransferPOSSales
+        eTransferTable
+        eUpdateRearImages
+        eUpdateSoftware
+        eUpdateTableStatus
+        eVerifonePointReport
+        eVerifyCustomer
+        eViewCurrentPlayLinkGuests
+        eViewDeposits
+        eViewInStoreOrders
+        eViewKioskOrders
+        eViewKitchenOrders
+        eViewLedgers
+        eViewReceipts
+        eViewTableBookings
+        eViewTracks
+        eViewWaitingList
+        eViewWastageRecord
+        eVoidTran
+        eWebBrowser
+        eWorldPayConfig
+        eWorldPayReport
+        entCashDec
+        fPLUShift
+        fRewards
+        frkLockTerminal
+        kcExitMode
+    End Enum
 
     Public Enum ScreenType
         _Unknown

@@ -64,9 +64,14 @@ Friend Module modTableControls
     ''' </summary>
     Public Function MoveToRow(ByVal objRs As cRecordset, ByVal szField As String, ByVal objValue As Object, Optional ByVal bReadOnly As Boolean = False) As Boolean
         Dim szValue As String = If(objValue Is Nothing, String.Empty, objValue.ToString())
+        Return MoveToMatch(objRs, Function(objRow) String.Equals(objRow.GetField(szField, String.Empty).ToString(), szValue, StringComparison.OrdinalIgnoreCase), bReadOnly)
+    End Function
+
+    ''' <summary>Opens every row of the recordset's table and makes current the first that fnMatch takes; False when none does.</summary>
+    Public Function MoveToMatch(ByVal objRs As cRecordset, ByVal fnMatch As Func(Of cRecordset, Boolean), Optional ByVal bReadOnly As Boolean = False) As Boolean
         If Not objRs.Find(String.Empty, bReadOnly) Then Return False
         Do While Not objRs.EOF
-            If String.Equals(objRs.GetField(szField, String.Empty).ToString(), szValue, StringComparison.OrdinalIgnoreCase) Then Return True
+            If fnMatch(objRs) Then Return True
             objRs.MoveNext()
         Loop
         Return False
