@@ -127,6 +127,7 @@ Public Class KeyboardControl
             MainKeyBoard
             FunctionKeyBoard
             eFunctionBar
+            eKeyBoardButton
         End Enum
 
         Public Enum enumExtendedKeyTypes
@@ -1520,6 +1521,26 @@ Public Class KeyboardControl
         SafeInvalidate()
         If objPressed Is Nothing OrElse objKey IsNot objPressed Then Exit Sub
         PressKey(objPressed, iCol, iRow)
+    End Sub
+
+    ''' <summary>
+    ''' Characters typed on a keyboard or read by a device, taken as on the number pad: digits are
+    ''' keyed, Back Space takes the last one off, Escape clears and Enter presses the pad's OK key.
+    ''' </summary>
+    Public Sub HandleChar(ByVal szData As String)
+        For Each chKey As Char In If(szData, String.Empty)
+            Select Case chKey
+                Case "0"c To "9"c
+                    QtyText = m_szQtyText & chKey
+                Case ChrW(8)
+                    If m_szQtyText.Length > 0 Then QtyText = m_szQtyText.Substring(0, m_szQtyText.Length - 1)
+                Case ChrW(27)
+                    QtyText = String.Empty
+                Case ChrW(13)
+                    Dim objOK As cButton = AllKeys().Find(Function(k) (k.KeyType = cButton.enumKeyTypes.eNumeric OrElse k.KeyType = cButton.enumKeyTypes.ktNumeric) AndAlso k.KeyOffset = 1)
+                    If objOK IsNot Nothing Then PressKey(objOK, objOK.Col, objOK.Row)
+            End Select
+        Next
     End Sub
 
     ''' <summary>What a key does when pressed: numeric keys build QtyText, sticky keys toggle, then OnButtonUp.</summary>
