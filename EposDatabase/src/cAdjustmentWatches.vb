@@ -35,7 +35,7 @@ Public Class cAdjustmentWatches
         End SyncLock
     End Function
 
-    Public Sub RemoveCacheRec(ByVal objKey As Object)
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
         SyncLock m_objLock
             m_colCache = Nothing
         End SyncLock

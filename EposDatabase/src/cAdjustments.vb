@@ -44,7 +44,7 @@ Public Class cAdjustments
         Return New ArrayList(m_objCache.Items.Values.Cast(Of cAdjustmentsItem).OrderByDescending(Function(o) o.m_lPriority).ThenBy(Function(o) o.m_lAdjustMentNo).ToList)
     End Function
 
-    Public Sub RemoveCacheRec(ByVal objKey As Object)
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
         m_objCache.Clear()
     End Sub
 

@@ -1,0 +1,188 @@
+Partial Public Class cTransaction
+
+#Region "Money lines"
+    ' No change was given back: the line records what was kept.
+    Public Sub AddNoChangeGiven(ByVal objJournal As CustomControl.CustomJournal, ByVal objChangeMedia As cMediaRec, ByVal objCurrentClerk As cClerkRec,
+                                ByVal objThisEcr As cECRRec, ByVal dChangeKept As Double, ByVal objRearForm As CustomControl.frmRearScreen,
+                                ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal lCIDTotal As Long, ByVal objCCTVDevice As cCCTVDevice)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eCashMovements, cUsrTxt.Txt("No Change Given"), dChangeKept, objCurrentClerk, objThisEcr, 1, False)
+        objItem.Offset = objChangeMedia.m_lMediaNo
+        objItem.MediaRestriction = lCIDTotal
+        AddLine(objItem, objJournal, String.Empty, objRearForm, objRearDisplay)
+    End Sub
+
+    ' The pennies a rounding media takes off or adds to the sale.
+    Public Sub AddSaleRounding(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal objMediaRec As cMediaRec,
+                               ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal dSaleDiff As Double, ByVal objRearForm As CustomControl.frmRearScreen,
+                               ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice)
+        If dSaleDiff = 0 Then Exit Sub
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eMediaRound, cUsrTxt.Txt("Rounding"), dSaleDiff, objCurrentClerk, objThisEcr)
+        objItem.Offset = objMediaRec.m_lMediaNo
+        objItem.AllowErrorCorrect = False
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
+    End Sub
+
+    Public Function AddTip(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dTip As Double, ByVal objCurrentClerk As cClerkRec,
+                           ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                           ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lTipClerk As Long, ByVal lSecurityClerkOverride As Long,
+                           ByVal lEcrLocation As Long, Optional ByVal eSource As cTransItem.eAddSource = cTransItem.eAddSource.eNone) As cTransItem
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eTip, cUsrTxt.Txt("Tip"), dTip, objCurrentClerk, objThisEcr)
+        If lTipClerk > 0 Then objItem.Offset = lTipClerk
+        If lEcrLocation <> 0 Then objItem.EcrLocationSoldAt = lEcrLocation
+        objItem.AddSource = eSource
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
+
+    Public Sub AddEFTGratuity(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dGratuity As Double, ByVal objClerk As cClerkRec,
+                              ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                              ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal eSource As cTransItem.eAddSource, ByVal szTransRef As String)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.EftGratuity, cUsrTxt.Txt("Gratuity"), dGratuity, objClerk, objThisEcr)
+        objItem.AddSource = eSource
+        objItem.TransactionRef = szTransRef
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
+    End Sub
+
+    ' Cash the card terminal paid out: a sale line on the cash back media (and its own media, when given).
+    Public Sub AddEFTCashBack(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dCashBack As Double, ByVal objClerk As cClerkRec,
+                              ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                              ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lCashBackMediaNo As Long, ByVal lMediaSeqNo As Long,
+                              ByVal szCardToken As String, ByVal objMediaRec As cMediaRec, ByVal iPointsUsed As Integer, ByVal dCashUsed As Decimal, ByVal bDrawerFired As Boolean,
+                              ByVal lSecurityClerkOverride As Long, ByVal szTransRef As String, ByVal lEcrLocation As Long, ByVal eSource As cTransItem.eAddSource,
+                              ByVal bHiddenOnReceipt As Boolean, ByVal szBaseCurrency As String)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.Cashback, cUsrTxt.Txt("Cash Back"), dCashBack, objClerk, objThisEcr)
+        With objItem
+            .Offset = lCashBackMediaNo
+            .CashBackMedia = True
+            .LongData1 = lMediaSeqNo
+            .CardNoHash = szCardToken
+            .CardPointsUsed = iPointsUsed
+            .CardCashUsed = CDbl(dCashUsed)
+            .DrawerFired = bDrawerFired
+            .TransactionRef = szTransRef
+            .AddSource = eSource
+            .HiddenOnReceipt = bHiddenOnReceipt
+            .OtherCurrencyCode = szBaseCurrency
+            If objMediaRec IsNot Nothing Then .MediaRestriction = objMediaRec.m_lMediaNo
+            If lEcrLocation <> 0 Then .EcrLocationSoldAt = lEcrLocation
+        End With
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Sub
+
+    Public Function AddEFTCharityDonation(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dDonation As Double, ByVal objClerk As cClerkRec,
+                                          ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                                          ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
+                                          ByVal eSource As cTransItem.eAddSource, ByVal bHiddenOnReceipt As Boolean, ByVal iFunctionNo As Integer) As cTransItem
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eCharityDonation, cUsrTxt.Txt("Charity Donation"), dDonation, objClerk, objThisEcr)
+        objItem.AddSource = eSource
+        objItem.HiddenOnReceipt = bHiddenOnReceipt
+        objItem.Offset = iFunctionNo
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
+
+    ' Money taken into the drawer for a reason (not a sale).
+    Public Function AddPaidIn(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal lReasonCode As Long,
+                              ByVal szReason As String, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen,
+                              ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice,
+                              Optional ByVal szDetails As String = "", Optional ByVal lSecurityClerkOverride As Long = 0) As cTransItem
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.ePaidIn, If(szReason.Length > 0, szReason, cUsrTxt.Txt("Paid In")), dValue, objCurrentClerk, objThisEcr)
+        objItem.Offset = lReasonCode
+        objItem.ReasonCode = lReasonCode
+        objItem.PrintText1 = szDetails
+        TransactionSaleType = cTransItem.eLineSaleType.AccountPayment
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
+
+    ' Money taken out of the drawer: the sale's total goes below nothing by it.
+    Public Sub AddPaidOut(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal lReasonCode As Long,
+                          ByVal szReason As String, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen,
+                          ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal szDetails As String,
+                          ByVal lSecurityClerkOverride As Long, ByVal lMediaRestriction As Long)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.ePaidOut, If(szReason.Length > 0, szReason, cUsrTxt.Txt("Paid Out")), -Math.Abs(dValue), objCurrentClerk, objThisEcr)
+        objItem.Offset = lReasonCode
+        objItem.ReasonCode = lReasonCode
+        objItem.PrintText1 = szDetails
+        objItem.MediaRestriction = lMediaRestriction
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Sub
+
+    ' Deposit return scheme money paid out for containers brought back.
+    Public Function AddDRSPaidOut(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal objCurrentClerk As cClerkRec,
+                                  ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                                  ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
+                                  ByVal lMediaRestriction As Long, ByVal iQty As Integer) As cTransItem
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eDRSPaidOut, cUsrTxt.Txt("DRS Paid Out"), -Math.Abs(dValue), objCurrentClerk, objThisEcr, Math.Max(iQty, 1))
+        objItem.MediaRestriction = lMediaRestriction
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
+
+    ' The deposit return charge of the sale's containers (the totals worked out by CalcDRSCharges).
+    Public Function AddDRSItem(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal objCurrentClerk As cClerkRec,
+                               ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                               ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal objTotals As cTotals) As cTransItem
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.DRSItem, cUsrTxt.Txt("DRS Deposit"), objTotals.dValue, objCurrentClerk, objThisEcr, CInt(objTotals.dQty))
+        objItem.Offset = objTotals.lOffset
+        objItem.AllowErrorCorrect = False
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
+    End Function
+
+    ' A sale put on account: paid later.
+    Public Sub AddOnAccount(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal objCurrentClerk As cClerkRec,
+                            ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                            ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long)
+        AddLine(NewLine(cTransItem.eLineTypes.OnAccount, cUsrTxt.Txt("On Account"), dValue, objCurrentClerk, objThisEcr), objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Sub
+
+    Public Sub AddDepositReceived(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal objCurrentClerk As cClerkRec,
+                                  ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                                  ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
+                                  ByVal szAccountAndName As String, ByVal szEmail As String)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eDeposit, cUsrTxt.Txt("Deposit") & " " & szAccountAndName, dValue, objCurrentClerk, objThisEcr)
+        objItem.StringData1 = szAccountAndName
+        objItem.StringData2 = szEmail
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Sub
+
+    ' A payment into a ledger (house) account.
+    Public Sub AddLedgerSettlement(ByVal objJournal As CustomControl.CustomJournal, ByVal szGuestName As String, ByVal lSchemeNo As Long, ByVal dtCardExpired As Date,
+                                   ByVal szStringData1 As String, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal objCurrentClerk As cClerkRec,
+                                   ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                                   ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.AddLedgerSettlement, cUsrTxt.Txt("Settlement") & " " & szGuestName, dValue, objCurrentClerk, objThisEcr)
+        objItem.RoomDescription = szGuestName
+        objItem.SchemeNoUsed = lSchemeNo
+        objItem.CardExpireDate = dtCardExpired
+        objItem.StringData1 = szStringData1
+        objItem.CreditType = cTransItem.eCreditType.eLedgerSettlement
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Sub
+
+    ' A gift card sold or topped up by the value.
+    Public Function AddGiftCardSale(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal objCurrentClerk As cClerkRec,
+                                    ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                                    ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
+                                    ByVal szCardNo As String, ByVal lReasonCode As Long) As cTransItem
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.GiftCardSale, cUsrTxt.Txt("Gift Card") & " " & szCardNo, dValue, objCurrentClerk, objThisEcr)
+        objItem.CardNoUsed = szCardNo
+        objItem.CardTypeUsed = cTransItem.eCardType.eGiftCard
+        objItem.ReasonCode = lReasonCode
+        objItem.CreditType = cTransItem.eCreditType.eGiftCardCredit
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
+
+    ' A charge keyed on a function (quantity times value).
+    Public Sub AddExtraCharge(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal iQty As Integer, ByVal dValue As Double,
+                              ByVal szDescription As String, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen,
+                              ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long)
+        AddLine(NewLine(cTransItem.eLineTypes.ltCharges, szDescription, iQty * dValue, objCurrentClerk, objThisEcr, iQty), objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Sub
+
+    ' A charge a hotel room system posted into the sale.
+    Public Sub AddRoomPostedItem(ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal iQty As Integer, ByVal lReasonCode As Long,
+                                 ByVal szDescription As String, ByVal dValue As Double, ByVal lSecurityClerkOverride As Long)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.RoomCharge, szDescription, dValue, objCurrentClerk, objThisEcr, iQty)
+        objItem.ReasonCode = lReasonCode
+        AddLine(objItem, Nothing, String.Empty, Nothing, Nothing, lSecurityClerkOverride)
+    End Sub
+#End Region
+
+End Class
