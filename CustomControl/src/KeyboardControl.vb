@@ -1420,7 +1420,7 @@ Public Class KeyboardControl
             g.DrawString(objKey.KeyText, KeyFont(objKey), objText, objTextRect, objFormat)
             Dim objSmall As Font = cFonts.GetFont(Me.Font.Name, Math.Max(6, Me.Font.Size - 1), FontStyle.Bold)
             If objStock IsNot Nothing Then
-                objFormat.Alignment = StringAlignment.Far : objFormat.LineAlignment = StringAlignment.Near
+                objFormat.Alignment = StringAlignment.Near : objFormat.LineAlignment = StringAlignment.Near
                 g.DrawString(objStock.m_dQty.ToString("0.##"), objSmall, objText, objRect, objFormat)
             End If
             Dim szBottomLeft As String = If(objKey.BottomLeftText Is Nothing, String.Empty, CStr(objKey.BottomLeftText))
