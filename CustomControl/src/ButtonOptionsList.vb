@@ -402,12 +402,7 @@ Public Class ButtonOptionsList
     End Function
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        cBufferedControl.InvalidateSafely(Me)
     End Sub
 #End Region
 

@@ -1,5 +1,5 @@
 Public Class CustomJournal
-    Inherits UserControl
+    Inherits cBufferedControl
     Public Enum eJournalMode
         eJournalModeText
         xAuditRoll
@@ -249,8 +249,6 @@ Public Class CustomJournal
     Private m_arrUserKeys(3) As cUserKey
     Private m_eTheme As fsButton.Themes
     Private m_objKeyColour As Color = Color.LightGray
-    Private m_objBuffer As Bitmap
-    Private m_bDirty As Boolean = True
     Private WithEvents m_objFlashTimer As New Timer With {.Interval = 500}
 
     Public Sub New()
@@ -594,12 +592,7 @@ Public Class CustomJournal
             Dim iIndex As Integer = m_arrItems.IndexOf(SelectedItem())
             If iIndex >= 0 AndAlso (iIndex < m_iTopIndex OrElse iIndex >= m_iTopIndex + VisibleLines) Then m_iTopIndex = Math.Max(0, iIndex - VisibleLines + 1)
         End If
-        If SuspendUpdate Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        If Not SuspendUpdate Then InvalidateSafely(Me)
     End Sub
 
     ''' <summary>Redraws the journal at once, from any thread.</summary>
@@ -612,12 +605,6 @@ Public Class CustomJournal
         End If
     End Sub
 
-    ''' <summary>Drops the drawing the journal keeps; it is drawn afresh when next shown.</summary>
-    Public Sub CleanMemory()
-        If m_objBuffer IsNot Nothing Then m_objBuffer.Dispose()
-        m_objBuffer = Nothing
-        m_bDirty = True
-    End Sub
 #End Region
 
 #Region "Drawing and mouse"
@@ -664,28 +651,7 @@ Public Class CustomJournal
         Return Color.FromArgb(CInt(objValue))
     End Function
 
-    Protected Overrides Sub OnInvalidated(ByVal e As InvalidateEventArgs)
-        m_bDirty = True
-        MyBase.OnInvalidated(e)
-    End Sub
-
-    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        MyBase.OnPaint(e)
-        If Me.ClientSize.Width < 1 OrElse Me.ClientSize.Height < 1 Then Exit Sub
-        If m_objBuffer Is Nothing OrElse m_objBuffer.Size <> Me.ClientSize Then
-            CleanMemory()
-            m_objBuffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
-        End If
-        If m_bDirty Then
-            Using g As Graphics = Graphics.FromImage(m_objBuffer)
-                DrawJournal(g)
-            End Using
-            m_bDirty = False
-        End If
-        e.Graphics.DrawImageUnscaled(m_objBuffer, 0, 0)
-    End Sub
-
-    Private Sub DrawJournal(ByVal g As Graphics)
+    Protected Overrides Sub DrawControl(ByVal g As Graphics)
         g.Clear(BackGroundColour)
         Dim iWidth As Integer = Me.ClientSize.Width
         Using objFormat As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.NoWrap},

@@ -870,12 +870,7 @@ Public Class KeyboardControl
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed OrElse m_bSuspendUpdate Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        If Not m_bSuspendUpdate Then cBufferedControl.InvalidateSafely(Me)
     End Sub
 
     ''' <summary>Drops the pictures the keyboard keeps for drawing; they are read again when next drawn.</summary>

@@ -1,5 +1,5 @@
 Public Class Keypad
-    Inherits UserControl
+    Inherits cBufferedControl
     Public Enum eMaskOptions
         [NOTHING]
         eNone
@@ -130,8 +130,6 @@ Public Class Keypad
     Private m_objTimeOutKey As Keypadkey
     Private m_iTimeOutLeft As Integer
     Private m_objPressed As Keypadkey
-    Private m_objBuffer As Bitmap
-    Private m_bDirty As Boolean = True
     Private WithEvents m_objTimer As New Timer With {.Interval = 1000}
     Private WithEvents m_objRepeatTimer As New Timer With {.Interval = 400}
 
@@ -476,20 +474,9 @@ Public Class Keypad
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed OrElse m_iSuspend > 0 Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        If m_iSuspend = 0 Then InvalidateSafely(Me)
     End Sub
 
-    ''' <summary>Drops the drawing the pad keeps; it is drawn afresh when next shown.</summary>
-    Public Sub CleanMemory()
-        If m_objBuffer IsNot Nothing Then m_objBuffer.Dispose()
-        m_objBuffer = Nothing
-        m_bDirty = True
-    End Sub
 #End Region
 
 #Region "Drawing and pressing"
@@ -501,28 +488,7 @@ Public Class Keypad
                              Math.Max(1, CInt(objKey.KeyWidth * dWidth) - 2 * iGap), Math.Max(1, CInt(dHeight) - 2 * iGap))
     End Function
 
-    Protected Overrides Sub OnInvalidated(ByVal e As InvalidateEventArgs)
-        m_bDirty = True
-        MyBase.OnInvalidated(e)
-    End Sub
-
-    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        MyBase.OnPaint(e)
-        If Me.ClientSize.Width < 1 OrElse Me.ClientSize.Height < 1 Then Exit Sub
-        If m_objBuffer Is Nothing OrElse m_objBuffer.Size <> Me.ClientSize Then
-            CleanMemory()
-            m_objBuffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
-        End If
-        If m_bDirty Then
-            Using g As Graphics = Graphics.FromImage(m_objBuffer)
-                DrawPad(g)
-            End Using
-            m_bDirty = False
-        End If
-        e.Graphics.DrawImageUnscaled(m_objBuffer, 0, 0)
-    End Sub
-
-    Private Sub DrawPad(ByVal g As Graphics)
+    Protected Overrides Sub DrawControl(ByVal g As Graphics)
         g.Clear(If(Me.BackColor.A = 0, SystemColors.Control, Me.BackColor))
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         Dim objFont As Font = cFonts.GetFont(If(FontName, Me.Font.Name), If(FontSize > 0, FontSize, Me.Font.Size), FontStyle)

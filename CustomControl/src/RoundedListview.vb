@@ -457,12 +457,7 @@ Public Class RoundedListview
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed Then Exit Sub
-        If Me.InvokeRequired Then
-            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        cBufferedControl.InvalidateSafely(Me)
     End Sub
 
     Public Sub SafeSetVisible(ByVal bVisible As Boolean)

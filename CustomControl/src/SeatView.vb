@@ -86,8 +86,7 @@ Public Class SeatView
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed Then Exit Sub
-        If Me.InvokeRequired Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate)) Else Me.Invalidate()
+        cBufferedControl.InvalidateSafely(Me)
     End Sub
 
     Private ReadOnly Property TableRect As Rectangle

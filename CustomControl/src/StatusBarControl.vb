@@ -108,11 +108,6 @@ Public Class StatusBarControl
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed Then Exit Sub
-        If Me.InvokeRequired Then
-            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        cBufferedControl.InvalidateSafely(Me)
     End Sub
 End Class

@@ -7,7 +7,7 @@
 ''' Ctrl+Z goes back to. With EnableTimer the plan raises OnTimer so the till refreshes statuses.
 ''' </summary>
 Public Class TablePlan
-    Inherits UserControl
+    Inherits cBufferedControl
     Public Enum MoveOperation
         Left
         Right
@@ -85,8 +85,6 @@ Public Class TablePlan
     Private m_arrSnapshots As New List(Of List(Of TablePlanDetRec))
     Private m_bFlashOn As Boolean
     Private m_iTicks As Integer
-    Private m_objBuffer As Bitmap
-    Private m_bDirty As Boolean = True
     Private WithEvents m_objTimer As New Timer With {.Interval = 5000}
 
     Public Sub New()
@@ -395,12 +393,7 @@ Public Class TablePlan
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        InvalidateSafely(Me)
     End Sub
 
     Public Sub SafeInvalidateRect(ByVal objRect As Rectangle)
@@ -412,12 +405,6 @@ Public Class TablePlan
         End If
     End Sub
 
-    ''' <summary>Drops the drawing the plan keeps; it is drawn afresh when next shown.</summary>
-    Public Sub CleanMemory()
-        If m_objBuffer IsNot Nothing Then m_objBuffer.Dispose()
-        m_objBuffer = Nothing
-        m_bDirty = True
-    End Sub
 #End Region
 
 #Region "Drawing and mouse"
@@ -464,28 +451,7 @@ Public Class TablePlan
         Return szCaption
     End Function
 
-    Protected Overrides Sub OnInvalidated(ByVal e As InvalidateEventArgs)
-        m_bDirty = True
-        MyBase.OnInvalidated(e)
-    End Sub
-
-    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        MyBase.OnPaint(e)
-        If Me.ClientSize.Width < 1 OrElse Me.ClientSize.Height < 1 Then Exit Sub
-        If m_objBuffer Is Nothing OrElse m_objBuffer.Size <> Me.ClientSize Then
-            CleanMemory()
-            m_objBuffer = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
-        End If
-        If m_bDirty Then
-            Using g As Graphics = Graphics.FromImage(m_objBuffer)
-                DrawPlan(g)
-            End Using
-            m_bDirty = False
-        End If
-        e.Graphics.DrawImageUnscaled(m_objBuffer, 0, 0)
-    End Sub
-
-    Private Sub DrawPlan(ByVal g As Graphics)
+    Protected Overrides Sub DrawControl(ByVal g As Graphics)
         g.Clear(If(Me.BackColor.A = 0, Color.White, Me.BackColor))
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         Dim objHeader As cTablePlanHeadRec = Header(m_iCurrentLevel)

@@ -147,12 +147,7 @@ Public Class frmRearScreen
     End Sub
 
     Private Sub SafeInvalidate()
-        If Me.IsDisposed Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        cBufferedControl.InvalidateSafely(Me)
     End Sub
 
     Private Sub DrawLine(ByVal g As Graphics, ByVal szLine As String, ByVal objFont As Font, ByVal objBrush As Brush, ByVal objRect As RectangleF)
