@@ -322,6 +322,14 @@ Public Class KeyboardControl
 
         Public Property Col As Integer
         Public Property Row As Integer
+
+        ''' <summary>The key's place on its page, "column,row" (its key in the page's keys).</summary>
+        Public ReadOnly Property Key As String
+            Get
+                Return CellKey(Col, Row)
+            End Get
+        End Property
+
         Public Property PageNo As Integer
         Public Property KeyboardNo As Long
         Public Property KeyBoardType As eKeyBoardType
@@ -645,7 +653,7 @@ Public Class KeyboardControl
 #End Region
 
 #Region "Keys"
-    Private Shared Function CellKey(ByVal iCol As Integer, ByVal iRow As Integer) As String
+    Friend Shared Function CellKey(ByVal iCol As Integer, ByVal iRow As Integer) As String
         Return iCol & "," & iRow
     End Function
 
