@@ -10,7 +10,7 @@ Public Class cTransaction
 
     Public Class cAdjustmentResult
 
-        Public Property ReturnCode As enumErrorStatus = enumErrorStatus.NotAdded
+        Public Property ReturnCode As enumErrorStatus = enumErrorStatus.eOK
         Public Property ErrorText As String = String.Empty
         Public Property MsgBoxTitle As String = String.Empty
         Public Property AdjustmentGiven As Double
@@ -411,12 +411,14 @@ Public Class cTransaction
     End Enum
 
     Public Enum enumErrorStatus
+        eOK
         eError
-        eReturnError
-        [Error]
         NotAdded
-        ResultError
-        retError
+        ' The other names the till uses for an error.
+        eReturnError = eError
+        [Error] = eError
+        ResultError = eError
+        retError = eError
     End Enum
 
     Public Enum eNumOrderType
