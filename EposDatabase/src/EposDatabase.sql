@@ -863,6 +863,33 @@ CREATE TABLE Options (
     YourServerIsTextLine2 TEXT,
 );
 
+CREATE TABLE Pagers (
+    Description TEXT,
+    PagerDeviceType INTEGER,
+    PagerID INTEGER,
+    PagerOffset INTEGER,
+);
+
+CREATE TABLE PagerTypes (
+    AttachedToDevice INTEGER,
+    BaudRate INTEGER,
+    CommsType INTEGER,
+    ComPort INTEGER,
+    DataBits INTEGER,
+    Description TEXT,
+    DeviceType INTEGER,
+    DTREnable BIT,
+    Handshake INTEGER,
+    IPAddress TEXT,
+    PagerMode INTEGER,
+    PagerTypeOffset INTEGER,
+    Parity INTEGER,
+    RTSEnable BIT,
+    StopBits INTEGER,
+    SystemID INTEGER,
+    Token TEXT,
+);
+
 CREATE TABLE PaymentKeybDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
@@ -916,12 +943,56 @@ CREATE TABLE PlayLinkAreas (
     ReceiptText10 TEXT,
 );
 
+CREATE TABLE PlayLinkBookingsHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Address1 TEXT,
+    Address2 TEXT,
+    Address3 TEXT,
+    Address4 TEXT,
+    ArriveTime DATETIME,
+    BookingArea INTEGER,
+    BookingRef INTEGER,
+    BusDate DATETIME,
+    ClerkID INTEGER,
+    CustomerID INTEGER,
+    Duration INTEGER,
+    Forename TEXT,
+    LocalTrans BIT,
+    Phone TEXT,
+    Postcode TEXT,
+    StartTimeBand INTEGER,
+    Status INTEGER,
+    Surname TEXT,
+    Title TEXT,
+    TotalUnits INTEGER,
+);
+
+CREATE TABLE PlayLinkGroups (
+    CapacityUnit INTEGER,
+    DepositPerc DOUBLE,
+    DepositType INTEGER,
+    Description TEXT,
+    Flags1 INTEGER,
+    Offset INTEGER,
+);
+
 CREATE TABLE PLUAllergens (
     ContainsAllergens TEXT,
-    IsAllergenPresent BIT,
+    IsAllergenPresent TEXT,
     LinkedAllergen INTEGER,
     Offset INTEGER,
     Plu INTEGER,
+);
+
+CREATE TABLE PLUCountDownGroups (
+    Description TEXT,
+    Offset INTEGER,
+);
+
+CREATE TABLE PLUCountDownGroupsDet (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    PluNo INTEGER,
 );
 
 CREATE TABLE PLUDietarySuitability (
@@ -939,16 +1010,20 @@ CREATE TABLE PLUDietReq (
 CREATE TABLE PluInfo (
     PluImage TEXT,
     PluNo INTEGER,
-    PluNotes NUMERIC,
+    PluNotes TEXT,
 );
 
 CREATE TABLE PluPrices (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CondimentPrice DOUBLE,
+    ModifierNo INTEGER,
     PLUNo INTEGER,
+    Price DOUBLE,
     PriceLevel INTEGER,
 );
 
 CREATE TABLE PLUS (
-    AgeLimit NUMERIC,
+    AgeLimit INTEGER,
     AltKPDescription TEXT,
     AltReceiptDescription TEXT,
     BonusPoints INTEGER,
@@ -966,14 +1041,14 @@ CREATE TABLE PLUS (
     KPFlag INTEGER,
     KVFlag INTEGER,
     KVPriorityPrinter INTEGER,
-    MaxMultiPly NUMERIC,
+    MaxMultiPly INTEGER,
     MaxOpenValue DOUBLE,
     MaxQtyPerSale INTEGER,
-    MinMultiPly NUMERIC,
+    MinMultiPly INTEGER,
     MinOpenValue DOUBLE,
     Modifier1Prefix TEXT,
     Modifier1Suffix TEXT,
-    NonLoopCondimentAfterXItems NUMERIC,
+    NonLoopCondimentAfterXItems INTEGER,
     PlayLinkGroup INTEGER,
     PluDisabled BIT,
     PLUNo INTEGER,
@@ -984,7 +1059,7 @@ CREATE TABLE PLUS (
     PromptGroup INTEGER,
     QSRItemType INTEGER,
     ReportQtyFactor INTEGER,
-    RoomChargeCode TEXT,
+    RoomChargeCode INTEGER,
     SalesGroupNo INTEGER,
     SecondaryReceiptDesc TEXT,
     ShelfLife INTEGER,
@@ -1004,17 +1079,91 @@ CREATE TABLE PLUS (
 );
 
 CREATE TABLE PluStock (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CountDownQty DOUBLE,
     CountDownType INTEGER,
+    EnableCountDown BIT,
+    LastUpdated DATETIME,
     PluNo INTEGER,
+    ProhibitSaleBelowZero BIT,
+);
+
+CREATE TABLE PluStockBuffer (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    PluNo INTEGER,
+    StockBuffer INTEGER,
 );
 
 CREATE TABLE PLUVariants (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     PLUNo INTEGER,
+    VariantPlu INTEGER,
+);
+
+CREATE TABLE PresetItemsDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ItemText TEXT,
+    ItemValue1 TEXT,
+    ItemValue2 TEXT,
+    LineNum INTEGER,
+    PresetType INTEGER,
+);
+
+CREATE TABLE PresetItemsHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    PresetType INTEGER,
 );
 
 CREATE TABLE PriceLevels (
     Description TEXT,
     PriceLevelNo INTEGER,
+);
+
+CREATE TABLE PrimaryGroups (
+    Description TEXT,
+    Flags1 INTEGER,
+    PrimaryGroupNo INTEGER,
+    PrinterFlags INTEGER,
+    RoomChargeCode INTEGER,
+);
+
+CREATE TABLE Printers (
+    AttachedToECR INTEGER,
+    BackupMethod INTEGER,
+    BackupPrinterNo INTEGER,
+    BaudRate INTEGER,
+    CodePageOption INTEGER,
+    CommPort INTEGER,
+    CommsType INTEGER,
+    Description TEXT,
+    FeedLines INTEGER,
+    HandShake INTEGER,
+    IPAddress TEXT,
+    LabelSize INTEGER,
+    ModelNo INTEGER,
+    OPOSPort TEXT,
+    PrinterFlags1 INTEGER,
+    PrinterNo INTEGER,
+    PrinterType INTEGER,
+    TimeOut INTEGER,
+    USBPortNo INTEGER,
+    WindowsPort TEXT,
+);
+
+CREATE TABLE PrinterTextDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Bold BIT,
+    DBLHeight BIT,
+    DBLWidth BIT,
+    Justification INTEGER,
+    LineNum INTEGER,
+    LineText TEXT,
+    TextType INTEGER,
+);
+
+CREATE TABLE PrinterTextHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    TextType INTEGER,
 );
 
 CREATE TABLE PrintingGroups (
@@ -1198,6 +1347,23 @@ CREATE TABLE ReportsKeybDet (
     UseItemDescription TEXT,
 );
 
+CREATE TABLE RoomShiftNumbers (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    EndTime TEXT,
+    ShiftNumber INTEGER,
+    SiteId INTEGER,
+    StartTime TEXT,
+);
+
+CREATE TABLE RoomSiteChargeCodes (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CodeType INTEGER,
+    Description TEXT,
+    RezChargeCode TEXT,
+    SiteId INTEGER,
+);
+
 CREATE TABLE RoomSiteIdDetail (
     BaudRate INTEGER,
     CommsMode INTEGER,
@@ -1207,6 +1373,7 @@ CREATE TABLE RoomSiteIdDetail (
     DefaultGuestNo INTEGER,
     DefaultRevenueCentre INTEGER,
     DefaultServingTime INTEGER,
+    DefaultShiftNo INTEGER,
     DTREnable BIT,
     Flags1 INTEGER,
     GuestLineHeaderFormat INTEGER,
@@ -1234,8 +1401,68 @@ CREATE TABLE SalesGroups (
     Flags1 INTEGER,
     MajorGroupNo INTEGER,
     PrinterFlags INTEGER,
-    RoomChargeCode TEXT,
+    RoomChargeCode INTEGER,
     SalesGroupNo INTEGER,
+);
+
+CREATE TABLE SeatingAreas (
+    AdjustPreviousPrices BIT,
+    AreaNo INTEGER,
+    Description TEXT,
+    Flags1 INTEGER,
+    Flags2 INTEGER,
+    MainKeyboardNo INTEGER,
+    PriceLevelNo INTEGER,
+    QuickServiceKeyboardNo INTEGER,
+    ResCode TEXT,
+    TransPrinterNo INTEGER,
+    TransPrintMode INTEGER,
+);
+
+CREATE TABLE SeatingAreasPrinterAssignment (
+    AreaNo INTEGER,
+    KP01MapsTo INTEGER,
+    KP02MapsTo INTEGER,
+    KP03MapsTo INTEGER,
+    KP04MapsTo INTEGER,
+    KP05MapsTo INTEGER,
+    KP06MapsTo INTEGER,
+    KP07MapsTo INTEGER,
+    KP08MapsTo INTEGER,
+    KP09MapsTo INTEGER,
+    KP10MapsTo INTEGER,
+    KP11MapsTo INTEGER,
+    KP12MapsTo INTEGER,
+    KP13MapsTo INTEGER,
+    KP14MapsTo INTEGER,
+    KP15MapsTo INTEGER,
+    KP16MapsTo INTEGER,
+    KV01MapsTo INTEGER,
+    KV02MapsTo INTEGER,
+    KV03MapsTo INTEGER,
+    KV04MapsTo INTEGER,
+    KV05MapsTo INTEGER,
+    KV06MapsTo INTEGER,
+    KV07MapsTo INTEGER,
+    KV08MapsTo INTEGER,
+    KV09MapsTo INTEGER,
+    KV10MapsTo INTEGER,
+    KV11MapsTo INTEGER,
+    KV12MapsTo INTEGER,
+    KV13MapsTo INTEGER,
+    KV14MapsTo INTEGER,
+    KV15MapsTo INTEGER,
+    KV16MapsTo INTEGER,
+    OverRideKPAssignment BIT,
+    OverRideKVAssignment BIT,
+    UseIfBillDivide INTEGER,
+);
+
+CREATE TABLE SeatingAreaTableZones (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    TableFrom INTEGER,
+    TableTo INTEGER,
 );
 
 CREATE TABLE StockTakingCountValues (
@@ -1333,11 +1560,12 @@ CREATE TABLE TablePlanDet (
 );
 
 CREATE TABLE TablePlanHead (
+    BackImage TEXT,
     Description TEXT,
-    IgnoreTableReservations NUMERIC,
+    IgnoreTableReservations BIT,
     LevelNo INTEGER,
-    ScreenHeight NUMERIC,
-    ScreenWidth NUMERIC,
+    ScreenHeight INTEGER,
+    ScreenWidth INTEGER,
 );
 
 CREATE TABLE TaxGroupLinks (
@@ -1346,6 +1574,20 @@ CREATE TABLE TaxGroupLinks (
     LinkTypeOffset INTEGER,
     SeatingArea INTEGER,
     TaxGroup INTEGER,
+);
+
+CREATE TABLE TaxGroupsDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AddOn BIT,
+    LineNum INTEGER,
+    TaxGroupNo INTEGER,
+    TaxNo INTEGER,
+    TaxOrder INTEGER,
+);
+
+CREATE TABLE TaxGroupsHeader (
+    Description TEXT,
+    TaxGroupNo INTEGER,
 );
 
 CREATE TABLE TaxRates (
@@ -1359,6 +1601,92 @@ CREATE TABLE TaxRates (
     ShiftTaxRate4 DOUBLE,
     TaxNo INTEGER,
     TaxRate DOUBLE,
+);
+
+CREATE TABLE TerminalConfig (
+    BillManagerCashMediaNo INTEGER,
+    BillManagerClerkType INTEGER,
+    BillManagerEFTSystem INTEGER,
+    BillManagerIP TEXT,
+    BillManagerMediaNo INTEGER,
+    BillManagerPortNo INTEGER,
+    BillManagerPrinterNo INTEGER,
+    BillManagerRetrys INTEGER,
+    BillManagerTimeout INTEGER,
+    BilManagerEFTBillReleaseTimeout INTEGER,
+    BusinessDay DATETIME,
+    ButtonTheme INTEGER,
+    ClerkLogoffAfterSale INTEGER,
+    ClerkLogonLoadsTablePlan INTEGER,
+    ClerkTimeOut INTEGER,
+    CompulsoryTables INTEGER,
+    DefaultEFTDevice INTEGER,
+    DefaultFloorPlan INTEGER,
+    DefaultFunctionBarPage INTEGER,
+    DefaultKeyboardLevel INTEGER,
+    DefaultPaymentScreenPage INTEGER,
+    DefaultPriceLevel INTEGER,
+    DefaultSeatArea INTEGER,
+    EcrDescription TEXT,
+    EcrNo INTEGER,
+    EnabledKVs INTEGER,
+    EnabledPrinters INTEGER,
+    Flags1 INTEGER,
+    Flags2 INTEGER,
+    Flags3 INTEGER,
+    FontSize INTEGER,
+    HandHeldQtrScreen BIT,
+    HeaderFontSize INTEGER,
+    IsMaster BIT,
+    JournalFontSize INTEGER,
+    KeyGap INTEGER,
+    KeyTextFontSize INTEGER,
+    KioskTableNo INTEGER,
+    LastEndOfDay DATETIME,
+    LicenceNo INTEGER,
+    LocalApp1 TEXT,
+    LocalRange INTEGER,
+    Location INTEGER,
+    MainMenuKeyboard INTEGER,
+    MasterConnectAutoRetrys INTEGER,
+    MasterConnectTimeout INTEGER,
+    NetWorkInterface TEXT,
+    OciusAccountID TEXT,
+    OciusAccountNo TEXT,
+    OciusUserID TEXT,
+    OciusUserPin TEXT,
+    OverrideGlobalFlagsReceipt BIT,
+    PepperTerminalCode TEXT,
+    PosMode INTEGER,
+    QSBottomKeyboard INTEGER,
+    QSTopKeyboard INTEGER,
+    RearJournalFontSize INTEGER,
+    RearLCDDisplayType INTEGER,
+    ReceiptHeader1 TEXT,
+    ReceiptHeader2 TEXT,
+    ReceiptHeader3 TEXT,
+    ReceiptHeader4 TEXT,
+    ReceiptHeader5 TEXT,
+    ReceiptPrinter INTEGER,
+    RoomSiteID INTEGER,
+    SalesModeTimeOut INTEGER,
+    ScreenSaver INTEGER,
+    ScreenSaverPlanLevel INTEGER,
+    ScreenSaverStartTime INTEGER,
+    SubTotalFontSize INTEGER,
+    TillModel INTEGER,
+    VLanNo INTEGER,
+);
+
+CREATE TABLE TimedEvents (
+    Description TEXT,
+    DisableOnBusDay DATETIME,
+    EndTime DATETIME,
+    EventNo INTEGER,
+    EventType INTEGER,
+    Offset1 INTEGER,
+    Offset2 INTEGER,
+    StartTime DATETIME,
 );
 
 CREATE TABLE TrackingMaster (

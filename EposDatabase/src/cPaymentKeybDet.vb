@@ -1,3 +1,8 @@
 Public Class cPaymentKeybDet
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("PaymentKeybDet")
+    End Sub
+
 End Class

@@ -1,3 +1,71 @@
+''' <summary>The PLU prices (PluPrices table: a row a PLU, price level and modifier) and their cache by PLU and level.</summary>
 Public Class cPluPrices
     Inherits cRecordset
+
+    Private Shared ReadOnly m_objLock As New Object
+    Private Shared m_colCache As Dictionary(Of String, cPluPricesRec)
+
+    Public Sub New()
+        MyBase.New("PluPrices")
+    End Sub
+
+    Private Shared Function Key(ByVal lPluNo As Long, ByVal iPriceLevel As Integer) As String
+        Return lPluNo & "," & iPriceLevel
+    End Function
+
+    ''' <summary>Reads every price row again into the cache, one record a PLU and level.</summary>
+    Public Overrides Sub Cache()
+        Dim colCache As New Dictionary(Of String, cPluPricesRec)
+        Dim objRs As New cPluPrices
+        If objRs.Find(String.Empty, True) Then
+            Do While Not objRs.EOF
+                Dim szKey As String = Key(objRs.LongValue("PluNo"), objRs.IntValue("PriceLevel"))
+                Dim objRec As cPluPricesRec = Nothing
+                If Not colCache.TryGetValue(szKey, objRec) Then
+                    objRec = New cPluPricesRec
+                    colCache(szKey) = objRec
+                End If
+                objRec.InitFromDatabase(objRs)
+                objRs.MoveNext()
+            Loop
+        End If
+        objRs.Close()
+        SyncLock m_objLock
+            m_colCache = colCache
+        End SyncLock
+    End Sub
+
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
+        SyncLock m_objLock
+            m_colCache = Nothing
+        End SyncLock
+    End Sub
+
+    ''' <summary>The PLU's prices at a level; with bCreate a record of zero prices when it has none, else Nothing.</summary>
+    Public Function FindCache(ByVal lPluNo As Long, ByVal iPriceLevel As Integer, ByVal bCreate As Boolean) As cPluPricesRec
+        Dim objRec As cPluPricesRec = Nothing
+        SyncLock m_objLock
+            If m_colCache Is Nothing Then Cache()
+            m_colCache.TryGetValue(Key(lPluNo, iPriceLevel), objRec)
+        End SyncLock
+        If objRec Is Nothing AndAlso bCreate Then
+            objRec = New cPluPricesRec
+            objRec.m_lPluNo = lPluNo
+            objRec.m_iPriceLevel = iPriceLevel
+        End If
+        Return objRec
+    End Function
+
+    ''' <summary>Makes objRec the cached prices of its PLU and level.</summary>
+    Public Shared Sub UpdateCacheRec(ByVal objRec As cPluPricesRec)
+        SyncLock m_objLock
+            If m_colCache IsNot Nothing Then m_colCache(Key(objRec.m_lPluNo, objRec.m_iPriceLevel)) = objRec
+        End SyncLock
+    End Sub
+
+    ''' <summary>Opens the row of a PLU's price at a level and modifier; True when it exists.</summary>
+    Public Function FindPrice(ByVal lPluNo As Long, ByVal iPriceLevel As Integer, ByVal iModifier As Integer) As Boolean
+        Return Query("SELECT * FROM " & TableName & " WHERE PluNo=@p0 AND PriceLevel=@p1 AND ModifierNo=@p2", False, lPluNo, iPriceLevel, iModifier) AndAlso Not EOF
+    End Function
+
 End Class

@@ -1,3 +1,8 @@
 Public Class cPrintSpooler
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("PrintSpooler")
+    End Sub
+
 End Class

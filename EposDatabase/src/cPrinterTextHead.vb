@@ -1,5 +1,18 @@
+''' <summary>The printer texts (PrinterTextHead table: a row a TextType, the receipt and report texts); their lines are cPrinterTextDetail's.</summary>
 Public Class cPrinterTextHead
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("PrinterTextHead")
+    End Sub
+
+    ''' <summary>Lists the alignments a line can have.</summary>
+    Public Shared Sub InitJustifyCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        For Each eValue As cPrinterTextDetail.ePrintAlign In New cPrinterTextDetail.ePrintAlign() {cPrinterTextDetail.ePrintAlign.Left, cPrinterTextDetail.ePrintAlign.Centre, cPrinterTextDetail.ePrintAlign.Right}
+            AddComboItem(objCombo.Items, EnumText(eValue), CInt(eValue))
+        Next
+    End Sub
 
     Public Enum eNumTextType
         eNone

@@ -1,3 +1,8 @@
 Public Class cProgramKeybDet
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("ProgramKeybDet")
+    End Sub
+
 End Class

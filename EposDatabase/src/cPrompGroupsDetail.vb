@@ -1,6 +1,10 @@
 Public Class cPrompGroupsDetail
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("PromptGroupsDetail")
+    End Sub
+
     Public Class cPrompGroupsDetailRec
 
         Public m_lOffset As Long

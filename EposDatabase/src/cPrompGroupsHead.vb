@@ -1,6 +1,10 @@
 Public Class cPrompGroupsHead
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("PromptGroupsHead")
+    End Sub
+
     Public Class cPrompGroupsHeadRec
 
         Public m_lPromptGroupNo As Long

@@ -1,6 +1,10 @@
 Public Class cRearImagesDetail
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("RearImagesDetail")
+    End Sub
+
     Public Class cRearImagesDetailRec
 
         Public m_iDurationSeconds As Integer

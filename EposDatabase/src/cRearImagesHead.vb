@@ -1,3 +1,8 @@
 Public Class cRearImagesHead
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("RearImagesHead")
+    End Sub
+
 End Class

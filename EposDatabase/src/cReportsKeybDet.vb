@@ -1,3 +1,8 @@
 Public Class cReportsKeybDet
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("ReportsKeybDet")
+    End Sub
+
 End Class

@@ -1,3 +1,8 @@
 Public Class cReservation
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("Reservations")
+    End Sub
+
 End Class

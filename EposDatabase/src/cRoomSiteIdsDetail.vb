@@ -1,6 +1,66 @@
+''' <summary>The rooms sites' connection and posting details (RoomSiteIdDetail table: a row a site) and their cache.</summary>
 Public Class cRoomSiteIdsDetail
     Inherits cRecordset
 
+    Private Shared ReadOnly m_objCache As New cTableCache(Of cRoomSiteIdsDetailRec)(Function() New cRoomSiteIdsDetail, Function(objRec) objRec.m_lSiteID, Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
+
+    Public Sub New()
+        MyBase.New("RoomSiteIdDetail")
+    End Sub
+
+    Public Overrides Sub Cache()
+        m_objCache.Load()
+    End Sub
+
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
+        m_objCache.Clear()
+    End Sub
+
+    Public Function FindCache(ByVal lSiteID As Long) As cRoomSiteIdsDetailRec
+        Return m_objCache.Find(lSiteID)
+    End Function
+
+    ''' <summary>Lists the rooms systems a site can post to.</summary>
+    Public Shared Sub InitInterfaceCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        AddEnumItems(objCombo.Items, GetType(enumRoomsSystem))
+    End Sub
+
+    Public Shared Sub InitCommsModeCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        AddEnumItems(objCombo.Items, GetType(enumCommsMode))
+    End Sub
+
+    Public Shared Sub InitPostingMethodCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        AddEnumItems(objCombo.Items, GetType(eRoomsItemSummary))
+    End Sub
+
+    Public Shared Sub InitGuestLineHeaderFormat(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        AddEnumItems(objCombo.Items, GetType(cRoomSiteIdsDetailRec.eGuestlineHeaderFormat))
+    End Sub
+
+    Public Shared Sub InitParityCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        objCombo.InitParity()
+    End Sub
+
+    Public Shared Sub InitStopBitsCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        objCombo.InitStopBits()
+    End Sub
+
+    Public Shared Sub InitDataBitsCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        objCombo.InitDataBits()
+    End Sub
+
+    Public Shared Sub InitHandshakeCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        objCombo.InitHandshake()
+    End Sub
+
+    ''' <summary>Names the bits of Flags1.</summary>
+    Public Shared Sub InitFlagDescriptions(ByVal objFlags As CustomControl.FlagsControl, ByVal iFlagNo As Integer)
+        SetFlagTexts(objFlags, New String() {"Post Non Zero Only", "Post To GuestLine Hotel", "Print Signature Receipt", "Stored Value Post Nett Only", "Post Item Values To Room After Discount"})
+    End Sub
     Public Enum enumCommsMode
         CM_COMPORT
         CM_HTTP

@@ -1,6 +1,10 @@
 Public Class cSteltronicOrdersDet
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("SteltronicOrdersDet")
+    End Sub
+
     Public Class cSteltronicOrdersDetRec
 
         ' 003 names no member of this enum: it holds only the zero value.

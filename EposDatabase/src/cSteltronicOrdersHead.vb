@@ -1,6 +1,10 @@
 Public Class cSteltronicOrdersHead
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("SteltronicOrdersHead")
+    End Sub
+
     Public Class cAddOrderResult
     End Class
 

@@ -1,6 +1,10 @@
 Public Class cStockTakingOrderDetail
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("StockTakingOrderDetail")
+    End Sub
+
     Public Class cOrderDetRec
 
         Public m_bDiscountable As Boolean

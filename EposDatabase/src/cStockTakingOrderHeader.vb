@@ -1,6 +1,10 @@
 Public Class cStockTakingOrderHeader
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("StockTakingOrderHeader")
+    End Sub
+
     Public Class cOrderHeaderRec
 
         Public m_bAutoDelivery As Boolean

@@ -1,6 +1,10 @@
 Public Class cStockTakingProducts
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("StockTakingProducts")
+    End Sub
+
     Public Class cProductRec
 
         Public m_dProdCost As Double

@@ -1,3 +1,8 @@
 Public Class cTaxGroupsDetail
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("TaxGroupsDetail")
+    End Sub
+
 End Class

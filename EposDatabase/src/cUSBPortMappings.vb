@@ -1,3 +1,8 @@
 Public Class cUSBPortMappings
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("USBPortMappings")
+    End Sub
+
 End Class

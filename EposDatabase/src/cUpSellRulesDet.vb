@@ -1,3 +1,8 @@
 Public Class cUpSellRulesDet
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("UpSellRulesDet")
+    End Sub
+
 End Class

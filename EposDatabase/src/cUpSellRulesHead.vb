@@ -1,3 +1,8 @@
 Public Class cUpSellRulesHead
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("UpSellRulesHead")
+    End Sub
+
 End Class

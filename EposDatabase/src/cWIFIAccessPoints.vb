@@ -1,3 +1,8 @@
 Public Class cWIFIAccessPoints
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("WIFIAccessPoints")
+    End Sub
+
 End Class

@@ -1,6 +1,10 @@
 Public Class cWastageBookHead
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("WastageBookHead")
+    End Sub
+
     Public Class cWastageBookHeadRec
 
         Public m_dtBusdate As Date

@@ -1,6 +1,10 @@
 Public Class cWebOrdersHead
     Inherits cRecordset
 
+    Public Sub New()
+        MyBase.New("WebOrdersHeader")
+    End Sub
+
     Public Class cWebOrderHeadRec
 
         Public m_lCurrentTransNo As Long

@@ -1,3 +1,8 @@
 Public Class cWebOrdersPayments
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("WebOrdersPayments")
+    End Sub
+
 End Class

@@ -1,20 +1,20 @@
 Public Enum ePluModifiers
-    Modifier1
-    Modifier10
-    Modifier11
-    Modifier12
-    Modifier13
-    Modifier14
-    Modifier15
-    Modifier16
-    Modifier17
-    Modifier18
-    Modifier2
-    Modifier3
-    Modifier4
-    Modifier5
-    Modifier6
-    Modifier7
-    Modifier8
-    Modifier9
+    Modifier1 = 1
+    Modifier2 = 2
+    Modifier3 = 3
+    Modifier4 = 4
+    Modifier5 = 5
+    Modifier6 = 6
+    Modifier7 = 7
+    Modifier8 = 8
+    Modifier9 = 9
+    Modifier10 = 10
+    Modifier11 = 11
+    Modifier12 = 12
+    Modifier13 = 13
+    Modifier14 = 14
+    Modifier15 = 15
+    Modifier16 = 16
+    Modifier17 = 17
+    Modifier18 = 18
 End Enum
