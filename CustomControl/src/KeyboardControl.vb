@@ -870,12 +870,7 @@ Public Class KeyboardControl
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed OrElse m_bSuspendUpdate Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        If Not m_bSuspendUpdate Then cBufferedControl.InvalidateSafely(Me)
     End Sub
 
     ''' <summary>Drops the pictures the keyboard keeps for drawing; they are read again when next drawn.</summary>
@@ -1420,7 +1415,7 @@ Public Class KeyboardControl
             g.DrawString(objKey.KeyText, KeyFont(objKey), objText, objTextRect, objFormat)
             Dim objSmall As Font = cFonts.GetFont(Me.Font.Name, Math.Max(6, Me.Font.Size - 1), FontStyle.Bold)
             If objStock IsNot Nothing Then
-                objFormat.Alignment = StringAlignment.Far : objFormat.LineAlignment = StringAlignment.Near
+                objFormat.Alignment = StringAlignment.Near : objFormat.LineAlignment = StringAlignment.Near
                 g.DrawString(objStock.m_dQty.ToString("0.##"), objSmall, objText, objRect, objFormat)
             End If
             Dim szBottomLeft As String = If(objKey.BottomLeftText Is Nothing, String.Empty, CStr(objKey.BottomLeftText))
