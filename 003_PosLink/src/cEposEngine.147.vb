@@ -403,7 +403,7 @@ Partial Public Class cEposEngine
                             End If
                             If Toret.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
                                 Dim szOperator As String = New String("")
-                                Dim objResponse As New RezlynxReference.cResponse
+                                Dim objResponse As New cRezlynxSoapRequests.cResponse
                                 'LOGIN
                                 Dim LX As New cRezlynx(objThisEcr, gblOptions.szAppPath, objRoomsInterface.URL, objRoomsInterface.TimeOut, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eRoomsUseLogging), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eUseCKOUTDateForPostDate))
                                 ' The stages run logon, payment, logoff. Each success advances by

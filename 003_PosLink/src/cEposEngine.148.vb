@@ -273,8 +273,8 @@ Partial Public Class cEposEngine
                     objWelcome = Nothing
                 Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.RezLynx
                     Dim szSessionID As String = New String(CType(String.Empty, Char()))
-                    Dim oResponse As New SoapApis.RezlynxReference.cResponse
-                    Dim oBalance As SoapApis.RezlynxReference.cpmsbkg_RoomFolioItemsAndBalance = Nothing
+                    Dim oResponse As New cRezlynxSoapRequests.cResponse
+                    Dim oBalance As cRezlynxSoapRequests.cpmsbkg_RoomFolioItemsAndBalance = Nothing
                     Dim ThisRez As New cRezlynx(objThisEcr, gblOptions.szAppPath, RoomData.m_objRoomSiteDetailsRec.URL, RoomData.m_objRoomSiteDetailsRec.TimeOut, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eLogRoomsComms), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eLogRoomsCommsDetail))
 
                     Dim ThisForm As New frmShowRoomsBalance(RoomData.RoomNo, bIsBalance)
@@ -304,7 +304,7 @@ Partial Public Class cEposEngine
                                     If oBalance.Items IsNot Nothing Then
                                         'Add the items
                                         Dim iLine As Integer = 0
-                                        For Each oItem As SoapApis.RezlynxReference.cpmsbkg_RoomFolioItemsAndBalance_Item In oBalance.Items
+                                        For Each oItem As cRezlynxSoapRequests.cpmsbkg_RoomFolioItemsAndBalance_Item In oBalance.Items
                                             ' Null items are skipped without using up a line
                                             ' number, so the rows stay numbered 0, 1, 2 and so on.
                                             If oItem IsNot Nothing Then

@@ -38,7 +38,7 @@ Partial Public Class cEposEngine
                      If arrFiles IsNot Nothing AndAlso gblOptions.iRoomSalesFilesCount > 0 Then
                         cLog.Log(gblOptions.szAppPath, cLog.eLogType.eDragonBoxDebug, "In SendNoneRoomSalesFiles = " & gblOptions.iRoomSalesFilesCount & " SiteID = " & szData)
                         Dim szSessionId As String = New String("")
-                        Dim objLogonResponse As SoapApis.RezlynxReference.cResponse = Nothing
+                        Dim objLogonResponse As cRezlynxSoapRequests.cResponse = Nothing
                         Dim objlsService As cRezlynx = Nothing
                         Dim bDeleteFile As Boolean
                         Dim bTransError As Boolean
@@ -202,7 +202,7 @@ Partial Public Class cEposEngine
    ''' bDeleteFile is the caller's bTransError, so True here means the caller deletes the file. It
    ''' is never set to False, only raised.
    ''' </summary>
-   Private Sub SendRezLynxFile(ByRef objService As cRezlynx, ByRef objLogonResponse As SoapApis.RezlynxReference.cResponse,
+   Private Sub SendRezLynxFile(ByRef objService As cRezlynx, ByRef objLogonResponse As cRezlynxSoapRequests.cResponse,
                                ByRef szSessionID As String, objRoomsInterface As cRoomSiteIdsDetailRec,
                                objSiteIdRec As cReasonCodesRec, szFile As String, ByRef bDeleteFile As Boolean)
       Dim szSiteID As String = objSiteIdRec.ItemData
@@ -236,8 +236,8 @@ Partial Public Class cEposEngine
                   Dim arrItems As Collection = CreateRoomItems(oTrans, dTotal, True, objRoomsInterface)
                   InitDefaultCodes(gblOptions.szAppPath, objSiteIdRec.m_lCodeNo, arrItems)
 
-                  Dim objSales As New RezlynxReference.ZReadSales
-                  Dim objPayments As New RezlynxReference.ZReadPayments
+                  Dim objSales As New cRezlynxSoapRequests.ZReadSales
+                  Dim objPayments As New cRezlynxSoapRequests.ZReadPayments
                   Dim dSalesTotal As Decimal = 0.0
                   Dim dPayTotal As Decimal = 0.0
 
@@ -252,7 +252,7 @@ Partial Public Class cEposEngine
                               'Payments
                               If objPayments.Payments Is Nothing Then iIndex = 0 Else iIndex = objPayments.Payments.Length
                               ReDim Preserve objPayments.Payments(iIndex)
-                              objPayments.Payments(iIndex) = New RezlynxReference.ZReadPayment
+                              objPayments.Payments(iIndex) = New cRezlynxSoapRequests.ZReadPayment
                               objPayments.Payments(iIndex).PayTypeCode = oSummartItem.PostingCode
                               objPayments.Payments(iIndex).Description = oSummartItem.Description
                               objPayments.Payments(iIndex).Amount = oSummartItem.TotalValue
@@ -262,7 +262,7 @@ Partial Public Class cEposEngine
                               If oSummartItem.TotalValue <> 0 Then
                                  If objSales.Sales Is Nothing Then iIndex = 0 Else iIndex = objSales.Sales.Length
                                  ReDim Preserve objSales.Sales(iIndex)
-                                 objSales.Sales(iIndex) = New RezlynxReference.ZReadSale
+                                 objSales.Sales(iIndex) = New cRezlynxSoapRequests.ZReadSale
                                  objSales.Sales(iIndex).AnalysisCode = oSummartItem.PostingCode
                                  ' Quantities above 1 are folded into the text, e.g. 3 and Coffee
                                  ' give "3 x Coffee".
@@ -285,7 +285,7 @@ Partial Public Class cEposEngine
                      End If
 
                      cLog.Log(gblOptions.szAppPath, cLog.eLogType.eMewsError, "Starting PostZRead PayTotal: " & dPayTotal & " Sales Total: " & dSalesTotal)
-                     Dim objrespSales As SoapApis.RezlynxReference.cResponse = objService.PostZRead(szSessionID, objSales, objPayments)
+                     Dim objrespSales As cRezlynxSoapRequests.cResponse = objService.PostZRead(szSessionID, objSales, objPayments)
                      If objrespSales.ExceptionCode = 0 Then
                         bDeleteFile = True
                         m_szLastNonRoomsPosting_ServiceException = String.Empty

@@ -14,10 +14,10 @@ Partial Public Class cEposEngine
     ''' Posts one item to the booking's folio, sending quantity and unit value separately.
     ''' </summary>
     Private Function RezLynxPostItemProc(ByVal szSessionID As String, ByVal objRezService As cRezlynx, ByVal objRoomDetails As cEnterRoomResult, _
-                                                   ByVal objPostItem As cRoomSummaryItems, ByVal szChargeCode As String) As SoapApis.RezlynxReference.cResponse
-        Dim objResponse As SoapApis.RezlynxReference.cResponse = Nothing
+                                                   ByVal objPostItem As cRoomSummaryItems, ByVal szChargeCode As String) As cRezlynxSoapRequests.cResponse
+        Dim objResponse As cRezlynxSoapRequests.cResponse = Nothing
         cLog.Log(gblOptions.szAppPath, cLog.eLogType.lgInfo, "Start PostToRoom BookingRef: " & objRoomDetails.m_szBookingRef)
-        objResponse = objRezService.PostToRoom(szSessionID, SoapApis.RezlynxReference.epmsbkg_RoomFreePostingMethod.rfpmCurrentVariableDate, objRoomDetails.m_szBookingRef, _
+        objResponse = objRezService.PostToRoom(szSessionID, cRezlynxSoapRequests.epmsbkg_RoomFreePostingMethod.rfpmCurrentVariableDate, objRoomDetails.m_szBookingRef, _
                                         EposDatabase.cUtilities.StringToInt(objRoomDetails.m_szFolioID), szChargeCode, objPostItem.Description, _
                                         objPostItem.Quantity, objPostItem.PostingValueOf1, objPostItem.ShiftNo)
         ' Failure is only logged here; the caller decides what to do with the returned response.
@@ -30,8 +30,8 @@ Partial Public Class cEposEngine
     End Function
 
     Private Function RezLynxLogin(ByVal objRezService As cRezlynx, ByVal szSiteID As String, ByVal szAreaID As String, ByVal szUserName As String, _
-                                                ByVal szPassword As String, ByRef szSessionID As String) As SoapApis.RezlynxReference.cResponse
-        Dim objResponse As SoapApis.RezlynxReference.cResponse = Nothing
+                                                ByVal szPassword As String, ByRef szSessionID As String) As cRezlynxSoapRequests.cResponse
+        Dim objResponse As cRezlynxSoapRequests.cResponse = Nothing
         If objRezService IsNot Nothing Then
             objResponse = objRezService.LogIn(szSiteID, szAreaID, szUserName, szPassword, szSessionID)
             If objResponse.ExceptionCode <> 0 Then
@@ -46,15 +46,15 @@ Partial Public Class cEposEngine
             ' A missing service yields a built response with code 9999, so callers always get a
             ' response object and a non-zero code.
             szSessionID = ""
-            objResponse = New SoapApis.RezlynxReference.cResponse
+            objResponse = New cRezlynxSoapRequests.cResponse
             objResponse.ExceptionCode = 9999
             objResponse.ExceptionDescription = "No Service"
         End If
         Return objResponse
     End Function
 
-    Private Function RezLynxLogOff(ByRef szSessionID As String, ByVal objRezService As cRezlynx) As SoapApis.RezlynxReference.cResponse
-        Dim objResponse As SoapApis.RezlynxReference.cResponse = Nothing
+    Private Function RezLynxLogOff(ByRef szSessionID As String, ByVal objRezService As cRezlynx) As cRezlynxSoapRequests.cResponse
+        Dim objResponse As cRezlynxSoapRequests.cResponse = Nothing
         If objRezService IsNot Nothing Then
             If String.IsNullOrEmpty(szSessionID) = False Then
                 objResponse = objRezService.LogOut(szSessionID)
@@ -62,12 +62,12 @@ Partial Public Class cEposEngine
                 ' Session Id" rather than logging out twice.
                 szSessionID = ""
             Else
-                objResponse = New SoapApis.RezlynxReference.cResponse
+                objResponse = New cRezlynxSoapRequests.cResponse
                 objResponse.ExceptionCode = 9999
                 objResponse.ExceptionDescription = "No Session Id"
             End If
         Else
-            objResponse = New SoapApis.RezlynxReference.cResponse
+            objResponse = New cRezlynxSoapRequests.cResponse
             objResponse.ExceptionCode = 9999
             objResponse.ExceptionDescription = "No Service"
         End If

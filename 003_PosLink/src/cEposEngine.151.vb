@@ -560,7 +560,7 @@ Partial Public Class cEposEngine
                         ' The session ID starts empty and is passed to the login, to every post
                         ' call and to the log-off.
                         Dim lpzRezSessionID As String = New String(CType(String.Empty, Char()))
-                        Dim objResponse As SoapApis.RezlynxReference.cResponse = New SoapApis.RezlynxReference.cResponse
+                        Dim objResponse As cRezlynxSoapRequests.cResponse = New cRezlynxSoapRequests.cResponse
                         Dim bDone As Boolean = False
                         Dim objRezlynx As cRezlynx = New cRezlynx(objThisEcr, gblOptions.szAppPath, objResult.m_objRoomSiteDetailsRec.URL, objResult.m_objRoomSiteDetailsRec.TimeOut, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.glWelcomeTestMode), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.glWelcomeDebug))
                         Dim eRezLynxStage As EngineEnums.eRoomsCommsStagePostItems = EngineEnums.eRoomsCommsStagePostItems.eLogon
@@ -595,7 +595,7 @@ Partial Public Class cEposEngine
                                                 objRezItem = objValue.Value
                                                 objRezItem.m_objTransaction.Quantity = 1
                                                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.ePoslinkError, "Start PostTransactionToRoom BookingRef: " & m_objEnterRoomResult.m_szBookingRef)
-                                                objResponse = objRezlynx.PostTransactionToRoom(lpzRezSessionID, SoapApis.RezlynxReference.epmsbkg_RoomFreePostingMethod.EMPOSTM_WITH_AUTHORISATION, m_objEnterRoomResult.m_szBookingRef, cUtilities.StringToInt(m_objEnterRoomResult.m_szFolioID), objRezItem)
+                                                objResponse = objRezlynx.PostTransactionToRoom(lpzRezSessionID, cRezlynxSoapRequests.epmsbkg_RoomFreePostingMethod.EMPOSTM_WITH_AUTHORISATION, m_objEnterRoomResult.m_szBookingRef, cUtilities.StringToInt(m_objEnterRoomResult.m_szFolioID), objRezItem)
                                                 If objResponse.ExceptionCode = 0 Then
                                                     cLog.Log(gblOptions.szAppPath, cLog.eLogType.ePoslinkError, "End PostTransactionToRoom BookingRef: " & m_objEnterRoomResult.m_szBookingRef & " OK")
                                                     For Each objItem As cRoomSummaryItems In objItems

@@ -411,7 +411,7 @@ Partial Public Class cEposEngine
                 objRetValue.m_bSupported = True
 
                 Dim ows As cRezlynx
-                Dim objGuestInfo As SoapApis.RezlynxReference.cResponse
+                Dim objGuestInfo As cRezlynxSoapRequests.cResponse
 
                 Dim sSessionId As String
                 Dim eCommsStage As EngineEnums.eRoomsCommsStageGetNames
@@ -421,7 +421,7 @@ Partial Public Class cEposEngine
                 sSessionId = New String(CType(String.Empty, Char()))
                 ' This must exist before the loop, because the Do Until condition reads
                 ' ExceptionCode on the first pass.
-                objGuestInfo = New SoapApis.RezlynxReference.cResponse
+                objGuestInfo = New cRezlynxSoapRequests.cResponse
                 ows = New cRezlynx(objThisEcr, mainModule.gblOptions.szAppPath, objRoomSiteId.m_objRec.URL, objRoomSiteId.m_objRec.TimeOut, EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.eIngenicoRoomsCorrectPnrDatatype), EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.eRoomsConvertAccentsToCaps))
 
                 eCommsStage = EngineEnums.eRoomsCommsStageGetNames.eLogon

@@ -491,8 +491,8 @@ Partial Public Class cEposEngine
         ' RezLynxLogin needs this site ID together with the area ID.
         If objRetValue.SiteID.Length > 0 Then
             Dim szSessionID As New String(CType(String.Empty, Char()))
-            Dim objResponse As New SoapApis.RezlynxReference.cResponse
-            Dim objFolioInfo As SoapApis.RezlynxReference.cpmsbkg_RoomFolioInfoV2Item = Nothing
+            Dim objResponse As New cRezlynxSoapRequests.cResponse
+            Dim objFolioInfo As cRezlynxSoapRequests.cpmsbkg_RoomFolioInfoV2Item = Nothing
             Dim eStage As EngineEnums.eRoomsCommsStageGetNames = EngineEnums.eRoomsCommsStageGetNames.eLogon
             Dim objRezlynx As New cRezlynx(gblOptions.cThisECR, _
                                            gblOptions.szAppPath, _
@@ -509,11 +509,11 @@ Partial Public Class cEposEngine
                         objResponse = RezLynxLogin(objRezlynx, objRetValue.SiteID, objRetValue.AreaID, objRoomsInterface.UserName, objRoomsInterface.Password, szSessionID)
 
                     Case EngineEnums.eRoomsCommsStageGetNames.eGetnames
-                        objResponse = objRezlynx.GetRoomFolioInfoV2(szSessionID, SoapApis.RezlynxReference.epmsbkg_RoomFolioInfoReq_RetrievalMethod.RoomNumber, objRetValue.RoomNo, objFolioInfo)
+                        objResponse = objRezlynx.GetRoomFolioInfoV2(szSessionID, cRezlynxSoapRequests.epmsbkg_RoomFolioInfoReq_RetrievalMethod.RoomNumber, objRetValue.RoomNo, objFolioInfo)
                         If objResponse.ExceptionCode = 0 Then
                             Dim frmGuest As New frmSelectGuest(objRetValue.RoomNo, False, False, False)
                             Dim bFound As Boolean = False
-                            Dim objFolioItem As SoapApis.RezlynxReference.cpmsbkg_RoomFolioInfoV2FolioItem = Nothing
+                            Dim objFolioItem As cRezlynxSoapRequests.cpmsbkg_RoomFolioInfoV2FolioItem = Nothing
                             If Not objFolioInfo Is Nothing AndAlso Not objFolioInfo.RoomFolioItems Is Nothing Then
                                 Dim szName As String
                                 For Each objFolioItem In objFolioInfo.RoomFolioItems
@@ -535,7 +535,7 @@ Partial Public Class cEposEngine
                                     ' The folio ID is the chosen item's number as text. The
                                     ' booking reference is the room's BookRefRoomRef, the same
                                     ' value shown in the list.
-                                    objRetValue.m_szFolioID = CStr(CType(frmGuest.ItemData1, SoapApis.RezlynxReference.cpmsbkg_RoomFolioInfoV2FolioItem).number)
+                                    objRetValue.m_szFolioID = CStr(CType(frmGuest.ItemData1, cRezlynxSoapRequests.cpmsbkg_RoomFolioInfoV2FolioItem).number)
                                     objRetValue.m_szBookingRef = objFolioInfo.BookRefRoomRef
                                 Else
                                     ' Marks the response as failed and also sets m_bError. The

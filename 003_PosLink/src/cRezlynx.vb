@@ -19,12 +19,12 @@ Public Class cRezlynx
     ''' PostTransactionToRoom.
     ''' </summary>
     Public Class cRezTransaction
-        Public m_objTransaction As New SoapApis.RezlynxReference.FinancialTransactionHeader
+        Public m_objTransaction As New cRezlynxSoapRequests.FinancialTransactionHeader
         ''' <summary>
         ''' Stays Nothing until the first AddItem, so a transaction with no items passes Nothing to
         ''' the service.
         ''' </summary>
-        Public m_arrTransItems() As SoapApis.RezlynxReference.FinancialTransaction = Nothing
+        Public m_arrTransItems() As cRezlynxSoapRequests.FinancialTransaction = Nothing
         Private m_szPostingCode As String
         Private m_szPostingCodeDescription As String
         Public ReadOnly Property PostingCodeDescription() As String
@@ -57,7 +57,7 @@ Public Class cRezlynx
                 iOldLength = m_arrTransItems.Length
             End If
             ReDim Preserve m_arrTransItems(iOldLength)
-            m_arrTransItems(iOldLength) = New SoapApis.RezlynxReference.FinancialTransaction
+            m_arrTransItems(iOldLength) = New cRezlynxSoapRequests.FinancialTransaction
             m_arrTransItems(iOldLength).Quantity = iQty
             m_arrTransItems(iOldLength).ShiftNo = iShiftNo
             ' The value is stored as the line's gross total as given. It is not multiplied by iQty
@@ -153,8 +153,8 @@ Public Class cRezlynx
     ''' call throws, or the service gives no response, the result has ExceptionCode 9999 and
     ''' ExceptionDescription holds LastException.
     ''' </summary>
-    Public Function PostZRead(ByVal SessionID As String, ByVal objSalesList As SoapApis.RezlynxReference.ZReadSales, ByVal objPaymentsList As SoapApis.RezlynxReference.ZReadPayments) As SoapApis.RezlynxReference.cResponse
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+    Public Function PostZRead(ByVal SessionID As String, ByVal objSalesList As cRezlynxSoapRequests.ZReadSales, ByVal objPaymentsList As cRezlynxSoapRequests.ZReadPayments) As cRezlynxSoapRequests.cResponse
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
@@ -168,7 +168,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -181,8 +181,8 @@ Public Class cRezlynx
     ''' objFolioItemsAndBalance is passed by reference so the service call can replace it with the
     ''' folio items and balance.
     ''' </summary>
-    Public Function GetRoomBalance(ByVal SessionID As String, ByVal szRoomID As String, ByVal iFolioID As Integer, ByRef objFolioItemsAndBalance As SoapApis.RezlynxReference.cpmsbkg_RoomFolioItemsAndBalance) As SoapApis.RezlynxReference.cResponse
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+    Public Function GetRoomBalance(ByVal SessionID As String, ByVal szRoomID As String, ByVal iFolioID As Integer, ByRef objFolioItemsAndBalance As cRezlynxSoapRequests.cpmsbkg_RoomFolioItemsAndBalance) As cRezlynxSoapRequests.cResponse
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
@@ -194,7 +194,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -204,8 +204,8 @@ Public Class cRezlynx
     End Function
 
 
-    Public Function GetRoomFolioInfoV2(ByVal SessionID As String, ByVal RetrivalMethod As SoapApis.RezlynxReference.epmsbkg_RoomFolioInfoReq_RetrievalMethod, ByVal RetrivalParameter As String, ByRef RoomFolioInfoItem As SoapApis.RezlynxReference.cpmsbkg_RoomFolioInfoV2Item) As SoapApis.RezlynxReference.cResponse
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+    Public Function GetRoomFolioInfoV2(ByVal SessionID As String, ByVal RetrivalMethod As cRezlynxSoapRequests.epmsbkg_RoomFolioInfoReq_RetrievalMethod, ByVal RetrivalParameter As String, ByRef RoomFolioInfoItem As cRezlynxSoapRequests.cpmsbkg_RoomFolioInfoV2Item) As cRezlynxSoapRequests.cResponse
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
@@ -217,7 +217,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -230,20 +230,20 @@ Public Class cRezlynx
     ''' With no filters supplied, the search covers confirmed future bookings and returns every
     ''' guest in name searches.
     ''' </summary>
-    Public Function GetRoomListFiltered(ByVal SessionID As String, ByVal objFilters As SoapApis.RezlynxReference.ReservationBookingSearchFilters, ByRef objRooms As SoapApis.RezlynxReference.ReservationBookingSearchResults) As SoapApis.RezlynxReference.cResponse
+    Public Function GetRoomListFiltered(ByVal SessionID As String, ByVal objFilters As cRezlynxSoapRequests.ReservationBookingSearchFilters, ByRef objRooms As cRezlynxSoapRequests.ReservationBookingSearchResults) As cRezlynxSoapRequests.cResponse
 
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
 
         ' The default filter is built even when setup failed. In that case it goes unused and the
         ' 9999 fallback is returned.
         If objFilters Is Nothing Then
-            Dim dArr(0) As SoapApis.RezlynxReference.BookingSearchBookingStatus
-            dArr(0) = SoapApis.RezlynxReference.BookingSearchBookingStatus.Confirmed
-            objFilters = New SoapApis.RezlynxReference.ReservationBookingSearchFilters
+            Dim dArr(0) As cRezlynxSoapRequests.BookingSearchBookingStatus
+            dArr(0) = cRezlynxSoapRequests.BookingSearchBookingStatus.Confirmed
+            objFilters = New cRezlynxSoapRequests.ReservationBookingSearchFilters
             objFilters.returnAllGuestsInNameSearches = True
-            objFilters.bookingType = SoapApis.RezlynxReference.BookingSearchBookingType.FutureBooking
+            objFilters.bookingType = cRezlynxSoapRequests.BookingSearchBookingType.FutureBooking
             objFilters.bookingStatus = dArr
         End If
 
@@ -256,7 +256,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -267,9 +267,9 @@ Public Class cRezlynx
     ''' <summary>
     ''' Every payment is sent with the fixed description "Room Payment".
     ''' </summary>
-    Public Function SendRoomPayment(ByVal SessionID As String, ByVal szBookingRef As String, ByVal szPaymentCode As String, ByVal dValue As Double, ByVal iFolioId As Integer) As SoapApis.RezlynxReference.cResponse
+    Public Function SendRoomPayment(ByVal SessionID As String, ByVal szBookingRef As String, ByVal szPaymentCode As String, ByVal dValue As Double, ByVal iFolioId As Integer) As cRezlynxSoapRequests.cResponse
 
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
         If objSetupRes.m_bResult Then
@@ -280,7 +280,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -289,8 +289,8 @@ Public Class cRezlynx
 
     End Function
 
-    Public Function GetAnalList(ByVal szSessionID As String, ByRef objCodesList As SoapApis.RezlynxReference.cpmscfg_AnalList) As SoapApis.RezlynxReference.cResponse
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+    Public Function GetAnalList(ByVal szSessionID As String, ByRef objCodesList As cRezlynxSoapRequests.cpmscfg_AnalList) As cRezlynxSoapRequests.cResponse
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
@@ -302,7 +302,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -311,8 +311,8 @@ Public Class cRezlynx
 
     End Function
 
-    Public Function GetMediaAnalList(ByVal szSessionID As String, ByRef objCodesList As SoapApis.RezlynxReference.cpmscfg_PayTypeList) As SoapApis.RezlynxReference.cResponse
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+    Public Function GetMediaAnalList(ByVal szSessionID As String, ByRef objCodesList As cRezlynxSoapRequests.cpmscfg_PayTypeList) As cRezlynxSoapRequests.cResponse
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
@@ -324,7 +324,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -340,9 +340,9 @@ Public Class cRezlynx
                                  ByVal InterfaceID As String, _
                                  ByVal OperatorCode As String, _
                                  ByVal Password As String, _
-                                 ByRef SessionID As String) As SoapApis.RezlynxReference.cResponse
+                                 ByRef SessionID As String) As cRezlynxSoapRequests.cResponse
 
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
         ' An interface ID that converts to zero or less is replaced by 52.
@@ -359,7 +359,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -368,9 +368,9 @@ Public Class cRezlynx
 
     End Function
 
-    Public Function LogOut(ByRef SessionID As String) As SoapApis.RezlynxReference.cResponse
+    Public Function LogOut(ByRef SessionID As String) As cRezlynxSoapRequests.cResponse
 
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
 
@@ -382,7 +382,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -395,16 +395,16 @@ Public Class cRezlynx
     ''' Posts a single charge line. PostTransactionToRoom posts several lines in one call.
     ''' </summary>
     Public Function PostToRoom(ByVal SessionID As String, _
-                               ByVal PostingMethod As SoapApis.RezlynxReference.epmsbkg_RoomFreePostingMethod, _
+                               ByVal PostingMethod As cRezlynxSoapRequests.epmsbkg_RoomFreePostingMethod, _
                                ByVal PostingParameter As String, _
                                ByVal FolioID As Integer, _
                                ByVal AnalCode As String, _
                                ByVal Description As String, _
                                ByVal Quantity As Integer, _
                                ByVal GrossTotal As Decimal, _
-                               ByVal ShiftNo As Integer) As SoapApis.RezlynxReference.cResponse
+                               ByVal ShiftNo As Integer) As cRezlynxSoapRequests.cResponse
 
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
 
@@ -416,7 +416,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If
@@ -431,12 +431,12 @@ Public Class cRezlynx
     ''' Nothing here would be handled like any other call failure.
     ''' </summary>
     Public Function PostTransactionToRoom(ByVal SessionID As String, _
-                               ByVal PostingMethod As SoapApis.RezlynxReference.epmsbkg_RoomFreePostingMethod, _
+                               ByVal PostingMethod As cRezlynxSoapRequests.epmsbkg_RoomFreePostingMethod, _
                                ByVal PostingParameter As String, _
                                ByVal FolioID As Integer, _
-                               ByVal objPostTransaction As cRezlynx.cRezTransaction) As SoapApis.RezlynxReference.cResponse
+                               ByVal objPostTransaction As cRezlynx.cRezTransaction) As cRezlynxSoapRequests.cResponse
 
-        Dim objRes As SoapApis.RezlynxReference.cResponse = Nothing
+        Dim objRes As cRezlynxSoapRequests.cResponse = Nothing
 
         Dim objSetupRes As cSetupServiceResult = SetupService()
 
@@ -448,7 +448,7 @@ Public Class cRezlynx
             End Try
         End If
         If objRes Is Nothing Then
-            objRes = New SoapApis.RezlynxReference.cResponse
+            objRes = New cRezlynxSoapRequests.cResponse
             objRes.ExceptionCode = 9999
             objRes.ExceptionDescription = LastException
         End If

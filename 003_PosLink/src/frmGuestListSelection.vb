@@ -177,22 +177,22 @@ Public Class frmGuestListSelection
 
     Private m_eCurrentFilter As eRoomType = eRoomType.eBedroom
     Private m_szSessionID As String = ""
-    Private m_objFilters As New SoapApis.RezlynxReference.ReservationBookingSearchFilters
+    Private m_objFilters As New cRezlynxSoapRequests.ReservationBookingSearchFilters
 
-    Private m_arrStatus(0) As SoapApis.RezlynxReference.BookingSearchBookingStatus
+    Private m_arrStatus(0) As cRezlynxSoapRequests.BookingSearchBookingStatus
 
     ''' <summary>
     ''' Adds one row per named guest on each booking, so a booking with two guests gives two rows
     ''' with the same room number. Bookings with PostsAllowed other than 0, or with no
     ''' BookRefRoomPickID, are skipped.
     ''' </summary>
-    Private Sub PopulateData(ByVal objFilteredRooms As SoapApis.RezlynxReference.ReservationBookingSearchResults)
+    Private Sub PopulateData(ByVal objFilteredRooms As cRezlynxSoapRequests.ReservationBookingSearchResults)
 
         For Each iBookingRoom In objFilteredRooms.Reservations
             If Not iBookingRoom Is Nothing Then
                 If iBookingRoom.Guests IsNot Nothing Then
                     If iBookingRoom.PostsAllowed = 0 Then
-                        For Each objGuestProfiles As SoapApis.RezlynxReference.ReservationBookingSearchGuestProfile In iBookingRoom.Guests
+                        For Each objGuestProfiles As cRezlynxSoapRequests.ReservationBookingSearchGuestProfile In iBookingRoom.Guests
                             If Not objGuestProfiles Is Nothing Then
                                 If Not iBookingRoom.BookRefRoomPickID Is Nothing Then
 
@@ -245,8 +245,8 @@ Public Class frmGuestListSelection
         ' if no rows are added.
         RoundedListview1.NoRecordsText = "Getting Room Details"
         RoundedListview1.SafeInvalidate()
-        Dim myData As SoapApis.RezlynxReference.ReservationBookingSearchResults = Nothing
-        Dim objResponse As SoapApis.RezlynxReference.cResponse = m_objRezService.GetRoomListFiltered(m_szSessionID, m_objFilters, myData)
+        Dim myData As cRezlynxSoapRequests.ReservationBookingSearchResults = Nothing
+        Dim objResponse As cRezlynxSoapRequests.cResponse = m_objRezService.GetRoomListFiltered(m_szSessionID, m_objFilters, myData)
 
 
         ' A null response reports the service LastException. A non-zero ExceptionCode reports its
@@ -289,7 +289,7 @@ Public Class frmGuestListSelection
         Me.ItemPadding(20)
 
         ' Only checked-in bookings are requested. The array holds exactly one status.
-        m_arrStatus(0) = SoapApis.RezlynxReference.BookingSearchBookingStatus.CHECKED_IN
+        m_arrStatus(0) = cRezlynxSoapRequests.BookingSearchBookingStatus.CHECKED_IN
         m_objFilters.returnAllGuestsInNameSearches = True
         ' Overwritten from m_eCurrentFilter before every query.
         m_objFilters.bookingType = 0

@@ -1,4 +1,4 @@
-Imports SoapApis.RezlynxReference
+Imports PosLink.cRezlynxSoapRequests
 Imports EposDatabase
 Imports CustomControl
 Partial Public Class frmRoomSiteIDS
@@ -112,7 +112,7 @@ Partial Public Class frmRoomSiteIDS
                 ' Log in, fetch, then log out within one Rezlynx client instance.
                 With New cRezlynx(gblOptions.cThisECR, gblOptions.szAppPath, txtURL.Text, txtTimeOut.IntValue, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eConsoleCommsTrace), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eThrowExceptions))
                     ' Every later call uses the session ID LogIn writes into szRezlynxSessionID.
-                    Dim objResponse As SoapApis.RezlynxReference.cResponse = .LogIn(txtRoomSiteID.Text, txtRoomAreaID.Text, txtUserName.Text, txtPassword.Text, szRezlynxSessionID)
+                    Dim objResponse As cRezlynxSoapRequests.cResponse = .LogIn(txtRoomSiteID.Text, txtRoomAreaID.Text, txtUserName.Text, txtPassword.Text, szRezlynxSessionID)
                     If objResponse.ExceptionCode = 0 Then
                         objResponse = .GetAnalList(szRezlynxSessionID, arrAnalList)
                         If objResponse.ExceptionCode <> 0 Then
@@ -253,7 +253,7 @@ Partial Public Class frmRoomSiteIDS
                 Dim arrPaymentMedias As cpmscfg_PayTypeList = Nothing
 
                 With New cRezlynx(gblOptions.cThisECR, gblOptions.szAppPath, txtURL.Text, txtTimeOut.IntValue, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eConsoleCommsTrace), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eThrowExceptions))
-                    Dim objResponse As SoapApis.RezlynxReference.cResponse = .LogIn(txtRoomSiteID.Text, txtRoomAreaID.Text, txtUserName.Text, txtPassword.Text, szRezlynxSessionID)
+                    Dim objResponse As cRezlynxSoapRequests.cResponse = .LogIn(txtRoomSiteID.Text, txtRoomAreaID.Text, txtUserName.Text, txtPassword.Text, szRezlynxSessionID)
                     If objResponse.ExceptionCode = 0 Then
                         ' The Rezlynx session is opened and closed the same way as for item codes,
                         ' but payment codes come from GetMediaAnalList.

@@ -32,7 +32,9 @@ Namespace BopzyWebService2
     End Class
 
     Public Class BopzyServices
+
         Public ServiceName As String
+        Public ServiceStatus As String
     End Class
 
     Public Enum DiscountType
@@ -67,8 +69,10 @@ Namespace BopzyWebService2
     End Enum
 
     Public Class LoyaltyItem
+
         Public Code As String
         Public Description As String
+        Public DiscountQuantity As Integer
         Public DiscountType As DiscountType
         Public DiscountValue As Integer
         Public ItemType As ItemType
@@ -97,10 +101,12 @@ Namespace BopzyWebService2
     End Class
 
     Public Class TerminalIdentity
+
         Public MID As String
         Public SATN As Long
         Public TID As String
         Public TransactionId As Long
+        Public TransactionIdSpecified As Boolean
     End Class
 
     Public Class Voucher

@@ -10,8 +10,20 @@ Namespace CashLessReference
     Public Class cCashLessFundRec
 
         Public m_arrRedemptionRestrictions As cCashlessFundsReceiptionRec()
+        Public m_bAllowedOnPOS As Boolean
+        Public m_bAllowTopUp As Boolean
         Public m_bAutoUseBalance As Boolean
+        Public m_bFri As Boolean
+        Public m_bMon As Boolean
+        Public m_bSat As Boolean
+        Public m_bSun As Boolean
+        Public m_bThr As Boolean
+        Public m_bTue As Boolean
+        Public m_bWed As Boolean
         Public m_dBalanceAvailableToSpend As Double
+        Public m_dMaxRedemptionValue As Double
+        Public m_dOverDraftLimit As Double
+        Public m_dTotalRedeptionValue As Double
         Public m_iFundNo As Integer
         Public m_szDescription As String
     End Class

@@ -375,8 +375,18 @@ Namespace EposDataImport
 
     Public Class cReportingTransRec
 
+        Public m_dTotal As Double
+        Public m_iSalDateDay As Integer
+        Public m_iSalDateHour As Integer
+        Public m_iSalDateMin As Integer
+        Public m_iSalDateMonth As Integer
+        Public m_iSalDateYear As Integer
+        Public m_iTrackType As Integer
         Public m_iTransPos As Integer
+        Public m_lTrackOffset As Long
         Public m_lTransID As Long
+        Public m_lTransNo As Long
+        Public m_szOrderNo As String
         Public m_szTransactionGUID As String
     End Class
 

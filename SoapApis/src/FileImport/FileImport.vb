@@ -9,6 +9,11 @@ Namespace FileImport
     End Class
 
     Public Class CategoryReturnStruct
+
+        Public bError As Boolean
+        Public lCategory As Long
+        Public szDescription As String
+        Public szError As String
     End Class
 
     Public Class CheckForImagesUpdatesResult
@@ -40,6 +45,9 @@ Namespace FileImport
     End Class
 
     Public Class ProductReturnStruct
+
+        Public bError As Boolean
+        Public szError As String
     End Class
 
     Public Class ProxyRequestResult

@@ -14,7 +14,9 @@ Namespace GiftCardReference
 
     Public Class cPartnerReverseTransactionResult
 
+        Public m_bError As Boolean
         Public m_bInvalidToken As Boolean
+        Public m_szError As String
     End Class
 
     Public Class cPartnerTransactionResult

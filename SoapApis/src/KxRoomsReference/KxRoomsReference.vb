@@ -26,6 +26,9 @@ Namespace KxRoomsReference
     End Enum
 
     Public Class KxResult
+
+        Public ErrorCode As KxError
+        Public ErrorText As String
     End Class
 
 End Namespace

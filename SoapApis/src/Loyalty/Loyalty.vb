@@ -51,6 +51,7 @@ Namespace Loyalty
     Public Class CustomerSearchRec
 
         Public m_dtDateOfBirth As Date
+        Public m_lCustomer As Long
         Public m_lCustomerNo As Long
         Public m_szAddress1 As String
         Public m_szAddress2 As String
@@ -139,6 +140,7 @@ Namespace Loyalty
     Public Class SchemeRec
 
         Public m_lFlags1 As Long
+        Public m_szDescription As String
     End Class
 
     Public Class EmployeeSearchField
@@ -336,6 +338,8 @@ Namespace Loyalty
         Public m_dSalValue As Double
         Public m_dStockQty As Double
         Public m_eLineType As eNumTransLineTypes
+        Public m_iModifier As Integer
+        Public m_iPriceLevel As Integer
         Public m_iSeatingArea As Integer
         Public m_lMajorGroup As Long
         Public m_lOffset As Long

@@ -15,7 +15,12 @@ Namespace PaydiantReference
     Public Class RetrieveTransactionMetadataRequest
 
         Public checkoutToken As String
+        Public dataElementTypes As DataElementType()
+        Public merchantId As String
+        Public merchantKey As String
         Public paydiantTransactionRefId As String
+        Public storeLocationId As String
+        Public terminalId As String
     End Class
 
     Public Class RetrieveTransactionMetadataResponse
@@ -31,8 +36,14 @@ Namespace PaydiantReference
     Public Class UpdateTransactionRequest
 
         Public checkoutToken As String
+        Public merchantId As String
+        Public merchantKey As String
         Public merchantTransactionRefId As String
         Public paydiantTransactionRefId As String
+        Public purchaseTicket As PurchaseTicket
+        Public storeLocationId As String
+        Public terminalId As String
+        Public transactionFlowRules As TransactionFlowRule()
     End Class
 
     Public Class UpdateTransactionResponse
@@ -41,7 +52,11 @@ Namespace PaydiantReference
     Public Class cancelTransactionRequest
 
         Public checkoutToken As String
+        Public merchantId As String
+        Public merchantKey As String
         Public paydiantTransactionRefId As String
+        Public storeLocationId As String
+        Public terminalId As String
     End Class
 
     Public Class cancelTransactionResponse
@@ -49,10 +64,17 @@ Namespace PaydiantReference
 
     Public Class obtainCheckoutTokenRequest
 
+        Public merchantId As String
+        Public merchantKey As String
+        Public storeLocationId As String
+        Public terminalId As String
+        Public tokenUsageType As TokenUsageType
         Public tokenUsageTypeSpecified As Boolean
     End Class
 
     Public Class obtainCheckoutTokenResponse
+
+        Public statusDetails As String
     End Class
 
 End Namespace

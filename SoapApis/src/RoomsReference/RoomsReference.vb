@@ -13,15 +13,27 @@ Namespace RoomsReference
     End Class
 
     Public Class cAddRoomSettleMentResult
+
+        Public m_dBalance As Double
+        Public m_szError As String
     End Class
 
     Public Class cCheckOutRoomResult
+
+        Public m_szError As String
     End Class
 
     Public Class cGetCheckedInRoomsResult
+
+        Public m_szError As String
     End Class
 
     Public Class cGetRoomAccountsResult
+
+        Public m_dBalance As Double
+        Public m_lBookingRef As Long
+        Public m_szError As String
+        Public m_szGuestName As String
     End Class
 
     Public Class cGetRoomInfoResult
@@ -40,9 +52,24 @@ Namespace RoomsReference
     End Class
 
     Public Class cRoomChargeItem
+
+        Public m_dTotalVal As Double
+        Public m_iItemType As Integer
+        Public m_iModifier As Integer
+        Public m_iPriceLevel As Integer
+        Public m_iQty As Integer
+        Public m_lLineKey As Long
+        Public m_lOffset As Long
+        Public m_szDescription As String
     End Class
 
     Public Class cRoomTransactionInfo
+
+        Public m_dtDate As Date
+        Public m_iSaleType As Integer
+        Public m_iTerminal As Integer
+        Public m_szDesc As String
+        Public m_szLocation As String
     End Class
 
     Public Class cServiceTestResult

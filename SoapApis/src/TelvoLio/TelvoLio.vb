@@ -8,9 +8,20 @@ Namespace TelvoLio
     End Enum
 
     Public Class RoomAccount
+
+        Public balance As Double
+        Public errorCode As ErrorCode
+        Public errorDescription As String
+        Public guestName As String
+        Public transactions As String()
     End Class
 
     Public Class RoomInfo
+
+        Public balance As Double
+        Public errorCode As ErrorCode
+        Public errorDescription As String
+        Public guestName As String
     End Class
 
 End Namespace

@@ -1,16 +1,21 @@
 Namespace WebOrdersReference
 
     Public Class cAddPaymentResult
+
+        Public m_objError As cWebServiceError
     End Class
 
     Public Class cGetWebOrdersResult
 
         Public m_arrRecs As cWebOrderRec()
+        Public m_objError As cWebServiceError
     End Class
 
     Public Class cPollWebOrdersResult
 
+        Public m_arrRecs As cWebOrderRec()
         Public m_iWebOrdersInProgress As Integer
+        Public m_objError As cWebServiceError
     End Class
 
     Public Class cServiceTestResult
@@ -25,11 +30,15 @@ Namespace WebOrdersReference
     End Class
 
     Public Class cUpdateAtStoreStatusResult
+
+        Public m_eAcceptStatus As eNumAcceptStatus
+        Public m_objError As cWebServiceError
     End Class
 
     Public Class cUpdateTotalsResult
 
         Public m_eNumAcceptStatus As eNumAcceptStatus
+        Public m_objError As cWebServiceError
     End Class
 
     Public Class cWebOrderAdjustmentRec
@@ -163,5 +172,11 @@ Namespace WebOrdersReference
         ePrintFailed
         ePrintRejected
     End Enum
+
+    Public Class cWebServiceError
+
+        Public m_bError As Boolean
+        Public m_szError As String
+    End Class
 
 End Namespace
