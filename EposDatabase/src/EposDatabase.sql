@@ -463,6 +463,7 @@ CREATE TABLE Interfaces (
 );
 
 CREATE TABLE IRC (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     DefaultKeyboardLevel INTEGER,
     DefaultPriceLevel INTEGER,
     Description TEXT,
@@ -656,6 +657,7 @@ CREATE TABLE MainMenuKeybDet (
 );
 
 CREATE TABLE Medias (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AllowZeroBalanceSale BIT,
     AutoReceiptPrint BIT,
     ChangeMediaNo INTEGER,
@@ -667,7 +669,7 @@ CREATE TABLE Medias (
     EnforceAmountTendered BIT,
     EnforceCashDec BIT,
     ExchRate DOUBLE,
-    ExchUpdateDate TEXT,
+    ExchUpdateDate DATETIME,
     Flags2 INTEGER,
     InhibitOverTendering BIT,
     InhibitPartialTender BIT,
@@ -681,7 +683,7 @@ CREATE TABLE Medias (
     NoChangeGiven BIT,
     OpensDrawerNo INTEGER,
     OtherCurrency BIT,
-    OtherCurrencyType INTEGER,
+    OtherCurrencyType TEXT,
     OverTenderingType INTEGER,
     PrePayMedia BIT,
     PrintExtraWithSigStrip BIT,

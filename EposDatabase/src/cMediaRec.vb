@@ -14,9 +14,129 @@ Public Class cMediaRec
     Public m_dtExchUpdateDate As Date
     Public m_dtLastCashLiftWaring As Date
     Public m_lMediaNo As Long
+    Public m_lCIDTotal As Long
+    Public m_lChangeMediaNo As Long
+    Public m_lPromptGroup As Long
+    Public m_lReceiptCopies As Long
+    Public m_lLiveStoreMediaMapping As Long
+    Public m_bAutoReceiptPrint As Boolean
+    Public m_bPrintExtraWithSigStrip As Boolean
+    Public m_eOpensDrawer As FunctionFlags.cBaseFunctionFlags.DrawerFlags
+    Public m_eOverTenderingType As cMedia.eOverTenderingType
+    Public Property Description As String = String.Empty
+    Public Property MediaType As eNumMediaTypes
+    Public Property MediaRounding As eNumMediaRounding
+    Public Property RefundUsage As enumRefundUsage
+    Public Property CurrencySymbol As String = String.Empty
+    Public Property OtherCurrency As Boolean
+    Public Property OtherCurrencyType As String = String.Empty
+    Public Property PrePayMedia As Boolean
+    Public Property RoomChargeCode As Long
+    ''' <summary>The track type the media asks to confirm (-1 any).</summary>
+    Public Property PromptForConfirmTrackType As Integer
+    Public Property MandatoryAdjustment As Long
+    Public Property MinTenderValue As Decimal
+    Public Property MaxTenderValue As Decimal
+    Public Property MediaQtyFactor As Decimal
+    ' The options of Flags2, bit 1 first (named by cMedia.InitFlagDescriptions).
+    Public Property AutoPopulateCashDeclaration As Boolean
+    Public Property DontShowInCashLift As Boolean
+    Public Property ThirdPartyPayment As Boolean
+    Public Property WebOrderMedia As Boolean
+    Public Property NoMoveOnSplitBill As Boolean
+    Public Property RemoveAllAdjustments As Boolean
+    Public Property NotAllowedWithDepositReceived As Boolean
+    Public Property NotAllowedWithLedgerSettlements As Boolean
+    Public Property ProhibitCashDrawer As Boolean
+    Public Property NoEftDeviceSelection As Boolean
+
+    ''' <summary>Whether a media may be used in refund mode.</summary>
+    Public Enum enumRefundUsage
+        eNone
+        AllowedOnlyInRefundMode
+        NotAllowedInRefundMode
+    End Enum
+
+    Public Sub InitFromDatabase(ByVal objRs As cRecordset)
+        m_lMediaNo = objRs.LongValue("MediaNo")
+        Description = objRs.StringValue("Description")
+        MediaType = CType(objRs.IntValue("MediaType"), eNumMediaTypes)
+        MediaRounding = CType(objRs.IntValue("MediaRounding"), eNumMediaRounding)
+        RefundUsage = CType(objRs.IntValue("RefundType"), enumRefundUsage)
+        m_lPromptGroup = objRs.LongValue("PromptGroup")
+        m_eOpensDrawer = CType(objRs.IntValue("OpensDrawerNo"), FunctionFlags.cBaseFunctionFlags.DrawerFlags)
+        m_bEnforceAmountTendered = objRs.BoolValue("EnforceAmountTendered")
+        m_bEnforceCashDec = objRs.BoolValue("EnforceCashDec")
+        m_bInhibitPartialTender = objRs.BoolValue("InhibitPartialTender")
+        m_bInhibitOverTender = objRs.BoolValue("InhibitOverTendering")
+        m_lCIDTotal = objRs.LongValue("CIDTotal")
+        m_bPrintExtraWithSigStrip = objRs.BoolValue("PrintExtraWithSigStrip")
+        PrePayMedia = objRs.BoolValue("PrePayMedia")
+        RoomChargeCode = objRs.LongValue("RoomChargeCode")
+        PromptForConfirmTrackType = objRs.IntValue("PromptTrackType")
+        m_eOverTenderingType = CType(objRs.IntValue("OverTenderingType"), cMedia.eOverTenderingType)
+        MandatoryAdjustment = objRs.LongValue("MandatoryAdjustment")
+        m_bAutoReceiptPrint = objRs.BoolValue("AutoReceiptPrint")
+        OtherCurrency = objRs.BoolValue("OtherCurrency")
+        m_dExchRate = objRs.DoubleValue("ExchRate")
+        CurrencySymbol = objRs.StringValue("CurrencySymbol")
+        OtherCurrencyType = objRs.StringValue("OtherCurrencyType")
+        m_dtExchUpdateDate = objRs.DateValue("ExchUpdateDate")
+        m_lChangeMediaNo = objRs.LongValue("ChangeMediaNo")
+        m_bPrintOnBill = objRs.BoolValue("PrintOnBills")
+        m_bDontShowInCashDec = objRs.BoolValue("DontShowInCashDec")
+        m_bNoChangeGiven = objRs.BoolValue("NoChangeGiven")
+        m_bAllowZeroBalanceSale = objRs.BoolValue("AllowZeroBalanceSale")
+        m_dDrawerLiftValue = objRs.DoubleValue("DrawerLiftValue")
+        m_lReceiptCopies = objRs.LongValue("ReceiptCopies")
+        MinTenderValue = CDec(objRs.DoubleValue("MinTenderValue"))
+        MaxTenderValue = CDec(objRs.DoubleValue("MaxTenderValue"))
+        MediaQtyFactor = CDec(objRs.DoubleValue("QtyFactor"))
+        m_lLiveStoreMediaMapping = objRs.LongValue("LiveStoreMediaMapping")
+        Dim lFlags As Long = objRs.LongValue("Flags2")
+        AutoPopulateCashDeclaration = BitSet(lFlags, 1)
+        DontShowInCashLift = BitSet(lFlags, 2)
+        ThirdPartyPayment = BitSet(lFlags, 3)
+        WebOrderMedia = BitSet(lFlags, 4)
+        NoMoveOnSplitBill = BitSet(lFlags, 5)
+        RemoveAllAdjustments = BitSet(lFlags, 6)
+        NotAllowedWithDepositReceived = BitSet(lFlags, 7)
+        NotAllowedWithLedgerSettlements = BitSet(lFlags, 8)
+        ProhibitCashDrawer = BitSet(lFlags, 9)
+        NoEftDeviceSelection = BitSet(lFlags, 10)
+    End Sub
+
+    Public Function Clone() As cMediaRec
+        Return CType(MemberwiseClone(), cMediaRec)
+    End Function
+
+    ''' <summary>A media type in words.</summary>
+    Public Shared Function TypeString(ByVal eType As eNumMediaTypes) As String
+        Return EnumText(eType)
+    End Function
+
+    ''' <summary>
+    ''' A value tendered in this media rounded as its MediaRounding says (to the nearest 0.05 or 0.10, halves
+    ''' away from zero, a negative sale's value alike); dRoundingAmount gets what the rounding added.
+    ''' </summary>
+    Public Function HandleRounding(ByVal dValue As Decimal, ByRef dRoundingAmount As Double, ByVal bNegative As Boolean) As Decimal
+        Dim dStep As Decimal = If(MediaRounding = eNumMediaRounding.eRoundNearest5, 0.05D, If(MediaRounding = eNumMediaRounding.eRoundNearest10, 0.1D, 0D))
+        Dim dRounded As Decimal = dValue
+        If dStep > 0 Then dRounded = Math.Round(dValue / dStep, MidpointRounding.AwayFromZero) * dStep
+        dRoundingAmount = CDbl(dRounded - dValue)
+        Return dRounded
+    End Function
+
+    ''' <summary>The media's exchange rate as a command line for the other tills: media, currency, base currency, rate, date (Chr(31) after each).</summary>
+    Public Function ExchangeSendString(ByVal szBaseCurrency As String) As String
+        Return m_lMediaNo & Chr(31) & OtherCurrencyType & Chr(31) & szBaseCurrency & Chr(31) & m_dExchRate.ToString(Globalization.CultureInfo.InvariantCulture) & Chr(31) &
+            m_dtExchUpdateDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & Chr(31)
+    End Function
 
     Public Enum eNumMediaRounding
         eNoRounding
+        eRoundNearest5
+        eRoundNearest10
     End Enum
 
     Public Enum eNumMediaTypes
