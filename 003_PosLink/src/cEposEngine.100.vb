@@ -138,7 +138,7 @@ Partial Public Class cEposEngine
 
                 ' The 0 after the offset is the quantity being reset to. The date fields are read
                 ' from LastUpdatedDate.
-                Dim szCommand As String = cUDPSender.FormatSetPLUStockData(StockCountServers.eBridgePOS, _
+                Dim szCommand As String = cUDPSender.FormatSetPLUStockData(EngineEnums.EnumPluSelectMode.SetPluStockQty, _
                                                                            lOffset, 0, objStockRec.m_bEnablePluCountdown, _
                                                                            objStockRec.m_bPhohibitSaleBelowZero, _
                                                                            objStockRec.PluCountDownQty, objStockRec.m_eType, _

@@ -382,7 +382,7 @@ Partial Public Class cEposEngine
             ' With no transaction there is nothing to store, so the result is treated as OK.
             If objTrans IsNot Nothing Then
                 objResult = Me.StoreTrack(objTracking, objJournal, objTrans, objCurrentClerk.ClerkID, False, False, True, False, False, True, False, False, False, _
-                             m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False, m_objBillLodege, gblOptions.cThisECR, _
+                             m_objResInterface, (m_ObjBaseForm), False, objCurrentClerk, objRearForm, False, False, m_objBillLodege, gblOptions.cThisECR, _
                                           m_objPosError, "ShutDownPC", True, m_objTabNotifications, gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, _
                                           Me.GetCurrentSession)
             Else

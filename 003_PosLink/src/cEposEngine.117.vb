@@ -388,37 +388,37 @@ Partial Public Class cEposEngine
                                ByVal dTotalValue As Double, _
                                ByRef objClerk As cClerkRec, _
                                ByVal objThisEcr As cECRRec, _
-                               ByVal szAfterKey As String, _
-                               ByVal objMainPlu As cTransItem, _
-                               ByVal szKPMessage As String, _
-                               ByVal bThisMainPluHasCondiments As Boolean, _
-                               ByVal bCanBeErrorCorrected As Boolean, _
-                               ByRef objRearForm As CustomControl.frmRearScreen, _
-                               ByVal lPriceLevel As Integer, _
-                               ByVal objRearDisplay As cRearDisplay, _
-                               ByRef objSalesBroadcast As cSalesBroadcast, _
-                               ByVal lSoldFromKeyboardNo As Long, _
-                               ByVal bSoldFromGroupsKeyboard As Boolean, _
-                               ByVal lUsePrintGroup As Long, _
-                               ByVal lUpSoldFromPLUNo As Long, _
-                               ByVal bRefundsGotoKP As Boolean, _
-                               ByVal bWastageGotoKP As Boolean, _
-                               ByVal szCardNoUsed As String, _
-                               ByVal lSchemeNoUsed As Long, _
-                               ByVal dPluWeight As Double, _
-                               ByVal iModifierNo As Integer, _
-                               ByVal objCCTV As cCCTVDevice, _
-                               ByVal szAltDescription As String, _
-                               ByVal bManualWeightEntry As Boolean, _
-                               ByRef objStatusBarBottom As CustomControl.StatusBarControl, _
-                               ByVal szPLUPreFix As String, _
-                               ByVal bCondimentsGrouped As Boolean, _
-                               ByVal iQtyMultiplyer As Integer, _
-                               ByVal lSoldFromQuickServiceKeyboardNo As Long, _
-                               ByVal bPriceWasOverride As Boolean, _
-                               ByVal dtCardExpireDate As Date, _
-                               ByVal szStringData1 As String, _
-                               ByVal szGuestName As String, _
+                               Optional ByVal szAfterKey As String = "", _
+                               Optional ByVal objMainPlu As cTransItem = Nothing, _
+                               Optional ByVal szKPMessage As String = "", _
+                               Optional ByVal bThisMainPluHasCondiments As Boolean = False, _
+                               Optional ByVal bCanBeErrorCorrected As Boolean = False, _
+                               Optional ByRef objRearForm As CustomControl.frmRearScreen = Nothing, _
+                               Optional ByVal lPriceLevel As Integer = 0, _
+                               Optional ByVal objRearDisplay As cRearDisplay = Nothing, _
+                               Optional ByRef objSalesBroadcast As cSalesBroadcast = Nothing, _
+                               Optional ByVal lSoldFromKeyboardNo As Long = 0, _
+                               Optional ByVal bSoldFromGroupsKeyboard As Boolean = False, _
+                               Optional ByVal lUsePrintGroup As Long = 0, _
+                               Optional ByVal lUpSoldFromPLUNo As Long = 0, _
+                               Optional ByVal bRefundsGotoKP As Boolean = False, _
+                               Optional ByVal bWastageGotoKP As Boolean = False, _
+                               Optional ByVal szCardNoUsed As String = "", _
+                               Optional ByVal lSchemeNoUsed As Long = 0, _
+                               Optional ByVal dPluWeight As Double = 0, _
+                               Optional ByVal iModifierNo As Integer = 0, _
+                               Optional ByVal objCCTV As cCCTVDevice = Nothing, _
+                               Optional ByVal szAltDescription As String = "", _
+                               Optional ByVal bManualWeightEntry As Boolean = False, _
+                               Optional ByRef objStatusBarBottom As CustomControl.StatusBarControl = Nothing, _
+                               Optional ByVal szPLUPreFix As String = "", _
+                               Optional ByVal bCondimentsGrouped As Boolean = False, _
+                               Optional ByVal iQtyMultiplyer As Integer = 1, _
+                               Optional ByVal lSoldFromQuickServiceKeyboardNo As Long = 0, _
+                               Optional ByVal bPriceWasOverride As Boolean = False, _
+                               Optional ByVal dtCardExpireDate As Date = Nothing, _
+                               Optional ByVal szStringData1 As String = "", _
+                               Optional ByVal szGuestName As String = "", _
                                Optional ByVal lClerkManagerOverride As Long = 0, _
                                Optional ByVal bAdHocCondiment As Boolean = False, _
                                Optional ByVal szDescription As String = Nothing, _

@@ -503,4 +503,60 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Shows a stock record's countdown on the keys of the main keyboard, the function bar and the
+    ''' quick service keyboard. A record whose countdown is off shows no count.
+    ''' </summary>
+    Private Sub SetKeyboardStockQtys(ByVal szAppPath As String, ByVal eLogFile As cLog.eLogType, ByVal objPluStockRec As cPluStockRec, ByVal bRedraw As Boolean)
+        If objPluStockRec Is Nothing Then Exit Sub
+
+        For Each objKeyboard As CustomControl.KeyboardControl In New CustomControl.KeyboardControl() {m_objMainKeyboard, m_objFunctionBar, m_ObjQuickServiceKeyboard}
+            If objKeyboard IsNot Nothing Then
+                Dim objQty As CustomControl.KeyboardControl.cStockQty = objKeyboard.GetStockRec(objPluStockRec.m_lOffset, True, objPluStockRec.m_eType)
+                objQty.m_dQty = objPluStockRec.PluCountDownQty
+                objQty.m_bEnabled = objPluStockRec.m_bEnablePluCountdown
+                If bRedraw Then objKeyboard.SafeInvalidate()
+            End If
+        Next
+        cLog.Log(szAppPath, eLogFile, "SetKeyboardStockQtys Type: " & objPluStockRec.m_eType & " Offset: " & objPluStockRec.m_lOffset & " Qty: " & objPluStockRec.PluCountDownQty & " Enabled: " & objPluStockRec.m_bEnablePluCountdown)
+    End Sub
+
+    ''' <summary>
+    ''' Takes a removed stock record's countdown off the keys of every keyboard.
+    ''' </summary>
+    Private Sub RemoveStockRec(ByVal lOffset As Long, ByVal eType As CustomControl.KeyboardControl.eNumCountDownType, ByVal bRedraw As Boolean)
+        For Each objKeyboard As CustomControl.KeyboardControl In New CustomControl.KeyboardControl() {m_objMainKeyboard, m_objFunctionBar, m_ObjQuickServiceKeyboard}
+            If objKeyboard IsNot Nothing Then
+                Dim objQty As CustomControl.KeyboardControl.cStockQty = objKeyboard.GetStockRec(lOffset, False, eType)
+                If objQty IsNot Nothing Then
+                    objQty.m_dQty = 0
+                    objQty.m_bEnabled = False
+                    If bRedraw Then objKeyboard.SafeInvalidate()
+                End If
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Enables or disables an item's keys on every keyboard. With bCallAPI the stock API is told,
+    ''' unless eSetAPIState says the deduct thread has told it already.
+    ''' </summary>
+    Public Sub EnableDisableItemProc(ByVal eType As cPluStockRec.eNumCountDownType, ByVal lOffset As Long, ByVal eMode As EngineEnums.EnumPluSelectMode, ByVal bCallAPI As Boolean, ByVal szCallingModule As String,
+                                     Optional ByVal eSetAPIState As cPluStockQtyBalance.cEngine.cBalanceRec.eNotifyApiState = cPluStockQtyBalance.cEngine.cBalanceRec.eNotifyApiState.None,
+                                     Optional ByVal dQty As Double = 0)
+        Dim bDisable As Boolean = (eMode = EngineEnums.EnumPluSelectMode.DisableItem)
+
+        InitDisabledKeyboardKeys(eType, lOffset, True, bDisable, cLog.eLogType.PLUCountDown, szCallingModule)
+
+        If bCallAPI AndAlso eSetAPIState <> cPluStockQtyBalance.cEngine.cBalanceRec.eNotifyApiState.Disabled AndAlso eSetAPIState <> cPluStockQtyBalance.cEngine.cBalanceRec.eNotifyApiState.Enabled Then
+            Dim arrOffsets As New ArrayList
+            arrOffsets.Add(lOffset)
+            If bDisable Then
+                CallStockAPI(Nothing, arrOffsets, False, True, dQty)
+            Else
+                CallStockAPI(arrOffsets, Nothing, False, True, dQty)
+            End If
+        End If
+    End Sub
 End Class

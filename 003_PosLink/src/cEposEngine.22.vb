@@ -469,7 +469,7 @@ Partial Public Class cEposEngine
     ''' Sends one inter-terminal job. bTCP picks the TCP send over the per-terminal UDP send.
     ''' bDontBroadcastUDP is passed straight to the sender.
     ''' </summary>
-    Public Shared Sub RunUDPJob(szAppPath As String, eIRCJob As EposComms.cUDPSender.eIRCJobTypes, szData As String, objThisEcr As EposDatabase.cECRRec, bDontBroadcastUDP As Boolean, bOnThread As Boolean, bTCP As Boolean, eLog As EposDatabase.cLog.eLogType)
+    Public Shared Sub RunUDPJob(szAppPath As String, eIRCJob As EposComms.cUDPSender.eIRCJobTypes, szData As String, objThisEcr As EposDatabase.cECRRec, bDontBroadcastUDP As Boolean, bOnThread As Boolean, Optional bTCP As Boolean = False, Optional eLog As EposDatabase.cLog.eLogType = EposDatabase.cLog.eLogType.eNone)
         Dim objUDPSender As New EposComms.cUDPSender(szAppPath, eIRCJob, szData, objThisEcr, bDontBroadcastUDP, 11000, 12000)
 
         If bTCP Then

@@ -651,4 +651,16 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Marks keyboard input as being processed. Returns False, and changes nothing, when input is
+    ''' already being processed; the caller clears ProcessingKeyboardInput when it is done.
+    ''' </summary>
+    Private Function SetProcessingKeyboardInput() As Boolean
+        SyncLock m_objProcessingKeyboardInputLock
+            If m_bProcessingKeyboardInput Then Return False
+            m_bProcessingKeyboardInput = True
+            Return True
+        End SyncLock
+    End Function
 End Class

@@ -1323,4 +1323,86 @@ Partial Public Class cEposEngine
         cLog.Log(gblOptions.szAppPath, cLog.eLogType.eError, szTitle & ": " & szError, cLog.SeverityLevel.Severe)
         SafeShowMsgBox(cUsrTxt.Txt(szTitle), szError & vbNewLine & cUsrTxt.Txt("POS Halted - Contact Support"), 0, cUsrTxt.Txt("OK"))
     End Sub
+
+    ''' <summary>
+    ''' Asks an attended till's clerk how the receipt goes out when receipts can be e-mailed:
+    ''' printed, e-mailed, both or not at all. E-mail asks for the address. Otherwise eSendType
+    ''' and szEmailAddress are left as they came.
+    ''' </summary>
+    Private Sub GetPrintEmailType(ByVal objTrans As cTransaction, ByRef eSendType As cPrinting.eNumSendType, ByRef szEmailAddress As String, ByVal bUnattended As Boolean)
+        If bUnattended Then Exit Sub
+        If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eLoyaltyEmailReceipts) = False Then Exit Sub
+
+        Select Case SafeShowMsgBox(cUsrTxt.Txt("Receipt"), cUsrTxt.Txt("Print Or Email Receipt"), cGlobalOptions.GetOption.DialogTimeoutSeconds,
+                                   cUsrTxt.Txt("Print"), cUsrTxt.Txt("Email"), cUsrTxt.Txt("Both"), cUsrTxt.Txt("None"), frmPopupBase.eButtonSelected.eButton1)
+            Case frmPopupBase.eButtonSelected.eButton2
+                eSendType = cPrinting.eNumSendType.eEmail
+            Case frmPopupBase.eButtonSelected.eButton3
+                eSendType = cPrinting.eNumSendType.ePrinterAndEmail
+            Case frmPopupBase.eButtonSelected.eButton4
+                eSendType = cPrinting.eNumSendType.eNone
+            Case Else
+                eSendType = cPrinting.eNumSendType.ePrinter
+        End Select
+
+        If eSendType = cPrinting.eNumSendType.eEmail OrElse eSendType = cPrinting.eNumSendType.ePrinterAndEmail Then
+            Dim frmEmail As New frmAlphaEntry(cUsrTxt.Txt("Enter Email Address"), cMagCardConfig.eNumCardTypes.None, 100, False, False, True, False)
+            frmEmail.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
+            frmEmail.ShowDialog(m_ObjBaseForm)
+            If frmEmail.DialogResult = System.Windows.Forms.DialogResult.OK AndAlso frmEmail.ReturnString.Length > 0 Then
+                szEmailAddress = frmEmail.ReturnString
+            Else
+                ' Without an address the receipt can only be printed.
+                eSendType = cPrinting.eNumSendType.ePrinter
+            End If
+            frmEmail.Dispose()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the printed receipt as the last receipt and, on a till that is not the tracking
+    ''' master, queues it in SendReceiptToMaster for SendReceiptsToMaster to pass on.
+    ''' </summary>
+    Private Sub SaveReceipt(ByVal szAppPath As String, ByVal objThisECR As cECRRec, ByVal objPrintResult As cPrinting.cPrintResult, ByVal objTransaction As cTransaction,
+                            ByVal objGetTotalsResult As cGetTotalsResult, ByVal objCurrentClerk As cClerkRec, ByVal lTransactionNo As Long, ByVal iTransPos As Integer, ByVal bUnattended As Boolean)
+        Dim objDoc As cPrintDocument = objPrintResult.PrintDocument
+        If objDoc Is Nothing Then Exit Sub
+
+        objDoc.UpdateLastReceipt(szAppPath)
+
+        If objThisECR IsNot Nothing AndAlso objThisECR.IsMaster = False Then
+            Dim szError As String = String.Empty
+            Dim szFile As String = szAppPath & "SendReceiptToMaster\" & objTransaction.TransactionGUID & "_" & lTransactionNo & "_" & iTransPos & ".RCT"
+            If cPrintDocument.Serialize(szFile, objDoc, szError) = False Then
+                cLog.Log(szAppPath, cLog.eLogType.eError, "SaveReceipt " & szFile & " Error: " & szError)
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Waits, on the base form's thread, for the cash drawers fired by this sale to close, showing
+    ''' the change. A clerk who cancels the wait leaves a journal entry.
+    ''' </summary>
+    Private Sub ShowWaitDrawerClosed(ByVal szAppPath As String, ByVal objRearDisplay As cRearDisplay, ByVal szChangeSymbol As String, ByVal dActualChange As Double,
+                                     ByVal objThisECR As cECRRec, ByVal objCurrentClerk As cClerkRec, ByVal iSessionNo As Integer)
+        If m_ObjBaseForm Is Nothing OrElse m_CashDraw Is Nothing Then Exit Sub
+
+        If InvokeRequired Then
+            Try
+                m_ObjBaseForm.Invoke(New DelegateShowWaitDrawerClosed(AddressOf ShowWaitDrawerClosed), New Object() {szAppPath, objRearDisplay, szChangeSymbol, dActualChange, objThisECR, objCurrentClerk, iSessionNo})
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            Exit Sub
+        End If
+
+        If m_CashDraw.TotalDrawersFired < 1 OrElse m_CashDraw.DrawerAlarmTime < 1 Then Exit Sub
+
+        Dim frmWait As New frmWaitForDrawerClose(szAppPath, m_CashDraw, objRearDisplay, szChangeSymbol, dActualChange, m_CashDraw.DrawerAlarmTime, m_CashDraw.DrawerAlarmTimeOut)
+        frmWait.StartWaitCashDrawer(m_ObjBaseForm)
+        If frmWait.CancelPressed Then
+            cJournalFile.AddJournalEntry(szAppPath, cUsrTxt.Txt("Cash Drawer Left Open"), cTransaction.eManualJournalTypes.eGeneralMsg, objThisECR, objCurrentClerk, Nothing, True, 0, 0, m_objPosError, iSessionNo, 0)
+        End If
+        frmWait.Dispose()
+    End Sub
 End Class

@@ -445,6 +445,7 @@ Partial Public Class cEposEngine
         Dim objFunctionRec As cFunctionsRec
         Dim arrRewards As New ArrayList
         Dim defaultPage As Integer = 1
+        Dim PromptForInt As Double
 
 
         If objJournal Is Nothing = False Then

@@ -117,7 +117,7 @@ Partial Public Class cEposEngine
                     Next
                 End If
             Case cTransItem.eLineTypes.eGiftVoucher
-                objTrans.RemoveAllComoItems(gblOptions.szAppPath, eLogType.eVoucherComms, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride)
+                objTrans.RemoveAllComoItems(gblOptions.szAppPath, cLog.eLogType.eVoucherComms, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride)
 
             Case cTransItem.eLineTypes.eLoyajoy
                 ' API-driven corrections skip the loyalty reversal and the reward notification
@@ -128,18 +128,18 @@ Partial Public Class cEposEngine
                 End If
             Case cTransItem.eLineTypes.eLoyaltyVoucher
                 If Not bFromAPI Then
-                    objTrans.RemoveVoucherItems(gblOptions.szAppPath, eLogType.eNone, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.Loyalty, objTransItem.UserID)
+                    objTrans.RemoveVoucherItems(gblOptions.szAppPath, cLog.eLogType.eNone, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.Loyalty, objTransItem.UserID)
                     SetNotificationQty("REWARD", 0)
                 End If
             Case cTransItem.eLineTypes.eAirMiles
                 If Not bFromAPI Then
-                    objTrans.RemoveVoucherItems(gblOptions.szAppPath, eLogType.eNone, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.AirMiles, objTransItem.UserID)
+                    objTrans.RemoveVoucherItems(gblOptions.szAppPath, cLog.eLogType.eNone, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.AirMiles, objTransItem.UserID)
                     SetNotificationQty("REWARD", 0)
                 End If
             Case cTransItem.eLineTypes.eCustFavourite
                 ' Unlike the loyalty and AirMiles branches, customer favourite vouchers are
                 ' removed even when bFromAPI is set. They are keyed by CustomerNo as a string.
-                objTrans.RemoveVoucherItems(gblOptions.szAppPath, eLogType.eNone, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.CustomerFavouritesApp, CStr(objTransItem.CustomerNo))
+                objTrans.RemoveVoucherItems(gblOptions.szAppPath, cLog.eLogType.eNone, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay, objKeyEventArgs.SecurityClerkOverride, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.CustomerFavouritesApp, CStr(objTransItem.CustomerNo))
             Case cTransItem.eLineTypes.eMediaAdjustment
                 ' Both the adjustment items and the loyalty swipe media items for the same card
                 ' number are removed, with adjustments first.

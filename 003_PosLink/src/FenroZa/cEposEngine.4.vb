@@ -814,5 +814,21 @@ Partial Public Class cEposEngine
 
     End Function
 
+
+    ''' <summary>
+    ''' A record deleted from a program list gets the same follow-up as a program edit.
+    ''' </summary>
+    Private Sub OnProgramDelete(ByVal sender As Object, ByVal e As frmSelectProgram.SelectProgramEventArgs)
+        If e.ProgNo Is Nothing Then Exit Sub
+        CheckAfterProgramEdit(e.ProgNo.ProgramNo, e.Offset, True, gblOptions.objCurrentClerk, False, gblOptions.objRearDisplay, gblOptions.objCCTVDevice, gblOptions.objSalesBroadcast)
+    End Sub
+
+    ''' <summary>
+    ''' The program whose records are about to be listed becomes the current program, so the
+    ''' follow-up to an edit or a delete acts on it.
+    ''' </summary>
+    Private Sub OnBeforeInitList(ByVal sender As Object, ByVal e As frmSelectProgram.SelectProgramEventArgs)
+        If e.ProgNo IsNot Nothing Then m_objCurrentProgram.m_objCurrentProg = e.ProgNo
+    End Sub
 End Class
 End Namespace
