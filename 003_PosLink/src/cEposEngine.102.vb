@@ -423,4 +423,49 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Fills the report viewer, on its own thread, with the terminal's details shown in program
+    ''' mode: version, terminal, address, business date, licence, company, location and master.
+    ''' </summary>
+    Private Sub ProgramReport()
+        If m_objReportViewer Is Nothing OrElse gblOptions.cThisECR Is Nothing Then Exit Sub
+
+        If m_objReportViewer.InvokeRequired Then
+            Try
+                m_objReportViewer.Invoke(New DelegateProgramReport(AddressOf ProgramReport))
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            Exit Sub
+        End If
+
+        Dim szMaster As String = cUsrTxt.Txt("Local Mode")
+        If cTracking.MasterTerminal.EcrNo > 0 Then szMaster = CStr(cTracking.MasterTerminal.EcrNo)
+
+        m_objReportViewer.ClearReport()
+        For Each arrLine As String() In New String()() {
+                New String() {cUsrTxt.Txt("Version"), gblOptions.szVersionString},
+                New String() {cUsrTxt.Txt("Terminal"), gblOptions.cThisECR.EcrNo & " " & gblOptions.cThisECR.Description},
+                New String() {cUsrTxt.Txt("IP Address"), gblOptions.cThisECR.IPAddress},
+                New String() {cUsrTxt.Txt("Business Date"), gblOptions.cThisECR.BusinessDate.ToShortDateString},
+                New String() {cUsrTxt.Txt("Licence"), CStr(gblOptions.objLicenceInfo.m_lLicenceNo)},
+                New String() {cUsrTxt.Txt("Company"), cGlobalOptions.GetOption.CompanyCode & " " & CompanyDescription},
+                New String() {cUsrTxt.Txt("Location"), cGlobalOptions.GetOption.LocationCode & " " & LocationDescription},
+                New String() {cUsrTxt.Txt("Master"), szMaster}}
+            m_objReportViewer.AddLine(arrLine, CustomControl.ReportViewLine.enumPrinterLineTypes.eTwoColumn)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The table wait time last entered or received, as hours and minutes; empty when none is set.
+    ''' </summary>
+    Private ReadOnly Property FormattedTableWaitTime() As String
+        Get
+            Dim lMinutes As Long = New cControl().GetNextNo(cControl.ControlTypes.eTableWaitTime)
+            If lMinutes < 1 Then Return String.Empty
+            If lMinutes < 60 Then Return lMinutes & " " & cUsrTxt.Txt("Mins")
+            Return (lMinutes \ 60) & ":" & (lMinutes Mod 60).ToString("00")
+        End Get
+    End Property
 End Class

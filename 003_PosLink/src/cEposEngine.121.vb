@@ -195,6 +195,8 @@ Partial Public Class cEposEngine
     Private WithEvents m_objAdvancedPLUStock As New cPLUStockAdvanced
 
     Private WithEvents m_objGenericKiosk As New cGenericKiosk
+    ' The last order a generic kiosk call ran, for the voucher reply.
+    Private m_objLastKioskOrderResult As ProcessKioskOrderProcResult
 
     Private WithEvents m_objXMLSender_1 As New cSendXMLFile
     Private WithEvents m_objXMLSender_2 As New cSendXMLFile

@@ -710,4 +710,45 @@ Partial Public Class cEposEngine
     End Sub
 #End Region
 #End Region
+
+    ''' <summary>
+    ''' A key under the journal carries the number of the function it runs, and runs it as a
+    ''' function key would.
+    ''' </summary>
+    Private Sub m_ObjJournal_OnUserKeyPress(ByVal sender As Object, ByVal e As CustomControl.CustomJournal.cKeyPressEventArgs) Handles m_ObjJournal.OnUserKeyPress
+        If e.ItemData Is Nothing OrElse cUtilities.StringToLong(CStr(e.ItemData)) < 1 Then Exit Sub
+
+        Dim objKey As New CustomControl.KeyboardControl.cButton(cGlobalOptions.GetOption.m_ButtonColour, 1, 1, 1, 1, CustomControl.KeyboardControl.cButton.eKeyBoardType.eStandard)
+        objKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.FunctionKey
+        objKey.KeyOffset = CInt(cUtilities.StringToLong(CStr(e.ItemData)))
+        HandleKey(m_ObjJournal, gblOptions.objCurrentTransaction, objKey, False, Nothing, False, String.Empty, String.Empty, cKeyboardWedge.ReaderTypes.Unknown, False,
+                  gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice, gblOptions.objCurrentClerk, gblOptions.cThisECR)
+    End Sub
+
+    ''' <summary>
+    ''' A table picked on the plan is shown on the table plan key.
+    ''' </summary>
+    Private Sub m_objTablePlan_TableSelected(ByVal sender As Object, ByVal e As CustomControl.TablePlan.TablePlanEventArgs) Handles m_objTablePlan.TableSelected
+        If m_ObjBaseForm IsNot Nothing Then m_ObjBaseForm.ResetActivity()
+        OnTablePlanTableSelected(e.Table, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, False)
+    End Sub
+
+    ''' <summary>
+    ''' Shows a table's name, covers and customer on the table plan key, with its level.
+    ''' </summary>
+    Private Sub OnTablePlanTableSelected(ByVal objTable As CustomControl.TablePlanDetRec, ByRef objCurrentClerk As cClerkRec, ByRef objTrans As cTransaction, ByVal bUnattended As Boolean)
+        If m_objTablePlanKey Is Nothing Then Exit Sub
+
+        m_objTablePlanKey.ClearItems()
+        If objTable Is Nothing Then
+            m_objTablePlanKey.TableText = String.Empty
+            Exit Sub
+        End If
+
+        Dim szText As String = cUsrTxt.Txt("Table") & " " & CStr(objTable.Caption)
+        If objTable.m_lCovers > 0 Then szText &= "  " & cUsrTxt.Txt("Covers") & ": " & objTable.m_lCovers
+        If objTable.CustomerName IsNot Nothing AndAlso objTable.CustomerName.Length > 0 Then szText &= "  " & objTable.CustomerName
+        m_objTablePlanKey.TableText = szText
+        If m_objTablePlan IsNot Nothing Then m_objTablePlanKey.LevelName = m_objTablePlan.CurrentLevelName
+    End Sub
 End Class

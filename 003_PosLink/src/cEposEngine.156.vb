@@ -852,4 +852,122 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+#Region "Generic Kiosk"
+
+    ''' <summary>
+    ''' An order sent by a self-service kiosk (POST /ORDER) is taken into the till.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnOrderSend(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnOrderSend
+        GenericKioskOrder(e, Nothing, False)
+    End Sub
+
+    ''' <summary>
+    ''' An order to be priced only (POST /ORDER/CALC): its totals come back and nothing is kept.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnOrderCalc(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnOrderCalc
+        GenericKioskOrder(e, Nothing, True)
+    End Sub
+
+    ''' <summary>
+    ''' A kiosk asks for an order it sent (GET /ORDER?orderid=..&amp;deviceid=..); the order is
+    ''' priced again as it stands and returned.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnOrderGet(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnOrderGet
+        GenericKioskOrder(e, GenericKioskQueryOrder(e), True)
+    End Sub
+
+    ''' <summary>
+    ''' A kiosk cancels an order it sent (GET /CANCELORDER?orderid=..&amp;deviceid=..); its items
+    ''' are voided.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnOrderCancel(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnOrderCancel
+        Dim objOrder As cPepperRequests.cPosLinkOrder = GenericKioskQueryOrder(e)
+        objOrder.OrderStatus = cKioskOrders.cKioskOrdersRec.eStatusCode.Cancelled
+        GenericKioskOrder(e, objOrder, False)
+    End Sub
+
+    ''' <summary>
+    ''' Vouchers posted by a kiosk (POST /VOUCHERS) are applied to the order they name, and the
+    ''' order comes back with the vouchers' result.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnAddVouchers(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnAddVouchers
+        GenericKioskOrder(e, Nothing, False)
+        Dim szError As String = String.Empty
+        If m_objLastKioskOrderResult IsNot Nothing Then szError = m_objLastKioskOrderResult.m_szError
+        e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(If(m_objLastKioskOrderResult Is Nothing, String.Empty, m_objLastKioskOrderResult.m_szJSON), szError)
+    End Sub
+
+    ''' <summary>
+    ''' A kiosk checks that the till is up (GET /STATUS): the business date and this terminal.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnStatus(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnStatus
+        Dim szJSON As String = "{"
+        szJSON &= cUtilities.AddJSONField("Result", cGenericKiosk.FormatErrorResponse(False, String.Empty), False, True)
+        szJSON &= cUtilities.AddJSONField("terminal", gblOptions.cThisECR.EcrNo, False, True)
+        szJSON &= cUtilities.AddJSONField("businessdate", gblOptions.cThisECR.BusinessDate.ToString("yyyy-MM-dd"), True, True)
+        szJSON &= cUtilities.AddJSONField("running", m_bRunning, False, False)
+        szJSON &= "}"
+        e.StatusCode = 200
+        e.ResponseJson = szJSON
+    End Sub
+
+    ''' <summary>
+    ''' A kiosk checks a clerk's sign-on code (GET /CLERK?code=..) before letting a member of staff
+    ''' use it.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnValidateClerk(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnValidateClerk
+        Dim objCode As cQueryData = e.GetQueryData("code")
+        Dim objClerk As cClerkRec = Nothing
+        If objCode IsNot Nothing AndAlso objCode.LongValue > 0 Then objClerk = New cClerk().FindClerkBySignOnCode(objCode.LongValue)
+
+        Dim szJSON As String = "{"
+        If objClerk Is Nothing OrElse objClerk.ClerkDisabled Then
+            szJSON &= cUtilities.AddJSONField("Result", cGenericKiosk.FormatErrorResponse(True, "Invalid Clerk"), False, False)
+        Else
+            szJSON &= cUtilities.AddJSONField("Result", cGenericKiosk.FormatErrorResponse(False, String.Empty), False, True)
+            szJSON &= cUtilities.AddJSONField("clerkid", objClerk.ClerkID, False, True)
+            szJSON &= cUtilities.AddJSONField("name", objClerk.Description, True, False)
+        End If
+        szJSON &= "}"
+        e.StatusCode = 200
+        e.ResponseJson = szJSON
+    End Sub
+
+    ''' <summary>
+    ''' The order a GET call names by its orderid and deviceid query values.
+    ''' </summary>
+    Private Function GenericKioskQueryOrder(ByVal e As cGenericKiosk.KioskEventArgs) As cPepperRequests.cPosLinkOrder
+        Dim objOrder As New cPepperRequests.cPosLinkOrder
+        Dim objOrderID As cQueryData = e.GetQueryData("orderid")
+        Dim objDeviceID As cQueryData = e.GetQueryData("deviceid")
+        objOrder.OrderID = If(objOrderID Is Nothing, String.Empty, objOrderID.StringValue)
+        objOrder.DeviceID = If(objDeviceID Is Nothing, "0", objDeviceID.StringValue)
+        Return objOrder
+    End Function
+
+    ''' <summary>
+    ''' Runs a kiosk order through ProcessKioskOrderProc for the kiosk clerk, which writes the
+    ''' response. With no order given, the posted JSON is decoded into one.
+    ''' </summary>
+    Private Sub GenericKioskOrder(ByRef e As cGenericKiosk.KioskEventArgs, ByVal objOrder As cPepperRequests.cPosLinkOrder, ByVal bCalcOnly As Boolean)
+        Dim objKioskClerk As cClerkRec = New cClerk().FindCache(999999998)
+        Dim objEcr As cECRRec = gblOptions.cThisECR
+        m_objLastKioskOrderResult = Nothing
+        e.StatusCode = 200
+
+        If objOrder Is Nothing Then
+            objOrder = New cPepperRequests.cPosLinkOrder
+            Dim objDecode As cPepperRequests.cPosLinkOrder.cDecodePosLinkJSONResult = objOrder.DecodeOrderJSON(e.PostJson, objEcr, objKioskClerk)
+            If objDecode.m_bError Then
+                e.ResponseJson = cGenericKiosk.CreateResponseJSON(String.Empty, objDecode.m_szError, False, String.Empty, 0, 0, cKioskOrders.cKioskOrdersRec.eStatusCode.eNew)
+                Exit Sub
+            End If
+        End If
+
+        Dim eJob As cStockNetConnection.eJobCode = If(bCalcOnly, cStockNetConnection.eJobCode.eCalculateOrder, cStockNetConnection.eJobCode.eAddOrder)
+        m_objLastKioskOrderResult = ProcessKioskOrderProc(e, objOrder, False, objEcr, objKioskClerk, cLog.eLogType.CustomerKiosk, gblOptions.szAppPath, eJob, bCalcOnly, cStockNetConnection.eVersion.eV2)
+    End Sub
+
+#End Region
 End Class

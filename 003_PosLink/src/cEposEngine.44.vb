@@ -354,4 +354,39 @@ Partial Public Class cEposEngine
     End Sub
 
 
+
+    ''' <summary>
+    ''' A terminal's reply to a job this terminal sent over UDP is handled as any other packet.
+    ''' </summary>
+    Private Sub m_UDPServer_DataRecieved(ByVal sender As Object, ByVal e As EposComms.cUDPSender.UDPSenderEventArgs)
+        If e Is Nothing OrElse e.Packet Is Nothing Then Exit Sub
+        HandleUDPPacket(gblOptions.objCurrentTransaction, e.Packet, e.RemoteEndPoint)
+    End Sub
+
+    ''' <summary>
+    ''' Acts on a packet from another terminal by its job: a terminal coming online or changing its
+    ''' configuration, a backup taking over as tracking master, a request to run the end of day
+    ''' and a new table wait time. Other jobs are logged.
+    ''' </summary>
+    Public Sub HandleUDPPacket(ByRef objTrans As cTransaction, ByVal objPacket As EposComms.cUDPDataBuffer2, ByVal objEndPoint As IPEndPoint)
+        If objPacket Is Nothing Then Exit Sub
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eIRCMessages, "HandleUDPPacket Job: " & objPacket.JobCode.ToString & " From: " & objPacket.FromEcr & " Data: " & objPacket.DataString)
+
+        Select Case objPacket.JobCode
+            Case EposComms.cUDPSender.eIRCJobTypes.BroadCast, EposComms.cUDPSender.eIRCJobTypes.BroadcastIPAddress
+                IRCInit(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.eSetECRConfig
+                IRCBroadCastConfigChange(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.OLIR
+                IRCBackupHasBecomeMaster(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.eRunEOD
+                HandleEODRequest(objPacket, objTrans, objEndPoint, gblOptions.objCurrentClerk, New PosLinkKeyEventArgs, gblOptions.objRearDisplay, gblOptions.cThisECR)
+            Case EposComms.cUDPSender.eIRCJobTypes.eTableWaitTime
+                Dim lMinutes As Long = cUtilities.StringToLong(objPacket.DataString)
+                Call New cControl().UpDateNextNo(cControl.ControlTypes.eTableWaitTime, lMinutes)
+                If m_objTablePlanKey IsNot Nothing AndAlso m_objTablePlanKey.Visible Then
+                    m_objTablePlanKey.RightText = If(FormattedTableWaitTime.Length > 0, cUsrTxt.Txt("Current Wait Time") & ": " & FormattedTableWaitTime, String.Empty)
+                End If
+        End Select
+    End Sub
 End Class

@@ -946,4 +946,33 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+#Region "Cash Drawer Events"
+
+    ''' <summary>
+    ''' A cash drawer has been left open past its alarm time (the drawer class sounds the alarm).
+    ''' </summary>
+    Private Sub m_CashDraw_OnCashDrawAlarm(ByVal sender As Object, ByVal e As cCashDraw2.CashDrawerEventArgs) Handles m_CashDraw.OnCashDrawAlarm
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.Hardware, "Cash Drawer Alarm")
+        StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eCashManagement, cUsrTxt.Txt("Close Cash Drawer"))
+    End Sub
+
+    ''' <summary>
+    ''' The drawer stayed open past the alarm's time-out: the journal records it against the clerk.
+    ''' </summary>
+    Private Sub m_CashDraw_OnCashDrawAlarmTimeOut(ByVal sender As Object, ByVal e As cCashDraw2.CashDrawerEventArgs) Handles m_CashDraw.OnCashDrawAlarmTimeOut
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.Hardware, "Cash Drawer Alarm Time Out")
+        StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eCashManagement, cUsrTxt.Txt("Cash Drawer Left Open"))
+        cJournalFile.AddJournalEntry(gblOptions.szAppPath, cUsrTxt.Txt("Cash Drawer Left Open"), cTransaction.eManualJournalTypes.eGeneralMsg, gblOptions.cThisECR, e.Clerk, Nothing, True, 0, 0, m_objPosError, GetCurrentSession, 0)
+    End Sub
+
+    ''' <summary>
+    ''' The drawers are shut again, which clears the drawer message.
+    ''' </summary>
+    Private Sub m_CashDraw_OnCashDrawClosed(ByVal sender As Object, ByVal e As cCashDraw2.CashDrawerEventArgs) Handles m_CashDraw.OnCashDrawClosed
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.Hardware, "Cash Drawer Closed")
+        StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eCashManagement, String.Empty)
+    End Sub
+
+#End Region
 End Class

@@ -12,6 +12,7 @@ Partial Public Class cEposEngine
         AdjustReward = eUseRewardType.eRedeemLoyaltyReward
         AdjustStampReward = eUseRewardType.eRedeemStamp
         AdjustRewardLoyaltyAdjustment = eUseRewardType.eRedeemLoyaltyAdjustment
+        AdjustRewardPepper = eUseRewardType.eRedeemPepperReward
         AdjustRewardHolePunch = eUseRewardType.eRedeemEagleEyeReward + 1
         AdjustRewardWebLookuup
     End Enum

@@ -541,5 +541,60 @@ Partial Public Class cEposEngine
         If m_objSpeech Is Nothing Then m_objSpeech = New Speech.cSpeech
         m_objSpeech.Speak(szText)
     End Sub
+
+    ''' <summary>
+    ''' The keyboard a sale starts on: its seating area's keyboard, else, with bUseClerkSecurity,
+    ''' the signed-on clerk's keyboard for this terminal, else the terminal's default keyboard. The
+    ''' function bar is hidden when that keyboard shows on its own.
+    ''' </summary>
+    Public Function MainDefaultKeyboardLevel(ByVal bUseClerkSecurity As Boolean, ByRef objTrans As cTransaction) As cMainDefaultKeyboardLevelResult
+        Dim objResult As New cMainDefaultKeyboardLevelResult
+
+        If objTrans IsNot Nothing AndAlso objTrans.SeatingArea > 0 Then
+            Dim objSeatAreaRec As cSeatingAreasRec = New EposDatabase.cSeatingAreas().FindCache(objTrans.SeatingArea)
+            If objSeatAreaRec IsNot Nothing AndAlso objSeatAreaRec.MainKeyboardNo > 0 Then objResult.m_lKeyboardNo = objSeatAreaRec.MainKeyboardNo
+        End If
+
+        If objResult.m_lKeyboardNo < 1 AndAlso bUseClerkSecurity AndAlso gblOptions.objClerkSecurity IsNot Nothing Then
+            objResult.m_lKeyboardNo = gblOptions.objClerkSecurity.KeyboardLevel(gblOptions.cThisECR)
+        End If
+
+        If objResult.m_lKeyboardNo < 1 Then objResult.m_lKeyboardNo = gblOptions.cThisECR.DefaultKeyboardLevel
+
+        Dim objHeadRec As cKeyboardHeadRec = m_rstMainKeyboardHead.FindCache(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, objResult.m_lKeyboardNo)
+        If objHeadRec IsNot Nothing Then
+            objResult.m_bHideFunctionBar = (objHeadRec.ScreenMode = CustomControl.KeyboardControl.eScreenMode.Full OrElse objHeadRec.ScreenMode = CustomControl.KeyboardControl.eScreenMode.eDisplayMainKeyboardOnly)
+        End If
+
+        Return objResult
+    End Function
+
+    ''' <summary>
+    ''' Shows a keyboard group on the main keyboard. A group's keys are kept as keyboard 50000 plus
+    ''' the group number, and group 0 (no group) is the keyboard that lists the groups.
+    ''' </summary>
+    Private Function InitGroupsKeyboard(ByVal objKeyboardGroupsRec As cKeyboardGroupsRec, ByVal bForceRefresh As Boolean, ByRef objTrans As cTransaction) As Boolean
+        If m_objMainKeyboard Is Nothing Then Return False
+
+        Dim lGroupNo As Long = 0
+        If objKeyboardGroupsRec IsNot Nothing Then lGroupNo = objKeyboardGroupsRec.m_lGroupNo
+
+        Dim bResult As Boolean = InitKeyboard(50000 + lGroupNo, bForceRefresh, True, False, objTrans, 1)
+        m_objMainKeyboard.KeyboardGroupsKeyboard = True
+        If objKeyboardGroupsRec IsNot Nothing Then m_objMainKeyboard.Title = cUsrTxt.ProgTxt(objKeyboardGroupsRec.Description)
+        Return bResult
+    End Function
+
+    ''' <summary>
+    ''' A kiosk customer gets a home key on the main keyboard's header to go back to the first
+    ''' keyboard; the function bar has no header keys.
+    ''' </summary>
+    Private Sub InitKioskHeaderButtons()
+        If m_objMainKeyboard IsNot Nothing Then
+            m_objMainKeyboard.ClearHeaderButtons()
+            m_objMainKeyboard.SetWantHomeButton(gblOptions.szAppPath, 53, cGlobalFlags.KeyboardCols, True)
+        End If
+        If m_objFunctionBar IsNot Nothing Then m_objFunctionBar.ClearHeaderButtons()
+    End Sub
 End Class
 End Namespace
