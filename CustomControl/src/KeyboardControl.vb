@@ -127,6 +127,7 @@ Public Class KeyboardControl
             MainKeyBoard
             FunctionKeyBoard
             eFunctionBar
+            eKeyBoardButton
         End Enum
 
         Public Enum enumExtendedKeyTypes
@@ -321,6 +322,14 @@ Public Class KeyboardControl
 
         Public Property Col As Integer
         Public Property Row As Integer
+
+        ''' <summary>The key's place on its page, "column,row" (its key in the page's keys).</summary>
+        Public ReadOnly Property Key As String
+            Get
+                Return CellKey(Col, Row)
+            End Get
+        End Property
+
         Public Property PageNo As Integer
         Public Property KeyboardNo As Long
         Public Property KeyBoardType As eKeyBoardType
@@ -493,7 +502,7 @@ Public Class KeyboardControl
     Private m_objHomeButton As cButton
     Private m_objPressed As cButton
     Private m_objDownPoint As Point
-    Private m_iDownCol, m_iDownRow As Integer
+    Private m_iDownCol, m_iDownRow, m_iDownClicks As Integer
     Private m_bFlashOn As Boolean
     Private m_objAnimated As New List(Of Image)
     Private WithEvents m_objRepeatTimer As New Timer With {.Interval = 400}
@@ -644,7 +653,7 @@ Public Class KeyboardControl
 #End Region
 
 #Region "Keys"
-    Private Shared Function CellKey(ByVal iCol As Integer, ByVal iRow As Integer) As String
+    Friend Shared Function CellKey(ByVal iCol As Integer, ByVal iRow As Integer) As String
         Return iCol & "," & iRow
     End Function
 
@@ -869,12 +878,7 @@ Public Class KeyboardControl
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed OrElse m_bSuspendUpdate Then Exit Sub
-        If Me.InvokeRequired Then
-            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        If Not m_bSuspendUpdate Then cBufferedControl.InvalidateSafely(Me)
     End Sub
 
     ''' <summary>Drops the pictures the keyboard keeps for drawing; they are read again when next drawn.</summary>
@@ -1419,7 +1423,7 @@ Public Class KeyboardControl
             g.DrawString(objKey.KeyText, KeyFont(objKey), objText, objTextRect, objFormat)
             Dim objSmall As Font = cFonts.GetFont(Me.Font.Name, Math.Max(6, Me.Font.Size - 1), FontStyle.Bold)
             If objStock IsNot Nothing Then
-                objFormat.Alignment = StringAlignment.Far : objFormat.LineAlignment = StringAlignment.Near
+                objFormat.Alignment = StringAlignment.Near : objFormat.LineAlignment = StringAlignment.Near
                 g.DrawString(objStock.m_dQty.ToString("0.##"), objSmall, objText, objRect, objFormat)
             End If
             Dim szBottomLeft As String = If(objKey.BottomLeftText Is Nothing, String.Empty, CStr(objKey.BottomLeftText))
@@ -1468,6 +1472,7 @@ Public Class KeyboardControl
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         MyBase.OnMouseDown(e)
         m_objDownPoint = e.Location
+        m_iDownClicks = e.Clicks
         Dim objStrip As Rectangle = ScrollStrip
         If objStrip.Contains(e.Location) Then
             CurrentPage = If(e.X < objStrip.Width \ 2, PrevPage, NextPage)
@@ -1507,7 +1512,8 @@ Public Class KeyboardControl
         Dim objKey As cButton = HitKey(e.Location, iCol, iRow)
         If m_bProgramMode Then
             If m_iDownCol < 1 OrElse iCol < 1 Then Exit Sub
-            ProgramSelect(m_iDownCol, m_iDownRow, iCol, iRow)
+            ' The second press of a double click (which opens the key's editor) leaves the selection as it is.
+            If m_iDownClicks < 2 Then ProgramSelect(m_iDownCol, m_iDownRow, iCol, iRow)
             RaiseEvent OnButtonUp(Me, New cKeyboardEventArgs With {.Key = KeyAtCell(m_iCurrentPage, m_iDownCol, m_iDownRow),
                                   .StartCol = Math.Min(m_iDownCol, iCol), .EndCol = Math.Max(m_iDownCol, iCol),
                                   .StartRow = Math.Min(m_iDownRow, iRow), .EndRow = Math.Max(m_iDownRow, iRow)})
@@ -1518,6 +1524,26 @@ Public Class KeyboardControl
         SafeInvalidate()
         If objPressed Is Nothing OrElse objKey IsNot objPressed Then Exit Sub
         PressKey(objPressed, iCol, iRow)
+    End Sub
+
+    ''' <summary>
+    ''' Characters typed on a keyboard or read by a device, taken as on the number pad: digits are
+    ''' keyed, Back Space takes the last one off, Escape clears and Enter presses the pad's OK key.
+    ''' </summary>
+    Public Sub HandleChar(ByVal szData As String)
+        For Each chKey As Char In If(szData, String.Empty)
+            Select Case chKey
+                Case "0"c To "9"c
+                    QtyText = m_szQtyText & chKey
+                Case ChrW(8)
+                    If m_szQtyText.Length > 0 Then QtyText = m_szQtyText.Substring(0, m_szQtyText.Length - 1)
+                Case ChrW(27)
+                    QtyText = String.Empty
+                Case ChrW(13)
+                    Dim objOK As cButton = AllKeys().Find(Function(k) (k.KeyType = cButton.enumKeyTypes.eNumeric OrElse k.KeyType = cButton.enumKeyTypes.ktNumeric) AndAlso k.KeyOffset = 1)
+                    If objOK IsNot Nothing Then PressKey(objOK, objOK.Col, objOK.Row)
+            End Select
+        Next
     End Sub
 
     ''' <summary>What a key does when pressed: numeric keys build QtyText, sticky keys toggle, then OnButtonUp.</summary>

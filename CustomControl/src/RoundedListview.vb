@@ -8,6 +8,12 @@ Public Class RoundedListview
         eFonticBox
     End Enum
 
+    ''' <summary>How a list shows its items: plain, or as pictures 500 by 75 one across.</summary>
+    Public Enum eListViewType
+        eNone
+        ePic500_75_1Hor
+    End Enum
+
     Public Enum enumDataType
         eString
         eValue
@@ -451,12 +457,7 @@ Public Class RoundedListview
     End Sub
 
     Public Sub SafeInvalidate()
-        If Me.IsDisposed Then Exit Sub
-        If Me.InvokeRequired Then
-            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate))
-        Else
-            Me.Invalidate()
-        End If
+        cBufferedControl.InvalidateSafely(Me)
     End Sub
 
     Public Sub SafeSetVisible(ByVal bVisible As Boolean)

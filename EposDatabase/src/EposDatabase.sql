@@ -289,10 +289,19 @@ CREATE TABLE DietarySuitability (
     Tooltip TEXT,
 );
 
+CREATE TABLE EFTCardMappings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Flags1 INTEGER,
+    MappingNo INTEGER,
+    MediaNo INTEGER,
+    MediaString TEXT,
+);
+
 CREATE TABLE EFTDevices (
-    BaudRate DOUBLE,
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BaudRate INTEGER,
     CommsType INTEGER,
-    ComPort NUMERIC,
+    ComPort INTEGER,
     Description TEXT,
     DeviceLocked BIT,
     DontShowInDeviceSelection BIT,
@@ -333,9 +342,30 @@ CREATE TABLE EFTTransactionsHead (
 );
 
 CREATE TABLE ExternalAppConfig (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AppType INTEGER,
     EnabledKps INTEGER,
     EnabledKvs INTEGER,
+);
+
+CREATE TABLE ExternalDevices (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BaudRate INTEGER,
+    CardTagAsHex BIT,
+    CDPort INTEGER,
+    CommsMode INTEGER,
+    ComPort INTEGER,
+    DataBits INTEGER,
+    DeviceType INTEGER,
+    DtrEnable BIT,
+    IPAddress TEXT,
+    IPPort INTEGER,
+    OPOSPort TEXT,
+    Parity INTEGER,
+    RTSEnable BIT,
+    StopBits INTEGER,
+    StringData1 TEXT,
+    USBPort INTEGER,
 );
 
 CREATE TABLE FunctionBarDet (
@@ -348,8 +378,88 @@ CREATE TABLE FunctionBarDet (
     PageNo INTEGER,
 );
 
+CREATE TABLE Functions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    DoubleValue1 DOUBLE,
+    DoubleValue2 DOUBLE,
+    DropDownValue1 INTEGER,
+    DropDownValue2 INTEGER,
+    Flag1 INTEGER,
+    FunctionNo INTEGER,
+    FunctionType INTEGER,
+    StringValue1 TEXT,
+    StringValue2 TEXT,
+);
+
 CREATE TABLE GlobalFlags (
     FlagName TEXT,
+);
+
+CREATE TABLE GlobalSettings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ColourVal1 INTEGER,
+    ColourVal2 INTEGER,
+    Combo1 INTEGER,
+    Combo10 INTEGER,
+    Combo11 INTEGER,
+    Combo12 INTEGER,
+    Combo13 INTEGER,
+    Combo14 INTEGER,
+    Combo15 INTEGER,
+    Combo2 INTEGER,
+    Combo3 INTEGER,
+    Combo4 INTEGER,
+    Combo5 INTEGER,
+    Combo6 INTEGER,
+    Combo7 INTEGER,
+    Combo8 INTEGER,
+    Combo9 INTEGER,
+    Flags1 INTEGER,
+    SettingsType INTEGER,
+    StringVal1 TEXT,
+    StringVal10 TEXT,
+    StringVal2 TEXT,
+    StringVal3 TEXT,
+    StringVal4 TEXT,
+    StringVal5 TEXT,
+    StringVal6 TEXT,
+    StringVal7 TEXT,
+    StringVal8 TEXT,
+    StringVal9 TEXT,
+);
+
+CREATE TABLE Interfaces (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ColourVal1 INTEGER,
+    ColourVal2 INTEGER,
+    Combo1 INTEGER,
+    Combo10 INTEGER,
+    Combo11 INTEGER,
+    Combo12 INTEGER,
+    Combo13 INTEGER,
+    Combo14 INTEGER,
+    Combo15 INTEGER,
+    Combo2 INTEGER,
+    Combo3 INTEGER,
+    Combo4 INTEGER,
+    Combo5 INTEGER,
+    Combo6 INTEGER,
+    Combo7 INTEGER,
+    Combo8 INTEGER,
+    Combo9 INTEGER,
+    Flags1 INTEGER,
+    InterfaceType INTEGER,
+    StringVal1 TEXT,
+    StringVal10 TEXT,
+    StringVal2 TEXT,
+    StringVal3 TEXT,
+    StringVal4 TEXT,
+    StringVal5 TEXT,
+    StringVal6 TEXT,
+    StringVal7 TEXT,
+    StringVal8 TEXT,
+    StringVal9 TEXT,
 );
 
 CREATE TABLE IRC (
