@@ -595,6 +595,20 @@ Public Class cRecordset
         m_colPending(szField) = objValue
     End Sub
 
+    ''' <summary>True when the row being added, or a value set since Edit, differs from what the current row holds.</summary>
+    Public Function DataHasChanged() As Boolean
+        If m_bAdding Then Return True
+        If m_colPending Is Nothing Then Return False
+        For Each objValue As KeyValuePair(Of String, Object) In m_colPending
+            Dim iCol As Integer = ColumnIndex(objValue.Key, False)
+            If iCol < 0 OrElse m_iRow >= m_arrRows.Count Then Return True
+            Dim arrRow() As Object = m_arrRows(m_iRow)
+            Dim objStored As Object = If(iCol < arrRow.Length, arrRow(iCol), Nothing)
+            If Not Convert.ToString(ToDbValue(objValue.Value), Globalization.CultureInfo.InvariantCulture).Equals(Convert.ToString(ToDbValue(objStored), Globalization.CultureInfo.InvariantCulture)) Then Return True
+        Next
+        Return False
+    End Function
+
     ''' <summary>Writes the row being added or changed to the table; the row stays current.</summary>
     Public Function Update() As Boolean
         SetError(String.Empty)
@@ -700,7 +714,7 @@ Public Class cRecordset
     End Function
 
     ''' <summary>Deletes the table's rows that match szWhere (all when empty).</summary>
-    Public Function DeleteALL(ByVal szWhere As String) As Boolean
+    Public Function DeleteALL(Optional ByVal szWhere As String = "") As Boolean
         Return Execute("DELETE FROM " & WriteTable & WhereClause(szWhere))
     End Function
 
