@@ -1,5 +1,144 @@
+''' <summary>
+''' The TrackingMaster table: a row for each open track (table or tab) with its file under TRACKS,
+''' kind, number, bill, covers, totals, who has it and where.
+''' </summary>
 Public Class cTrackingMaster
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("TrackingMaster")
+    End Sub
+
+    ' The row of a track file (by its GUID).
+    Public Overloads Function FindTrack(ByVal bReadWrite As Boolean, ByVal szFileName As String, ByVal bBackupToo As Boolean, ByVal bLocalOnly As Boolean) As cFindTrackResult
+        Return Result(Query("SELECT * FROM TrackingMaster WHERE TrackFileName = @p0" & If(bBackupToo, "", " AND IsBackup = 0") & If(bLocalOnly, " AND LocalTrack = 1", ""),
+                            Not bReadWrite, szFileName))
+    End Function
+
+    ' The tracks of a kind and number (a bill number of -1 is any bill), live and of training or not;
+    ' in the location only when tracks do not float between locations.
+    Public Overloads Function FindTrack(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long,
+                                        Optional ByVal lBillNo As Long = -1, Optional ByVal bSuspendedOnly As Boolean = False,
+                                        Optional ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean = False, Optional ByVal bTraining As Boolean = False,
+                                        Optional ByVal bInLocationOnly As Boolean = False, Optional ByVal bAllowMixing As Boolean = False,
+                                        Optional ByVal lLockedToClerk As Long = -1) As cFindTrackResult
+        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE TrackType = @p0 AND Offset = @p1 AND Training = @p2 AND IsBackup = 0"
+        If lBillNo <> -1 Then szSql &= " AND BillNo = @p3"
+        If bInLocationOnly Then szSql &= " AND Location = @p4"
+        If bSuspendedOnly Then szSql &= " AND SaleSuspend = 1"
+        If lLockedToClerk <> -1 Then szSql &= " AND LockedToClerk = @p5"
+        Return Result(Query(szSql & " ORDER BY TimeCreated", Not bReadWrite, CInt(eType), lOffset, bTraining, lBillNo, lLocation, lLockedToClerk))
+    End Function
+
+    ' The tracks of a kind and number waiting for a clerk to pick them up (suspended sales when asked).
+    Public Function FindTrackWithClerkPickup(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long,
+                                             ByVal lBillNo As Long, ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean, ByVal bSaleSuspended As Boolean,
+                                             ByVal bTraining As Boolean, ByVal bInLocationOnly As Boolean, ByVal bAllowMixing As Boolean, ByVal lClerk As Long) As cFindTrackResult
+        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE TrackType = @p0 AND Offset = @p1 AND Training = @p2 AND IsBackup = 0 AND ClerkForNextPickup = @p3"
+        If lBillNo <> -1 Then szSql &= " AND BillNo = @p4"
+        If bInLocationOnly Then szSql &= " AND Location = @p5"
+        If bSaleSuspended Then szSql &= " AND SaleSuspend = 1"
+        Return Result(Query(szSql & " ORDER BY TimeCreated", Not bReadWrite, CInt(eType), lOffset, bTraining, lClerk, lBillNo, lLocation))
+    End Function
+
+    ' Every track (this till's only, or training ones, when asked), backups too when asked.
+    Public Function FindAllTracks(ByVal bLocalOnly As Boolean, ByVal bTrainingOnly As Boolean, ByVal bBackupToo As Boolean) As Boolean
+        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE 1 = 1" & If(bLocalOnly, " AND LocalTrack = 1", "") & If(bTrainingOnly, " AND Training = 1", "") & If(bBackupToo, "", " AND IsBackup = 0")
+        Return Query(szSql & " ORDER BY TrackType, Offset", False) AndAlso Not EOF
+    End Function
+
+    ' The tracks kept as a backup (of a location, 0 every one).
+    Public Function FindBackupTracks(ByVal lLocation As Long) As cFindTrackResult
+        Return Result(Query("SELECT * FROM TrackingMaster WHERE IsBackup = 1" & If(lLocation <> 0, " AND Location = @p0", "") & " ORDER BY TrackType, Offset", False, lLocation))
+    End Function
+
+    Private Function Result(ByVal bOK As Boolean) As cFindTrackResult
+        Dim objRet As New cFindTrackResult With {.m_bError = Not bOK, .m_szError = If(bOK, String.Empty, GetLastError.Description)}
+        objRet.m_bFound = bOK AndAlso Not EOF
+        Return objRet
+    End Function
+
+    ' The backup tracks whose files are here become live tracks.
+    Public Function MakeBackupTracksLive(ByVal szAppPath As String) As cMakeBackupTracksLiveResult
+        Dim objRet As New cMakeBackupTracksLiveResult
+        If FindBackupTracks(0).m_bError Then
+            objRet.m_bError = True
+            objRet.m_szError = GetLastError.Description
+            Return objRet
+        End If
+        Do While Not EOF
+            If IO.File.Exists(szAppPath & "TRACKS\" & StringValue("TrackFileName") & ".Bin") Then
+                Edit()
+                SetFields("IsBackup", False)
+                If Not Update() Then
+                    objRet.m_bError = True
+                    objRet.m_szError = GetLastError.Description
+                End If
+            End If
+            MoveNext()
+        Loop
+        Close()
+        Return objRet
+    End Function
+
+    ' The sale's track row and file go.
+    Public Function DeleteTrack(ByVal objTrans As cTransaction, Optional ByVal szAppPath As String = "", Optional ByVal eType As eNumTrackingType = eNumTrackingType.ePosLinkTrack,
+                                Optional ByVal szFrom As String = "") As cDeleteTrackResult
+        Dim objRet As New cDeleteTrackResult
+        objRet.m_bOK = DeleteTrackFile(szAppPath, objTrans.TransactionGUID)
+        If Not objRet.m_bOK Then objRet.m_szError = GetLastError.Description
+        cLog.Log(szAppPath, cLog.eLogType.TrackAdd, "DeleteTrack " & objTrans.TrackDescription & " " & objTrans.TransactionGUID & " " & eType.ToString & " from " & szFrom)
+        Return objRet
+    End Function
+
+    ' Removes a track's row (by file GUID) and, with an app path, its file.
+    Friend Function DeleteTrackFile(ByVal szAppPath As String, ByVal szFileName As String) As Boolean
+        If szAppPath.Length > 0 Then
+            Try
+                IO.File.Delete(szAppPath & "TRACKS\" & szFileName & ".Bin")
+            Catch ex As Exception
+                SetError(ex.Message)
+            End Try
+        End If
+        ' Query runs the statement with its value as a parameter (it returns no rows).
+        Dim bOK As Boolean = Query("DELETE FROM TrackingMaster WHERE TrackFileName = @p0", False, szFileName)
+        Close()
+        Return bOK
+    End Function
+
+    ' Tracks open on the till for another clerk (other than the one named): how many.
+    Public Function TrackInUse(ByVal iEcrNo As Integer, Optional ByVal lClerkID As Long = 0) As Long
+        If EOF Then Return 0
+        Return If(IntValue("OnEcr") <> 0 AndAlso IntValue("OnEcr") <> iEcrNo, 1, 0)
+    End Function
+
+    ' Whether the current track is locked to a clerk other than the one named (its clerk, 0 when not).
+    Public Function TrackLockedToClerk(ByVal lClerkID As Long, ByVal lLockType As Long) As Long
+        If EOF Then Return 0
+        Dim lLockedTo As Long = LongValue("LockedToClerk")
+        Return If(lLockedTo <> 0 AndAlso lLockedTo <> lClerkID, lLockedTo, 0)
+    End Function
+
+    ' The latest time in a date column of the rows matching the condition.
+    Public Shared Function MaxTime(ByVal szField As String, ByVal szWhere As String) As Date
+        Dim objRs As New cTrackingMaster
+        Dim dtMax As Date = Date.MinValue
+        If objRs.Find(szWhere, True) Then
+            Do While Not objRs.EOF
+                If objRs.DateValue(szField) > dtMax Then dtMax = objRs.DateValue(szField)
+                objRs.MoveNext()
+            Loop
+        End If
+        objRs.Close()
+        Return dtMax
+    End Function
+
+    ' The current row as one line of text (cTrackMasterRec.DecodeString reads it), on the till named.
+    Public Function ReplyString(ByVal iEcrNo As Integer) As String
+        Dim objRec As New cTrackMasterRec
+        objRec.InitFromDatabase(Me)
+        Return objRec.ReplyString(iEcrNo)
+    End Function
 
     Public Class cDeleteTrackResult
 
