@@ -1,3 +1,27 @@
+''' <summary>The keyboard groups (number, description, colours, theme and font of their keys).</summary>
 Public Class cKeyboardGroups
     Inherits cRecordset
+
+    Private Shared ReadOnly m_objCache As New cTableCache(Of cKeyboardGroupsRec)(Function() New cKeyboardGroups, Function(objRec) objRec.m_lGroupNo, Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
+
+    Public Sub New()
+        MyBase.New("KeyboardGroups")
+    End Sub
+
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
+        m_objCache.Clear()
+    End Sub
+
+    Public Function FindCache(ByVal lGroupNo As Long) As cKeyboardGroupsRec
+        Return m_objCache.Find(lGroupNo)
+    End Function
+
+    ''' <summary>Lists the groups (number, description) in a ListView or ListBoxEx.</summary>
+    Public Sub InitListView(ByVal objList As Object)
+        StartList(objList)
+        For Each objRec As cKeyboardGroupsRec In m_objCache.Items.Values
+            AddListItem(objList, objRec.m_lGroupNo, objRec.m_szDescription)
+        Next
+    End Sub
+
 End Class
