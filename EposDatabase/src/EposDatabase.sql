@@ -1181,6 +1181,15 @@ CREATE TABLE PrintingGroups (
     StatusColour INTEGER,
 );
 
+CREATE TABLE PrintSpooler (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ReportDateTime DATETIME,
+    ReportFileName TEXT,
+    ReportTitle TEXT,
+    ReporType INTEGER,
+    SpooledByClerk INTEGER,
+);
+
 CREATE TABLE ProgramKeybDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
@@ -1207,6 +1216,10 @@ CREATE TABLE ProgramKeybDet (
 );
 
 CREATE TABLE PromptGroupsDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ButtonOffset INTEGER,
+    ButtonText TEXT,
+    ButtonType INTEGER,
     LineNum INTEGER,
     PromptGroupNo INTEGER,
 );
@@ -1245,6 +1258,14 @@ CREATE TABLE QuickServiceKeyboardDet (
     UseItemDescription TEXT,
 );
 
+CREATE TABLE RearImagesDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    DurationSeconds INTEGER,
+    ImageName TEXT,
+    LineNum INTEGER,
+    Offset INTEGER,
+);
+
 CREATE TABLE RearImagesHead (
     Description TEXT,
     Enabled BIT,
@@ -1276,6 +1297,27 @@ CREATE TABLE ReceiptDesignDet (
     Orintation NUMERIC,
     TemplateNo INTEGER,
     Zone NUMERIC,
+);
+
+CREATE TABLE ReceiptDesignHead (
+    Description TEXT,
+    TemplateNo INTEGER,
+    TotalCols INTEGER,
+    TotalRows INTEGER,
+    Zone1Height INTEGER,
+    Zone1Row INTEGER,
+    Zone2Height INTEGER,
+    Zone2Row INTEGER,
+    Zone3Height INTEGER,
+    Zone3Row INTEGER,
+    Zone4Height INTEGER,
+    Zone4Row INTEGER,
+    Zone5Height INTEGER,
+    Zone5Row INTEGER,
+    Zone6Height INTEGER,
+    Zone6Row INTEGER,
+    Zone7Height INTEGER,
+    Zone7Row INTEGER,
 );
 
 CREATE TABLE ReceiptHistory (
@@ -1347,6 +1389,14 @@ CREATE TABLE ReportsKeybDet (
     TextAlignment INTEGER,
     TextColour INTEGER,
     UseItemDescription TEXT,
+);
+
+CREATE TABLE Reservations (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Covers INTEGER,
+    CustomerName TEXT,
+    Status INTEGER,
+    TableNo INTEGER,
 );
 
 CREATE TABLE RoomShiftNumbers (
@@ -1467,6 +1517,20 @@ CREATE TABLE SeatingAreaTableZones (
     TableTo INTEGER,
 );
 
+CREATE TABLE SteltronicOrdersDet (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    LineType INTEGER,
+    OrderRef TEXT,
+);
+
+CREATE TABLE SteltronicOrdersHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    DateReceived DATETIME,
+    OrderJson TEXT,
+    OrderRef TEXT,
+    StatusCode INTEGER,
+);
+
 CREATE TABLE StockTakingCountValues (
     Category INTEGER,
     ItemType INTEGER,
@@ -1482,42 +1546,42 @@ CREATE TABLE StockTakingCountValues (
 );
 
 CREATE TABLE StockTakingOrderDetail (
-    Category NUMERIC,
-    DelSize NUMERIC,
-    DelUnit NUMERIC,
-    Discount INTEGER,
+    Category INTEGER,
+    DelSize DOUBLE,
+    DelUnit TEXT,
+    Discount DOUBLE,
     LineNum INTEGER,
     Location TEXT,
     OrderNo TEXT,
     OrderType INTEGER,
     Price DOUBLE,
     ProdNum INTEGER,
-    Qty INTEGER,
+    Qty DOUBLE,
     SupLineNum INTEGER,
     Supplier TEXT,
     TaxNo INTEGER,
-    Temperature NUMERIC,
-    VAT NUMERIC,
+    Temperature DOUBLE,
+    VAT DOUBLE,
 );
 
 CREATE TABLE StockTakingOrderHeader (
     AutoDelivery BIT,
     ChargeDate DATETIME,
-    Comments NUMERIC,
+    Comments TEXT,
     DeliveryNum INTEGER,
-    Discount INTEGER,
+    Discount DOUBLE,
     ExpectedDate DATETIME,
     Location TEXT,
-    LocationTo NUMERIC,
-    Locked NUMERIC,
-    Net NUMERIC,
+    LocationTo TEXT,
+    Locked BIT,
+    Net DOUBLE,
     OrderDate DATETIME,
     OrderNo TEXT,
     OrderType INTEGER,
-    Posted NUMERIC,
-    PurNo INTEGER,
+    Posted BIT,
+    PurNo TEXT,
     Supplier TEXT,
-    Vat NUMERIC,
+    Vat DOUBLE,
 );
 
 CREATE TABLE StockTakingProducts (
@@ -1526,6 +1590,7 @@ CREATE TABLE StockTakingProducts (
     Category INTEGER,
     Description TEXT,
     DontShowInCountSheet BIT,
+    InUse BIT,
     LineNum INTEGER,
     Location TEXT,
     ProdCost DOUBLE,
@@ -1726,153 +1791,60 @@ CREATE TABLE TrackingMaster (
     Training BIT,
 );
 
+CREATE TABLE UpSellRulesDet (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    RuleCat INTEGER,
+    RuleNo INTEGER,
+    RuleOffset INTEGER,
+    RuleType INTEGER,
+);
+
+CREATE TABLE UpSellRulesHead (
+    ChangeRule BIT,
+    Description TEXT,
+    ItemsFontSize INTEGER,
+    MaxItemsToShow INTEGER,
+    RuleNo INTEGER,
+    SecondsToShow INTEGER,
+    TitleFontSize INTEGER,
+);
+
+CREATE TABLE USBPortMappings (
+    PortNo INTEGER,
+    USBPort TEXT,
+);
+
 CREATE TABLE WastageBookHead (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
-    Busdate NUMERIC,
+    Busdate DATETIME,
     ClerkID INTEGER,
-    ReasonCode TEXT,
+    Comments TEXT,
+    ReasonCode INTEGER,
+    ReasonDesc TEXT,
 );
 
 CREATE TABLE WebOrdersHeader (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AcceptStatus INTEGER,
-    AdjustMentGroupNo INTEGER,
-    AdjustMentNo INTEGER,
-    AreaNo INTEGER,
     AtreemoSendStatus INTEGER,
-    AutoSizeTable TEXT,
-    BackImage TEXT,
-    BtnImagePos INTEGER,
-    ButtonGroupNo INTEGER,
-    ButtonOffset INTEGER,
-    ButtonText TEXT,
-    ButtonType INTEGER,
-    CashDec BIT,
-    CashDrawer NUMERIC,
-    ChargeExtraOver NUMERIC,
-    CheckForOpenDeposits BIT,
-    CheckForOpenTracks BIT,
-    CheckForUnallocatedTables BIT,
-    CIDNo INTEGER,
-    ClerkID INTEGER,
-    CompanyCode TEXT,
+    CanceledStatus INTEGER,
     ConfirmOnPos INTEGER,
-    Consolidate BIT,
+    CurrentTransNo INTEGER,
     Customer INTEGER,
-    CustomOperator NUMERIC,
-    CustomTotalizer NUMERIC,
-    DallasCode TEXT,
     DeliveryDate DATETIME,
-    Description TEXT,
-    DontAllowIfOpenTracks BIT,
-    DontAllowIfOpenWastageEntrys BIT,
-    EcrNo INTEGER,
-    EFTNo INTEGER,
-    EMailReportTo TEXT,
-    EnforceAmountTendered BIT,
-    Factor DOUBLE,
-    FontBold NUMERIC,
-    FontFamily NUMERIC,
-    FontSize NUMERIC,
-    Height INTEGER,
-    HideQty INTEGER,
-    HideSection BIT,
-    IgnoreTableReservations TEXT,
-    ImageFileName TEXT,
-    ImageName TEXT,
-    InhibitOverTendering BIT,
-    InhibitPartialTender BIT,
-    IPAddress TEXT,
-    ItemPrefix TEXT,
-    ItemSuffix TEXT,
-    KeyboardNo INTEGER,
-    KeyCol INTEGER,
-    KeyColour INTEGER,
-    KeyOffset INTEGER,
-    KeyRow INTEGER,
-    KeysDown NUMERIC,
-    KeysRight NUMERIC,
-    KeyText TEXT,
-    KeyType INTEGER,
-    LevelNo INTEGER,
-    LineNum INTEGER,
-    LocationCode TEXT,
-    LocationNo INTEGER,
-    MajorGroupNo INTEGER,
-    MaxTenderValue DOUBLE,
-    MediaNo INTEGER,
-    MediaType INTEGER,
-    Modifier NUMERIC,
-    ModifierNo INTEGER,
-    MultiSelectOffset1 NUMERIC,
-    MultiSelectOffset2 NUMERIC,
-    MultiSelectOffset3 NUMERIC,
-    NoTerminalSelection BIT,
-    Offset INTEGER,
-    OnlyAllowedOnEcr NUMERIC,
-    OnlyAllowedOnPosLocation NUMERIC,
     OrderNo INTEGER,
     OrderStatus INTEGER,
     OrderType INTEGER,
-    OtherCurrency BIT,
-    OtherCurrencyType TEXT,
-    PageNo INTEGER,
-    PaymentOnlyOnECR NUMERIC,
-    PluDisabled BIT,
-    PluImage TEXT,
-    PluNo INTEGER,
-    PriceLevelNo INTEGER,
-    PrinterNo INTEGER,
-    PrintGroupNo INTEGER,
     PrintOrderStatus INTEGER,
-    PrintReportCopies BIT,
-    PromptGroup INTEGER,
-    PromptGroupNo INTEGER,
-    ReportDesc TEXT,
-    ReportNo INTEGER,
-    ReportOffset INTEGER,
-    ReportSeq INTEGER,
-    ReportSubOffset INTEGER,
-    ReportSubOffset2 NUMERIC,
-    ReportType INTEGER,
-    RequireMentMaxValue DOUBLE,
-    RequireMentMethod NUMERIC,
-    RequireMentMinValue DOUBLE,
-    RequireMentValue DOUBLE,
-    ResTableRef TEXT,
-    RewardMaxValue DOUBLE,
-    RewardMethod NUMERIC,
-    RewardMinValue DOUBLE,
-    RewardValue DOUBLE,
     RoomsSendStatus INTEGER,
-    SalesGroupNo INTEGER,
-    ScreenHeight INTEGER,
-    ScreenWidth INTEGER,
-    SeatsAccross INTEGER,
-    SeatsDown INTEGER,
-    SecurityEnabled BIT,
-    SecurityGroups NUMERIC,
-    SecurityLevel INTEGER,
-    SelectLocation NUMERIC,
-    SendToStockNet BIT,
-    ShowDateOnHeader BIT,
-    ShowPercent DOUBLE,
-    ShowTotal DOUBLE,
-    SignOnCode INTEGER,
     StockDeducted BIT,
-    SwipeCardCode TEXT,
-    TableDisabled TEXT,
-    TableJoinNo INTEGER,
-    TableNo INTEGER,
-    TableType INTEGER,
-    TaxNo INTEGER,
-    TextAlignment NUMERIC,
-    TextColour INTEGER,
-    UseItemDescription TEXT,
-    ViewType INTEGER,
-    Width INTEGER,
-    xPos INTEGER,
-    yPos INTEGER,
-    ZClearLevel BIT,
-    ZResetAllReports BIT,
+    TransactionGuid TEXT,
+);
+
+CREATE TABLE WebOrdersPayments (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Customer INTEGER,
+    MediaNo INTEGER,
+    OrderNo INTEGER,
+    Takings DOUBLE,
 );

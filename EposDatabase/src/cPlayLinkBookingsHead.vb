@@ -51,6 +51,7 @@ Public Class cPlayLinkBookingsHead
         Public m_szAddress4 As String
         Public m_szPostcode As String
         Public m_szTelephone As String
+        Public m_szContact As String
         Public m_dtBusDate As Date
         Public m_dtDepartTime As Date
         Public m_lClerkID As Long

@@ -56,6 +56,11 @@ Public Class cPrinters
         Next
     End Sub
 
+    ''' <summary>Lists the printers a KP slot can map to by default, after "Not Mapped" (ItemData 0).</summary>
+    Public Sub InitKPMappingsCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        InitCombo(objCombo, cUsrTxt.Txt("Not Mapped"))
+    End Sub
+
     ''' <summary>Lists the printers a bill manager may print on, after the terminal's own receipt printer (ItemData 0).</summary>
     Public Sub InitComboForBillManager(ByVal objCombo As CustomControl.ComboBoxEx)
         InitCombo(objCombo, cUsrTxt.Txt("<<DEFAULT>>"))

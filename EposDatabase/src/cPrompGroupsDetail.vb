@@ -1,3 +1,4 @@
+''' <summary>The buttons of the prompt groups (PromptGroupsDetail table).</summary>
 Public Class cPrompGroupsDetail
     Inherits cRecordset
 
@@ -5,43 +6,71 @@ Public Class cPrompGroupsDetail
         MyBase.New("PromptGroupsDetail")
     End Sub
 
+    ''' <summary>A button of a prompt group: a row of PromptGroupsDetail.</summary>
     Public Class cPrompGroupsDetailRec
 
         Public m_lOffset As Long
-        Public m_szButtonText As String
+        Public m_szButtonText As String = String.Empty
+        Public m_ePromptType As ePromptType
+        Public m_iLineNum As Integer
+
+        Public Sub initFromDatabase(ByVal objRs As cRecordset)
+            m_iLineNum = objRs.IntValue("LineNum")
+            m_ePromptType = CType(objRs.IntValue("ButtonType"), ePromptType)
+            m_lOffset = objRs.LongValue("ButtonOffset")
+            m_szButtonText = objRs.StringValue("ButtonText")
+        End Sub
+
+        Public ReadOnly Property PromptTypeDesc As String
+            Get
+                Return EnumText(m_ePromptType)
+            End Get
+        End Property
 
     End Class
 
+    ' What a prompt group button does; the names of one kind share its value (the numbers some names end in are theirs).
     Public Enum ePromptType
-        eNone
-        eCONDIMENT
-        eItemIngredient
-        eItemNumber
-        eItemPlu
-        eMainKeyBoard
-        eModifier
-        eNOTE_LINE
-        eOpenPriceLevel
-        ePLU
-        eQuikeyKeyBoard
-        LinkToCondimentGrp
-        LinkToMainKeyboardGrp
-        Modifier
-        NoPopup
-        PLU
-        PricedModifier
-        PriceLevel
-        PROMPT_PLU_CATEGORY
-        PROMPT_PLU_NO
-        PromptUpgrade_2
-        PromptUpsell_1
-        QuickService_7
-        RelayPluGrp
-        SetDependanttotallisted_8
-        SetDeptart_6
-        StockItem
-        UpSell
-        VoucherUpsell
+        eNone = 0
+        PromptUpsell_1 = 1
+        UpSell = 1
+        PromptUpgrade_2 = 2
+        PLU = 3
+        ePLU = 3
+        eItemPlu = 3
+        PROMPT_PLU_NO = 3
+        Modifier = 4
+        eModifier = 4
+        PriceLevel = 5
+        eOpenPriceLevel = 5
+        SetDeptart_6 = 6
+        QuickService_7 = 7
+        eQuikeyKeyBoard = 7
+        SetDependanttotallisted_8 = 8
+        eMainKeyBoard = 9
+        LinkToMainKeyboardGrp = 9
+        eCONDIMENT = 10
+        LinkToCondimentGrp = 10
+        eNOTE_LINE = 11
+        eItemIngredient = 12
+        eItemNumber = 13
+        PricedModifier = 14
+        StockItem = 15
+        NoPopup = 16
+        RelayPluGrp = 17
+        PROMPT_PLU_CATEGORY = 18
+        VoucherUpsell = 19
     End Enum
+
+    ''' <summary>Lists what a button can do (one entry a kind).</summary>
+    Public Sub InitPromptTypesCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        Dim arrDone As New List(Of Integer)
+        For Each eType As ePromptType In [Enum].GetValues(GetType(ePromptType))
+            If arrDone.Contains(CInt(eType)) Then Continue For
+            arrDone.Add(CInt(eType))
+            AddComboItem(objCombo.Items, EnumText(eType), CInt(eType))
+        Next
+    End Sub
 
 End Class

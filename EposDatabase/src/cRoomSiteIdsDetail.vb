@@ -41,6 +41,11 @@ Public Class cRoomSiteIdsDetail
         AddEnumItems(objCombo.Items, GetType(cRoomSiteIdsDetailRec.eGuestlineHeaderFormat))
     End Sub
 
+    ''' <summary>Lists the terminals a site's serial link can hang off, after "None" (ItemData 0).</summary>
+    Public Shared Sub InitEcrCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        Call New cIRCFile().InitCombo(objCombo, cUsrTxt.Txt("<<NONE>>"), 0, Nothing)
+    End Sub
+
     Public Shared Sub InitParityCombo(ByVal objCombo As CustomControl.ComboBoxEx)
         objCombo.InitParity()
     End Sub

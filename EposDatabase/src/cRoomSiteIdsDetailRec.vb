@@ -24,6 +24,7 @@ Public Class cRoomSiteIdsDetailRec
     Public Property GuestlineHeaderFormat As eGuestlineHeaderFormat
     Public Property TipsPostingCode As Long
     Public Property PaidOutPostingCode As Long
+    Public Property ServiceChargePostingCode As Long
     Public Property RoomsPrinter As Long
     Public Property ConnectedToEcr As Long
     Public Property ProfitCentre As Integer
@@ -44,6 +45,7 @@ Public Class cRoomSiteIdsDetailRec
         GuestlineHeaderFormat = CType(objRs.IntValue("GuestLineHeaderFormat"), eGuestlineHeaderFormat)
         TipsPostingCode = objRs.LongValue("TipsPostingCode")
         PaidOutPostingCode = objRs.LongValue("PaidOutPostingCode")
+        ServiceChargePostingCode = objRs.LongValue("ServiceChargePostingCode")
         RoomsPrinter = objRs.LongValue("RoomsPrinter")
         ConnectedToEcr = objRs.LongValue("ConnectedToEcr")
         ProfitCentre = objRs.IntValue("DefaultRevenueCentre")

@@ -1,3 +1,4 @@
+''' <summary>The stock deliveries and transfers (StockTakingOrderHeader table: a row an order).</summary>
 Public Class cStockTakingOrderHeader
     Inherits cRecordset
 
@@ -23,6 +24,28 @@ Public Class cStockTakingOrderHeader
         Public m_szPurNo As String
         Public m_szSupplier As String
         Public m_szToLocation As String
+        Public m_eOrderType As eNumOrderType
+
+        ''' <summary>A row of StockTakingOrderHeader.</summary>
+        Public Sub InitFromDatabase(ByVal objRs As cRecordset)
+            m_szLocation = objRs.StringValue("Location")
+            m_eOrderType = CType(objRs.IntValue("OrderType"), eNumOrderType)
+            m_szSupplier = objRs.StringValue("Supplier")
+            m_szOrderNo = objRs.StringValue("OrderNo")
+            m_szToLocation = objRs.StringValue("LocationTo")
+            m_dtOrderDate = objRs.DateValue("OrderDate")
+            m_dtChargeDate = objRs.DateValue("ChargeDate")
+            m_dtExpectedDate = objRs.DateValue("ExpectedDate")
+            m_dNet = objRs.DoubleValue("Net")
+            m_dVat = objRs.DoubleValue("Vat")
+            m_dDiscount = objRs.DoubleValue("Discount")
+            m_szComments = objRs.StringValue("Comments")
+            m_szPurNo = objRs.StringValue("PurNo")
+            m_lDeliveryNum = objRs.LongValue("DeliveryNum")
+            m_bPosted = objRs.BoolValue("Posted")
+            m_bLocked = objRs.BoolValue("Locked")
+            m_bAutoDelivery = objRs.BoolValue("AutoDelivery")
+        End Sub
 
     End Class
 
