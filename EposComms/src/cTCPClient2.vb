@@ -307,6 +307,8 @@ Partial Public Class cTCPClient2
         NotInstalled = 14
         OpenFailure = 15
         PrinterNotReady = 16
+        eComPortBusy = 17
+        eComPortNotFound = 18
     End Enum
 
     Public Enum eNumTrackResultReturnCodes
