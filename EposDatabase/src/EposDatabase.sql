@@ -1280,7 +1280,15 @@ CREATE TABLE ReceiptDesignDet (
 
 CREATE TABLE ReceiptHistory (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Adjusted BIT,
+    ClerkNo INTEGER,
+    FileName TEXT,
+    MediaNo INTEGER,
     PrintCount INTEGER,
+    SaleDate DATETIME,
+    TerminalNo INTEGER,
+    TrackOffset INTEGER,
+    TrackType INTEGER,
     TransGUID TEXT,
     TransPos INTEGER,
 );
