@@ -1355,7 +1355,15 @@ CREATE TABLE ReceiptDesignHead (
 
 CREATE TABLE ReceiptHistory (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Adjusted BIT,
+    ClerkNo INTEGER,
+    FileName TEXT,
+    MediaNo INTEGER,
     PrintCount INTEGER,
+    SaleDate DATETIME,
+    TerminalNo INTEGER,
+    TrackOffset INTEGER,
+    TrackType INTEGER,
     TransGUID TEXT,
     TransPos INTEGER,
 );
