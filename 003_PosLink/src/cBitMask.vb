@@ -35,6 +35,46 @@ Partial Public Class cCashDraw2
         End Class
 #End Region
 
+        Public Sub New()
+            m_arrBits = New ArrayList
+        End Sub
+
+#Region "Bits"
+        ''' <summary>Adds a bit to test (IsClosed) or to set (GetBitValue, when bValue is True).</summary>
+        Public Sub AddBit(ByVal eNumBit As cBit.eBit, ByVal bValue As Boolean)
+            m_arrBits.Add(New cBit(eNumBit, bValue))
+        End Sub
+
+        Public Sub Reset()
+            m_arrBits.Clear()
+        End Sub
+
+        ''' <summary>The byte with every bit added as True set, e.g. bits 1 and 5 give 17.</summary>
+        Public Function GetBitValue() As Byte
+            Dim iVal As Byte = 0
+            For Each ob As cBit In m_arrBits
+                If ob.m_bValue Then iVal = SetBit(iVal, CByte(ob.m_eBitToCheck), True)
+            Next
+            Return iVal
+        End Function
+
+        ''' <summary>Replaces the bits by those set in iVal, each added as True.</summary>
+        Public Sub SetBitValue(ByVal iVal As Byte)
+            m_arrBits.Clear()
+            For iBit As Integer = 1 To 8
+                If (iVal And (1 << (iBit - 1))) <> 0 Then AddBit(CType(iBit, cBit.eBit), True)
+            Next
+        End Sub
+
+        ''' <summary>eOn or eOff as the bit was added, eNotSet when it wasn't.</summary>
+        Public Function BitValue(ByVal eNumBit As cBit.eBit) As eBitVal
+            For Each ob As cBit In m_arrBits
+                If ob.m_eBitToCheck = eNumBit Then Return If(ob.m_bValue, eBitVal.eOn, eBitVal.eOff)
+            Next
+            Return eBitVal.eNotSet
+        End Function
+#End Region
+
 #Region "Enum eBitVal"
         Public Enum eBitVal
             eNotSet

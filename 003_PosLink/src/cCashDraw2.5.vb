@@ -847,6 +847,7 @@ Partial Public Class cCashDraw2
                 Catch ex As Exception
                     iAddress = -1
                 End Try
+                objRet.DrawerOpened = (iAddress > -1)
             End If
 
         Else

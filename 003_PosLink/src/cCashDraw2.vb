@@ -278,7 +278,7 @@ Partial Public Class cCashDraw2
                 End If
 
             Case cExternalDevicesRec.eCommsMode.ASRockDriver
-                objResult = OpenASRRockDriverDrawerDriver(objDeviceRec)
+                objResult = OpenDIODrawer(objDeviceRec)
                 If objResult.DrawerOpened Then
                     'Mark the output port as requiring to be written to on Press Finish
                     If collPortsFired.ContainsKey(objDeviceRec.PortKey) = False Then

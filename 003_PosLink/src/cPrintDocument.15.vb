@@ -1,3 +1,4 @@
+Imports PosLink.cPrintDocLine.eLineType
 Imports PosLink.PrintConstants
 Imports PosLink.clsDataResource
 Imports PosLink.clsDataResource.DataResourceVariables.ePrinterPaperSize
