@@ -1,47 +1,54 @@
 ''' <summary>
 ''' Requests to the Givex gift-card and loyalty host, over the connections added to it.
 ''' </summary>
-Public Class cGivexComms
+Partial Public Class cGivexComms
 
     Public Enum eLanguage
         English
     End Enum
 
     Public Enum eTransactionMessages
+        Activation
+        Balance
+        Forced_Redemption
+        Gift_Cancel
+        Increment
+        Points_Cancel
+        Points_Issuance
         Points_Redemption
     End Enum
 
-    Public Class cGivexAddress
+    Partial Public Class cGivexAddress
     End Class
 
-    Public Class cMakeRequestResult
+    Partial Public Class cMakeRequestResult
     End Class
 
-    Public Class cGivexBase
+    Partial Public Class cGivexBase
     End Class
 
-    Public Class cActivationRequest : Inherits cGivexBase
+    Partial Public Class cActivationRequest : Inherits cGivexBase
     End Class
 
-    Public Class cBalanceEnquiry : Inherits cGivexBase
+    Partial Public Class cBalanceEnquiry : Inherits cGivexBase
     End Class
 
-    Public Class cForcedRedemptionRequest : Inherits cGivexBase
+    Partial Public Class cForcedRedemptionRequest : Inherits cGivexBase
     End Class
 
-    Public Class cGiftCardCancelRequest : Inherits cGivexBase
+    Partial Public Class cGiftCardCancelRequest : Inherits cGivexBase
     End Class
 
-    Public Class cIncrementBalance : Inherits cGivexBase
+    Partial Public Class cIncrementBalance : Inherits cGivexBase
     End Class
 
-    Public Class cIssuePointsRequest : Inherits cGivexBase
+    Partial Public Class cIssuePointsRequest : Inherits cGivexBase
     End Class
 
-    Public Class cLoyaltyCancelRequest : Inherits cGivexBase
+    Partial Public Class cLoyaltyCancelRequest : Inherits cGivexBase
     End Class
 
-    Public Class cRedeemLoyaltyRequest : Inherits cGivexBase
+    Partial Public Class cRedeemLoyaltyRequest : Inherits cGivexBase
     End Class
 
 End Class

@@ -1,4 +1,4 @@
-Public Class cLicenceInfo
+Partial Public Class cLicenceInfo
 
     Public m_lLicenceNo As Long
 
