@@ -180,7 +180,8 @@ Public Class cRecordset
     ''' <summary>
     ''' The CREATE TABLE statement of each table in EposDatabase.sql (embedded), by table name. The file holds
     ''' one "CREATE TABLE Name (" block a table, one column a line, each line ending with a comma; the
-    ''' comma before the closing ");" is dropped here.
+    ''' comma before the closing ");" is dropped here, "--" lines are left out, and a number, flag or text column
+    ''' that names no default gets 0 or "" (so a row added without it reads as 0, False or "", never null).
     ''' </summary>
     Protected Shared Function Schema() As Dictionary(Of String, String)
         SyncLock m_objDbLock
@@ -194,14 +195,30 @@ Public Class cRecordset
                 End Using
                 Dim objBlock As New System.Text.RegularExpressions.Regex("CREATE\s+TABLE\s+(\w+)\s*\((.*?)\)\s*;", System.Text.RegularExpressions.RegexOptions.Singleline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 For Each objMatch As System.Text.RegularExpressions.Match In objBlock.Matches(szText)
-                    Dim szColumns As String = objMatch.Groups(2).Value.TrimEnd()
-                    If szColumns.EndsWith(",") Then szColumns = szColumns.Substring(0, szColumns.Length - 1)
-                    colSchema(objMatch.Groups(1).Value) = "CREATE TABLE IF NOT EXISTS " & objMatch.Groups(1).Value & " (" & szColumns & vbLf & ")"
+                    Dim arrColumns As New List(Of String)
+                    For Each szLine As String In objMatch.Groups(2).Value.Split(ControlChars.Lf)
+                        Dim szDef As String = szLine.Trim().TrimEnd(","c).Trim()
+                        If szDef.Length > 0 AndAlso Not szDef.StartsWith("--") Then arrColumns.Add("    " & WithDefault(szDef))
+                    Next
+                    colSchema(objMatch.Groups(1).Value) = "CREATE TABLE IF NOT EXISTS " & objMatch.Groups(1).Value & " (" & vbLf & String.Join("," & vbLf, arrColumns) & vbLf & ")"
                 Next
                 m_colSchema = colSchema
             End If
             Return m_colSchema
         End SyncLock
+    End Function
+
+    ''' <summary>A column definition with the default its kind reads as when a row leaves it unset (0, False or ""), unless it names one.</summary>
+    Private Shared Function WithDefault(ByVal szDef As String) As String
+        Dim arrWords() As String = szDef.ToUpperInvariant().Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+        If arrWords.Length < 2 OrElse szDef.ToUpperInvariant().Contains("DEFAULT") OrElse szDef.ToUpperInvariant().Contains("PRIMARY KEY") Then Return szDef
+        Select Case arrWords(1)
+            Case "INTEGER", "INT", "DOUBLE", "FLOAT", "NUMERIC", "BIT", "BOOLEAN"
+                Return szDef & " DEFAULT 0"
+            Case "TEXT"
+                Return szDef & " DEFAULT ''"
+        End Select
+        Return szDef
     End Function
 
     Private Shared Function RunSql(ByVal objConn As Mono.Data.Sqlite.SqliteConnection, ByVal szSql As String, ByVal ParamArray arrValues() As Object) As Integer
