@@ -1,4 +1,4 @@
-Public Class cExternalDeviceRoomComms
+Partial Public Class cExternalDeviceRoomComms
 
     Public Class cOpenPortResult
 
@@ -7,7 +7,7 @@ Public Class cExternalDeviceRoomComms
 
     End Class
 
-    Public Class cPostToRoomResult
+    Partial Public Class cPostToRoomResult
 
         Public m_bError As Boolean
         Public m_bInterfaceError As Boolean
@@ -24,13 +24,13 @@ Public Class cExternalDeviceRoomComms
 
     End Class
 
-    Public Class cRoomResult
+    Partial Public Class cRoomResult
 
         Public m_bError As Boolean
         Public m_szErrorDesc As String
         Public m_szRoomNo As String
 
-        Public Class cRoomGuest
+        Partial Public Class cRoomGuest
 
             Public m_bNoPost As Boolean
             Public m_dCreditLimit As Double

@@ -1,4 +1,4 @@
-Public Class cPostToRoomData
+Partial Public Class cPostToRoomData
 
     Public m_bCreditLimitOverride As Boolean
     Public m_bNonRoomSale As Boolean
