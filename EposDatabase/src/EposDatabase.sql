@@ -479,6 +479,18 @@ CREATE TABLE Interfaces (
     StringVal9 TEXT,
 );
 
+CREATE TABLE IntervalAreas (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AddBillNumber BIT,
+    AreaNo INTEGER,
+    Description TEXT,
+    JournalDescription TEXT,
+    KPFlag INTEGER,
+    KPRedirect BIT,
+    KVFlag INTEGER,
+    KVRedirect BIT,
+);
+
 CREATE TABLE IRC (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     DefaultKeyboardLevel INTEGER,
@@ -577,11 +589,12 @@ CREATE TABLE KioskOrders (
 );
 
 CREATE TABLE KitchenVideoNetwork (
-    AttachedToECR NUMERIC,
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AttachedToECR INTEGER,
     BackupMethod INTEGER,
     BackupPrinterNo INTEGER,
-    BaudRate DOUBLE,
-    CommPort NUMERIC,
+    BaudRate INTEGER,
+    CommPort INTEGER,
     CommsType INTEGER,
     Description TEXT,
     IPAddress TEXT,
@@ -589,6 +602,27 @@ CREATE TABLE KitchenVideoNetwork (
     ModelNo INTEGER,
     PrinterFlags1 INTEGER,
     Timeout INTEGER,
+);
+
+CREATE TABLE KPKVOptions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Flags1 INTEGER,
+    Mapping INTEGER,
+    Offset INTEGER,
+    RecType INTEGER,
+);
+
+CREATE TABLE Locations (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    LocationNo INTEGER,
+);
+
+CREATE TABLE LocationsRestrict (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    LocationNo INTEGER,
+    Offset INTEGER,
+    RestrictType INTEGER,
 );
 
 CREATE TABLE LoyaltyBonusOffer (
@@ -662,6 +696,20 @@ CREATE TABLE LoyaltyStampCardHeader (
     TotalStamps INTEGER,
 );
 
+CREATE TABLE MacroDet (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    KeyOffset INTEGER,
+    KeyType INTEGER,
+    MacroLineNo INTEGER,
+    MacroNo INTEGER,
+);
+
+CREATE TABLE MacroHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    MacroNo INTEGER,
+);
+
 CREATE TABLE MainMenuKeybDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
@@ -687,6 +735,33 @@ CREATE TABLE MainMenuKeybDet (
     TextAlignment INTEGER,
     TextColour INTEGER,
     UseItemDescription BIT,
+);
+
+CREATE TABLE MajorGroups (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Flags1 INTEGER,
+    MajorGroupNo INTEGER,
+    PrimaryGroupNo INTEGER,
+    PrinterFlags INTEGER,
+    RoomChargeCode INTEGER,
+);
+
+CREATE TABLE MediaPromptGroupsDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ButtonOffset INTEGER,
+    ButtonText TEXT,
+    ButtonType INTEGER,
+    LineNum INTEGER,
+    PromptGroupNo INTEGER,
+);
+
+CREATE TABLE MediaPromptGroupsHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    DialogPrompt TEXT,
+    Flags1 INTEGER,
+    PromptGroupNo INTEGER,
 );
 
 CREATE TABLE Medias (
@@ -729,7 +804,22 @@ CREATE TABLE Medias (
     RoomChargeCode INTEGER,
 );
 
+CREATE TABLE MembershipSchemes (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Offset INTEGER,
+    SchemeCode TEXT,
+);
+
+CREATE TABLE MembershipSchemesAdjustments (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AdjustmentNo INTEGER,
+    LineNum INTEGER,
+    Offset INTEGER,
+);
+
 CREATE TABLE Modifiers (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
     Factor DOUBLE,
     ItemPrefix TEXT,
