@@ -1430,6 +1430,14 @@ Public Class cChipAndPin
         eReprintEFTReceipt = 11
         eIncrementPreAuth = 12
         eEndOfDay = 13
+        ChipAndPinGo = eTransaction
+        ePreAuth = eGetTokenWithValue
+        eOffLine = eOciusSetOffLineMode
+        eEFTDLL = eOciusCheckForUpdate
+        ePrintLastReceipt = eReprintEFTReceipt
+        None = 14
+        Idle = 15
+        eChipPinSetup = 16
     End Enum
 
 End Class

@@ -56,6 +56,7 @@ Public Class cChipPinResult
         eError      'error (details in m_szErrorText
         eProcessingOnThread     '<- obsolete, shouldn't happen now
         eRestartApp 'when change is made to EFT system, calls for an restart of the App to take place to re-start the EFT devices
+        eNone = eNOError
     End Enum
 
     ''' <summary>

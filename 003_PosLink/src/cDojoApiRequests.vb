@@ -1434,6 +1434,7 @@ Public Class cDojoApiRequests
             Sale
             MatchedRefund
             UnlinkedRefund
+            NotSet = NONE
         End Enum
         Public m_bError As Boolean
         Public m_szError As String = ""

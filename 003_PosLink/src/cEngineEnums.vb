@@ -22,6 +22,11 @@ Public Enum eMode As Short
     ePluOptions = 12
     eEmployeeRewards = 13
     eShowAdjustments = 14
+    eTablePlanMode = eTablePlan
+    eKioskMode = 15
+    eStartUp = 16
+    eTableManagementMode = 17
+    eTableTransfer = 18
 End Enum
 
 
@@ -32,6 +37,8 @@ Public Enum eNumRetCode As Short
     ResultOK
     ResultError
     AppKill
+    OK = ResultOK
+    Success = ResultOK
 End Enum
 Public Enum eNetStatus As Short
     eOFFLINE
@@ -42,6 +49,7 @@ End Enum
 Public Enum EnumJournalSelectMode As Short
     None
     eKPHoldUnhold
+    eNone = None
 End Enum
 
 
@@ -105,6 +113,7 @@ Public Enum eNumConnectResult
     eOK
     eAbort
     eErrorButContinue
+    eResultOK = eOK
 End Enum
 
 Public Enum eNumMainMenuOptions

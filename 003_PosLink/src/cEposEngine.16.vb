@@ -496,7 +496,7 @@ Partial Public Class cEposEngine
                         ' Card details are added only for an error-free result that carries a
                         ' token. Any other outcome leaves the bill as it was and lets the store
                         ' carry on.
-                        If Not objChipPinRes Is Nothing AndAlso objChipPinRes.m_eErrorCode = cChipAndPin.enumErrors.NoError AndAlso objChipPinRes.Token.Length > 0 Then
+                        If Not objChipPinRes Is Nothing AndAlso objChipPinRes.m_eErrorCode = cChipPinResult.eErrorCode.eNOError AndAlso objChipPinRes.Token.Length > 0 Then
                             ' The value recorded on the bill leaves out what the earlier pre-auth
                             ' lines already hold. A 60.00 result with 20.00 on earlier lines is
                             ' stored as 40.00.

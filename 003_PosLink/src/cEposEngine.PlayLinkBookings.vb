@@ -680,7 +680,7 @@ Partial Public Class cEposEngine
                                                         ' ended by ETX. Integers are not zero-padded, so
                                                         ' 14:05:09 is written as "14", ETX, "5", ETX, "9",
                                                         ' ETX.
-                                                        objCheckOutFile.WriteLine(objRecBook.SendString & Date.Now.Hour & ControlChars.ETX & Date.Now.Minute & ControlChars.ETX & Date.Now.Second & ControlChars.ETX)
+                                                        objCheckOutFile.WriteLine(objRecBook.SendString & Date.Now.Hour & ChrW(3) & Date.Now.Minute & ChrW(3) & Date.Now.Second & ChrW(3))
 
 
                                                         objCheckOutFile.CloseFile()

@@ -235,7 +235,7 @@ Partial Public Class cEposEngine
 
                 If objResult Is Nothing = False Then
 
-                    If objResult.m_eErrorCode = cChipPinResult.enumErrorCode.GetOk Then
+                    If objResult.m_eErrorCode = cChipPinResult.eErrorCode.eNOError Then
                         ' A GetOk result without a token is treated as a failure, so no card line
                         ' is added without a token.
                         If objResult.Token.Length > 0 Then

@@ -68,6 +68,7 @@ Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements IDisposa
     eCardNotFound = 6
     eInsufficientFunds = 7
     eCardExpired = 8
+      ecNoError = eNOError
   End Enum
 
   Public Property VersionString() As String

@@ -23,6 +23,8 @@ Partial Public Class cKVDocument
         eCourseAway = 12
         eSetMobileNumber = 13
         eSetOrderStatus = 14
+        eCustomerPaid = 12
+        eCustomerCollected = 13
     End Enum
 
     Public Class cQSRStatus

@@ -159,7 +159,7 @@ Partial Public Class cKVDocument
             sString &= m_objTicketArivalTime.Hour & sPrefix
             sString &= m_objTicketArivalTime.Minute & sPrefix
             sString &= m_objTicketArivalTime.Second & sPrefix
-            sString &= m_szPosLinkVer & sPrefix
+            sString &= m_szPosLinkVersion & sPrefix
             sString &= m_objCompleteDate.Day & sPrefix
             sString &= m_objCompleteDate.Month & sPrefix
             sString &= m_objCompleteDate.Year & sPrefix
@@ -537,7 +537,7 @@ Partial Public Class cKVDocument
                                                 Case 64
                                                     m_objDefaultHilightTextColour = EposDatabase.cUtilities.ColourFromString(arrIn(iLoopVar))
                                                 Case 65 'Track No
-                                                    m_lTrackNo = EposDatabase.cUtilities.StringToLong(arrIn(iLoopVar))
+                                                    m_lTrackNumber = EposDatabase.cUtilities.StringToLong(arrIn(iLoopVar))
                                                 Case 66
                                                     m_lPagerNo = EposDatabase.cUtilities.StringToLong(arrIn(iLoopVar))
 

@@ -8,8 +8,184 @@ Partial Public Class cKVDocument
 
 
     Private m_eSortOrder As eSortOrder          'direction to sort in
-    Public m_objTicketArivalTime As cDateClass  'time ticket was created
+    Public m_objTicketArivalTime As New cDateClass  'time ticket was created
     Public m_lDocSeqNo As Long
+    Public m_arrLines As New ArrayList                  'detail lines in ticket order
+    Public m_arrAllItemLines As New ArrayList           'every item line, kept by RemoveLine
+    Public m_arrSortedCookingItems As New ArrayList     'item lines in cooking order
+    Public m_arrAllergens As New ArrayList              'cKVDocAllergenRec
+    Public m_lKVDocID As Long
+    Public m_iApplyToKV As Integer
+    Public m_lFromEcr As Long
+    Public m_lFlags1 As Long
+    Public m_lFromClerk As Long
+    Public m_bRefund As Boolean
+    Public m_lOrderNo As Long
+    Public m_lBillNo As Long
+    Public m_szTrackName As String = String.Empty
+    Public m_lTransOffset As Long
+    Public m_eTransType As eTrackType
+    Public m_eSaleType As eSalesType
+    Public m_lLocationNo As Long
+    Public m_szPosLinkVersion As String = String.Empty
+    Public m_objCompleteDate As New cDateClass
+    Public m_ePacketSource As ePacketSource
+    Public m_iCovers As Integer
+    Public m_iSeatingArea As Integer
+    Public m_dTotalOrderCookMins As Double
+    Public m_objCookingStartDate As New cDateClass
+    Public m_lWebOrderNo As Long
+    Public m_objWebOrderTimeFrom As New cDateClass
+    Public m_objWebOrderTimeTo As New cDateClass
+    Public m_eWebOrderType As eNumWebOrderType
+    Public m_objBusDate As New cDateClass
+    Public m_lTrackNumber As Long
+    Public m_lPagerNo As Long
+    Public m_szTableDescription As String = String.Empty
+    Public m_szWebOrderDisplayNo As String = String.Empty
+    Public m_szMobileNo As String = String.Empty
+    Public m_bRealTime As Boolean
+    Public m_eOrderStatus As eOrderStatus
+    Public m_objOrderStatusTime As New cDateClass
+    Public m_szPagerOrderGUID As String = String.Empty
+    Public m_bIsWastage As Boolean
+    Public m_szDeliveryLocation As String = String.Empty
+    Public m_bDontMerge As Boolean
+    Public m_bHasAllergen As Boolean
+    Public m_iKVTicketType As Integer
+    Public m_iWebOrderNamePrintFlags As Integer
+    Public m_objTicketHeaderColour As System.Drawing.Color
+    Public m_objTicketSelectColour As System.Drawing.Color
+    Public m_objPriorityColour As System.Drawing.Color
+    Public m_objDefaultHilightBackColour As System.Drawing.Color
+    Public m_objDefaultHilightTextColour As System.Drawing.Color
+
+    Public Property SeatingAreaDescription As String = String.Empty
+    Public Property ClerkDescription As String = String.Empty
+    Public Property PriorityOrder As Boolean
+    Public Property StatusChanged As Boolean
+    Public Property WebOrderName As String = String.Empty
+    Public Property WebOrderPhone As String = String.Empty
+    Public Property LoyaltyCustomerName As String = String.Empty
+    Public Property TillDescription As String = String.Empty
+
+    Public Property TrackName() As String
+      Get
+        Return m_szTrackName
+      End Get
+      Set(ByVal value As String)
+        m_szTrackName = value
+      End Set
+    End Property
+
+    Public Property PagerNo() As Long
+      Get
+        Return m_lPagerNo
+      End Get
+      Set(ByVal value As Long)
+        m_lPagerNo = value
+      End Set
+    End Property
+
+    Public Property TableDescription() As String
+      Get
+        Return m_szTableDescription
+      End Get
+      Set(ByVal value As String)
+        m_szTableDescription = value
+      End Set
+    End Property
+
+    Public Property WebOrderDisplayNo() As String
+      Get
+        Return m_szWebOrderDisplayNo
+      End Get
+      Set(ByVal value As String)
+        m_szWebOrderDisplayNo = value
+      End Set
+    End Property
+
+    Public Property MobileNo() As String
+      Get
+        Return m_szMobileNo
+      End Get
+      Set(ByVal value As String)
+        m_szMobileNo = value
+      End Set
+    End Property
+
+    Public Property DeliveryLocation() As String
+      Get
+        Return m_szDeliveryLocation
+      End Get
+      Set(ByVal value As String)
+        m_szDeliveryLocation = value
+      End Set
+    End Property
+
+    Public Property DontMerge() As Boolean
+      Get
+        Return m_bDontMerge
+      End Get
+      Set(ByVal value As Boolean)
+        m_bDontMerge = value
+      End Set
+    End Property
+
+    Public Property HasAllergen() As Boolean
+      Get
+        Return m_bHasAllergen
+      End Get
+      Set(ByVal value As Boolean)
+        m_bHasAllergen = value
+      End Set
+    End Property
+
+    Public Property KVDocTicketType() As Integer
+      Get
+        Return m_iKVTicketType
+      End Get
+      Set(ByVal value As Integer)
+        m_iKVTicketType = value
+      End Set
+    End Property
+
+    Public Property WebOrderNamePrintFlags() As Integer
+      Get
+        Return m_iWebOrderNamePrintFlags
+      End Get
+      Set(ByVal value As Integer)
+        m_iWebOrderNamePrintFlags = value
+      End Set
+    End Property
+
+    ''' <summary>The ticket's arrival time as the till shows times.</summary>
+    Public ReadOnly Property TicketArivalTimeString() As String
+      Get
+        Return cUtilities.FormatTimeString(m_objTicketArivalTime.MakeDate, False)
+      End Get
+    End Property
+
+    ''' <summary>The detail lines, in ticket order.</summary>
+    Public Function GetLines() As ArrayList
+      Return m_arrLines
+    End Function
+
+    ''' <summary>
+    ''' Attaches each linked line to the main line whose LineKey it names, as Consolidate does
+    ''' before it merges; the lines stay in m_arrLines.
+    ''' </summary>
+    Public Sub MakeCondiments()
+      For Each oMainLine As cKVDocDetRec In m_arrLines
+        If oMainLine.LinkedLineKey.Length = 0 Then
+          For Each oLinkLine As cKVDocDetRec In m_arrLines
+            If oLinkLine.LinkedLineKey.Length > 0 AndAlso oLinkLine.LinkedLineKey = oMainLine.LineKey Then
+              oMainLine.AddCondimentItem(oLinkLine)
+            End If
+          Next
+        End If
+      Next
+    End Sub
     ''' <summary>
     ''' Allows objects of this type to be sorted
     ''' Sort criteria is based on arrival time, document sequence

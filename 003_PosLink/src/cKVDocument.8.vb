@@ -330,6 +330,7 @@ Partial Public Class cKVDocument
       eFooter
       eCourseItem
       eManualMessage
+        eItem = eLine
     End Enum
 
     '*******************************************************************************

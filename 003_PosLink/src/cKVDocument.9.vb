@@ -23,6 +23,9 @@ Partial Public Class cKVDocument
             eHeading
             eFooter
             eCourseItem
+            eItem = eLine
+            eMainPLU = eLine
+            ePluItem = eLine
         End Enum
 
         'status of each course as it is assembled and sent to the kitchen and prepared.

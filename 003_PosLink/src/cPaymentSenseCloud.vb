@@ -504,7 +504,7 @@ Public Class cPaymentSenseCloud
 
                                     Dim objPrintDoc As New cPrintDocument
                                     cPrinting.CreatePrintDoc(objPrintDoc, objView, Nothing)
-                                    objPrintDoc.SaveToSpooler(m_szAppPath, m_objThisEcr, cPrintDocument.eSpooledReportType.eX, objEftReport.m_szReportType, Nothing)
+                                    objPrintDoc.SaveToSpooler(m_szAppPath, m_objThisEcr, cPrintDocument.eSpooledReportType.eEFTReport, objEftReport.m_szReportType, Nothing)
 
                                     objView.Dispose()
                                     objView = Nothing

@@ -500,6 +500,7 @@ Public Class cPaymentSenseRequests
         eCompletion = 3
         eAccountVerification = 4
         eRefund = 5
+        UnKnown = eNONE
     End Enum
     Public Function CancelTransaction() As cCancelTransactionResult
         Dim objResult As cWebRequest.cWebRequestResult

@@ -513,6 +513,10 @@ Partial Public Class cPrinting
         eNone = 0
         ePrintStub
         ePrintLastStub
+        eNoStub = eNone
+        eDefault = eNone
+        AllStubData = ePrintStub
+        eOutOfOrder = 3
     End Enum
 
     ''' <summary>
@@ -541,6 +545,11 @@ Partial Public Class cPrinting
         eGivex
         eEFTReceipt
         eRoomsSignatureReceipt
+        eReceiptPrint = eReceipt
+        ePrintBillReceipt = eBill
+        eWastageReceipt = eWastage
+        ePrintRoomsSignatureReceipt = eRoomsSignatureReceipt
+        eAuditTrail = 9
     End Enum
 
     ''' <summary>
@@ -551,6 +560,10 @@ Partial Public Class cPrinting
         eNone
         eSendToKPSLocal
         eSendToKPSForceSendAll
+        eDefault = eNone
+        eDoNofK = 3
+        eSendIfAnyPrinter = 4
+        eSendToNoWhereLocallyOrPrint = 5
     End Enum
 
     ''' <summary>
@@ -562,6 +575,7 @@ Partial Public Class cPrinting
         eRateNetVatTotal = 1
         eNormalNetVat = 2
         eConsolidatedNetVat = 3
+        eDefault = eNormal
     End Enum
 
 End Class

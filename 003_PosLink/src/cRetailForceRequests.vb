@@ -24,6 +24,7 @@ Public Class cRetailForceRequests
 		NullReceipt = 1000
 		PrintingReceipt = 1001
 		MiscellaneousNonFiscal = 1100
+		SaleReceipt = Receipt
 	End Enum
 
 	Public Enum eReferenceType

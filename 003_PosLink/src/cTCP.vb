@@ -1,4 +1,5 @@
 Option Strict On
+Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading
@@ -7,6 +8,8 @@ Imports EposComms
 
 
 Public Class cTCP
+    ''' <summary>The acknowledge character a reply ends with.</summary>
+    Private Const vbAck As Char = ChrW(6)
     Private m_objSocket As Socket = Nothing
     Private m_bEnableEvents As Boolean
     Private m_bPushOnNoData As Boolean

@@ -324,6 +324,7 @@ Partial Public Class cVerifoneEngageHosp
             eCancel
             eYes
             eNo
+            eSuccess = 0
         End Enum
 
         Public Class NpasResponse

@@ -217,7 +217,7 @@ Public Class ciLinkResRec
         While True
             ' Every ACK character is removed wherever it appears, so one arriving inside a field
             ' cannot make CInt fail on the result code.
-            iReplyLen = szData.IndexOf(ControlChars.Ack)
+            iReplyLen = szData.IndexOf(ChrW(6))
             If iReplyLen > -1 Then
                 szData = szData.Remove(iReplyLen, 1)
             Else
@@ -342,7 +342,7 @@ Public Class ciLinkResRec
         Dim szFld As String
         Dim iFld As Integer
         While True
-            iReplyLen = szData.IndexOf(ControlChars.Ack)
+            iReplyLen = szData.IndexOf(ChrW(6))
             If iReplyLen > -1 Then
                 szData = szData.Remove(iReplyLen, 1)
             Else

@@ -325,7 +325,7 @@ Partial Public Class cEposEngine
 
                             ' A failure while unattended is silent. The line keeps its top-up
                             ' value and nothing is reported to the caller.
-                            If objCredit.m_eErrorCode = cGiftCardRequests.eNumGiftCardErrorCodes.NoError Then
+                            If objCredit.m_eErrorCode = cGiftCardRequests.eGiftCardErrorCodes.eNOError Then
                                 objTransItem.LastTopUpValue = 0
                             ElseIf bUnattended = True Then
                             Else
