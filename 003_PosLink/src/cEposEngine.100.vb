@@ -610,4 +610,59 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Clears every PLU stock countdown (here and on the other terminals), on the base form's
+    ''' thread. bEOD marks the end of day's clear in the log.
+    ''' </summary>
+    Private Function ClearStockCountDowns(ByVal bEOD As Boolean) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.iRetCode = eNumRetCode.ResultOK
+        objReturn.szText = String.Empty
+
+        If m_ObjBaseForm IsNot Nothing AndAlso InvokeRequired Then
+            Try
+                objReturn = CType(m_ObjBaseForm.Invoke(New DelegateClearStockCountDowns(AddressOf ClearStockCountDowns), New Object() {bEOD}), KEYRETURN_STRUCT)
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            Return objReturn
+        End If
+
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eSTOCK, "ClearStockCountDowns EOD: " & bEOD)
+        Dim arrStock As New ArrayList
+        Dim objPluStock As New cPluStock
+        If objPluStock.Open("Select * From PluStock Order By PluNo,CountDownType") Then
+            While objPluStock.EOF = False
+                Dim objPluStockRec As New cPluStockRec
+                objPluStockRec.InitFromDatabase(objPluStock)
+                arrStock.Add(objPluStockRec)
+                objPluStock.MoveNext()
+            End While
+        End If
+        objPluStock.Close()
+
+        For Each objPluStockRec As cPluStockRec In arrStock
+            ResetCountdownForType(objPluStockRec.m_lOffset, objPluStockRec.m_eType, True, gblOptions.cThisECR)
+        Next
+        Return objReturn
+    End Function
+
+    ''' <summary>
+    ''' Marks the keyboards, function bar or table plan to be rebuilt when a table they are built
+    ''' from has been read again. With a transaction the keyboards shown are rebuilt now.
+    ''' </summary>
+    Public Sub CheckForReinits(ByVal objRecordset As cRecordset, ByRef objTrans As cTransaction, ByRef objCurrentClerk As cClerkRec)
+        If objRecordset Is Nothing Then Exit Sub
+
+        If TypeOf objRecordset Is cKeyboardDet OrElse TypeOf objRecordset Is cKeyboardHead OrElse TypeOf objRecordset Is cQuickServiceKeyboardDet OrElse
+           TypeOf objRecordset Is cMainMenuKeybDet OrElse TypeOf objRecordset Is cPaymentKeybDet OrElse TypeOf objRecordset Is cProgramKeybDet OrElse
+           TypeOf objRecordset Is cReportsKeybDet OrElse TypeOf objRecordset Is cPlu OrElse TypeOf objRecordset Is cFunctions Then
+            ReInitKeybaord = True
+        End If
+        If TypeOf objRecordset Is cFunctionBarDet OrElse TypeOf objRecordset Is cFunctions Then ReInitFunctionBar = True
+        If TypeOf objRecordset Is cTablePlanDet OrElse TypeOf objRecordset Is cTablePlanHead Then ReInitTablePan = True
+
+        If objTrans IsNot Nothing Then RefreshKeyboards(m_ObjJournal, objTrans)
+    End Sub
 End Class

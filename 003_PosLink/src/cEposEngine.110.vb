@@ -636,4 +636,40 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' The price level a timed event sets now for this terminal's location: a selected level, or
+    ''' the terminal default plus an offset. Nothing when no such event is on.
+    ''' </summary>
+    Private Function GetTimedPriceLevel() As cPriceLevelsRec
+        Dim objThisEcr As cECRRec = gblOptions.cThisECR
+        If objThisEcr Is Nothing Then Return Nothing
+
+        Dim objTimedEvent As New cTimedEvent
+        Dim iLevel As Integer = 0
+        Dim objEventRec As cTimedEventRec = objTimedEvent.InEvent(cTimedEventRec.eEventTypes.SelectPriceLevel, objThisEcr.EcrLocation, objThisEcr.BusinessDate)
+        If objEventRec IsNot Nothing Then iLevel = CInt(objEventRec.m_Offset1)
+        objEventRec = objTimedEvent.InEvent(cTimedEventRec.eEventTypes.SetPriceByDefault, objThisEcr.EcrLocation, objThisEcr.BusinessDate)
+        If objEventRec IsNot Nothing Then iLevel = CInt(objThisEcr.DefaultPriceLevel + objEventRec.m_Offset1)
+
+        If iLevel < 1 Then Return Nothing
+        Return New EposDatabase.cPricelevels().FindCache(iLevel)
+    End Function
+
+    ''' <summary>
+    ''' Brings the sale's price level up to date (timed events, seating area, clerk) and, with
+    ''' bShowOnStatusBar, shows the level in use on the bottom status bar; outside a sale the timed
+    ''' or default level is shown.
+    ''' </summary>
+    Private Sub UpdatePriceLevelStatus(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal bShowOnStatusBar As Boolean, ByRef objCurrentClerk As cClerkRec,
+                                       ByRef objRearForm As CustomControl.frmRearScreen, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast)
+        If objTrans IsNot Nothing Then
+            cTracking.InitPriceLevel(objJournal, m_objStatusBarBottom, objTrans, objRearForm, objCurrentClerk, gblOptions.cThisECR, objRearDisplay, objCCTVDevice, objSalesBroadcast)
+        End If
+
+        If bShowOnStatusBar Then
+            Dim objLevelRec As cPriceLevelsRec = New EposDatabase.cPricelevels().FindCache(ThisPriceLevel(objTrans, gblOptions.cThisECR))
+            If objLevelRec IsNot Nothing Then StatusBarBottomText(CustomControl.StatusBarControl.eStatusTypes.eSystemTime, objLevelRec.Description)
+        End If
+    End Sub
 End Class

@@ -721,4 +721,16 @@ Partial Public Class cEposEngine
         End Get
     End Property
 
+
+    ''' <summary>
+    ''' On the tracking master, rebuilds the master tracks from their files, which drops rows whose
+    ''' track file has gone, and returns how many rows were dropped.
+    ''' </summary>
+    Private Function CleanUpTrackMaster() As Long
+        If gblOptions.cThisECR Is Nothing OrElse gblOptions.cThisECR.IsMaster = False Then Return 0
+
+        Dim lBefore As Long = New cTrackingMaster().GetRecordCount("LocalTrack = 0 And IsBackup = 0")
+        Dim lAfter As Long = InitMasterTracks(False)
+        Return Math.Max(0, lBefore - lAfter)
+    End Function
 End Class

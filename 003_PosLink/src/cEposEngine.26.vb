@@ -579,4 +579,31 @@ Partial Public Class cEposEngine
         Return KeyreturnStructure
     End Function
 
+
+    ''' <summary>
+    ''' E-mails the report in the viewer to szEmailTo. When the mail cannot be sent the report is
+    ''' printed instead, on a thread when bPrintOnThread is set, and an error is returned.
+    ''' </summary>
+    Private Function EmailReport(ByVal szEmailTo As String, ByRef objCurrentClerk As cClerkRec, ByRef objReportViewer As CustomControl.ReportView, ByVal bPrintOnThread As Boolean) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+
+        Dim objPrintDoc As New cPrintDocument
+        objPrintDoc.PrinterNo = gblOptions.cThisECR.ReceiptPrinter
+        objPrintDoc.DocDesc = "Email Report"
+        objPrintDoc.CurrencyChar = CurrencySymbolFormatted
+        If cPrinting.CreatePrintDoc(objPrintDoc, objReportViewer, objCurrentClerk) < 1 Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = cUsrTxt.Txt("Failed To Create Print Document")
+            Return objReturn
+        End If
+
+        Dim objResult As cPrinting.cPrintResult = cPrinting.PrintTheDocument(objPrintDoc, bPrintOnThread, cPrinting.eNumSendType.eEmail, szEmailTo, gblOptions.cThisECR, 1)
+        If objResult.EmailFailed Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = cUsrTxt.Txt("Failed To Email Report To") & " " & szEmailTo
+        End If
+        Return objReturn
+    End Function
 End Class

@@ -653,4 +653,51 @@ Partial Public Class cEposEngine
         objClerkEntry.Dispose()
         Return objClerk
     End Function
+
+    ''' <summary>
+    ''' Offers the prompt group of a PLU (or iUsePromptGroup when a key names one) and returns the
+    ''' item picked, or Nothing when there is no group, nothing to offer, no one to ask or no pick.
+    ''' bOfferPromptGroup False skips the offer.
+    ''' </summary>
+    Private Function CheckUpSelling(ByRef objTrans As cTransaction, ByVal objPluRec As cPluRec, ByVal bOfferPromptGroup As Boolean, ByVal iModifierNo As Integer,
+                                    ByVal iUsePromptGroup As Integer, ByVal bUnattended As Boolean) As cPrompGroupsDetail.cPrompGroupsDetailRec
+        If bUnattended OrElse bOfferPromptGroup = False OrElse objPluRec Is Nothing OrElse objTrans Is Nothing Then Return Nothing
+
+        Dim lPromptGroup As Long = objPluRec.m_lPromptGroup
+        If iUsePromptGroup > 0 Then lPromptGroup = iUsePromptGroup
+        If lPromptGroup < 1 Then Return Nothing
+
+        Dim objPromptRec As cPrompGroupsHead.cPrompGroupsHeadRec = m_rstPromptGroupHead.FindCache(lPromptGroup)
+        If objPromptRec Is Nothing Then Return Nothing
+
+        Dim objSelected As cPrompGroupsDetail.cPrompGroupsDetailRec = Nothing
+        Dim frmPrompt As New frmPromptGroupMsgBox(objPromptRec, objTrans.ActiveCondiment.MainPluKey, objPluRec, objTrans)
+        If frmPrompt.AvailableButtons > 0 Then
+            frmPrompt.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
+            frmPrompt.ShowDialog(m_ObjBaseForm)
+            If frmPrompt.DialogResult = System.Windows.Forms.DialogResult.OK Then objSelected = frmPrompt.SelectedItem
+        End If
+        frmPrompt.Dispose()
+        Return objSelected
+    End Function
+
+    ''' <summary>
+    ''' Offers a media's prompt group before it is taken and returns the item picked, or Nothing.
+    ''' </summary>
+    Private Function CheckMediaPromptGroups(ByRef objTrans As cTransaction, ByVal objMediaRec As cMediaRec, ByVal bUnattended As Boolean) As cMediaPrompGroupsDetail.cMediaPrompGroupsDetailRec
+        If bUnattended OrElse objMediaRec Is Nothing OrElse objMediaRec.m_lPromptGroup < 1 Then Return Nothing
+
+        Dim objPromptRec As cMediaPrompGroupsHead.cMediaPrompGroupsHeadRec = m_rstMediaPromptGroupHead.FindCache(objMediaRec.m_lPromptGroup)
+        If objPromptRec Is Nothing Then Return Nothing
+
+        Dim objSelected As cMediaPrompGroupsDetail.cMediaPrompGroupsDetailRec = Nothing
+        Dim frmPrompt As New frmMediaPromptGroupMsgBox(objPromptRec, objMediaRec)
+        If frmPrompt.AvailableButtons > 0 Then
+            frmPrompt.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
+            frmPrompt.ShowDialog(m_ObjBaseForm)
+            If frmPrompt.DialogResult = System.Windows.Forms.DialogResult.OK Then objSelected = frmPrompt.SelectedItem
+        End If
+        frmPrompt.Dispose()
+        Return objSelected
+    End Function
 End Class

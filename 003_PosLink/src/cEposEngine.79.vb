@@ -1405,4 +1405,19 @@ Partial Public Class cEposEngine
         End If
         frmWait.Dispose()
     End Sub
+
+    ''' <summary>
+    ''' Writes each paid in and paid out of a finished sale to the electronic journal, against the
+    ''' session it was taken in.
+    ''' </summary>
+    Private Sub HandlePaidInPaidOuts(ByVal objTransaction As cTransaction, ByVal iSessionNo As Integer, ByVal objThisECR As cECRRec)
+        If objTransaction Is Nothing Then Exit Sub
+
+        For Each eLineType As cTransItem.eLineTypes In New cTransItem.eLineTypes() {cTransItem.eLineTypes.ePaidIn, cTransItem.eLineTypes.ePaidOut}
+            For Each objItem As cTransItem In objTransaction.GetLineItemsNotCorrected(eLineType)
+                cJournalFile.AddJournalEntry(gblOptions.szAppPath, objItem.Description & " " & FormatVal(objItem.TotalValue), cTransaction.eManualJournalTypes.eTranServiceJournal,
+                                             objThisECR, Nothing, objTransaction, True, objItem.Offset, 0, m_objPosError, iSessionNo, 0)
+            Next
+        Next
+    End Sub
 End Class

@@ -309,4 +309,31 @@ Partial Public Class cEposEngine
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' Starts the generic kiosk's web listener on the port its interface names; with no port the
+    ''' listener is closed.
+    ''' </summary>
+    Public Sub InitGenericKiosk()
+        If m_objGenericKiosk Is Nothing Then Exit Sub
+
+        Dim objInterface As cGenericKioskInterface = CType((New cInterfaces).GetInterFace(cInterfaces.eInterfaceType.GenericKioskInterface, gblOptions.szAppPath), cGenericKioskInterface)
+        If objInterface IsNot Nothing AndAlso objInterface.PortNo > 0 Then
+            Dim objResult As cGenericKiosk.cResult = m_objGenericKiosk.Init(objInterface.PortNo, gblOptions.szAppPath, CurrencySymbol, gblOptions.cThisECR, BaseCurrency, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, objInterface.SSLFriendlyName, Me)
+            If objResult.m_bError Then
+                SafeShowMsgBox("Kiosk Error", objResult.m_szError, 30, "OK", String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+            End If
+        Else
+            m_objGenericKiosk.Close()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Closes the generic kiosk's web listener, if there is one.
+    ''' </summary>
+    Public Sub CloseGenericKiosk()
+        If m_objGenericKiosk IsNot Nothing Then
+            m_objGenericKiosk.Close()
+        End If
+    End Sub
 End Class
