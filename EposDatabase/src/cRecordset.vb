@@ -150,8 +150,7 @@ Public Class cRecordset
                 Dim bNew As Boolean = Not System.IO.File.Exists(szFile)
                 Dim szFolder As String = System.IO.Path.GetDirectoryName(szFile)
                 If szFolder.Length > 0 AndAlso Not System.IO.Directory.Exists(szFolder) Then System.IO.Directory.CreateDirectory(szFolder)
-                Dim objConn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & szFile & ";Version=3;Default Timeout=30")
-                objConn.Open()
+                Dim objConn As Mono.Data.Sqlite.SqliteConnection = OpenFile(szFile)
                 RunSql(objConn, "PRAGMA journal_mode=WAL")
                 If bNew Then
                     Try
@@ -168,6 +167,14 @@ Public Class cRecordset
             End If
             Return m_objConnection
         End SyncLock
+    End Function
+
+    ''' <summary>An open connection to the SQLite file szFile (a path written with "\" works on Unix too: SQLite opens it itself).</summary>
+    Protected Shared Function OpenFile(ByVal szFile As String) As Mono.Data.Sqlite.SqliteConnection
+        If System.IO.Path.DirectorySeparatorChar = "/"c Then szFile = szFile.Replace("\"c, "/"c)
+        Dim objConn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & szFile & ";Version=3;Default Timeout=30")
+        objConn.Open()
+        Return objConn
     End Function
 
     ''' <summary>The connection this recordset reads and writes through (the till's database; cStockLinkRecordSet's is its own file).</summary>

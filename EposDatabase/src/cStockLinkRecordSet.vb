@@ -32,9 +32,7 @@ Public Class cStockLinkRecordSet
             If m_objStockConnection IsNot Nothing AndAlso Not m_szStockFile.Equals(m_szDataBasePath, StringComparison.OrdinalIgnoreCase) Then CloseConnection()
             If m_objStockConnection Is Nothing Then
                 If Not System.IO.File.Exists(m_szDataBasePath) Then Throw New System.IO.FileNotFoundException("Stock database not found: " & m_szDataBasePath)
-                Dim objConn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & m_szDataBasePath & ";Version=3;Default Timeout=30")
-                objConn.Open()
-                m_objStockConnection = objConn
+                m_objStockConnection = OpenFile(m_szDataBasePath)
                 m_szStockFile = m_szDataBasePath
             End If
             Return m_objStockConnection
