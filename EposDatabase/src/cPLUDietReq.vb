@@ -73,4 +73,13 @@ Public Class cPLUDietReq
         Return objHead
     End Function
 
+    ''' <summary>Deletes the current row (a PLU's link to a requirement); False when there is none.</summary>
+    Public Function Delete() As Boolean
+        If EOF Then Return False
+        Dim lPluNo As Long = LongValue("PluNo")
+        Dim lDietReq As Long = LongValue("DietRecOffset")
+        RemoveCacheRec(Nothing)
+        Return Query("DELETE FROM " & TableName & " WHERE PluNo=@p0 AND DietRecOffset=@p1", False, lPluNo, lDietReq)
+    End Function
+
 End Class

@@ -88,4 +88,12 @@ Public Class cPagerTypes
         None
     End Enum
 
+    ''' <summary>Deletes the current row (a pager system); False when there is none.</summary>
+    Public Function Delete() As Boolean
+        If EOF Then Return False
+        Dim lOffset As Long = LongValue("PagerTypeOffset")
+        m_objCache.Clear()
+        Return Query("DELETE FROM " & TableName & " WHERE PagerTypeOffset=@p0", False, lOffset)
+    End Function
+
 End Class

@@ -45,4 +45,12 @@ Public Class cPagers
         Next
     End Sub
 
+    ''' <summary>Deletes the current row (a pager); False when there is none.</summary>
+    Public Function Delete() As Boolean
+        If EOF Then Return False
+        Dim lOffset As Long = LongValue("PagerOffset")
+        m_objCache.Clear()
+        Return Query("DELETE FROM " & TableName & " WHERE PagerOffset=@p0", False, lOffset)
+    End Function
+
 End Class

@@ -1,5 +1,6 @@
+''' <summary>The keys of the payment keyboards (PaymentKeybDet table, the columns of KeyboardDet).</summary>
 Public Class cPaymentKeybDet
-    Inherits cRecordset
+    Inherits cKeyboardDet
 
     Public Sub New()
         MyBase.New("PaymentKeybDet")

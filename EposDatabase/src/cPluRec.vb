@@ -137,6 +137,20 @@ Public Class cPluRec
         End Get
     End Property
 
+    ''' <summary>The condiment keyboards the PLU's trigger lists name, in list order (lists that are no condiment keyboard are left out).</summary>
+    Public ReadOnly Property CondimentLists As List(Of cKeyboardHeadRec)
+        Get
+            Dim arrLists As New List(Of cKeyboardHeadRec)
+            Dim objHeads As New cKeyboardHead
+            For iList As Integer = 1 To MaxlistPos
+                If TriggerList(iList) <= 0 Then Continue For
+                Dim objHead As cKeyboardHeadRec = objHeads.FindCache(cKeyboardHeadRec.eKeyBoardType.eCondiment, TriggerList(iList))
+                If objHead IsNot Nothing Then arrLists.Add(objHead)
+            Next
+            Return arrLists
+        End Get
+    End Property
+
     ''' <summary>The PLU's own printer control flags, or its sales group's when it is set to use those.</summary>
     Public ReadOnly Property PrinterControlFlags As cPrinterControlFlags
         Get

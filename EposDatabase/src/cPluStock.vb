@@ -104,4 +104,10 @@ Public Class cPluStock
         Return UpdateDatabase(objRec)
     End Function
 
+    ''' <summary>Drops the countdown of a type and offset; True when the row is gone.</summary>
+    Public Function ClearStockLevels(ByVal lOffset As Long, ByVal eType As cPluStockRec.eNumCountDownType) As Boolean
+        m_objCache.Clear()
+        Return Query("DELETE FROM " & TableName & " WHERE PluNo=@p0 AND CountDownType=@p1", False, lOffset, CInt(eType))
+    End Function
+
 End Class

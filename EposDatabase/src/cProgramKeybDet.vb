@@ -1,5 +1,6 @@
+''' <summary>The keys of the programming keyboards (ProgramKeybDet table, the columns of KeyboardDet).</summary>
 Public Class cProgramKeybDet
-    Inherits cRecordset
+    Inherits cKeyboardDet
 
     Public Sub New()
         MyBase.New("ProgramKeybDet")

@@ -1,5 +1,6 @@
+''' <summary>The keys of the quick service keyboards (QuickServiceKeyboardDet table, the columns of KeyboardDet).</summary>
 Public Class cQuickServiceKeyboardDet
-    Inherits cRecordset
+    Inherits cKeyboardDet
 
     Public Sub New()
         MyBase.New("QuickServiceKeyboardDet")

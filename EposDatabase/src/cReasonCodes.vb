@@ -209,4 +209,9 @@ Public Class cReasonCodes
         e_ReasonCodeType_TransferWithinBatch = 28
     End Enum
 
+    Public Function DeleteReason(ByVal eType As eReasonCodes, ByVal lReasonNo As Long) As Boolean
+        m_objCache.Clear()
+        Return Query("DELETE FROM " & TableName & " WHERE ReasonType=@p0 AND ReasonNo=@p1", False, CInt(eType), lReasonNo)
+    End Function
+
 End Class

@@ -1,5 +1,6 @@
+''' <summary>The keys of the reports keyboards (ReportsKeybDet table, the columns of KeyboardDet).</summary>
 Public Class cReportsKeybDet
-    Inherits cRecordset
+    Inherits cKeyboardDet
 
     Public Sub New()
         MyBase.New("ReportsKeybDet")

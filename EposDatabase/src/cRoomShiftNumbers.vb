@@ -22,4 +22,8 @@ Public Class cRoomShiftNumbers
         Return iShift
     End Function
 
+    Public Function DeleteAllForSiteID(ByVal lSiteID As Long) As Boolean
+        Return Query("DELETE FROM " & TableName & " WHERE SiteId=@p0", False, lSiteID)
+    End Function
+
 End Class

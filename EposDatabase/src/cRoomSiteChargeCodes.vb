@@ -30,4 +30,8 @@ Public Class cRoomSiteChargeCodes
         Return arrCodes
     End Function
 
+    Public Function DeleteAllForSiteID(ByVal lSiteID As Long) As Boolean
+        Return Query("DELETE FROM " & TableName & " WHERE SiteId=@p0", False, lSiteID)
+    End Function
+
 End Class

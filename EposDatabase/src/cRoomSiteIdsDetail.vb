@@ -147,4 +147,9 @@ Public Class cRoomSiteIdsDetail
         eROSDetail
     End Enum
 
+    Public Function DeleteAllForSiteID(ByVal lSiteID As Long) As Boolean
+        m_objCache.Clear()
+        Return Query("DELETE FROM " & TableName & " WHERE SiteId=@p0", False, lSiteID)
+    End Function
+
 End Class

@@ -45,10 +45,12 @@ Public Class cWebOrdersHead
         Failed = 2
     End Enum
 
+    ' Whether an order was cancelled; the names of one state share its value.
     Public Enum eNumCanceledStatus
-        NotCanceled
-        ToBeCancelled
-        Cancelled
+        NotCanceled = 0
+        eNotCanceled = 0
+        ToBeCancelled = 1
+        Cancelled = 2
     End Enum
 
     ''' <summary>Whether an at-table order stored here still waits to be accepted on the till.</summary>
