@@ -3,6 +3,7 @@
 ''' applied, its reward, its limits (covers, subtotal, dates, track kind) and its flags.
 ''' </summary>
 Public Class cAdjustmentsItem
+    Inherits cAdjustment
 
     Public m_bPrintBold As Boolean
     Public m_bPrintDBLHeight As Boolean

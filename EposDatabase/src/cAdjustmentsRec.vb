@@ -1,2 +1,3 @@
+''' <summary>The adjustment record (cAdjustmentsItem) under another of the names the till's code gives it.</summary>
 Public Class cAdjustmentsRec
 End Class

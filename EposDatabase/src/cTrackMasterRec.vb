@@ -104,7 +104,7 @@ Public Class cTrackMasterRec
     End Property
 
     Public Function GetTrackPath(ByVal szAppPath As String) As String
-        Return szAppPath & "TRACKS\" & m_szFileName & ".Bin"
+        Return cTransaction.TrackPath(szAppPath, m_szFileName)
     End Function
 
     Public Sub InitFromDatabase(ByVal objRs As cRecordset)

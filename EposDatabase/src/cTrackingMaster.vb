@@ -15,30 +15,41 @@ Public Class cTrackingMaster
                             Not bReadWrite, szFileName))
     End Function
 
-    ' The tracks of a kind and number (a bill number of -1 is any bill), live and of training or not;
-    ' in the location only when tracks do not float between locations.
+    ' The tracks of a kind and number (a bill number of -1 is any bill), live; of training or not
+    ' unless training and live tracks may mix; in the location only when tracks do not float.
     Public Overloads Function FindTrack(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long,
-                                        Optional ByVal lBillNo As Long = -1, Optional ByVal bSuspendedOnly As Boolean = False,
-                                        Optional ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean = False, Optional ByVal bTraining As Boolean = False,
+                                        Optional ByVal lBillNo As Long = -1, Optional ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean = False,
+                                        Optional ByVal bSuspendedOnly As Boolean = False, Optional ByVal bTraining As Boolean = False,
                                         Optional ByVal bInLocationOnly As Boolean = False, Optional ByVal bAllowMixing As Boolean = False,
                                         Optional ByVal lLockedToClerk As Long = -1) As cFindTrackResult
-        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE TrackType = @p0 AND Offset = @p1 AND Training = @p2 AND IsBackup = 0"
+        Return Result(FindTracks(bReadWrite, lLocation, eType, lOffset, lBillNo, If(bSuspendedOnly, 1, -1), bTraining, bInLocationOnly, bAllowMixing, lLockedToClerk))
+    End Function
+
+    ' The same tracks (suspended ones too when asked), read only or not; True when there is one.
+    Public Overloads Function FindTrack(ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long, ByVal lBillNo As Long,
+                                        ByVal bReadWrite As Boolean, ByVal bSuspendedToo As Boolean, ByVal bInLocationOnly As Boolean, ByVal bAllowMixing As Boolean) As Boolean
+        Return FindTracks(bReadWrite, lLocation, eType, lOffset, lBillNo, If(bSuspendedToo, -1, 0), False, bInLocationOnly, bAllowMixing, -1) AndAlso Not EOF
+    End Function
+
+    ' iSuspended: 1 suspended sales only, 0 none, -1 either.
+    Private Function FindTracks(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long, ByVal lBillNo As Long,
+                                ByVal iSuspended As Integer, ByVal bTraining As Boolean, ByVal bInLocationOnly As Boolean, ByVal bAllowMixing As Boolean,
+                                ByVal lLockedToClerk As Long, Optional ByVal lPickupClerk As Long = -1) As Boolean
+        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE TrackType = @p0 AND Offset = @p1 AND IsBackup = 0"
+        If Not bAllowMixing Then szSql &= " AND Training = @p2"
         If lBillNo <> -1 Then szSql &= " AND BillNo = @p3"
         If bInLocationOnly Then szSql &= " AND Location = @p4"
-        If bSuspendedOnly Then szSql &= " AND SaleSuspend = 1"
+        If iSuspended <> -1 Then szSql &= " AND SaleSuspend = @p6"
         If lLockedToClerk <> -1 Then szSql &= " AND LockedToClerk = @p5"
-        Return Result(Query(szSql & " ORDER BY TimeCreated", Not bReadWrite, CInt(eType), lOffset, bTraining, lBillNo, lLocation, lLockedToClerk))
+        If lPickupClerk <> -1 Then szSql &= " AND ClerkForNextPickup = @p7"
+        Return Query(szSql & " ORDER BY TimeCreated", Not bReadWrite, CInt(eType), lOffset, bTraining, lBillNo, lLocation, lLockedToClerk, iSuspended, lPickupClerk)
     End Function
 
     ' The tracks of a kind and number waiting for a clerk to pick them up (suspended sales when asked).
     Public Function FindTrackWithClerkPickup(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long,
                                              ByVal lBillNo As Long, ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean, ByVal bSaleSuspended As Boolean,
                                              ByVal bTraining As Boolean, ByVal bInLocationOnly As Boolean, ByVal bAllowMixing As Boolean, ByVal lClerk As Long) As cFindTrackResult
-        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE TrackType = @p0 AND Offset = @p1 AND Training = @p2 AND IsBackup = 0 AND ClerkForNextPickup = @p3"
-        If lBillNo <> -1 Then szSql &= " AND BillNo = @p4"
-        If bInLocationOnly Then szSql &= " AND Location = @p5"
-        If bSaleSuspended Then szSql &= " AND SaleSuspend = 1"
-        Return Result(Query(szSql & " ORDER BY TimeCreated", Not bReadWrite, CInt(eType), lOffset, bTraining, lClerk, lBillNo, lLocation))
+        Return Result(FindTracks(bReadWrite, lLocation, eType, lOffset, lBillNo, If(bSaleSuspended, 1, -1), bTraining, bInLocationOnly, bAllowMixing, -1, lClerk))
     End Function
 
     ' Every track (this till's only, or training ones, when asked), backups too when asked.
@@ -67,7 +78,7 @@ Public Class cTrackingMaster
             Return objRet
         End If
         Do While Not EOF
-            If IO.File.Exists(szAppPath & "TRACKS\" & StringValue("TrackFileName") & ".Bin") Then
+            If IO.File.Exists(cTransaction.TrackPath(szAppPath, StringValue("TrackFileName"))) Then
                 Edit()
                 SetFields("IsBackup", False)
                 If Not Update() Then
@@ -82,7 +93,7 @@ Public Class cTrackingMaster
     End Function
 
     ' The sale's track row and file go.
-    Public Function DeleteTrack(ByVal objTrans As cTransaction, Optional ByVal szAppPath As String = "", Optional ByVal eType As eNumTrackingType = eNumTrackingType.ePosLinkTrack,
+    Public Overloads Function DeleteTrack(ByVal objTrans As cTransaction, Optional ByVal szAppPath As String = "", Optional ByVal eType As eNumTrackingType = eNumTrackingType.ePosLinkTrack,
                                 Optional ByVal szFrom As String = "") As cDeleteTrackResult
         Dim objRet As New cDeleteTrackResult
         objRet.m_bOK = DeleteTrackFile(szAppPath, objTrans.TransactionGUID)
@@ -95,13 +106,25 @@ Public Class cTrackingMaster
     Friend Function DeleteTrackFile(ByVal szAppPath As String, ByVal szFileName As String) As Boolean
         If szAppPath.Length > 0 Then
             Try
-                IO.File.Delete(szAppPath & "TRACKS\" & szFileName & ".Bin")
+                IO.File.Delete(cTransaction.TrackPath(szAppPath, szFileName))
             Catch ex As Exception
                 SetError(ex.Message)
             End Try
         End If
+        Return DeleteTrack(szFileName, True)
+    End Function
+
+    ' The row of a track file whose file has gone (its backup rows too when asked).
+    Public Overloads Function DeleteTrack(ByVal szFileName As String, ByVal bBackupToo As Boolean) As Boolean
         ' Query runs the statement with its value as a parameter (it returns no rows).
-        Dim bOK As Boolean = Query("DELETE FROM TrackingMaster WHERE TrackFileName = @p0", False, szFileName)
+        Dim bOK As Boolean = Query("DELETE FROM TrackingMaster WHERE TrackFileName = @p0" & If(bBackupToo, "", " AND IsBackup = 0"), False, szFileName)
+        Close()
+        Return bOK
+    End Function
+
+    ' A row by its ID (a completed track's).
+    Public Overloads Function DeleteTrack(ByVal lID As Long) As Boolean
+        Dim bOK As Boolean = Query("DELETE FROM TrackingMaster WHERE ID = @p0", False, lID)
         Close()
         Return bOK
     End Function

@@ -266,6 +266,13 @@ Public Class cTransItem
         End Get
     End Property
 
+    ' What the line adds to the sale: a refunded line keeps its value unsigned and takes it off.
+    Friend ReadOnly Property SaleValue As Double
+        Get
+            Return If(Refunded, -TotalValue, TotalValue)
+        End Get
+    End Property
+
     ' The value before this condiment's set-menu deduction came off it.
     Public ReadOnly Property TotalValueIgnoreSetMenu As Double
         Get

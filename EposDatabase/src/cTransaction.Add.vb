@@ -24,8 +24,8 @@ Partial Public Class cTransaction
 
     Public Function AddTip(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dTip As Double, ByVal objCurrentClerk As cClerkRec,
                            ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
-                           ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lTipClerk As Long, ByVal lSecurityClerkOverride As Long,
-                           ByVal lEcrLocation As Long, Optional ByVal eSource As cTransItem.eAddSource = cTransItem.eAddSource.eNone) As cTransItem
+                           ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, Optional ByVal lTipClerk As Long = 0, Optional ByVal lSecurityClerkOverride As Long = 0,
+                           Optional ByVal lEcrLocation As Long = 0, Optional ByVal eSource As cTransItem.eAddSource = cTransItem.eAddSource.eNone) As cTransItem
         Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eTip, cUsrTxt.Txt("Tip"), dTip, objCurrentClerk, objThisEcr)
         If lTipClerk > 0 Then objItem.Offset = lTipClerk
         If lEcrLocation <> 0 Then objItem.EcrLocationSoldAt = lEcrLocation
@@ -47,8 +47,8 @@ Partial Public Class cTransaction
                               ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                               ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lCashBackMediaNo As Long, ByVal lMediaSeqNo As Long,
                               ByVal szCardToken As String, ByVal objMediaRec As cMediaRec, ByVal iPointsUsed As Integer, ByVal dCashUsed As Decimal, ByVal bDrawerFired As Boolean,
-                              ByVal lSecurityClerkOverride As Long, ByVal szTransRef As String, ByVal lEcrLocation As Long, ByVal eSource As cTransItem.eAddSource,
-                              ByVal bHiddenOnReceipt As Boolean, ByVal szBaseCurrency As String)
+                              ByVal lSecurityClerkOverride As Long, ByVal szTransRef As String, ByVal lEcrLocation As Long, Optional ByVal eSource As cTransItem.eAddSource = Nothing,
+                              Optional ByVal bHiddenOnReceipt As Boolean = False, Optional ByVal szBaseCurrency As String = "")
         Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.Cashback, cUsrTxt.Txt("Cash Back"), dCashBack, objClerk, objThisEcr)
         With objItem
             .Offset = lCashBackMediaNo
@@ -71,7 +71,7 @@ Partial Public Class cTransaction
     Public Function AddEFTCharityDonation(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dDonation As Double, ByVal objClerk As cClerkRec,
                                           ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                                           ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
-                                          ByVal eSource As cTransItem.eAddSource, ByVal bHiddenOnReceipt As Boolean, ByVal iFunctionNo As Integer) As cTransItem
+                                          Optional ByVal eSource As cTransItem.eAddSource = Nothing, Optional ByVal bHiddenOnReceipt As Boolean = False, Optional ByVal iFunctionNo As Integer = 0) As cTransItem
         Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eCharityDonation, cUsrTxt.Txt("Charity Donation"), dDonation, objClerk, objThisEcr)
         objItem.AddSource = eSource
         objItem.HiddenOnReceipt = bHiddenOnReceipt
@@ -109,7 +109,7 @@ Partial Public Class cTransaction
     Public Function AddDRSPaidOut(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal objCurrentClerk As cClerkRec,
                                   ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                                   ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
-                                  ByVal lMediaRestriction As Long, ByVal iQty As Integer) As cTransItem
+                                  Optional ByVal lMediaRestriction As Long = 0, Optional ByVal iQty As Integer = 1) As cTransItem
         Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eDRSPaidOut, cUsrTxt.Txt("DRS Paid Out"), -Math.Abs(dValue), objCurrentClerk, objThisEcr, Math.Max(iQty, 1))
         objItem.MediaRestriction = lMediaRestriction
         Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
@@ -159,11 +159,13 @@ Partial Public Class cTransaction
     ' A gift card sold or topped up by the value.
     Public Function AddGiftCardSale(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dValue As Double, ByVal objCurrentClerk As cClerkRec,
                                     ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
-                                    ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
-                                    ByVal szCardNo As String, ByVal lReasonCode As Long) As cTransItem
+                                    ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, Optional ByVal lSecurityClerkOverride As Long = 0,
+                                    Optional ByVal szCardNo As String = "", Optional ByVal lReasonCode As Long = 0, Optional ByVal szTransRef As String = "",
+                                    Optional ByVal eCardType As cTransItem.eCardType = cTransItem.eCardType.eGiftCard) As cTransItem
         Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.GiftCardSale, cUsrTxt.Txt("Gift Card") & " " & szCardNo, dValue, objCurrentClerk, objThisEcr)
         objItem.CardNoUsed = szCardNo
-        objItem.CardTypeUsed = cTransItem.eCardType.eGiftCard
+        objItem.CardTypeUsed = eCardType
+        objItem.TransactionRef = szTransRef
         objItem.ReasonCode = lReasonCode
         objItem.CreditType = cTransItem.eCreditType.eGiftCardCredit
         Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
@@ -183,6 +185,83 @@ Partial Public Class cTransaction
         objItem.ReasonCode = lReasonCode
         AddLine(objItem, Nothing, String.Empty, Nothing, Nothing, lSecurityClerkOverride)
     End Sub
+
+    ' A payment: the media's number and type, what it took and the card or voucher behind it.
+    Public Function AddMedia(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal objMediaRec As cMediaRec, ByVal dValue As Double,
+                             ByVal objClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                             ByVal objSalesBroadcast As cSalesBroadcast, Optional ByVal lCIDTotal As Long = 0, Optional ByVal szCardRedeemedOn As String = "", Optional ByVal dCardBalance As Double = 0,
+                             Optional ByVal objCCTVDevice As cCCTVDevice = Nothing, Optional ByVal dtCardExpireDate As Date = Nothing, Optional ByVal szGuestName As String = "", Optional ByVal lMediaSeqNo As Long = 0,
+                             Optional ByVal szCardToken As String = "", Optional ByVal szGivexReplyData As String = "", Optional ByVal szStringData1 As String = "", Optional ByVal iPointsUsed As Integer = 0,
+                             Optional ByVal dCashUsed As Double = 0, Optional ByVal lTransID As Long = 0, Optional ByVal lSecurityClerkOverride As Long = 0, Optional ByVal szTransRef As String = "",
+                             Optional ByVal iMediaQty As Integer = 1, Optional ByVal bPaymentFromWebOrder As Boolean = False, Optional ByVal lEcrLocation As Long = 0, Optional ByVal iRoomExtraPrinter As Integer = 0,
+                             Optional ByVal eFromSource As cTransItem.eAddSource = Nothing, Optional ByVal szReference As String = "", Optional ByVal szEmailAddress As String = "", Optional ByVal lCustomerNo As Long = 0,
+                             Optional ByVal szCardNumberHash As String = "", Optional ByVal iEmployeePoints As Integer = 0, Optional ByVal lSchemeNoUsed As Long = 0, Optional ByVal eReaderType As cKeyboardWedge.ReaderTypes = Nothing,
+                             Optional ByVal szAuthCode As String = "", Optional ByVal szBaseCurrency As String = "",
+                             Optional ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem = Nothing, Optional ByVal szVoucherCode As String = "",
+                             Optional ByVal szLinkedReference As String = "", Optional ByVal szDescription As String = "", Optional ByVal dtAuthDateTime As Date = Nothing,
+                             Optional ByVal szEFTCurrencyCode As String = "", Optional ByVal szCardIssueCode As String = "", Optional ByVal szCardIssueCodeDesc As String = "",
+                             Optional ByVal lRoomsSiteIdOffset As Long = 0, Optional ByVal szPepperLocationId As String = "") As cTransItem
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eMedia, If(szDescription.Length > 0, szDescription, objMediaRec.Description), dValue, objClerk, objThisEcr,
+                                            Math.Max(iMediaQty, 1), False)
+        With objItem
+            .Offset = objMediaRec.m_lMediaNo
+            .SalesGroup = objMediaRec.MediaType
+            .MediaBaseValue = dValue
+            .SubTotalAtTime = CDbl(TotalToPay())
+            .CardNoUsed = szCardRedeemedOn
+            .CardBalance = dCardBalance
+            .CardExpireDate = dtCardExpireDate
+            .RoomDescription = szGuestName
+            .CardNoHash = szCardNumberHash
+            .GivexReplyData = szGivexReplyData
+            .StringData1 = szStringData1
+            .CardPointsUsed = iPointsUsed
+            .CardCashUsed = dCashUsed
+            .LoyaltyTransID = lTransID
+            .TransactionRef = szTransRef
+            .LongData1 = lMediaSeqNo
+            .AddSource = eFromSource
+            .Reference = szReference
+            .StringData2 = szEmailAddress
+            .CustomerNo = lCustomerNo
+            .CardPointsGained = iEmployeePoints
+            .SchemeNoUsed = lSchemeNoUsed
+            .ReaderType = eReaderType
+            .AuthCode = szAuthCode
+            .VoucherSystem = eVoucherSystem
+            .VoucherCodeUsed = szVoucherCode
+            .LinkedReference = szLinkedReference
+            .OtherCurrencyCode = szEFTCurrencyCode
+            .AltDescription2 = szCardIssueCodeDesc
+            .AltDescription3 = szCardIssueCode
+            .RoomSiteIdOffset = lRoomsSiteIdOffset
+            .RoomsExtraPrinter = iRoomExtraPrinter
+            .PepperLocationID = szPepperLocationId
+            .CurrencySymbol = szBaseCurrency
+            .MediaRestriction = lCIDTotal
+            If lEcrLocation <> 0 Then .EcrLocationSoldAt = lEcrLocation
+            If dtAuthDateTime.Year > 1900 Then .DateTimeSold = dtAuthDateTime
+        End With
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
+
+    ' The change given back on a media, after the media and sale totals it was worked out from.
+    Public Function AddChangeLine(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal objMediaRec As cMediaRec,
+                                  ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal dChange As Double, ByVal objRearForm As CustomControl.frmRearScreen,
+                                  ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice,
+                                  ByVal dMediaTotal As Double, ByVal dTransTotal As Double, ByVal szBaseCurrency As String) As cTransItem
+        If dChange = 0 Then Return Nothing
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eChange, cUsrTxt.Txt("CHANGE"), dChange, objCurrentClerk, objThisEcr, 1, False)
+        objItem.Offset = objMediaRec.m_lMediaNo
+        objItem.SalesGroup = objMediaRec.MediaType
+        objItem.MediaBaseValue = dChange
+        objItem.ChangeValue = dChange
+        objItem.SubTotalAtTime = dTransTotal - dMediaTotal
+        objItem.OtherCurrencyCode = szBaseCurrency
+        objItem.AllowErrorCorrect = False
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
+    End Function
+
 #End Region
 
 End Class

@@ -51,10 +51,10 @@ Partial Public Class cTransaction
     Public Function AddDiscount(ByVal objJournal As CustomControl.CustomJournal, ByVal objCurrentClerk As cClerkRec, ByVal lAdjustMentNo As Long, ByVal szDescription As String,
                                 ByVal dValue As Double, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                                 ByVal objCCTVDevice As cCCTVDevice, ByVal objSalesBroadcast As cSalesBroadcast, ByVal arrItems As ArrayList, ByVal lEcrLocation As Long,
-                                ByVal eSource As cTransItem.eAddSource, ByVal szCurrencySymbol As String, ByVal szPepperRewardID As String,
-                                ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem, ByVal szVoucherCode As String,
-                                ByVal eRewardType As cTransItem.enumAdjustmentRewardType, ByVal bRedeemVoucherAtEnd As Boolean, ByVal szAppPath As String,
-                                ByVal szFrom As String) As AddDiscountResult
+                                ByVal eSource As cTransItem.eAddSource, ByVal szCurrencySymbol As String, Optional ByVal szPepperRewardID As String = "",
+                                Optional ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem = Nothing, Optional ByVal szVoucherCode As String = "",
+                                Optional ByVal eRewardType As cTransItem.enumAdjustmentRewardType = Nothing, Optional ByVal bRedeemVoucherAtEnd As Boolean = False, Optional ByVal szAppPath As String = "",
+                                Optional ByVal szFrom As String = "") As AddDiscountResult
         Dim objRet As New AddDiscountResult
         Dim arrLines As ArrayList = DiscountItems(arrItems)
         If arrLines.Count = 0 Then
@@ -81,9 +81,9 @@ Partial Public Class cTransaction
     Public Function AddDiscount2(ByVal objJournal As CustomControl.CustomJournal, ByVal objCurrentClerk As cClerkRec, ByVal lAdjustMentNo As Long, ByVal szDescription As String,
                                  ByVal dValue As Double, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                                  ByVal objCCTVDevice As cCCTVDevice, ByVal objSalesBroadcast As cSalesBroadcast, ByVal arrApplyItems() As cApplyDiscItem, ByVal lEcrLocation As Long,
-                                 ByVal eSource As cTransItem.eAddSource, ByVal szCurrencySymbol As String, ByVal szPepperRewardID As String,
-                                 ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem, ByVal szVoucherCode As String, ByVal objAssets As Object,
-                                 ByVal bIsServiceCharge As Boolean, ByVal szAppPath As String, Optional ByVal szFrom As String = "") As cTransItem
+                                 Optional ByVal eSource As cTransItem.eAddSource = cTransItem.eAddSource.eNone, Optional ByVal szCurrencySymbol As String = "", Optional ByVal szPepperRewardID As String = "",
+                                 Optional ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem = Nothing, Optional ByVal szVoucherCode As String = "", Optional ByVal objAssets As Object = Nothing,
+                                 Optional ByVal bIsServiceCharge As Boolean = False, Optional ByVal szAppPath As String = "", Optional ByVal szFrom As String = "") As cTransItem
         Dim arrShares As New ArrayList
         If arrApplyItems IsNot Nothing Then
             For Each objApply As cApplyDiscItem In arrApplyItems

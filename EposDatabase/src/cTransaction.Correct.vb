@@ -121,11 +121,11 @@ Partial Public Class cTransaction
     End Sub
 
     ' An item given free (comped) in part or whole for a reason.
-    Public Sub CompTransItem(ByVal szAppPath As String, ByVal objCompRec As Object, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
-                             ByVal objItem As cTransItem, ByVal lCompCodeNo As Long, ByVal objJournalItem As CustomControl.CustomJournal.CJournalItem, ByVal szReason As String,
-                             ByVal dCompValue As Decimal, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen,
-                             ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal objRearDisplay As cRearDisplay,
-                             ByVal lSecurityClerkOverride As Long)
+    Public Sub CompTransItem(ByVal szAppPath As String, Optional ByVal objCompRec As Object = Nothing, Optional ByVal objJournal As CustomControl.CustomJournal = Nothing, Optional ByVal szCurrencySymbol As String = "",
+                             Optional ByVal objItem As cTransItem = Nothing, Optional ByVal lCompCodeNo As Long = 0, Optional ByVal objJournalItem As CustomControl.CustomJournal.CJournalItem = Nothing, Optional ByVal szReason As String = "",
+                             Optional ByVal dCompValue As Decimal = 0, Optional ByVal objCurrentClerk As cClerkRec = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing,
+                             Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing, Optional ByVal objCCTVDevice As cCCTVDevice = Nothing, Optional ByVal objRearDisplay As cRearDisplay = Nothing,
+                             Optional ByVal lSecurityClerkOverride As Long = 0)
         objItem.CompCode = lCompCodeNo
         objItem.CompValue = If(lCompCodeNo = 0, 0, If(dCompValue = 0, objItem.TotalValueIgnoreComps, CDbl(dCompValue)))
         objItem.CompedItem = objItem.CompValue <> 0
@@ -167,19 +167,19 @@ Partial Public Class cTransaction
     End Sub
 
     ' The adjustments given at subtotal taken off (service charges too, when asked).
-    Public Sub RemoveSubTotalAdjustmentLines(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
-                                             ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast,
-                                             ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay, ByVal objCCTVDevice As cCCTVDevice,
-                                             ByVal bServiceChargesToo As Boolean, ByVal lSecurityClerkOverride As Long)
+    Public Sub RemoveSubTotalAdjustmentLines(ByVal szAppPath As String, Optional ByVal eLogType As cLog.eLogType = Nothing, Optional ByVal objJournal As CustomControl.CustomJournal = Nothing, Optional ByVal szCurrencySymbol As String = "",
+                                             Optional ByVal objCurrentClerk As cClerkRec = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing,
+                                             Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing, Optional ByVal objRearDisplay As cRearDisplay = Nothing, Optional ByVal objCCTVDevice As cCCTVDevice = Nothing,
+                                             Optional ByVal bServiceChargesToo As Boolean = False, Optional ByVal lSecurityClerkOverride As Long = 0)
         CorrectLines(AdjustmentLines.Where(Function(o) o.SubTotalAppliedAdjustment AndAlso (bServiceChargesToo OrElse Not o.IsServiceCharge)), objJournal, szAppPath, "RemoveSubTotalAdjustmentLines")
         DoneSubTotal = False
     End Sub
 
     ' At payment the subtotal adjustments come off unless asked to stay or set to stay; True when any did.
-    Public Function RemoveSubTotalLines(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
-                                        ByVal objMediaItem As cTransItem, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast,
-                                        ByVal bDontRemoveSubTotalAdjustments As Boolean, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
-                                        ByVal objCCTVDevice As cCCTVDevice) As Boolean
+    Public Function RemoveSubTotalLines(ByVal szAppPath As String, Optional ByVal eLogType As cLog.eLogType = Nothing, Optional ByVal objJournal As CustomControl.CustomJournal = Nothing, Optional ByVal szCurrencySymbol As String = "",
+                                        Optional ByVal objMediaItem As cTransItem = Nothing, Optional ByVal objCurrentClerk As cClerkRec = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing,
+                                        Optional ByVal bDontRemoveSubTotalAdjustments As Boolean = False, Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing, Optional ByVal objRearDisplay As cRearDisplay = Nothing,
+                                        Optional ByVal objCCTVDevice As cCCTVDevice = Nothing) As Boolean
         If bDontRemoveSubTotalAdjustments Then Return False
         Dim objAdjustments As New cAdjustments
         Dim arrLines As List(Of cTransItem) = AdjustmentLines.Where(Function(o) o.SubTotalAppliedAdjustment).Where(Function(o)

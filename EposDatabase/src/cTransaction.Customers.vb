@@ -156,8 +156,8 @@ Partial Public Class cTransaction
                                       ByVal objThisEcr As cECRRec, ByVal objCurrentClerk As cClerkRec, ByVal objRearForm As CustomControl.frmRearScreen,
                                       ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice,
                                       ByVal lClerkManagerOverride As Long, ByVal arrRewards() As cTransactionItems.cLoyaltyInfo.cCounterResult, ByVal szOrderID As String,
-                                      ByVal bNotificationsSet As Boolean, ByVal szPinCode As String, ByVal szLocationID As String, ByVal szPassPhrase As String,
-                                      ByVal szPhotoBase64 As String, ByVal bHideBalance As Boolean) As cTransItem
+                                      Optional ByVal bNotificationsSet As Boolean = False, Optional ByVal szPinCode As String = "", Optional ByVal szLocationID As String = "", Optional ByVal szPassPhrase As String = "",
+                                      Optional ByVal szPhotoBase64 As String = "", Optional ByVal bHideBalance As Boolean = False) As cTransItem
         Dim objItem As cTransItem = GerPepperCustomer(String.Empty, szUserID)
         If objItem Is Nothing Then objItem = NewCustomerLine(cTransItem.eLineTypes.ePepperCustomer, szFullName, String.Empty, objCurrentClerk, objThisEcr, bHideBalance)
         With objItem

@@ -316,6 +316,16 @@ Partial Public Class cTransaction
         objItem.IntData1 = iDirectSale
         AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
+    ' A print group set on the sale's items as they are sold.
+    Public Sub AddAutoSetPrintGroupEntry(ByVal objJournal As CustomControl.CustomJournal, ByVal objPrintGroup As cPrintGroupRec, ByVal objCurrentClerk As cClerkRec,
+                                         ByVal objThisEcr As cECRRec, ByVal lSecurityClerkOverride As Long)
+        CourseStatusRec = objPrintGroup
+        Dim objItem As cTransItem = NewInfoLine(cTransItem.eLineTypes.eKPKVTextMessage, objPrintGroup.Description, objCurrentClerk, objThisEcr)
+        objItem.PrinterGroup = objPrintGroup.m_lPrintGroupNo
+        objItem.HiddenOnReceipt = True
+        AddLine(objItem, objJournal, String.Empty, Nothing, Nothing, lSecurityClerkOverride)
+    End Sub
+
 #End Region
 
 End Class

@@ -5,7 +5,7 @@ Partial Public Class cTransaction
 
 #Region "The journal"
     ' Shows the bill's lines on the journal (emptied first unless the same list is kept).
-    Public Sub FillJournal(ByVal objJournal As CustomControl.CustomJournal, ByVal bClear As Boolean, ByVal objThisEcr As cECRRec, Optional ByVal bSelectLast As Boolean = False,
+    Public Sub FillJournal(ByVal objJournal As CustomControl.CustomJournal, Optional ByVal bClear As Boolean = True, Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByVal bSelectLast As Boolean = False,
                            Optional ByVal eAddType As eJournalAddTypes = eJournalAddTypes.eNone, Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing)
         If objJournal Is Nothing Then Exit Sub
         FillWith(objJournal, Lines.Where(Function(o) Not o.HiddenOnJournal), bClear AndAlso eAddType <> eJournalAddTypes.KeepSameList)
@@ -109,7 +109,7 @@ Partial Public Class cTransaction
 
     ' The price level items are sold at; bOnceOnly keeps it for the next item only.
     Public Sub SetPriceLevel(ByVal objStatusBar As CustomControl.StatusBarControl, ByVal bOnceOnly As Boolean, ByVal iPriceLevel As Integer,
-                             ByVal bTimed As Boolean, ByVal objThisEcr As cECRRec, Optional ByVal bSetByUser As Boolean = False)
+                             Optional ByVal bTimed As Boolean = False, Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByVal bSetByUser As Boolean = False)
         PriceLevel = iPriceLevel
         PriceLevelSetByUser = bSetByUser
         m_bPriceLevelOnceOnly = bOnceOnly

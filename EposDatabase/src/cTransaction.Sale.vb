@@ -125,7 +125,7 @@ Partial Public Class cTransaction
     Public Property LastAgeCheck As Long
     Public Property CurrentSeatNo As Integer
     Public Property Seats As New SortedList
-    Public Property Allergens As New Hashtable
+    Public Property Allergens As New cAllergenList
     Public Property AllergenShowWarnings As Boolean
     Public Property RefundFlags As New cRefundFlags
     Public Property WastageFlags As FunctionFlags.cWastage
@@ -429,7 +429,7 @@ Partial Public Class cTransaction
     End Function
 
     ' The quantity of items sold; condiments count only when asked for.
-    Public Function PluCount(ByVal bCorrectedToo As Boolean, ByVal bCondimentsToo As Boolean) As Long
+    Public Function PluCount(Optional ByVal bCorrectedToo As Boolean = False, Optional ByVal bCondimentsToo As Boolean = False) As Long
         Return ItemLines(bCorrectedToo).Where(Function(o) bCondimentsToo OrElse Not o.SoldAsCondiment).Sum(Function(o) CLng(o.Quantity))
     End Function
 
@@ -488,7 +488,7 @@ Partial Public Class cTransaction
     End Property
 
     ' The covers of the sale; bAtLeastOne counts a sale without covers as one.
-    Public Function Covers(ByVal bAtLeastOne As Boolean) As Integer
+    Public Function Covers(Optional ByVal bAtLeastOne As Boolean = False) As Integer
         Return If(bAtLeastOne AndAlso m_iCovers < 1, 1, m_iCovers)
     End Function
 #End Region

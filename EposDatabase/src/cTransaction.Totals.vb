@@ -3,7 +3,7 @@ Partial Public Class cTransaction
     ' Lines that add to the sale's total: items, adjustments, charges and the money lines that are
     ' not a tender; a line corrected out adds nothing.
     Private Shared Function SaleValue(ByVal arrLines As IEnumerable(Of cTransItem)) As Double
-        Return Math.Round(arrLines.Where(Function(o) o.AddToSubTotal AndAlso Not o.ErrorCorrected).Sum(Function(o) o.TotalValue), 2)
+        Return Math.Round(arrLines.Where(Function(o) o.AddToSubTotal AndAlso Not o.ErrorCorrected).Sum(Function(o) o.SaleValue), 2)
     End Function
 
     ' The media taken less the change given back.
@@ -173,7 +173,7 @@ Partial Public Class cTransaction
     End Function
 
     Public Function SeatItemValue(ByVal iSeatNo As Integer) As Double
-        Return Math.Round(Lines.Where(Function(o) o.AddToSubTotal AndAlso Not o.ErrorCorrected AndAlso (iSeatNo = 0 OrElse o.SeatNo = iSeatNo)).Sum(Function(o) o.TotalValue), 2)
+        Return Math.Round(Lines.Where(Function(o) o.AddToSubTotal AndAlso Not o.ErrorCorrected AndAlso (iSeatNo = 0 OrElse o.SeatNo = iSeatNo)).Sum(Function(o) o.SaleValue), 2)
     End Function
 
 #Region "What kind of sale it is"

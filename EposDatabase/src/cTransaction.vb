@@ -224,6 +224,7 @@ Public Class cTransaction
             Public m_lMediaNo As Long
             Public m_szDescription As String
             Public m_szVoucherCode As String
+            Public m_szCardNoHash As String
             Public m_eMediaType As cMediaRec.eNumMediaTypes
             ' What the original sale took on this media.
             Public m_dValue As Double
@@ -306,15 +307,16 @@ Public Class cTransaction
         End Function
 
         ' What the original sale took on each media and voucher, keyed by media number and voucher code.
-        Public Function GetMediaAllowedTotals() As SortedList
-            Dim arrRet As New SortedList
+        Public Function GetMediaAllowedTotals() As SortedList(Of String, cMediaAllowedTotals)
+            Dim arrRet As New SortedList(Of String, cMediaAllowedTotals)
             If AllowedMedias IsNot Nothing Then
                 For Each objRec As cRefundMediaRec In AllowedMedias
                     Dim szKey As String = objRec.m_lMediaNo.ToString("D9") & ":" & objRec.m_iVoucherSystem & ":" & objRec.m_szVoucherCode
-                    Dim objTotal As cMediaAllowedTotals = CType(arrRet(szKey), cMediaAllowedTotals)
-                    If objTotal Is Nothing Then
+                    Dim objTotal As cMediaAllowedTotals = Nothing
+                    If Not arrRet.TryGetValue(szKey, objTotal) Then
                         objTotal = New cMediaAllowedTotals With {.m_lMediaNo = objRec.m_lMediaNo, .m_szDescription = objRec.m_szDescription,
-                            .m_iVoucherSystem = objRec.m_iVoucherSystem, .m_szVoucherCode = objRec.m_szVoucherCode, .m_eMediaType = objRec.m_eMediaType}
+                            .m_iVoucherSystem = objRec.m_iVoucherSystem, .m_szVoucherCode = objRec.m_szVoucherCode, .m_eMediaType = objRec.m_eMediaType,
+                            .m_szCardNoHash = objRec.m_szCardNoHash}
                         arrRet.Add(szKey, objTotal)
                     End If
                     objTotal.m_dValue += objRec.m_dValue
