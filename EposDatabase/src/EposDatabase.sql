@@ -710,6 +710,31 @@ CREATE TABLE MacroHead (
     MacroNo INTEGER,
 );
 
+CREATE TABLE MagCardConfig (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ContainsString TEXT,
+    Description TEXT,
+    EndCheck INTEGER,
+    FixedLengthOf INTEGER,
+    OffsetEndCheck INTEGER,
+    OffsetEndCheck2 INTEGER,
+    OffsetRangeFrom INTEGER,
+    OffsetRangeTo INTEGER,
+    OffsetStartCheck INTEGER,
+    OffsetStartCheck2 INTEGER,
+    ReaderType INTEGER,
+    RuleDisabled BIT,
+    RuleNo INTEGER,
+    RuleType INTEGER,
+    StartCheck INTEGER,
+    TrackForOffset INTEGER,
+    TrackForOffset2 INTEGER,
+    TrackForVLAN INTEGER,
+    TrackNo INTEGER,
+    VLANEndCheck INTEGER,
+    VLANStartCheck INTEGER,
+);
+
 CREATE TABLE MainMenuKeybDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,

@@ -4,11 +4,6 @@ Public Class cClerk
 
     Private Shared ReadOnly m_objCache As New cTableCache(Of cClerkRec)(Function() New cClerk, Function(objRec) objRec.ClerkID, Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
 
-    ''' <summary>The columns a clerk's record is made of.</summary>
-    Private Shared ReadOnly m_arrColumns() As String = {"ClerkID", "Description", "SignOnCode", "SwipeCardCode", "DallasCode", "SecurityLevel", "SecurityLevelHandHeld",
-        "TrainingClerk", "CashDrawer", "JournalOnRight", "OnlyAllowedOnEcr", "OnlyAllowedOnPosLocation", "ClerkDoesNotOpenDrawer", "ClockOnDisabled", "NoClerkOnDisplay",
-        "ClerkDisabled", "PaymentOnlyOnECR", "JobRate01", "JobRate02", "JobRate03", "JobRate04", "JobRate05", "JobRate06", "JobRate07", "TAJobCodes"}
-
     Public Sub New()
         MyBase.New("Clerks")
     End Sub
@@ -81,15 +76,6 @@ Public Class cClerk
             AddListItem(objList, objRec.ClerkID, objRec.Description)
         Next
     End Sub
-
-    ''' <summary>True when the row being edited differs from the row the table holds (a new row always differs).</summary>
-    Public Function DataHasChanged() As Boolean
-        Dim objStored As New cClerk
-        Dim bChanged As Boolean = Not MoveToRow(objStored, "ClerkID", GetField("ClerkID", 0L), True)
-        If Not bChanged Then bChanged = m_arrColumns.Any(Function(szColumn) GetField(szColumn, String.Empty).ToString() <> objStored.GetField(szColumn, String.Empty).ToString())
-        objStored.Close()
-        Return bChanged
-    End Function
 
     ''' <summary>
     ''' Moves the code read by eMethod (a Dallas key, a swipe card, else the sign-on PIN) from clerk lFromClerk
