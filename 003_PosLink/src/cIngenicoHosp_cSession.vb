@@ -94,7 +94,7 @@ Partial Public Class cIngenicoHosp
 
 #Region "SQL Requests"
 
-        Public Shared Sub PadDataRight(ByRef szdata As String, ByVal ibytes As Integer, ByRef szRet As String, ByVal szPadChar As String)
+        Public Shared Sub PadDataRight(ByRef szdata As String, ByVal ibytes As Integer, ByRef szRet As String, Optional ByVal szPadChar As String = "0")
             ' Each field is fixed width. Longer values keep only their leftmost characters and
             ' shorter ones are padded. For example "AB" at width 4 with pad "0" appends "AB00".
             ' szRet is changed as well, and only the first character of szPadChar is used.
@@ -102,7 +102,7 @@ Partial Public Class cIngenicoHosp
             If szRet.Length < ibytes Then szRet = szRet.PadRight(ibytes, CChar(szPadChar))
             szdata &= szRet
         End Sub
-        Public Shared Sub PadDataLeft(ByRef szdata As String, ByVal ibytes As Integer, ByRef szRet As String, ByVal szPadChar As String)
+        Public Shared Sub PadDataLeft(ByRef szdata As String, ByVal ibytes As Integer, ByRef szRet As String, Optional ByVal szPadChar As String = "0")
             ' This mirrors PadDataRight but pads on the left, so "AB" at width 4 with pad "0"
             ' appends "00AB".
             If szRet.Length > ibytes Then szRet = Mid(szRet, 1, ibytes)

@@ -141,7 +141,7 @@ Partial Public Class cPepperRequests
         Return objRes
     End Function
 
-    Private Function DoPepperPOSTRequest(ByVal szEndPoint As String, ByVal szData As String, ByVal eLogType As cLog.eLogType) As cWebRequest.cWebRequestResult
+    Private Function DoPepperPOSTRequest(ByVal szEndPoint As String, ByVal szData As String, Optional ByVal eLogType As cLog.eLogType = cLog.eLogType.ePepperLog) As cWebRequest.cWebRequestResult
         Dim objRes As cWebRequest.cWebRequestResult
         ' With no base URL, no request is made. A failed result is built locally instead, and
         ' it is not passed through LogResult.

@@ -228,7 +228,7 @@ Partial Public Class cPrintDocLine
     ''' <summary>
     ''' Adding Text Line
     ''' </summary>
-    Public Sub AddTextWrapLine(ByVal szTxt As String, ByVal bBold As Boolean, ByVal bDblWidth As Boolean, ByVal bDblHeight As Boolean)
+    Public Sub AddTextWrapLine(ByVal szTxt As String, Optional ByVal bBold As Boolean = False, Optional ByVal bDblWidth As Boolean = False, Optional ByVal bDblHeight As Boolean = False)
 
         ' A single left-justified column with wrapping always on. AddFooter wraps only when
         ' the caller asks.
@@ -416,7 +416,7 @@ Partial Public Class cPrintDocLine
     'PURPOSE: Adds a dashes line
 #Region "Procedure : AddDashesLine"
     Public Sub AddDashesLine(ByVal bFullWidthDash As Boolean, ByVal eJustify As enumJustify, _
-           ByVal TemplateLineType As eTemplateLineType)
+           Optional ByVal TemplateLineType As eTemplateLineType = eTemplateLineType.eNone)
 
         ' A full-width dash uses one column. A part dash puts an empty first column before the
         ' dash so it starts at the second column. The two layouts are told apart by their line

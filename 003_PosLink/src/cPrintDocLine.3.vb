@@ -158,7 +158,7 @@ Partial Public Class cPrintDocLine
     m_eTemplateLineType = eTemplateLineType.eNone
   End Sub
 
-  Public Sub AddLine(ByVal szText As String, ByVal Justify As enumJustify, ByVal DoubleWidth As Boolean, ByVal DoubleHeight As Boolean, ByVal bBold As Boolean, ByVal bRed As Boolean, ByVal bUnderLine As Boolean, ByVal TemplateLineType As eTemplateLineType)
+  Public Sub AddLine(ByVal szText As String, ByVal Justify As enumJustify, Optional ByVal DoubleWidth As Boolean = False, Optional ByVal DoubleHeight As Boolean = False, Optional ByVal bBold As Boolean = False, Optional ByVal bRed As Boolean = False, Optional ByVal bUnderLine As Boolean = False, Optional ByVal TemplateLineType As eTemplateLineType = eTemplateLineType.eNone)
     ReDim m_Colls(0)
     m_Colls(0) = New cPrinterCol(szText, bBold, Justify, DoubleWidth, DoubleHeight, bUnderLine, bRed)
     m_LineType = eLineType.eDefault
@@ -203,13 +203,13 @@ Partial Public Class cPrintDocLine
   ''' <summary>
   ''' EFT lines are always given the eItems template type, whatever the caller uses elsewhere.
   ''' </summary>
-  Public Sub AddEFTReceiptLine1(ByVal szText As String, ByVal Justify As enumJustify, ByVal DoubleWidth As Boolean, ByVal DoubleHeight As Boolean, ByVal bBold As Boolean, ByVal bInverted As Boolean)
+  Public Sub AddEFTReceiptLine1(ByVal szText As String, ByVal Justify As enumJustify, Optional ByVal DoubleWidth As Boolean = False, Optional ByVal DoubleHeight As Boolean = False, Optional ByVal bBold As Boolean = False, Optional ByVal bInverted As Boolean = False)
     ReDim m_Colls(0)
     m_Colls(0) = New cPrinterCol(szText, bBold, Justify, DoubleWidth, DoubleHeight, False, False, False, bInverted)
     m_LineType = eLineType.eEFTReceiptLine1
     m_eTemplateLineType = eTemplateLineType.eItems
   End Sub
-  Public Sub AddEFTReceiptLine2(ByVal szTextLeft As String, ByVal szTextRight As String, ByVal DoubleWidth As Boolean, ByVal DoubleHeight As Boolean, ByVal bBold As Boolean)
+  Public Sub AddEFTReceiptLine2(ByVal szTextLeft As String, ByVal szTextRight As String, Optional ByVal DoubleWidth As Boolean = False, Optional ByVal DoubleHeight As Boolean = False, Optional ByVal bBold As Boolean = False)
     ReDim m_Colls(1)
     m_Colls(0) = New cPrinterCol(szTextLeft, bBold, enumJustify.eLeft, DoubleWidth, DoubleHeight)
     m_Colls(1) = New cPrinterCol(szTextRight, bBold, enumJustify.eRight, DoubleWidth, DoubleHeight)

@@ -7,6 +7,9 @@ Partial Public Class cPrintDocLine
    Partial Public Class cPrinterCol
       Inherits Object
       '
+      ''' <summary>Tag of a column record in a saved document, and its field separator.</summary>
+      Private Const C_STORE_COLFILESTRING As String = "C"
+      Private Const C_DELIMITER As String = ChrW(31)
       Public szText As String ' Text in colls
       Public bBold As Boolean ' True for bold font
       Public Justify As cPrintDocLine.enumJustify ' Justification of text
@@ -45,12 +48,12 @@ Partial Public Class cPrintDocLine
       Sub New(ByVal ColText As String, _
          ByVal Bold As Boolean, _
          ByVal Justification As cPrintDocLine.enumJustify, _
-         ByVal DblWidth As Boolean, _
-         ByVal DblHeight As Boolean, _
-         ByVal UnderLine As Boolean, _
-         ByVal ShowRed As Boolean, _
-         ByVal ForceRollLabel As Boolean, _
-         ByVal Inverted As Boolean)
+         Optional ByVal DblWidth As Boolean = False, _
+         Optional ByVal DblHeight As Boolean = False, _
+         Optional ByVal UnderLine As Boolean = False, _
+         Optional ByVal ShowRed As Boolean = False, _
+         Optional ByVal ForceRollLabel As Boolean = False, _
+         Optional ByVal Inverted As Boolean = False)
 
          ' Store the passed params in the fields
          szText = ColText

@@ -305,7 +305,7 @@ Partial Public Class cPrintDocument
         Return bRes
     End Function
 
-    Public Function PrintText(ByVal objPrinterRec As cPrintersRec, ByVal eModel As eNumPrinterModels, ByVal bignoreHeadersAndFooters As Boolean, ByVal eEndLineMarker As eFormatLineEndMarker) As String
+    Public Function PrintText(Optional ByVal objPrinterRec As cPrintersRec = Nothing, Optional ByVal eModel As eNumPrinterModels = eNumPrinterModels.eJournal, Optional ByVal bignoreHeadersAndFooters As Boolean = False, Optional ByVal eEndLineMarker As eFormatLineEndMarker = eFormatLineEndMarker.eCRLF) As String
         Dim szText As String = String.Empty
         Dim bAddSpace As Boolean
         Dim objPrintDocLines As cPrintDocLine

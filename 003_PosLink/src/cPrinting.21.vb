@@ -578,4 +578,9 @@ Partial Public Class cPrinting
         eDefault = eNormal
     End Enum
 
+    ''' <summary>The layout of a printer model, as cPrintDocument.FindConfig gives it.</summary>
+    Public Shared Function FindConfig(ByVal eModel As cPrinters.eNumPrinterModels, ByVal objPrinterRec As cPrintersRec) As cPrinterConfig
+        Return New cPrintDocument().FindConfig(eModel, objPrinterRec)
+    End Function
+
 End Class

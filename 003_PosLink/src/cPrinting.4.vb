@@ -34,9 +34,9 @@ Partial Public Class cPrinting
 
             ' The receipt header uses objCurrentClerk, the clerk at the till. The clerk header
             ' below uses objClerk, the clerk whose attendance record is being printed.
-            Call frmMainForm.objPrintingClass.PrintHeaderText(objDoc, cPrinting.ePrintType.eReceipt, objThisEcr, objCurrentClerk, False)
+            Call PrintHeaderText(objDoc, cPrinting.ePrintType.eReceipt, objThisEcr, objCurrentClerk, False)
 
-            Call frmMainForm.objPrintingClass.AddClerkTillHeader(objDoc, objClerk, Nothing, objThisEcr, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ClerkOns_ID), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ClerkOns_Name))
+            Call AddClerkTillHeader(objDoc, objClerk, Nothing, objThisEcr, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ClerkOns_ID), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ClerkOns_Name))
 
             objDoc.AddBlankLine()
 
@@ -399,7 +399,7 @@ Partial Public Class cPrinting
             objPrintDoc.CurrencyChar = objCurrencySettings.CurrencySymbol
         End If
 
-        Call frmMainForm.objPrintingClass.PrintHeaderText(objPrintDoc, cPrinting.ePrintType.eReceipt, objThisEcr, objCurrentClerk, False)
+        Call PrintHeaderText(objPrintDoc, cPrinting.ePrintType.eReceipt, objThisEcr, objCurrentClerk, False)
 
         ' For Givex the heading comes from the Givex interface; every other system uses the global
         ' gift card option. No heading is printed when the description is empty or the Givex
@@ -513,7 +513,7 @@ Partial Public Class cPrinting
             objPrintDoc.CurrencyChar = objCurrencySettings.CurrencySymbol
         End If
 
-        Call frmMainForm.objPrintingClass.PrintHeaderText(objPrintDoc, cPrinting.ePrintType.eReceipt, objThisEcr, objCurrentClerk, False)
+        Call PrintHeaderText(objPrintDoc, cPrinting.ePrintType.eReceipt, objThisEcr, objCurrentClerk, False)
 
         objGivex = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eGivex)
 

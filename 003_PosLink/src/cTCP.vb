@@ -2153,7 +2153,7 @@ Public Class cTCP
     ''' <summary>
     ''' Creates an instance of the cTCP class
     ''' </summary>
-    Public Sub New(bTranasction As Boolean, szAppPath As String, eLogType As cLog.eLogType)
+    Public Sub New(bTranasction As Boolean, szAppPath As String, Optional eLogType As cLog.eLogType = cLog.eLogType.TCPComms)
         m_bTranasction = bTranasction
         m_szAppPath = szAppPath
         m_eLogType = eLogType

@@ -15,7 +15,7 @@ Public Class cTokenResult
     ''' credentials differ, or when the last fetch failed. The expiry is compared with UtcNow, and
     ''' only when its year is above 2000, so a default date never expires.
     ''' </summary>
-    Public Function NeedToken(ByVal szCompany As String, ByVal szUser As String, ByVal szPass As String, ByVal bForce As Boolean) As Boolean
+    Public Function NeedToken(ByVal szCompany As String, ByVal szUser As String, ByVal szPass As String, Optional ByVal bForce As Boolean = False) As Boolean
         If bForce = True Then Return True
         If m_szToken.Length = 0 Then Return True
         If m_dtExpDate.Year > 2000 Then

@@ -93,14 +93,14 @@ Partial Public Class cPrinting
     ''' </summary>
     Private Shared Function AddPrinterTextLines(ByRef objPrintDoc As cPrintDocument, _
                                     ByVal eType As EposDatabase.cPrinterTextHead.eNumTextType, _
-                                    ByVal bWantBlankLine As Boolean, _
-                                    ByVal dRoundedSaleTotal As Double, _
-                                    ByRef objClerk As EposDatabase.cClerkRec, _
-                                    ByVal szRoomNo As String, _
-                                    ByVal szRoomName As String, _
-                                    ByVal objTrans As EposDatabase.cTransaction, _
-                                    ByVal szLocationDesc As String, _
-                                    ByVal objThisEcr As EposDatabase.cECRRec) As Integer
+                                    Optional ByVal bWantBlankLine As Boolean = False, _
+                                    Optional ByVal dRoundedSaleTotal As Double = 0, _
+                                    Optional ByRef objClerk As EposDatabase.cClerkRec = Nothing, _
+                                    Optional ByVal szRoomNo As String = "", _
+                                    Optional ByVal szRoomName As String = "", _
+                                    Optional ByVal objTrans As EposDatabase.cTransaction = Nothing, _
+                                    Optional ByVal szLocationDesc As String = "", _
+                                    Optional ByVal objThisEcr As EposDatabase.cECRRec = Nothing) As Integer
 
         Dim objDetList As EposDatabase.cPrinterTextDetail.cPrinterTextDetCacheRec
         Dim iRunNo As Integer = 0
