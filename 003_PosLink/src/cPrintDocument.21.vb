@@ -126,9 +126,8 @@ Partial Public Class cPrintDocument
                                     Return False
                                 End If
                             Else
-                                Dim objprogressbar As ProgressBar = Nothing
-                                ' A Nothing progress bar keeps the port opening from moving the
-                                ' caller's progress bar.
+                                Dim objprogressbar As Label = Nothing
+                                ' A Nothing label keeps the port opening from showing its progress.
                                 Dim oResult As cOpenPortResult = OpenLPTPort(objprogressbar, objLPTPort, objPrinterRec, ComRetrys, PrinterConfig.SendBufferSize, objPrinterRec.GetPrinterStatus)
                                 LastError = oResult.m_szError
                                 ePortStatus = oResult.m_eResult
@@ -315,7 +314,7 @@ Partial Public Class cPrintDocument
                                 End If
 
                             Else
-                                Dim objprogressbar As ProgressBar = Nothing
+                                Dim objprogressbar As Label = Nothing
                                 ' Unlike the LPT path, the printer status is not passed when
                                 ' opening the USB port.
                                 Dim oResult As cOpenPortResult = OpenUSBPort(objprogressbar, PrinterConfig, objUSBPort, objPrinterRec, ComRetrys, PrinterConfig.SendBufferSize, False)

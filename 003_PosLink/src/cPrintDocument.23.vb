@@ -388,7 +388,7 @@ Partial Public Class cPrintDocument
                 Else
                     ' A failed attempt closes the socket before the next one. There is no delay
                     ' between TCP attempts.
-                    objCloseResult = CloseSocket(objPort)
+                    CloseSocket(objPort)
                 End If
             Next iTry
 
@@ -418,7 +418,7 @@ Partial Public Class cPrintDocument
             Else
                 ' Reached only when every attempt failed. The socket is closed again so the caller
                 ' is not left holding a half-open one.
-                objCloseResult = CloseSocket(objPort)
+                CloseSocket(objPort)
             End If
         Else
             objResult.m_eResult = EposComms.cTCPClient2.eComPortStatus.eError

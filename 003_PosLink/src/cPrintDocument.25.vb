@@ -88,7 +88,7 @@ Partial Public Class cPrintDocument
                         'Store the results
                         Me.LastError = oResult.m_szError
                         eResult = oResult.m_eResult
-                        Me.PrinterPaperStatus = oResult.m_ePaperStatus
+                        Me.PrinterPaperStatus = CType(oResult.m_ePaperStatus, eNumPrinterPaperStatus)
                     End If
                 Else
                     eResult = EposComms.cTCPClient2.eComPortStatus.NotInNetwork
@@ -100,7 +100,7 @@ Partial Public Class cPrintDocument
                 'Store the results
                 Me.LastError = objResult.m_szError
                 eResult = objResult.m_eResult
-                Me.PrinterPaperStatus = objResult.m_ePaperStatus
+                Me.PrinterPaperStatus = CType(objResult.m_ePaperStatus, eNumPrinterPaperStatus)
             End If
             '################################################################################################################
             'Here We Open The Port If We Are Sending To This Computer
@@ -151,7 +151,7 @@ Partial Public Class cPrintDocument
                             If Not buffer Is Nothing Then
                                 'Now Send The Array Of Information
                                 'Print Loop
-                                Dim iBytesSent_LOCAL As Integer = SendLPTData(objRemoteLPtPort, objPrinterConfig, buffer, objPrinterRec, Nothing, Nothing, False)
+                                Dim iBytesSent_LOCAL As Long = SendLPTData(objRemoteLPtPort, objPrinterConfig, buffer, objPrinterRec, Nothing, Nothing, False)
 
                                 'Is The All The Bytes Sent
                                 If iBytesSent_LOCAL <> buffer.Length Then
@@ -328,7 +328,7 @@ Partial Public Class cPrintDocument
                         'Store the results
                         Me.LastError = oRes.m_szError
                         eResult = oRes.m_eResult
-                        Me.PrinterPaperStatus = oRes.m_ePaperStatus
+                        Me.PrinterPaperStatus = CType(oRes.m_ePaperStatus, eNumPrinterPaperStatus)
                     End If
                 Else
                     eResult = EposComms.cTCPClient2.eComPortStatus.NotInNetwork
@@ -340,7 +340,7 @@ Partial Public Class cPrintDocument
                 'Store the results
                 Me.LastError = objRes.m_szError
                 eResult = objRes.m_eResult
-                Me.PrinterPaperStatus = objRes.m_ePaperStatus
+                Me.PrinterPaperStatus = CType(objRes.m_ePaperStatus, eNumPrinterPaperStatus)
             End If
             '################################################################################################################
             'Here We Open The Port If We Are Sending To This Computer
@@ -563,7 +563,7 @@ Partial Public Class cPrintDocument
                         'Store the results
                         Me.LastError = oRes.m_szError
                         eResult = oRes.m_eResult
-                        Me.PrinterPaperStatus = oRes.m_ePaperStatus
+                        Me.PrinterPaperStatus = CType(oRes.m_ePaperStatus, eNumPrinterPaperStatus)
                     End If
                 Else
                     eResult = EposComms.cTCPClient2.eComPortStatus.NotInNetwork
@@ -575,7 +575,7 @@ Partial Public Class cPrintDocument
                 'Store the results
                 Me.LastError = objRes.m_szError
                 eResult = objRes.m_eResult
-                Me.PrinterPaperStatus = objRes.m_ePaperStatus
+                Me.PrinterPaperStatus = CType(objRes.m_ePaperStatus, eNumPrinterPaperStatus)
             End If
             '################################################################################################################
             'Here We Open The Port If We Are Sending To This Computer

@@ -896,7 +896,7 @@ Partial Public Class cPrintDocument
     ''' count as not sent. The collection is shared, so the answer holds for every document in
     ''' the process.
     ''' </summary>
-    Public Shared Function LogoSentToPrinter(ByVal lPrinterNo As Integer) As Boolean
+    Public Shared Function LogoSentToPrinter(ByVal lPrinterNo As Long) As Boolean
 
         Dim bResult As Boolean
         Dim szKey As String = lPrinterNo.ToString
@@ -915,7 +915,7 @@ Partial Public Class cPrintDocument
 
     End Function
 
-    Public Shared Sub SetLogoSentToPrinter(ByVal lPrinterNo As Integer, ByVal value As Boolean)
+    Public Shared Sub SetLogoSentToPrinter(ByVal lPrinterNo As Long, ByVal value As Boolean)
 
         Dim szKey As String = lPrinterNo.ToString
 
