@@ -854,4 +854,170 @@ Partial Public Class cEposEngine
 #End Region
 
 
+
+#Region "Table Bookings"
+
+    ''' <summary>
+    ''' Offers the bookings that can be seated at an empty table being opened, through the
+    ''' reservation interface. Nothing when there is no interface, the track is not a table or the
+    ''' table already has items.
+    ''' </summary>
+    Private Function ShowTableBookings(ByVal eType As cTransaction.eTrackType, ByVal lTable As Long, ByVal objDestItems As cCalcDestItemsResult, ByRef objCurrentClerk As cClerkRec,
+                                       ByVal szReservationCheckID As String, ByVal szTableReservationRef As String, ByRef objTrans As cTransaction, ByVal bUnattended As Boolean) As cResTableInterface.cResult
+        If m_objResInterface Is Nothing OrElse bUnattended Then Return Nothing
+        If eType <> cTransaction.eTrackType.Table AndAlso eType <> cTransaction.eTrackType.eTable AndAlso eType <> cTransaction.eTrackType._TableNo Then Return Nothing
+        If objDestItems IsNot Nothing AndAlso objDestItems.m_iDestItems > 0 Then Return Nothing
+
+        Return m_objResInterface.OpenTable(m_ObjBaseForm, lTable, objCurrentClerk, szReservationCheckID, szTableReservationRef, False, gblOptions.cThisECR.BusinessDate, objTrans, bUnattended)
+    End Function
+
+    ''' <summary>
+    ''' Seats a booking chosen in ShowTableBookings at the table now open (lTable, or the
+    ''' transaction's own table when 0).
+    ''' </summary>
+    Private Function AllocateTableBooking(ByRef objTrans As cTransaction, ByVal objBooking As cResTableInterface.cResult, ByVal lTable As Long, ByVal szTableReservationRef As String) As cResTableInterface.cResult
+        If m_objResInterface Is Nothing OrElse objBooking Is Nothing OrElse objBooking.UserPressedCancel OrElse objTrans Is Nothing Then Return Nothing
+        If objBooking.ResCheckID Is Nothing OrElse objBooking.ResCheckID.Length = 0 Then Return Nothing
+
+        If lTable < 1 Then lTable = objTrans.Offset
+        Return m_objResInterface.StoreTable(objBooking.ResCheckID, lTable)
+    End Function
+
+    ''' <summary>
+    ''' Moves a booking with its bill from the table it was on to the table the bill moved to.
+    ''' </summary>
+    Private Function MoveTableBooking(ByRef objTrans As cTransaction, ByVal objBooking As cResTableInterface.cResult, ByVal objPreviousTrack As cTransaction, ByRef objCurrentClerk As cClerkRec) As cResTableInterface.cResult
+        If m_objResInterface Is Nothing OrElse objBooking Is Nothing OrElse objTrans Is Nothing OrElse objPreviousTrack Is Nothing Then Return Nothing
+        Return m_objResInterface.MoveTable(objBooking, objPreviousTrack.Offset, objTrans.Offset, m_objResInterface.TableDuration, objCurrentClerk)
+    End Function
+
+    ''' <summary>
+    ''' Switches the table plan's function bar between today's bookings and the function keys.
+    ''' </summary>
+    Private Function ViewTableBookings_Function(ByRef objTrans As cTransaction, ByRef objCurrentClerk As cClerkRec, ByRef objJournal As CustomJournal, ByRef objRearForm As frmRearScreen,
+                                                ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByVal bUnattended As Boolean,
+                                                ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+
+        If m_objResInterface Is Nothing Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = cUsrTxt.Txt("No Reservation Interface")
+            Return objReturn
+        End If
+
+        If m_eTablePlanFunctionView = eTablePlanFunctionView.eBookings Then
+            m_eTablePlanFunctionView = eTablePlanFunctionView.eFunctionBar
+            SafeInitFunctionBar(cFunctionBarDet.eFunctionBarTypes.eTablePlan_Default, True, objTrans, False)
+        Else
+            m_eTablePlanFunctionView = eTablePlanFunctionView.eBookings
+            InitTableBookingsFunctionBar()
+        End If
+        objReturn.bResetFunctionBarPage = False
+        Return objReturn
+    End Function
+
+    ''' <summary>
+    ''' Seats walk-in guests: the table picked on the plan is opened with no booking prompt.
+    ''' </summary>
+    Private Function ReservationWalkIn_Function(ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByVal bUnattended As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
+                                                ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByRef objCurrentClerk As cClerkRec) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+
+        Dim objTable As TablePlanDetRec = Nothing
+        If m_objTablePlan IsNot Nothing Then objTable = m_objTablePlan.SelectedTable
+        If objTable Is Nothing OrElse objTable.m_lTableNo < 1 Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = cUsrTxt.Txt("No Table Selected")
+            Return objReturn
+        End If
+
+        If OpenTable(m_ObjJournal, objTrans, cTransaction.eTrackType._TableNo, True, objTable.m_lTableNo, False, True, False, objCurrentClerk, objKeyEventArgs, m_objRearForm, bUnattended,
+                     True, String.Empty, CStr(objTable.ResTableRef), objTable, objRearDisplay, objSalesBroadcast, objCCTVDevice) Then
+            If TablePlanMode Then DoExitModeEvent(objTrans)
+        End If
+        Return objReturn
+    End Function
+
+    ''' <summary>
+    ''' Shows the guest details the reservation system holds for the sale's booking.
+    ''' </summary>
+    Private Function ResBookingInfo_Function(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec,
+                                            ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+
+        If objTrans Is Nothing OrElse objTrans.ResCheckID.Length = 0 Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = cUsrTxt.Txt("No Booking On This Transaction")
+        ElseIf m_objResInterface Is Nothing Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = cUsrTxt.Txt("No Reservation Interface")
+        Else
+            objReturn = ShowBookingInfo(objTrans.ResCheckID, objTrans.ResBookingRef, bUnattended)
+        End If
+        Return objReturn
+    End Function
+
+    ''' <summary>
+    ''' A booking key on the bookings bar ("check,booking" in its item data) shows that booking's
+    ''' guest details.
+    ''' </summary>
+    Private Function TableBooking_KeyAction(ByVal objKey As KeyboardControl.cButton, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
+        Dim arrParts() As String = CStr(objKey.ItemData).Split(","c)
+        If m_objResInterface Is Nothing OrElse arrParts.Length < 2 Then
+            Dim objReturn As New KEYRETURN_STRUCT
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = cUsrTxt.Txt("No Booking On This Key")
+            Return objReturn
+        End If
+        Return ShowBookingInfo(arrParts(0), arrParts(1), bUnattended)
+    End Function
+
+    ''' <summary>
+    ''' A wait time key sets the table wait time to its minutes, here and on the other terminals.
+    ''' </summary>
+    Private Function TableWalkInTime_Keyarction(ByVal objKey As KeyboardControl.cButton, ByVal bUnattended As Boolean, ByRef objTrans As cTransaction, ByRef objJournal As CustomJournal,
+                                                ByRef objCurrentClerk As cClerkRec, ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+
+        Dim lMinutes As Long = objKey.KeyOffset
+        Call New cControl().UpDateNextNo(cControl.ControlTypes.eTableWaitTime, lMinutes)
+        RunUDPJob(gblOptions.szAppPath, EposComms.cUDPSender.eIRCJobTypes.eTableWaitTime, CStr(lMinutes), gblOptions.cThisECR, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.STBykdsLoggingToFile), True, True, cLog.eLogType.eNone)
+        If m_objTablePlanKey IsNot Nothing AndAlso m_objTablePlanKey.Visible Then
+            m_objTablePlanKey.RightText = If(FormattedTableWaitTime.Length > 0, cUsrTxt.Txt("Current Wait Time") & ": " & FormattedTableWaitTime, String.Empty)
+        End If
+        Return objReturn
+    End Function
+
+    ''' <summary>
+    ''' The guest details of a booking as a message (name, phone, visits and points).
+    ''' </summary>
+    Private Function ShowBookingInfo(ByVal szResCheckID As String, ByVal szBookingRef As String, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+
+        Dim objInfo As cResTableInterface.cGetBookingInfoResult = m_objResInterface.GetBookingInfo(szResCheckID, szBookingRef)
+        If objInfo Is Nothing OrElse objInfo.m_bError Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = If(objInfo Is Nothing, cUsrTxt.Txt("Booking Not Found"), objInfo.m_szError)
+        ElseIf bUnattended = False Then
+            Dim szInfo As String = (objInfo.m_szTitle & " " & objInfo.m_szFirstName & " " & objInfo.m_szLastname).Trim
+            If objInfo.m_szTelephone IsNot Nothing AndAlso objInfo.m_szTelephone.Length > 0 Then szInfo &= vbNewLine & objInfo.m_szTelephone
+            If objInfo.m_szMobile IsNot Nothing AndAlso objInfo.m_szMobile.Length > 0 Then szInfo &= vbNewLine & objInfo.m_szMobile
+            If objInfo.m_dtVisitDate.Year > 1900 Then szInfo &= vbNewLine & cUsrTxt.Txt("Last Visit") & ": " & objInfo.m_dtVisitDate.ToShortDateString
+            If objInfo.m_lLoyaltyPoints > 0 Then szInfo &= vbNewLine & cUsrTxt.Txt("Points") & ": " & objInfo.m_lLoyaltyPoints
+            SafeShowMsgBox(cUsrTxt.Txt("Booking") & " " & szBookingRef, szInfo, cGlobalOptions.GetOption.DialogTimeoutSeconds, cUsrTxt.Txt("OK"))
+        End If
+        Return objReturn
+    End Function
+
+#End Region
 End Class

@@ -359,4 +359,144 @@ Partial Public Class cEposEngine
 #End Region
 
 
+
+    ''' <summary>
+    ''' Lets the clerk set the terminal's date and time, or take them from the tracking master.
+    ''' </summary>
+    Private Function SetDateAndTime_Function(ByVal objRec As EposDatabase.cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs) As KEYRETURN_STRUCT
+        Dim RetStruct As New KEYRETURN_STRUCT
+        RetStruct.szJournalText = String.Empty
+        RetStruct.szText = String.Empty
+
+        Dim frm As New frmDateTime(GetCurrentSession)
+        frm.ShowDialog(m_ObjBaseForm)
+        frm.Dispose()
+        Return RetStruct
+    End Function
+
+    ''' <summary>
+    ''' Shows the receipts of every clerk for the business date.
+    ''' </summary>
+    Private Function ReceiptHistory_Function(ByVal objRec As EposDatabase.cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs) As KEYRETURN_STRUCT
+        Dim RetStruct As New KEYRETURN_STRUCT
+        RetStruct.szJournalText = String.Empty
+        RetStruct.szText = String.Empty
+
+        Dim objViewReceipt As New frmViewReceipts(-1, gblOptions.cThisECR.BusinessDate)
+        objViewReceipt.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
+        If objViewReceipt.LoadData(-1) Then
+            objViewReceipt.ShowDialog(m_ObjBaseForm)
+        Else
+            RetStruct.bResetFunctionBarPage = False
+            RetStruct.szText = cUsrTxt.Txt("No Receipts To View")
+            RetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
+        End If
+        objViewReceipt.Dispose()
+        Return RetStruct
+    End Function
+
+    ''' <summary>
+    ''' After the clerk confirms, frees every track lock on the tracking master.
+    ''' </summary>
+    Private Function ResetTrackLocks_Function(ByRef objTrans As EposDatabase.cTransaction, ByVal objRec As EposDatabase.cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
+                                              ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
+        Dim RetStruct As New KEYRETURN_STRUCT
+        RetStruct.szJournalText = String.Empty
+        RetStruct.szText = String.Empty
+
+        If bUnattended = False Then
+            If SafeShowMsgBox(cUsrTxt.Txt("Reset Track Locks"), cUsrTxt.Txt("Reset All Track Locks") & " ?", 30, cUsrTxt.Txt("Yes"), cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
+                RetStruct.bResetFunctionBarPage = False
+                Return RetStruct
+            End If
+        End If
+
+        Dim objTracking As New cTracking
+        If objTracking.ResetAllTrackLocks(False, objCurrentClerk, gblOptions.cThisECR, bUnattended, gblOptions.szAppPath) Then
+            RetStruct.szJournalText = cUsrTxt.Txt("Track Locks Reset")
+        Else
+            RetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
+            RetStruct.szText = cUsrTxt.Txt("Failed To Reset Track Locks")
+        End If
+        objTracking.Disconnect()
+        Return RetStruct
+    End Function
+
+    ''' <summary>
+    ''' After the clerk confirms, deletes every PLU; the keyboards are rebuilt when next shown.
+    ''' </summary>
+    Private Function DeleteAllPlus(ByRef objKeyEventArgs As PosLinkKeyEventArgs) As KEYRETURN_STRUCT
+        Dim RetStruct As New KEYRETURN_STRUCT
+        RetStruct.szJournalText = String.Empty
+        RetStruct.szText = String.Empty
+
+        If SafeShowMsgBox(cUsrTxt.Txt("Delete All PLUs"), cUsrTxt.Txt("Delete All PLUs") & " ?", 30, cUsrTxt.Txt("Yes"), cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
+            RetStruct.bResetFunctionBarPage = False
+            Return RetStruct
+        End If
+
+        Dim objPlu As New cPlu
+        If objPlu.DeleteALL() Then
+            objPlu.Cache()
+            ReInitKeybaord = True
+            RetStruct.szJournalText = cUsrTxt.Txt("All PLUs Deleted")
+        Else
+            RetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
+            RetStruct.szText = cUsrTxt.Txt("Failed To Delete PLUs")
+        End If
+        objPlu.Close()
+        Return RetStruct
+    End Function
+
+    ''' <summary>
+    ''' After the clerk confirms, clears the sales totals the reports are built from.
+    ''' </summary>
+    Private Function ClearAllSalesData_Function(ByVal objRec As EposDatabase.cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal objThisEcr As EposDatabase.cECRRec) As KEYRETURN_STRUCT
+        Dim RetStruct As New KEYRETURN_STRUCT
+        RetStruct.szJournalText = String.Empty
+        RetStruct.szText = String.Empty
+
+        If SafeShowMsgBox(cUsrTxt.Txt("Clear All Sales Data"), cUsrTxt.Txt("Clear All Sales Data") & " ?", 30, cUsrTxt.Txt("Yes"), cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
+            RetStruct.bResetFunctionBarPage = False
+            Return RetStruct
+        End If
+
+        Dim objTotals As New cReportTotals
+        If objTotals.DeleteALL() Then
+            RetStruct.szJournalText = cUsrTxt.Txt("All Sales Data Cleared")
+        Else
+            RetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
+            RetStruct.szText = cUsrTxt.Txt("Failed To Clear Sales Data")
+        End If
+        objTotals.Close()
+        Return RetStruct
+    End Function
+
+    ''' <summary>
+    ''' After the clerk confirms, clears every open track (tables, tabs and clerk bills) on the
+    ''' tracking master.
+    ''' </summary>
+    Private Function ClearAllTracks(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByRef objCurrentClerk As EposDatabase.cClerkRec,
+                                    ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean,
+                                    ByRef objRearDisplay As EposDatabase.cRearDisplay, ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, ByRef objCCTVDevice As EposDatabase.cCCTVDevice,
+                                    ByVal objThisEcr As EposDatabase.cECRRec) As KEYRETURN_STRUCT
+        Dim RetStruct As New KEYRETURN_STRUCT
+        RetStruct.szJournalText = String.Empty
+        RetStruct.szText = String.Empty
+
+        If bUnattended = False Then
+            If SafeShowMsgBox(cUsrTxt.Txt("Clear All Tracks"), cUsrTxt.Txt("Clear All Tables, Tabs And Clerk Bills") & " ?", 30, cUsrTxt.Txt("Yes"), cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
+                RetStruct.bResetFunctionBarPage = False
+                Return RetStruct
+            End If
+        End If
+
+        Dim objTracking As New cTracking
+        If objTracking.ClearAllTracks(False, objCurrentClerk, objThisEcr, bUnattended, gblOptions.szAppPath) = False Then
+            RetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
+            RetStruct.szText = cUsrTxt.Txt("Failed To Clear Tracks")
+        End If
+        objTracking.Disconnect()
+        Return RetStruct
+    End Function
 End Class

@@ -620,4 +620,54 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' After the clerk confirms, copies the till's database file into szFolderToBackupTo (the
+    ''' DatabaseBackup folder when empty) under a dated name, and with bSendasEmail e-mails the
+    ''' copy to szMailAddressToUse (the mail settings' recipient when empty).
+    ''' </summary>
+    Private Function BackUpSQLDatabase(ByVal bSendasEmail As Boolean, ByVal szFolderToBackupTo As String, ByVal szMailAddressToUse As String, ByRef objKeyEventArgs As PosLinkKeyEventArgs) As KEYRETURN_STRUCT
+        Dim objResult As New KEYRETURN_STRUCT
+        objResult.szText = String.Empty
+        objResult.szJournalText = String.Empty
+        objResult.iRetCode = EngineEnums.eNumRetCode.ResultOK
+        objResult.bShowTextIfOKResult = True
+        objResult.szMsgBoxTitleText = EposDatabase.cUsrTxt.Txt("Backup Database")
+
+        If szFolderToBackupTo Is Nothing OrElse szFolderToBackupTo.Length = 0 Then szFolderToBackupTo = gblOptions.szAppPath & "DatabaseBackup\"
+        EposDatabase.cUtilities.CheckForLastSlash(szFolderToBackupTo)
+
+        If bSendasEmail = False Then
+            If SafeShowMsgBox(EposDatabase.cUsrTxt.Txt("Backup"), EposDatabase.cUsrTxt.Txt("Backup Database") & vbNewLine & szFolderToBackupTo, 30, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
+                objResult.bShowTextIfOKResult = False
+                Return objResult
+            End If
+        End If
+
+        Dim szSource As String = gblOptions.szAppPath & EposDatabase.cRecordset.DatabaseName & ".db"
+        Dim szDest As String = szFolderToBackupTo & EposDatabase.cRecordset.DatabaseName & " " & Date.Now.ToString("yyyyMMdd HHmmss") & ".db"
+        Try
+            EposDatabase.cUtilities.CreateFolder(szFolderToBackupTo)
+            System.IO.File.Copy(szSource, szDest, True)
+        Catch ex As Exception
+            objResult.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objResult.szText = EposDatabase.cUsrTxt.Txt("Failed To Create Backup #1", szDest) & vbNewLine & ex.Message
+            Return objResult
+        End Try
+
+        If bSendasEmail Then
+            Dim mSettings As EposDatabase.cMailSettings = EposDatabase.cUtilities.ReadSettingsFile(gblOptions.szAppPath)
+            If szMailAddressToUse Is Nothing OrElse szMailAddressToUse.Length = 0 Then szMailAddressToUse = mSettings.m_szTo
+            Dim objRet As EposDatabase.cErrorSending.cSendErrorResult = EposDatabase.cErrorSending.SendError(EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, gblOptions.cThisECR.EcrNo, gblOptions.cThisECR.LicenceNo, EposDatabase.cUsrTxt.Txt("Database Backup From Site"), EposDatabase.cUsrTxt.Txt("Attached Is Email Backup"), szDest, gblOptions.szVersionString, szMailAddressToUse, True)
+            If objRet.m_bError Then
+                objResult.iRetCode = EngineEnums.eNumRetCode.ResultError
+                objResult.szText = EposDatabase.cUsrTxt.Txt("Failed To Email Database Backup #1", objRet.m_szError)
+            Else
+                objResult.szText = EposDatabase.cUsrTxt.Txt("Database Backup Has Been E-Mailed To #1", szMailAddressToUse)
+            End If
+        Else
+            objResult.szText = EposDatabase.cUsrTxt.Txt("Database Backup Saved As #1", szDest)
+        End If
+        Return objResult
+    End Function
 End Class

@@ -578,4 +578,16 @@ Partial Public Class cEposEngine
             Return CType(m_rstGlobalSettings.GetInterFace(cGlobalSettings.eGlobalSettingsType.eCurrency), cGlobalSettings.cCurrencySettings).CurrencySymbol
         End Get
     End Property
+
+    ''' <summary>
+    ''' Brings the screen up to date with the terminal record after one of its options changed:
+    ''' fonts and layout, then the status bar's terminal, business date and receipt panes.
+    ''' </summary>
+    Private Sub InitControlFromEcrRec()
+        InitLayoutFonts()
+        SafeSizeControls()
+        UpdateThisTerminal()
+        UpdateBusinessDate()
+        UpdateReceiptStatus()
+    End Sub
 End Class
