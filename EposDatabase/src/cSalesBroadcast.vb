@@ -1,4 +1,4 @@
-Public Class cSalesBroadcast
+Partial Public Class cSalesBroadcast
 
     Public Enum eNumMediaTypes
         eAccountSale

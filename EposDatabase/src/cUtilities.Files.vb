@@ -383,4 +383,17 @@ Partial Public Class cUtilities
         Return objRet
     End Function
 
+    ''' <summary>
+    ''' Writes the bill to szFileName and reads it back to prove it whole, up to 5 tries; False
+    ''' when objTrans is Nothing or no try gave a file that reads back.
+    ''' </summary>
+    Public Shared Function SerializeWithVerify(ByVal objTrans As cTransaction, ByVal szFileName As String) As Boolean
+        If objTrans Is Nothing Then Return False
+        For iTry As Integer = 1 To 5
+            Dim szError As String = String.Empty
+            If objTrans.Serialize(szFileName, szError) >= 1 AndAlso cTransaction.Deserialize(szFileName, False, Nothing) IsNot Nothing Then Return True
+        Next
+        Return False
+    End Function
+
 End Class

@@ -193,6 +193,25 @@ Partial Public Class cUtilities
         Return Math.Ceiling(Math.Round(dValue * dFactor, 6)) / dFactor
     End Function
 
+    ''' <summary>The value rounded up to the next whole unit (100 of the minor unit); a whole value stays.</summary>
+    Public Shared Function RoundNext100(ByVal dValue As Decimal) As Decimal
+        Return Math.Ceiling(dValue)
+    End Function
+
+    ''' <summary>True when szValue is a number (sign and decimal point allowed).</summary>
+    Public Shared Function isStringNumber(ByVal szValue As String) As Boolean
+        Dim dValue As Decimal
+        Return Not String.IsNullOrEmpty(szValue) AndAlso Decimal.TryParse(szValue.Trim, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, dValue)
+    End Function
+
+    ''' <summary>The host name of a URL ("https://host:443/path" gives "host"); empty when it isn't one.</summary>
+    Public Shared Function HostFromURL(ByVal szURL As String) As String
+        Dim objUri As Uri = Nothing
+        If String.IsNullOrEmpty(szURL) Then Return String.Empty
+        If Not Uri.TryCreate(If(szURL.Contains("://"), szURL, "http://" & szURL), UriKind.Absolute, objUri) Then Return String.Empty
+        Return objUri.Host
+    End Function
+
     Public Shared Function RoundDown(ByVal dValue As Double, ByVal iDP As Integer) As Double
         Dim dFactor As Double = Math.Pow(10, iDP)
         Return Math.Floor(Math.Round(dValue * dFactor, 6)) / dFactor
