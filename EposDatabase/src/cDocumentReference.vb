@@ -8,6 +8,7 @@ Public Class cDocumentReference
     Public Property DocumentId As String = String.Empty
     Public Property DocumentNumber As String = String.Empty
     Public Property FiscalDocumentNumber As String = String.Empty
+    Public Property FiscalDocumentRevision As Long
     Public Property DocumentType As Integer
     Public Property DocumentCreateDate As Date
     Public Property DocumentBookDate As Date

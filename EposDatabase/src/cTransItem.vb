@@ -66,6 +66,9 @@ Public Class cTransItem
     Public Property ErrorCorrected As Boolean
     Public Property ExchRate As Double
     Public Property FiscalDocRef As cDocumentReference
+    Public Property FishBowlDiscountID As Long
+    Public Property FishBowlPromoID As Integer
+    Public Property FishBowlRedeptionID As String = String.Empty
     Public Property FontColour As Color
     Public Property FontName As String = String.Empty
     Public Property FontSize As Single
@@ -108,6 +111,8 @@ Public Class cTransItem
     Public Property LinkedPluModKey As String = String.Empty
     Public Property LinkedReference As String = String.Empty
     Public Property LongData1 As Long
+    Public Property LoyaltyMinRedemption As Integer
+    Public Property LoyaltyPointValue As Double
     Public Property LoyaltyTransID As Long
     Public Property MainPlu As cTransItem
     Public Property MajorGroup As Long
@@ -433,6 +438,38 @@ Public Class cTransItem
         Dim objRedemption As cEmployeeRedemption = GetRedemptionItem(szTransGUID)
         If objRedemption IsNot Nothing Then m_arrRedemptions.Remove(objRedemption)
         Return objRedemption
+    End Function
+
+' What the line posts to a hotel room: an item (or tip, charge) at its value after discounts with
+    ' its tax; a media or change line as a payment, a non-room media only when non-room media post too.
+    Public Function GetRoomPostTotals(ByVal bPostNonRooms As Boolean) As cRoomPostTotals
+        Dim objRet As New cRoomPostTotals With {.eLineType = LineType, .lOffset = Offset}
+        Select Case LineType
+            Case eLineTypes.eItem, eLineTypes.eTip, eLineTypes.EftGratuity, eLineTypes.ltCharges, eLineTypes.DRSItem
+                objRet.bAddLine = True
+                objRet.dDiscountTotal = Discount(False)
+                objRet.dServiceTotal = ServiceCharge
+                objRet.dAdjustedVal = AdjustedValue(False)
+                objRet.dPostVal = If(Refunded, -1, 1) * objRet.dAdjustedVal
+                objRet.dAddOnTaxTotal = Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalAddOnTax), 2)
+                objRet.dNonAddOnTaxTotal = Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalNonAddOnTax), 2)
+            Case eLineTypes.eMedia, eLineTypes.eChange
+                Dim objMedia As cMediaRec = New cMedia().FindCache(Offset)
+                Dim bRoomMedia As Boolean = objMedia IsNot Nothing AndAlso (objMedia.MediaType = cMediaRec.eNumMediaTypes.ChargeToRoom OrElse
+                                                                          objMedia.MediaType = cMediaRec.eNumMediaTypes.RoomMedia OrElse objMedia.RoomChargeCode > 0)
+                objRet.bIsMediaType = True
+                objRet.IsChange = LineType = eLineTypes.eChange
+                objRet.bAddLine = bPostNonRooms OrElse bRoomMedia
+                objRet.dPostVal = TotalValue
+                objRet.dAdjustedVal = TotalValue
+        End Select
+        Return objRet
+    End Function
+
+    ' The line as the StockNet data dump lists an open order's item.
+    Public Function StockNetReplyString(ByVal szTransactionGUID As String) As String
+        Return String.Join(",", "ITM", szTransactionGUID, Offset, Description.Replace(",", " "), Quantity, ModifierNo, PriceLevel,
+                           TotalValue.ToString("0.00", Globalization.CultureInfo.InvariantCulture), ClerkSoldItem, DateTimeSold.ToString("yyyyMMddHHmmss"))
     End Function
 
 #Region "Adjustments and taxes"

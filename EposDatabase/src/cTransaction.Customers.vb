@@ -83,8 +83,8 @@ Partial Public Class cTransaction
             .VerifyMethod = eVerifyMethod
             .CardNoHash = szCardHash
             .OpeningBalance = iAvailableBalance
-            .CreditLimit = dMinRedemption
-            .OnePointWorth = dPointValue
+            .LoyaltyMinRedemption = CInt(dMinRedemption)
+            .LoyaltyPointValue = dPointValue
             .CurrencySymbol = szCurrencySymbol
             .ClerkManagerOverride = lSecurityClerkOverride
         End With
@@ -206,7 +206,7 @@ Partial Public Class cTransaction
             .SchemeNoUsed = objLoyalty.m_lSchemeNo
             .OpeningBalance = objLoyalty.OpeningPoints
             .CardBalance = objLoyalty.CashAvailable
-            .OnePointWorth = objLoyalty.m_dPointValue
+            .LoyaltyPointValue = objLoyalty.m_dPointValue
             .OffLine = objLoyalty.m_bOffLine
             .OffLineSchemeType = objLoyalty.m_bOffLineSchemeType
             .OnLineCode = If(szActivationCode.Length > 0, szActivationCode, objLoyalty.ActivationCode)

@@ -171,6 +171,14 @@ Partial Public Class cTransaction
         objLine.ItemHeld = objMainPlu.ItemHeld
         objLine.MainPlu = objMainPlu
     End Sub
+
+    ' The modifier the next items are sold with, shown on the journal.
+    Public Sub SetModifier(ByVal objJournal As CustomControl.CustomJournal, ByVal objModifier As cModifiersRec, ByVal bUserKeyPress As Boolean)
+        CurrentModifier.ModifierNo = objModifier.ModifierNo
+        CurrentModifier.UserKeyPress = bUserKeyPress
+        If objJournal IsNot Nothing Then objJournal.SetMessage(False, objModifier.Description)
+    End Sub
+
 #End Region
 
 End Class

@@ -25,7 +25,13 @@ Partial Public Class cTransaction
         Dim bRefund As Boolean = iQty < 0
         Dim iSign As Integer = If(bRefund, -1, 1)
         Dim szName As String = If(String.IsNullOrEmpty(szDescription), objPluRec.Description, szDescription)
-        If iModifierNo = 1 Then szName = Join(objPluRec.Modifier1Prefix, szName, objPluRec.Modifier1Suffix)
+        ' A modifier puts its text before and after the item; the PLU's own text for modifier 1 comes first.
+        If iModifierNo = 1 AndAlso (objPluRec.Modifier1Prefix.Length > 0 OrElse objPluRec.Modifier1Suffix.Length > 0) Then
+            szName = Join(objPluRec.Modifier1Prefix, szName, objPluRec.Modifier1Suffix)
+        ElseIf iModifierNo > 0 Then
+            Dim objModifier As cModifiersRec = New cModifiers().FindCache(iModifierNo)
+            If objModifier IsNot Nothing Then szName = Join(objModifier.ItemPrefix, szName, objModifier.ItemSuffix)
+        End If
         Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.PluLine, Join(szPLUPreFix, szName, szPLUSuffix), dTotalValue * iSign, objClerk, objThisEcr, iQty * iSign)
         Dim objGroup As cSalesGroupRec = New cSalesGroups().FindCache(objPluRec.m_iSalesGroup)
         With objItem

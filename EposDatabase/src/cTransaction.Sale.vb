@@ -124,7 +124,6 @@ Partial Public Class cTransaction
     Public Property DoneSubTotal As Boolean
     Public Property LastAgeCheck As Long
     Public Property CurrentSeatNo As Integer
-    Public Property Seats As New SortedList
     Public Property Allergens As New cAllergenList
     Public Property AllergenShowWarnings As Boolean
     Public Property RefundFlags As New cRefundFlags

@@ -90,4 +90,58 @@ Partial Public Class cTransaction
     End Sub
 #End Region
 
+#Region "Seats"
+    ' The seats set up at the table, by number.
+    <Newtonsoft.Json.JsonProperty> Private m_colSeats As New SortedList(Of Integer, cSeatInfo)
+
+    ' The seat numbers, each under its own number.
+    Public ReadOnly Property Seats As SortedList
+        Get
+            Dim colRet As New SortedList
+            For Each iSeatNo As Integer In m_colSeats.Keys
+                colRet.Add(iSeatNo, iSeatNo)
+            Next
+            Return colRet
+        End Get
+    End Property
+
+    Public Function GetSeat(ByVal iSeatNo As Integer) As cSeatInfo
+        Dim objSeat As cSeatInfo = Nothing
+        m_colSeats.TryGetValue(iSeatNo, objSeat)
+        Return objSeat
+    End Function
+
+    ' A seat is set up (or set up again, under its number).
+    Public Sub SetSeat(ByVal objSeat As cSeatInfo)
+        m_colSeats(objSeat.SeatNo) = objSeat
+        TransactionChanged = True
+    End Sub
+
+    Public Function SeatExists(ByVal iSeatNo As Integer) As Boolean
+        Return m_colSeats.ContainsKey(iSeatNo)
+    End Function
+
+    ' One past the highest seat.
+    Public ReadOnly Property NextFreeSeatNo As Integer
+        Get
+            Return If(m_colSeats.Count = 0, 1, m_colSeats.Keys.Max + 1)
+        End Get
+    End Property
+
+    ' A seat with no items goes; True when it went.
+    Public Function RemoveSeatIfEmpty(ByVal iSeatNo As Integer) As Boolean
+        If AllLines.Any(Function(o) o.SeatNo = iSeatNo AndAlso o.LineType = cTransItem.eLineTypes.eItem AndAlso Not o.ErrorCorrected) Then Return False
+        Dim bRemoved As Boolean = m_colSeats.Remove(iSeatNo)
+        If bRemoved AndAlso CurrentSeatNo = iSeatNo Then CurrentSeatNo = 0
+        Return bRemoved
+    End Function
+
+    ' The seats that hold items: a bill each when the sale is split by seat.
+    Public ReadOnly Property BillsFromSeats As Integer
+        Get
+            Return ItemLines(False).Where(Function(o) o.SeatNo > 0).Select(Function(o) o.SeatNo).Distinct.Count
+        End Get
+    End Property
+#End Region
+
 End Class

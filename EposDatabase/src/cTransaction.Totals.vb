@@ -89,6 +89,10 @@ Partial Public Class cTransaction
         Return Totals(LinesOf(iTransPos))
     End Function
 
+    Public Function GetTotalsForTransPos(ByVal iTransPos As Integer) As cGetTotalsResult
+        Return GetTotalsByTransPOS(iTransPos)
+    End Function
+
     Private Function Totals(ByVal arrLines As List(Of cTransItem)) As cGetTotalsResult
         Dim objRet As New cGetTotalsResult
         Dim dMainMedia As Double = 0

@@ -97,6 +97,33 @@ Public Class cTransactionItems
             End Get
         End Property
 
+        Public ReadOnly Property OpeningCashBalance As Double
+            Get
+                Return m_dOpeningCash
+            End Get
+        End Property
+
+        ' Spent today on the card, this sale's spend on it included, and what the daily limit leaves.
+        Public ReadOnly Property TodaysTotalSpend As Double
+            Get
+                Return Math.Round(m_dTodaysTotalSpend + m_dUsedCash, 2)
+            End Get
+        End Property
+
+        Public ReadOnly Property BalanceRemainingToday As Double
+            Get
+                Return Math.Max(0, Math.Round(m_dMaxDailySpend - TodaysTotalSpend, 2))
+            End Get
+        End Property
+
+        ' The period the cash allowance runs for (CashPeriod 0 to 3).
+        Public ReadOnly Property CashPeriodString As String
+            Get
+                Dim arrPeriods() As String = {"Daily", "Weekly", "Monthly", "Yearly"}
+                Return cUsrTxt.Txt(If(CashPeriod >= 0 AndAlso CashPeriod < arrPeriods.Length, arrPeriods(CashPeriod), "Daily"))
+            End Get
+        End Property
+
         Public ReadOnly Property NoActivationDetails As Boolean
             Get
                 Return ActivationCode.Length = 0
