@@ -312,6 +312,8 @@ CREATE TABLE EFTDevices (
     Flags1 INTEGER,
     IntegrationVersion INTEGER,
     IPAddress TEXT,
+    LastLoggedInPass TEXT,
+    LastLoggedInUser TEXT,
     LogoffType INTEGER,
     MgrPin TEXT,
     PaySenseTerminal INTEGER,

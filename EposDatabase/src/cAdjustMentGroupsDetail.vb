@@ -47,6 +47,29 @@ Public Class cAdjustMentGroupsDetail
         RemoveCacheRec(iAdjustMentNo)
     End Sub
 
+    ''' <summary>Deletes the group's lines of that link type and offset.</summary>
+    Public Function DeleteLine(ByVal objAdjustMentNo As Object, ByVal eType As cAdjustMentGroupsDetailRec.enumLinkType, ByVal lLinkOffset As Long) As Boolean
+        RemoveCacheRec(objAdjustMentNo)
+        Return Query("DELETE FROM " & TableName & " WHERE AdjustMentNo=@p0 AND LinkType=@p1 AND LinkOffset=@p2", False, CLng(objAdjustMentNo), CInt(eType), lLinkOffset)
+    End Function
+
+    ''' <summary>
+    ''' True when the PLU (with the modifier) is in the group's basket and not excluded from it. szBasket
+    ''' gets the group's description; with bLog the answer is logged.
+    ''' </summary>
+    Public Function BelongsToBasket(ByVal iAdjustMentNo As Integer, ByVal objPlu As cPluRec, ByVal iModifierNo As Integer, ByRef szBasket As String, ByVal bLog As Boolean, ByVal szAppPath As String) As Boolean
+        szBasket = New cAdjustMentGroups().GetDescription(iAdjustMentNo)
+        Dim objGroup As cAdjustMentGroupsDetailCacheRec = FindCache(iAdjustMentNo)
+        If objGroup Is Nothing OrElse objPlu Is Nothing Then Return False
+        Dim lMajorGroup As Long = 0
+        Dim objSalesGroup As cSalesGroupRec = New cSalesGroups().FindCache(objPlu.m_iSalesGroup)
+        If objSalesGroup IsNot Nothing Then lMajorGroup = objSalesGroup.m_iMajorGroup
+        Dim objStatus As cAdjustMentGroupsDetailCacheRec.cBasketStatus = objGroup.BelongsToBasket(objPlu.m_lPluNo, objPlu.m_iSalesGroup, lMajorGroup, iModifierNo)
+        Dim bIn As Boolean = objStatus.m_eInGroup <> cAdjustMentGroupsDetailRec.enumLinkType.eNone AndAlso Not objStatus.m_bExclude
+        If bLog Then cLog.Log(szAppPath, cLog.eLogType.CustomReports, "Plu " & objPlu.m_lPluNo & If(bIn, " In", " Not In") & " Basket " & iAdjustMentNo & " " & szBasket)
+        Return bIn
+    End Function
+
     ''' <summary>Makes current the group's line of that link type and offset; False when there is none.</summary>
     Public Function FindLine(ByVal objAdjustMentNo As Object, ByVal eType As cAdjustMentGroupsDetailRec.enumLinkType, ByVal lLinkOffset As Long) As Boolean
         Return MoveToMatch(Me, Function(objRs) objRs.LongValue("AdjustMentNo") = CLng(objAdjustMentNo) AndAlso objRs.IntValue("LinkType") = eType AndAlso objRs.LongValue("LinkOffset") = lLinkOffset)

@@ -24,6 +24,14 @@ Public Class cBarcodes
         Return m_objCache.Find(szBarCode)
     End Function
 
+    ''' <summary>Deletes the bar code's row (by its ID, else by its text).</summary>
+    Public Function DeleteBarCode(ByVal objRec As cBarcodeRec) As Boolean
+        If objRec Is Nothing Then Return False
+        m_objCache.Clear()
+        If objRec.m_lID > 0 Then Return Query("DELETE FROM " & TableName & " WHERE ID=@p0", False, objRec.m_lID)
+        Return Query("DELETE FROM " & TableName & " WHERE BarCode=@p0", False, objRec.m_szBarCode)
+    End Function
+
     ''' <summary>Every barcode that starts with szBarCode.</summary>
     Public Function FindBarCodes(ByVal szBarCode As String) As ArrayList
         Dim arrRecs As New ArrayList

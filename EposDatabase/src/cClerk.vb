@@ -8,6 +8,48 @@ Public Class cClerk
         MyBase.New("Clerks")
     End Sub
 
+    ''' <summary>The fields the clerk list can be filtered by (security level, till location).</summary>
+    Public ReadOnly Property ClerkFilterFields() As ArrayList
+        Get
+            Return New ArrayList From {New cFilterField With {.m_szFieldName = "SecurityLevel", .m_szDesc = "Security Level"},
+                                       New cFilterField With {.m_szFieldName = "OnlyAllowedOnPosLocation", .m_szDesc = "Location"}}
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Lists the clerks whose security level is lSecurityLevel or above (0 lists all) and, with a filter field,
+    ''' whose szFilterField is szFilterValue: column 1 the clerk number, 2 the name, ItemData the number.
+    ''' </summary>
+    Public Sub InitProgramViewWithSecurity(ByVal objList As CustomControl.RoundedListview, ByVal eProgNo As cProgramItems.enumProgramOptions,
+                                           ByVal szFilterField As String, ByVal szFilterValue As String, ByVal szAppPath As String, ByVal lSecurityLevel As Long)
+        objList.ClearItems()
+        Dim objRs As New cClerk
+        objRs.OrderBy = "ClerkID"
+        If objRs.Find(String.Empty, True) Then
+            Do While Not objRs.EOF
+                Dim bShow As Boolean = objRs.LongValue("SecurityLevel") >= lSecurityLevel
+                If bShow AndAlso Not String.IsNullOrEmpty(szFilterField) Then bShow = String.Equals(objRs.GetField(szFilterField, String.Empty).ToString(), If(szFilterValue, String.Empty), StringComparison.OrdinalIgnoreCase)
+                If bShow Then
+                    Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+                    objItem.SetItem(1, 1, objRs.LongValue("ClerkID"))
+                    objItem.SetItem(2, 1, objRs.StringValue("Description"))
+                    objItem.ItemData = objRs.LongValue("ClerkID")
+                    objList.AddItem(objItem)
+                End If
+                objRs.MoveNext()
+            Loop
+        End If
+        objRs.Close()
+    End Sub
+
+    ''' <summary>Deletes the current row (a clerk); False when there is none.</summary>
+    Public Function Delete() As Boolean
+        If EOF Then Return False
+        Dim lClerkID As Long = LongValue("ClerkID")
+        m_objCache.Clear()
+        Return Query("DELETE FROM " & TableName & " WHERE ClerkID=@p0", False, lClerkID)
+    End Function
+
     Public Overrides Sub Cache()
         m_objCache.Load()
     End Sub

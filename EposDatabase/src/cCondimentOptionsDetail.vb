@@ -11,4 +11,9 @@ Public Class cCondimentOptionsDetail
         Return Color.FromArgb(IntValue(szField))
     End Function
 
+    ''' <summary>Deletes the keys of option list lOffset.</summary>
+    Public Function DeleteDet(ByVal lOffset As Long) As Boolean
+        Return Query("DELETE FROM " & TableName & " WHERE Offset=@p0", False, lOffset)
+    End Function
+
 End Class

@@ -32,4 +32,9 @@ Public Class cCondimentOptionsSections
         Return Color.FromArgb(IntValue(szField))
     End Function
 
+    ''' <summary>Deletes the sections of option list lOffset.</summary>
+    Public Function DeleteDet(ByVal lOffset As Long) As Boolean
+        Return Query("DELETE FROM " & TableName & " WHERE Offset=@p0", False, lOffset)
+    End Function
+
 End Class

@@ -56,6 +56,8 @@ Public Class cEFTDeviceRec
     Public Property DisableCancelTransaction As Boolean
     Public Property DisableNewTransaction As Boolean
     Public Property SendOffLineTransactionsAtBootEOD As Boolean
+    ''' <summary>No "Transaction Complete" pause before the card payment screen closes.</summary>
+    Public Property DisableChipAndPinConfirm As Boolean
     ''' <summary>What the device last said when it could not be reached, and the address it was last reached on.</summary>
     Public Property DeviceConnectError As String = String.Empty
     Public Property LastConnectedIp As String = String.Empty
@@ -98,6 +100,9 @@ Public Class cEFTDeviceRec
         DisableCancelTransaction = BitSet(lFlags, 8)
         DisableNewTransaction = BitSet(lFlags, 9)
         SendOffLineTransactionsAtBootEOD = BitSet(lFlags, 10)
+        DisableChipAndPinConfirm = BitSet(lFlags, 11)
+        LastLoggedInUser = objRs.StringValue("LastLoggedInUser")
+        LastLoggedInPass = objRs.StringValue("LastLoggedInPass")
     End Sub
 
     ''' <summary>The device's address, this computer when none is set.</summary>

@@ -109,7 +109,7 @@ Public Class cEFTDevices
     ''' <summary>The option each bit of an EFT device's Flags1 holds, bit 1 first (read by cEFTDeviceRec).</summary>
     Private Shared ReadOnly m_arrFlags1() As String = {"Prompt For Cash Back", "Confirm Cash Back", "Prompt For EFT Customer Receipt", "Prompt For EFT Merchant Receipt",
         "Prompt For Gratuity On POS", "Prompt For Gratuity On PED", "Prompt For Customer Present", "Disable Cancel Transaction", "Disable New Transaction",
-        "Send Off Line Transactions At Boot And EOD"}
+        "Send Off Line Transactions At Boot And EOD", "Disable Chip And Pin Confirm"}
 
     Private Shared ReadOnly m_objCache As New cTableCache(Of cEFTDeviceRec)(Function() New cEFTDevices, Function(objRec) objRec.m_EFTNo, Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
 
@@ -167,6 +167,22 @@ Public Class cEFTDevices
     ''' <summary>The receipt pickup folders of the devices that have one.</summary>
     Public Function GetAllPrinterPickupFolders() As ArrayList
         Return New ArrayList(GetAllDevices().Cast(Of cEFTDeviceRec).Where(Function(objRec) objRec.PrinterPickupFolder.Length > 0).Select(Function(objRec) objRec.PrinterPickupFolder).Distinct().ToList())
+    End Function
+
+    ''' <summary>Keeps the user and password device lEFTNo was last logged on with (its row and the cached record).</summary>
+    Public Function SetUserPass(ByVal lEFTNo As Long, ByVal szUser As String, ByVal szPass As String) As Boolean
+        Dim objRec As cEFTDeviceRec = FindDevice(lEFTNo)
+        If objRec IsNot Nothing Then
+            objRec.LastLoggedInUser = szUser
+            objRec.LastLoggedInPass = szPass
+        End If
+        Dim objRs As New cEFTDevices
+        If Not MoveToRow(objRs, "EFTNo", lEFTNo) Then Return False
+        objRs.SetFields("LastLoggedInUser", szUser)
+        objRs.SetFields("LastLoggedInPass", szPass)
+        Dim bResult As Boolean = objRs.Update()
+        objRs.Close()
+        Return bResult
     End Function
 
     Public Sub InitCombo(ByVal objCombo As CustomControl.ComboBoxEx, ByVal szNoneText As String)

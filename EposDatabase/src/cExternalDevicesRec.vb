@@ -37,6 +37,45 @@ Public Class cExternalDevicesRec
         StringData1 = objRs.StringValue("StringData1")
     End Sub
 
+    ''' <summary>The device's network address (m_szIPAddress).</summary>
+    Public Property IPAddress As String
+        Get
+            Return m_szIPAddress
+        End Get
+        Set(ByVal value As String)
+            m_szIPAddress = If(value, String.Empty)
+        End Set
+    End Property
+
+    ''' <summary>Writes the settings to the device type's row of ExternalDevices (adding the row when there is none).</summary>
+    Public Function UpdateDatabase() As Boolean
+        Dim objRs As New cExternalDevices
+        If MoveToRow(objRs, "DeviceType", CInt(m_eDeviceType)) Then
+            objRs.Edit()
+        Else
+            objRs.AddNew()
+            objRs.SetFields("DeviceType", m_eDeviceType)
+        End If
+        objRs.SetFields("CommsMode", m_eCommsMode)
+        objRs.SetFields("ComPort", m_iComPort)
+        objRs.SetFields("BaudRate", m_iBaudRate)
+        objRs.SetFields("DataBits", m_iDataBits)
+        objRs.SetFields("Parity", m_eParity)
+        objRs.SetFields("StopBits", m_eStopBits)
+        objRs.SetFields("DtrEnable", m_bDTREnable)
+        objRs.SetFields("RTSEnable", m_bRTSEnable)
+        objRs.SetFields("CDPort", m_iCDPort)
+        objRs.SetFields("USBPort", m_iUSBPort)
+        objRs.SetFields("IPAddress", m_szIPAddress)
+        objRs.SetFields("IPPort", m_iIPPort)
+        objRs.SetFields("CardTagAsHex", m_bCardTagAsHex)
+        objRs.SetFields("OPOSPort", OPOSPort)
+        objRs.SetFields("StringData1", StringData1)
+        Dim bResult As Boolean = objRs.Update()
+        objRs.Close()
+        Return bResult
+    End Function
+
     ''' <summary>The port the device is on, the same text for two devices on one port: "COM3", "USB1", "192.168.1.5:9100" or the OPOS name.</summary>
     Public ReadOnly Property PortKey() As String
         Get

@@ -27,6 +27,16 @@ Public Class cIRCFile
         Return Query("SELECT * FROM IRC WHERE EcrNo = @p0", bReadOnly, iEcrNo) AndAlso Not EOF
     End Function
 
+    ''' <summary>Removes the terminal's rows from the IRC file: how many there were (-1 when the delete failed).</summary>
+    Public Function RemoveTerminal(ByVal iEcrNo As Integer) As Long
+        Dim lCount As Long = 0
+        If Query("SELECT COUNT(*) AS RowCount FROM IRC WHERE EcrNo = @p0", True, iEcrNo) AndAlso Not EOF Then lCount = LongValue("RowCount")
+        Close()
+        m_objCache.Clear()
+        If Not Query("DELETE FROM IRC WHERE EcrNo = @p0", False, iEcrNo) Then Return -1
+        Return lCount
+    End Function
+
     ''' <summary>The terminal, Nothing when the file holds none.</summary>
     Public Function FindCache(ByVal lEcrNo As Long) As cECRRec
         Return m_objCache.Find(lEcrNo)

@@ -22,6 +22,11 @@ Public Class cMediaPrompGroupsHead
         MyBase.New("MediaPromptGroupsHead")
     End Sub
 
+    ''' <summary>The prompt group (Nothing when there is none).</summary>
+    Public Function FindCache(ByVal lPromptGroupNo As Long) As cMediaPrompGroupsHeadRec
+        Return m_objCache.Find(lPromptGroupNo)
+    End Function
+
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
         m_objCache.Clear()
     End Sub

@@ -110,6 +110,38 @@ Public Class cMediaRec
         Return CType(MemberwiseClone(), cMediaRec)
     End Function
 
+    ''' <summary>dPayment rounded up (away from zero) to the next multiple of dStep; a multiple stays as it is.</summary>
+    Private Function TenderAmountNext(ByVal dPayment As Double, ByVal dStep As Decimal) As Double
+        Dim dValue As Decimal = CDec(dPayment)
+        Dim dUp As Decimal = Math.Ceiling(Math.Abs(dValue) / dStep) * dStep
+        Return CDbl(If(dValue < 0, -dUp, dUp))
+    End Function
+
+    ''' <summary>The exact amount to pay in this media, rounded as its MediaRounding says; dRemainder gets what the rounding added.</summary>
+    Public Function TenderAmountExact(ByVal dPayment As Double, ByRef dRemainder As Double, ByVal bNegative As Boolean) As Double
+        Return CDbl(HandleRounding(CDec(dPayment), dRemainder, bNegative))
+    End Function
+
+    ''' <summary>The amount to pay rounded up to the next 10 (in hundredths of the currency: 0.10).</summary>
+    Public Function TenderAmountNext10(ByVal dPayment As Double, ByVal bNegative As Boolean) As Double
+        Return TenderAmountNext(dPayment, 0.1D)
+    End Function
+
+    ''' <summary>The amount to pay rounded up to the next 100 hundredths (1.00).</summary>
+    Public Function TenderAmountNext100(ByVal dPayment As Double, ByVal bNegative As Boolean) As Double
+        Return TenderAmountNext(dPayment, 1D)
+    End Function
+
+    ''' <summary>The amount to pay rounded up to the next 500 hundredths (5.00).</summary>
+    Public Function TenderAmountNext500(ByVal dPayment As Double, ByVal bNegative As Boolean) As Double
+        Return TenderAmountNext(dPayment, 5D)
+    End Function
+
+    ''' <summary>The amount to pay rounded up to the next 1000 hundredths (10.00).</summary>
+    Public Function TenderAmountNext1000(ByVal dPayment As Double, ByVal bNegative As Boolean) As Double
+        Return TenderAmountNext(dPayment, 10D)
+    End Function
+
     ''' <summary>A media type in words.</summary>
     Public Shared Function TypeString(ByVal eType As eNumMediaTypes) As String
         Return EnumText(eType)
