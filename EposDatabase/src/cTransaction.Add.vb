@@ -262,6 +262,30 @@ Partial Public Class cTransaction
         Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
     End Function
 
+    ' A hotel room's balance settled at the till: the line takes the balance the guest pays.
+    Public Sub AddRoomSettleMentBalance(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal szRoomNo As String,
+                                        ByVal szSiteID As String, ByVal szBookingRef As String, ByVal iPersonID As Integer, ByVal iEventModuleID As Integer,
+                                        ByVal szAreaID As String, ByVal szGuestName As String, ByVal szFolioID As String, ByVal dRoomBalance As Double,
+                                        ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen,
+                                        ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice,
+                                        ByVal lBookingRef As Long, ByVal dBalance As Double, ByVal lRoomsSiteIdOffset As Long)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.RoomSettlement, cUsrTxt.Txt("Room") & " " & szRoomNo & " " & szGuestName, dRoomBalance, objCurrentClerk, objThisEcr)
+        With objItem
+            .RoomNo = szRoomNo
+            .RoomsSiteID = szSiteID
+            .BookingRef = If(lBookingRef > 0, lBookingRef.ToString, szBookingRef)
+            .RoomsPersonID = iPersonID
+            .RoomsEventModuleID = iEventModuleID
+            .RoomsAreaID = szAreaID
+            .RoomDescription = szGuestName
+            .RoomFolioID = szFolioID
+            .CardBalance = dBalance
+            .RoomSiteIdOffset = lRoomsSiteIdOffset
+            .AllowErrorCorrect = False
+        End With
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
+    End Sub
+
 #End Region
 
 End Class

@@ -333,6 +333,30 @@ Partial Public Class cTransaction
         Return dBefore <> TotalToPay()
     End Function
 
+    ' The sale is subtotalled: its items are marked as subtotalled (correcting one then needs the
+    ' right to) and a line shows the subtotal (it adds nothing; it goes when the subtotal does).
+    Public Sub AddSubTotal(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
+                           ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast,
+                           ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay, ByVal objCCTVDevice As cCCTVDevice)
+        RemoveSubTotalLine(objJournal)
+        For Each objLine As cTransItem In ItemLines(False)
+            objLine.SubTotalPerformed = True
+        Next
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.SubtotalLine, cUsrTxt.Txt("SUBTOTAL"), CDbl(TotalToPay()), objCurrentClerk, objThisEcr, 1, False)
+        objItem.AllowErrorCorrect = False
+        objItem.QuantityColoumHidden = True
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
+        DoneSubTotal = True
+        NewSubTotalItemsAdded = False
+        cLog.Log(szAppPath, eLogType, "AddSubTotal " & TransactionGUID & " " & objItem.TotalValue)
+    End Sub
+
+    Private Sub RemoveSubTotalLine(ByVal objJournal As CustomControl.CustomJournal)
+        For Each objLine As cTransItem In Lines.Where(Function(o) o.LineType = cTransItem.eLineTypes.SubtotalLine).ToList
+            RemoveItem(objJournal, objLine, False, Nothing)
+        Next
+    End Sub
+
     ' The adjustments given for the covers are worked out again after the covers changed.
     Public Sub CalcOnCoversAdjustments(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
                                        ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen,

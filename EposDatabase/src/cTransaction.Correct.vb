@@ -180,6 +180,7 @@ Partial Public Class cTransaction
                                         Optional ByVal objMediaItem As cTransItem = Nothing, Optional ByVal objCurrentClerk As cClerkRec = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing,
                                         Optional ByVal bDontRemoveSubTotalAdjustments As Boolean = False, Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing, Optional ByVal objRearDisplay As cRearDisplay = Nothing,
                                         Optional ByVal objCCTVDevice As cCCTVDevice = Nothing) As Boolean
+        RemoveSubTotalLine(objJournal)
         If bDontRemoveSubTotalAdjustments Then Return False
         Dim objAdjustments As New cAdjustments
         Dim arrLines As List(Of cTransItem) = AdjustmentLines.Where(Function(o) o.SubTotalAppliedAdjustment).Where(Function(o)

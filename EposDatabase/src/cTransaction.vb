@@ -34,6 +34,13 @@ Public Class cTransaction
         Public Property TotalItems As Double
         Public Property ItemsSold As Integer
 
+        ' Condiments were chosen for each of the main item's quantity ("2 of 3" until the third).
+        Public ReadOnly Property Complete As Boolean
+            Get
+                Return ItemsSold >= Math.Max(1, TotalItems)
+            End Get
+        End Property
+
         ' Condiment mode ends: nothing is being chosen any more.
         Public Sub Reset()
             MainPluKey = String.Empty
