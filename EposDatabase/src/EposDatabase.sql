@@ -368,6 +368,33 @@ CREATE TABLE ExternalDevices (
     USBPort INTEGER,
 );
 
+CREATE TABLE FiscalisationClientID (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClientId TEXT,
+    EcrNo INTEGER,
+    IdType INTEGER,
+    Location TEXT,
+    SearchText TEXT,
+    TssInit BIT,
+);
+
+CREATE TABLE FiscalisationErrors (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClientId TEXT,
+    DocNo TEXT,
+    DocRevision INTEGER,
+    DocStartTime INTEGER,
+    DocType INTEGER,
+    ErrorMessage TEXT,
+    FileName TEXT,
+);
+
+CREATE TABLE FiscalisationVatId (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Rate DOUBLE,
+    VatId INTEGER,
+);
+
 CREATE TABLE FunctionBarDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
