@@ -7,6 +7,67 @@ Partial Public Class cEPOSFileImportRequests
     Inherits cSoapServiceBase
 
     Partial Public Class EcrRecord
+        Private _szOSVersion As String
+        Private _commsStatus As CommsState
+        Private _windowsUpdStatus As WindowsUpdateStatus
+        Private _latestFramework As String
+        Private _overrideGlobalFlagsReceipt As Boolean
+        Private _loyaltyDataToSend As Long
+        Private _appType As ApplicationType
+        Private _computerID As String
+        Private _companyCode As String
+        Private _locationCode As String
+        Private _terminalNo As Long
+        Private _description As String
+        Private _iPAddress As String
+        Private _hostName As String
+        Private _receiptPrinter As Long
+        Private _isMaster As Boolean
+        Private _posLocation As Integer
+        Private _defaultKeyboardLevel As Integer
+        Private _defaultPriceLevel As Integer
+        Private _defaultFloorPlanLevel As Integer
+        Private _clerkTimeout As Integer
+        Private _vLanNo As Integer
+        Private _ecrModel As Long
+        Private _enabledKPS As Long
+        Private _enabledKVS As Long
+        Private _flags1 As Long
+        Private _flags2 As Long
+        Private _localRange As String
+        Private _defaultSeatArea As Long
+        Private _quickServiceTopKeyboard As Long
+        Private _quickServiceBottomKeyboard As Long
+        Private _defaultFunctionBarPage As Integer
+        Private _screenSaverStartTime As Integer
+        Private _floorPlanScreenSaverLevel As Integer
+        Private _defaultPaymentScreenPage As Integer
+        Private _buttonStyle As Integer
+        Private _clerkLogoffAfterSale As Integer
+        Private _compulsoryTables As Integer
+        Private _clerkLogonLoadsTablePlan As Integer
+        Private _billManagerMedia As Integer
+        Private _windowsScreenSaverEnabled As Boolean
+        Private _defaultEFTDevice As Integer
+        Private _eFTUserID As String
+        Private _eFTUserPin As String
+        Private _accountNo As String
+        Private _accountID As String
+        Private _licenceNo As Long
+        Private _currentVersion As String
+        Private _platform As PlatformType
+        Private _multiAddressesDetected As Boolean
+        Private _businessDate As Date
+        Private _broadCastAddress As String
+        Private _mBDiskFree As Integer
+        Private _lastPostingError As String
+        Private _appStartTime As Date
+        Private _salesDataToSend As Long
+        Private _posMode As Integer
+        Private _keyGap As Integer
+        Private _billManagerPrinterNo As Integer
+        Private _receiptHeaderText As String()
+
 
         ''' <summary>
         ''' Every String property of EcrRecord follows this pattern. The setter stores the value

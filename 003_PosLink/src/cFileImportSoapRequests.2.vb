@@ -224,11 +224,11 @@ Partial Public Class cFileImportSoapRequests
         Return m_objService.GetStockItems(sCompanyCode, sLocation, lAfterID, lGetCount, bInUseOnly, lCategory, lLevelNum)
     End Function
 
-    Public Function GetProgram(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal szTable As String, ByVal szWhere As String, ByVal iRecordLimit As Integer, ByVal iLastID As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal szEncoding As String) As EposFileImportService.cGetProgramResult
+    Public Function GetProgram(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal szTable As String, ByVal szWhere As String, ByVal iRecordLimit As Integer, ByVal iLastID As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType, ByVal szEncoding As String) As SoapApis.FileImport.GetProgramResult
         Return m_objService.GetProgram(szCompanyCode, szLocation, iTerminalNo, szUserName, szPassword, szTable, szWhere, iRecordLimit, iLastID, eAppType, szEncoding)
     End Function
 
-    Public Function CheckForImageUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cCheckForImagesUpdatesResult
+    Public Function CheckForImageUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType) As SoapApis.FileImport.CheckForImagesUpdatesResult
         Return m_objService.CheckForImageUpdates(sCompanyCode, szUserName, szPassword, sLocation, lTerminalNo, eAppType)
     End Function
 
@@ -236,13 +236,13 @@ Partial Public Class cFileImportSoapRequests
     ''' Method, URL, headers, body and content type are forwarded as strings without checks. The
     ''' outcome comes back as a cProxyRequestResult, not as an HTTP response.
     ''' </summary>
-    Public Function ProxyRequest(ByVal szCompanyCode As String, ByVal szMethod As String, ByVal szURL As String, ByVal arrHeaders() As EposFileImportService.cHeaderInfo, ByVal szDataToPost As String, ByVal szContextType As String, ByVal szAccept As String) As EposFileImportService.cProxyRequestResult
+    Public Function ProxyRequest(ByVal szCompanyCode As String, ByVal szMethod As String, ByVal szURL As String, ByVal arrHeaders() As SoapApis.FileImport.HeaderInfo, ByVal szDataToPost As String, ByVal szContextType As String, ByVal szAccept As String) As SoapApis.FileImport.ProxyRequestResult
 
         Return m_objService.ProxyRequest(szCompanyCode, szMethod, szURL, arrHeaders, szDataToPost, szContextType, szAccept)
 
     End Function
 
-    Public Function CheckForUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType) As EposFileImportService.cCheckForUpdatesResult
+    Public Function CheckForUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As SoapApis.FileImport.eApplicationType) As SoapApis.FileImport.CheckForUpdatesResult
         Return m_objService.CheckForUpdates(sCompanyCode, szUserName, szPassword, sLocation, lTerminalNo, eAppType)
     End Function
 

@@ -2,13 +2,18 @@ Imports System.Text
 Imports EposDatabase
 Imports System.Net.WebRequestMethods
 
+''' <summary>
+''' Base of the web-service clients: credentials, options and exception flags; the REST token and
+''' requests come from cWebServiceBase, whose credential fields the properties here read and set.
+''' </summary>
 Public Class cSoapServiceBase
+    Inherits cWebServiceBase
+
     Private m_bDisableKeepAliveService As Boolean
     Private m_iTimeOutSeconds As Integer
     Private m_bSendChunked As Boolean
 
     Private m_szComputerID As String
-    Private m_szAppPath As String = String.Empty
     Private m_szURL As String = String.Empty
     Private m_bExceptionOccured As Boolean = False
     Private m_bMethodNotFoundException As Boolean = False
@@ -20,14 +25,10 @@ Public Class cSoapServiceBase
     Private m_bSSLError As Boolean = False
     Private m_bTLSError As Boolean = False
     Private m_bKeepAliveException As Boolean = False
-    Private m_szLastException As String = String.Empty
-    Private m_szLocationCode As String = ""
-    Private m_szCompanyCode As String = ""
     Private m_iTerminalNo As Integer
-    Private m_szUserName As String = ""
-    Private m_szPassword As String = ""
-    Private m_szVersionString As String = String.Empty
-    Private m_objProxy As cProxy.cGetProxyResult = Nothing
+    Protected m_objProxy As cProxy.cGetProxyResult = Nothing
+    ''' <summary>The log a request class writes to.</summary>
+    Protected m_eLogId As cLog.eLogType
 
     Public Sub New()
     End Sub
@@ -144,14 +145,14 @@ Public Class cSoapServiceBase
 
     Public Property LocationCode() As String
         Get
-            If m_szLocationCode Is Nothing Then
+            If m_szLocation Is Nothing Then
                 Return String.Empty
             Else
-                Return m_szLocationCode
+                Return m_szLocation
             End If
         End Get
         Set(value As String)
-            m_szLocationCode = value
+            m_szLocation = value
         End Set
     End Property
 
@@ -341,6 +342,23 @@ Public Class cSoapServiceBase
             m_bDisableKeepAliveService = value
         End Set
     End Property
+
+    ''' <summary>Keep the service's connection open between calls (the inverse of DisableKeepAliveOnWebServices).</summary>
+    Public Property KeepAliveService As Boolean
+        Get
+            Return Not m_bDisableKeepAliveService
+        End Get
+        Set(value As Boolean)
+            m_bDisableKeepAliveService = Not value
+        End Set
+    End Property
+
+    ''' <summary>A call came back: the internet comms status reads OK again.</summary>
+    Protected Sub InternetBackOnLine()
+        If gblOptions.objInternetCommsStatus IsNot Nothing AndAlso gblOptions.objInternetCommsStatus.CommsOK = False Then
+            gblOptions.objInternetCommsStatus.CommsOK = True
+        End If
+    End Sub
 
     Public Property SendChunked As Boolean
         Get

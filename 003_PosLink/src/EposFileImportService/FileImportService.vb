@@ -243,27 +243,27 @@ Namespace EposFileImportService
         End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.jalnodex.co.uk/FileImportService/GetProgram", RequestNamespace:="http://www.jalnodex.co.uk/FileImportService", ResponseNamespace:="http://www.jalnodex.co.uk/FileImportService", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function GetProgram(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal szTable As String, ByVal szWhere As String, ByVal iRecordLimit As Integer, ByVal iLastID As Long, ByVal eAppType As eApplicationType, ByVal szEncoding As String) As cGetProgramResult
+        Public Function GetProgram(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szUserName As String, ByVal szPassword As String, ByVal szTable As String, ByVal szWhere As String, ByVal iRecordLimit As Integer, ByVal iLastID As Long, ByVal eAppType As eApplicationType, ByVal szEncoding As String) As GetProgramResult
             Dim results() As Object = Me.Invoke("GetProgram", New Object() {szCompanyCode, szLocation, iTerminalNo, szUserName, szPassword, szTable, szWhere, iRecordLimit, iLastID, eAppType, szEncoding})
-            Return CType(results(0), cGetProgramResult)
+            Return CType(results(0), GetProgramResult)
         End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.jalnodex.co.uk/FileImportService/CheckForImageUpdates", RequestNamespace:="http://www.jalnodex.co.uk/FileImportService", ResponseNamespace:="http://www.jalnodex.co.uk/FileImportService", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function CheckForImageUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As eApplicationType) As cCheckForImagesUpdatesResult
+        Public Function CheckForImageUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As eApplicationType) As CheckForImagesUpdatesResult
             Dim results() As Object = Me.Invoke("CheckForImageUpdates", New Object() {sCompanyCode, szUserName, szPassword, sLocation, lTerminalNo, eAppType})
-            Return CType(results(0), cCheckForImagesUpdatesResult)
+            Return CType(results(0), CheckForImagesUpdatesResult)
         End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.jalnodex.co.uk/FileImportService/ProxyRequest", RequestNamespace:="http://www.jalnodex.co.uk/FileImportService", ResponseNamespace:="http://www.jalnodex.co.uk/FileImportService", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function ProxyRequest(ByVal szCompanyCode As String, ByVal szMethod As String, ByVal szURL As String, ByVal arrHeaders As cHeaderInfo(), ByVal szDataToPost As String, ByVal szContextType As String, ByVal szAccept As String) As cProxyRequestResult
+        Public Function ProxyRequest(ByVal szCompanyCode As String, ByVal szMethod As String, ByVal szURL As String, ByVal arrHeaders As HeaderInfo(), ByVal szDataToPost As String, ByVal szContextType As String, ByVal szAccept As String) As ProxyRequestResult
             Dim results() As Object = Me.Invoke("ProxyRequest", New Object() {szCompanyCode, szMethod, szURL, arrHeaders, szDataToPost, szContextType, szAccept})
-            Return CType(results(0), cProxyRequestResult)
+            Return CType(results(0), ProxyRequestResult)
         End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.jalnodex.co.uk/FileImportService/CheckForUpdates", RequestNamespace:="http://www.jalnodex.co.uk/FileImportService", ResponseNamespace:="http://www.jalnodex.co.uk/FileImportService", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function CheckForUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As eApplicationType) As cCheckForUpdatesResult
+        Public Function CheckForUpdates(ByVal sCompanyCode As String, ByVal szUserName As String, ByVal szPassword As String, ByVal sLocation As String, ByVal lTerminalNo As Long, ByVal eAppType As eApplicationType) As CheckForUpdatesResult
             Dim results() As Object = Me.Invoke("CheckForUpdates", New Object() {sCompanyCode, szUserName, szPassword, sLocation, lTerminalNo, eAppType})
-            Return CType(results(0), cCheckForUpdatesResult)
+            Return CType(results(0), CheckForUpdatesResult)
         End Function
 
     End Class
@@ -396,35 +396,6 @@ Namespace EposFileImportService
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
     Partial Public Class cImageFileList
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class cGetProgramResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class cCheckForImagesUpdatesResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class cProxyRequestResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class cCheckForUpdatesResult
-    End Class
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.jalnodex.co.uk/FileImportService")>  _
-    Partial Public Class cHeaderInfo
-
-        Public m_szName As String
-
-        Public m_szVal As String
     End Class
 
 End Namespace
