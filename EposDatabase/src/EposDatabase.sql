@@ -628,6 +628,7 @@ CREATE TABLE LocationsRestrict (
 );
 
 CREATE TABLE LoyaltyBonusOffer (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AdjustmentGroup INTEGER,
     ApplyToScheme INTEGER,
     BonusType INTEGER,
@@ -643,6 +644,7 @@ CREATE TABLE LoyaltyBonusOffer (
 );
 
 CREATE TABLE LoyaltyScheme (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AddPointsOnRedeem BIT,
     AdjustmentNo INTEGER,
     AmountSpent DOUBLE,
@@ -655,7 +657,7 @@ CREATE TABLE LoyaltyScheme (
     LoyaltySchemeType INTEGER,
     MaxCreditLimit DOUBLE,
     MaxDailySpend DOUBLE,
-    MaxPoints TEXT,
+    MaxPoints DOUBLE,
     MaxPointsPerTrans DOUBLE,
     MaxRedeemPerTrans DOUBLE,
     Message1 TEXT,
@@ -683,7 +685,21 @@ CREATE TABLE LoyaltyScheme (
     SchemeRule2 INTEGER,
 );
 
+CREATE TABLE LoyaltySchemeCardRange (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CardFrom INTEGER,
+    CardTo INTEGER,
+    SchemeNo INTEGER,
+);
+
+CREATE TABLE LoyaltySchemeStampOffers (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    LoyaltyStampOffset INTEGER,
+    SchemeNo INTEGER,
+);
+
 CREATE TABLE LoyaltyStampCardHeader (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
     MaxRewardMethod INTEGER,
     MaxRewardPerVisit INTEGER,
@@ -696,6 +712,20 @@ CREATE TABLE LoyaltyStampCardHeader (
     RewardVaildDays INTEGER,
     StampDescription TEXT,
     TotalStamps INTEGER,
+);
+
+CREATE TABLE LoyaltyStampCardQualifyItems (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ItemOffset INTEGER,
+    ItemType INTEGER,
+    Offset INTEGER,
+);
+
+CREATE TABLE LoyaltyStampCardRewards (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Adjustment INTEGER,
+    Offset INTEGER,
+    StampPos INTEGER,
 );
 
 CREATE TABLE MacroDet (
