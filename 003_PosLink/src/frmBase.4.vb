@@ -312,6 +312,277 @@ Partial Public Class frmBase
     Private Delegate Function DelegateShowMsgBox(szTitle As String, szMessage As String, iTimeOut As Integer, iButtons As Integer) As frmPopupBase.eButtonSelected
     Private Delegate Function DelegateShowMsgBox2(szTitle As String, szMessage As String, iTimeOut As Integer, szButton1Txt As String, szButton2Txt As String, szButton3Txt As String, szButton4Txt As String, eDefaultButton As frmPopupBase.eButtonSelected) As frmPopupBase.eButtonSelected
 
+    ''' <summary>
+    ''' Shows a message on the form's thread and returns the button chosen. iButtons
+    ''' frmMsgBox.eButtons.eOK (1) gives OK only; any other value gives Yes and No, Yes being
+    ''' eButton1. When the Invoke fails, eButton2 comes back, which callers take as not confirmed.
+    ''' </summary>
+    Private Function SafeShowMsgBox(ByVal szTitle As String, ByVal szMessage As String, ByVal iTimeOut As Integer, ByVal iButtons As Integer) As frmPopupBase.eButtonSelected
+        If Me.InvokeRequired Then
+            Dim eResult As frmPopupBase.eButtonSelected = frmPopupBase.eButtonSelected.eButton2
+            Try
+                eResult = CType(Me.Invoke(New DelegateShowMsgBox(AddressOf SafeShowMsgBox), szTitle, szMessage, iTimeOut, iButtons), frmPopupBase.eButtonSelected)
+            Catch ex As Exception
+            End Try
+            Return eResult
+        End If
+
+        Dim objMsgBox As New frmMsgBox(szTitle, szMessage)
+        If iButtons = frmMsgBox.eButtons.eOK Then
+            objMsgBox.initOK()
+        Else
+            objMsgBox.initYesNo()
+        End If
+        objMsgBox.SetAutoCloseTimeOut(iTimeOut, frmPopupBase.eButtonSelected.eButton1)
+        objMsgBox.TopMost = True
+        objMsgBox.ShowDialog(Me)
+        Dim eSelected As frmPopupBase.eButtonSelected = objMsgBox.ButtonSelected
+        objMsgBox.Dispose()
+        Return eSelected
+    End Function
+
+    ''' <summary>
+    ''' The till's start, on the thread frmBase_Load starts while the splash screen shows: the
+    ''' database and this terminal's record, the options, the licence (no licence, no till), the
+    ''' engine with the form's controls, the tables, the engine's background work, then the splash
+    ''' closes and the sales screen shows. A step that fails shows why and closes the till.
+    ''' </summary>
+    Private Sub LoadThread()
+        ' Load shows the splash only after starting this thread: its window is waited for, so the
+        ' updates and the closing below reach it.
+        While m_bRunning AndAlso m_objSplash IsNot Nothing AndAlso Not m_objSplash.IsHandleCreated
+            Thread.Sleep(50)
+        End While
+
+        UpdateSplashText(cUsrTxt.Txt("Creating Folders"), False)
+        cEposEngine.CreateFolders(gblOptions.szAppPath)
+
+        If cRecordset.DatabaseType = cRecordset.eDatabase.eSQLServer Then
+            UpdateSplashText(cUsrTxt.Txt("Waiting For Database Service"), False)
+            m_objSrv = New cWindowsService("MSSQL$SQLEXPRESS", String.Empty, String.Empty, String.Empty)
+            m_objSrv.WaitForStart()
+        End If
+
+        ' Reading this terminal's record opens the database; a terminal without a record yet keeps
+        ' the new record's settings.
+        UpdateSplashText(cUsrTxt.Txt("Opening Database"), False)
+        gblOptions.cThisECR = New cECRRec
+        Dim objTerminal As New cTerminalConfig
+        If objTerminal.Find(String.Empty, True) Then
+            objTerminal.LoadEcrRec(gblOptions.szAppPath, gblOptions.cThisECR)
+        ElseIf objTerminal.GetLastError.Description.Length > 0 Then
+            SafeShowMsgBox("Database Error", objTerminal.GetLastError.Description, 30, frmMsgBox.eButtons.eOK)
+            objTerminal.Close()
+            ExitApp(True, eExitType.eUnknown, True)
+            Return
+        End If
+        objTerminal.Close()
+
+        ' Every table class of the database, for the table checks and the caches.
+        gblOptions.arrDataBaseTypes = New ArrayList
+        For Each objType As Type In GetType(cRecordset).Assembly.GetTypes()
+            If objType.IsSubclassOf(GetType(cRecordset)) AndAlso Not objType.IsAbstract AndAlso objType.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
+                gblOptions.arrDataBaseTypes.Add(objType)
+            End If
+        Next
+
+        UpdateSplashText(cUsrTxt.Txt("Reading Options"), False)
+        Dim objOptions As New cGlobalOptions
+        objOptions.Cache()
+        objOptions.Close()
+        cEposEngine.ResetTrackLocks()
+
+        ' The licence: without one the till goes no further.
+        UpdateSplashText(cUsrTxt.Txt("Checking Licence"), False)
+        Dim szLicenceFile As String = gblOptions.szAppPath & "Licence.Lic"
+        gblOptions.objLicenceInfo = New cLicenceInfo(gblOptions.szAppPath, szLicenceFile, cLicenceInfo.eProduct.ePosLinkComms)
+        Dim bContinue As Boolean = True
+        Dim lCodeEntered As Long = 0
+        Dim bNewLicenceEntered As Boolean = False
+        Dim bLicenceFromFile As Boolean = False
+        DoLicenceLoop(bContinue, szLicenceFile, lCodeEntered, bNewLicenceEntered, bLicenceFromFile)
+        If Not bContinue Then
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "No Licence, PosLink Closing", cLog.SeverityLevel.Severe)
+            ExitApp(True, eExitType.eUnknown, True)
+            Return
+        End If
+        ' A licence entered now is this terminal's licence number from here on.
+        If bNewLicenceEntered AndAlso lCodeEntered > 0 Then
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "New Licence " & lCodeEntered & If(bLicenceFromFile, " From File", " From Web"))
+            gblOptions.cThisECR.LicenceNo = lCodeEntered
+            Dim objTerminalSave As New cTerminalConfig
+            objTerminalSave.SaveEcrRec(gblOptions.cThisECR)
+        End If
+
+        ' The engine, given the form's controls.
+        UpdateSplashText(cUsrTxt.Txt("Starting"), False)
+        m_ProcessKeys = New cEposEngine(Me, NumericKeyboard, MainKeyboard, FunctionBar, CustomJournal1, TablePlan1, ReportViewer1, MenuPad, StatusBar1, StatusBar2, TablePlanKey1, QuickServiceKeyboard, pnlProg, TerminalLock1,
+                                        gblOptions.eDeviceMode, SplashLabel(), ScreenSaver1, gblOptions.cThisECR.Platform, cECRRec.eNumDeviceType.None, ButtonOptionsList1, MenuGrid1, gblOptions.szAppPath)
+
+        If m_objSplash IsNot Nothing Then m_objSplash.InitProgressBar(gblOptions.arrDataBaseTypes.Count + 4)
+        If Not m_ProcessKeys.CheckAllTables(True, m_objSplash) Then
+            ExitApp(True, eExitType.eUnknown, False)
+            Return
+        End If
+
+        If m_objArgs IsNot Nothing Then
+            If m_objArgs.Selected(cCommandLineArgs.eCommandArg.eDropTable) Then
+                m_ProcessKeys.DropTable(m_objArgs.Data(cCommandLineArgs.eCommandArg.eDropTable))
+            End If
+            If m_objArgs.Selected(cCommandLineArgs.eCommandArg.eRebuildMaster) Then
+                m_ProcessKeys.InitMasterTracks(True)
+            End If
+        End If
+
+        ' The engine's background work.
+        UpdateSplashText(cUsrTxt.Txt("Starting Services"), False)
+        m_ProcessKeys.CheckTLS12()
+        m_ProcessKeys.StartUDPServer(gblOptions.cThisECR, m_objLowThreadPriority)
+        m_ProcessKeys.StartHeartBeatThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartCurrencyUpdateThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartSyncTimeThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartPostingThread1(m_objLowThreadPriority)
+        m_ProcessKeys.StartPostingThread2(m_objLowThreadPriority)
+        m_ProcessKeys.StartLiveStoreSendThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartFileSendThreads(m_objLowThreadPriority)
+        m_ProcessKeys.StartSendFailedVouchersThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartSendFailedHttpRequests(m_objLowThreadPriority)
+        m_ProcessKeys.StartFailedTracksThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartPollWebOrdersThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartKioskOrdersKPSendThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartPollZapperThread(m_objLowThreadPriority)
+        m_ProcessKeys.StartPollCheckinsThread(m_objLowThreadPriority)
+        If gblOptions.cThisECR.IsHandHeld Then
+            m_ProcessKeys.StartBatteryMonitor(m_objLowThreadPriority)
+            m_ProcessKeys.StartWIFIMonitor(m_objLowThreadPriority)
+        End If
+        m_ProcessKeys.LoadComplete()
+        SendOffLineTransactions()
+
+        m_InactiveThread = New Thread(AddressOf InactiveThreadProc)
+        m_InactiveThread.Name = "Base InactiveThread"
+        m_InactiveThread.Priority = m_objLowThreadPriority
+        m_InactiveThread.IsBackground = True
+        m_InactiveThread.Start()
+
+        UpdateSplashText(cUsrTxt.Txt("Complete"), True)
+        CloseSplashScreen()
+
+        ' The sales screen.
+        Try
+            Me.Invoke(Sub() HandleMenuSelection(eNumMainMenuOptions.eSalesMode, gblOptions.objCurrentTransaction))
+        Catch ex As Exception
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "LoadThread Sales Screen Ex: " & ex.Message, cLog.SeverityLevel.Severe)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Counts the seconds without a touch (ResetActivity starts again from 0) while the till runs:
+    ''' the business date and the internet status are checked each second, and once the engine
+    ''' allows it the screen saver shows when the count reaches its timeout.
+    ''' </summary>
+    Private Sub InactiveThreadProc()
+        While m_bRunning
+            Thread.Sleep(1000)
+            If m_bRunning AndAlso m_ProcessKeys IsNot Nothing Then
+                m_lNoActivity += 1
+                Try
+                    m_ProcessKeys.CheckBusDate()
+                    m_ProcessKeys.UpdateInternetComms()
+                    If m_ProcessKeys.InactiveTimerEnabled AndAlso m_ProcessKeys.CanInactiveTime Then
+                        Dim iTimeOut As Integer = m_ProcessKeys.ScreenSaverTimeout
+                        If iTimeOut > 0 AndAlso m_lNoActivity = iTimeOut Then
+                            ShowScreenSaver()
+                        End If
+                    End If
+                Catch ex As Exception
+                    cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "InactiveThread Ex: " & ex.Message, cLog.SeverityLevel.Severe)
+                End Try
+            End If
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' Closes the till once: the splash goes, the engine stores any open sale and stops, the
+    ''' journal and status bars are disposed, and with bCloseForm the form closes (FormClosed passes
+    ''' False, the form being closed already). bFromStartUp: the till is leaving before or while it
+    ''' starts, so nothing of the engine is stopped.
+    ''' </summary>
+    Public Sub ExitApp(ByVal bCloseForm As Boolean, ByVal eType As eExitType, ByVal bFromStartUp As Boolean)
+        SyncLock m_objExitAppLock
+            If Not m_bRunning Then Exit Sub
+            m_bRunning = False
+        End SyncLock
+
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "ExitApp " & eType.ToString())
+        CloseSplashScreen()
+
+        If Not bFromStartUp AndAlso m_ProcessKeys IsNot Nothing Then
+            Try
+                If Not m_bQueryEndSessionDone Then
+                    m_ProcessKeys.StoreTrackOnExit()
+                End If
+                m_ProcessKeys.StopWIFIMonitor()
+                m_ProcessKeys.CloseEngine(True)
+            Catch ex As Exception
+                cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "ExitApp Ex: " & ex.Message, cLog.SeverityLevel.Severe)
+            End Try
+        End If
+
+        SafeDisposeCustomJournal()
+        SafeDisposeStatusBars()
+
+        If bCloseForm Then
+            SafeCloseForm()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Hooked to UnhandledExceptionManager: before the error is shown, the splash and the screen
+    ''' saver are taken away so the message can be seen.
+    ''' </summary>
+    Private Sub BeforeExceptionCaused(sender As Object, e As EventArgs)
+        Try
+            CloseSplashScreen()
+            HideScreenSaver()
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The -SQL argument: asks up to iTries times for the name of the database to use (the current
+    ''' one offered) and writes the name given to the database configuration. Returns OK once a name
+    ''' is written, else the dialog's result.
+    ''' </summary>
+    Private Function SafeShowSelectSqlServer(ByVal iTries As Integer) As DialogResult
+        If Me.InvokeRequired Then
+            Dim eResult As DialogResult = DialogResult.Cancel
+            Try
+                eResult = CType(Me.Invoke(New Func(Of Integer, DialogResult)(AddressOf SafeShowSelectSqlServer), iTries), DialogResult)
+            Catch ex As Exception
+            End Try
+            Return eResult
+        End If
+
+        Dim eRet As DialogResult = DialogResult.Cancel
+        For iTry As Integer = 1 To iTries
+            Dim frmName As New frmAlphaEntry(cUsrTxt.Txt("Config Sql Database"), cMagCardConfig.eNumCardTypes.None, 30, False, False, True, False)
+            frmName.Text = cRecordset.DatabaseName
+            frmName.ShowDialog(Me)
+            eRet = frmName.DialogResult
+            Dim szName As String = frmName.ReturnString
+            frmName.Dispose()
+            If eRet <> DialogResult.OK Then Exit For
+            If szName.Length > 0 Then
+                cRecordset.DatabaseName = szName
+                cRecordset.UpdateDatabaseConfig(gblOptions.szAppPath)
+                Return DialogResult.OK
+            End If
+            eRet = DialogResult.Cancel
+        Next
+        Return eRet
+    End Function
+
 #End Region
 
 #Region "Safe Dispose Custom Journal And Dispose Touch Bars"
@@ -348,12 +619,105 @@ Partial Public Class frmBase
 
     Private Delegate Sub DelegateShowScreenSaver()
 
+    ''' <summary>
+    ''' Covers the form with the screen saver and starts it; on the form's thread.
+    ''' </summary>
+    Private Sub ShowScreenSaver()
+        If Me.InvokeRequired Then
+            Try
+                Me.Invoke(InvokeShowScreenSaver)
+            Catch ex As Exception
+            End Try
+        Else
+            ScreenSaver1.Bounds = Me.ClientRectangle
+            ScreenSaver1.Visible = True
+            ScreenSaver1.BringToFront()
+            ScreenSaver1.Running = True
+        End If
+    End Sub
+
 
 #End Region
 
 #Region " Safe Hide Screen Saver"
 
     Private Delegate Sub DelegateHideScreenSaver()
+
+    ''' <summary>
+    ''' Stops and hides the screen saver, and the idle count starts again; on the form's thread.
+    ''' </summary>
+    Public Sub HideScreenSaver()
+        If Me.InvokeRequired Then
+            Try
+                Me.Invoke(New DelegateHideScreenSaver(AddressOf HideScreenSaver))
+            Catch ex As Exception
+            End Try
+        Else
+            ScreenSaver1.Running = False
+            ScreenSaver1.Visible = False
+            ResetActivity()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A touch, a key or any use of the till: the idle count starts again from 0.
+    ''' </summary>
+    Public Sub ResetActivity()
+        m_lNoActivity = 0
+    End Sub
+
+    ''' <summary>
+    ''' The wait cursor on or off. Windows counts Cursor.Show and Hide, so m_bCursorVisible keeps
+    ''' them paired; the cursor is hidden again only when the terminal's eShowMouseCursor flag is set.
+    ''' </summary>
+    Private Sub ShowWaitCursor(ByVal bShowCursor As Boolean)
+        If bShowCursor Then
+            If Not m_bCursorVisible Then
+                System.Windows.Forms.Cursor.Show()
+                m_bCursorVisible = True
+            End If
+            Me.Cursor = Cursors.WaitCursor
+            m_eCusrorState = eCursorState.eWait
+        Else
+            Me.Cursor = Cursors.Default
+            m_eCusrorState = eCursorState.eNormal
+            If gblOptions.cThisECR IsNot Nothing AndAlso gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.eShowMouseCursor) AndAlso m_bCursorVisible Then
+                System.Windows.Forms.Cursor.Hide()
+                m_bCursorVisible = False
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A power notice while the battery is shown: a request to suspend is refused
+    ''' (BROADCAST_QUERY_DENY), every other notice is answered True.
+    ''' </summary>
+    Private Sub HandlePowerMsg(ByRef m As Message)
+        Const PBT_APMQUERYSUSPEND As Integer = 0
+        If m.WParam.ToInt32() = PBT_APMQUERYSUSPEND Then
+            m.Result = New IntPtr(BROADCAST_QUERY_DENY)
+        Else
+            m.Result = New IntPtr(1)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A kiosk sale is over: the customer is given the order (bill) number unless the sale ended
+    ''' on a timeout, and the kiosk goes back to its screen saver; on the form's thread.
+    ''' </summary>
+    Private Sub OnKioskSaleComplete(ByVal e As kioskModeSaleCompleteEventArgs)
+        If Me.InvokeRequired Then
+            Try
+                Me.Invoke(InvokeOnKioskSaleComplete, e)
+            Catch ex As Exception
+            End Try
+        Else
+            If Not e.m_bTimeout AndAlso e.m_lBillNo > 0 Then
+                SafeShowMsgBox(cUsrTxt.Txt("Thank You"), cUsrTxt.Txt("Your Order Number Is") & " " & e.m_lBillNo, 10, frmMsgBox.eButtons.eOK)
+            End If
+            ShowScreenSaver()
+        End If
+    End Sub
 
 
 #End Region
@@ -660,5 +1024,48 @@ Partial Public Class frmBase
         ' The service's state text is passed straight to the splash screen.
         UpdateSplashText(szState, False)
 
+    End Sub
+
+    ''' <summary>
+    ''' A key let go on one of the sales screen's keyboards goes to the engine as that key, with the
+    ''' quantity typed on the numeric keyboard.
+    ''' </summary>
+    Private Sub Keyboard_OnButtonUp(ByVal sender As Object, ByVal e As CustomControl.KeyboardControl.cKeyboardEventArgs) Handles MainKeyboard.OnButtonUp, FunctionBar.OnButtonUp, NumericKeyboard.OnButtonUp, QuickServiceKeyboard.OnButtonUp
+        ResetActivity()
+        If m_ProcessKeys Is Nothing OrElse e.Key Is Nothing Then Exit Sub
+        m_ProcessKeys.HandleKey(CustomJournal1, gblOptions.objCurrentTransaction, e.Key, False, CType(sender, CustomControl.KeyboardControl), False, NumericKeyboard.QtyText, String.Empty, cKeyboardWedge.ReaderTypes.Unknown, False, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice, gblOptions.objCurrentClerk, gblOptions.cThisECR)
+    End Sub
+
+    Private Sub MainKeyboard_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MainKeyboard.MouseDoubleClick
+        ModeDoubleClick(e)
+    End Sub
+
+    Private Sub CustomJournal1_OnJournalItemClicked(ByVal sender As Object, ByVal e As CustomControl.CustomJournal.CustomJournalEventArgs) Handles CustomJournal1.OnJournalItemClicked
+        ResetActivity()
+    End Sub
+
+    Private Sub m_ProcessKeys_OnExitApp(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_ProcessKeys.OnExitApp
+        ExitApp(True, eExitType.eUser, False)
+    End Sub
+
+    ''' <summary>
+    ''' A main menu option chosen through the engine (its menu grid or a function key) runs as one
+    ''' chosen on the menu pad; on the form's thread.
+    ''' </summary>
+    Private Sub m_ProcessKeys_OnMainMenuSelection(ByVal sender As Object, ByVal e As MainMenuSelectionEventArgs) Handles m_ProcessKeys.OnMainMenuSelection
+        ResetActivity()
+        If Me.InvokeRequired Then
+            Try
+                Me.Invoke(Sub() HandleMenuSelection(e.MenuOption, gblOptions.objCurrentTransaction))
+            Catch ex As Exception
+            End Try
+        Else
+            HandleMenuSelection(e.MenuOption, gblOptions.objCurrentTransaction)
+        End If
+    End Sub
+
+    Private Sub m_ProcessKeys_ReadBackGroundImages(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_ProcessKeys.ReadBackGroundImages
+        ReadBackGroundImage()
+        SafeInvalidate()
     End Sub
 End Class

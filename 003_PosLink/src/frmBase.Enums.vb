@@ -16,4 +16,14 @@ Partial Public Class frmBase
         ePrinterError
     End Enum
 
+    ''' <summary>
+    ''' Why the till is closing, as ExitApp logs it.
+    ''' </summary>
+    Public Enum eExitType
+        eUnknown
+        eUser
+        eMainFormClose
+        ePower
+    End Enum
+
 End Class

@@ -7,6 +7,13 @@ Imports EposDatabase
 Public Class frmMsgBox
     Inherits PosLink.frmPopupBase
     Private m_ButtonColour As System.Drawing.Color
+
+    ''' <summary>
+    ''' The buttons a caller asks for by number (frmBase.SafeShowMsgBox): eOK is OK alone.
+    ''' </summary>
+    Public Enum eButtons
+        eOK = 1
+    End Enum
     Public Sub initOKCancel()
         ButtonText(1, cUsrTxt.Txt("OK"))
         ButtonText(2, cUsrTxt.Txt("Cancel"))
