@@ -1,4 +1,5 @@
 Option Strict On
+Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading
@@ -7,6 +8,8 @@ Imports EposComms
 
 
 Public Class cTCP
+    ''' <summary>The acknowledge character a reply ends with.</summary>
+    Private Const vbAck As Char = ChrW(6)
     Private m_objSocket As Socket = Nothing
     Private m_bEnableEvents As Boolean
     Private m_bPushOnNoData As Boolean
@@ -2150,7 +2153,7 @@ Public Class cTCP
     ''' <summary>
     ''' Creates an instance of the cTCP class
     ''' </summary>
-    Public Sub New(bTranasction As Boolean, szAppPath As String, eLogType As cLog.eLogType)
+    Public Sub New(bTranasction As Boolean, szAppPath As String, Optional eLogType As cLog.eLogType = cLog.eLogType.TCPComms)
         m_bTranasction = bTranasction
         m_szAppPath = szAppPath
         m_eLogType = eLogType

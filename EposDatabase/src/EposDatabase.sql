@@ -312,6 +312,8 @@ CREATE TABLE EFTDevices (
     Flags1 INTEGER,
     IntegrationVersion INTEGER,
     IPAddress TEXT,
+    LastLoggedInPass TEXT,
+    LastLoggedInUser TEXT,
     LogoffType INTEGER,
     MgrPin TEXT,
     PaySenseTerminal INTEGER,
@@ -366,6 +368,33 @@ CREATE TABLE ExternalDevices (
     StopBits INTEGER,
     StringData1 TEXT,
     USBPort INTEGER,
+);
+
+CREATE TABLE FiscalisationClientID (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClientId TEXT,
+    EcrNo INTEGER,
+    IdType INTEGER,
+    Location TEXT,
+    SearchText TEXT,
+    TssInit BIT,
+);
+
+CREATE TABLE FiscalisationErrors (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClientId TEXT,
+    DocNo TEXT,
+    DocRevision INTEGER,
+    DocStartTime INTEGER,
+    DocType INTEGER,
+    ErrorMessage TEXT,
+    FileName TEXT,
+);
+
+CREATE TABLE FiscalisationVatId (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Rate DOUBLE,
+    VatId INTEGER,
 );
 
 CREATE TABLE FunctionBarDet (
@@ -479,6 +508,18 @@ CREATE TABLE Interfaces (
     StringVal9 TEXT,
 );
 
+CREATE TABLE IntervalAreas (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AddBillNumber BIT,
+    AreaNo INTEGER,
+    Description TEXT,
+    JournalDescription TEXT,
+    KPFlag INTEGER,
+    KPRedirect BIT,
+    KVFlag INTEGER,
+    KVRedirect BIT,
+);
+
 CREATE TABLE IRC (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     DefaultKeyboardLevel INTEGER,
@@ -577,11 +618,12 @@ CREATE TABLE KioskOrders (
 );
 
 CREATE TABLE KitchenVideoNetwork (
-    AttachedToECR NUMERIC,
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AttachedToECR INTEGER,
     BackupMethod INTEGER,
     BackupPrinterNo INTEGER,
-    BaudRate DOUBLE,
-    CommPort NUMERIC,
+    BaudRate INTEGER,
+    CommPort INTEGER,
     CommsType INTEGER,
     Description TEXT,
     IPAddress TEXT,
@@ -591,7 +633,29 @@ CREATE TABLE KitchenVideoNetwork (
     Timeout INTEGER,
 );
 
+CREATE TABLE KPKVOptions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Flags1 INTEGER,
+    Mapping INTEGER,
+    Offset INTEGER,
+    RecType INTEGER,
+);
+
+CREATE TABLE Locations (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    LocationNo INTEGER,
+);
+
+CREATE TABLE LocationsRestrict (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    LocationNo INTEGER,
+    Offset INTEGER,
+    RestrictType INTEGER,
+);
+
 CREATE TABLE LoyaltyBonusOffer (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AdjustmentGroup INTEGER,
     ApplyToScheme INTEGER,
     BonusType INTEGER,
@@ -607,6 +671,7 @@ CREATE TABLE LoyaltyBonusOffer (
 );
 
 CREATE TABLE LoyaltyScheme (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AddPointsOnRedeem BIT,
     AdjustmentNo INTEGER,
     AmountSpent DOUBLE,
@@ -619,7 +684,7 @@ CREATE TABLE LoyaltyScheme (
     LoyaltySchemeType INTEGER,
     MaxCreditLimit DOUBLE,
     MaxDailySpend DOUBLE,
-    MaxPoints TEXT,
+    MaxPoints DOUBLE,
     MaxPointsPerTrans DOUBLE,
     MaxRedeemPerTrans DOUBLE,
     Message1 TEXT,
@@ -647,7 +712,21 @@ CREATE TABLE LoyaltyScheme (
     SchemeRule2 INTEGER,
 );
 
+CREATE TABLE LoyaltySchemeCardRange (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CardFrom INTEGER,
+    CardTo INTEGER,
+    SchemeNo INTEGER,
+);
+
+CREATE TABLE LoyaltySchemeStampOffers (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    LoyaltyStampOffset INTEGER,
+    SchemeNo INTEGER,
+);
+
 CREATE TABLE LoyaltyStampCardHeader (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
     MaxRewardMethod INTEGER,
     MaxRewardPerVisit INTEGER,
@@ -660,6 +739,59 @@ CREATE TABLE LoyaltyStampCardHeader (
     RewardVaildDays INTEGER,
     StampDescription TEXT,
     TotalStamps INTEGER,
+);
+
+CREATE TABLE LoyaltyStampCardQualifyItems (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ItemOffset INTEGER,
+    ItemType INTEGER,
+    Offset INTEGER,
+);
+
+CREATE TABLE LoyaltyStampCardRewards (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Adjustment INTEGER,
+    Offset INTEGER,
+    StampPos INTEGER,
+);
+
+CREATE TABLE MacroDet (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    KeyOffset INTEGER,
+    KeyType INTEGER,
+    MacroLineNo INTEGER,
+    MacroNo INTEGER,
+);
+
+CREATE TABLE MacroHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    MacroNo INTEGER,
+);
+
+CREATE TABLE MagCardConfig (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ContainsString TEXT,
+    Description TEXT,
+    EndCheck INTEGER,
+    FixedLengthOf INTEGER,
+    OffsetEndCheck INTEGER,
+    OffsetEndCheck2 INTEGER,
+    OffsetRangeFrom INTEGER,
+    OffsetRangeTo INTEGER,
+    OffsetStartCheck INTEGER,
+    OffsetStartCheck2 INTEGER,
+    ReaderType INTEGER,
+    RuleDisabled BIT,
+    RuleNo INTEGER,
+    RuleType INTEGER,
+    StartCheck INTEGER,
+    TrackForOffset INTEGER,
+    TrackForOffset2 INTEGER,
+    TrackForVLAN INTEGER,
+    TrackNo INTEGER,
+    VLANEndCheck INTEGER,
+    VLANStartCheck INTEGER,
 );
 
 CREATE TABLE MainMenuKeybDet (
@@ -687,6 +819,33 @@ CREATE TABLE MainMenuKeybDet (
     TextAlignment INTEGER,
     TextColour INTEGER,
     UseItemDescription BIT,
+);
+
+CREATE TABLE MajorGroups (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Flags1 INTEGER,
+    MajorGroupNo INTEGER,
+    PrimaryGroupNo INTEGER,
+    PrinterFlags INTEGER,
+    RoomChargeCode INTEGER,
+);
+
+CREATE TABLE MediaPromptGroupsDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ButtonOffset INTEGER,
+    ButtonText TEXT,
+    ButtonType INTEGER,
+    LineNum INTEGER,
+    PromptGroupNo INTEGER,
+);
+
+CREATE TABLE MediaPromptGroupsHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    DialogPrompt TEXT,
+    Flags1 INTEGER,
+    PromptGroupNo INTEGER,
 );
 
 CREATE TABLE Medias (
@@ -729,7 +888,22 @@ CREATE TABLE Medias (
     RoomChargeCode INTEGER,
 );
 
+CREATE TABLE MembershipSchemes (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Offset INTEGER,
+    SchemeCode TEXT,
+);
+
+CREATE TABLE MembershipSchemesAdjustments (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AdjustmentNo INTEGER,
+    LineNum INTEGER,
+    Offset INTEGER,
+);
+
 CREATE TABLE Modifiers (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
     Factor DOUBLE,
     ItemPrefix TEXT,
@@ -929,27 +1103,27 @@ CREATE TABLE PaymentKeybDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
     ButtonGroupNo INTEGER,
-    FontBold NUMERIC,
-    FontFamily NUMERIC,
-    FontSize NUMERIC,
+    FontBold INTEGER,
+    FontFamily TEXT,
+    FontSize DOUBLE,
     ImageFileName TEXT,
     KeyboardNo INTEGER,
     KeyCol INTEGER,
     KeyColour INTEGER,
     KeyOffset INTEGER,
     KeyRow INTEGER,
-    KeysDown NUMERIC,
-    KeysRight NUMERIC,
+    KeysDown INTEGER,
+    KeysRight INTEGER,
     KeyText TEXT,
     KeyType INTEGER,
     Modifier INTEGER,
     PageNo INTEGER,
     PromptGroup INTEGER,
     SecurityEnabled BIT,
-    SecurityGroups NUMERIC,
+    SecurityGroups TEXT,
     TextAlignment INTEGER,
     TextColour INTEGER,
-    UseItemDescription TEXT,
+    UseItemDescription BIT,
 );
 
 CREATE TABLE PlayLinkAreas (
@@ -1227,25 +1401,27 @@ CREATE TABLE ProgramKeybDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
     ButtonGroupNo INTEGER,
-    FontBold NUMERIC,
-    FontFamily NUMERIC,
-    FontSize NUMERIC,
+    FontBold INTEGER,
+    FontFamily TEXT,
+    FontSize DOUBLE,
     ImageFileName TEXT,
     KeyboardNo INTEGER,
     KeyCol INTEGER,
     KeyColour INTEGER,
     KeyOffset INTEGER,
     KeyRow INTEGER,
-    KeysDown NUMERIC,
-    KeysRight NUMERIC,
+    KeysDown INTEGER,
+    KeysRight INTEGER,
     KeyText TEXT,
     KeyType INTEGER,
+    Modifier INTEGER,
     PageNo INTEGER,
+    PromptGroup INTEGER,
     SecurityEnabled BIT,
-    SecurityGroups NUMERIC,
+    SecurityGroups TEXT,
     TextAlignment INTEGER,
     TextColour INTEGER,
-    UseItemDescription TEXT,
+    UseItemDescription BIT,
 );
 
 CREATE TABLE PromptGroupsDetail (
@@ -1268,27 +1444,27 @@ CREATE TABLE QuickServiceKeyboardDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
     ButtonGroupNo INTEGER,
-    FontBold NUMERIC,
-    FontFamily NUMERIC,
-    FontSize NUMERIC,
+    FontBold INTEGER,
+    FontFamily TEXT,
+    FontSize DOUBLE,
     ImageFileName TEXT,
     KeyboardNo INTEGER,
     KeyCol INTEGER,
     KeyColour INTEGER,
     KeyOffset INTEGER,
     KeyRow INTEGER,
-    KeysDown NUMERIC,
-    KeysRight NUMERIC,
+    KeysDown INTEGER,
+    KeysRight INTEGER,
     KeyText TEXT,
     KeyType INTEGER,
     Modifier INTEGER,
     PageNo INTEGER,
     PromptGroup INTEGER,
     SecurityEnabled BIT,
-    SecurityGroups NUMERIC,
+    SecurityGroups TEXT,
     TextAlignment INTEGER,
     TextColour INTEGER,
-    UseItemDescription TEXT,
+    UseItemDescription BIT,
 );
 
 CREATE TABLE RearImagesDetail (
@@ -1409,27 +1585,27 @@ CREATE TABLE ReportsKeybDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
     ButtonGroupNo INTEGER,
-    FontBold NUMERIC,
-    FontFamily NUMERIC,
-    FontSize NUMERIC,
+    FontBold INTEGER,
+    FontFamily TEXT,
+    FontSize DOUBLE,
     ImageFileName TEXT,
     KeyboardNo INTEGER,
     KeyCol INTEGER,
     KeyColour INTEGER,
     KeyOffset INTEGER,
     KeyRow INTEGER,
-    KeysDown NUMERIC,
-    KeysRight NUMERIC,
+    KeysDown INTEGER,
+    KeysRight INTEGER,
     KeyText TEXT,
     KeyType INTEGER,
     Modifier INTEGER,
     PageNo INTEGER,
     PromptGroup INTEGER,
     SecurityEnabled BIT,
-    SecurityGroups NUMERIC,
+    SecurityGroups TEXT,
     TextAlignment INTEGER,
     TextColour INTEGER,
-    UseItemDescription TEXT,
+    UseItemDescription BIT,
 );
 
 CREATE TABLE Reservations (
@@ -1888,4 +2064,11 @@ CREATE TABLE WebOrdersPayments (
     MediaNo INTEGER,
     OrderNo INTEGER,
     Takings DOUBLE,
+);
+
+CREATE TABLE WIFIAccessPoints (
+    Offset INTEGER,
+    Password TEXT,
+    SSID TEXT,
+    Threshold INTEGER,
 );

@@ -51,10 +51,10 @@ Partial Public Class cTransaction
     Public Function AddDiscount(ByVal objJournal As CustomControl.CustomJournal, ByVal objCurrentClerk As cClerkRec, ByVal lAdjustMentNo As Long, ByVal szDescription As String,
                                 ByVal dValue As Double, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                                 ByVal objCCTVDevice As cCCTVDevice, ByVal objSalesBroadcast As cSalesBroadcast, ByVal arrItems As ArrayList, ByVal lEcrLocation As Long,
-                                ByVal eSource As cTransItem.eAddSource, ByVal szCurrencySymbol As String, ByVal szPepperRewardID As String,
-                                ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem, ByVal szVoucherCode As String,
-                                ByVal eRewardType As cTransItem.enumAdjustmentRewardType, ByVal bRedeemVoucherAtEnd As Boolean, ByVal szAppPath As String,
-                                ByVal szFrom As String) As AddDiscountResult
+                                ByVal eSource As cTransItem.eAddSource, ByVal szCurrencySymbol As String, Optional ByVal szPepperRewardID As String = "",
+                                Optional ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem = Nothing, Optional ByVal szVoucherCode As String = "",
+                                Optional ByVal eRewardType As cTransItem.enumAdjustmentRewardType = Nothing, Optional ByVal bRedeemVoucherAtEnd As Boolean = False, Optional ByVal szAppPath As String = "",
+                                Optional ByVal szFrom As String = "") As AddDiscountResult
         Dim objRet As New AddDiscountResult
         Dim arrLines As ArrayList = DiscountItems(arrItems)
         If arrLines.Count = 0 Then
@@ -81,9 +81,9 @@ Partial Public Class cTransaction
     Public Function AddDiscount2(ByVal objJournal As CustomControl.CustomJournal, ByVal objCurrentClerk As cClerkRec, ByVal lAdjustMentNo As Long, ByVal szDescription As String,
                                  ByVal dValue As Double, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                                  ByVal objCCTVDevice As cCCTVDevice, ByVal objSalesBroadcast As cSalesBroadcast, ByVal arrApplyItems() As cApplyDiscItem, ByVal lEcrLocation As Long,
-                                 ByVal eSource As cTransItem.eAddSource, ByVal szCurrencySymbol As String, ByVal szPepperRewardID As String,
-                                 ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem, ByVal szVoucherCode As String, ByVal objAssets As Object,
-                                 ByVal bIsServiceCharge As Boolean, ByVal szAppPath As String, Optional ByVal szFrom As String = "") As cTransItem
+                                 Optional ByVal eSource As cTransItem.eAddSource = cTransItem.eAddSource.eNone, Optional ByVal szCurrencySymbol As String = "", Optional ByVal szPepperRewardID As String = "",
+                                 Optional ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem = Nothing, Optional ByVal szVoucherCode As String = "", Optional ByVal objAssets As Object = Nothing,
+                                 Optional ByVal bIsServiceCharge As Boolean = False, Optional ByVal szAppPath As String = "", Optional ByVal szFrom As String = "") As cTransItem
         Dim arrShares As New ArrayList
         If arrApplyItems IsNot Nothing Then
             For Each objApply As cApplyDiscItem In arrApplyItems
@@ -332,6 +332,30 @@ Partial Public Class cTransaction
         cLog.Log(szAppPath, eLogType, "CalcSubtotalAdjustments " & dBefore & " to " & TotalToPay())
         Return dBefore <> TotalToPay()
     End Function
+
+    ' The sale is subtotalled: its items are marked as subtotalled (correcting one then needs the
+    ' right to) and a line shows the subtotal (it adds nothing; it goes when the subtotal does).
+    Public Sub AddSubTotal(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
+                           ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast,
+                           ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay, ByVal objCCTVDevice As cCCTVDevice)
+        RemoveSubTotalLine(objJournal)
+        For Each objLine As cTransItem In ItemLines(False)
+            objLine.SubTotalPerformed = True
+        Next
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.SubtotalLine, cUsrTxt.Txt("SUBTOTAL"), CDbl(TotalToPay()), objCurrentClerk, objThisEcr, 1, False)
+        objItem.AllowErrorCorrect = False
+        objItem.QuantityColoumHidden = True
+        AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay)
+        DoneSubTotal = True
+        NewSubTotalItemsAdded = False
+        cLog.Log(szAppPath, eLogType, "AddSubTotal " & TransactionGUID & " " & objItem.TotalValue)
+    End Sub
+
+    Private Sub RemoveSubTotalLine(ByVal objJournal As CustomControl.CustomJournal)
+        For Each objLine As cTransItem In Lines.Where(Function(o) o.LineType = cTransItem.eLineTypes.SubtotalLine).ToList
+            RemoveItem(objJournal, objLine, False, Nothing)
+        Next
+    End Sub
 
     ' The adjustments given for the covers are worked out again after the covers changed.
     Public Sub CalcOnCoversAdjustments(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
