@@ -55,42 +55,12 @@ Partial Public Class cEPOSFileImportRequests
         Return szArea & "/" & Uri.EscapeDataString(CompanyCode) & "/" & Uri.EscapeDataString(LocationCode) & "/" & m_objThisEcr.EcrNo
     End Function
 
-    ''' <summary>
-    ''' Sends one REST request (POST when objData is given, as JSON) with the service token and
-    ''' reads the JSON answer into T; Nothing with LastException set when it fails.
-    ''' </summary>
-    Private Function RestRequest(Of T As Class)(ByVal szPath As String, ByVal bPost As Boolean, Optional ByVal objData As Object = Nothing,
+    Private Overloads Function RestRequest(Of T As Class)(ByVal szPath As String, ByVal bPost As Boolean, Optional ByVal objData As Object = Nothing,
                                                 Optional ByVal iTimeOutSeconds As Integer = 0, Optional ByVal objProgressBar As ProgressBar = Nothing) As T
         Dim objSetup As cSetupServiceResult = SetupService()
-        If Not objSetup.m_bResult Then
-            LastException = objSetup.m_szError
-            Return Nothing
-        End If
         If iTimeOutSeconds > 0 Then objSetup.m_iTimeOutSeconds = iTimeOutSeconds
         objSetup.m_objProgressBar = objProgressBar
-        GetToken(objSetup)
-
-        Dim objResult As cWebRequest.cWebRequestResult
-        If bPost Then
-            Dim szData As String = String.Empty
-            If objData IsNot Nothing Then szData = cSimpleJSONRead.SerializeJsonObject(objData)
-            objResult = MakePOSTRequest(objSetup.m_szBaseURL & szPath, szData, m_objToken, objSetup)
-        Else
-            objResult = MakeGetRequest(objSetup.m_szBaseURL & szPath, m_objToken, objSetup)
-        End If
-
-        If objResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
-            InternetBackOnLine()
-            Try
-                Return cSimpleJSONRead.DeserializeJsonObject(Of T)(objResult.m_szData)
-            Catch ex As Exception
-                HandleException(ex, 21)
-            End Try
-        Else
-            LastException = objResult.m_szError
-            cLog.Log(AppPath, m_eLogId, szPath & ": " & objResult.m_szError)
-        End If
-        Return Nothing
+        Return RestRequest(Of T)(objSetup, szPath, bPost, objData)
     End Function
 
     ''' <summary>The result, or one that carries LastException as its error when there is none.</summary>
@@ -107,24 +77,7 @@ Partial Public Class cEPOSFileImportRequests
 #Region "Service and terminal"
     ''' <summary>Tests the service at szURL: reachable, and these credentials accepted.</summary>
     Public Function TestWebService(ByVal szURL As String) As ServiceTestResult
-        Dim objSetup As cSetupServiceResult = SetupService(szURL)
-        Dim objResult As ServiceTestResult = Nothing
-        If objSetup.m_bResult Then
-            GetToken(objSetup)
-            Dim objReply As cWebRequest.cWebRequestResult = MakeGetRequest(objSetup.m_szBaseURL & TerminalPath("servicetest"), m_objToken, objSetup)
-            If objReply.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
-                InternetBackOnLine()
-                Try
-                    objResult = cSimpleJSONRead.DeserializeJsonObject(Of ServiceTestResult)(objReply.m_szData)
-                Catch ex As Exception
-                    HandleException(ex, 22)
-                End Try
-            Else
-                LastException = objReply.m_szError
-            End If
-        Else
-            LastException = objSetup.m_szError
-        End If
+        Dim objResult As ServiceTestResult = RestRequest(Of ServiceTestResult)(SetupService(szURL), TerminalPath("servicetest"), False)
         If objResult Is Nothing Then
             objResult = New ServiceTestResult With {.IsError = True, .ErrorMessage = LastException}
         End If

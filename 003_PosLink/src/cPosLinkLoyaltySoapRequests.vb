@@ -427,15 +427,15 @@ Public Class cPosLinkLoyaltySoapRequests
 
     End Class
 
-    Public Function CheckCompanyCode(ByVal szKey As String) As PosLinkLoyaltyWebService.cServiceCallResult
+    Public Function CheckCompanyCode(ByVal szKey As String) As Global.SoapApis.Loyalty.ServiceCallResult
         Return Me.m_objService.CheckCompanyCode(szKey)
     End Function
 
-    Public Function PosLinkUpdateCustomerDetails(ByVal szKey As String, ByVal objCustomer As PosLinkLoyaltyWebService.cCustomerSearchRec, ByVal eCustomerType As PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lClerkID As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bCheckEmailAddress As Boolean, ByVal eNumUpdateMode As PosLinkLoyaltyWebService.eUpdateMode) As PosLinkLoyaltyWebService.cAddCustomerResult
+    Public Function PosLinkUpdateCustomerDetails(ByVal szKey As String, ByVal objCustomer As Global.SoapApis.Loyalty.CustomerSearchRec, ByVal eCustomerType As PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lClerkID As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bCheckEmailAddress As Boolean, ByVal eNumUpdateMode As PosLinkLoyaltyWebService.eUpdateMode) As Global.SoapApis.Loyalty.AddCustomerResult
         Return Me.m_objService.PosLinkUpdateCustomerDetails(szKey, objCustomer, eCustomerType, lClerkID, iBusDay, iBusMonth, iBusYear, bCheckEmailAddress, eNumUpdateMode)
     End Function
 
-    Public Function GetBopzyAdjustmentCode(ByVal szKey As String, ByVal szCode As String, ByVal szDesc As String) As PosLinkLoyaltyWebService.cGetBopzyAdjustmentCodeResult
+    Public Function GetBopzyAdjustmentCode(ByVal szKey As String, ByVal szCode As String, ByVal szDesc As String) As Global.SoapApis.PosLinkLoyaltyWebService.cGetBopzyAdjustmentCodeResult
         Return Me.m_objService.GetBopzyAdjustmentCode(szKey, szCode, szDesc)
     End Function
 
@@ -447,63 +447,63 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.GivexProc(szCompanyCode, szLocation, iTerminalNo, szSendData, bNoReply, szUserID, szPassword, szURL1, szURL2, iPort1, iPort2, iTimeOut)
     End Function
 
-    Public Function GetAdjustmentCode(ByVal szKey As String, ByVal szDescription As String) As PosLinkLoyaltyWebService.cGetBopzyAdjustmentCodeResult
+    Public Function GetAdjustmentCode(ByVal szKey As String, ByVal szDescription As String) As Global.SoapApis.PosLinkLoyaltyWebService.cGetBopzyAdjustmentCodeResult
         Return Me.m_objService.GetAdjustmentCode(szKey, szDescription)
     End Function
 
-    Public Function GetCustomerTransactions(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal szLocation As String) As PosLinkLoyaltyWebService.cGetCustomerTransactionsResult
+    Public Function GetCustomerTransactions(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal szLocation As String) As Global.SoapApis.Loyalty.GetCustomerTransactionsResult
         Return Me.m_objService.GetCustomerTransactions(szKey, lCustomerNo, szLocation)
     End Function
 
-    Public Function GetCustomerTransactionItems(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal szLocation As String, ByVal lOffsetFilter As Long, ByVal eLineTypeFilter As PosLinkLoyaltyWebService.eNumTransLineTypes, ByVal bFilterByLineType As Boolean, ByVal iDayFrom As Integer, ByVal iMonthFrom As Integer, ByVal iYearFrom As Integer, ByVal iDayTo As Integer, ByVal iMonthTo As Integer, ByVal iYearTo As Integer) As PosLinkLoyaltyWebService.cGetCustomerTransactionItemsResult
+    Public Function GetCustomerTransactionItems(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal szLocation As String, ByVal lOffsetFilter As Long, ByVal eLineTypeFilter As PosLinkLoyaltyWebService.eNumTransLineTypes, ByVal bFilterByLineType As Boolean, ByVal iDayFrom As Integer, ByVal iMonthFrom As Integer, ByVal iYearFrom As Integer, ByVal iDayTo As Integer, ByVal iMonthTo As Integer, ByVal iYearTo As Integer) As Global.SoapApis.Loyalty.GetCustomerTransactionItemsResult
         Return Me.m_objService.GetCustomerTransactionItems(szKey, lCustomerNo, szLocation, lOffsetFilter, eLineTypeFilter, bFilterByLineType, iDayFrom, iMonthFrom, iYearFrom, iDayTo, iMonthTo, iYearTo)
     End Function
 
-    Public Function GetCustomerTransactionsDetail(ByVal szKey As String, ByVal lHeadID As Long) As PosLinkLoyaltyWebService.cGetCustomerTransactionsDetailResult
+    Public Function GetCustomerTransactionsDetail(ByVal szKey As String, ByVal lHeadID As Long) As Global.SoapApis.Loyalty.GetCustomerTransactionsDetailResult
         Return Me.m_objService.GetCustomerTransactionsDetail(szKey, lHeadID)
     End Function
 
-    Public Function GetMandatoryFields(ByVal szKey As String, ByVal eType As PosLinkLoyaltyWebService.eNumMandatoryType) As PosLinkLoyaltyWebService.cGetMandatoryFieldsResult
+    Public Function GetMandatoryFields(ByVal szKey As String, ByVal eType As PosLinkLoyaltyWebService.eNumMandatoryType) As Global.SoapApis.Loyalty.GetMandatoryFieldsResult
         Return Me.m_objService.GetMandatoryFields(szKey, eType)
     End Function
 
-    Public Function GetGivexPromoCodes(ByVal szKey As String, ByVal szCardNo As String) As PosLinkLoyaltyWebService.cGetGivexPromoCodesResult
+    Public Function GetGivexPromoCodes(ByVal szKey As String, ByVal szCardNo As String) As Global.SoapApis.Loyalty.GetGivexPromoCodesResult
         Return Me.m_objService.GetGivexPromoCodes(szKey, szCardNo)
     End Function
 
-    Public Function PosLinkGetCardDetailsSimple(ByVal szKey As String, ByVal sCardNo As String) As PosLinkLoyaltyWebService.cCardRec
+    Public Function PosLinkGetCardDetailsSimple(ByVal szKey As String, ByVal sCardNo As String) As Global.SoapApis.Loyalty.CardRec
         Return Me.m_objService.PosLinkGetCardDetailsSimple(szKey, sCardNo)
     End Function
 
-    Public Function EmployeeSearch(ByVal szKey As String, ByVal arrFields() As PosLinkLoyaltyWebService.cEmployeeSearchField, ByVal lClerkID As Long, ByVal iMaxRecords As Integer) As PosLinkLoyaltyWebService.cEmployeeSearchResult
+    Public Function EmployeeSearch(ByVal szKey As String, ByVal arrFields() As Global.SoapApis.Loyalty.EmployeeSearchField, ByVal lClerkID As Long, ByVal iMaxRecords As Integer) As Global.SoapApis.Loyalty.EmployeeSearchResult
         Return Me.m_objService.EmployeeSearch(szKey, arrFields, lClerkID, iMaxRecords)
     End Function
 
-    Public Function AddEmployeeTransaction(ByVal szKey As String, ByVal szTransGUID As String, ByVal szEmployeeID As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal lClerkID As Long, ByVal iSchemeNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal eTransType As PosLinkLoyaltyWebService.eNumTransType, ByVal dTransValue As Double, ByVal eValueType As PosLinkLoyaltyWebService.eNumValueType, ByVal iQty As Integer, ByVal szRuleGUID As String) As PosLinkLoyaltyWebService.cAddEmployeeTransactionResult
+    Public Function AddEmployeeTransaction(ByVal szKey As String, ByVal szTransGUID As String, ByVal szEmployeeID As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal lClerkID As Long, ByVal iSchemeNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal eTransType As PosLinkLoyaltyWebService.eNumTransType, ByVal dTransValue As Double, ByVal eValueType As PosLinkLoyaltyWebService.eNumValueType, ByVal iQty As Integer, ByVal szRuleGUID As String) As Global.SoapApis.Loyalty.AddEmployeeTransactionResult
         Return Me.m_objService.AddEmployeeTransaction(szKey, szTransGUID, szEmployeeID, szLocation, iTillNo, lClerkID, iSchemeNo, iDay, iMonth, iYear, iHour, iMin, iSec, eTransType, dTransValue, eValueType, iQty, szRuleGUID)
     End Function
 
-    Public Function GetCodes(ByVal szKey As String, ByVal szCodeGroup As String) As PosLinkLoyaltyWebService.cGetCodesResult
+    Public Function GetCodes(ByVal szKey As String, ByVal szCodeGroup As String) As Global.SoapApis.Loyalty.GetCodesResult
         Return Me.m_objService.GetCodes(szKey, szCodeGroup)
     End Function
 
-    Public Function PosLinkUsePointsReward(ByVal szKey As String, ByVal szCardNo As String, ByVal lCustomerNo As Long, ByVal lPointsUse As Long, ByVal lRewardNo As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bWasOffLine As Boolean, ByVal bFromFile As Boolean, ByVal lReverseID As Long) As PosLinkLoyaltyWebService.cRedeemStruct
+    Public Function PosLinkUsePointsReward(ByVal szKey As String, ByVal szCardNo As String, ByVal lCustomerNo As Long, ByVal lPointsUse As Long, ByVal lRewardNo As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bWasOffLine As Boolean, ByVal bFromFile As Boolean, ByVal lReverseID As Long) As Global.SoapApis.Loyalty.RedeemStruct
         Return Me.m_objService.PosLinkUsePointsReward(szKey, szCardNo, lCustomerNo, lPointsUse, lRewardNo, iBusDay, iBusMonth, iBusYear, bWasOffLine, bFromFile, lReverseID)
     End Function
 
-    Public Function UseStamp(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal lDatabaseID As Long, ByVal lStampsUsed As Long) As PosLinkLoyaltyWebService.cUseStampResult
+    Public Function UseStamp(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal lDatabaseID As Long, ByVal lStampsUsed As Long) As Global.SoapApis.Loyalty.UseStampResult
         Return Me.m_objService.UseStamp(szKey, iDay, iMonth, iYear, lDatabaseID, lStampsUsed)
     End Function
 
-    Public Function CustomerSearch(ByVal szKey As String, ByVal arrSearchCriteria() As PosLinkLoyaltyWebService.cSearchOptions, ByVal eSearchType As PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lFromCustomerNo As Long, ByVal iMaxRecs As Integer, ByVal bFilterByLocation As Boolean, ByVal bExactMatch As Boolean) As PosLinkLoyaltyWebService.cCustomerSearchResult
+    Public Function CustomerSearch(ByVal szKey As String, ByVal arrSearchCriteria() As Global.SoapApis.Loyalty.SearchOptions, ByVal eSearchType As PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lFromCustomerNo As Long, ByVal iMaxRecs As Integer, ByVal bFilterByLocation As Boolean, ByVal bExactMatch As Boolean) As Global.SoapApis.Loyalty.CustomerSearchResult
         Return Me.m_objService.CustomerSearch(szKey, arrSearchCriteria, eSearchType, lFromCustomerNo, iMaxRecs, bFilterByLocation, bExactMatch)
     End Function
 
-    Public Function ReverseRenewLoyaltyCard(ByVal szKey As String, ByVal lClerkID As Long, ByVal dPLUValue As Double, ByVal szCardNo As String, ByVal iDateIssued_Day As Integer, ByVal iDateIssued_Month As Integer, ByVal iDateIssued_Year As Integer, ByVal bEnabled As Boolean, ByVal iDateExpired_Day As Integer, ByVal iDateExpired_Month As Integer, ByVal iDateExpired_Year As Integer, ByVal lSchemeNo As Long) As PosLinkLoyaltyWebService.cReverseRenewLoyaltyCardResult
+    Public Function ReverseRenewLoyaltyCard(ByVal szKey As String, ByVal lClerkID As Long, ByVal dPLUValue As Double, ByVal szCardNo As String, ByVal iDateIssued_Day As Integer, ByVal iDateIssued_Month As Integer, ByVal iDateIssued_Year As Integer, ByVal bEnabled As Boolean, ByVal iDateExpired_Day As Integer, ByVal iDateExpired_Month As Integer, ByVal iDateExpired_Year As Integer, ByVal lSchemeNo As Long) As Global.SoapApis.Loyalty.ReverseRenewLoyaltyCardResult
         Return Me.m_objService.ReverseRenewLoyaltyCard(szKey, lClerkID, dPLUValue, szCardNo, iDateIssued_Day, iDateIssued_Month, iDateIssued_Year, bEnabled, iDateExpired_Day, iDateExpired_Month, iDateExpired_Year, lSchemeNo)
     End Function
 
-    Public Function RenewLoyaltyCard(ByVal szKey As String, ByVal lClerkID As Long, ByVal dPLUValue As Double, ByVal szCardNo As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal bCheckOnly As Boolean, ByVal bAllowNonExpiredCard As Boolean, ByVal bAddRemainingDays As Boolean) As PosLinkLoyaltyWebService.cRenewLoyaltyCardResult
+    Public Function RenewLoyaltyCard(ByVal szKey As String, ByVal lClerkID As Long, ByVal dPLUValue As Double, ByVal szCardNo As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal bCheckOnly As Boolean, ByVal bAllowNonExpiredCard As Boolean, ByVal bAddRemainingDays As Boolean) As Global.SoapApis.Loyalty.RenewLoyaltyCardResult
         Return Me.m_objService.RenewLoyaltyCard(szKey, lClerkID, dPLUValue, szCardNo, iDay, iMonth, iYear, bCheckOnly, bAllowNonExpiredCard, bAddRemainingDays)
     End Function
 
@@ -511,15 +511,15 @@ Public Class cPosLinkLoyaltySoapRequests
     ''' lDataLength is sent alongside the buffer rather than derived from it, so the caller must
     ''' keep the two consistent.
     ''' </summary>
-    Public Function PosLinkAddTransactionDetailsV2(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, <Xml.Serialization.XmlElement(DataType:="base64Binary")> ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal bDeleteFirst As Boolean, ByVal lSessionNo As Long, ByVal iCompresseType As Integer) As PosLinkLoyaltyWebService.cServiceCallResult
+    Public Function PosLinkAddTransactionDetailsV2(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, <Xml.Serialization.XmlElement(DataType:="base64Binary")> ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal bDeleteFirst As Boolean, ByVal lSessionNo As Long, ByVal iCompresseType As Integer) As Global.SoapApis.Loyalty.ServiceCallResult
         Return Me.m_objService.PosLinkAddTransactionDetailsV2(szKey, iDay, iMonth, iYear, sFileName, arrBuff, lDataLength, bDeleteFirst, lSessionNo, iCompresseType)
     End Function
 
-    Public Function PosLinkAddWorldPointsDetails(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, <Xml.Serialization.XmlElement(DataType:="base64Binary")> ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal iCompresseType As Integer) As PosLinkLoyaltyWebService.cServiceCallResult
+    Public Function PosLinkAddWorldPointsDetails(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal sFileName As String, <Xml.Serialization.XmlElement(DataType:="base64Binary")> ByVal arrBuff() As Byte, ByVal lDataLength As Long, ByVal iCompresseType As Integer) As Global.SoapApis.Loyalty.ServiceCallResult
         Return Me.m_objService.PosLinkAddWorldPointsDetails(szKey, iDay, iMonth, iYear, sFileName, arrBuff, lDataLength, iCompresseType)
     End Function
 
-    Public Function PosLinkGetCardDetails(ByVal szKey As String, ByVal sCardNo As String, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bAllowAddCardIfNotFound As Boolean, ByVal lClerkID As Long) As PosLinkLoyaltyWebService.cCardRec
+    Public Function PosLinkGetCardDetails(ByVal szKey As String, ByVal sCardNo As String, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bAllowAddCardIfNotFound As Boolean, ByVal lClerkID As Long) As Global.SoapApis.Loyalty.CardRec
         Return Me.m_objService.PosLinkGetCardDetails(szKey, sCardNo, iBusDay, iBusMonth, iBusYear, bAllowAddCardIfNotFound, lClerkID)
     End Function
 
@@ -527,51 +527,51 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.PosLinkGetCustomerCards(szKey, lCustomer, bActiveOnly, iBusDay, iBusMonth, iBusYear, eSchemeType)
     End Function
 
-    Public Function PosLinkGetCardDetailsByEmail(ByVal szKey As String, ByVal sEmailAddress As String, ByVal szFirstName As String, ByVal szLastName As String, ByVal szPhone As String, ByVal iDOBDay As Integer, ByVal iDOBMonth As Integer, ByVal iDOBYear As Integer, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bAllowAddCardIfNotFound As Boolean, ByVal lClerkID As Long) As PosLinkLoyaltyWebService.cCardRec
+    Public Function PosLinkGetCardDetailsByEmail(ByVal szKey As String, ByVal sEmailAddress As String, ByVal szFirstName As String, ByVal szLastName As String, ByVal szPhone As String, ByVal iDOBDay As Integer, ByVal iDOBMonth As Integer, ByVal iDOBYear As Integer, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bAllowAddCardIfNotFound As Boolean, ByVal lClerkID As Long) As Global.SoapApis.Loyalty.CardRec
         Return Me.m_objService.PosLinkGetCardDetailsByEmail(szKey, sEmailAddress, szFirstName, szLastName, szPhone, iDOBDay, iDOBMonth, iDOBYear, iBusDay, iBusMonth, iBusYear, bAllowAddCardIfNotFound, lClerkID)
     End Function
 
-    Public Function TopUpPointsByCard(ByVal szKey As String, ByVal szCardNo As String, ByVal iPointsToAdd As Integer) As PosLinkLoyaltyWebService.cRedeemStruct
+    Public Function TopUpPointsByCard(ByVal szKey As String, ByVal szCardNo As String, ByVal iPointsToAdd As Integer) As Global.SoapApis.Loyalty.RedeemStruct
         Return Me.m_objService.TopUpPointsByCard(szKey, szCardNo, iPointsToAdd)
     End Function
 
-    Public Function TopUpCashByCard(ByVal szKey As String, ByVal szCardNo As String, ByVal dCashVal As Double) As PosLinkLoyaltyWebService.cRedeemStruct
+    Public Function TopUpCashByCard(ByVal szKey As String, ByVal szCardNo As String, ByVal dCashVal As Double) As Global.SoapApis.Loyalty.RedeemStruct
         Return Me.m_objService.TopUpCashByCard(szKey, szCardNo, dCashVal)
     End Function
 
-    Public Function TopUpCash(ByVal szKey As String, ByVal lCustomer As Long, ByVal dCashVal As Double) As PosLinkLoyaltyWebService.cServiceCallResult
+    Public Function TopUpCash(ByVal szKey As String, ByVal lCustomer As Long, ByVal dCashVal As Double) As Global.SoapApis.Loyalty.ServiceCallResult
         Return Me.m_objService.TopUpCash(szKey, lCustomer, dCashVal)
     End Function
 
-    Public Function AddNewCard(ByVal szKey As String, ByVal lClerkID As Long, ByVal lCustomer As Long, ByVal szCardNo As String, ByVal dPLUValue As Double, ByVal lUsedSchemeNo As Long, ByVal szSignUpCode As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer) As PosLinkLoyaltyWebService.cCardRec
+    Public Function AddNewCard(ByVal szKey As String, ByVal lClerkID As Long, ByVal lCustomer As Long, ByVal szCardNo As String, ByVal dPLUValue As Double, ByVal lUsedSchemeNo As Long, ByVal szSignUpCode As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer) As Global.SoapApis.Loyalty.CardRec
         Return Me.m_objService.AddNewCard(szKey, lClerkID, lCustomer, szCardNo, dPLUValue, lUsedSchemeNo, szSignUpCode, iDay, iMonth, iYear)
     End Function
 
-    Public Function GetSearchFields(ByVal szKey As String, ByVal eSearchType As PosLinkLoyaltyWebService.eCustomerSearchType) As PosLinkLoyaltyWebService.cSearchOptions()
+    Public Function GetSearchFields(ByVal szKey As String, ByVal eSearchType As PosLinkLoyaltyWebService.eCustomerSearchType) As Global.SoapApis.Loyalty.SearchOptions()
         Return Me.m_objService.GetSearchFields(szKey, eSearchType)
     End Function
 
-    Public Function GetAddressFromPostCode(ByVal szPostCode As String, ByVal bLngLatOnly As Boolean) As PosLinkLoyaltyWebService.cAddressResult
+    Public Function GetAddressFromPostCode(ByVal szPostCode As String, ByVal bLngLatOnly As Boolean) As Global.SoapApis.Loyalty.AddressResult
         Return Me.m_objService.GetAddressFromPostCode(szPostCode, bLngLatOnly)
     End Function
 
-    Public Function ServiceTest(ByVal szKey As String) As PosLinkLoyaltyWebService.cServiceTestResult
+    Public Function ServiceTest(ByVal szKey As String) As Global.SoapApis.Loyalty.ServiceTestResult
         Return Me.m_objService.ServiceTest(szKey)
     End Function
 
-    Public Function AddStamps(ByVal szKey As String, ByVal szType As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal szCardNo As String, ByVal lCustomerNo As Long, ByVal lStampOffset As Long, ByVal lStampCount As Long, ByVal lTransNo As Long) As PosLinkLoyaltyWebService.cAddStampsResult
+    Public Function AddStamps(ByVal szKey As String, ByVal szType As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal szCardNo As String, ByVal lCustomerNo As Long, ByVal lStampOffset As Long, ByVal lStampCount As Long, ByVal lTransNo As Long) As Global.SoapApis.Loyalty.AddStampsResult
         Return Me.m_objService.AddStamps(szKey, szType, iDay, iMonth, iYear, szCardNo, lCustomerNo, lStampOffset, lStampCount, lTransNo)
     End Function
 
-    Public Function PosLinkGainPointsV2(ByVal szKey As String, ByVal szCardNo As String, ByVal dCashTotalSpent As Double, ByVal lBonusPoints As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal lSchemeNo As Long, ByVal bOffLineLoyaltyScheme As Boolean, ByVal lCustomerNo As Long, ByVal bFromFile As Boolean, ByVal lLineKey As Long, ByVal arrBonusItems() As PosLinkLoyaltyWebService.cLoyaltyBonusRewardRec) As PosLinkLoyaltyWebService.cRedeemStruct
+    Public Function PosLinkGainPointsV2(ByVal szKey As String, ByVal szCardNo As String, ByVal dCashTotalSpent As Double, ByVal lBonusPoints As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal lSchemeNo As Long, ByVal bOffLineLoyaltyScheme As Boolean, ByVal lCustomerNo As Long, ByVal bFromFile As Boolean, ByVal lLineKey As Long, ByVal arrBonusItems() As Global.SoapApis.Loyalty.LoyaltyBonusRewardRec) As Global.SoapApis.Loyalty.RedeemStruct
         Return Me.m_objService.PosLinkGainPointsV2(szKey, szCardNo, dCashTotalSpent, lBonusPoints, iBusDay, iBusMonth, iBusYear, lSchemeNo, bOffLineLoyaltyScheme, lCustomerNo, bFromFile, lLineKey, arrBonusItems)
     End Function
 
-    Public Function PosLinkUsePoints(ByVal szKey As String, ByVal szCardNo As String, ByVal lCustomerNo As Long, ByVal lSchemeNo As Long, ByVal dCashTotalRedeemed As Double, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bWasOffLine As Boolean, ByVal bFromFile As Boolean, ByVal lLineKey As Long, ByVal iHour As Integer, ByVal iMin As Integer, ByVal bIgnoreDailyCreditValue As Boolean) As PosLinkLoyaltyWebService.cRedeemStruct
+    Public Function PosLinkUsePoints(ByVal szKey As String, ByVal szCardNo As String, ByVal lCustomerNo As Long, ByVal lSchemeNo As Long, ByVal dCashTotalRedeemed As Double, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bWasOffLine As Boolean, ByVal bFromFile As Boolean, ByVal lLineKey As Long, ByVal iHour As Integer, ByVal iMin As Integer, ByVal bIgnoreDailyCreditValue As Boolean) As Global.SoapApis.Loyalty.RedeemStruct
         Return m_objService.PosLinkUsePoints(szKey, szCardNo, lCustomerNo, lSchemeNo, dCashTotalRedeemed, iBusDay, iBusMonth, iBusYear, bWasOffLine, bFromFile, lLineKey, iHour, iMin, bIgnoreDailyCreditValue)
     End Function
 
-    Public Function GetEmployeeDetails(ByVal szKey As String, ByVal szEmployeeID As String, ByVal lClerkID As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer) As PosLinkLoyaltyWebService.cGetEmployeeDetailsResult
+    Public Function GetEmployeeDetails(ByVal szKey As String, ByVal szEmployeeID As String, ByVal lClerkID As Long, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer) As Global.SoapApis.Loyalty.GetEmployeeDetailsResult
         Return Me.m_objService.GetEmployeeDetails(szKey, szEmployeeID, lClerkID, iDay, iMonth, iYear)
     End Function
 

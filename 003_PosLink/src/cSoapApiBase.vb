@@ -360,6 +360,41 @@ Public Class cSoapServiceBase
         End If
     End Sub
 
+    ''' <summary>
+    ''' Sends one REST request to the service objSetup points at (POST when objData is given, as
+    ''' JSON) with the service token, and reads the JSON answer into T; Nothing with LastException
+    ''' set when the setup or the request fails.
+    ''' </summary>
+    Protected Function RestRequest(Of T As Class)(ByVal objSetup As cSetupServiceResult, ByVal szPath As String, ByVal bPost As Boolean, Optional ByVal objData As Object = Nothing) As T
+        If Not objSetup.m_bResult Then
+            LastException = objSetup.m_szError
+            Return Nothing
+        End If
+        GetToken(objSetup)
+
+        Dim objResult As EposWebComms.cWebRequest.cWebRequestResult
+        If bPost Then
+            Dim szData As String = String.Empty
+            If objData IsNot Nothing Then szData = cSimpleJSONRead.SerializeJsonObject(objData)
+            objResult = MakePOSTRequest(objSetup.m_szBaseURL & szPath, szData, m_objToken, objSetup)
+        Else
+            objResult = MakeGetRequest(objSetup.m_szBaseURL & szPath, m_objToken, objSetup)
+        End If
+
+        If objResult.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
+            InternetBackOnLine()
+            Try
+                Return cSimpleJSONRead.DeserializeJsonObject(Of T)(objResult.m_szData)
+            Catch ex As Exception
+                HandleException(ex, 21)
+            End Try
+        Else
+            LastException = objResult.m_szError
+            cLog.Log(AppPath, m_eLogId, szPath & ": " & objResult.m_szError)
+        End If
+        Return Nothing
+    End Function
+
     Public Property SendChunked As Boolean
         Get
             Return m_bSendChunked

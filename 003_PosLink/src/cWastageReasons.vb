@@ -25,7 +25,7 @@ Public Class cWastageReasons
                                                               gblOptions.objLicenceInfo, _
                                                               gblOptions.szVersionString)
 
-        Dim objData As PosLinkLoyaltyWebService.cGetCodesResult = objLoyaltyRequests.GetCodes("WREASON")
+        Dim objData As Global.SoapApis.Loyalty.GetCodesResult = objLoyaltyRequests.GetCodes("WREASON")
         Dim objResult As New cReasonResult
 
         ' A Nothing reply means the request itself failed, so the error text comes from the
@@ -34,7 +34,7 @@ Public Class cWastageReasons
             If objData.m_eErrorCode <> PosLink.PosLinkLoyaltyWebService.eNumErrorStatus.eError Then
                 If Not objData.m_arrCodes Is Nothing Then
 
-                    Dim objCodesRec As PosLink.PosLinkLoyaltyWebService.cCodesRec
+                    Dim objCodesRec As Global.SoapApis.Loyalty.CodesRec
                     Dim frmList As New frmListSelection
                     Dim lvItem As CustomControl.RoundedListview.RoundedListViewItem
                     Dim iCount As Int32 = 0

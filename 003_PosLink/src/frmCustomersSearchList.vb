@@ -5,7 +5,7 @@ Public Class frmCustomersSearchList
         eManualCheckedInCustomer = 1
     End Enum
 
-    Private m_arFields() As PosLinkLoyaltyWebService.cEmployeeSearchField = Nothing
+    Private m_arFields() As Global.SoapApis.Loyalty.EmployeeSearchField = Nothing
     Private m_lClerkID As Long
     Private m_bShowWithoutPhoto As Boolean
     Private m_szForename As String = ""
@@ -14,7 +14,7 @@ Public Class frmCustomersSearchList
     Private objPlaytechNeonResult As cPlaytechNeonRequests.cGetCustomersInCasinoResult = Nothing
     Private objNeonGetCustomerImageResult As cPlaytechNeonRequests.cGetCustomerImageResult = Nothing
 
-    Private m_SelectedItem As PosLinkLoyaltyWebService.cSmallEmployeeRec = Nothing
+    Private m_SelectedItem As Global.SoapApis.Loyalty.SmallEmployeeRec = Nothing
     Private m_objSelListItem As CustomControl.RoundedListview.RoundedListViewItem = Nothing
     Private m_objLoadThread As System.Threading.Thread = Nothing
     Private m_objLoadThread2 As System.Threading.Thread = Nothing
@@ -23,7 +23,7 @@ Public Class frmCustomersSearchList
     Private m_arrPinCodeTracks As New Hashtable
     Private m_eSystem As eSystem
 
-    Public ReadOnly Property SelectedItem() As PosLinkLoyaltyWebService.cSmallEmployeeRec
+    Public ReadOnly Property SelectedItem() As Global.SoapApis.Loyalty.SmallEmployeeRec
         Get
             Return m_SelectedItem
         End Get
