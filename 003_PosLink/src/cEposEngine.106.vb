@@ -294,7 +294,7 @@ Partial Public Class cEposEngine
                                         ' The journal is refilled, the transaction released and
                                         ' the clerk logged off only after the store succeeds.
                                         Dim objStoreResult As cTracking.cStoreTrackResult = Me.StoreTrack(objTracking, objJournal, objTrans, -1, True, True, True, False, False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False, m_objBillLodege, objThisEcr, m_objPosError, "OpenTable", bUnattended, m_objTabNotifications, mainModule.gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, GetCurrentSession)
-                                        If objStoreResult.m_eStatus = cTracking.cStoreTrackResult.eStoreStatus.Success Then
+                                        If objStoreResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                             objTrans.FillJournal(objJournal, True, objThisEcr, False, cTransaction.eJournalAddTypes.Normal, objRearForm)
                                             SetTransToNULL(mainModule.gblOptions.szAppPath, objTrans, "DoTransferMergeTrackProc")
                                             If TablePlanMode Then

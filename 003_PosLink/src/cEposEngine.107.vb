@@ -668,7 +668,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
                                                           objCCTVDevice, _
                                                           objSalesBroadcast, _
                                                           GetCurrentSession())
-                                                If objStoreTrackResult.m_eStatus <> cTracking.eTrackMasterResult.eSucess Then
+                                                If objStoreTrackResult.m_eStatus <> cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                                     bDontOpen = True
                                                 End If
                                                 If bDontOpen = False Then

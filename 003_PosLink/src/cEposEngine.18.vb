@@ -47,7 +47,7 @@ Partial Public Class cEposEngine
                     ' The current track must be stored before a number is drawn. If StoreTrack
                     ' fails, its error text is returned and no number is used.
                     objStoreTrackRes = Me.StoreTrack(objTrack, objJournal, objTrans, -1, False, False, True, False, False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False, m_objBillLodege, gblOptions.cThisECR, m_objPosError, "BillNumber_Function", bUnattended, m_objTabNotifications, gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, Me.GetCurrentSession)
-                    If objStoreTrackRes.m_eStatus = cTracking.eStoreTrackResponse.eSucess Then
+                    If objStoreTrackRes.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                         Dim lNextNumber As Long
                         lNextNumber = objTrack.NextNumber(cControl.ControlTypes.eBillNumbers, objCurrentClerk, gblOptions.cThisECR, bUnattended, gblOptions.szAppPath)
                         ' A result of zero or less means the master terminal gave no number. CInt
@@ -107,7 +107,7 @@ Partial Public Class cEposEngine
                         objOffset = objTrans.Offset
                         Dim objStoreTrackRes As cTracking.cStoreTrackResult
                         objStoreTrackRes = Me.StoreTrack(objTrack, objJournal, objTrans, -1, False, False, True, False, False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False, m_objBillLodege, gblOptions.cThisECR, m_objPosError, "BillNumber_Function", bUnattended, m_objTabNotifications, gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, Me.GetCurrentSession)
-                        If objStoreTrackRes.m_eStatus = cTracking.eStoreTrackResponse.eSucess Then
+                        If objStoreTrackRes.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                             Dim lNextNumber As Long
                             lNextNumber = objTrack.NextNumber(cControl.ControlTypes.eBillNumbers, objCurrentClerk, gblOptions.cThisECR, bUnattended, gblOptions.szAppPath)
                             If m_ObjBaseForm IsNot Nothing Then
@@ -147,7 +147,7 @@ Partial Public Class cEposEngine
                     objTrans.BillNo = lNextNumber
                     Dim objStoreTrackRes As cTracking.cStoreTrackResult
                     objStoreTrackRes = Me.StoreTrack(objTrack, objJournal, objTrans, -1, False, False, True, False, False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False, m_objBillLodege, gblOptions.cThisECR, m_objPosError, "BillNumber_Function", bUnattended, m_objTabNotifications, gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, Me.GetCurrentSession)
-                    If objStoreTrackRes.m_eStatus = cTracking.eStoreTrackResponse.eSucess Then
+                    If objStoreTrackRes.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                         If m_ObjBaseForm IsNot Nothing Then
                             m_ObjBaseForm.SafeShowWaitCursor(True)
                         End If

@@ -223,7 +223,7 @@ Partial Public Class cEposEngine
                                 ' m_szError, with no logoff and no new track.
                                 Select Case objResult.m_eStatus
 
-                                    Case cTracking.cStoreTrackResult.eStatus.eOK
+                                    Case cTracking.cStoreTrackResult.eStoreTrackStatus.eOK
 
                                         Dim iEnd As Decimal = objTrans.TotalToPay
 

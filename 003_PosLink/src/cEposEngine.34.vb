@@ -78,7 +78,7 @@ Partial Public Class cEposEngine
 
                                             Dim objLoadResult As cTracking.cStoreTrackResult = StoreTrack(cTable, objJournal, objTrans, -1, False, False, False, False, False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False,
                                                                                                           m_objBillLodege, gblOptions.cThisECR, m_objPosError, "SpltBill_Function2", bUnattended, m_objTabNotifications, gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, GetCurrentSession())
-                                            If objLoadResult.m_eStatus = cTracking.eStoreTrackResult.OK Then
+                                            If objLoadResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                                 ' objTrans is ByRef, so the caller's current
                                                 ' transaction becomes the selected table's
                                                 ' transaction. This happens only after the previous
@@ -157,7 +157,7 @@ Partial Public Class cEposEngine
 
                                         Dim objLoadResult As cTracking.cStoreTrackResult = StoreTrack(cTable, objJournal, objTrans, -1, False, False, False, False, False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False,
                                                                                                            m_objBillLodege, gblOptions.cThisECR, m_objPosError, "SplitBill_Function", bUnattended, m_objTabNotifications, gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, GetCurrentSession())
-                                        If objLoadResult.m_eStatus = cTracking.eStoreTrackResult.OK Then
+                                        If objLoadResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                             objTrans = objSplitTrans
 
                                         Else
@@ -207,7 +207,7 @@ Partial Public Class cEposEngine
 
                                         Dim objLoadResult As cTracking.cStoreTrackResult = StoreTrack(cTable, objJournal, objTrans, -1, False, False, False, False, False, False, True, False, False, m_objResInterface, m_ObjBaseForm, False, objCurrentClerk, objRearForm, False, False,
                                                                                                            m_objBillLodege, gblOptions.cThisECR, m_objPosError, "SplitBill_Function", bUnattended, m_objTabNotifications, gblOptions.szAppPath, objRearDisplay, objCCTVDevice, objSalesBroadcast, GetCurrentSession())
-                                        If objLoadResult.m_eStatus = cTracking.eStoreTrackResult.OK Then
+                                        If objLoadResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                             objTrans = objSplitTrans
                                         Else
                                             result1 = True

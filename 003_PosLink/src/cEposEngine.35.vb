@@ -295,7 +295,7 @@ Partial Public Class cEposEngine
 
                     Select Case oStoreTrackResult.m_eStatus
 
-                        Case cTracking.cStoreTrackResult.Status.OK
+                        Case cTracking.cStoreTrackResult.eStoreTrackStatus.eOK
 
                             ' OldTrans is handed over, and objTrans is replaced by the result.
                             Dim oGetTrack As cTracking.cGetTrackResult = objTrack.GetTrack(objJournal, True, cTransaction.eTrackType.eClerk, objCurrentClerk.ClerkID, True, True, objCurrentClerk.TrainingClerk, m_objStatusBarTop, m_objStatusBarBottom, -1, m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, OldTrans, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, Nothing _
@@ -375,7 +375,7 @@ Partial Public Class cEposEngine
 
                         Select Case oStoreTrackResult.m_eStatus
 
-                            Case cTracking.cStoreTrackResult.Status.OK
+                            Case cTracking.cStoreTrackResult.eStoreTrackStatus.eOK
                                 'Get Sale
                                 Dim oGetTrack As cTracking.cGetTrackResult = objTrack.GetTrack(objJournal, True, cTransaction.eTrackType.eClerk, objCurrentClerk.ClerkID, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, m_objStatusBarBottom, -1, m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, Nothing _
                                    , objRearDisplay, objCCTVDevice, objSalesBroadcast, "SuspendSale_Function", GetCurrentSession, gblOptions.szAppPath)

@@ -75,7 +75,7 @@ Partial Public Class cEposEngine
                     ' use only the returned status and error text.
                     oTrack.Disconnect()
 
-                    If .m_eStatus = cTracking.cStoreTrackResult.eTrackResult.eOK Then
+                    If .m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                         'Setting The Transaction Record To Null, So That The Unsaved Trans Processing In 'LogonLogoff' will not store the transaction 
                         SetTransToNULL(gblOptions.szAppPath, objTrans, "RestartPC_Function")
                         ' This must run after SetTransToNULL. Otherwise the unsaved-sale handling

@@ -1005,7 +1005,7 @@ Partial Public Class cEposEngine
 
                             ' Only an eGTR_eok status counts as a successful removal. Any other
                             ' status blocks the follow-on steps at the end.
-                            If Not objStoreTrackResult.m_eStatus = cTracking.cStoreTrackResult.enumGetTrackResult.eGTR_eok Then
+                            If Not objStoreTrackResult.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                 bRemovedWaitingListEntriesAndTracking = False
                             Else
                                 bRemovedWaitingListEntriesAndTracking = True

@@ -585,7 +585,7 @@ Partial Public Class cEposEngine
 
                             ' After a successful store the caller's transaction variable is
                             ' cleared, so objTrans is Nothing when it reaches LogonLogoff.
-                            If objRes.m_eStatus = cTracking.cStoreTrackResult.eStatus.eOK Then
+                            If objRes.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                                 '-------------------------------------------------------------------------
                                 SetTransToNULL(szAppPath, objTrans, "EFTBillLodging_Function")
 

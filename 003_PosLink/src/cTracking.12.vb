@@ -70,7 +70,7 @@ Partial Public Class cTracking
                         objSummary = cReportSummary.DeSerialize(objRes.m_szFileName, szError)
                         ' The fetched report file is deleted straight after deserializing, whether
                         ' or not that worked, so a failed read does not leave files behind.
-                        DeleteFile(objRes.m_szFileName)
+                        cUtilities.DeleteFile(objRes.m_szFileName)
                         If objSummary IsNot Nothing Then
                             For Each objSummaryRec In objSummary.Reports.Items()
                                 For Each objTotalsRec In objSummaryRec.ReportLines.Items()

@@ -28,7 +28,7 @@ Partial Public Class cTracking
         ' did not succeed.
         If Not Me.m_eTrackMasterResult.TcpTrackMaster Is Nothing Then
             lResult = Me.m_eTrackMasterResult.TcpTrackMaster.NextOrderNo(eType, lMaxNo)
-        ElseIf Me.m_eTrackMasterResult.Result = eTrackMasterResult.NA Then
+        ElseIf Me.m_eTrackMasterResult.Result = eTrackMasterResponse.eLocalMode Then
             Dim objControl As New EposDatabase.cControl
             szNumber = CStr(objControl.NextNumber(eType, lMaxNo))
             ' The till number is padded on the right to three digits, then the counter is

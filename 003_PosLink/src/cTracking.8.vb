@@ -444,7 +444,7 @@ Partial Public Class cTracking
 				bHaveSales = m_eTrackMasterResult.TcpTrackMaster.AnySuspendedTracks(objThisEcr.EcrLocation, lClerkID, szCurrentTrackGUID, bTraining, bKeepSeparateTrainingTracks)
 			End If
 
-			If m_eTrackMasterResult.Result = cTrackMasterResult.eResult.eOK Then
+			If m_eTrackMasterResult.Result = eTrackMasterResponse.eSucess Then
 				bOK = True
 			End If
 

@@ -175,7 +175,7 @@ Public Class cVivaRequests
         ' Only the exact APassword element is replaced with asterisks; the rest of the envelope is
         ' logged as sent.
         cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & objStringBuilder.ToString.Replace("<APassword>" & szPasswordXml & "</APassword>", "<APassword>***</APassword>") & " ID " & m_szUserName & " Key ***")
-        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=Nothing, soapEnvlope:=objStringBuilder.ToString, szContentType:="application/xml", szEventType:=String.Empty)
+        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(sURL:=szURL, objHeaderInfo:=Nothing, szDataToPost:=objStringBuilder.ToString, szContentType:="application/xml")
 
         If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
@@ -331,7 +331,7 @@ Public Class cVivaRequests
         ' ===================================================================================
         '    Request balance
         ' ===================================================================================
-        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, soapEnvlope:=objStringBuilder.ToString, szContentType:="application/xml", szEventType:=String.Empty)
+        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(sURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, szDataToPost:=objStringBuilder.ToString, szContentType:="application/xml")
 
         If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
@@ -402,7 +402,7 @@ Public Class cVivaRequests
 
         ' The request holds no credentials, so it is logged whole.
         cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & szRequest & " Bearer " & objToken.m_szToken)
-        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, soapEnvlope:=szRequest, szContentType:="application/xml", szEventType:=String.Empty)
+        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(sURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, szDataToPost:=szRequest, szContentType:="application/xml")
 
         If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
@@ -468,7 +468,7 @@ Public Class cVivaRequests
         Dim szRequest As String = CreateRequest(szAction:="Refund", dValue:=dValue, szSwipeCode:=szVoucherCode)
 
         cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & szRequest & " Bearer " & objToken.m_szToken)
-        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(AddressURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, soapEnvlope:=szRequest, szContentType:="application/xml", szEventType:=String.Empty)
+        Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(sURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, szDataToPost:=szRequest, szContentType:="application/xml")
 
         If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
@@ -552,7 +552,7 @@ Public Class cVivaRequests
         ' ===================================================================================
         '    Create a web request object
         ' ===================================================================================
-        m_objWebRequests = New cWebRequest(szPath:=m_szAppPath, szAppBuildVersionString:=m_szVersionString) With {.DisableRedirect = False, .Location = m_szLocation, .Terminal = m_objThisEcr.EcrNo, .CompanyCode = m_szCompanyCode, .TimeOutSeconds = m_iTimeOut}
+        m_objWebRequests = New cWebRequest(szAppPath:=m_szAppPath, szVersionString:=m_szVersionString) With {.DisableRedirect = False, .Location = m_szLocation, .Terminal = m_objThisEcr.EcrNo, .CompanyCode = m_szCompanyCode, .TimeOutSeconds = m_iTimeOut}
 
     End Sub
 
