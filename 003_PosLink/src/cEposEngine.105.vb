@@ -46,7 +46,7 @@ Partial Public Class cEposEngine
         Dim objClerkSecurity As New EposDatabase.cClerkSecurity
         Dim objbookingSecurity As EposDatabase.cClerkSecurityRec = objClerkSecurity.GetClerkSecurity(objCurrentClerk, objThisEcr)
 
-        ' Passed to ProcessMedia below. It is True only when the engine is on the payment screen.
+        ' Passed to ProcessMediaFunction below. It is True only when the engine is on the payment screen.
         If Me.CurrentMode = EngineEnums.eMode.ePaymentScreen Then
             bInSale = True
         Else
@@ -128,10 +128,7 @@ Partial Public Class cEposEngine
                             ' the record from FindCache.
                             Dim objPreSaleMedia As EposDatabase.cMediaRec = CType(objMedia.Clone, EposDatabase.cMediaRec)
                             objPreSaleMedia.PrePayMedia = True
-                            Me.ProcessMedia(objJournal, gblOptions.szAppPath, objPreSaleMedia, objDetail.m_dTotalValue, _
-                                        bInSale, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eUnknown, -1, False, objTrans, _
-                                        objbookingSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, 1, objThisEcr.EcrLocation, objFromKeyboard, bFromMacro, _
-                                        objRearDisplay, objSalesBroadcast, objCCTVDevice, objThisEcr, False, bUnattended, , String.Empty, String.Empty, "HandlePreSalesDetRecs")
+                            Me.ProcessMediaFunction(objJournal, gblOptions.szAppPath, objThisEcr, objPreSaleMedia, objDetail.m_dTotalValue, bInSale, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eUnknown, -1, False, objTrans, objbookingSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, objThisEcr.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, Nothing, String.Empty)
 
                         End If
                     Case SoapApis.EposDataImport.enumPreSalesItemType.eSvcCharge

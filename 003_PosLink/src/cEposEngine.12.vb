@@ -426,4 +426,45 @@ Partial Public Class cEposEngine
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' Downloads the files of a folder on the updates server into szLocalPath, through the proxy
+    ''' settings as CheckForChkDsk uses them. A file already held locally is fetched again only
+    ''' when bOverwrite is set. Failures are logged and leave what was fetched.
+    ''' </summary>
+    Private Sub GetServerFiles(ByVal szServerFolder As String, ByVal szLocalPath As String, ByVal bOverwrite As Boolean)
+        Try
+            If szLocalPath Is Nothing OrElse szLocalPath.Length = 0 Then Exit Sub
+            If szLocalPath.EndsWith("\") = False Then szLocalPath &= "\"
+            cCheckForUpdates.CreateFolder(szLocalPath)
+
+            Dim udtPrxInterface As EposDatabase.cInterfaces.cProxyInterface = New EposDatabase.cInterfaces().GetInterFace(EposDatabase.cInterfaces.eInterfaceType.eProxyInterface)
+            Dim objUpdatesChecker As New cCheckForUpdates(gblOptions.cThisECR.GetFlag2(EposDatabase.cECRRec.eFlags2.ConnectionToUpdateServerUsesSSL),
+                                                          udtPrxInterface.Address, udtPrxInterface.UserName, udtPrxInterface.Password, udtPrxInterface.Domain, udtPrxInterface.Port,
+                                                          gblOptions.szVersionString,
+                                                          udtPrxInterface.Flag1(EposDatabase.cInterfaces.cProxyInterface.eProxyFlags.eUsesSocks5),
+                                                          udtPrxInterface.Flag1(EposDatabase.cInterfaces.cProxyInterface.eProxyFlags.eUseSystemWideProxy),
+                                                          udtPrxInterface.Flag1(EposDatabase.cInterfaces.cProxyInterface.eProxyFlags.eUseSysLoginDetails),
+                                                          False)
+            Dim szDomain As String = gblOptions.szPosUpdatesDomain
+            If szDomain Is Nothing OrElse szDomain.Length = 0 Then szDomain = cCheckForUpdates.PosUpdatesDomain(gblOptions.szAppPath)
+
+            Dim objList As cCheckForUpdates.cGetFilesResult = objUpdatesChecker.GetFilesOnServer("https://" & szDomain & "/PosLink/" & szServerFolder & "/", 30, Nothing)
+            If objList Is Nothing OrElse objList.m_bError OrElse objList.m_arrFiles Is Nothing Then
+                cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "GetServerFiles " & szServerFolder & ": " & If(objList Is Nothing, String.Empty, objList.m_szError))
+                Exit Sub
+            End If
+            For Each objFile As cCheckForUpdates.cGetFilesResult.cServerListFileInfo In objList.m_arrFiles
+                If objFile Is Nothing OrElse String.IsNullOrEmpty(objFile.m_szFileName) Then Continue For
+                If bOverwrite = False AndAlso System.IO.File.Exists(szLocalPath & objFile.m_szFileName) Then Continue For
+                Dim objResult As cCheckForUpdates.cGetFileResult = objUpdatesChecker.GetFile(objFile.m_szFileName, szServerFolder, szLocalPath, Nothing, objFile.m_szFileName, String.Empty, Nothing,
+                                                                                             szDomain, 30, cCheckForUpdates.cServerFileInfo.eFileType.eUnknown)
+                If objResult.m_eStatus <> cCheckForUpdates.cGetFileResult.eStatus.eOK Then
+                    cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "GetServerFiles " & szServerFolder & "/" & objFile.m_szFileName & ": " & objResult.m_szError)
+                End If
+            Next
+        Catch ex As Exception
+            DoAssert(ex)
+        End Try
+    End Sub
 End Class

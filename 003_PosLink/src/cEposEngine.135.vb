@@ -183,6 +183,84 @@ Partial Public Class cEposEngine
 
     End Function
 
+
+    ''' <summary>
+    ''' Ends a StockNet job that went through, as ProcessInStoreOrderProc ends an in-store order: an
+    ''' order that is not kept open is subtotalled where it has no tax lines and handed to
+    ''' ProcessMediaFinal, and bResult tells whether that completed the sale. A sale that is not
+    ''' complete is put back in tracking as FinalStockNetConnectionError keeps it. The reply's
+    ''' order JSON is built last.
+    ''' </summary>
+    Private Function FinalStockNetConnectionProc(ByVal objMediaRec As cMediaRec, ByVal objPaymentItem As cTransItem, ByVal objTrans As cTransaction, ByVal objTracking As cTracking,
+                                                 ByVal objAppTerminal As cECRRec, ByVal objAppClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
+                                                 ByRef bError As Boolean, ByRef szError As String, ByVal bKeepOpen As Boolean, ByVal dTotalPayments As Decimal,
+                                                 ByRef bResult As Boolean, ByVal objOrder As cPepperRequests.cPosLinkOrder, ByVal objTabInterface As cInterfaces.cTabPaymentsInterface,
+                                                 ByVal eLog As cLog.eLogType, ByVal iChanges As Integer, ByVal iMediaChanges As Integer, ByVal iItemEdits As Integer) As cFinalStockNetConnectionProcResult
+        Dim objResult As New cFinalStockNetConnectionProcResult
+        objResult.m_szJSON = String.Empty
+        bResult = False
+        If objTrans Is Nothing Then Return objResult
+
+        Dim szAppPath As String = gblOptions.szAppPath
+        cLog.Log(szAppPath, eLog, "FinalStockNetConnectionProc Open: " & CStr(bKeepOpen) & " Payments: " & CStr(dTotalPayments) & " Changes: " & CStr(iChanges) & " Media Changes: " & CStr(iMediaChanges) & " Item Edits: " & CStr(iItemEdits))
+
+        Dim eOrderType As cStockNetConnection.enumOrderType = cStockNetConnection.enumOrderType.ePosTransaction
+        Dim ePrintOption As cPepperRequests.ePrintOption = cPepperRequests.ePrintOption.eNone
+        If objOrder IsNot Nothing Then
+            eOrderType = objOrder.OrderType
+            ePrintOption = objOrder.PrintOption
+        End If
+        Dim szReceiptText As String = String.Empty
+
+        If bError = False AndAlso bKeepOpen = False Then
+            Dim objTaxLines As ArrayList = objTrans.GetLineItemsNotCorrected(cTransItem.eLineTypes.eTaxSubLine)
+            If (objTaxLines Is Nothing OrElse objTaxLines.Count = 0) AndAlso Not objTrans.DoneSubTotal Then
+                PrepareSubTotal(Nothing, szAppPath, False, objTrans, objAppClerk, Nothing, Nothing, Nothing, Nothing, objAppTerminal, objKeyEventArgs, True, False, False, False)
+            End If
+            Dim objFinal As cProcessMediaFinalResult = ProcessMediaFinal(objAppTerminal, szAppPath, Nothing, objTrans, objMediaRec, False, -1, objPaymentItem, True, objAppClerk, 0D, 0, Nothing, False, False,
+                                                                         objKeyEventArgs, Nothing, True, True, Nothing, CLng(objAppTerminal.EcrLocation), cTransItem.eAddSource.ePosLink, Nothing, Nothing, Nothing,
+                                                                         False, False, False, m_objTabNotifications, True, eOrderType, cPrinters.eNumPrinterModels.eUnknownPrinter, ePrintOption)
+            If objFinal.m_iRetCode = EngineEnums.eNumRetCode.ResultError Then
+                bError = True
+                szError = objFinal.m_szText
+            Else
+                szReceiptText = objFinal.m_szReceiptText
+            End If
+            bResult = objFinal.m_bComplete
+            cLog.Log(szAppPath, eLog, "FinalStockNetConnectionProc Complete: " & CStr(bResult))
+        End If
+
+        If bResult = False Then
+            ' The sale stays on its track, as FinalStockNetConnectionError keeps it.
+            Dim lTrackOffset As Long = -1
+            If objTrans.TrackType = cTransaction.eTrackType.eTrackOnly Then
+                lTrackOffset = objTrans.Offset
+            End If
+            If StoreTrack(objTracking, Nothing, objTrans, lTrackOffset, False, False, False, False, False, False, False, False, False, Nothing, Nothing, False, objAppClerk, Nothing, True, True, Nothing, objAppTerminal, Nothing, "", True, m_objTabNotifications, szAppPath, Nothing, Nothing, Nothing, GetCurrentSession).m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eError Then
+                bError = True
+                szError = "Failed To Store Track"
+            End If
+        End If
+
+        If objOrder IsNot Nothing Then
+            ' As for in-store orders: no print option blanks the receipt, otherwise the bill code
+            ' stands in when finalising gave no receipt text.
+            If ePrintOption <> cPepperRequests.ePrintOption.eNone Then
+                If szReceiptText Is Nothing OrElse szReceiptText.Length = 0 Then
+                    szReceiptText = DoPrintBillCode(objOrder, objTrans, objAppClerk, objAppTerminal)
+                End If
+            Else
+                szReceiptText = String.Empty
+            End If
+            Dim eStatusCode As cKioskOrders.cKioskOrdersRec.eStatusCode = objOrder.OrderStatus
+            If bResult Then eStatusCode = cKioskOrders.cKioskOrdersRec.eStatusCode.eEposComplete
+            objResult.m_szJSON = objTrans.CreateOrderJSON(objOrder.OrderID, objOrder.UserID, objTrans.TransactionPos, objOrder.ibsOrderID, objOrder.LocationID, String.Empty, Nothing, Not bResult, False, Nothing, objOrder.OrderType, objTrans.TrackType, objTrans.Offset, objOrder.DeviceID, eStatusCode, gblOptions.szVersionString, szReceiptText, Nothing)
+        Else
+            objResult.m_szJSON = objTrans.CreateOrderJSON("", "", objTrans.TransactionPos, "", "", String.Empty, Nothing, Not bResult, False, Nothing, cPepperRequests.eStockNetOrderType.eNewOrder, objTrans.TrackType, objTrans.Offset, "", cKioskOrders.cKioskOrdersRec.eStatusCode.eNew, gblOptions.szVersionString, szReceiptText, Nothing)
+        End If
+
+        Return objResult
+    End Function
     ''' <summary>
     ''' This builds the order JSON for a failed StockNet job and puts the transaction back in
     ''' tracking. It returns an empty JSON string when objTrans is Nothing.

@@ -80,7 +80,7 @@ Partial Public Class cEposEngine
                 ' before paying. The media is always sent as prepay with customer -1.
                 If (IntelligentMedia_Function.iRetCode = EngineEnums.eNumRetCode.ResultOK) Then
                     'do the pay
-                    ProcessMedia(objJournal, gblOptions.szAppPath, objMedia, dbValToPayMedia, True, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eNone, -1, False, objTrans, gblOptions.objClerkSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, 1, gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, gblOptions.cThisECR, False, bUnattended, , String.Empty, String.Empty, "IntelligentMedia_Function").CopyIn(IntelligentMedia_Function)
+                    ProcessMediaFunction(objJournal, gblOptions.szAppPath, gblOptions.cThisECR, objMedia, dbValToPayMedia, True, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eNone, -1, False, objTrans, gblOptions.objClerkSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, Nothing, String.Empty).CopyIn(IntelligentMedia_Function)
                 End If
             Else
                 IntelligentMedia_Function.bResetFunctionBarPage = False
@@ -137,7 +137,7 @@ Partial Public Class cEposEngine
         objMediaRec = objMedia.FindCache(lMediaNo)
 
         ' These two tests swap the sentinels: -1 becomes 0, 0 becomes -1, and any other id such as
-        ' 42 passes through unchanged. The result goes to ProcessMedia as the target customer.
+        ' 42 passes through unchanged. The result goes to ProcessMediaFunction as the target customer.
         If iCIDNo = -1 Then
             lTargetCustID = 0
         Else
@@ -201,7 +201,7 @@ Partial Public Class cEposEngine
                     If (HandlePresetTender.iRetCode = EngineEnums.eNumRetCode.ResultOK) Then
 
                         'Process media
-                        ProcessMedia(objJournal, gblOptions.szAppPath, objMediaRec, dValue, bPrePayMedia, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eNone, lTargetCustID, False, objTrans, objThisClerkSec, False, objCurrentClerk, objKeyEventArgs, objRearForm, 1, gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, gblOptions.cThisECR, False, bUnattended, , String.Empty, String.Empty, "HandlePresetTender").CopyIn(HandlePresetTender)
+                        ProcessMediaFunction(objJournal, gblOptions.szAppPath, gblOptions.cThisECR, objMediaRec, dValue, bPrePayMedia, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eNone, lTargetCustID, False, objTrans, objThisClerkSec, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, Nothing, String.Empty).CopyIn(HandlePresetTender)
                     End If
 
                     ' Only ResultError undoes the rebuilt subtotal here; other non-OK codes leave
@@ -616,4 +616,41 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' The media key: takes the tender through ProcessMediaFunction for this engine (its last
+    ''' media method, its base form, from the keyboard) and returns the outcome as a key return.
+    ''' Without a media record the media number is looked up; a value of 0 pays the balance.
+    ''' </summary>
+    Private Function MEDIA_KeyAction(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByVal lMediaNo As Long, ByVal bFromPaymentScreen As Boolean,
+                                     ByRef objFromKeyboard As CustomControl.KeyboardControl, Optional ByVal szSwipeCardNo As String = "",
+                                     Optional ByVal eReaderType As EposDatabase.cKeyboardWedge.ReaderTypes = Nothing, Optional ByVal dMediaValue As Double = 0,
+                                     Optional ByVal objMediaRec As EposDatabase.cMediaRec = Nothing, Optional ByVal bFromMacro As Boolean = False,
+                                     Optional ByVal bForceAsPrePay As Boolean = False, Optional ByVal objClerkSecurity As EposDatabase.cClerkSecurityRec = Nothing,
+                                     Optional ByVal bManualValueEntry As Boolean = False, Optional ByRef objCurrentClerk As EposDatabase.cClerkRec = Nothing,
+                                     Optional ByRef objKeyEventArgs As PosLinkKeyEventArgs = Nothing, Optional ByRef objRearForm As CustomControl.frmRearScreen = Nothing,
+                                     Optional ByVal bUnattended As Boolean = False, Optional ByVal objRearDisplay As EposDatabase.cRearDisplay = Nothing,
+                                     Optional ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast = Nothing, Optional ByRef objCCTVDevice As EposDatabase.cCCTVDevice = Nothing,
+                                     Optional ByVal eVoucherSystem As EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem = Nothing, Optional ByVal szVoucherCode As String = "",
+                                     Optional ByVal objThisEcr As EposDatabase.cECRRec = Nothing) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.iRetCode = EngineEnums.eNumRetCode.ResultOK
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+
+        If objMediaRec Is Nothing Then objMediaRec = New EposDatabase.cMedia().FindCache(lMediaNo)
+        If objMediaRec Is Nothing Then
+            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            objReturn.szText = Txt("Media #1 Not Found", CStr(lMediaNo))
+            Return objReturn
+        End If
+        If objThisEcr Is Nothing Then objThisEcr = gblOptions.cThisECR
+
+        Dim objResult As cProcessMediaResult = ProcessMediaFunction(objJournal, gblOptions.szAppPath, objThisEcr, objMediaRec, dMediaValue, bFromPaymentScreen, szSwipeCardNo, eReaderType, -1, bForceAsPrePay,
+                                                                    objTrans, objClerkSecurity, bManualValueEntry, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod,
+                                                                    m_ObjBaseForm, False, objThisEcr.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice,
+                                                                    False, False, EposDatabase.cTransItem.eAddSource.eKeyboard, eVoucherSystem, szVoucherCode)
+        objResult.CopyIn(objReturn)
+        Return objReturn
+    End Function
 End Class

@@ -3419,4 +3419,60 @@ Partial Public Class cEposEngine
 
     End Function
 
+
+    ''' <summary>
+    ''' Gets the weight for a weighed PLU: from the scale when the terminal has one set up, else
+    ''' entered by hand (three decimals, in the unit szWeightString names). bNoWeightEntry is
+    ''' False only for a scale reading. A scale error (shown), a cancelled entry or an unattended
+    ''' till without a scale leave the weight at 0 and return an error in objKeyReturn.
+    ''' </summary>
+    Private Sub GetPLUWeight(ByRef objTrans As cTransaction, ByRef bNoWeightEntry As Boolean, ByRef objKeyReturn As KEYRETURN_STRUCT, ByRef dWeight As Double,
+                             ByRef szWeightString As String, ByVal iWeightType As Integer, ByVal bUnattended As Boolean)
+        bNoWeightEntry = True
+        dWeight = 0
+        If szWeightString Is Nothing Then szWeightString = String.Empty
+
+        Dim objScaleDevice As cExternalDevicesRec = gblOptions.objScaleDevice
+        If objScaleDevice IsNot Nothing AndAlso objScaleDevice.m_eCommsMode <> cExternalDevicesRec.eCommsMode.eNotSetUp AndAlso
+           objScaleDevice.m_eCommsMode <> cExternalDevicesRec.eCommsMode.eNone AndAlso objScaleDevice.m_eCommsMode <> cExternalDevicesRec.eCommsMode.eDeviceNotUsed Then
+            Dim objScale As New cScaleLink(objScaleDevice)
+            If objScale.Open(gblOptions.szAppPath) Then
+                Dim objReply As cScaleLink.cDataReply = objScale.Communicate_NCIProtocol()
+                objScale.Close()
+                If objReply IsNot Nothing AndAlso objReply.m_eErrorCode = cScaleLink.cDataReply.eDataStatus.eDataOK Then
+                    dWeight = objReply.Weight
+                    bNoWeightEntry = False
+                    Exit Sub
+                End If
+                Dim szError As String = cUsrTxt.Txt("Scale Error")
+                If objReply IsNot Nothing Then szError = objReply.ErrorText
+                objKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                objKeyReturn.szText = szError
+                If bUnattended = False Then
+                    SafeShowMsgBox(cUsrTxt.Txt("Weight Error"), szError, 30, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+                End If
+                Exit Sub
+            End If
+            objScale.Close()
+        End If
+
+        ' Without a scale an unattended till cannot weigh, and a cancelled entry ends the sale
+        ' of the item: both come back as an error without text, so the callers' weight loops end.
+        If bUnattended Then
+            objKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            Exit Sub
+        End If
+        Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Weight") & " " & szWeightString, cMagCardConfig.eNumCardTypes.eDecimal, 0, False, False, String.Empty)
+        objEntry.DecimalPlaces = 3
+        objEntry.MaxEntryLength = 8
+        objEntry.ShowDialog(m_ObjBaseForm)
+        If objEntry.DialogResult = DialogResult.OK Then
+            dWeight = objEntry.ReturnValue
+            If dWeight < 0 Then dWeight = 0
+        Else
+            objKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+        End If
+        objEntry.Dispose()
+        objEntry = Nothing
+    End Sub
 End Class

@@ -721,4 +721,104 @@ Partial Public Class cEposEngine
             End While
         End If
     End Sub
+
+    ''' <summary>
+    ''' Finds the room a sale is charged to: the rooms site (the terminal's own, the only one set up,
+    ''' or one the user picks), the room number (asked for when none is given, then formatted with
+    ''' the site's mask) and the guest, through the lookup of the site's rooms system as PostToRoom
+    ''' posts to it. A manual site takes the room as entered. Always returns a result; a cancel sets
+    ''' m_bError and m_bUserCanceled with no text.
+    ''' </summary>
+    Private Function EnterRoom(ByVal szRoomNo As String, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal dValueToPost As Decimal, ByVal objThisEcr As EposDatabase.cECRRec, ByVal szPaymentMethod As String) As cEnterRoomResult
+        Dim objRetValue As New cEnterRoomResult
+        objRetValue.m_szError = String.Empty
+        objRetValue.m_szMsgBoxTitleText = String.Empty
+        objRetValue.m_szGuestName = String.Empty
+        If szRoomNo Is Nothing Then szRoomNo = String.Empty
+
+        ' The rooms site.
+        Dim arrValidIDS As New SortedList
+        InitSiteIds(New EposDatabase.cReasonCodes().GetCacheArray(EposDatabase.cReasonCodes.eReasonCodes.RoomSiteIDS), objThisEcr, arrValidIDS)
+        If arrValidIDS.Count = 0 Then
+            objRetValue.m_bError = True
+            objRetValue.m_szError = EposDatabase.cUsrTxt.Txt("No Rooms System Configured")
+            Return objRetValue
+        End If
+        Dim objSiteRec As EposDatabase.cReasonCodesRec = Nothing
+        If arrValidIDS.Count = 1 Then
+            objSiteRec = CType(arrValidIDS.GetByIndex(0), EposDatabase.cReasonCodesRec)
+        Else
+            Dim objFrm As New frmSelectReasonCode()
+            objFrm.InitList(arrValidIDS, EposDatabase.cUsrTxt.Txt("Room Site IDS"))
+            objFrm.ShowDialog(m_ObjBaseForm)
+            If objFrm.DialogResult = DialogResult.OK Then
+                For Each objEntry As DictionaryEntry In arrValidIDS
+                    Dim objRec As EposDatabase.cReasonCodesRec = CType(objEntry.Value, EposDatabase.cReasonCodesRec)
+                    If objRec IsNot Nothing AndAlso objRec.m_lCodeNo = objFrm.SelectedReason Then
+                        objSiteRec = objRec
+                        Exit For
+                    End If
+                Next
+            End If
+            objFrm.Dispose()
+            objFrm = Nothing
+            If objSiteRec Is Nothing Then
+                objRetValue.m_bError = True
+                objRetValue.m_bUserCanceled = True
+                Return objRetValue
+            End If
+        End If
+        Dim objRoomsInterface As EposDatabase.cRoomSiteIdsDetailRec = New EposDatabase.cRoomSiteIdsDetail().FindCache(objSiteRec.m_lCodeNo)
+        objRetValue.SiteID = objSiteRec.ItemData
+        objRetValue.AreaID = objSiteRec.ItemData2
+        objRetValue.m_objRoomSiteDetailsRec = objRoomsInterface
+        objRetValue.m_lRoomsSiteIdOffset = objSiteRec.m_lCodeNo
+
+        ' The room number.
+        If szRoomNo.Length = 0 Then
+            Dim objEntry As New frmEntry(EposDatabase.cUsrTxt.Txt("Enter Room No"), EposDatabase.cMagCardConfig.eNumCardTypes.eRoom, 0, False, False, String.Empty)
+            objEntry.AutoCloseTimeOut = EposDatabase.cGlobalOptions.GetOption.DialogTimeoutSeconds
+            objEntry.ShowDialog(m_ObjBaseForm)
+            If objEntry.DialogResult = DialogResult.OK Then szRoomNo = Trim(objEntry.ReturnString)
+            objEntry.Dispose()
+            objEntry = Nothing
+            If szRoomNo.Length = 0 Then
+                objRetValue.m_bError = True
+                objRetValue.m_bUserCanceled = True
+                Return objRetValue
+            End If
+        End If
+        szRoomNo = FormatRoomNo(szRoomNo, objRoomsInterface)
+        objRetValue.RoomNo = szRoomNo
+
+        ' The guest, from the site's rooms system. A plain room enquiry: no request type, enquiry
+        ' text or match limit.
+        Select Case objRoomsInterface.RoomsSystem
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eRoomsByRef
+                GetStockNetRoom(objRetValue, szRoomNo)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eKinetics
+                GetKineticsRoom(objRetValue, objRoomsInterface)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eTelvoLio
+                GetTelvoLioRoom(objRetValue, szRoomNo, objRoomsInterface)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eFidelio
+                GetFidelioRoom(objRetValue, objRoomsInterface, objCurrentClerk, objThisEcr, szPaymentMethod, 0, String.Empty, 0)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eWelcome
+                GetWelcomeSystemsRoom(objRetValue, szRoomNo, objRoomsInterface, objCurrentClerk, objThisEcr, szPaymentMethod, 0, String.Empty, 0)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eMews
+                GetMewsRoom(objRetValue, szRoomNo, objRoomsInterface)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eHighLevelSoftware
+                GetHighLevelSoftwareRoom(objRetValue, szRoomNo, objRoomsInterface)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eRezlynx
+                GetRezLynxRoom(objRetValue, szRoomNo, objRoomsInterface)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eSHL, EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eC3,
+                 EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.enExternalDevice
+                GetExternalDeviceRoom(objRetValue, objRoomsInterface, objCurrentClerk, dValueToPost, objThisEcr, szPaymentMethod, 0, String.Empty, 0)
+            Case EposDatabase.cRoomSiteIdsDetail.enumRoomsSystem.eManual
+                ' No system to ask: the room stands as entered.
+            Case Else
+                objRetValue.m_bError = True
+                objRetValue.m_szError = EposDatabase.cUsrTxt.Txt("No Rooms System Configured")
+        End Select
+        Return objRetValue
+    End Function
 End Class

@@ -1261,4 +1261,68 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Works out an order sent for calculation only: a new transaction is made as
+    ''' ProcessKioskOrderProc makes one for calc-only, the order's items are added through
+    ''' AddJSONItemsToTransaction (no stock is taken), the sale is subtotalled and the order JSON
+    ''' returned. Nothing is stored.
+    ''' </summary>
+    Private Function MakeTransactionFromJSON(ByVal objOrder As cPepperRequests.cPosLinkOrder, ByVal objEcr As EposDatabase.cECRRec, ByVal objClerk As EposDatabase.cClerkRec,
+                                             ByVal eLogID As EposDatabase.cLog.eLogType, ByVal szAppPath As String) As ProcessKioskOrderProcResult
+        Dim objResult As New ProcessKioskOrderProcResult
+        If objOrder Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szError = "No Order"
+            Return objResult
+        End If
+
+        Dim objUseClerk As EposDatabase.cClerkRec = objClerk
+        If objOrder.TrackType = EposDatabase.cTransaction.eTrackType.not_set Then
+            objOrder.TrackType = EposDatabase.cTransaction.eTrackType.Clerk
+            objOrder.TrackOffset = objUseClerk.ClerkID
+        End If
+        Dim lTrackOffset As Long = objOrder.TrackOffset
+        Dim lTransClerk As Long = objUseClerk.ClerkID
+        If objOrder.TrackType = EposDatabase.cTransaction.eTrackType.Clerk Then
+            If lTrackOffset < 1 Then
+                lTrackOffset = objUseClerk.ClerkID
+            Else
+                Dim objTrackClerk As EposDatabase.cClerkRec = New EposDatabase.cClerk().FindCache(lTrackOffset)
+                If objTrackClerk IsNot Nothing Then
+                    objUseClerk = objTrackClerk.Clone()
+                    lTransClerk = lTrackOffset
+                End If
+            End If
+        End If
+
+        Dim objTrans As New EposDatabase.cTransaction(objOrder.TrackType, lTrackOffset, lTransClerk, objEcr.EcrNo, False, objEcr.EcrLocation, False, objOrder.SeatingArea)
+        cTracking.InitPriceLevel(Nothing, Nothing, objTrans, Nothing, objUseClerk, objEcr, Nothing, Nothing, Nothing)
+        If objTrans.SeatingArea < 1 AndAlso objEcr.DefaultSeatArea > 0 Then
+            ChangeSeatingArea(Nothing, objEcr.DefaultSeatArea, objTrans, objUseClerk, objEcr)
+        End If
+        objResult.m_eTrackType = objTrans.TrackType
+        objResult.m_lTrackOffset = objTrans.Offset
+
+        Dim objAdded As cAddJSONItemsToTransactionResult
+        Try
+            objAdded = AddJSONItemsToTransaction(objOrder, szAppPath, objTrans, objUseClerk, objEcr, New PosLinkKeyEventArgs, Nothing, Nothing, Nothing, Nothing, Nothing, eLogID, True, False, True)
+        Catch ex As Exception
+            EposDatabase.cUtilities.DoAssert(ex, eLogID, szAppPath, "Crash In AddJSONItemsToTransaction")
+            objAdded = New cAddJSONItemsToTransactionResult
+            objAdded.AddError(szAppPath, eLogID, "", "Exception", "AddJSONItemsToTransaction Ex: " & ex.Message)
+        End Try
+
+        If objAdded.HasError Then
+            objResult.m_bError = True
+            objResult.m_szError = objAdded.m_szError
+            objResult.m_szJSON = objTrans.CreateOrderJSON(objOrder.OrderID, objOrder.UserID, objTrans.TransactionPos, objTrans.TransactionGUID, objOrder.LocationID, String.Empty, Nothing, True, False, Nothing, objOrder.OrderType, objTrans.TrackType, objTrans.Offset, objOrder.DeviceID, objOrder.OrderStatus, gblOptions.szVersionString, String.Empty, objAdded.m_arrErrors)
+        Else
+            If Not objTrans.DoneSubTotal Then
+                PrepareSubTotal(Nothing, szAppPath, False, objTrans, objUseClerk, Nothing, Nothing, Nothing, Nothing, objEcr, New PosLinkKeyEventArgs, True, False, False, False)
+            End If
+            objResult.m_szJSON = objTrans.CreateOrderJSON(objOrder.OrderID, objOrder.UserID, objTrans.TransactionPos, objTrans.TransactionGUID, objOrder.LocationID, String.Empty, Nothing, True, False, Nothing, objOrder.OrderType, objTrans.TrackType, objTrans.Offset, objOrder.DeviceID, objOrder.OrderStatus, gblOptions.szVersionString, String.Empty, Nothing)
+        End If
+        Return objResult
+    End Function
 End Class

@@ -488,31 +488,31 @@ Partial Public Class cEposEngine
                 If objResultEmp.m_iRetCode = EngineEnums.eNumRetCode.OK Then
 
                   ' The security record follows the clerk's level at this terminal and is passed
-                  ' to ProcessMedia.
+                  ' to ProcessMediaFunction.
                   Dim objSec As cClerkSecurityRec = New cClerkSecurity().FindCache(objCurrentClerk.SecurityLevel(objThisEcr))
 
                   Dim bSkipStateCheck As Boolean = False
                   Dim bForceSubtotal As Boolean = False
 
-                  ' When already on the payment screen, ProcessMedia is told to skip its state
+                  ' When already on the payment screen, ProcessMediaFunction is told to skip its state
                   ' check.
                   If CurrentMode = EngineEnums.eMode.ePaymentScreen Then
                     bSkipStateCheck = True
                   End If
 
-                  ' ProcessMedia runs on a subtotalled transaction. bForceSubtotal records that
+                  ' ProcessMediaFunction runs on a subtotalled transaction. bForceSubtotal records that
                   ' this call made the subtotal, so the failure path can undo it.
                   If objTrans.DoneSubTotal = False Then
                     PrepareSubTotal(objJournal, gblOptions.szAppPath, False, objTrans, objCurrentClerk, objSalesBroadcast, objRearForm, objRearDisplay, objCCTVDevice, mainModule.gblOptions.cThisECR, objKeyEventArgs, bUnattended, , True)
                     bForceSubtotal = True
                   End If
 
-                  Dim objSpecialMediaResult As cProcessMediaResult = Me.ProcessMedia(objJournal, gblOptions.szAppPath, objMedia1, dblValue, bSkipStateCheck, String.Empty, cKeyboardWedge.ReaderTypes.None, , , objTrans, objSec, True, objCurrentClerk, objKeyEventArgs, objRearForm, 1, mainModule.gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, mainModule.gblOptions.cThisECR, , bUnattended, , , , "DeductEmployeeBalance_Function")
+                  Dim objSpecialMediaResult As cProcessMediaResult = Me.ProcessMediaFunction(objJournal, gblOptions.szAppPath, mainModule.gblOptions.cThisECR, objMedia1, dblValue, bSkipStateCheck, String.Empty, cKeyboardWedge.ReaderTypes.None, -1, False, objTrans, objSec, True, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, mainModule.gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, Nothing, String.Empty)
                   objSpecialMediaResult.CopyIn(objReturn)
 
                   If objReturn.iRetCode = EngineEnums.eNumRetCode.OK Then
 
-                    ' The balance is committed only after ProcessMedia returns OK, so a media line
+                    ' The balance is committed only after ProcessMediaFunction returns OK, so a media line
                     ' that fails never deducts from the employee balance.
                     HandleEmployeeCashMedia_Commit(objResultEmp, objThisEcr, objCurrentClerk)
 

@@ -424,34 +424,14 @@ Partial Public Class cEposEngine
             RearMessageSignOn(objCurrentClerk, objTrans, objRearDisplay)
         End If
 
-        ' These flags are set before ProcessMedia receives objTrans. The void receipt follows the
+        ' These flags are set before ProcessMediaFunction receives objTrans. The void receipt follows the
         ' function's ePrintTransaction flag, and the normal receipt is always suppressed.
         objTrans.PrintVoidTransactionReceipt = bPrintVoidTransactionReceipt
         objTrans.PrintReceipt = False
-        ' The transaction is closed out through ProcessMedia with a zero value. Its result is
-        ' copied into sResult, so the caller sees ProcessMedia's return code and text. objThisEcr
+        ' The transaction is closed out through ProcessMediaFunction with a zero value. Its result is
+        ' copied into sResult, so the caller sees ProcessMediaFunction's return code and text. objThisEcr
         ' must not be Nothing here because EcrLocation is read from it.
-        ProcessMedia(objJournal, gblOptions.szAppPath, _
-                                                           Nothing, _
-                                                           0.0, _
-                                                           False, _
-                                                           String.Empty, _
-                                                           EposDatabase.cKeyboardWedge.ReaderTypes.enotspecifed, _
-                                                           -1, _
-                                                           False, _
-                                                           objTrans, _
-                                                           gblOptions.objClerkSecurity, _
-                                                           False, _
-                                                           objCurrentClerk, _
-                                                           objKeyEventArgs, _
-                                                           objRearForm, _
-                                                           1, _
-                                                           objThisEcr.EcrLocation, _
-                                                           objFromKeyboard, _
-                                                           bFromMacro, _
-                                                           objRearDisplay, _
-                                                           objSalesBroadcast, objCCTVDevice, objThisEcr, True, _
-                                                           bUnattended, EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eNone, String.Empty, String.Empty, "VoidTransaction_Function").CopyIn(sResult)
+        ProcessMediaFunction(objJournal, gblOptions.szAppPath, objThisEcr, Nothing, 0.0, False, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.enotspecifed, -1, False, objTrans, gblOptions.objClerkSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, objThisEcr.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, True, False, cTransItem.eAddSource.eKeyboard, EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eNone, String.Empty).CopyIn(sResult)
 
         Return sResult
     End Function

@@ -389,4 +389,36 @@ Partial Public Class cEposEngine
                 End If
         End Select
     End Sub
+
+    ''' <summary>
+    ''' Sells one of each PLU that is not disabled, in PLU number order, each as if its key were
+    ''' pressed (a one-off PLU button, as a scanned bar code is sold). iMaxPlus above 0 stops after
+    ''' that many; the first sale that fails ends the run and its result is returned.
+    ''' </summary>
+    Private Function SellOneOfEachPLU(ByRef objJournal As CustomJournal, ByRef objFromKeyboard As KeyboardControl, ByRef objTrans As cTransaction,
+                                      ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByRef objCurrentClerk As cClerkRec,
+                                      ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice,
+                                      ByVal iMaxPlus As Integer, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
+        Dim objKeyReturn As New KEYRETURN_STRUCT
+        objKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultOK
+        objKeyReturn.szText = String.Empty
+        objKeyReturn.szJournalText = String.Empty
+
+        Dim arrPlus As New List(Of cPluRec)(New cPlu().GetCache())
+        arrPlus.Sort(Function(a, b) a.m_lPluNo.CompareTo(b.m_lPluNo))
+        Dim iSold As Integer = 0
+        For Each objPluRec As cPluRec In arrPlus
+            If objPluRec Is Nothing OrElse objPluRec.m_bDisabled Then Continue For
+            Dim objKey As New KeyboardControl.cButton(Color.LightGray, 0, 0, 1, 1, KeyboardControl.cButton.eKeyBoardType.eGeneralKeypad)
+            objKey.KeyOffset = objPluRec.m_lPluNo
+            objKey.KeyType = KeyboardControl.cButton.enumKeyTypes.ePlu
+            objKeyReturn = PLU_Keyaction(objJournal, objTrans, objKey, objFromKeyboard, 1, True, False, False, 0, False, 0, False,
+                                         objKeyEventArgs, objRearForm, bUnattended, 0, objCurrentClerk, objRearDisplay,
+                                         objSalesBroadcast, objCCTVDevice, String.Empty, 0, 0, 0, 0)
+            If objKeyReturn.iRetCode <> EngineEnums.eNumRetCode.ResultOK Then Exit For
+            iSold += 1
+            If iMaxPlus > 0 AndAlso iSold >= iMaxPlus Then Exit For
+        Next
+        Return objKeyReturn
+    End Function
 End Class

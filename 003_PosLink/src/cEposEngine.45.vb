@@ -318,4 +318,264 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+#Region "StockLink Loyalty"
+    ''' <summary>
+    ''' Enters a StockLink loyalty card: asks for the card when none is given, looks it up through
+    ''' GetCardDetails and hands the result to EnterLoyaltyDetailsProc. Without a transaction the
+    ''' card is only looked up and its details returned. A given scheme number above 0 marks the
+    ''' card as a local scheme type.
+    ''' </summary>
+    Private Function EnterStockLinkLoyaltyDetails(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal szCardNo As String, ByVal lOffLineSchemeNo As Long,
+                                                  Optional ByVal bDietReq As Boolean = False, Optional ByVal bEnterDOB As Boolean = False,
+                                                  Optional ByRef objCurrentClerk As cClerkRec = Nothing, Optional ByVal bAlwaysShowConfirm As Boolean = False,
+                                                  Optional ByRef objKeyEventArgs As PosLinkKeyEventArgs = Nothing, Optional ByRef objRearForm As frmRearScreen = Nothing,
+                                                  Optional ByVal bUnattended As Boolean = False, Optional ByRef objRearDisplay As cRearDisplay = Nothing,
+                                                  Optional ByRef objCCTVDevice As cCCTVDevice = Nothing, Optional ByRef objSalesBroadcast As cSalesBroadcast = Nothing,
+                                                  Optional ByVal eConfirm As EngineEnums.eLoyaltyConfimOption = EngineEnums.eLoyaltyConfimOption.eDefault) As cEnterLoyaltyDetailsResult
+        Dim objResult As New cEnterLoyaltyDetailsResult
+        objResult.m_szText = String.Empty
+        objResult.m_bError = False
+
+        If szCardNo Is Nothing Then
+            szCardNo = String.Empty
+        Else
+            szCardNo = Trim(szCardNo)
+        End If
+
+        If objTrans IsNot Nothing Then
+            If objTrans.TrainingTrack = True Then
+                objResult.m_szText = cUsrTxt.NotAllowedInTrainingMode
+                objResult.m_bError = True
+            ElseIf cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowRedeemingPointsTwice) = False AndAlso objTrans.HasLoyaltyCustomer = True Then
+                ' As with the other schemes, a card already on the sale blocks another one.
+                objResult.m_szText = cUsrTxt.Txt("Already Using Card") & ": " & objTrans.LoyaltyCardNo
+                objResult.m_bError = True
+                ResetKeyPad(bUnattended)
+            End If
+        End If
+        If objResult.m_bError Then Return objResult
+
+        Dim bManualEntry As Boolean = False
+        If szCardNo.Length = 0 Then
+            If bUnattended = False Then
+                Dim szEntry As String = cUsrTxt.Txt("Enter Card Number")
+                If gblOptions.objLoyaltyCommsStatus IsNot Nothing AndAlso gblOptions.objLoyaltyCommsStatus.CommsOK = False Then
+                    szEntry = szEntry & " OffLine"
+                End If
+                Dim oEntryForm As New frmEntry(szEntry, cMagCardConfig.eNumCardTypes.eLoyalty, 0, False, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.e120_HideLoyaltyNumberOnScreen), String.Empty)
+                oEntryForm.InitWithBkSpace()
+                oEntryForm.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
+                oEntryForm.ShowDialog(m_ObjBaseForm)
+                If oEntryForm.DialogResult = DialogResult.OK Then
+                    szCardNo = Trim(oEntryForm.ReturnString)
+                    bManualEntry = (szCardNo.Length > 0 AndAlso oEntryForm.SwipeTypeUsed = cKeyboardWedge.ReaderTypes.eManualEntry)
+                End If
+                oEntryForm.Dispose()
+                oEntryForm = Nothing
+                ' A cancelled or empty entry fails without a message.
+                If szCardNo.Length = 0 Then
+                    objResult.m_bError = True
+                    Return objResult
+                End If
+            Else
+                objResult.m_bError = True
+                objResult.m_szText = cUsrTxt.Txt("No Card Number")
+                Return objResult
+            End If
+        End If
+
+        objResult.m_szCardNo = szCardNo
+        objResult.m_objCardDetails = GetCardDetails(szCardNo, False, True, objCurrentClerk, bUnattended)
+
+        EnterLoyaltyDetailsProc(objResult, objTrans, objJournal, bAlwaysShowConfirm, objCurrentClerk, objKeyEventArgs, objRearForm, lOffLineSchemeNo > 0, bDietReq, bEnterDOB,
+                                objTrans IsNot Nothing, bUnattended, objRearDisplay, objCCTVDevice, objSalesBroadcast, eConfirm, bManualEntry)
+        Return objResult
+    End Function
+
+    ''' <summary>
+    ''' Applies a looked-up StockLink card (objResult.m_objCardDetails) to the sale: builds the
+    ''' loyalty record through InitTransactionLoyalty, asks for confirmation where called for and
+    ''' adds the loyalty customer line. A failed lookup comes back in objResult as an error.
+    ''' </summary>
+    Private Sub EnterLoyaltyDetailsProc(ByRef objResult As cEnterLoyaltyDetailsResult, ByRef objTrans As cTransaction, ByRef objJournal As CustomJournal, ByVal bAlwaysShowConfirm As Boolean,
+                                        ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen,
+                                        Optional ByVal bLocalSchemeType As Boolean = False, Optional ByVal bDietReq As Boolean = False, Optional ByVal bEnterDOB As Boolean = False,
+                                        Optional ByVal bAddToTransaction As Boolean = True, Optional ByVal bUnattended As Boolean = False,
+                                        Optional ByRef objRearDisplay As cRearDisplay = Nothing, Optional ByRef objCCTVDevice As cCCTVDevice = Nothing,
+                                        Optional ByRef objSalesBroadcast As cSalesBroadcast = Nothing,
+                                        Optional ByVal eConfirm As EngineEnums.eLoyaltyConfimOption = EngineEnums.eLoyaltyConfimOption.eDefault,
+                                        Optional ByVal bManualEntry As Boolean = False)
+        If objResult Is Nothing Then objResult = New cEnterLoyaltyDetailsResult
+        If objResult.m_szText Is Nothing Then objResult.m_szText = String.Empty
+
+        Dim objCardDetails As cPosLinkLoyaltyRequests.GetCardDetailsResult = objResult.m_objCardDetails
+        If objCardDetails Is Nothing OrElse objCardDetails.IsError = True OrElse objCardDetails.LoyaltyCard Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szMsgBoxTitleText = cUsrTxt.Txt("Loyalty Error")
+            If objCardDetails IsNot Nothing AndAlso objCardDetails.ErrorMessage IsNot Nothing AndAlso objCardDetails.ErrorMessage.Length > 0 Then
+                objResult.m_szText = objCardDetails.ErrorMessage
+            Else
+                objResult.m_szText = cUsrTxt.Txt("Cannot Get Card Details")
+            End If
+            Exit Sub
+        End If
+
+        objResult.m_objLoyDetails = InitTransactionLoyalty(objJournal, objTrans, objCardDetails, bLocalSchemeType, objCurrentClerk, objKeyEventArgs, objRearForm, False, objRearDisplay, objCCTVDevice, objSalesBroadcast)
+        objResult.m_szCardNo = objResult.m_objLoyDetails.CardNo
+        objResult.m_lCustomerNo = objResult.m_objLoyDetails.m_lCustomerNo
+        objResult.m_szName = objResult.m_objLoyDetails.Name
+        objResult.m_lPointsBalance = objResult.m_objLoyDetails.PointsAvailable
+        objResult.m_dCashBalance = CDec(objResult.m_objLoyDetails.CashAvailable)
+
+        If objTrans Is Nothing OrElse bAddToTransaction = False Then Exit Sub
+
+        ' eAlwaysShow and eNeverShow decide on their own; eDefault follows bAlwaysShowConfirm.
+        Dim bConfirm As Boolean
+        Select Case eConfirm
+            Case EngineEnums.eLoyaltyConfimOption.eAlwaysShow
+                bConfirm = True
+            Case EngineEnums.eLoyaltyConfimOption.eNeverShow
+                bConfirm = False
+            Case Else
+                bConfirm = bAlwaysShowConfirm
+        End Select
+        If bConfirm AndAlso bUnattended = False Then
+            Dim szMsg As String = objResult.m_szName
+            If szMsg.Length > 0 Then szMsg &= vbNewLine
+            szMsg &= cUsrTxt.Txt("Card") & " " & objResult.m_szCardNo & vbNewLine
+            szMsg &= cUsrTxt.Txt("Points") & " " & CStr(objResult.m_objLoyDetails.PointsAvailable) & vbNewLine
+            szMsg &= cUsrTxt.Txt("Balance") & " " & FormatVal(objResult.m_objLoyDetails.CashAvailable)
+            Dim arrMessage() As String = objCardDetails.LoyaltyCard.SchemeDetails.Message
+            If arrMessage IsNot Nothing Then
+                For Each szLine As String In arrMessage
+                    If szLine IsNot Nothing AndAlso szLine.Length > 0 Then szMsg &= vbNewLine & szLine
+                Next
+            End If
+            objResult.m_bConfirmationShown = True
+            If SafeShowMsgBox(cUsrTxt.Txt("Loyalty Info"), szMsg, 30, cUsrTxt.Txt("OK"), cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1) <> frmPopupBase.eButtonSelected.eButton1 Then
+                ' Cancel leaves the sale without the card and without a message.
+                objResult.m_bError = True
+                Exit Sub
+            End If
+        End If
+
+        Dim objThisEcr As cECRRec = gblOptions.cThisECR
+        Dim bSubTotalled As Boolean = False
+        ' As for the other schemes, subtotal lines are taken off before the customer is added and
+        ' built again afterwards.
+        If objTrans.DoneSubTotal Then
+            bSubTotalled = True
+            objTrans.RemoveSubTotalLines(gblOptions.szAppPath, cLog.eLogType.eNone, objJournal, CurrencySymbolFormatted, Nothing, objCurrentClerk, objThisEcr, objSalesBroadcast, True, objRearForm, objRearDisplay, objCCTVDevice)
+        End If
+        Dim szEmail As String = String.Empty
+        If objCardDetails.LoyaltyCard.CustomerDetails IsNot Nothing AndAlso objCardDetails.LoyaltyCard.CustomerDetails.Email IsNot Nothing Then
+            szEmail = objCardDetails.LoyaltyCard.CustomerDetails.Email
+        End If
+        Dim lSecurityClerkOverride As Long = 0
+        If objKeyEventArgs IsNot Nothing Then lSecurityClerkOverride = objKeyEventArgs.SecurityClerkOverride
+        objTrans.AddStockLinkLoyaltyCustomer(objJournal, CurrencySymbolFormatted, objResult.m_objLoyDetails,
+                                             objThisEcr, objCurrentClerk, objRearForm, objRearDisplay,
+                                             cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.OverwriteLoyaltyID), False,
+                                             objSalesBroadcast, objCCTVDevice, bManualEntry, String.Empty, bDietReq,
+                                             Nothing, bEnterDOB, True, lSecurityClerkOverride,
+                                             cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.GetCustomerAddToTransToFirstCard), szEmail)
+        If bSubTotalled Then
+            PrepareSubTotal(objJournal, gblOptions.szAppPath, False, objTrans, objCurrentClerk, objSalesBroadcast, objRearForm, objRearDisplay, objCCTVDevice, objThisEcr, objKeyEventArgs, bUnattended, False, True, False, cLog.eLogType.eNone)
+        End If
+
+        Dim objRewards As cGetAllowedAdjustmentsResult = GetAllowedAdjustments(objTrans, False, cLoyaltyRewards.eLoyaltyType.eStockLink)
+        SetNotificationQty("REWARD", objRewards.m_iQty)
+    End Sub
+
+    ''' <summary>
+    ''' Looks a customer up on the loyalty server by email, name, phone and date of birth, for
+    ''' media that hand over a customer instead of a card. Nothing when the server gives no card or
+    ''' an error; there is no offline lookup by email, so bAllowOffLineMode changes nothing.
+    ''' </summary>
+    Private Function GetCardDetailsByEmail(ByVal szEmail As String, ByVal szFirstName As String, ByVal szLastName As String, ByVal szPhone As String,
+                                           ByVal iDOBDay As Integer, ByVal iDOBMonth As Integer, ByVal iDOBYear As Integer,
+                                           ByVal bAddIfNotFound As Boolean, ByVal bAllowOffLineMode As Boolean, ByRef objCurrentClerk As cClerkRec) As cPosLinkLoyaltyRequests.GetCardDetailsResult
+        Dim objWebFunctions As New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
+        Dim lOperator As Long = 0
+        If objCurrentClerk IsNot Nothing Then lOperator = objCurrentClerk.ClerkID
+        If lOperator < 0 Then lOperator = 0
+
+        Dim objReturn As cPosLinkLoyaltyRequests.GetCardDetailsResult = objWebFunctions.PosLinkGetCardDetailsByEmail(szEmail, szFirstName, szLastName, szPhone, iDOBDay, iDOBMonth, iDOBYear,
+                                                                                                                       gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year,
+                                                                                                                       bAddIfNotFound, lOperator)
+        objWebFunctions.Dispose()
+        objWebFunctions = Nothing
+
+        If objReturn IsNot Nothing AndAlso (objReturn.IsError = True OrElse objReturn.LoyaltyCard Is Nothing) Then objReturn = Nothing
+        If objReturn IsNot Nothing Then PopulateStampDatabase(objReturn)
+        Return objReturn
+    End Function
+
+    ''' <summary>
+    ''' Adds to the local stamp card tables the stamp cards of a card lookup that the till does not
+    ''' hold yet, with their qualify items, so that they are known offline. Stamp cards already
+    ''' programmed here are left as they are. Nothing, an offline result or a card without stamp
+    ''' cards changes nothing.
+    ''' </summary>
+    Private Sub PopulateStampDatabase(ByVal objCardDetails As cPosLinkLoyaltyRequests.GetCardDetailsResult)
+        If objCardDetails Is Nothing OrElse objCardDetails.OffLineRecord OrElse objCardDetails.LoyaltyCard Is Nothing Then Exit Sub
+        If objCardDetails.LoyaltyCard.StampCards Is Nothing Then Exit Sub
+
+        Try
+            Dim colKnown As New Generic.HashSet(Of Long)
+            Dim objHeader As New cLoyaltyStampCardHeader
+            If objHeader.Open("Select Offset From LoyaltyStampCardHeader", True) Then
+                Do While Not objHeader.EOF
+                    colKnown.Add(objHeader.LongValue("Offset"))
+                    objHeader.MoveNext()
+                Loop
+            End If
+            objHeader.Close()
+
+            For Each objSC In objCardDetails.LoyaltyCard.StampCards
+                If objSC Is Nothing OrElse objSC.Offset <= 0 OrElse colKnown.Contains(objSC.Offset) Then Continue For
+                If objHeader.Open("Select * From LoyaltyStampCardHeader Where ID=-1", False) Then
+                    objHeader.AddNew()
+                    objHeader.SetFields("Offset", objSC.Offset)
+                    objHeader.SetFields("Description", objSC.Description)
+                    objHeader.SetFields("TotalStamps", objSC.TotalStamps)
+                    objHeader.SetFields("StampDescription", objSC.StampDescription)
+                    objHeader.SetFields("MinSpend", objSC.MinSpend)
+                    Try
+                        objHeader.SetFields("RewardActiveFrom", EposDatabase.cUtilities.MakeDate(objSC.RewardActiveFromDay, objSC.RewardActiveFromMonth, objSC.RewardActiveFromYear))
+                        objHeader.SetFields("RewardActiveTo", EposDatabase.cUtilities.MakeDate(objSC.RewardActiveToDay, objSC.RewardActiveToMonth, objSC.RewardActiveToYear))
+                    Catch ex As Exception
+                        DoAssert(ex)
+                    End Try
+                    objHeader.SetFields("RewardVaildDays", objSC.RewardValidDays)
+                    objHeader.SetFields("QualifyMethod", objSC.QualifyMethod)
+                    objHeader.SetFields("MaxRewardsPerQty", objSC.MaxRewardsPerQty)
+                    objHeader.SetFields("MaxRewardPerVisit", objSC.MaxRewardsPerVisit)
+                    objHeader.SetFields("MaxRewardMethod", objSC.MaxRewardMethod)
+                    objHeader.Update()
+                End If
+                objHeader.Close()
+                colKnown.Add(objSC.Offset)
+
+                If objSC.LoyaltyStampCardQualifyItems IsNot Nothing Then
+                    Dim objQualifyItems As New cLoyaltyStampCardQualifyItems
+                    For Each objQualify In objSC.LoyaltyStampCardQualifyItems
+                        If objQualify Is Nothing Then Continue For
+                        If objQualifyItems.Open("Select * From " & objQualifyItems.TableName & " Where ID=-1", False) Then
+                            objQualifyItems.AddNew()
+                            objQualifyItems.SetFields("Offset", objSC.Offset)
+                            objQualifyItems.SetFields("ItemType", objQualify.ItemType)
+                            objQualifyItems.SetFields("ItemOffset", objQualify.ItemOffset)
+                            objQualifyItems.Update()
+                        End If
+                        objQualifyItems.Close()
+                    Next
+                End If
+            Next
+        Catch ex As Exception
+            DoAssert(ex)
+        End Try
+    End Sub
+#End Region
 End Class

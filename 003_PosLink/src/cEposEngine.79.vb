@@ -1420,4 +1420,33 @@ Partial Public Class cEposEngine
             Next
         Next
     End Sub
+
+    ''' <summary>
+    ''' Works out where the sale stands on payment: the rounded sale total (with the media's sale
+    ''' rounding dSaleDiff, which ProcessMediaFinal_Change books as a line), the rounded total paid
+    ''' and the change due, which ProcessMediaFinal_Change gives. A negative-type sale is compared
+    ''' on its size, and its change is negative. Returns the transaction's totals.
+    ''' </summary>
+    Private Function CalcPay_Sale_Change(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByVal objMediaRec As EposDatabase.cMediaRec,
+                                         ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef dRoundedPayTotal As Decimal, ByRef dRoundedSaleTotal As Decimal,
+                                         ByRef dRoundedChange As Decimal, ByVal bUnattended As Boolean, ByVal dSaleDiff As Double, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
+                                         ByRef objRearForm As CustomControl.frmRearScreen, ByVal lEcrLocation As Long, ByVal eFromSource As cTransItem.eAddSource,
+                                         ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice) As EposDatabase.cGetTotalsResult
+        Dim objTotals As EposDatabase.cGetTotalsResult = objTrans.GetTotals()
+        Dim dSale As Decimal = Math.Round(CDec(objTotals.m_dSaleTotal) + CDec(dSaleDiff), 2)
+        Dim dPaid As Decimal = Math.Round(CDec(objTotals.m_dTotalTakings), 2)
+        Dim bNegative As Boolean = objTrans.NegativeTypeSale
+        If bNegative Then
+            dSale = Math.Abs(dSale)
+            dPaid = Math.Abs(dPaid)
+        End If
+        dRoundedSaleTotal = dSale
+        dRoundedPayTotal = dPaid
+        dRoundedChange = 0D
+        If dPaid > dSale Then
+            dRoundedChange = dPaid - dSale
+            If bNegative Then dRoundedChange = -dRoundedChange
+        End If
+        Return objTotals
+    End Function
 End Class

@@ -328,6 +328,49 @@ Partial Public Class cEposEngine
         End If
 
     End Sub
+    ''' <summary>
+    ''' Sends one web order to the kitchen printers, as a transaction made from the order on this
+    ''' terminal with the KP app's settings. An order already sent to the KP is sent again only
+    ''' when bResend is set; m_bSendit tells whether a send was made at all and m_bSentAnything
+    ''' whether any item went.
+    ''' </summary>
+    Public Function SendWebOrderToKP(ByVal objRec As cWebOrderRec, ByVal szFromFunction As String, ByVal objCurrentClerk As cClerkRec, ByVal bResend As Boolean) As cSendWebOrderToKPResult
+        Dim objResult As New cSendWebOrderToKPResult
+        If objRec Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szError = cUsrTxt.Txt("No Order")
+            Return objResult
+        End If
+
+        objResult.m_bSendit = bResend OrElse objRec.m_eNumOrderStatus <> eOrderStatus.eSentToKP
+        If objResult.m_bSendit = False Then Return objResult
+
+        Dim objECR As cECRRec = gblOptions.cThisECR.CreateCopy
+        Dim objAppConfiguration As cExternalAppConfiguration.cExterNalAppConfigRec = (New cExternalAppConfiguration).FindCache(cExternalAppConfiguration.cExterNalAppConfigRec.eAppType.eKPApp)
+        If objAppConfiguration IsNot Nothing Then
+            objAppConfiguration.UpdateEcrRec(objECR)
+        End If
+
+        Dim objTrans As cTransaction = MakeTransactionFromWebOrder(objRec, False, Nothing, objECR, cTransItem.eAddSource.eNone, gblOptions.szAppPath, cTransaction.eNumTransactionSource.eWebOrder)
+        If objTrans Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szError = cUsrTxt.Txt("Failed To Make Transaction")
+            Return objResult
+        End If
+
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eWebOrdersEngine, "SendWebOrderToKP Order: " & objRec.m_lOrderNo & " From: " & szFromFunction & " Resend: " & CStr(bResend))
+        Dim objKPResult As cPrinting.cSendToKPsResult = cPrinting.SendToKPs(Nothing, objTrans, True, cPrinting.eKPLocalSendOptions.eDoNofK, objECR.ReceiptPrinter, False, False,
+                                                                          gblOptions.szAppPath, objECR, objCurrentClerk, cUsrTxt.Txt("Web Order"), False)
+        If objKPResult IsNot Nothing Then
+            objResult.m_bSentAnything = objKPResult.AnyThingSent
+            If objKPResult.AnyThingSent AndAlso objKPResult.m_iKPDocPrinted < 1 Then
+                objResult.m_bError = True
+                objResult.m_szError = objKPResult.m_szError
+                If objResult.m_szError Is Nothing OrElse objResult.m_szError.Length = 0 Then objResult.m_szError = cUsrTxt.Txt("KP Print Failed")
+            End If
+        End If
+        Return objResult
+    End Function
 #End Region
 #Region "ConstructFullScreenForm"
     ''' <summary>

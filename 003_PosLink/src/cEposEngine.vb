@@ -336,4 +336,32 @@ Partial Public Class cEposEngine
             m_objGenericKiosk.Close()
         End If
     End Sub
+
+    ''' <summary>
+    ''' (Re)starts both StockNet listening connections, on the form's thread (the delegate for it is
+    ''' declared with the others) and under the shared connection lock. Each connection knows its
+    ''' own version; the interface it answers for is read when a job comes in.
+    ''' </summary>
+    Public Sub InitStockNetConnection()
+        If m_ObjBaseForm IsNot Nothing AndAlso m_ObjBaseForm.InvokeRequired Then
+            m_ObjBaseForm.Invoke(New DelegateInitStockNetConnection(AddressOf InitStockNetConnection))
+            Exit Sub
+        End If
+        SyncLock m_objStockNetConnectionLock
+            m_objStockNetConnectionV1.Close()
+            m_objStockNetConnectionV2.Close()
+            m_objStockNetConnectionV1.Init(gblOptions.szAppPath, gblOptions.cThisECR)
+            m_objStockNetConnectionV2.Init(gblOptions.szAppPath, gblOptions.cThisECR)
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Stops both StockNet listening connections, under the shared connection lock.
+    ''' </summary>
+    Public Sub CloseStockNetConnection()
+        SyncLock m_objStockNetConnectionLock
+            m_objStockNetConnectionV1.Close()
+            m_objStockNetConnectionV2.Close()
+        End SyncLock
+    End Sub
 End Class

@@ -185,4 +185,62 @@ Partial Public Class cEposEngine
         objTransItem.LongData1 = objDetRec.m_lLineNum
         arrTransItems.Add(objTransItem)
     End Sub
+
+    ''' <summary>
+    ''' Builds a transaction from a web order: its lines through AddWebItemProc, parents before the
+    ''' lines linked to them, and the payments the order already has. bAtTill is set where this
+    ''' till's clerk takes a payment on the order; the sale is then made under that clerk, and
+    ''' otherwise under none. Nothing when the order has no lines.
+    ''' </summary>
+    Public Function MakeTransactionFromWebOrder(ByVal objRec As SoapApis.WebOrdersReference.cWebOrderRec, ByVal bAtTill As Boolean, ByVal objClerk As EposDatabase.cClerkRec,
+                                                ByVal objThisEcr As EposDatabase.cECRRec, ByVal eFromSource As EposDatabase.cTransItem.eAddSource, ByVal szAppPath As String,
+                                                ByVal eSource As EposDatabase.cTransaction.eNumTransactionSource) As EposDatabase.cTransaction
+        If objRec Is Nothing OrElse objRec.m_arrDetails Is Nothing OrElse objRec.m_arrDetails.Length = 0 Then Return Nothing
+
+        Dim objUseClerk As EposDatabase.cClerkRec = Nothing
+        If bAtTill Then objUseClerk = objClerk
+
+        Dim objTrans As New EposDatabase.cTransaction
+        objTrans.TransactionSource = eSource
+        Dim objCurrencySettings As EposDatabase.cGlobalSettings.cCurrencySettings = New EposDatabase.cGlobalSettings().GetInterFace(EposDatabase.cGlobalSettings.eGlobalSettingsType.CurrencySettings)
+        Dim arrTransItems As New ArrayList
+        Try
+            ' Top-level lines first, then linked lines pass by pass, so each line's parent is on the
+            ' sale before it; a line whose parent never comes is added last without one.
+            Dim arrLeft As New List(Of SoapApis.WebOrdersReference.cWebOrderDetailRec)
+            For Each objDetRec As SoapApis.WebOrdersReference.cWebOrderDetailRec In objRec.m_arrDetails
+                If objDetRec IsNot Nothing Then arrLeft.Add(objDetRec)
+            Next
+            Dim colAdded As New HashSet(Of Long)
+            Do While arrLeft.Count > 0
+                Dim arrThisPass As List(Of SoapApis.WebOrdersReference.cWebOrderDetailRec) = arrLeft.FindAll(Function(o) o.m_lLinkedLineNum <= 0 OrElse colAdded.Contains(o.m_lLinkedLineNum))
+                If arrThisPass.Count = 0 Then arrThisPass = New List(Of SoapApis.WebOrdersReference.cWebOrderDetailRec)(arrLeft)
+                For Each objDetRec As SoapApis.WebOrdersReference.cWebOrderDetailRec In arrThisPass
+                    AddWebItemProc(objRec, objThisEcr, objTrans, objDetRec, arrTransItems, objCurrencySettings, eFromSource, objUseClerk)
+                    colAdded.Add(objDetRec.m_lLineNum)
+                    arrLeft.Remove(objDetRec)
+                Next
+            Loop
+
+            If objRec.m_arrPayments IsNot Nothing Then
+                Dim objMedia As New EposDatabase.cMedia
+                For Each objPayment As SoapApis.WebOrdersReference.cWebOrderPaymentsRec In objRec.m_arrPayments
+                    If objPayment Is Nothing Then Continue For
+                    Dim objMediaRec As EposDatabase.cMediaRec = objMedia.FindCache(objPayment.m_lMediaNo)
+                    If objMediaRec Is Nothing Then
+                        EposDatabase.cLog.Log(szAppPath, EposDatabase.cLog.eLogType.eWebOrdersEngine, "Web Order " & objRec.m_lOrderNo & " Media Not Found: " & objPayment.m_lMediaNo)
+                    Else
+                        objTrans.AddMedia(Nothing, CurrencySymbolFormatted, objMediaRec, objPayment.m_dTakings, objUseClerk, objThisEcr, Nothing, Nothing, Nothing,
+                                          szCardRedeemedOn:=EposDatabase.cUtilities.StringtoString(objPayment.m_szCardNo), bPaymentFromWebOrder:=True,
+                                          lEcrLocation:=objThisEcr.EcrLocation, eFromSource:=eFromSource)
+                    End If
+                Next
+            End If
+        Catch ex As Exception
+            EposDatabase.cLog.Log(szAppPath, EposDatabase.cLog.eLogType.eWebOrdersEngine, "MakeTransactionFromWebOrder Order " & objRec.m_lOrderNo & ": " & ex.Message)
+            DoAssert(ex)
+            Return Nothing
+        End Try
+        Return objTrans
+    End Function
 End Class

@@ -549,11 +549,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
                     'just in case card was pressed yet clear tax
                     objTrans.ClearTaxes()
 
-                    ProcessMedia(objJournal, gblOptions.szAppPath, Nothing, 0, False, String.Empty, cKeyboardWedge.ReaderTypes._NotDefined, _
-                                 -1, False, objTrans, gblOptions.objClerkSecurity, False, objCurrentClerk, objKeyEventArgs, _
-                                 objRearForm, 1, _
-                                 gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, _
-                                 gblOptions.cThisECR, False, bUnattended, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.None, String.Empty, String.Empty, "NoSale_Function").CopyIn(KeyReturn)
+                    ProcessMediaFunction(objJournal, gblOptions.szAppPath, gblOptions.cThisECR, Nothing, 0, False, String.Empty, cKeyboardWedge.ReaderTypes._NotDefined, -1, False, objTrans, gblOptions.objClerkSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.None, String.Empty).CopyIn(KeyReturn)
 
 
                 End If
