@@ -475,6 +475,28 @@ CREATE TABLE GlobalSettings (
     StringVal9 TEXT,
 );
 
+CREATE TABLE InStoreOrders (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
+    BusinessDate DATETIME,
+    CollectedTime DATETIME,
+    CollectionTime DATETIME,
+    CookingTimeMins DOUBLE,
+    DisplayOrderId TEXT,
+    IntegratorId TEXT,
+    KPPrintTime DATETIME,
+    KPStatus INTEGER,
+    OrderId TEXT,
+    OrderTime DATETIME,
+    OrderType INTEGER,
+    StatusCode INTEGER,
+    TerminalNo INTEGER,
+    TrackGUID TEXT,
+    TrackOffset INTEGER,
+    TrackType INTEGER,
+    Training BIT,
+);
+
 CREATE TABLE Interfaces (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     ColourVal1 INTEGER,
@@ -602,19 +624,26 @@ CREATE TABLE KeyboardHead (
 
 CREATE TABLE KioskOrders (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
     BusinessDate DATETIME,
+    CollectedTime DATETIME,
     CollectionTime DATETIME,
     CookingTimeMins DOUBLE,
-    IntegratorId INTEGER,
-    KioskID INTEGER,
+    DisplayOrderNo TEXT,
+    IntegratorId TEXT,
+    KioskID TEXT,
+    KioskLocation TEXT,
     KioskOrderRef TEXT,
     KPPrintTime DATETIME,
     KPStatus INTEGER,
     OrderTime DATETIME,
-    StatusCode TEXT,
+    OrderType INTEGER,
+    StatusCode INTEGER,
+    TableNo INTEGER,
     TerminalNo INTEGER,
     TrackGUID TEXT,
     TrackOffset INTEGER,
+    TrackType INTEGER,
 );
 
 CREATE TABLE KitchenVideoNetwork (
