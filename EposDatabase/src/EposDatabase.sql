@@ -82,8 +82,8 @@ CREATE TABLE Allergens (
 CREATE TABLE Barcodes (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BarCode TEXT,
-    Location NUMERIC,
-    PLU NUMERIC,
+    Location TEXT,
+    PLU INTEGER,
     PLUNo INTEGER,
 );
 
@@ -337,9 +337,9 @@ CREATE TABLE EFTTransactionsDet (
 
 CREATE TABLE EFTTransactionsHead (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
-    Complete NUMERIC,
+    Complete BIT,
     DateTimeSent DATETIME,
-    Deleted NUMERIC,
+    Deleted BIT,
     EFTReference TEXT,
 );
 
@@ -602,6 +602,7 @@ CREATE TABLE KeyboardHead (
 
 CREATE TABLE KioskOrders (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
     BusinessDate DATETIME,
     CollectionTime DATETIME,
     CookingTimeMins DOUBLE,
@@ -611,10 +612,13 @@ CREATE TABLE KioskOrders (
     KPPrintTime DATETIME,
     KPStatus INTEGER,
     OrderTime DATETIME,
+    OrderType INTEGER,
     StatusCode TEXT,
+    TableNo INTEGER,
     TerminalNo INTEGER,
     TrackGUID TEXT,
     TrackOffset INTEGER,
+    TrackType INTEGER,
 );
 
 CREATE TABLE KitchenVideoNetwork (
@@ -1493,19 +1497,19 @@ CREATE TABLE ReasonCodes (
 
 CREATE TABLE ReceiptDesignDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
-    DoubleHeight NUMERIC,
-    DoubleWidth NUMERIC,
+    DoubleHeight BIT,
+    DoubleWidth BIT,
     FieldType INTEGER,
-    FontStyle NUMERIC,
-    Justification NUMERIC,
+    FontStyle INTEGER,
+    Justification INTEGER,
     LineType INTEGER,
     ObjectCol INTEGER,
     ObjectRow INTEGER,
     ObjectText TEXT,
-    ObjectWidth NUMERIC,
-    Orintation NUMERIC,
+    ObjectWidth INTEGER,
+    Orintation INTEGER,
     TemplateNo INTEGER,
-    Zone NUMERIC,
+    Zone INTEGER,
 );
 
 CREATE TABLE ReceiptDesignHead (
@@ -1545,11 +1549,12 @@ CREATE TABLE ReceiptHistory (
 );
 
 CREATE TABLE ReceiptVoucherDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     IsBold BIT,
     IsDoubleHeight BIT,
     IsDoubleWidth BIT,
     IsUnderLine BIT,
-    Justification NUMERIC,
+    Justification INTEGER,
     LineNum INTEGER,
     ReceiptText TEXT,
     VoucherNo INTEGER,
@@ -1821,7 +1826,16 @@ CREATE TABLE StockTakingProducts (
 );
 
 CREATE TABLE StockTakingRecipies (
-    Location NUMERIC,
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BarCode TEXT,
+    Category INTEGER,
+    Description TEXT,
+    InUse BIT,
+    KeyRecipe BIT,
+    Location TEXT,
+    PortionPrice DOUBLE,
+    PortionQty DOUBLE,
+    PortionUnit TEXT,
     RecipieNo INTEGER,
 );
 
