@@ -263,6 +263,15 @@ CREATE TABLE CustomCashDec (
     MediaNo INTEGER,
 );
 
+CREATE TABLE DateRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Enabled BIT,
+    FromDate DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    ToDate DATETIME,
+);
+
 CREATE TABLE DeliveryLocationMappings (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Code TEXT,
@@ -1293,6 +1302,13 @@ CREATE TABLE PresetItemsHead (
     PresetType INTEGER,
 );
 
+CREATE TABLE PriceLevelRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    PriceLevel INTEGER,
+    RestrictType INTEGER,
+);
+
 CREATE TABLE PriceLevels (
     Description TEXT,
     PriceLevelNo INTEGER,
@@ -1644,6 +1660,20 @@ CREATE TABLE SalesGroups (
     SalesGroupNo INTEGER,
 );
 
+CREATE TABLE SeatingAreaDefaultKeyboards (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    KeyboardNo INTEGER,
+    Position INTEGER,
+);
+
+CREATE TABLE SeatingAreaRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    Offset INTEGER,
+    RestrictType INTEGER,
+);
+
 CREATE TABLE SeatingAreas (
     AdjustPreviousPrices BIT,
     AreaNo INTEGER,
@@ -1932,6 +1962,13 @@ CREATE TABLE TerminalConfig (
     VLanNo INTEGER,
 );
 
+CREATE TABLE TillRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE TimedEvents (
     Description TEXT,
     DisableOnBusDay DATETIME,
@@ -1940,6 +1977,16 @@ CREATE TABLE TimedEvents (
     EventType INTEGER,
     Offset1 INTEGER,
     Offset2 INTEGER,
+    StartTime DATETIME,
+);
+
+CREATE TABLE TimeRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Days INTEGER,
+    Description TEXT,
+    EndTime DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
     StartTime DATETIME,
 );
 

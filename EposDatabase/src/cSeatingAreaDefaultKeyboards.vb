@@ -1,10 +1,104 @@
+''' <summary>
+''' The keyboards a seating area offers by position (SeatingAreaDefaultKeyboards table: AreaNo,
+''' Position, KeyboardNo), for the function that loads "the area's keyboard at position n". The
+''' area's editor lists positions 1 to MAX_POSITIONS and sets each one's keyboard.
+''' </summary>
 Public Class cSeatingAreaDefaultKeyboards
+    Inherits cRecordset
+
+    Public Const MAX_POSITIONS As Integer = 10
 
     Public Class cSeatingAreaDefaultKeyboardsRec
 
         Public m_lAreaNo As Long
         Public m_lKeyboardNo As Long
+        Public m_iPosition As Integer
 
     End Class
+
+    Private Shared ReadOnly m_objLock As New Object
+    Private Shared m_colCache As Dictionary(Of String, cSeatingAreaDefaultKeyboardsRec)
+
+    Public Sub New()
+        MyBase.New("SeatingAreaDefaultKeyboards")
+    End Sub
+
+    Private Shared Function Key(ByVal lAreaNo As Long, ByVal iPosition As Integer) As String
+        Return lAreaNo & "," & iPosition
+    End Function
+
+    Public Overrides Sub Cache()
+        Dim colCache As New Dictionary(Of String, cSeatingAreaDefaultKeyboardsRec)
+        Dim objRs As New cSeatingAreaDefaultKeyboards
+        If objRs.Find(String.Empty, True) Then
+            Do While Not objRs.EOF
+                Dim objRec As New cSeatingAreaDefaultKeyboardsRec With {.m_lAreaNo = objRs.LongValue("AreaNo"), .m_iPosition = objRs.IntValue("Position"), .m_lKeyboardNo = objRs.LongValue("KeyboardNo")}
+                colCache(Key(objRec.m_lAreaNo, objRec.m_iPosition)) = objRec
+                objRs.MoveNext()
+            Loop
+        End If
+        objRs.Close()
+        SyncLock m_objLock
+            m_colCache = colCache
+        End SyncLock
+    End Sub
+
+    Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
+        SyncLock m_objLock
+            m_colCache = Nothing
+        End SyncLock
+    End Sub
+
+    ''' <summary>The keyboard set for the area's position, or Nothing.</summary>
+    Public Function FindCache(ByVal lAreaNo As Long, ByVal iPosition As Integer) As cSeatingAreaDefaultKeyboardsRec
+        SyncLock m_objLock
+            If m_colCache Is Nothing Then Cache()
+            Dim objRec As cSeatingAreaDefaultKeyboardsRec = Nothing
+            m_colCache.TryGetValue(Key(lAreaNo, iPosition), objRec)
+            Return objRec
+        End SyncLock
+    End Function
+
+    ''' <summary>Lists the area's positions, each with its keyboard (none shown as 0).</summary>
+    Public Sub InitListView(ByVal lAreaNo As Long, ByVal objList As ListView)
+        objList.Items.Clear()
+        If objList.Columns.Count = 0 Then
+            objList.Columns.Add(cUsrTxt.Txt("Position"), 100)
+            objList.Columns.Add(cUsrTxt.Txt("Keyboard"), Math.Max(200, objList.ClientSize.Width - 110))
+        End If
+        For iPosition As Integer = 1 To MAX_POSITIONS
+            Dim objRec As cSeatingAreaDefaultKeyboardsRec = FindCache(lAreaNo, iPosition)
+            If objRec Is Nothing Then objRec = New cSeatingAreaDefaultKeyboardsRec With {.m_lAreaNo = lAreaNo, .m_iPosition = iPosition}
+            Dim objItem As New ListViewItem
+            InitItem(objItem, objRec)
+            objList.Items.Add(objItem)
+        Next
+    End Sub
+
+    Public Sub InitItem(ByVal objItem As ListViewItem, ByVal objRec As cSeatingAreaDefaultKeyboardsRec)
+        Dim objHead As cKeyboardHeadRec = If(objRec.m_lKeyboardNo > 0, (New cKeyboardHead).FindCache(cKeyboardHeadRec.eKeyBoardType.eNormal, objRec.m_lKeyboardNo), Nothing)
+        objItem.Tag = objRec
+        objItem.SubItems.Clear()
+        objItem.Text = CStr(objRec.m_iPosition)
+        objItem.SubItems.Add(If(objHead Is Nothing, CStr(objRec.m_lKeyboardNo), objRec.m_lKeyboardNo & " " & objHead.Description))
+    End Sub
+
+    ''' <summary>Replaces the area's keyboards with the list's (positions without one are left out).</summary>
+    Public Function SaveListView(ByVal lAreaNo As Long, ByVal objList As ListView) As Boolean
+        If Not Query("DELETE FROM " & TableName & " WHERE AreaNo=@p0", False, lAreaNo) Then Return False
+        Dim bOK As Boolean = True
+        For Each objItem As ListViewItem In objList.Items
+            Dim objRec As cSeatingAreaDefaultKeyboardsRec = TryCast(objItem.Tag, cSeatingAreaDefaultKeyboardsRec)
+            If objRec Is Nothing OrElse objRec.m_lKeyboardNo <= 0 Then Continue For
+            AddNew()
+            SetFields("AreaNo", lAreaNo)
+            SetFields("Position", objRec.m_iPosition)
+            SetFields("KeyboardNo", objRec.m_lKeyboardNo)
+            bOK = Update() AndAlso bOK
+        Next
+        Close()
+        RemoveCacheRec(Nothing)
+        Return bOK
+    End Function
 
 End Class

@@ -1,10 +1,11 @@
 Public Class cSeatingAreaRestrictionsRec
 
+    ''' <summary>The kind of item restricted; a media's areas are saved as MediaSeatingAreaRestriction and checked as eMediaSeating.</summary>
     Public Enum eNumRestrictionTypes
-        eMediaSeating
-        ePromptGroups
-        MediaSeatingAreaRestriction
-        RCT_HAPPY_HOUR
+        ePromptGroups = 1
+        MediaSeatingAreaRestriction = 2
+        eMediaSeating = MediaSeatingAreaRestriction
+        RCT_HAPPY_HOUR = 3
     End Enum
 
 End Class

@@ -2,10 +2,11 @@ Public Class cTillRestrictionsRec
 
     Public m_iTerminalNo As Integer
 
+    ''' <summary>The kind of item restricted; the rear images' terminals are RearImages (m_kiImage).</summary>
     Public Enum eNumRestrictionTypes
-        ePromptGroups
-        m_kiImage
-        RearImages
+        ePromptGroups = 0
+        RearImages = 2
+        m_kiImage = RearImages
     End Enum
 
 End Class
