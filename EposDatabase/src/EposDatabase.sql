@@ -1551,6 +1551,31 @@ CREATE TABLE ReportsKeybDet (
     UseItemDescription BIT,
 );
 
+CREATE TABLE ReportTotals (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ReportOffset INTEGER,
+    ReportType INTEGER,
+    RepQuantityL1 REAL,
+    RepQuantityL2 REAL,
+    RepQuantityL3 REAL,
+    RepQuantityL4 REAL,
+    RepStockQuantityL1 REAL,
+    RepStockQuantityL2 REAL,
+    RepStockQuantityL3 REAL,
+    RepStockQuantityL4 REAL,
+    RepValueL1 REAL,
+    RepValueL2 REAL,
+    RepValueL3 REAL,
+    RepValueL4 REAL,
+    RepWeightL1 REAL,
+    RepWeightL2 REAL,
+    RepWeightL3 REAL,
+    RepWeightL4 REAL,
+    SubReportOffset INTEGER,
+    SubReportOffset2 INTEGER,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE Reservations (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Covers INTEGER,
