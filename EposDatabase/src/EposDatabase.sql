@@ -370,6 +370,33 @@ CREATE TABLE ExternalDevices (
     USBPort INTEGER,
 );
 
+CREATE TABLE FiscalisationClientID (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClientId TEXT,
+    EcrNo INTEGER,
+    IdType INTEGER,
+    Location TEXT,
+    SearchText TEXT,
+    TssInit BIT,
+);
+
+CREATE TABLE FiscalisationErrors (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClientId TEXT,
+    DocNo TEXT,
+    DocRevision INTEGER,
+    DocStartTime INTEGER,
+    DocType INTEGER,
+    ErrorMessage TEXT,
+    FileName TEXT,
+);
+
+CREATE TABLE FiscalisationVatId (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Rate DOUBLE,
+    VatId INTEGER,
+);
+
 CREATE TABLE FunctionBarDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BtnImagePos INTEGER,
@@ -628,6 +655,7 @@ CREATE TABLE LocationsRestrict (
 );
 
 CREATE TABLE LoyaltyBonusOffer (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AdjustmentGroup INTEGER,
     ApplyToScheme INTEGER,
     BonusType INTEGER,
@@ -643,6 +671,7 @@ CREATE TABLE LoyaltyBonusOffer (
 );
 
 CREATE TABLE LoyaltyScheme (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     AddPointsOnRedeem BIT,
     AdjustmentNo INTEGER,
     AmountSpent DOUBLE,
@@ -655,7 +684,7 @@ CREATE TABLE LoyaltyScheme (
     LoyaltySchemeType INTEGER,
     MaxCreditLimit DOUBLE,
     MaxDailySpend DOUBLE,
-    MaxPoints TEXT,
+    MaxPoints DOUBLE,
     MaxPointsPerTrans DOUBLE,
     MaxRedeemPerTrans DOUBLE,
     Message1 TEXT,
@@ -683,7 +712,21 @@ CREATE TABLE LoyaltyScheme (
     SchemeRule2 INTEGER,
 );
 
+CREATE TABLE LoyaltySchemeCardRange (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CardFrom INTEGER,
+    CardTo INTEGER,
+    SchemeNo INTEGER,
+);
+
+CREATE TABLE LoyaltySchemeStampOffers (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    LoyaltyStampOffset INTEGER,
+    SchemeNo INTEGER,
+);
+
 CREATE TABLE LoyaltyStampCardHeader (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
     MaxRewardMethod INTEGER,
     MaxRewardPerVisit INTEGER,
@@ -696,6 +739,20 @@ CREATE TABLE LoyaltyStampCardHeader (
     RewardVaildDays INTEGER,
     StampDescription TEXT,
     TotalStamps INTEGER,
+);
+
+CREATE TABLE LoyaltyStampCardQualifyItems (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ItemOffset INTEGER,
+    ItemType INTEGER,
+    Offset INTEGER,
+);
+
+CREATE TABLE LoyaltyStampCardRewards (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Adjustment INTEGER,
+    Offset INTEGER,
+    StampPos INTEGER,
 );
 
 CREATE TABLE MacroDet (
