@@ -263,6 +263,15 @@ CREATE TABLE CustomCashDec (
     MediaNo INTEGER,
 );
 
+CREATE TABLE DateRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Enabled BIT,
+    FromDate DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    ToDate DATETIME,
+);
+
 CREATE TABLE DeliveryLocationMappings (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Code TEXT,
@@ -1352,6 +1361,13 @@ CREATE TABLE PresetItemsHead (
     PresetType INTEGER,
 );
 
+CREATE TABLE PriceLevelRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    PriceLevel INTEGER,
+    RestrictType INTEGER,
+);
+
 CREATE TABLE PriceLevels (
     Description TEXT,
     PriceLevelNo INTEGER,
@@ -1638,6 +1654,31 @@ CREATE TABLE ReportsKeybDet (
     UseItemDescription BIT,
 );
 
+CREATE TABLE ReportTotals (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ReportOffset INTEGER,
+    ReportType INTEGER,
+    RepQuantityL1 REAL,
+    RepQuantityL2 REAL,
+    RepQuantityL3 REAL,
+    RepQuantityL4 REAL,
+    RepStockQuantityL1 REAL,
+    RepStockQuantityL2 REAL,
+    RepStockQuantityL3 REAL,
+    RepStockQuantityL4 REAL,
+    RepValueL1 REAL,
+    RepValueL2 REAL,
+    RepValueL3 REAL,
+    RepValueL4 REAL,
+    RepWeightL1 REAL,
+    RepWeightL2 REAL,
+    RepWeightL3 REAL,
+    RepWeightL4 REAL,
+    SubReportOffset INTEGER,
+    SubReportOffset2 INTEGER,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE Reservations (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Covers INTEGER,
@@ -1702,6 +1743,20 @@ CREATE TABLE SalesGroups (
     PrinterFlags INTEGER,
     RoomChargeCode INTEGER,
     SalesGroupNo INTEGER,
+);
+
+CREATE TABLE SeatingAreaDefaultKeyboards (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    KeyboardNo INTEGER,
+    Position INTEGER,
+);
+
+CREATE TABLE SeatingAreaRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    Offset INTEGER,
+    RestrictType INTEGER,
 );
 
 CREATE TABLE SeatingAreas (
@@ -2001,6 +2056,13 @@ CREATE TABLE TerminalConfig (
     VLanNo INTEGER,
 );
 
+CREATE TABLE TillRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE TimedEvents (
     Description TEXT,
     DisableOnBusDay DATETIME,
@@ -2009,6 +2071,16 @@ CREATE TABLE TimedEvents (
     EventType INTEGER,
     Offset1 INTEGER,
     Offset2 INTEGER,
+    StartTime DATETIME,
+);
+
+CREATE TABLE TimeRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Days INTEGER,
+    Description TEXT,
+    EndTime DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
     StartTime DATETIME,
 );
 
