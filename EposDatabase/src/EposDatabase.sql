@@ -82,8 +82,8 @@ CREATE TABLE Allergens (
 CREATE TABLE Barcodes (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BarCode TEXT,
-    Location NUMERIC,
-    PLU NUMERIC,
+    Location TEXT,
+    PLU INTEGER,
     PLUNo INTEGER,
 );
 
@@ -263,6 +263,15 @@ CREATE TABLE CustomCashDec (
     MediaNo INTEGER,
 );
 
+CREATE TABLE DateRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Enabled BIT,
+    FromDate DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    ToDate DATETIME,
+);
+
 CREATE TABLE DeliveryLocationMappings (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Code TEXT,
@@ -337,9 +346,9 @@ CREATE TABLE EFTTransactionsDet (
 
 CREATE TABLE EFTTransactionsHead (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
-    Complete NUMERIC,
+    Complete BIT,
     DateTimeSent DATETIME,
-    Deleted NUMERIC,
+    Deleted BIT,
     EFTReference TEXT,
 );
 
@@ -475,6 +484,28 @@ CREATE TABLE GlobalSettings (
     StringVal9 TEXT,
 );
 
+CREATE TABLE InStoreOrders (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
+    BusinessDate DATETIME,
+    CollectedTime DATETIME,
+    CollectionTime DATETIME,
+    CookingTimeMins DOUBLE,
+    DisplayOrderId TEXT,
+    IntegratorId TEXT,
+    KPPrintTime DATETIME,
+    KPStatus INTEGER,
+    OrderId TEXT,
+    OrderTime DATETIME,
+    OrderType INTEGER,
+    StatusCode INTEGER,
+    TerminalNo INTEGER,
+    TrackGUID TEXT,
+    TrackOffset INTEGER,
+    TrackType INTEGER,
+    Training BIT,
+);
+
 CREATE TABLE Interfaces (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     ColourVal1 INTEGER,
@@ -602,19 +633,26 @@ CREATE TABLE KeyboardHead (
 
 CREATE TABLE KioskOrders (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
     BusinessDate DATETIME,
+    CollectedTime DATETIME,
     CollectionTime DATETIME,
     CookingTimeMins DOUBLE,
-    IntegratorId INTEGER,
-    KioskID INTEGER,
+    DisplayOrderNo TEXT,
+    IntegratorId TEXT,
+    KioskID TEXT,
+    KioskLocation TEXT,
     KioskOrderRef TEXT,
     KPPrintTime DATETIME,
     KPStatus INTEGER,
     OrderTime DATETIME,
-    StatusCode TEXT,
+    OrderType INTEGER,
+    StatusCode INTEGER,
+    TableNo INTEGER,
     TerminalNo INTEGER,
     TrackGUID TEXT,
     TrackOffset INTEGER,
+    TrackType INTEGER,
 );
 
 CREATE TABLE KitchenVideoNetwork (
@@ -1323,6 +1361,13 @@ CREATE TABLE PresetItemsHead (
     PresetType INTEGER,
 );
 
+CREATE TABLE PriceLevelRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    PriceLevel INTEGER,
+    RestrictType INTEGER,
+);
+
 CREATE TABLE PriceLevels (
     Description TEXT,
     PriceLevelNo INTEGER,
@@ -1493,19 +1538,19 @@ CREATE TABLE ReasonCodes (
 
 CREATE TABLE ReceiptDesignDet (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
-    DoubleHeight NUMERIC,
-    DoubleWidth NUMERIC,
+    DoubleHeight BIT,
+    DoubleWidth BIT,
     FieldType INTEGER,
-    FontStyle NUMERIC,
-    Justification NUMERIC,
+    FontStyle INTEGER,
+    Justification INTEGER,
     LineType INTEGER,
     ObjectCol INTEGER,
     ObjectRow INTEGER,
     ObjectText TEXT,
-    ObjectWidth NUMERIC,
-    Orintation NUMERIC,
+    ObjectWidth INTEGER,
+    Orintation INTEGER,
     TemplateNo INTEGER,
-    Zone NUMERIC,
+    Zone INTEGER,
 );
 
 CREATE TABLE ReceiptDesignHead (
@@ -1545,11 +1590,12 @@ CREATE TABLE ReceiptHistory (
 );
 
 CREATE TABLE ReceiptVoucherDetail (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     IsBold BIT,
     IsDoubleHeight BIT,
     IsDoubleWidth BIT,
     IsUnderLine BIT,
-    Justification NUMERIC,
+    Justification INTEGER,
     LineNum INTEGER,
     ReceiptText TEXT,
     VoucherNo INTEGER,
@@ -1606,6 +1652,31 @@ CREATE TABLE ReportsKeybDet (
     TextAlignment INTEGER,
     TextColour INTEGER,
     UseItemDescription BIT,
+);
+
+CREATE TABLE ReportTotals (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ReportOffset INTEGER,
+    ReportType INTEGER,
+    RepQuantityL1 REAL,
+    RepQuantityL2 REAL,
+    RepQuantityL3 REAL,
+    RepQuantityL4 REAL,
+    RepStockQuantityL1 REAL,
+    RepStockQuantityL2 REAL,
+    RepStockQuantityL3 REAL,
+    RepStockQuantityL4 REAL,
+    RepValueL1 REAL,
+    RepValueL2 REAL,
+    RepValueL3 REAL,
+    RepValueL4 REAL,
+    RepWeightL1 REAL,
+    RepWeightL2 REAL,
+    RepWeightL3 REAL,
+    RepWeightL4 REAL,
+    SubReportOffset INTEGER,
+    SubReportOffset2 INTEGER,
+    TerminalNo INTEGER,
 );
 
 CREATE TABLE Reservations (
@@ -1672,6 +1743,20 @@ CREATE TABLE SalesGroups (
     PrinterFlags INTEGER,
     RoomChargeCode INTEGER,
     SalesGroupNo INTEGER,
+);
+
+CREATE TABLE SeatingAreaDefaultKeyboards (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    KeyboardNo INTEGER,
+    Position INTEGER,
+);
+
+CREATE TABLE SeatingAreaRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    Offset INTEGER,
+    RestrictType INTEGER,
 );
 
 CREATE TABLE SeatingAreas (
@@ -1821,7 +1906,16 @@ CREATE TABLE StockTakingProducts (
 );
 
 CREATE TABLE StockTakingRecipies (
-    Location NUMERIC,
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BarCode TEXT,
+    Category INTEGER,
+    Description TEXT,
+    InUse BIT,
+    KeyRecipe BIT,
+    Location TEXT,
+    PortionPrice DOUBLE,
+    PortionQty DOUBLE,
+    PortionUnit TEXT,
     RecipieNo INTEGER,
 );
 
@@ -1962,6 +2056,13 @@ CREATE TABLE TerminalConfig (
     VLanNo INTEGER,
 );
 
+CREATE TABLE TillRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE TimedEvents (
     Description TEXT,
     DisableOnBusDay DATETIME,
@@ -1970,6 +2071,16 @@ CREATE TABLE TimedEvents (
     EventType INTEGER,
     Offset1 INTEGER,
     Offset2 INTEGER,
+    StartTime DATETIME,
+);
+
+CREATE TABLE TimeRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Days INTEGER,
+    Description TEXT,
+    EndTime DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
     StartTime DATETIME,
 );
 
