@@ -289,6 +289,13 @@ CREATE TABLE DietarySuitability (
     Tooltip TEXT,
 );
 
+CREATE TABLE DRSValues (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Offset INTEGER,
+    Rate DOUBLE,
+);
+
 CREATE TABLE EFTCardMappings (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Flags1 INTEGER,
@@ -645,6 +652,12 @@ CREATE TABLE KPKVOptions (
     RecType INTEGER,
 );
 
+CREATE TABLE LastMaster (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    DateChanged DATETIME,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE Locations (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
@@ -672,6 +685,13 @@ CREATE TABLE LoyaltyBonusOffer (
     Offset INTEGER,
     RewardFactor DOUBLE,
     ToDate DATETIME,
+);
+
+CREATE TABLE LoyaltyCard (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CardNo TEXT,
+    Customer INTEGER,
+    SchemeNo INTEGER,
 );
 
 CREATE TABLE LoyaltyScheme (
@@ -1561,6 +1581,7 @@ CREATE TABLE ReceiptVoucherDetail (
 );
 
 CREATE TABLE ReceiptVoucherHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BarCodeType INTEGER,
     BasketGroup INTEGER,
     Description TEXT,
@@ -1577,7 +1598,7 @@ CREATE TABLE ReceiptVoucherHead (
     OffsetValue DOUBLE,
     RunFromDate DATETIME,
     RunToDate DATETIME,
-    SubTotalMin TEXT,
+    SubTotalMin DOUBLE,
     TimesAllowed INTEGER,
     TimesAllowedRule INTEGER,
     VoucherCode TEXT,
@@ -1762,6 +1783,11 @@ CREATE TABLE SeatingAreaTableZones (
     AreaNo INTEGER,
     TableFrom INTEGER,
     TableTo INTEGER,
+);
+
+CREATE TABLE Session (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    SessionNo INTEGER,
 );
 
 CREATE TABLE SteltronicOrdersDet (

@@ -1,2 +1,9 @@
+''' <summary>An exchange rate: one unit of the target currency in the base currency, on its trade date.</summary>
 Public Class cCurrencyData
+
+    Public Property BaseCode As String = String.Empty
+    Public Property TargetCode As String = String.Empty
+    Public Property Rate As Double
+    Public Property TradeDate As Date
+
 End Class

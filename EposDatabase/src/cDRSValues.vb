@@ -1,3 +1,8 @@
 Public Class cDRSValues
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("DRSValues")
+    End Sub
+
 End Class

@@ -1,3 +1,8 @@
 Public Class cReceiptVoucherDetail
     Inherits cRecordset
+
+    Public Sub New()
+        MyBase.New("ReceiptVoucherDetail")
+    End Sub
+
 End Class

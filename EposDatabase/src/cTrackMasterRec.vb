@@ -96,6 +96,12 @@ Public Class cTrackMasterRec
         End Get
     End Property
 
+    ' The code a customer keyed opens the track: its pass code, or its pass phrase (case ignored).
+    Public Function HasPinCode(ByVal szCode As String) As Boolean
+        If String.IsNullOrEmpty(szCode) Then Return False
+        Return szCode = PassCode OrElse String.Equals(szCode, PassPhrase, StringComparison.OrdinalIgnoreCase)
+    End Function
+
     ' A real, live track a customer can pay: not training, not an engineer's, and its sale read.
     Public ReadOnly Property ValidOpenTrack As Boolean
         Get
