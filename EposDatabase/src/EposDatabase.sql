@@ -263,6 +263,15 @@ CREATE TABLE CustomCashDec (
     MediaNo INTEGER,
 );
 
+CREATE TABLE DateRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Enabled BIT,
+    FromDate DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    ToDate DATETIME,
+);
+
 CREATE TABLE DeliveryLocationMappings (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Code TEXT,
@@ -482,6 +491,28 @@ CREATE TABLE GlobalSettings (
     StringVal9 TEXT,
 );
 
+CREATE TABLE InStoreOrders (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
+    BusinessDate DATETIME,
+    CollectedTime DATETIME,
+    CollectionTime DATETIME,
+    CookingTimeMins DOUBLE,
+    DisplayOrderId TEXT,
+    IntegratorId TEXT,
+    KPPrintTime DATETIME,
+    KPStatus INTEGER,
+    OrderId TEXT,
+    OrderTime DATETIME,
+    OrderType INTEGER,
+    StatusCode INTEGER,
+    TerminalNo INTEGER,
+    TrackGUID TEXT,
+    TrackOffset INTEGER,
+    TrackType INTEGER,
+    Training BIT,
+);
+
 CREATE TABLE Interfaces (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     ColourVal1 INTEGER,
@@ -611,16 +642,19 @@ CREATE TABLE KioskOrders (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BillNo INTEGER,
     BusinessDate DATETIME,
+    CollectedTime DATETIME,
     CollectionTime DATETIME,
     CookingTimeMins DOUBLE,
-    IntegratorId INTEGER,
-    KioskID INTEGER,
+    DisplayOrderNo TEXT,
+    IntegratorId TEXT,
+    KioskID TEXT,
+    KioskLocation TEXT,
     KioskOrderRef TEXT,
     KPPrintTime DATETIME,
     KPStatus INTEGER,
     OrderTime DATETIME,
     OrderType INTEGER,
-    StatusCode TEXT,
+    StatusCode INTEGER,
     TableNo INTEGER,
     TerminalNo INTEGER,
     TrackGUID TEXT,
@@ -1347,6 +1381,13 @@ CREATE TABLE PresetItemsHead (
     PresetType INTEGER,
 );
 
+CREATE TABLE PriceLevelRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    PriceLevel INTEGER,
+    RestrictType INTEGER,
+);
+
 CREATE TABLE PriceLevels (
     Description TEXT,
     PriceLevelNo INTEGER,
@@ -1725,6 +1766,20 @@ CREATE TABLE SalesGroups (
     SalesGroupNo INTEGER,
 );
 
+CREATE TABLE SeatingAreaDefaultKeyboards (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    KeyboardNo INTEGER,
+    Position INTEGER,
+);
+
+CREATE TABLE SeatingAreaRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    Offset INTEGER,
+    RestrictType INTEGER,
+);
+
 CREATE TABLE SeatingAreas (
     AdjustPreviousPrices BIT,
     AreaNo INTEGER,
@@ -2027,6 +2082,13 @@ CREATE TABLE TerminalConfig (
     VLanNo INTEGER,
 );
 
+CREATE TABLE TillRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Offset INTEGER,
+    RestrictType INTEGER,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE TimedEvents (
     Description TEXT,
     DisableOnBusDay DATETIME,
@@ -2035,6 +2097,16 @@ CREATE TABLE TimedEvents (
     EventType INTEGER,
     Offset1 INTEGER,
     Offset2 INTEGER,
+    StartTime DATETIME,
+);
+
+CREATE TABLE TimeRestrictions (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Days INTEGER,
+    Description TEXT,
+    EndTime DATETIME,
+    Offset INTEGER,
+    RestrictType INTEGER,
     StartTime DATETIME,
 );
 
