@@ -298,6 +298,13 @@ CREATE TABLE DietarySuitability (
     Tooltip TEXT,
 );
 
+CREATE TABLE DRSValues (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Offset INTEGER,
+    Rate DOUBLE,
+);
+
 CREATE TABLE EFTCardMappings (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Flags1 INTEGER,
@@ -679,6 +686,12 @@ CREATE TABLE KPKVOptions (
     RecType INTEGER,
 );
 
+CREATE TABLE LastMaster (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    DateChanged DATETIME,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE Locations (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
@@ -706,6 +719,13 @@ CREATE TABLE LoyaltyBonusOffer (
     Offset INTEGER,
     RewardFactor DOUBLE,
     ToDate DATETIME,
+);
+
+CREATE TABLE LoyaltyCard (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CardNo TEXT,
+    Customer INTEGER,
+    SchemeNo INTEGER,
 );
 
 CREATE TABLE LoyaltyScheme (
@@ -1602,6 +1622,7 @@ CREATE TABLE ReceiptVoucherDetail (
 );
 
 CREATE TABLE ReceiptVoucherHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BarCodeType INTEGER,
     BasketGroup INTEGER,
     Description TEXT,
@@ -1618,7 +1639,7 @@ CREATE TABLE ReceiptVoucherHead (
     OffsetValue DOUBLE,
     RunFromDate DATETIME,
     RunToDate DATETIME,
-    SubTotalMin TEXT,
+    SubTotalMin DOUBLE,
     TimesAllowed INTEGER,
     TimesAllowedRule INTEGER,
     VoucherCode TEXT,
@@ -1817,6 +1838,11 @@ CREATE TABLE SeatingAreaTableZones (
     AreaNo INTEGER,
     TableFrom INTEGER,
     TableTo INTEGER,
+);
+
+CREATE TABLE Session (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    SessionNo INTEGER,
 );
 
 CREATE TABLE SteltronicOrdersDet (
