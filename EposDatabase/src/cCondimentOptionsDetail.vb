@@ -16,4 +16,9 @@ Public Class cCondimentOptionsDetail
         Return Query("DELETE FROM " & TableName & " WHERE Offset=@p0", False, lOffset)
     End Function
 
+    ''' <summary>Opens the buttons of a section of option list lOffset by row and button (read only); False when the read fails.</summary>
+    Public Function FindSection(ByVal lOffset As Long, ByVal lSectionNo As Long) As Boolean
+        Return Query("SELECT * FROM " & TableName & " WHERE Offset=@p0 AND SectionNo=@p1 ORDER BY RowNo, ButtonNo", True, lOffset, lSectionNo)
+    End Function
+
 End Class

@@ -37,4 +37,9 @@ Public Class cCondimentOptionsSections
         Return Query("DELETE FROM " & TableName & " WHERE Offset=@p0", False, lOffset)
     End Function
 
+    ''' <summary>Opens the sections of option list lOffset in section order (read only); False when the read fails.</summary>
+    Public Function FindList(ByVal lOffset As Long) As Boolean
+        Return Query("SELECT * FROM " & TableName & " WHERE Offset=@p0 ORDER BY SectionNo", True, lOffset)
+    End Function
+
 End Class

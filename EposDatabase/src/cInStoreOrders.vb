@@ -123,6 +123,8 @@ Public Class cInStoreOrders
         Public m_bError As Boolean
         Public m_szError As String = String.Empty
         Public m_objTransaction As cTransaction
+        ''' <summary>The order's status after the cancel (numbered as the kiosk orders' statuses).</summary>
+        Public m_eStatus As cKioskOrders.cKioskOrdersRec.eStatusCode
 
     End Class
 
@@ -151,13 +153,16 @@ Public Class cInStoreOrders
         End If
         Dim objRec As New cInStoreOrdersRec
         objRec.InitFromDataBase(Me)
+        objResult.m_eStatus = CType(objRec.m_eStatusCode, cKioskOrders.cKioskOrdersRec.eStatusCode)
         Select Case objRec.m_eStatusCode
             Case cInStoreOrdersRec.eStatusCode.OrderCollected, cInStoreOrdersRec.eStatusCode.OrderDispensed, cInStoreOrdersRec.eStatusCode.OrderCancelled
                 objResult.m_bError = True
                 objResult.m_szError = "Order Status " & objRec.StatusString
             Case Else
                 SetFields("StatusCode", cInStoreOrdersRec.eStatusCode.OrderCancelled)
-                If Not Update() Then
+                If Update() Then
+                    objResult.m_eStatus = cKioskOrders.cKioskOrdersRec.eStatusCode.eCancelled
+                Else
                     objResult.m_bError = True
                     objResult.m_szError = GetLastError().Description
                 End If
