@@ -4,6 +4,8 @@
 Public Class cProximityReaders
 
     Public Class cConnectResult
+        Public m_bError As Boolean
+        Public m_szError As String = String.Empty
     End Class
 
     Public Event OnCardRead(ByVal sender As Object, ByVal szCardData As String)
@@ -26,6 +28,7 @@ End Class
 Public Class cSharpX500MagReader
 
     Public Class cTrackResult
+        Public m_bHasData As Boolean
     End Class
 
 End Class
@@ -36,9 +39,18 @@ End Class
 Public Class cTimex
 
     Public Class cOpenPortResult
+        Public m_bError As Boolean
+        Public m_iPortNum As Integer
+        Public m_iPortType As Integer
+        Public m_szError As String = String.Empty
+        Public m_szSerialNo As String = String.Empty
     End Class
 
     Public Class cReadPortResult
+        Public m_bDallasKeyOff As Boolean
+        Public m_bError As Boolean
+        Public m_szError As String = String.Empty
+        Public m_szReturn As String = String.Empty
     End Class
 
 End Class

@@ -4,6 +4,9 @@
 Public Class cOAuth
 
     Public Class cAccessTokenDetails
+        Public m_bError As Boolean
+        Public m_bTimeOut As Boolean
+        Public m_szError As String = String.Empty
     End Class
 
 End Class

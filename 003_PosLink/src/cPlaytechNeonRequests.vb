@@ -613,6 +613,7 @@ Public Class cPlaytechNeonRequests
 #Region "Cashdesk Requests"
 
     Public Class cGetCustomersInCasinoResult
+        Public m_bError As Boolean
         Public m_bSuccess As Boolean
         Public m_szError As String
         Public m_arrCustomers() As CustomerData

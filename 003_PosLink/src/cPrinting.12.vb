@@ -794,7 +794,7 @@ Partial Public Class cPrinting
                           bIsDeliveryLocation, 0)
 
         If objDoc IsNot Nothing Then
-            Dim objSendResult As cSendToKPsResult = objDoc.SendToKV(gblOptions.szAppPath, objThisEcr, False, True, True)
+            Dim objSendResult As cKVDocument.cSendToKVResult = objDoc.SendToKV(gblOptions.szAppPath, objThisEcr, False, True, True)
             ' After a successful send, each sold, non-held item records its sent quantity on all
             ' 16 slots. A corrected item records it negated, so quantity 2 corrected is stored as
             ' -2.

@@ -17,6 +17,8 @@ Partial Public Class cResTableInterface
     ''' One item pre-ordered with a reservation, as it goes onto the till transaction.
     ''' </summary>
     Public Class cPosTransaction
+        Public m_szAdjustmentGUID As String = String.Empty
+        Public m_objTransItem As EposDatabase.cTransItem
         Public m_szId As String = String.Empty
         Public m_szMenuGUID As String = String.Empty
         Public m_szDescription As String = String.Empty

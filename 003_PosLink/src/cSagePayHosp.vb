@@ -4,6 +4,8 @@
 Public Class cSagePayHosp
 
     Public Class cStartServerResult
+        Public m_bError As Boolean
+        Public m_szError As String = String.Empty
     End Class
 
 End Class

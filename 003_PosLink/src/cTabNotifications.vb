@@ -20,12 +20,16 @@ Public Class cTabNotifications
     End Class
 
     Public Class c5LoyaltyNotificationItem
+        Public m_szOrderOrderID As String = String.Empty
     End Class
 
     Public Class cTableCodeNotificationItem
+        Public m_szOrderOrderID As String = String.Empty
     End Class
 
     Public Class cOnTransferTrackResult
+        Public m_bError As Boolean
+        Public m_szError As String = String.Empty
     End Class
 
 End Class

@@ -7,6 +7,10 @@ Public Class cURLSender
     ''' One request to send: its method among others.
     ''' </summary>
     Public Class cSendRequest
+        Public m_szContentType As String = String.Empty
+        Public m_szData As String = String.Empty
+        Public m_szURL As String = String.Empty
+        Public m_arrHeaders As EposWebComms.cWebRequest.cHeaderInfo
 
         Public Enum enumMethod
             ePost

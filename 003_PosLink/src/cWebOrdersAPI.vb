@@ -4,6 +4,7 @@
 Public Class cWebOrdersAPI
 
     Public Class cCalcCookingMinsResult
+        Public m_dtTime As Date
     End Class
 
     Public Class cSendAllocatePLU

@@ -29,6 +29,26 @@ Public Class cWebServiceCommsProc
     ''' What the exchange is to do and with what.
     ''' </summary>
     Public Class cParams
+        Public m_bError As Boolean
+        Public m_bPaymentOnly As Boolean
+        Public m_bProcessLoyalty As Boolean
+        Public m_dAuthValue As Double
+        Public m_dDiscountAmount As Double
+        Public m_dTip As Double
+        Public m_dValue As Double
+        Public m_dVoucherValue As Double
+        Public m_dtDOB As Date
+        Public m_szCustomerEmail As String = String.Empty
+        Public m_szError As String = String.Empty
+        Public m_szFirstName As String = String.Empty
+        Public m_szLastName As String = String.Empty
+        Public m_szPhone As String = String.Empty
+        Public m_szSwipeNo As String = String.Empty
+        Public m_szTransRef As String = String.Empty
+        Public m_objRearScreen As CustomControl.frmRearScreen
+        Public m_objCurrentClerk As EposDatabase.cClerkRec
+        Public m_objMediaRec As EposDatabase.cMediaRec
+        Public m_objTrans As EposDatabase.cTransaction
         Public m_ePaydientType As ePaydientType
     End Class
 

@@ -7,6 +7,9 @@ Public Class cWebSocket
 
     Public Class WebStocketEventArgs
         Inherits EventArgs
+        Public m_bFromError As Boolean
+        Public m_szData As String = String.Empty
+        Public m_objReader As EposDatabase.cSimpleJSONRead
     End Class
 
     Public Class WebSocketErrorArgs
