@@ -5,7 +5,17 @@
 Public Class cIRCFile
     Inherits cRecordset
 
+    ''' <summary>A terminal of the file, as code that holds a terminal by this name takes one: its record.</summary>
     Public Class cTerminalRec
+
+        Public Property Ecr As cECRRec
+
+        ''' <summary>A terminal record (Nothing stays Nothing).</summary>
+        Public Shared Widening Operator CType(ByVal objEcr As cECRRec) As cTerminalRec
+            If objEcr Is Nothing Then Return Nothing
+            Return New cTerminalRec With {.Ecr = objEcr}
+        End Operator
+
     End Class
 
     Private Shared ReadOnly m_objCache As New cTableCache(Of cECRRec)(Function() New cIRCFile, Function(objRec) objRec.EcrNo, Sub(objRec, objRs) objRec.InitFromIRCDatabase(objRs))
@@ -23,8 +33,8 @@ Public Class cIRCFile
     End Sub
 
     ''' <summary>Makes current the row of the terminal; False when there is none.</summary>
-    Public Overloads Function Find(ByVal iEcrNo As Integer, ByVal bReadOnly As Boolean) As Boolean
-        Return Query("SELECT * FROM IRC WHERE EcrNo = @p0", bReadOnly, iEcrNo) AndAlso Not EOF
+    Public Overloads Function Find(ByVal lEcrNo As Long, ByVal bReadOnly As Boolean) As Boolean
+        Return Query("SELECT * FROM IRC WHERE EcrNo = @p0", bReadOnly, lEcrNo) AndAlso Not EOF
     End Function
 
     ''' <summary>Removes the terminal's rows from the IRC file: how many there were (-1 when the delete failed).</summary>

@@ -14,7 +14,9 @@ Public Class cInStoreOrders
         Return szAppPath & "InStoreOrders\" & szTrackGUID & ".bin"
     End Function
 
+    ''' <summary>An order; as a comparer it puts orders oldest first (then by order id).</summary>
     Public Class cInStoreOrdersRec
+        Implements IComparer
 
         Public m_dCookingTimeMins As Double
         Public m_dtBusinessDate As Date
@@ -71,6 +73,14 @@ Public Class cInStoreOrders
             m_dtCollectedTime = objRs.DateValue("CollectedTime")
             m_dCookingTimeMins = objRs.DoubleValue("CookingTimeMins")
         End Sub
+
+        Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
+            Dim objX As cInStoreOrdersRec = TryCast(x, cInStoreOrdersRec), objY As cInStoreOrdersRec = TryCast(y, cInStoreOrdersRec)
+            If objX Is Nothing OrElse objY Is Nothing Then Return If(objX Is Nothing, If(objY Is Nothing, 0, -1), 1)
+            Dim iResult As Integer = objX.m_dtOrderTime.CompareTo(objY.m_dtOrderTime)
+            If iResult = 0 Then iResult = String.CompareOrdinal(objX.OrderId, objY.OrderId)
+            Return iResult
+        End Function
 
         Public Property TrackGUID() As String
             Get

@@ -36,7 +36,9 @@ Public Class cKioskOrders
 
     End Class
 
+    ''' <summary>An order; as a comparer it puts orders oldest first (then by reference and kiosk).</summary>
     Partial Public Class cKioskOrdersRec
+        Implements IComparer
 
         Public m_dCookingTimeMins As Double
         Public m_dtBusinessDate As Date
@@ -175,6 +177,14 @@ Public Class cKioskOrders
             BillNo = objRs.LongValue("BillNo")
             DisplayOrderNo = objRs.StringValue("DisplayOrderNo")
         End Sub
+
+        Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
+            Dim objX As cKioskOrdersRec = TryCast(x, cKioskOrdersRec), objY As cKioskOrdersRec = TryCast(y, cKioskOrdersRec)
+            If objX Is Nothing OrElse objY Is Nothing Then Return If(objX Is Nothing, If(objY Is Nothing, 0, -1), 1)
+            Dim iResult As Integer = objX.m_dtOrderTime.CompareTo(objY.m_dtOrderTime)
+            If iResult = 0 Then iResult = String.CompareOrdinal(objX.KioskOrderRefAndKioskID, objY.KioskOrderRefAndKioskID)
+            Return iResult
+        End Function
 
         ''' <summary>The order's reference and kiosk together: one order across the kiosks.</summary>
         Public ReadOnly Property KioskOrderRefAndKioskID() As String

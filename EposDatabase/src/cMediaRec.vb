@@ -151,7 +151,7 @@ Public Class cMediaRec
     ''' A value tendered in this media rounded as its MediaRounding says (to the nearest 0.05 or 0.10, halves
     ''' away from zero, a negative sale's value alike); dRoundingAmount gets what the rounding added.
     ''' </summary>
-    Public Function HandleRounding(ByVal dValue As Decimal, ByRef dRoundingAmount As Double, ByVal bNegative As Boolean) As Decimal
+    Public Function HandleRounding(ByVal dValue As Decimal, Optional ByRef dRoundingAmount As Double = 0, Optional ByVal bNegative As Boolean = False) As Decimal
         Dim dStep As Decimal = If(MediaRounding = eNumMediaRounding.eRoundNearest5, 0.05D, If(MediaRounding = eNumMediaRounding.eRoundNearest10, 0.1D, 0D))
         Dim dRounded As Decimal = dValue
         If dStep > 0 Then dRounded = Math.Round(dValue / dStep, MidpointRounding.AwayFromZero) * dStep
