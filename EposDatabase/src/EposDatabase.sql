@@ -254,6 +254,12 @@ CREATE TABLE CondimentOptionsSections (
     TextColour INTEGER,
 );
 
+CREATE TABLE Control (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    NextNo INTEGER,
+    SeqType TEXT,
+);
+
 CREATE TABLE CustomCashDec (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     CustomCashNo INTEGER,
