@@ -304,6 +304,13 @@ CREATE TABLE DietarySuitability (
     Tooltip TEXT,
 );
 
+CREATE TABLE DRSValues (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Offset INTEGER,
+    Rate DOUBLE,
+);
+
 CREATE TABLE EFTCardMappings (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Flags1 INTEGER,
@@ -490,6 +497,28 @@ CREATE TABLE GlobalSettings (
     StringVal9 TEXT,
 );
 
+CREATE TABLE InStoreOrders (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BillNo INTEGER,
+    BusinessDate DATETIME,
+    CollectedTime DATETIME,
+    CollectionTime DATETIME,
+    CookingTimeMins DOUBLE,
+    DisplayOrderId TEXT,
+    IntegratorId TEXT,
+    KPPrintTime DATETIME,
+    KPStatus INTEGER,
+    OrderId TEXT,
+    OrderTime DATETIME,
+    OrderType INTEGER,
+    StatusCode INTEGER,
+    TerminalNo INTEGER,
+    TrackGUID TEXT,
+    TrackOffset INTEGER,
+    TrackType INTEGER,
+    Training BIT,
+);
+
 CREATE TABLE Interfaces (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     ColourVal1 INTEGER,
@@ -619,16 +648,19 @@ CREATE TABLE KioskOrders (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BillNo INTEGER,
     BusinessDate DATETIME,
+    CollectedTime DATETIME,
     CollectionTime DATETIME,
     CookingTimeMins DOUBLE,
-    IntegratorId INTEGER,
-    KioskID INTEGER,
+    DisplayOrderNo TEXT,
+    IntegratorId TEXT,
+    KioskID TEXT,
+    KioskLocation TEXT,
     KioskOrderRef TEXT,
     KPPrintTime DATETIME,
     KPStatus INTEGER,
     OrderTime DATETIME,
     OrderType INTEGER,
-    StatusCode TEXT,
+    StatusCode INTEGER,
     TableNo INTEGER,
     TerminalNo INTEGER,
     TrackGUID TEXT,
@@ -660,6 +692,12 @@ CREATE TABLE KPKVOptions (
     RecType INTEGER,
 );
 
+CREATE TABLE LastMaster (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    DateChanged DATETIME,
+    TerminalNo INTEGER,
+);
+
 CREATE TABLE Locations (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,
@@ -687,6 +725,13 @@ CREATE TABLE LoyaltyBonusOffer (
     Offset INTEGER,
     RewardFactor DOUBLE,
     ToDate DATETIME,
+);
+
+CREATE TABLE LoyaltyCard (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CardNo TEXT,
+    Customer INTEGER,
+    SchemeNo INTEGER,
 );
 
 CREATE TABLE LoyaltyScheme (
@@ -1583,6 +1628,7 @@ CREATE TABLE ReceiptVoucherDetail (
 );
 
 CREATE TABLE ReceiptVoucherHead (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BarCodeType INTEGER,
     BasketGroup INTEGER,
     Description TEXT,
@@ -1599,7 +1645,7 @@ CREATE TABLE ReceiptVoucherHead (
     OffsetValue DOUBLE,
     RunFromDate DATETIME,
     RunToDate DATETIME,
-    SubTotalMin TEXT,
+    SubTotalMin DOUBLE,
     TimesAllowed INTEGER,
     TimesAllowedRule INTEGER,
     VoucherCode TEXT,
@@ -1798,6 +1844,11 @@ CREATE TABLE SeatingAreaTableZones (
     AreaNo INTEGER,
     TableFrom INTEGER,
     TableTo INTEGER,
+);
+
+CREATE TABLE Session (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    SessionNo INTEGER,
 );
 
 CREATE TABLE SteltronicOrdersDet (
