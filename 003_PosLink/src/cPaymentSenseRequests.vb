@@ -654,7 +654,7 @@ Public Class cPaymentSenseRequests
         End Select
     End Function
 
-    Public Function DoTransaction(szTID As String, dValue As Double, damountCashback As Double, eType As eTransType, szCurrency As String, bcardholderNotPresent As Boolean, szAuthCode As String, damountPreAuthorisedTotal As Double) As cDoTransactionResult
+    Public Function DoTransaction(szTID As String, dValue As Double, damountCashback As Double, eType As eTransType, szCurrency As String, bcardholderNotPresent As Boolean, Optional szAuthCode As String = "", Optional damountPreAuthorisedTotal As Double = 0) As cDoTransactionResult
         Dim objOut As New cDoTransactionResult
         Dim szJSON As String = String.Empty
         Dim objResult As cWebRequest.cWebRequestResult

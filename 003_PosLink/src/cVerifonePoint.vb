@@ -9,6 +9,8 @@ Public Class cVerifonePoint
         eRefund
     End Enum
 
+    Public Event UpdateStatus(ByVal sender As Object, ByVal e As StageEventArgs)
+
     Public Class StageEventArgs
         Inherits EventArgs
     End Class

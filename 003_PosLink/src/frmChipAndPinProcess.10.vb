@@ -105,7 +105,7 @@ Partial Public Class frmChipAndPinProcess
 
                         If objReportMsg.m_bReportValid = False Then
                             objMainRet.m_bError = True
-                            If objReportMsg.m_eStatus <> enumRequestStatus.eOK Then
+                            If objReportMsg.m_eStatus <> cGetPayScenceResult.cReportMsg.eRequestStatus.RequestSent Then
                                 objMainRet.m_szError = objReportMsg.RequestStatusMessage
                             Else
                                 objMainRet.m_szError = "Invalid Report"

@@ -656,7 +656,7 @@ Partial Public Class frmChipAndPinProcess
     ''' iTimeOut goes to the prompt, not to the wait. The answer is read from
     ''' m_eSelectedButtonPrompt after the wait.
     ''' </summary>
-    Private Function ShowButtonPrompt(ByVal szTitle As String, ByVal szLabelText As String, ByVal iTimeOut As Integer, ByVal eDefaultButton As eButtonSelected, ByVal arrButtons() As String) As eButtonSelected
+    Private Function ShowButtonPrompt(ByVal szTitle As String, ByVal szLabelText As String, ByVal iTimeOut As Integer, ByVal eDefaultButton As eButtonSelected, ByVal ParamArray arrButtons() As String) As eButtonSelected
         m_objButtonPromptWait = New Threading.AutoResetEvent(False)
         SafeShowButtonPrompt(szTitle, szLabelText, iTimeOut, eDefaultButton, arrButtons)
         m_objButtonPromptWait.WaitOne()
@@ -680,6 +680,160 @@ Partial Public Class frmChipAndPinProcess
         Title2 = ""
         SafeSetOrigLocation()
         Return m_szSelectedReturnValue
+    End Function
+
+    ''' <summary>
+    ''' A Paymentsense Cloud outcome: an error or a declined card is shown with an OK button, a
+    ''' timed out transaction asks staff to check the PDQ, and a successful one fills the result
+    ''' and closes the form.
+    ''' </summary>
+    Private Sub HandlePSConnectResult(ByVal objRes As cPaymentSenseRequests.cDoTransactionResult)
+        If objRes.m_szTransactionResult = "TIMED_OUT" Then
+            SafeShowCheckTransactionButton()
+        ElseIf objRes.m_bError OrElse objRes.m_szTransactionResult <> "SUCCESSFUL" Then
+            m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+            m_objResult.ErrorText = If(objRes.m_szError.Length > 0, objRes.m_szError, objRes.m_szTransactionResult)
+            SafeUpdateLabel(cUsrTxt.Txt("Paymentsense Cloud"), m_objResult.ErrorText)
+            SafeShowOKButton(20)
+            cLog.Log(m_szAppPath, m_eLogID, "Paymentsense Error: " & m_objResult.ErrorText)
+        Else
+            SetCardResult(objRes.m_damountTotal, objRes.m_damountCashback, objRes.m_damountGratuity, objRes.m_szauthCode, objRes.m_szTransactionId, objRes.CardSchemeName, objRes.m_szprimaryAccountNumber)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A Dojo outcome: captured (or, for a pre-auth, authorised) with a successful payment fills
+    ''' the result, the payment intent's id becoming the token, and closes the form; anything else
+    ''' is shown with an OK button.
+    ''' </summary>
+    Private Sub HandleDojoResult(ByVal objRes As cDojoApiRequests.DoTransactionResult)
+        Dim bOK As Boolean = False
+        If Not objRes.m_bError AndAlso objRes.m_objPaymentIntent IsNot Nothing AndAlso objRes.m_objTerminalSession IsNot Nothing Then
+            Select Case objRes.m_objTerminalSession.m_eStatus
+                Case cDojoApiRequests.StatusRec.enumStatus.Captured, cDojoApiRequests.StatusRec.enumStatus.Authorized
+                    bOK = objRes.m_objPaymentIntent.m_objPaymentDetailds.m_szMessage = "SUCCESSFUL"
+            End Select
+        End If
+        If bOK Then
+            With objRes.m_objPaymentIntent
+                m_objResult.Token = .m_szId
+                SetCardResult(CDbl(.m_objTotalAmount.m_dAmount), CDbl(.m_objCashBackAmount.m_dAmount), CDbl(.m_objTipsAmount.m_dAmount), .m_objPaymentDetailds.m_szAuthCode, .m_objPaymentDetailds.m_szTransactionId, .m_objPaymentDetailds.m_szcardtype, .m_objPaymentDetailds.m_szcardnumber)
+            End With
+        Else
+            m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+            m_objResult.ErrorText = objRes.m_szError
+            If m_objResult.ErrorText.Length = 0 AndAlso objRes.m_objTerminalSession IsNot Nothing Then m_objResult.ErrorText = objRes.m_objTerminalSession.m_eStatus.ToString()
+            SafeUpdateLabel(cUsrTxt.Txt("Dojo Error"), m_objResult.ErrorText)
+            SafeShowOKButton(20)
+            cLog.Log(m_szAppPath, m_eLogID, "Dojo Error: " & m_objResult.ErrorText)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' An Adyen outcome: an error is shown with an OK button; a payment goes on to its customer
+    ''' receipt, asked for when the device prompts for it.
+    ''' </summary>
+    Private Sub HandleAdyenConnectResult(ByVal objRes As cAdyenRequests.cDoTransactionResult)
+        m_AdyenObjResp = objRes
+        If objRes.m_bError Then
+            m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+            m_objResult.ErrorText = objRes.m_szError
+            SafeUpdateLabel(cUsrTxt.Txt("Adyen Cloud Error"), m_objResult.ErrorText)
+            SafeShowOKButton(20)
+            cLog.Log(m_szAppPath, m_eLogID, "Adyen Error: " & m_objResult.ErrorText)
+        ElseIf m_objDevice.PromptForEFTCustomerReceipt Then
+            SafeShowPrintCustomerReceipt("Adyen", eEnumButtonAction.ePrintCustomerReceipt)
+        Else
+            PrintAdyenConnectData(objRes, cAdyenRequests.enumReceiptType.eTransactionResult, cAdyenRequests.enumReceiptType.eCustomer)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Prints an Adyen receipt (eReceipt: customer or merchant, enon for none) and moves on from
+    ''' the stage just answered: after the customer receipt (eTransactionResult) comes the merchant
+    ''' one, asked for when the device prompts for it; after the merchant one (eCustomer) the
+    ''' payment is recorded and the form closes.
+    ''' </summary>
+    Private Sub PrintAdyenConnectData(ByVal objRes As cAdyenRequests.cDoTransactionResult, ByVal eStage As cAdyenRequests.enumReceiptType, ByVal eReceipt As cAdyenRequests.enumReceiptType)
+        Dim arrLines As cAdyenRequests.cReceiptLine() = Nothing
+        Select Case eReceipt
+            Case cAdyenRequests.enumReceiptType.eCustomer
+                arrLines = objRes.m_arrCustomerReceiptLines
+                m_bCustomerReceiptPrinted = True
+            Case cAdyenRequests.enumReceiptType.eMerchant
+                arrLines = objRes.m_arrMerchantReceiptLines
+                m_bMerchantReceiptPrinted = True
+        End Select
+        If arrLines IsNot Nothing Then
+            Dim objDoc As New cPrintDocument
+            objDoc.DocDesc = "Adyen EFT Receipt"
+            objDoc.PrinterNo = gblOptions.cThisECR.ReceiptPrinter
+            objDoc.SendLogo = False
+            For Each objReceiptLine As cAdyenRequests.cReceiptLine In arrLines
+                Dim objLine As New cPrintDocLine
+                objLine.AddLine(objReceiptLine.m_szTitle & objReceiptLine.m_szValue, cPrintDocLine.enumJustify.eLeft, objReceiptLine.m_bdblWidth, objReceiptLine.m_bdbldblHeight, objReceiptLine.m_bBold, False, objReceiptLine.m_bUnderline, cPrintDocLine.eTemplateLineType.eNone)
+                objDoc.AddLine = objLine
+            Next
+            objDoc.PrintOnThread(m_szAppPath, gblOptions.cThisECR)
+        End If
+
+        If eStage = cAdyenRequests.enumReceiptType.eTransactionResult Then
+            If m_objDevice.PromptForEFTMerchantReceipt Then
+                SafeShowPrintMerchantReceipt("Adyen", eEnumButtonAction.ePrintMerchantReceipt)
+            Else
+                PrintAdyenConnectData(objRes, cAdyenRequests.enumReceiptType.eCustomer, cAdyenRequests.enumReceiptType.eMerchant)
+            End If
+        Else
+            SetCardResult(objRes.m_damountTotal, objRes.m_damountCashback, objRes.m_damountGratuity, objRes.m_szauthCode, objRes.m_szTransactionId, objRes.CardSchemeName, objRes.m_szCardNo)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Records a card payment the terminal took (dTotal authorised, cashback and gratuity in it)
+    ''' in the result, negative for a refund, and closes the form.
+    ''' </summary>
+    Private Sub SetCardResult(ByVal dTotal As Double, ByVal dCashBack As Double, ByVal dGratuity As Double, ByVal szAuthCode As String, ByVal szTransRef As String, ByVal szCardType As String, ByVal szMaskedCardNo As String)
+        Dim iSign As Integer = If(IsRefundType, -1, 1)
+        m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eNOError
+        m_objResult.ErrorText = "OK"
+        m_objResult.m_dValue = Math.Abs(dTotal) * iSign
+        m_objResult.m_dAuthedValue = m_objResult.m_dValue
+        m_objResult.m_dCashBackTotal = Math.Abs(dCashBack) * iSign
+        m_objResult.m_dGratuityTotal = Math.Abs(dGratuity) * iSign
+        m_objResult.AuthCode = szAuthCode
+        m_objResult.TransRef = szTransRef
+        m_objResult.CardType = szCardType
+        m_objResult.MaskedCardNo = szMaskedCardNo
+        m_objResult.CustomerEFTPrinted = CustomerReceiptPrinted
+        m_objResult.MerchantEftPrinted = MerchantReceiptPrinted
+        m_objResult.EFTType = m_eEFTType
+        cLog.Log(m_szAppPath, m_objResult.m_eLogID, "Payment OK CardType = " & szCardType & " Value = " & m_objResult.m_dValue)
+        SafeUpdateLabel(String.Empty, cUsrTxt.Txt("Transaction Complete") & ": " & FormatVal(m_objResult.m_dValue))
+        CloseForm(DialogResult.OK)
+    End Sub
+
+    Private Function SafeShowMsgBox(ByVal szTitle As String, ByVal szMessage As String, ByVal iTimeOut As Integer, ByVal szButton1Txt As String, ByVal szButton2Txt As String, ByVal szButton3Txt As String, ByVal szButton4Txt As String, ByVal eDefaultButton As eButtonSelected) As eButtonSelected
+        If Me.InvokeRequired Then
+            Dim eRet As eButtonSelected = eDefaultButton
+            Try
+                eRet = CType(Me.Invoke(InvokeShowMsgBox, szTitle, szMessage, iTimeOut, szButton1Txt, szButton2Txt, szButton3Txt, szButton4Txt, eDefaultButton), eButtonSelected)
+            Catch ex As Exception
+                cLog.Log(m_szAppPath, m_eLogID, "In SafeShowMsgBox EX: " & ex.Message, cLog.SeverityLevel.eDebug)
+            End Try
+            Return eRet
+        End If
+
+        Dim objMsgBox As New frmMsgBox(szTitle, szMessage)
+        If szButton1Txt.Length > 0 Then objMsgBox.ButtonText(1, szButton1Txt)
+        If szButton2Txt.Length > 0 Then objMsgBox.ButtonText(2, szButton2Txt)
+        If szButton3Txt.Length > 0 Then objMsgBox.ButtonText(3, szButton3Txt)
+        If szButton4Txt.Length > 0 Then objMsgBox.ButtonText(4, szButton4Txt)
+        objMsgBox.SetAutoCloseTimeOut(iTimeOut, eDefaultButton)
+        objMsgBox.TopMost = True
+        objMsgBox.ShowDialog(Me)
+        Dim eSelected As eButtonSelected = objMsgBox.ButtonSelected
+        objMsgBox.Dispose()
+        Return eSelected
     End Function
 
 #End Region

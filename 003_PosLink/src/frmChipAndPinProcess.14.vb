@@ -1,6 +1,6 @@
 Imports System.Net.Sockets
 Imports EposDatabase.FunctionFlags
-Imports EposDatabase.cEFTDevices.eEFTSystem
+Imports EposDatabase.cEFTDevices
 Imports EposComms.cSimpleTCPClient
 Imports EposDatabase.cDatabaseDefinitions.eTransactionTotalIndexes
 Imports System.Runtime.InteropServices

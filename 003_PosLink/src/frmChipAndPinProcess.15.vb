@@ -190,6 +190,18 @@ Partial Public Class frmChipAndPinProcess
         End Select
     End Sub
 
+    ''' <summary>
+    ''' Prints a Verifone Point receipt on this till's receipt printer, saying so on the form.
+    ''' </summary>
+    Private Sub PrintVerifonePointReceipt(ByVal objReceipt As cEFTReceipt, ByVal szMessage As String)
+        SafeUpdateLabel("Verifone Point", cUsrTxt.Txt(szMessage))
+        If objReceipt Is Nothing Then Exit Sub
+        Dim objDoc As New cPrintDocument
+        If objDoc.CreateVerifoneReceipt(objReceipt, gblOptions.cThisECR.ReceiptPrinter) Then
+            objDoc.Print(m_szAppPath, gblOptions.cThisECR)
+        End If
+    End Sub
+
     Private Sub HandleOnGlobalPayButton(ByVal iButton As Integer, ByVal objItemData1 As Object, ByVal objItemData2 As Object)
         Dim eButtonAction As eEnumButtonAction
         If objItemData1 IsNot Nothing Then

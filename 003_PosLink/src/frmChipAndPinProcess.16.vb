@@ -592,6 +592,108 @@ Partial Public Class frmChipAndPinProcess
         objThread.Start()
     End Sub
 
+    ''' <summary>
+    ''' The keypad's starting place is kept (the button layouts put it back), and the request for
+    ''' the device and mode runs on a thread of its own, so the form stays live for its buttons.
+    ''' </summary>
+    Private Sub frmChipAndPinProcess_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        m_objInitKeypadSize = KeyPadControl1.Size
+        m_objInitKeypadLocation = KeyPadControl1.Location
+        If m_objDevice IsNot Nothing Then Title = m_objDevice.Description
+        Dim objThread As New Thread(AddressOf HandleEFT)
+        objThread.Name = "ChipAndPin HandleEFT"
+        objThread.IsBackground = True
+        objThread.Start()
+    End Sub
+
+    Private Sub frmChipAndPinProcess_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        CloseThreads()
+    End Sub
+
+    ''' <summary>
+    ''' The corner cancel shown when the terminal stops answering: once pressed as often as the
+    ''' time-out asked for, the payment ends as cancelled.
+    ''' </summary>
+    Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+        m_iCancelClickTimes += 1
+        If m_iCancelClickTimes >= m_iNumClicksToCancel Then
+            m_bCancelPressed = True
+            m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+            m_objResult.ErrorText = cUsrTxt.Txt("Transaction Cancelled")
+            cLog.Log(m_szAppPath, m_eLogID, "btnCancel - Transaction Cancelled")
+            CloseThreads()
+            CloseForm(DialogResult.OK)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A keypad button goes to the button handling of the device's EFT system, with the number it
+    ''' reports and the data it carries. While a keypad entry is being typed, only its Enter and
+    ''' Cancel count.
+    ''' </summary>
+    Private Sub KeyPadControl1_OnButton(ByVal sender As Object, ByVal e As Keypad.KeypadEventArgs) Handles KeyPadControl1.OnButton
+        If m_objKeyPadResult IsNot Nothing Then Exit Sub
+        Dim iButton As Integer = 0
+        Dim objItemData As Object = Nothing
+        Dim objItemData2 As Object = Nothing
+        Dim szText As String = String.Empty
+        If e IsNot Nothing Then
+            iButton = e.ButtonNo
+            objItemData = e.ItemData
+            szText = e.Text
+            Dim objKey As Keypad.Keypadkey = CType(KeyPadControl1.GetKeys()(e.Col & "," & e.Row), Keypad.Keypadkey)
+            If objKey IsNot Nothing Then objItemData2 = objKey.m_objItemData2
+        End If
+        Select Case m_eEFTType
+            Case cEFTDevices.eEFTSystem.ePaySenceConnect
+                HandleOnPSConnectButton(iButton, objItemData, objItemData2)
+            Case cEFTDevices.eEFTSystem.eVerifonePoint
+                HandleOnVerifonePointButton(iButton, objItemData, objItemData2)
+            Case cEFTDevices.eEFTSystem.eGlobalPay
+                HandleOnGlobalPayButton(iButton, objItemData, objItemData2)
+            Case cEFTDevices.eEFTSystem.eAdyenCloud
+                HandleOnAdyenButton(iButton, objItemData, objItemData2)
+            Case cEFTDevices.eEFTSystem.ePayScence
+                HandleOnPayScenceButton(iButton, objItemData, objItemData2)
+            Case Else
+                HandleOnButton(iButton, objItemData, szText, e)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Prints a receipt file the terminal left (a .PRN) on this till's receipt printer, as it is.
+    ''' </summary>
+    Private Sub PrintDoc(ByVal szFileName As String)
+        Dim objDoc As New cPrintDocument
+        objDoc.DocDesc = "EFT Receipt"
+        objDoc.PrinterNo = gblOptions.cThisECR.ReceiptPrinter
+        objDoc.SendLogo = False
+        If objDoc.AddLinesFromFile(szFileName, System.Text.Encoding.Default) Then
+            objDoc.Print(m_szAppPath, gblOptions.cThisECR)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Installs the software an EFT system needs (on the form's thread); True when the install
+    ''' ended OK.
+    ''' </summary>
+    Private Function InstallEFT(ByVal eInstallType As frmInstallSoftware.eInstallType, ByVal bReboot As Boolean) As Boolean
+        If Me.InvokeRequired Then
+            Dim bRet As Boolean = False
+            Try
+                bRet = CBool(Me.Invoke(New DelegateInstallEFT(AddressOf InstallEFT), eInstallType, bReboot))
+            Catch ex As Exception
+                cLog.Log(m_szAppPath, m_eLogID, "In InstallEFT EX: " & ex.Message, cLog.SeverityLevel.eDebug)
+            End Try
+            Return bRet
+        End If
+        Dim frmInstall As New frmInstallSoftware(eInstallType, bReboot, False)
+        frmInstall.ShowDialog(Me)
+        Dim bInstalled As Boolean = frmInstall.DialogResult = DialogResult.OK
+        frmInstall.Dispose()
+        Return bInstalled
+    End Function
+
 #End Region
 
 #Region "Handle Select Mode  For Buttons"

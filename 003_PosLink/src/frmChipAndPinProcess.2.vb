@@ -56,6 +56,119 @@ Partial Public Class frmChipAndPinProcess
             m_ePaySenseReports = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' The Verifone Point report DoReport is asked for in report mode.
+    ''' </summary>
+    Public Property VerifonePointReport() As EposDatabase.FunctionFlags.cVerifonePointReport.eReport
+        Get
+            Return m_eVerifonePointReport
+        End Get
+        Set(ByVal value As EposDatabase.FunctionFlags.cVerifonePointReport.eReport)
+            m_eVerifonePointReport = value
+        End Set
+    End Property
+#End Region
+
+#Region "Requests Made Without Showing The Form"
+
+    ''' <summary>
+    ''' Sends the device's stored offline transactions, without showing the form; the outcome is in
+    ''' Result.
+    ''' </summary>
+    Public Sub SendOffLineTransactions()
+        m_eMainMode = cChipAndPin.enumChipPinMode.eSendOffLineTransactions
+        HandleEFT()
+    End Sub
+
+    ''' <summary>
+    ''' Logs the device off, without showing the form; the outcome is in Result.
+    ''' </summary>
+    Public Sub SendLogout()
+        m_eMainMode = cChipAndPin.enumChipPinMode.eLogout
+        HandleEFT()
+    End Sub
+
+    ''' <summary>
+    ''' Asks the Ocius terminal for its details (REQINFO). A failure leaves its text in the record's
+    ''' TransactionError.
+    ''' </summary>
+    Public Function GetEFTInfo() As cOciusEFTRecord
+        m_eMainMode = cChipAndPin.enumChipPinMode.eGetEFTInfo
+        If m_objDevice IsNot Nothing Then
+            Dim objReply As TCP_REPLY_STRUCT = CommideaRequest(eOciusOperation.eRequestInfo, m_objDevice.m_eEftSystem = cEFTDevices.eEFTSystem.eOciusHosted, True)
+            If objReply.eErrorCode = eTCPErrorCodes.eNOERROR Then
+                m_objEFTInfoRecord.DecodeReply(objReply.Data)
+            Else
+                m_objEFTInfoRecord.TransactionError = If(String.IsNullOrEmpty(objReply.Data), cUsrTxt.Txt("Failed To Get Device Details"), objReply.Data)
+            End If
+        End If
+        Return m_objEFTInfoRecord
+    End Function
+
+    ''' <summary>
+    ''' The card terminals' end of day for dtBusDate: each device that runs through the EFTConnect
+    ''' bridge is sent its end of day in turn, each with a result of its own.
+    ''' </summary>
+    Public Sub EndOfDay(ByVal dtBusDate As Date)
+        Dim arrDevices As ArrayList = New cEFTDevices().GetAllDevices()
+        If arrDevices Is Nothing Then Exit Sub
+        For Each objDevice As cEFTDeviceRec In arrDevices
+            If objDevice IsNot Nothing Then
+                Select Case objDevice.m_eEftSystem
+                    Case cEFTDevices.eEFTSystem.eGuardian, cEFTDevices.eEFTSystem.eIsGate, cEFTDevices.eEFTSystem.eVerifoneEngage, cEFTDevices.eEFTSystem.eVerifoneEngageHosted
+                        m_objDevice = objDevice
+                        m_eEFTType = objDevice.m_eEftSystem
+                        SetLogId()
+                        m_eMainMode = cChipAndPin.enumChipPinMode.eEndOfDay
+                        m_dtBusDate = dtBusDate
+                        m_objResult = New cChipPinResult
+                        HandleEFT()
+                        cLog.Log(m_szAppPath, m_eLogID, "EndOfDay " & objDevice.Description & ": " & m_objResult.ErrorText)
+                End Select
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Reports the WorldPay configuration EasyVTerminal keeps on the root drive, one line an
+    ''' instance, in szText. False when there is none.
+    ''' </summary>
+    Public Function Config(ByVal eEftSystem As cEFTDevices.eEFTSystem, ByRef szText As String) As Boolean
+        Dim objConfig As cChipAndPin.cWorldPayConfig = cChipAndPin.GetWorldPayConfig(GetRootDrive())
+        If objConfig.m_arrInstances.Count = 0 Then
+            szText = cUsrTxt.Txt("No Configuration Found") & " " & objConfig.m_szYesEFTFolder
+            Return False
+        End If
+        szText = eEftSystem.ToString() & " " & objConfig.m_szYesEFTFolder
+        For Each objRec As cChipAndPin.cWorldPayConfig.cWorldPaySettingsRec In objConfig.m_arrInstances.Values
+            szText &= vbCrLf & cUsrTxt.Txt("Instance") & " " & objRec.m_iInstanceNo & ": " & cUsrTxt.Txt("Port") & " " & objRec.m_lTransPort &
+                      ", " & cUsrTxt.Txt("Status") & " " & objRec.m_lStatusPort & ", " & cUsrTxt.Txt("Receipt") & " " & objRec.m_lReceiptPort &
+                      If(objRec.m_bHosted, ", " & cUsrTxt.Txt("Hosted"), String.Empty)
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Shows the form over objBase while the terminal reprints its last customer or merchant
+    ''' receipt.
+    ''' </summary>
+    Public Function ReprintEFTReceipt(ByVal objBase As Form, ByVal ePrintType As ReceiptType) As ReprintEFTReceiptResult
+        Dim objRet As New ReprintEFTReceiptResult
+        m_eMainMode = cChipAndPin.enumChipPinMode.eReprintEFTReceipt
+        If ePrintType = ReceiptType.MERCHANT Then
+            m_eReportNo = FunctionFlags.cOciusReport.eOciusReports.eMerchantEFTReceiptCopy
+        Else
+            m_eReportNo = FunctionFlags.cOciusReport.eOciusReports.eCustomerEFTReceiptCopy
+        End If
+        AutoCloseTimeOut = 0
+        ShowDialog(objBase)
+        If m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError Then
+            objRet.m_bError = True
+            objRet.m_szError = m_objResult.ErrorText
+        End If
+        Return objRet
+    End Function
 #End Region
 
 #Region "Support Delegates and functions"
@@ -152,6 +265,62 @@ Partial Public Class frmChipAndPinProcess
 
     End Sub
 
+    ''' <summary>
+    ''' Ends the form's links to the terminal: the Ocius, WorldPay and Sagem connections and their
+    ''' watchers, the PayScence and EFTConnect listeners, the Verifone Point polling, the Adyen
+    ''' notifications and the serial port. Safe to call more than once.
+    ''' </summary>
+    Private Sub CloseThreads()
+        cLog.Log(m_szAppPath, m_eLogID, "In CloseThreads")
+        m_bMonitorStatusRunning = False
+        For Each objTCP As cTCP In New cTCP() {m_objOciusStatus, m_objOciusTransaction, m_objOciusLogon, m_objWorldPayStatus, m_objWorldPayPrinter, m_objSagemTransaction}
+            If objTCP IsNot Nothing Then objTCP.Disconnect()
+        Next
+        If m_objPayScencePrintServer IsNot Nothing Then m_objPayScencePrintServer.StopServer()
+        If m_objEFTConnectv3TransactionStatus IsNot Nothing Then m_objEFTConnectv3TransactionStatus.StopServer()
+        If m_objEFTConnectv3Transaction IsNot Nothing Then m_objEFTConnectv3Transaction.Close()
+        If m_objPayScenceSocket IsNot Nothing Then m_objPayScenceSocket.Close()
+        If m_objVerifonePoint IsNot Nothing Then m_objVerifonePoint.Polling = False
+        If m_objVerifonePointSecond IsNot Nothing Then m_objVerifonePointSecond.Polling = False
+        CloseAdyen()
+        CloseSerialPort()
+    End Sub
+
+    ''' <summary>
+    ''' Closes the serial port a request opened; the port object is kept for the next request.
+    ''' </summary>
+    Private Sub CloseSerialPort()
+        If IsSerialPortOpen Then
+            Try
+                m_objPort.Close()
+            Catch ex As Exception
+                cLog.Log(m_szAppPath, m_eLogID, "In CloseSerialPort EX: " & ex.Message, cLog.SeverityLevel.eDebug)
+            End Try
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Drops the Adyen request and closes its notification socket, so a new transaction starts
+    ''' with new ones.
+    ''' </summary>
+    Private Sub CloseAdyen()
+        If m_objAdyenNotifications IsNot Nothing Then
+            m_objAdyenNotifications.Close()
+            m_objAdyenNotifications = Nothing
+        End If
+        m_objAdyenRequest = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The letter of the drive the till runs from, without its colon ("C" for C:\PosLink\), as
+    ''' the EFT applications' folders (C:\YESEFT) are looked for there.
+    ''' </summary>
+    Private Function GetRootDrive() As String
+        Dim szRoot As String = IO.Path.GetPathRoot(m_szAppPath)
+        If String.IsNullOrEmpty(szRoot) Then Return "C"
+        Return szRoot.Substring(0, 1)
+    End Function
+
     Private Sub SafeShowCancelButton()
         If Me.InvokeRequired Then
             Dim objSafeShowButton As DelegateShowCancelButton = AddressOf SafeShowCancelButton
@@ -225,8 +394,8 @@ Partial Public Class frmChipAndPinProcess
             KeyPadControl1.Cols = 2
             m_objButtonReplyStatus = Nothing
 
-            ButtonText(1, EposDatabase.cUsrTxt.Txt("Retry"), eEnumButtonAction.eeServiceButton, cServiceEventType.eRetry)
-            ButtonText(2, EposDatabase.cUsrTxt.Txt("Abort"), eEnumButtonAction.eeServiceButton, cServiceEventType.eAbort)
+            ButtonText(1, EposDatabase.cUsrTxt.Txt("Retry"), eEnumButtonAction.eeServiceButton, ceServiceEFT.eNumButtonType.eRetry)
+            ButtonText(2, EposDatabase.cUsrTxt.Txt("Abort"), eEnumButtonAction.eeServiceButton, ceServiceEFT.eNumButtonType.eAbort)
             SafeSetKeyPadVisible(True)
 
         End If
@@ -270,8 +439,8 @@ Partial Public Class frmChipAndPinProcess
             KeyPadControl1.Rows = 1
             KeyPadControl1.Cols = 2
 
-            ButtonText(1, EposDatabase.cUsrTxt.Txt("Yes"), eEnumButtonAction.eeServiceButton, cServiceEventType.eeServicePrintReceiptYes)
-            ButtonText(2, EposDatabase.cUsrTxt.Txt("No"), eEnumButtonAction.eeServiceButton, cServiceEventType.eeServicePrintReceiptNo)
+            ButtonText(1, EposDatabase.cUsrTxt.Txt("Yes"), eEnumButtonAction.eeServiceButton, ceServiceEFT.eNumButtonType.eeServicePrintReceiptYes)
+            ButtonText(2, EposDatabase.cUsrTxt.Txt("No"), eEnumButtonAction.eeServiceButton, ceServiceEFT.eNumButtonType.eeServicePrintReceiptNo)
 
             SafeSetKeyPadVisible(True)
         End If
@@ -309,10 +478,10 @@ Partial Public Class frmChipAndPinProcess
             If gblOptions.bBeta Then
                 KeyPadControl1.Cols = 3
             End If
-            ButtonText(1, EposDatabase.cUsrTxt.Txt("Retry"), eEnumButtonAction.eeServiceButton, cServiceEventType.eRetryPrint)
+            ButtonText(1, EposDatabase.cUsrTxt.Txt("Retry"), eEnumButtonAction.eeServiceButton, ceServiceEFT.eNumButtonType.eRetryPrint)
             ' Cancel sends the end-print event, which closes the receipt step instead of retrying.
-            ButtonText(2, EposDatabase.cUsrTxt.Txt("Cancel"), eEnumButtonAction.eeServiceButton, cServiceEventType.eServiceEndPrintReceipt)
-            ButtonText(3, EposDatabase.cUsrTxt.Txt("Preview"), eEnumButtonAction.eeServiceButton, cServiceEventType.ePreviewPrint)
+            ButtonText(2, EposDatabase.cUsrTxt.Txt("Cancel"), eEnumButtonAction.eeServiceButton, ceServiceEFT.eNumButtonType.eServiceEndPrintReceipt)
+            ButtonText(3, EposDatabase.cUsrTxt.Txt("Preview"), eEnumButtonAction.eeServiceButton, ceServiceEFT.eNumButtonType.ePreviewPrint)
             SafeSetKeyPadVisible(True)
         End If
     End Sub

@@ -724,4 +724,186 @@ Partial Public Class frmChipAndPinProcess
     End Sub
 
 #End Region
+#Region "Terminal Events"
+    ''' <summary>
+    ''' The Ocius transaction link's reply to the T record: a receipt (XML=) is printed, and the
+    ''' result either records the payment and closes the form or is shown as the terminal's error.
+    ''' </summary>
+    Private Sub m_objOciusTransaction_onTransactionDataRecieved(ByVal sender As Object, ByRef e As cTCP.ChipPinEventArgs) Handles m_objOciusTransaction.onTransactionDataRecieved
+        cLog.Log(m_szAppPath, m_eLogID, "TRANS: " & e.Data)
+        If e.Data.Length = 0 OrElse e.Data.ToUpper = "TIMEOUT" Then Exit Sub
+        If e.Data.ToUpper.StartsWith("XML=") Then
+            HandleXMLPrinting(e.Data, cUsrTxt.Txt("Printing Receipt"), True)
+            Exit Sub
+        End If
+
+        m_bGotTransMessage = True
+        m_bResultRecieved = True
+        m_objOciusTRecord.DecodeReply(e.Data)
+        If m_objOciusTRecord.TransactionResult = 0 Then
+            m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eNOError
+            m_objResult.m_dValue = m_objOciusTRecord.TotalValue
+            m_objResult.m_dAuthedValue = m_objOciusTRecord.TotalValue
+            m_objResult.TransRef = m_objOciusTRecord.MerchantReferenceNumberInvoice
+            m_objResult.m_dGratuityTotal = m_objOciusTRecord.GratuityValue
+            m_objResult.m_dCashBackTotal = m_objOciusTRecord.CashBackValue
+            m_objResult.m_dCharityDonationValue = m_objOciusTRecord.CharityDonationValue
+            m_objResult.Token = m_objOciusTRecord.TokenID
+            m_objResult.CardNumberHash = m_objOciusTRecord.CardNumberHash
+            m_objResult.CardType = m_objOciusTRecord.CardType
+            m_objResult.StartDate = m_objOciusTRecord.StartDate
+            m_objResult.CardExpiryDate = m_objOciusTRecord.CardExpiryDate
+            m_objResult.AuthCode = m_objOciusTRecord.AuthCode
+            m_objResult.MaskedCardNo = m_objOciusTRecord.CardNumber
+            m_objResult.IssueNo = m_objOciusTRecord.IssueNo
+            m_objResult.CustomerEFTPrinted = CustomerReceiptPrinted
+            m_objResult.MerchantEftPrinted = MerchantReceiptPrinted
+            m_objResult.EFTType = m_eEFTType
+            m_objResult.ErrorText = e.Data
+            SafeUpdateLabel(m_objOciusTRecord.TransactionError, cUsrTxt.Txt("#1 Transaction Complete #2", m_objOciusTRecord.CardType, FormatVal(m_objOciusTRecord.TotalValue)))
+            CloseThreads()
+            CloseForm(DialogResult.OK)
+        Else
+            m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+            m_objResult.ErrorText = m_objOciusTRecord.TransactionError
+            SafeUpdateLabel(cUsrTxt.Txt("Error"), m_objResult.ErrorText)
+            SafeShowOKButton(20)
+        End If
+        If m_objOciusTRecord.IsTerminate Then e.DisConnect = True
+    End Sub
+
+    ''' <summary>
+    ''' The Ocius logon link's reply after a logon: a refused logon is shown with Abort, and a
+    ''' record that asks to terminate closes the link.
+    ''' </summary>
+    Private Sub m_objOciusLogon_onTransactionDataRecieved(ByVal sender As Object, ByRef e As cTCP.ChipPinEventArgs) Handles m_objOciusLogon.onTransactionDataRecieved
+        cLog.Log(m_szAppPath, m_eLogID, "LOGON: " & e.Data)
+        If e.Data.Length = 0 OrElse e.Data.ToUpper = "TIMEOUT" Then Exit Sub
+        m_objOciusLRecord.DecodeReply(e.Data)
+        If m_objOciusLRecord.LoggedIn Then
+            SafeUpdateLabel(String.Empty, cUsrTxt.Txt("Logged On"))
+        ElseIf m_objOciusLRecord.LogonError.Length > 0 Then
+            SafeUpdateLabel(cUsrTxt.Txt("Error"), m_objOciusLRecord.LogonError)
+            SafeShowAbortButton()
+        End If
+        If m_objOciusLRecord.IsTerminate Then e.DisConnect = True
+    End Sub
+
+    ''' <summary>
+    ''' EasyVTerminal's status port: information is shown (with Abort where the terminal allows
+    ''' it), and a question to the till gets its buttons.
+    ''' </summary>
+    Private Sub m_objWorldPayStatus_onStatusDataRecieved(ByVal sender As Object, ByRef e As cTCP.ChipPinEventArgs) Handles m_objWorldPayStatus.onStatusDataRecieved
+        If m_objWorldPayStatusRec Is Nothing OrElse e.Data.Length = 0 Then Exit Sub
+        m_objWorldPayStatusRec.Reset()
+        m_objWorldPayStatusRec.DecodeReply(e.Data)
+        Select Case m_objWorldPayStatusRec.MsgType
+            Case cWorldPayStatusRec.enumMsgType.eStatusInfo
+                SafeUpdateLabel("WorldPay", m_objWorldPayStatusRec.DataString)
+                If m_objWorldPayStatusRec.ShowAbort AndAlso Not m_objDevice.DisableCancelTransaction Then
+                    SafeShowAbortButton()
+                Else
+                    SafeClearOciusButtons()
+                End If
+            Case cWorldPayStatusRec.enumMsgType.ePosResponse
+                SafeShowWorldPayButtons(m_objWorldPayStatusRec)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' EasyVTerminal's receipt port: each receipt it sends is printed as it comes on this till's
+    ''' receipt printer.
+    ''' </summary>
+    Private Sub m_objWorldPayPrinter_onStatusDataRecieved(ByVal sender As Object, ByRef e As cTCP.ChipPinEventArgs) Handles m_objWorldPayPrinter.onStatusDataRecieved
+        If e.Data.Length = 0 OrElse e.Data.ToUpper = "TIMEOUT" Then Exit Sub
+        PrintTextReceipt("WorldPay EFT Receipt", e.Data.Replace(vbCr, String.Empty).Split(CChar(vbLf)))
+    End Sub
+
+    ''' <summary>
+    ''' EFTConnect's print port (PayScence): a receipt message is printed on this till's receipt
+    ''' printer.
+    ''' </summary>
+    Private Sub m_objPayScencePrintServer_OnPacketsRecieved(ByVal sender As Object, ByVal e As cSimpleTCPServer.TCPServerEventArgs) Handles m_objPayScencePrintServer.OnPacketsRecieved
+        If e.IsError OrElse String.IsNullOrEmpty(e.Message) Then Exit Sub
+        Dim objReceiptMsg As New cGetPayScenceResult.cReceiptMsg
+        objReceiptMsg.DecodeReceiptMsg(e.Message)
+        If objReceiptMsg.m_arrLines Is Nothing Then Exit Sub
+        SafeUpdateLabel("Status", "Printing Receipt")
+        PrintTextReceipt("PayScence EFT Receipt", Array.ConvertAll(objReceiptMsg.m_arrLines, Function(objLine) objLine.m_szText))
+    End Sub
+
+    ''' <summary>
+    ''' Prints text lines as a receipt on this till's receipt printer, left justified and without
+    ''' the logo.
+    ''' </summary>
+    Private Sub PrintTextReceipt(ByVal szDocDesc As String, ByVal arrLines As String())
+        If gblOptions.cThisECR.ReceiptPrinter < 1 Then Exit Sub
+        Dim objDoc As New cPrintDocument
+        objDoc.DocDesc = szDocDesc
+        objDoc.PrinterNo = gblOptions.cThisECR.ReceiptPrinter
+        objDoc.SendLogo = False
+        For Each szLine As String In arrLines
+            Dim objLine As New cPrintDocLine
+            objLine.AddLine(szLine, cPrintDocLine.enumJustify.eLeft, False, False, False, False, False, cPrintDocLine.eTemplateLineType.eNone)
+            objDoc.AddLine = objLine
+        Next
+        objDoc.PrintOnThread(m_szAppPath, gblOptions.cThisECR)
+    End Sub
+
+    ''' <summary>
+    ''' Paymentsense Cloud's notices while a transaction runs: each is shown, and Abort is offered
+    ''' while the card is awaited (unless the device forbids cancelling).
+    ''' </summary>
+    Private Sub m_objPaySenseConnectRequest_OnTransactionResult(ByVal sender As Object, ByVal e As cPaymentSenseRequests.TransEventArgs) Handles m_objPaySenseConnectRequest.OnTransactionResult
+        If String.IsNullOrEmpty(e.m_szNotification) Then Exit Sub
+        SafeUpdateLabel("Paymentsense Cloud", e.m_szNotification.Replace("_", " "))
+        If e.m_szNotification = "PRESENT_CARD" AndAlso Not m_objDevice.DisableCancelTransaction Then
+            SafeShowAbortButton()
+        Else
+            SafeClearOciusButtons()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A Verifone Point stage: its message is shown and, where the terminal waits for the till,
+    ''' the buttons that answer it; the completed stage records the payment and closes the form.
+    ''' </summary>
+    Private Sub m_objVerifonePoint_UpdateStatus(ByVal sender As Object, ByVal e As cVerifonePoint.StageEventArgs) Handles m_objVerifonePoint.UpdateStatus, m_objVerifonePointSecond.UpdateStatus
+        SafeUpdateLabel("Verifone Point", e.m_szMessage)
+        Select Case e.m_eStage
+            Case cVerifonePoint.StageEventArgs.eStage.eWaitingForCard
+                If Not m_objDevice.DisableCancelTransaction Then SafeShowAbortButton()
+            Case cVerifonePoint.StageEventArgs.eStage.eCustomerReceipt
+                If m_objDevice.PromptForEFTCustomerReceipt Then
+                    SafeShowPrintCustomerReceipt("Verifone Point", eEnumButtonAction.ePrintCustomerReceipt)
+                Else
+                    PrintVerifonePointReceipt(e.m_objReceipt, "Printing Customer Receipt")
+                    m_objVerifonePoint.ProgressNextStage()
+                End If
+            Case cVerifonePoint.StageEventArgs.eStage.eMerchantReceipt
+                If m_objDevice.PromptForEFTMerchantReceipt Then
+                    SafeShowPrintMerchantReceipt("Verifone Point", eEnumButtonAction.ePrintMerchantReceipt)
+                Else
+                    PrintVerifonePointReceipt(e.m_objReceipt, "Printing Merchant Receipt")
+                    m_objVerifonePoint.ProgressNextStage()
+                End If
+            Case cVerifonePoint.StageEventArgs.eStage.eCallAuthCentre
+                SafeShowCallAuthCentreButton()
+            Case cVerifonePoint.StageEventArgs.eStage.eDuplicateTransaction
+                SafeShowForceDuplicateButton()
+            Case cVerifonePoint.StageEventArgs.eStage.eSignature
+                SafeShowSignatureButton("Verifone Point", 65)
+            Case cVerifonePoint.StageEventArgs.eStage.eComplete
+                If e.m_bError Then
+                    m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+                    m_objResult.ErrorText = e.m_szMessage
+                    SafeShowOKButton(20)
+                Else
+                    SetCardResult(e.m_dValue, e.m_dCashBack, e.m_dGratuity, e.m_szAuthCode, e.m_szTransRef, e.m_szCardType, e.m_szMaskedCardNo)
+                End If
+            Case Else
+                SafeClearOciusButtons()
+        End Select
+    End Sub
+#End Region
 End Class

@@ -484,7 +484,7 @@ Partial Public Class frmChipAndPinProcess
     ''' row of one column and clears any earlier buttons. iButton is the position in that row.
     ''' iButtonNo is the number reported back when the button is pressed, and the two can differ.
     ''' </summary>
-    Private Function ButtonText(iButton As Long, szCaption As String, eButtonAction As eEnumButtonAction, iButtonNo As Integer) As Keypad.Keypadkey
+    Private Function ButtonText(iButton As Long, szCaption As String, eButtonAction As eEnumButtonAction, Optional iButtonNo As Integer = 0) As Keypad.Keypadkey
         If iButton = 1 Then
             KeyPadControl1.Cols = 1
             KeyPadControl1.Rows = 1

@@ -20,7 +20,7 @@ Imports EposDatabase.FunctionFlags.cEFTTransactions
 Imports EposDatabase.cGeneral
 Imports EposDatabase.cECRData
 
-Imports PosLink.cChipAndPin.enumChipPinMode
+Imports PosLink.cChipAndPin
 Imports EposDatabase.cCommideaUtils
 
 Partial Public Class frmChipAndPinProcess

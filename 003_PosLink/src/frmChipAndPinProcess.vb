@@ -44,7 +44,7 @@ Partial Public Class frmChipAndPinProcess
     Private m_eEFTType As cEFTDevices.eEFTSystem
     Private m_objWorldPayStatusRec As cWorldPayStatusRec
     Private m_bWorldPayHosted As Boolean
-    Private m_objResult As cChipPinResult
+    Private m_objResult As New cChipPinResult
     Private m_dAmountToProcess As Double
     Private m_szSelectedReturnValue As String
     Private m_eSelectedButtonPrompt As eButtonSelected
@@ -129,13 +129,13 @@ Partial Public Class frmChipAndPinProcess
     Private m_szLastStatusPacket As String
     Private m_bLogonSent As Boolean
 
-    Private m_objOciusTRecord As cOciusTRecord
-    Private m_objEFTInfoRecord As cOciusEFTRecord
-    Private m_objOciusZRecord As cOciusZRecord
-    Private m_objOciusLRecord As cOciusLoginRecord
-    Private m_objWorldPayTRecord As cWorldPayTRecord
-    Private m_objPayScenseRecord As cPayScenseRecord
-    Private m_objWorldPayReport As cWorldPayReportRecord
+    Private m_objOciusTRecord As New cOciusTRecord
+    Private m_objEFTInfoRecord As New cOciusEFTRecord
+    Private m_objOciusZRecord As New cOciusZRecord
+    Private m_objOciusLRecord As New cOciusLoginRecord
+    Private m_objWorldPayTRecord As New cWorldPayTRecord
+    Private m_objPayScenseRecord As New cPayScenseRecord
+    Private m_objWorldPayReport As New cWorldPayReportRecord
 
     Private m_bResultRecieved As Boolean
     Private m_objDevice As cEFTDeviceRec
@@ -188,7 +188,7 @@ Partial Public Class frmChipAndPinProcess
     ''' synchronised on it is serialised across all open payment windows, not just this one.
     ''' </summary>
     Private Shared m_objAdLock As Object = New Object
-    Private InvokeShowMsgBox As DelegateShowMsgBox
+    Private InvokeShowMsgBox As New DelegateShowMsgBox(AddressOf SafeShowMsgBox)
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

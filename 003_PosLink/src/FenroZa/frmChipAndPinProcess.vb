@@ -3,6 +3,7 @@ Option Strict On
 
 Imports PosLink
 Imports EposDatabase
+Imports EposDatabase.cLog
 Imports CustomControl
 Imports SagePayGuardianHosp
 Imports EposComms
@@ -250,11 +251,19 @@ Partial Public Class frmChipAndPinProcess
         eCheckFailed = 12
         eeServiceButton = 13
         eAbortWPTransaction = 14
+        eClickOK = 15
         eQuestion = 17
         eUserMessageOK = 18
         eKeyPad = 19
         eSafeShowButtonPrompt = 20
         eSafeShowAlphaPrompt = 21
+    End Enum
+
+    ''' <summary>
+    ''' The kind of text an entry keyboard takes.
+    ''' </summary>
+    Private Enum eKeyBoardTextType
+        eUpperAlpha
     End Enum
 
     Public Enum eInstructionType
