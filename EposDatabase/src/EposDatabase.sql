@@ -1714,6 +1714,16 @@ CREATE TABLE Reservations (
     TableNo INTEGER,
 );
 
+CREATE TABLE RoomChargeCodeMappings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CodeType INTEGER,
+    MappedChargeCode TEXT,
+    PosChargeCode INTEGER,
+    SeatingArea INTEGER,
+    ShiftNumber INTEGER,
+    SiteId INTEGER,
+);
+
 CREATE TABLE RoomShiftNumbers (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     Description TEXT,

@@ -82,6 +82,14 @@ Partial Public Class cECRRec
     Public Property BillManagerPortNo As Integer
     Public Property BillManagerTimeout As Integer
     Public Property BillManagerRetrys As Integer
+    ''' <summary>The terminal's device ports by number (the receipt printer on USB is the first).</summary>
+    Public Enum eComPortNum
+        eNone = 0
+        eUSB_Printer = 1
+    End Enum
+
+    ''' <summary>Seconds before "Release Lock" may be pressed on a bill a card terminal holds.</summary>
+    Public Property BilManagerEFTBillReleaseTimeout As Integer
     Public Property MasterConnectRetrys As Integer
     Public Property SendSalesToTerminal As Integer
 
@@ -129,6 +137,14 @@ Partial Public Class cECRRec
             Return GetFlag2(eFlag)
         End Get
     End Property
+
+    Public Sub SetFlag1(ByVal eFlag As eFlags1, ByVal bValue As Boolean)
+        Flags1 = If(bValue, Flags1 Or BitOf(eFlag), Flags1 And Not BitOf(eFlag))
+    End Sub
+
+    Public Sub SetFlag3(ByVal eFlag As eFlags3, ByVal bValue As Boolean)
+        Flags3 = If(bValue, Flags3 Or BitOf(eFlag), Flags3 And Not BitOf(eFlag))
+    End Sub
 
     Public Sub SetFlag2(ByVal eFlag As eFlags2, ByVal bValue As Boolean)
         Flags2 = If(bValue, Flags2 Or BitOf(eFlag), Flags2 And Not BitOf(eFlag))

@@ -1,2 +1,31 @@
+''' <summary>One row of a receipt template: its fields, left to right, keyed by column.</summary>
 Public Class cReceiptDesignRowRec
+
+    Public ReadOnly m_lRow As Long
+    Private ReadOnly m_colDetails As New cCollection
+
+    Public Sub New(ByVal lRow As Long)
+        m_lRow = lRow
+    End Sub
+
+    ''' <summary>The row's fields (cReceiptDesignRec), in the order added.</summary>
+    Public ReadOnly Property Details As cCollection
+        Get
+            Return m_colDetails
+        End Get
+    End Property
+
+    ''' <summary>Adds a field; a second field at the same column takes its place.</summary>
+    Public Sub AddCol(ByVal objRec As cReceiptDesignRec)
+        m_colDetails.AddItem(CStr(objRec.m_lCol), objRec)
+    End Sub
+
+    ''' <summary>The zone of the row (its first field's), 0 when it is in none.</summary>
+    Public ReadOnly Property Zone As Integer
+        Get
+            Dim objFirst As cReceiptDesignRec = TryCast(m_colDetails.Items.Cast(Of Object).FirstOrDefault, cReceiptDesignRec)
+            Return If(objFirst Is Nothing, 0, objFirst.m_iZone)
+        End Get
+    End Property
+
 End Class
