@@ -1118,6 +1118,17 @@ Public Class cRecordset
         m_arrProgInfo.Add(objProgInfo)
     End Sub
 
+    ''' <summary>The table's programs (cProgInfo, linked ones included) in the order the table lists them.</summary>
+    Public ReadOnly Property ProgramInfo() As cCollection
+        Get
+            Dim colPrograms As New cCollection
+            For iLoop As Integer = 0 To m_arrProgInfo.Count - 1
+                colPrograms.AddItem(CInt(m_arrProgInfo(iLoop).ProgramNo) & ":" & iLoop, m_arrProgInfo(iLoop))
+            Next
+            Return colPrograms
+        End Get
+    End Property
+
     ''' <summary>The column that numbers a program's rows ("" when its rows are not picked one at a time).</summary>
     Public ReadOnly Property OffsetField() As String
         Get
