@@ -1,10 +1,11 @@
 ''' <summary>
 ''' The till's client of the MyCheck pay-at-table service: opening tables, table status and payments.
 ''' </summary>
-Public Class cMyCheckRequests
+Partial Public Class cMyCheckRequests
 
     Public Class cPaymentResult
         Public m_bError As Boolean
+        Public m_szError As String = String.Empty
         Public m_dAuthValue As Double
         Public m_dTips As Double
         Public m_szTransRef As String = String.Empty
@@ -29,6 +30,7 @@ Public Class cMyCheckRequests
 
         Public Class cMyCheckDiscount
             Public m_dValue As Double
+            Public Description As String = String.Empty
         End Class
 
     End Class

@@ -256,6 +256,11 @@ Partial Public Class cPepperRequests
     Public m_arrRewards() As cTransactionItems.cLoyaltyInfo.cCounterResult
     Private m_eSortOrder As eSortOrder
 
+    ''' <summary>The order type of a transaction's order JSON when no app order stands behind it.</summary>
+    Public Enum eStockNetOrderType
+        eNewOrder = cStockNetConnection.enumOrderType.ePosTransaction
+    End Enum
+
     Public Enum eSortOrder As Integer
       eNone = 0
       eCheckInDateAsc = 1

@@ -2,7 +2,7 @@
 ''' Runs one web-service exchange (Pepper, Loke, YOYO, MyCheck, Paydiant, Zapper, wastage, fonts,
 ''' drinks exchange) for frmWebServiceComms, asking it to show prompts, the keyboard or to close.
 ''' </summary>
-Public Class cWebServiceCommsProc
+Partial Public Class cWebServiceCommsProc
 
     Public Enum enumCommsType
         ePepperPayment
@@ -50,6 +50,7 @@ Public Class cWebServiceCommsProc
         Public m_objMediaRec As EposDatabase.cMediaRec
         Public m_objTrans As EposDatabase.cTransaction
         Public m_ePaydientType As ePaydientType
+        Public m_objPanel As Panel
     End Class
 
     Public Class cLokeParams
@@ -57,18 +58,109 @@ Public Class cWebServiceCommsProc
             eSale
             eRefund
         End Enum
+        Public m_dValue As Double
+        Public m_szCurrencyCode As String = String.Empty
+        Public m_dtBusDate As Date
+        Public m_objTrans As EposDatabase.cTransaction
+        Public m_szPosRef As String = String.Empty
+        Public m_szUserID As String = String.Empty
+        Public m_szTabID As String = String.Empty
+        Public m_eSaleType As eSaleType
+        Public m_objLokeResult As cLokeRequests.cTransactionResponse
+    End Class
+
+    Public Class cYOYOParams
+        Public m_dValue As Double
+        Public m_lTransID As Long
+        Public m_szTransRef As String = String.Empty
+        Public m_szSwipeNo As String = String.Empty
+        Public m_objTrans As EposDatabase.cTransaction
+        Public m_objMediaRec As EposDatabase.cMediaRec
+        Public m_arrTransItems() As cYOYORequests.cPaymentResult.cYOYOTransItem
+        Public m_objCurrentClerk As EposDatabase.cClerkRec
+        Public m_objResult As cYOYORequests.cPaymentResult
+    End Class
+
+    Public Class cPepperParams
+        Public m_dValue As Double
+        Public m_szCurrencyCode As String = String.Empty
+        Public m_dtBusDate As Date
+        Public m_arrItems() As cPepperRequests.cPepperBasket
+        Public m_arrRewards() As cPepperRequests.cPepperRedeemBasket
+        Public m_szCustomerID As String = String.Empty
+        Public m_szCustomerName As String = String.Empty
+        Public m_szPepperOrderID As String = String.Empty
+        Public m_szPepperLocationID As String = String.Empty
+        Public m_szTxnID As String = String.Empty
+        Public m_szNotificationURL As String = String.Empty
+        Public m_szAPIToken As String = String.Empty
+        Public m_szApplicationID As String = String.Empty
+        Public m_szJSON As String = String.Empty
+        Public m_objPepperCustomer As EposDatabase.cTransItem
+        Public m_objPepperResult As cPepperRequests.cMakePepperPaymentResult
+        Public m_objUpdatePepperOrderResult As cPepperRequests.cUpdatePepperOrderResult
+    End Class
+
+    Public Class cMyCheckParams
+        Public m_dValue As Double
+        Public m_szCurrencyCode As String = String.Empty
+        Public m_arrItems() As cMyCheckRequests.cPaymentResult.cMyCheckItem
+        Public m_szPinCode As String = String.Empty
+        Public m_dtBusDate As Date
+        Public m_objClerk As EposDatabase.cClerkRec
+        Public m_bRefund As Boolean
+        Public m_objTrans As EposDatabase.cTransaction
+        Public m_objResult As cMyCheckRequests.cPaymentResult
+    End Class
+
+    Public Class cDrinksExParams
+        Public m_szURL As String = String.Empty
+        Public m_iTimeOut As Integer
+        Public m_szToken As String = String.Empty
+        Public m_iPriceLevel As Integer
+    End Class
+
+    Public Class cWastageParams
+        Public m_arrRecs() As SoapApis.EposDataImport.cPosLinkWastageRow
+        Public m_lClerkID As Long
+        Public m_szDetails As String = String.Empty
+        Public m_dtDate As Date
+        Public m_szRequestGuid As String = String.Empty
+        Public m_lPosReference As Long
+        Public m_objResult As SoapApis.EposDataImport.cPosLinkWastageResult
     End Class
 
     Public Class PromptEventArgs
         Inherits EventArgs
+        Public Property Prompt As String = String.Empty
+        Public Property Title As String = String.Empty
+        ''' <summary>The keys to show side by side; Nothing keeps the keys shown.</summary>
+        Public Property Buttons As CustomControl.Keypad.KeypadEventArgs()
+
+        Public Sub New(ByVal szTitle As String, ByVal szPrompt As String, Optional ByVal arrButtons As CustomControl.Keypad.KeypadEventArgs() = Nothing)
+            Title = szTitle
+            Prompt = szPrompt
+            Buttons = arrButtons
+        End Sub
     End Class
 
     Public Class SuspendEventArgs
         Inherits EventArgs
+        ''' <summary>True suspends the keyboard's events, False turns them back on.</summary>
+        Public Property BoolFlag As Boolean
+
+        Public Sub New(ByVal bFlag As Boolean)
+            BoolFlag = bFlag
+        End Sub
     End Class
 
     Public Class CloseEventArgs
         Inherits EventArgs
+        Public Property Result As DialogResult
+
+        Public Sub New(ByVal eResult As DialogResult)
+            Result = eResult
+        End Sub
     End Class
 
     Public Event ShowPrompt(ByVal sender As Object, ByVal e As PromptEventArgs)
@@ -79,10 +171,21 @@ Public Class cWebServiceCommsProc
     Public Event OnClose(ByVal sender As Object, ByVal e As CloseEventArgs)
 
     Public m_objParams As New cParams
+    Public m_objYOYOParams As New cYOYOParams
+    Public m_objPepperParams As New cPepperParams
+    Public m_objMyCheckParams As New cMyCheckParams
+    Public m_objLokeParams As New cLokeParams
+    Public m_objDrinksExParams As New cDrinksExParams
+    Public m_objWastageParams As New cWastageParams
+
+    ''' <summary>The job Start runs.</summary>
+    Public m_eCommsType As enumCommsType
+    ''' <summary>Run without the dialog: no prompts, errors go to the log only.</summary>
+    Public m_bUnattended As Boolean
 
     Private ReadOnly m_objForm As Form
     Private ReadOnly m_objPanel As Panel
-    Private ReadOnly m_objKeyPad As CustomControl.Keypad
+    Private WithEvents m_objKeyPad As CustomControl.Keypad
 
     Public Sub New(ByVal objForm As Form, ByVal objPanel As Panel, ByVal objKeyPad As CustomControl.Keypad)
         m_objForm = objForm
