@@ -974,10 +974,82 @@ Partial Public Class cResTableInterface
         End Property
     End Class
 
+    ''' <summary>
+    ''' A request built line by line (Data joins them), and a reply read into an XML document whose
+    ''' elements are looked up by name.
+    ''' </summary>
     Partial Private Class cXML
-        Private m_szLastError As String
+        Private m_szLastError As String = String.Empty
         Private m_arrLines As ArrayList = New ArrayList
         Private m_XMLdoc As XmlDocument = New XmlDocument
+
+        Public Sub AddLine(ByVal szLine As String)
+            m_arrLines.Add(szLine)
+        End Sub
+
+        ''' <summary>The request's lines, one per line.</summary>
+        Public ReadOnly Property Data As String
+            Get
+                Return String.Join(vbCrLf, m_arrLines.ToArray())
+            End Get
+        End Property
+
+        Public Sub Reset()
+            m_arrLines.Clear()
+            m_XMLdoc = New XmlDocument
+            m_szLastError = String.Empty
+        End Sub
+
+        ''' <summary>
+        ''' Loads a reply; False (with LastError) when it is empty or not XML. szContentType, the
+        ''' reply's content type where it came over the web, goes into the error.
+        ''' </summary>
+        Public Function Decode(ByVal szData As String, ByVal szContentType As String) As Boolean
+            m_XMLdoc = New XmlDocument
+            m_szLastError = String.Empty
+            szData = cUtilities.StringtoString(szData).Trim().TrimStart(ChrW(&HFEFF))
+            If szData.Length = 0 Then
+                m_szLastError = "No Data"
+            Else
+                Try
+                    m_XMLdoc.LoadXml(szData)
+                    Return True
+                Catch ex As Exception
+                    m_szLastError = ex.Message
+                End Try
+            End If
+            If cUtilities.StringtoString(szContentType).Length > 0 Then m_szLastError &= " (" & szContentType & ")"
+            Return False
+        End Function
+
+        Public ReadOnly Property LastError As String
+            Get
+                Return m_szLastError
+            End Get
+        End Property
+
+        Public ReadOnly Property XMLDoc As XmlDocument
+            Get
+                Return m_XMLdoc
+            End Get
+        End Property
+
+        ''' <summary>The elements named szName anywhere in the reply; an empty name gives the top-level nodes.</summary>
+        Public Function XMLNodes(ByVal szName As String) As XmlNodeList
+            If String.IsNullOrEmpty(szName) Then Return m_XMLdoc.ChildNodes
+            Return m_XMLdoc.GetElementsByTagName(szName)
+        End Function
+
+        ''' <summary>The text of the first element named szName, or an empty string.</summary>
+        Public Function XMLStringValue(ByVal szName As String) As String
+            Dim objNodes As XmlNodeList = XMLNodes(szName)
+            If objNodes.Count = 0 Then Return String.Empty
+            Return objNodes(0).InnerText
+        End Function
+
+        Public Function XMLLongValue(ByVal szName As String) As Long
+            Return cUtilities.StringToLong(XMLStringValue(szName))
+        End Function
     End Class
 
 #End Region

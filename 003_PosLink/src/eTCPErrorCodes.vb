@@ -1,5 +1,5 @@
 ''' <summary>
-''' Codes are 0 to 5 by position; eNOERROR is 0.
+''' Codes are 0 to 5 by position; eNOERROR is 0 (eSuccess and eCodeSuccess name it too).
 ''' </summary>
 Public Enum eTCPErrorCodes
     eNOERROR
@@ -8,4 +8,6 @@ Public Enum eTCPErrorCodes
     eException
     eSpecificError
     eNotLoggedOn
+    eSuccess = eNOERROR
+    eCodeSuccess = eNOERROR
 End Enum
