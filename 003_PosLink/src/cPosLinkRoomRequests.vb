@@ -114,9 +114,9 @@ Public Class cPosLinkRoomRequests
 
     End Function
 
-    Public Function GetCheckedInRooms(iSiteID As Integer) As cGetCheckedInRoomsResult
+    Public Function GetCheckedInRooms(iSiteID As Integer) As SoapApis.RoomsReference.cGetCheckedInRoomsResult
 
-        Dim objReturn As cGetCheckedInRoomsResult = Nothing
+        Dim objReturn As SoapApis.RoomsReference.cGetCheckedInRoomsResult = Nothing
 
         With SetupService()
             If Me.CheckVars(CompanyCode, LocationCode) = True AndAlso .m_bResult = True Then

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' A TCP connection to a device or a helper program that talks in lines: Send writes text, Read
-''' takes the answer and splits it into fields at a separator.
+''' takes the answer and splits it into fields at a separator; WriteBytes and ReadBytes pass raw
+''' bytes to and from a device that talks byte by byte.
 ''' </summary>
 Public Class cSocket
 
@@ -73,19 +74,47 @@ Public Class cSocket
         Return True
     End Function
 
+    Public ReadOnly Property Connected() As Boolean
+        Get
+            Return m_objClient IsNot Nothing AndAlso m_objClient.Connected
+        End Get
+    End Property
+
     Public Function Send(ByVal szData As String) As Boolean
-        If m_objClient Is Nothing OrElse Not m_objClient.Connected Then
+        Return WriteBytes(Text.Encoding.UTF8.GetBytes(szData))
+    End Function
+
+    Public Function WriteBytes(ByVal arrBytes() As Byte) As Boolean
+        If Not Connected Then
             m_szLastError = "Not Connected"
             Return False
         End If
         Try
-            Dim arrBytes() As Byte = Text.Encoding.UTF8.GetBytes(szData)
             m_objClient.GetStream().Write(arrBytes, 0, arrBytes.Length)
             Return True
         Catch ex As Exception
             m_szLastError = ex.Message
             Return False
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Reads what has arrived, up to the buffer's length, without waiting: the count read, 0 when
+    ''' nothing is waiting, -1 when not connected or the other end has closed (the connection is
+    ''' then closed here too, so Connected turns False).
+    ''' </summary>
+    Public Function ReadBytes(ByVal arrBuffer() As Byte) As Integer
+        If Not Connected Then Return -1
+        Try
+            If m_objClient.Available > 0 Then Return m_objClient.GetStream().Read(arrBuffer, 0, Math.Min(arrBuffer.Length, m_objClient.Available))
+            ' Readable with nothing to read: the other end has closed.
+            If Not m_objClient.Client.Poll(0, SelectMode.SelectRead) Then Return 0
+            m_szLastError = "Connection Closed"
+        Catch ex As Exception
+            m_szLastError = ex.Message
+        End Try
+        Close()
+        Return -1
     End Function
 
     ''' <summary>
@@ -96,7 +125,7 @@ Public Class cSocket
     Public Function Read(ByVal iTimeOutSeconds As Integer, ByVal iPollMs As Integer, ByVal szSeparator As String) As cReadResult
         Dim objResult As New cReadResult
         objResult.m_szSeparator = If(szSeparator, String.Empty)
-        If m_objClient Is Nothing OrElse Not m_objClient.Connected Then
+        If Not Connected Then
             objResult.m_eErrorCode = eErrorCodes.eNotConnected
             objResult.ErrorString = "Not Connected"
             m_szLastError = objResult.ErrorString

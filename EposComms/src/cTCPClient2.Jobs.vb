@@ -19,6 +19,11 @@ Partial Public Class cTCPClient2
         Return AsBuffer(WithTimeOut(iTimeOutSeconds, Function() DoJob("InitKVJob", eJobCode, szData)))
     End Function
 
+    ''' <summary>Tells a kitchen video unit the business day the terminal has moved on to (end of day).</summary>
+    Public Function ResetKVMonitor(ByVal dtBusDate As Date) As Boolean
+        Return Done(DoJob("ResetKVMonitor", dtBusDate))
+    End Function
+
     ''' <summary>
     ''' Sends data (text or bytes) to the device the other terminal opened for this one, and reads
     ''' its answer; iTimeOutSeconds 0 keeps the usual wait.

@@ -20,6 +20,12 @@ Public Class cTCPDataBuffer2
         Return DataString.Split(ControlChars.Lf)
     End Function
 
+    Public ReadOnly Property DataArray() As String()
+        Get
+            Return GetDataArray()
+        End Get
+    End Property
+
     ''' <summary>
     ''' Field iIndex of the data, or an empty string past its end.
     ''' </summary>

@@ -53,9 +53,9 @@ Namespace PosLinkRoomWebService
         End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkroomservice.example/GetCheckedInRooms", RequestNamespace:="http://poslinkroomservice.example/", ResponseNamespace:="http://poslinkroomservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function GetCheckedInRooms(ByVal szKey As String, ByVal iSiteID As Long) As cGetCheckedInRoomsResult
+        Public Function GetCheckedInRooms(ByVal szKey As String, ByVal iSiteID As Long) As Global.SoapApis.RoomsReference.cGetCheckedInRoomsResult
             Dim results() As Object = Me.Invoke("GetCheckedInRooms", New Object() {szKey, iSiteID})
-            Return CType(results(0), cGetCheckedInRoomsResult)
+            Return CType(results(0), Global.SoapApis.RoomsReference.cGetCheckedInRoomsResult)
         End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkroomservice.example/GetRoomAccounts", RequestNamespace:="http://poslinkroomservice.example/", ResponseNamespace:="http://poslinkroomservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _

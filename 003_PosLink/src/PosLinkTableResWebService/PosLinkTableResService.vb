@@ -72,6 +72,10 @@ Namespace PosLinkTableResWebService
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinktablereswebservice.example/")>  _
     Partial Public Class cServiceTestResult
+
+        Public m_bCompanyError As Boolean
+        Public m_szCompanyError As String
+        Public m_szVersion As String
     End Class
 
     <System.SerializableAttribute(),  _

@@ -7,8 +7,27 @@ Namespace CashLessReference
         Public m_szError As String
     End Class
 
+    Public Class cCashLessBalanceRec
+
+        Public m_dAvailable As Double
+    End Class
+
+    Public Class cCashLessCustomerRec
+
+        Public m_bAccountEnabled As Boolean
+        Public m_iExpireDay As Integer
+        Public m_iExpireMonth As Integer
+        Public m_iExpireYear As Integer
+        Public m_lCustomer As Long
+        Public m_lSubCustomerNo As Long
+        Public m_objCashLessProfileRec As cCashLessProfileRec
+        Public m_szForeName As String
+        Public m_szSurName As String
+    End Class
+
     Public Class cCashLessFundRec
 
+        Public m_arrAllowedLocations As String()
         Public m_arrRedemptionRestrictions As cCashlessFundsReceiptionRec()
         Public m_bAllowedOnPOS As Boolean
         Public m_bAllowTopUp As Boolean
@@ -25,12 +44,19 @@ Namespace CashLessReference
         Public m_dOverDraftLimit As Double
         Public m_dTotalRedeptionValue As Double
         Public m_iFundNo As Integer
+        Public m_objFundBalance As cCashLessBalanceRec
+        Public m_objOverDraftBalance As cCashLessBalanceRec
         Public m_szDescription As String
     End Class
 
     Public Class cCashLessProfileDetRec
 
         Public m_objCashLessFund As cCashLessFundRec
+    End Class
+
+    Public Class cCashLessProfileRec
+
+        Public m_arrRecs As cCashLessProfileDetRec()
     End Class
 
     Public Class cCashlessFundsReceiptionRec
@@ -44,6 +70,7 @@ Namespace CashLessReference
         Public m_bError As Boolean
         Public m_bTokenExpired As Boolean
         Public m_iFundNo As Integer
+        Public m_objNewBalance As cCashLessBalanceRec
         Public m_szError As String
         Public m_szTransGUID As String
     End Class
@@ -58,6 +85,7 @@ Namespace CashLessReference
 
         Public m_bError As Boolean
         Public m_bTokenExpired As Boolean
+        Public m_objCustomer As cCashLessCustomerRec
         Public m_szError As String
     End Class
 

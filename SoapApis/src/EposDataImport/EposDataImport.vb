@@ -117,6 +117,13 @@ Namespace EposDataImport
 
     Public Class cGetReceiptResult
 
+        Public m_arrAdjustments As cReportingAdjustmentsRec()
+        Public m_arrCardTypes As cReportingCardTypeRec()
+        Public m_arrCustomers As cReportingCustomerRec()
+        Public m_arrFiscalInfo As cReportingFiscalRec()
+        Public m_arrMedias As cReportingMediaRec()
+        Public m_arrOthers As cReportingOthersRec()
+        Public m_arrPlus As cReportingPlusRec()
         Public m_bError As Boolean
         Public m_szError As String
     End Class
@@ -338,8 +345,29 @@ Namespace EposDataImport
     Public Class cReportingAdjustmentsRec
 
         Public m_iVoucherSystem As Integer
+        Public m_lLineNum As Long
         Public m_szDescription As String
         Public m_szVoucherCode As String
+    End Class
+
+    Public Class cReportingCardTypeRec
+
+        Public m_iCardType As Integer
+        Public m_lLineNum As Long
+        Public m_szCardNo As String
+        Public m_szCardNoHash As String
+    End Class
+
+    Public Class cReportingCustomerRec
+
+        Public m_dTotalValue As Double
+        Public m_iItemType As Integer
+        Public m_lCustomerNo As Long
+        Public m_lLineNum As Long
+        Public m_lManagerOveride As Long
+        Public m_szCardNoHash As String
+        Public m_szCardNoUsed As String
+        Public m_szDescription As String
     End Class
 
     Public Class cReportingFiscalRec
@@ -358,9 +386,42 @@ Namespace EposDataImport
         Public m_szTerminalNumber As String
     End Class
 
+    Public Class cReportingMediaRec
+
+        Public m_bIsChange As Boolean
+        Public m_dMediaBaseValue As Double
+        Public m_dRefundMediaBaseValue As Double
+        Public m_dRefundValue As Double
+        Public m_dTotalValue As Double
+        Public m_iMediaNo As Integer
+        Public m_iQty As Integer
+        Public m_iVoucherSystem As Integer
+        Public m_lLineNum As Long
+        Public m_szCardNoHash As String
+        Public m_szDescription As String
+        Public m_szReference As String
+        Public m_szVoucherCode As String
+    End Class
+
+    Public Class cReportingOthersRec
+
+        Public m_dRefundValue As Double
+        Public m_dTotalValue As Double
+        Public m_iItemType As Integer
+        Public m_iQty As Integer
+        Public m_iReasonCode As Integer
+        Public m_iRefundQty As Integer
+        Public m_lLineNum As Long
+        Public m_lOffset As Long
+        Public m_szDescription As String
+    End Class
+
     Public Class cReportingPlusDiscRec
 
+        Public m_bIsServiceCharge As Boolean
+        Public m_dRefundValue As Double
         Public m_dTotalValue As Double
+        Public m_lAdjustmentLineNum As Long
         Public m_lAdjustmentNo As Long
     End Class
 
@@ -371,6 +432,36 @@ Namespace EposDataImport
         Public m_dRefund_AddOnValue As Double
         Public m_dRefund_NonAddOnValue As Double
         Public m_iTaxNo As Integer
+    End Class
+
+    Public Class cReportingPlusRec
+
+        Public m_arrPLUDisc As cReportingPlusDiscRec()
+        Public m_arrPLUTax As cReportingPlusTaxRec()
+        Public m_bIsCondiment As Boolean
+        Public m_dAdjustmentsValue As Double
+        Public m_dCompValue As Double
+        Public m_dDRSValue As Double
+        Public m_dRefundValue As Double
+        Public m_dServiceChargeValue As Double
+        Public m_dSetMenuAdjustments As Double
+        Public m_dSetMenuDeduction As Double
+        Public m_dStockQty As Double
+        Public m_dTaxAddOnValue As Double
+        Public m_dTaxNonAddValue As Double
+        Public m_dTotalValue As Double
+        Public m_dWeight As Double
+        Public m_iDRSCat As Integer
+        Public m_iLinkedLineNum As Integer
+        Public m_iManagerOveride As Integer
+        Public m_iModifierNo As Integer
+        Public m_iPriceLevel As Integer
+        Public m_iQty As Integer
+        Public m_iRefundQty As Integer
+        Public m_iSeatingArea As Integer
+        Public m_lLineNum As Long
+        Public m_lPluNo As Long
+        Public m_szDescription As String
     End Class
 
     Public Class cReportingTransRec

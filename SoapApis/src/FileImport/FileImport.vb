@@ -2,14 +2,19 @@ Namespace FileImport
 
     Public Class BioTemplateFile
 
+        Public m_arrBioTemplateItems As BioTemplateItem()
         Public m_lClerkID As Long
     End Class
 
     Public Class BioTemplateItem
+
+        Public m_lFingerID As Long
+        Public m_szExistingHash As String
     End Class
 
     Public Class CategoryReturnStruct
 
+        Public arrSubCategories As SubCategoryStruct()
         Public bError As Boolean
         Public lCategory As Long
         Public szDescription As String
@@ -33,6 +38,8 @@ Namespace FileImport
 
     Public Class GetProgramResult
 
+        Public m_arrDataLines As ProgramDataLine()
+        Public m_arrFields As ProgramField()
         Public m_bError As Boolean
         Public m_lLastID As Long
         Public m_szError As String
@@ -46,8 +53,35 @@ Namespace FileImport
 
     Public Class ProductReturnStruct
 
+        Public arrProducts As ProductStruct()
         Public bError As Boolean
         Public szError As String
+    End Class
+
+    Public Class ProductStruct
+
+        Public dRSize As Double
+        Public dSKCost As Double
+        Public dSKSize As Double
+        Public lCategory As Long
+        Public lID As Long
+        Public lProductNo As Long
+        Public lSubCat As Long
+        Public szDescription As String
+        Public szRUnit As String
+        Public szSKUnit As String
+        Public szStockDescription As String
+    End Class
+
+    Public Class ProgramDataLine
+
+        Public m_arrBytes As Byte()
+    End Class
+
+    Public Class ProgramField
+
+        Public m_szField As String
+        Public m_szType As String
     End Class
 
     Public Class ProxyRequestResult
@@ -64,6 +98,13 @@ Namespace FileImport
         Public m_iStatusCode As Integer
         Public m_szData As String
         Public m_szError As String
+    End Class
+
+    Public Class SubCategoryStruct
+
+        Public lCategory As Long
+        Public lSubCatNo As Long
+        Public szDescription As String
     End Class
 
     Public Enum eApplicationID

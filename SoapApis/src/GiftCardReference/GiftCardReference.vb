@@ -44,11 +44,17 @@ Namespace GiftCardReference
         Public m_bTillIsAuthed As Boolean
         Public m_bWebServiceCredentialsValid As Boolean
         Public m_eCompanyError As eNumErrorStatus
+        Public m_eErrorCode As eGiftCardErrorCodes
         Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
         Public m_szCompanyError As String
         Public m_szLocationError As String
         Public m_szVersion As String
     End Class
+
+    Public Enum eGiftCardErrorCodes
+        eNOError = 0
+        eInvalidKeyDetails = 2
+    End Enum
 
     Public Enum eGiftLineType
         ItemIssueRefund

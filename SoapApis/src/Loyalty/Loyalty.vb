@@ -159,6 +159,7 @@ Namespace Loyalty
 
         Public m_arrCodes As CodesRec()
         Public m_eErrorCode As eNumErrorStatus
+        Public m_szError As String
     End Class
 
     Public Class GetCustomerTransactionItemsResult
@@ -251,11 +252,14 @@ Namespace Loyalty
 
     Public Class RedeemStruct
 
+        Public m_arrAdvertText As String()
+        Public m_arrBonusItems As LoyaltyBonusRewardRec()
         Public m_bError As Boolean
         Public m_dCashGained As Double
         Public m_dCashUsed As Double
         Public m_iPointsGained As Integer
         Public m_iPointsUsed As Integer
+        Public m_lBonusOfferPoints As Long
         Public m_lRef As Long
         Public m_szError As String
     End Class

@@ -10,12 +10,14 @@ Namespace PlayLinkReference
     Public Class cGetCheckInDataResult
 
         Public m_arrRecs As cCheckInDataRec()
+        Public m_eErrorCode As eNumErrorStatus
     End Class
 
     Public Class cGetPlayLinkBookingResult
 
         Public m_bBookingFound As Boolean
         Public m_eErrorCode As eNumErrorStatus
+        Public m_objBooking As cPlayLinkBookingHeadRec
         Public m_szError As String
     End Class
 
@@ -35,6 +37,7 @@ Namespace PlayLinkReference
 
     Public Class cHandlePlayLinkCheckInCheckOutResult
 
+        Public m_eErrorCode As eNumErrorStatus
         Public m_szError As String
     End Class
 
@@ -92,6 +95,7 @@ Namespace PlayLinkReference
     Public Class cUpdatePlayLinkBookingResult
 
         Public m_eErrorCode As eNumErrorStatus
+        Public m_objBooking As cPlayLinkBookingHeadRec
         Public m_szError As String
     End Class
 

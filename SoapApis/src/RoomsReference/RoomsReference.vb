@@ -15,22 +15,28 @@ Namespace RoomsReference
     Public Class cAddRoomSettleMentResult
 
         Public m_dBalance As Double
+        Public m_eErrorCode As eNumRoomChargeStatus
         Public m_szError As String
     End Class
 
     Public Class cCheckOutRoomResult
 
+        Public m_eErrorCode As eNumRoomChargeStatus
         Public m_szError As String
     End Class
 
     Public Class cGetCheckedInRoomsResult
 
+        Public m_arrBookings As cRoomBookingInfo()
+        Public m_eErrorCode As eNumRoomStatus
         Public m_szError As String
     End Class
 
     Public Class cGetRoomAccountsResult
 
+        Public m_arrTransactions As cRoomTransactionInfo()
         Public m_dBalance As Double
+        Public m_eErrorCode As eNumRoomStatus
         Public m_lBookingRef As Long
         Public m_szError As String
         Public m_szGuestName As String
@@ -68,6 +74,7 @@ Namespace RoomsReference
         Public m_dtDate As Date
         Public m_iSaleType As Integer
         Public m_iTerminal As Integer
+        Public m_SalValue As Decimal
         Public m_szDesc As String
         Public m_szLocation As String
     End Class

@@ -24,6 +24,7 @@ Namespace WebOrdersReference
         Public m_bWebServiceCredentialsValid As Boolean
         Public m_eCompanyError As Global.SoapApis.EposDataImport.eNumErrorStatus
         Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
+        Public m_objError As cWebServiceError
         Public m_szCompanyError As String
         Public m_szLocationError As String
         Public m_szVersion As String
