@@ -172,7 +172,7 @@ Partial Public Class cEposEngine
                                             ' pressed.
                                             Dim objKeyToFind As New CustomControl.KeyboardControl.cButton(EposDatabase.cGlobalOptions.GetOption.m_ButtonColour, 1, 1, 1, 1)
                                             objKeyToFind.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.eFunction
-                                            objKeyToFind.KeyOffset = objDetail.m_lOffset
+                                            objKeyToFind.KeyOffset = CInt(objDetail.m_lOffset)
                                             Me.Functions_KeyAction(objJournal, objTrans, objKeyToFind, Nothing, False, False, String.Empty, objKeyEventArgs, objRearForm, True, objRearDisplay, objSalesBroadcast, objCCTVDevice, String.Empty, objCurrentClerk, objThisEcr)
                                     End Select
                                 End If

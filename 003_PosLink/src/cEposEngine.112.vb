@@ -240,7 +240,7 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' send EFT logoff
     ''' </summary>
-    Private Function SendEFTLogoff(ByVal bUnattended As Boolean, ByRef objLabel As Label, ByVal bFromKeyPress As Boolean, ByVal objSelectedDevice As cEFTDeviceRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs) As KEYRETURN_STRUCT
+    Private Function SendEFTLogoff(ByVal bUnattended As Boolean, ByRef objLabel As System.Windows.Forms.Label, ByVal bFromKeyPress As Boolean, ByVal objSelectedDevice As cEFTDeviceRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs) As KEYRETURN_STRUCT
         Dim sRet As KEYRETURN_STRUCT = Nothing
         ' A missing device returns an error with no text.
         If objSelectedDevice Is Nothing Then
@@ -287,7 +287,7 @@ Partial Public Class cEposEngine
     End Function
 
     'H1193
-    Public Function SendOffLineTransactions(ByVal bUnattended As Boolean, ByRef objLabel As Label, ByVal bFromKeyPress As Boolean, ByVal objSelectedDevice As cEFTDeviceRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByVal bLogout As Boolean) As KEYRETURN_STRUCT
+    Public Function SendOffLineTransactions(ByVal bUnattended As Boolean, ByRef objLabel As System.Windows.Forms.Label, ByVal bFromKeyPress As Boolean, ByVal objSelectedDevice As cEFTDeviceRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByVal bLogout As Boolean) As KEYRETURN_STRUCT
         Dim sRet As KEYRETURN_STRUCT = Nothing
         If objSelectedDevice Is Nothing Then
             sRet.iRetCode = EngineEnums.eNumRetCode.ResultError

@@ -51,7 +51,7 @@ Partial Public Class cEposEngine
                 End If
 
                 Dim lRequestPort As Integer
-                lRequestPort = objRoomsInterface.ConnectedToEcr
+                lRequestPort = CInt(objRoomsInterface.ConnectedToEcr)
                 Select Case objRoomsInterface.CommsMode
                     Case EposDatabase.cRoomSiteIdsDetail.enumCommsMode.enSiteSetupSerialEPos
                         ' A device wired to this terminal is opened locally. Example:

@@ -265,9 +265,9 @@ Partial Public Class cEposEngine
                                             Dim eSequence As cInterfaces.cGenericKioskInterface.eOrderSequence = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eGenericKiosk).OrderSequence
                                             Select Case eSequence
                                                 Case cInterfaces.cGenericKioskInterface.eOrderSequence.eSequencial
-                                                    lBillNo = objTracking.NextNumber(EposDatabase.cControl.ControlTypes.eNextKioskOrderNo, cGlobalOptions.GetOption.MaxBillNo, objKioskClerk, objEcr, , gblOptions.szAppPath)
+                                                    lBillNo = objTracking.NextNumber(EposDatabase.cControl.ControlTypes.eNextKioskOrderNo, cGlobalOptions.GetOption.MaxBillNo, objKioskClerk, objEcr, True, gblOptions.szAppPath)
                                                 Case cInterfaces.cGenericKioskInterface.eOrderSequence.eSameAsLive
-                                                    lBillNo = objTracking.NextNumber(EposDatabase.cControl.ControlTypes.eBillingNumbers, objKioskClerk, objEcr, , gblOptions.szAppPath)
+                                                    lBillNo = objTracking.NextNumber(EposDatabase.cControl.ControlTypes.eBillingNumbers, objKioskClerk, objEcr, True, gblOptions.szAppPath)
                                             End Select
                                             objTracking.Disconnect()
                                             ' Only a positive number is stored. A row left without

@@ -139,7 +139,7 @@ Partial Public Class cEposEngine
 		Dim pFlags As New FunctionFlags.cPriceLevels(objRec)
 		If objTrans Is Nothing = False Then
 
-			Dim lPriceLevel As Integer = pFlags.m_lPriceLevel
+			Dim lPriceLevel As Integer = CInt(pFlags.m_lPriceLevel)
 			' A flag level below 1 means the level is picked from a list. Cancelling or
 			' picking an offset below 1 gives an error with no text.
 			If lPriceLevel < 1 Then

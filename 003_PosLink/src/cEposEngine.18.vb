@@ -60,7 +60,7 @@ Partial Public Class cEposEngine
                             TrackResult = objTrack.GetTrack(objJournal, True, cTransaction.eTrackType.eTable, SelectedTable.m_lTableNo, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, _
                                                         m_objStatusBarBottom, CInt(lNextNumber), _
                                                         m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, _
-                                                         Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, , objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
+                                                         Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
                             ' objTrans is ByRef, so the caller's transaction is replaced by the
                             ' reopened track. The caller gets Nothing when GetTrack returns none.
                             objTrans = TrackResult.m_objTrans
@@ -117,7 +117,7 @@ Partial Public Class cEposEngine
                             TrackResult = objTrack.GetTrack(objJournal, True, objTrackType, objOffset, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, _
                                                         m_objStatusBarBottom, CInt(lNextNumber), _
                                                         m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, _
-                                                         Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, , objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
+                                                         Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
                             objTrans = TrackResult.m_objTrans
                             If objTrans IsNot Nothing Then
                                 If objFFAddBill.GetFlag(FunctionFlags.cAddBill.Flags.enterTrackName) Then
@@ -158,7 +158,7 @@ Partial Public Class cEposEngine
                         TrackResult = objTrack.GetTrack(objJournal, True, objTrackType, objOffset, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, _
                                                          m_objStatusBarBottom, CInt(lNextNumber), _
                                                          m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, _
-                                                          Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, , objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
+                                                          Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
                         objTrans = TrackResult.m_objTrans
                         If objTrans IsNot Nothing Then
                             If objFFAddBill.GetFlag(FunctionFlags.cAddBill.Flags.enterTrackName) Then

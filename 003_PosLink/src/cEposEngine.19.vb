@@ -394,7 +394,7 @@ Partial Public Class cEposEngine
         Dim dTip As Double = 0
         ' When unattended there is no prompt and dTip stays 0, so no tip is added.
         If Not bUnattended Then
-            Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Tip"))
+            Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Tip"), cMagCardConfig.eNumCardTypes.eDecimal, 0, False, False, String.Empty)
             objEntry.DecimalPlaces = 2
             objEntry.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
             objEntry.ShowDialog(m_ObjBaseForm)

@@ -139,7 +139,7 @@ Partial Public Class cEposEngine
             e.TaxLines = objFinalResult.m_arrTaxLines
             If Not objFinalResult.m_arrTaxLines Is Nothing Then
                 For Each objTaxLine As cTaxRatesRec In objFinalResult.m_arrTaxLines
-                    e.TotalTax += objTaxLine.TotalTax
+                    e.TotalTax += CDec(objTaxLine.TotalTax)
                 Next
             End If
 

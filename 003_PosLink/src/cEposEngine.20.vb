@@ -97,7 +97,7 @@ Partial Public Class cEposEngine
             End If
 
             If objOpenTrans Is Nothing Then
-              objOpenTrans = objTrack.GetTrack(Nothing, False, cTransaction.eTrackType.Table, objSelTable.m_lTableNo, False, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, m_objStatusBarBottom, , m_ObjBaseForm, , , , , objCurrentClerk.EngineerClerk, , , m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, mainModule.gblOptions.cThisECR, bUnattended, , objRearDisplay, objCCTVDevice, objSalesBroadcast, "DutchPrint_Function", GetCurrentSession, mainModule.gblOptions.szAppPath).m_objTrans
+              objOpenTrans = objTrack.GetTrack(Nothing, False, cTransaction.eTrackType.Table, objSelTable.m_lTableNo, False, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, m_objStatusBarBottom, 0, m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, Nothing, Nothing, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, mainModule.gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "DutchPrint_Function", GetCurrentSession, mainModule.gblOptions.szAppPath).m_objTrans
             End If
 
             If objOpenTrans Is Nothing = False Then
@@ -461,7 +461,7 @@ Partial Public Class cEposEngine
             ' message.
             If dblValue = 0 Then
 
-              Dim frm1 As New frmEntry(cUsrTxt.Txt("Enter Amount"), cMagCardConfig.eNumCardTypes.MagCardNotSet, EntryType.eNumerical, False, , String.Empty)
+              Dim frm1 As New frmEntry(cUsrTxt.Txt("Enter Amount"), cMagCardConfig.eNumCardTypes.MagCardNotSet, EntryType.eNumerical, False, False, String.Empty)
               frm1.DecimalPlaces = 2
               frm1.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
               frm1.ShowDialog(m_ObjBaseForm)

@@ -406,7 +406,7 @@ Partial Public Class cEposEngine
                             End If
                         Case FunctionFlags.cCharityDonation.eRoundMethod.RoundUp
                             If objTotals.m_dTotalToPay > 0 Then
-                                dVal = CDbl(Math.Round(cUtilities.RoundNext100(objTotals.m_dTotalToPay) - objTotals.m_dTotalToPay, 2))
+                                dVal = CDbl(Math.Round(cUtilities.RoundNext100(CDec(objTotals.m_dTotalToPay)) - objTotals.m_dTotalToPay, 2))
                                 res2 = Windows.Forms.DialogResult.OK
                             End If
                     End Select

@@ -114,7 +114,7 @@ Partial Public Class cEposEngine
 
                 ' The receipt is rendered only for the preview. Nothing is refunded unless the
                 ' clerk presses OK.
-                Dim objprintResult = cPrinting.PrintReceipt(objRecalledFinalisedTrans, False, False, False, objCurrentClerk, 0, 0, 0, cGlobalOptions.GetOption.m_eReceiptTaxFormat, 0, True, True, True, objThisEcr, cPrinting.eNumSendType.ePrinter, "", Now, InterNetOK)
+                Dim objprintResult = cPrinting.PrintReceipt(objRecalledFinalisedTrans, False, False, False, objCurrentClerk, 0, 0, 0, CType(cGlobalOptions.GetOption.m_eReceiptTaxFormat, cPrinting.eNumTaxFormat), 0, True, True, True, objThisEcr, cPrinting.eNumSendType.ePrinter, "", Now, InterNetOK, Nothing, Nothing, Nothing, False)
                 If objprintResult.PrintDocument IsNot Nothing Then
                     Dim frmPrintPreview As New frmViewReceipt(objprintResult.PrintDocument, False, False)
                     frmPrintPreview.TopMost = True

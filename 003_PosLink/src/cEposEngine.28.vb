@@ -85,7 +85,7 @@ Partial Public Class cEposEngine
                             ' Otherwise the list is built for the selected line only, so it can be
                             ' empty even when reasons exist.
                             If (objCompRec.GetFlag(FunctionFlags.cComplimentary.Flags.eAllItems)) Then
-                                iReasonCount = objFrm.InitList(cReasonCodes.eReasonCodes.enumCompliments)
+                                iReasonCount = objFrm.InitList(cReasonCodes.eReasonCodes.enumCompliments, Nothing)
                                 If (iReasonCount < 1) Then
                                     objReturn.bResetFunctionBarPage = False
                                     objReturn.iRetCode = eNumRetCode.ResultError
@@ -231,7 +231,7 @@ Partial Public Class cEposEngine
 
                                             If (objCompRec.m_eValueType = FunctionFlags.cComplimentary.eCompValueType.ePercentage) Then
                                                 If (Not bUnattended) Then
-                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Percentage"), cMagCardConfig.eNumCardTypes.enumNone, DATADUMPCHECK_SECONDS)
+                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Percentage"), cMagCardConfig.eNumCardTypes.enumNone, DATADUMPCHECK_SECONDS, False, False, String.Empty)
                                                     objEntry.DecimalPlaces = 0
                                                     objEntry.MaxEntryLength = 3
                                                     objEntry.MaxValue = 100
@@ -274,7 +274,7 @@ Partial Public Class cEposEngine
                                                 If (Not bUnattended) Then
                                                     ' Money entry allows 2 decimal places but sets no
                                                     ' maximum. The total is checked after entry instead.
-                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.enumNone, DATADUMPCHECK_SECONDS)
+                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.enumNone, DATADUMPCHECK_SECONDS, False, False, String.Empty)
                                                     objEntry.DecimalPlaces = 2
                                                     objEntry.MaxEntryLength = 6
 
@@ -457,7 +457,7 @@ Partial Public Class cEposEngine
         objReturn.szJournalText = String.Empty
         objReturn.szText = String.Empty
         If (Not objTrans Is Nothing) Then
-            Dim objResult As cPrinting.cPrintTicketsResult = cPrinting.PrintTickets(objTrans, gblOptions.cThisECR.ReceiptPrinter, gblOptions.szAppPath, gblOptions.cThisECR, objCurrentClerk, , objKeyEventArgs.FromMacro, bUnattended)
+            Dim objResult As cPrinting.cPrintTicketsResult = cPrinting.PrintTickets(objTrans, gblOptions.cThisECR.ReceiptPrinter, gblOptions.szAppPath, gblOptions.cThisECR, objCurrentClerk, False, objKeyEventArgs.FromMacro, bUnattended)
             If (objResult.m_bError) Then
                 objReturn.bResetFunctionBarPage = False
                 objReturn.iRetCode = eNumRetCode.ResultError
@@ -520,7 +520,7 @@ Partial Public Class cEposEngine
                         If (Not objTransItem.CashedOff) Then
                             objTrans.TransactionPos = objTransItem.TransPos
 
-                            Dim objSendKPsResult As cPrinting.cSendToKPsResult = cPrinting.SendToKPs(objJournal, objTrans, True, cPrinting.eKPLocalSendOptions.eNone, gblOptions.cThisECR.ReceiptPrinter, False, True, gblOptions.szAppPath, gblOptions.cThisECR, objCurrentClerk)
+                            Dim objSendKPsResult As cPrinting.cSendToKPsResult = cPrinting.SendToKPs(objJournal, objTrans, True, cPrinting.eKPLocalSendOptions.eNone, gblOptions.cThisECR.ReceiptPrinter, False, True, gblOptions.szAppPath, gblOptions.cThisECR, objCurrentClerk, String.Empty, False)
 
                             ' A send counts as successful once any group has printed at least one
                             ' kitchen printer or kitchen video document.

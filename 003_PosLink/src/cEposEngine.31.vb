@@ -182,42 +182,41 @@ Partial Public Class cEposEngine
                             Dim objStore As New cTracking
                             cLog.Log(gblOptions.szAppPath, cLog.eLogType.eDebug, "In StoreTableOrTab_Function StoreTrack OK Start Value: " & iStartVal)
 
-                            ' bUnattended is passed as False while bIsUnattended carries the real
-                            ' value, so the two parameters differ whenever this store runs
-                            ' unattended. bStoreOff and bFreeText both follow bStoreOf, so setting
-                            ' ePrintKitchenIrrespective turns both off. bCashOff is always True
-                            ' here.
+                            ' bReleaseClerkLockOnLogoffForTabs is passed as False while bUnattended
+                            ' carries the real value. bSendToKPsIfTable and bSendToKPsIfTab both
+                            ' follow bStoreOf, so setting ePrintKitchenIrrespective turns both off.
+                            ' bShowCantConnectError is always True here.
                             Dim objResult As cTracking.cStoreTrackResult = StoreTrack(objStore,
                             objJournal,
                             objTrans,
-                            DefaultID:=-1,
-                            bStoreOff:=bStoreOf,
-                            bFreeText:=bStoreOf,
-                            bAllowDupProds:=True,
-                            b1ItemOnly:=False,
-                            bLinesOff:=False,
-                            bOrderSave:=False,
-                            bCashOff:=True,
-                            bNoFreeMarked:=objFlags.GetFlag(EposDatabase.FunctionFlags.cStoreTable.Flags.eDontDoFreeModifiers),
-                            bDontPromote:=False,
-                            objResInterface:=m_objResInterface,
-                            parentForm:=m_ObjBaseForm,
-                            bDoSplitLine:=objFlags.GetFlag(EposDatabase.FunctionFlags.cStoreTable.Flags.eDoSplitLine),
-                            objClerk:=objCurrentClerk,
-                            objRearForm:=objRearForm,
-                            bTrackOff:=False,
-                            bUnattended:=False,
-                            objBillLodge:=m_objBillLodege,
-                            objThisECR:=gblOptions.cThisECR,
-                            objPosError:=m_objPosError,
-                        szCallingFunc:="StoreTableOrTab_Function3",
-                            bIsUnattended:=bUnattended,
-                            rTabNotifications:=m_objTabNotifications,
-                            szAppPath:=gblOptions.szAppPath,
-                            objRearDisplay:=objRearDisplay,
-                            objCCTVDevice:=objCCTVDevice,
-                            objSalesBroadcast:=objSalesBroadcast,
-                            objCurrSession:=GetCurrentSession)
+                            -1,
+                            bStoreOf,
+                            bStoreOf,
+                            True,
+                            False,
+                            False,
+                            False,
+                            True,
+                            objFlags.GetFlag(EposDatabase.FunctionFlags.cStoreTable.Flags.eDontDoFreeModifiers),
+                            False,
+                            m_objResInterface,
+                            m_ObjBaseForm,
+                            objFlags.GetFlag(EposDatabase.FunctionFlags.cStoreTable.Flags.eDoSplitLine),
+                            objCurrentClerk,
+                            objRearForm,
+                            False,
+                            False,
+                            m_objBillLodege,
+                            gblOptions.cThisECR,
+                            m_objPosError,
+                        "StoreTableOrTab_Function3",
+                            bUnattended,
+                            m_objTabNotifications,
+                            gblOptions.szAppPath,
+                            objRearDisplay,
+                            objCCTVDevice,
+                            objSalesBroadcast,
+                            GetCurrentSession)
 
                                 ' Any status other than eOK becomes ResultError carrying
                                 ' m_szError, with no logoff and no new track.

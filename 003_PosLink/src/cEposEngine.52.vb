@@ -113,8 +113,8 @@ Partial Public Class cEposEngine
                                                 ByVal objRearDisplay As cRearDisplay, _
                                                 ByRef objSalesBroadcast As cSalesBroadcast, _
                                                 ByRef objCCTVDevice As cCCTVDevice, _
-                                                ByVal szUserID As String, _
-                                                ByVal objThisEcr As cECRRec _
+                                                Optional ByVal szUserID As String = "", _
+                                                Optional ByVal objThisEcr As cECRRec = Nothing _
                                                 ) As KEYRETURN_STRUCT
 
         Dim objKeyReturn As New KEYRETURN_STRUCT

@@ -18,7 +18,7 @@ Partial Public Class cEposEngine
                   ByVal szCurrencySymbol As String, ByVal objJournal As CustomControl.CustomJournal, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objRearScreen As CustomControl.frmRearScreen, _
                   ByVal objRearDisplay As cRearDisplay, ByVal objCCTV As cCCTVDevice, ByRef objCurrentClerk As cClerkRec, _
                   ByVal lClerkManagerOverride As Long, ByRef arrErrorItems() As cTransItem, _
-                  ByVal bOnceOnly As Boolean, ByRef arrRemoveAdjustmentLines As ArrayList) _
+                  Optional ByVal bOnceOnly As Boolean = False, Optional ByRef arrRemoveAdjustmentLines As ArrayList = Nothing) _
                    As Boolean
         ' Used from various places, can also be called for stacking levels
         Dim bOK As Boolean = True

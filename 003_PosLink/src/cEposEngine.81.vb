@@ -387,7 +387,7 @@ Partial Public Class cEposEngine
                 End If
                 objSeatAreaTable.Close()
 
-                objListForm.SetDisplayType(3, False, 2)
+                objListForm.SetDisplayType(3, False, 2, 0)
                 objListForm.ShowDialog(ObjBaseForm)
                 ' A cancelled list leaves the area at 0. The call returns OK with no change, and
                 ' the function bar page is not reset.

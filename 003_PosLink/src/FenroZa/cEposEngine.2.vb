@@ -711,7 +711,7 @@ Partial Public Class cEposEngine
                                 ' The clerk picks a checked-in guest. The guest's code becomes the
                                 ' reference, and the name is passed on for the refund. A guest
                                 ' with an empty code gives an error with no message.
-                                cPepperUsers = ListPepperUsers(objCurrentClerk, bUnattended)
+                                cPepperUsers = ListPepperUsers(objCurrentClerk, bUnattended, Nothing, False, True)
                                 If Not cPepperUsers.m_bError Then
                                     szOriginalRef = cPepperUsers.m_szCode
                                     szPepperName = cPepperUsers.m_szUserName
