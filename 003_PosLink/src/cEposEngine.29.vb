@@ -434,4 +434,86 @@ Partial Public Class cEposEngine
     End Sub
 #End Region
 
+
+    ''' <summary>
+    ''' Carries a refunded line's share of its sale's adjustments into the refund: each adjustment
+    ''' the item had is merged by its key into arrAdjustments (the transaction-level list the
+    ''' discount lines are made from afterwards), and the new line is added to it with the share
+    ''' that is refunded, the remaining value scaled by the item's refund factor.
+    ''' </summary>
+    Private Sub AddRefundAdjustments(ByRef objTrans As cTransaction, ByVal objLineItem As cTransItem, ByVal objItem As frmRefundTransaction.cRefundItemRec, ByRef arrAdjustments As Hashtable)
+        If objLineItem Is Nothing OrElse objItem Is Nothing OrElse objItem.m_arrAdjustments Is Nothing Then Exit Sub
+        If arrAdjustments Is Nothing Then arrAdjustments = New Hashtable
+        For Each objEntry As DictionaryEntry In objItem.m_arrAdjustments
+            Dim objAdjustment As frmRefundTransaction.cAdjustmentItemRec = CType(objEntry.Value, frmRefundTransaction.cAdjustmentItemRec)
+            If objAdjustment Is Nothing Then Continue For
+            Dim objTotal As frmRefundTransaction.cAdjustmentItemRec
+            If arrAdjustments.ContainsKey(objEntry.Key) Then
+                objTotal = CType(arrAdjustments(objEntry.Key), frmRefundTransaction.cAdjustmentItemRec)
+            Else
+                objTotal = New frmRefundTransaction.cAdjustmentItemRec
+                objTotal.m_lAdjustmentNo = objAdjustment.m_lAdjustmentNo
+                objTotal.m_lPepperLineID = objAdjustment.m_lPepperLineID
+                objTotal.m_lLineNum = objAdjustment.m_lLineNum
+                objTotal.m_bIsServiceCharge = objAdjustment.m_bIsServiceCharge
+                objTotal.Description = objAdjustment.Description
+                objTotal.m_szVoucherCode = objAdjustment.m_szVoucherCode
+                objTotal.m_iVoucherSystem = objAdjustment.m_iVoucherSystem
+                arrAdjustments.Add(objEntry.Key, objTotal)
+            End If
+            Dim dShare As Double = objAdjustment.m_dValue * objItem.m_dRefundFactor
+            objTotal.m_iQty += objAdjustment.m_iQty
+            objTotal.m_dOriginalValue += objAdjustment.m_dOriginalValue
+            objTotal.m_dRefundValue += objAdjustment.m_dRefundValue
+            objTotal.m_dValue += dShare
+            objTotal.AddPLU(dShare, objLineItem)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Refunds from an earlier sale: the refund dialog looks the sale up by the search method's
+    ''' query (a Pepper order ID, a receipt's transaction number, or the list) and the reference,
+    ''' and the lines picked there are added to the refund through AddRefundToTransaction with
+    ''' their taxes; the tender is then taken as usual. A cancelled dialog, or none unattended,
+    ''' returns an error without text.
+    ''' </summary>
+    Private Function RefundTransactionProc(ByVal objThisECR As cECRRec, ByRef objJournal As CustomJournal, ByRef objCurrentClerk As cClerkRec, ByRef objTrans As cTransaction,
+                                           ByVal eSearchMethod As FunctionFlags.cRefundTransaction.eTransSearchType, ByVal szOriginalRef As String, ByVal szPepperName As String,
+                                           ByVal bLookupRefTran As Boolean, ByVal bOutOfDateLimit As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen,
+                                           ByVal bUnattended As Boolean, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast,
+                                           ByVal bRefundAll As Boolean) As KEYRETURN_STRUCT
+        Dim objReturn As New KEYRETURN_STRUCT
+        objReturn.iRetCode = eNumRetCode.ResultOK
+        objReturn.szText = String.Empty
+        objReturn.szJournalText = String.Empty
+        If szOriginalRef Is Nothing Then szOriginalRef = String.Empty
+        If szPepperName Is Nothing Then szPepperName = String.Empty
+
+        Dim eQuery As SoapApis.EposDataImport.eTransactionQuery
+        Select Case eSearchMethod
+            Case FunctionFlags.cRefundTransaction.eTransSearchType.ePepperOrderNumberSearch, FunctionFlags.cRefundTransaction.eTransSearchType.ePepperPresentSearch
+                eQuery = SoapApis.EposDataImport.eTransactionQuery.PepperOrderID
+            Case FunctionFlags.cRefundTransaction.eTransSearchType.eReceiptRefSearch
+                eQuery = SoapApis.EposDataImport.eTransactionQuery.TransactionNumber
+            Case Else
+                eQuery = SoapApis.EposDataImport.eTransactionQuery.eTransNo
+        End Select
+
+        Dim objForm As New frmRefundTransaction(eQuery, szOriginalRef, True, bRefundAll)
+        objForm.LoadForm(m_ObjBaseForm, bUnattended)
+        Dim objSelected As frmRefundTransaction.cSelectedTrans = Nothing
+        If bUnattended = False AndAlso objForm.DialogResult = DialogResult.OK Then objSelected = objForm.SelectedItem
+        objForm.Dispose()
+        objForm = Nothing
+
+        If objSelected Is Nothing OrElse objSelected.m_arrItems Is Nothing Then
+            objReturn.iRetCode = eNumRetCode.ResultError
+            objReturn.bResetFunctionBarPage = False
+            Return objReturn
+        End If
+
+        AddRefundToTransaction(objTrans, objSelected, Nothing, objJournal, szPepperName, objCurrentClerk, objThisECR, objRearDisplay, objCCTVDevice, objSalesBroadcast, True,
+                               gblOptions.szAppPath, objRearForm, False, bUnattended, objKeyEventArgs)
+        Return objReturn
+    End Function
 End Class

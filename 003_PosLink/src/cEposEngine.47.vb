@@ -895,4 +895,66 @@ Partial Public Class cEposEngine
 
 #End Region
 
+
+    ''' <summary>
+    ''' Runs a batch report built by RunBatchReport: szReportList holds one record per report,
+    ''' each ended by Chr(3), of nine fields each ended by Chr(2) (report no, sequence, Z clear,
+    ''' level, report type, offset, sub offset, offset 2, reset all). Each report goes on the view
+    ''' through cReportTotals.BuildSingleReport for each chosen terminal, or for all terminals when
+    ''' none is chosen and the batch selects none, else for this terminal. A Z clear then zeroes
+    ''' what was reported, and reset all zeroes every report of those terminals. The dummy record
+    ''' (report type 0) only carries the clear flags.
+    ''' </summary>
+    Private Sub BuildReport(ByRef objTrans As cTransaction, ByVal objBatchReportsHeadRec As EposDatabase.cBatchReportsHeadRec, ByVal szReportList As String, ByVal arrReportTerminals As ArrayList,
+                            ByVal bIncClocks As Boolean, ByVal eTimeZone As cReportTotals.cTimeBandArray.eBandIntervals, ByVal bNoTerminalSelection As Boolean,
+                            ByRef objCurrentClerk As cClerkRec, ByRef objReportViewer As CustomControl.ReportView, ByVal bUnattended As Boolean)
+        If szReportList Is Nothing OrElse szReportList.Length = 0 OrElse objReportViewer Is Nothing Then Exit Sub
+        Dim objThisEcr As cECRRec = gblOptions.cThisECR
+
+        ' The terminals to report on; Nothing in the list stands for all terminals.
+        Dim arrTerminals As New List(Of cECRRec)
+        Dim bAllTerminals As Boolean = False
+        If arrReportTerminals IsNot Nothing AndAlso arrReportTerminals.Count > 0 Then
+            For Each objTheTill As CustomControl.RoundedListview.RoundedListViewItem In arrReportTerminals
+                Dim objEcr As cECRRec = cIRCFile.FindTerminal(objTheTill.ItemData, objThisEcr)
+                If objEcr IsNot Nothing Then arrTerminals.Add(objEcr)
+            Next
+        ElseIf bNoTerminalSelection Then
+            bAllTerminals = True
+            arrTerminals.Add(Nothing)
+        Else
+            arrTerminals.Add(objThisEcr)
+        End If
+
+        Dim objTotals As New cReportTotals
+        For Each szRecord As String In szReportList.Split(Chr(3))
+            If szRecord.Length = 0 Then Continue For
+            Dim arrFields() As String = szRecord.Split(Chr(2))
+            If arrFields.Length < 9 Then Continue For
+            Dim bZClear As Boolean = cUtilities.StringToBool(arrFields(2))
+            Dim eReportType As cReportTotals.eNumReports = CType(cUtilities.StringToInt(arrFields(4)), cReportTotals.eNumReports)
+            Dim bResetAll As Boolean = cUtilities.StringToBool(arrFields(8))
+            Dim objDetRec As New cBatchReportsDetRec
+            objDetRec.m_eReportType = eReportType
+            objDetRec.m_lReportOffset = cUtilities.StringToLong(arrFields(5))
+            objDetRec.m_lReportSubOffset = cUtilities.StringToLong(arrFields(6))
+            objDetRec.m_lReportSubOffset2 = cUtilities.StringToLong(arrFields(7))
+            objDetRec.m_bShowTotal = True
+
+            For Each objReportEcr As cECRRec In arrTerminals
+                Dim iTerminal As Integer = 0
+                If objReportEcr IsNot Nothing Then iTerminal = objReportEcr.EcrNo
+                If CInt(eReportType) > 0 Then
+                    objTotals.BuildSingleReport(gblOptions.szAppPath, objCurrentClerk, objThisEcr, objDetRec, objThisEcr.BusinessDate, objReportViewer, eTimeZone, objReportEcr, bAllTerminals)
+                    If bZClear Then objTotals.ZeroSales(iTerminal, eReportType, objDetRec.m_lReportOffset, objDetRec.m_lReportSubOffset, objDetRec.m_lReportSubOffset2)
+                End If
+                If bZClear AndAlso bResetAll Then
+                    For Each eType As cReportTotals.eNumReports In [Enum].GetValues(GetType(cReportTotals.eNumReports))
+                        objTotals.ZeroSales(iTerminal, eType, -1, -1, -1)
+                    Next
+                End If
+            Next
+        Next
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "BuildReport Batch: " & objBatchReportsHeadRec.m_lReportNo & " Terminals: " & CStr(arrTerminals.Count) & " Unattended: " & CStr(bUnattended))
+    End Sub
 End Class

@@ -776,4 +776,43 @@ Partial Public Class cEposEngine
         Return szErr
     End Function
 
+
+    ''' <summary>
+    ''' Awards points without the loyalty server, when offline or when the server gave no answer:
+    ''' the card's scheme from the local scheme table gives its points for each amount spent, so
+    ''' a qualifying balance of 25.00 on a scheme of 2 points per 10.00 gains 4; the bonus points
+    ''' are added and the scheme's cap per transaction applies. A balance under the minimum spend
+    ''' gains only the bonus. The award is logged with its transaction number.
+    ''' </summary>
+    Private Function PosLinkGainPointsLocal(ByVal szAppPath As String, ByVal objLoyaltyInfo As cTransactionItems.cLoyaltyInfo, ByVal dQualBalance As Double, ByVal iBonusPoints As Integer,
+                                            ByVal dtBusDate As Date, ByVal iEcrNo As Integer, ByVal lTransactionNo As Long,
+                                            ByVal arrBonusItems() As SoapApis.Loyalty.LoyaltyBonusRewardRec) As SoapApis.Loyalty.RedeemStruct
+        Dim objResult As New SoapApis.Loyalty.RedeemStruct
+        objResult.m_szError = String.Empty
+        If objLoyaltyInfo Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szError = cUsrTxt.Txt("No Loyalty Card")
+            Return objResult
+        End If
+
+        Dim lPoints As Long = 0
+        If dQualBalance >= objLoyaltyInfo.m_dMinSpend Then
+            Dim objScheme As New cLoyaltyScheme
+            If objScheme.FindScheme(objLoyaltyInfo.m_lSchemeNo) Then
+                Dim dAmountSpent As Double = objScheme.DoubleValue("AmountSpent")
+                Dim dPoints As Double = objScheme.DoubleValue("Points")
+                If dAmountSpent > 0 Then lPoints = CLng(Math.Floor(dQualBalance / dAmountSpent) * dPoints)
+            End If
+            objScheme.Close()
+        End If
+        lPoints += iBonusPoints
+        If objLoyaltyInfo.MaxPointsPerTrans > 0 AndAlso lPoints > objLoyaltyInfo.MaxPointsPerTrans Then lPoints = objLoyaltyInfo.MaxPointsPerTrans
+        If lPoints < 0 Then lPoints = 0
+
+        objResult.m_iPointsGained = CInt(lPoints)
+        objResult.m_lRef = lTransactionNo
+        cLog.Log(szAppPath, cLog.eLogType.eGeneral, "PosLinkGainPointsLocal Card: " & objLoyaltyInfo.CardNo & " Scheme: " & objLoyaltyInfo.m_lSchemeNo & " Qualifying: " & CStr(dQualBalance) &
+                 " Points: " & CStr(lPoints) & " Terminal: " & CStr(iEcrNo) & " Date: " & dtBusDate.ToShortDateString() & " Trans: " & CStr(lTransactionNo))
+        Return objResult
+    End Function
 End Class

@@ -477,4 +477,124 @@ Partial Public Class cEposEngine
     End Function
 
 
+
+    ''' <summary>
+    ''' Asks for an EagleEye card when none is given, as EnterExternalLoyaltyDetails does, and
+    ''' checks that the EagleEye POS Connect settings are there. Returns the request object, or
+    ''' Nothing with the error in objResult.
+    ''' </summary>
+    Private Function GetEagleEyeCard(ByRef objResult As cEnterLoyaltyDetailsResult, ByRef szCardNo As String, ByRef bManualEntry As Boolean, ByVal bUnattended As Boolean,
+                                     ByVal bAlphaEntry As Boolean, ByVal eCardType As cMagCardConfig.eNumCardTypes, ByVal objThisEcr As cECRRec) As cEagleEyeRequests
+        objResult.m_szMsgBoxTitleText = cUsrTxt.Txt("EagleEye Error")
+        If szCardNo Is Nothing Then szCardNo = String.Empty
+        szCardNo = Trim(szCardNo)
+        bManualEntry = False
+        If szCardNo.Length = 0 Then
+            If bUnattended Then
+                objResult.m_bError = True
+                objResult.m_szText = cUsrTxt.Txt("No Card Number")
+                Return Nothing
+            End If
+            Dim objRes As GetLoyaltyCardNoResult = GetLoyaltyCardNo(cUsrTxt.Txt("Enter Card Number"), bAlphaEntry, eCardType)
+            szCardNo = Trim(objRes.m_szCardNo)
+            bManualEntry = objRes.m_bManualEntry
+            If szCardNo.Length = 0 Then
+                objResult.m_bError = True
+                Return Nothing
+            End If
+        End If
+        objResult.m_szCardNo = szCardNo
+
+        Dim objInterface As cInterfaces.cEagleEyeInterface = CType((New cInterfaces).GetInterFace(cInterfaces.eInterfaceType.eit_EagleEye, gblOptions.szAppPath), cInterfaces.cEagleEyeInterface)
+        If objInterface Is Nothing OrElse objInterface.POSConnect_URL.Length = 0 OrElse objInterface.POSConnect_ClientID.Length = 0 OrElse objInterface.POSConnect_Secret.Length = 0 Then
+            objResult.m_bError = True
+            objResult.m_szText = cUsrTxt.Txt("No URL Configured In Interfaces")
+            Return Nothing
+        End If
+        Return New cEagleEyeRequests(objThisEcr, gblOptions.szAppPath, objInterface.URL, objInterface.TimeOut, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode,
+                                     objInterface.UserName, objInterface.Password, objInterface.MerchantID, gblOptions.szVersionString, objInterface.POSConnect_URL,
+                                     objInterface.POSConnect_ClientID, objInterface.POSConnect_Secret)
+    End Function
+
+    ''' <summary>
+    ''' Puts an EagleEye stamp card on the sale: the card's token is verified with EagleEye and
+    ''' added as the sale's EagleEye token line, which ProcessEagleEyeToken stamps when the sale
+    ''' ends. A sale takes one token.
+    ''' </summary>
+    Private Function EnterEagleEyeStampCardDetails(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal szCardNo As String, ByRef objCurrentClerk As cClerkRec,
+                                                   ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal bAlphaEntry As Boolean,
+                                                   ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, ByVal objThisEcr As cECRRec) As cEnterLoyaltyDetailsResult
+        Dim objResult As New cEnterLoyaltyDetailsResult
+        If objTrans Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szText = cUsrTxt.NoTransaction
+            Return objResult
+        End If
+        Dim objExisting As cTransItem = objTrans.GetLineItem(cTransItem.eLineTypes.EagleEyeToken)
+        If objExisting IsNot Nothing Then
+            objResult.m_bError = True
+            objResult.m_szText = cUsrTxt.Txt("Already Using Card") & ": " & objExisting.CardNoUsed
+            Return objResult
+        End If
+
+        Dim bManualEntry As Boolean
+        Dim objRequests As cEagleEyeRequests = GetEagleEyeCard(objResult, szCardNo, bManualEntry, bUnattended, bAlphaEntry, cMagCardConfig.eNumCardTypes.eLoyaltyCardNumber, objThisEcr)
+        If objRequests Is Nothing Then Return objResult
+
+        Dim objVerify As cEagleEyeRequests.cAccountVerifyResult = objRequests.AccountVerify(szCardNo, cEagleEyeRequests.eNumMessageType.eVerify)
+        objRequests.Dispose()
+        If objVerify.m_bError Then
+            objResult.m_bError = True
+            objResult.m_szText = objVerify.m_szError
+            Return objResult
+        End If
+        Dim lSecurityClerkOverride As Long = 0
+        If objKeyEventArgs IsNot Nothing Then lSecurityClerkOverride = objKeyEventArgs.SecurityClerkOverride
+        objResult.m_objCustomer = objTrans.AddEagleEyeToken(objJournal, CurrencySymbolFormatted, szCardNo, objThisEcr, objCurrentClerk, objRearForm, objRearDisplay, objSalesBroadcast,
+                                                            objCCTVDevice, lSecurityClerkOverride, bManualEntry)
+        Return objResult
+    End Function
+
+    ''' <summary>
+    ''' Puts an EagleEye rewards customer on the sale: the card opens the customer's wallet with
+    ''' EagleEye, and the customer line keeps the wallet and its reference for the end of the
+    ''' sale. A sale takes one such customer.
+    ''' </summary>
+    Private Function EnterEagleEyeReawrdCardDetails(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal szCardNo As String, ByRef objCurrentClerk As cClerkRec,
+                                                    ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen, ByVal bUnattended As Boolean, ByVal bAlphaEntry As Boolean,
+                                                    ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, ByVal objThisEcr As cECRRec) As cEnterLoyaltyDetailsResult
+        Dim objResult As New cEnterLoyaltyDetailsResult
+        If objTrans Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szText = cUsrTxt.NoTransaction
+            Return objResult
+        End If
+        Dim objExisting As cTransItem = objTrans.GetLineItem(cTransItem.eLineTypes.eEagleEyeRewardCustomer)
+        If objExisting IsNot Nothing AndAlso Not objExisting.ErrorCorrected Then
+            objResult.m_bError = True
+            objResult.m_szText = cUsrTxt.Txt("Already Using Card") & ": " & objExisting.CardNoUsed
+            Return objResult
+        End If
+
+        Dim bManualEntry As Boolean
+        Dim objRequests As cEagleEyeRequests = GetEagleEyeCard(objResult, szCardNo, bManualEntry, bUnattended, bAlphaEntry, cMagCardConfig.eNumCardTypes.eEagleEyeRewards, objThisEcr)
+        If objRequests Is Nothing Then Return objResult
+
+        Dim objCustomer As cEagleEyeRequests.cGetLoyaltyCustomerResult = objRequests.GetLoyaltyCustomer(szCardNo, False)
+        objRequests.Dispose()
+        If objCustomer.m_bError Then
+            objResult.m_bError = True
+            objResult.m_szText = objCustomer.m_szError
+            Return objResult
+        End If
+        objResult.m_szName = objCustomer.Description
+        objResult.m_szExternalId = objCustomer.m_szwalletId
+        objResult.m_lPointsBalance = objCustomer.m_iStampBalance
+        Dim lSecurityClerkOverride As Long = 0
+        If objKeyEventArgs IsNot Nothing Then lSecurityClerkOverride = objKeyEventArgs.SecurityClerkOverride
+        objResult.m_objCustomer = objTrans.AddEagleEyeRewardCustomer(objJournal, CurrencySymbolFormatted, szCardNo, objCustomer.Description, objCustomer.m_szwalletId, objCustomer.m_szReference,
+                                                                     objCustomer.m_iStampBalance, objThisEcr, objCurrentClerk, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice,
+                                                                     lSecurityClerkOverride, bManualEntry)
+        Return objResult
+    End Function
 End Class

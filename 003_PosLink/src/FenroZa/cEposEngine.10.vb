@@ -596,5 +596,138 @@ Partial Public Class cEposEngine
     End Sub
 
 
+
+    ''' <summary>
+    ''' Gives back a web voucher whose line is taken off the sale, to the system that redeemed it:
+    ''' Atreemo by the voucher code, as a failed Atreemo redemption is reversed, and Huggg by the
+    ''' code and the redemption ID kept in the line's StringData2. Other voucher systems keep no
+    ''' redemption to give back. A refusal is logged and shown when attended; the line is
+    ''' corrected either way.
+    ''' </summary>
+    Private Sub ReverseWebVoucher(ByRef objTrans As cTransaction, ByRef objTransItem As cTransItem, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean, ByVal objThisEcr As cECRRec)
+        If objTransItem Is Nothing OrElse objTransItem.VoucherCodeUsed.Length = 0 Then Exit Sub
+        Dim szError As String = String.Empty
+        Select Case objTransItem.VoucherSystem
+            Case EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.Atreemo
+                Dim objInterface As EposDatabase.cInterfaces.cAtreeMoInterface = New EposDatabase.cInterfaces().GetInterFace(EposDatabase.cInterfaces.eInterfaceType.Atreemo, gblOptions.szAppPath)
+                If objInterface Is Nothing OrElse objInterface.URL.Length = 0 Then Exit Sub
+                Dim objAtreemo As New cAtreemoRequests(objThisEcr, gblOptions.szAppPath, objInterface.URL, objInterface.TimeOut, cGlobalOptions.GetOption.LocationCode,
+                                                       cGlobalOptions.GetOption.CompanyCode, objInterface.UserName, objInterface.Password, gblOptions.szVersionString, objInterface.LocationID)
+                Dim objResult As cAtreemoRequests.cReverseVoucherResult = objAtreemo.ReverseVoucher(objTransItem.VoucherCodeUsed)
+                If objResult Is Nothing Then
+                    szError = cUsrTxt.Txt("Failed To Reverse Voucher")
+                ElseIf objResult.m_bError Then
+                    szError = objResult.m_szError
+                End If
+                objAtreemo.Dispose()
+            Case EposDatabase.FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.Huggg
+                Dim objInterface As EposDatabase.cInterfaces.cHugggInterface = New EposDatabase.cInterfaces().GetInterFace(EposDatabase.cInterfaces.eInterfaceType.Huggg, gblOptions.szAppPath)
+                If objInterface Is Nothing OrElse objInterface.URL.Length = 0 Then Exit Sub
+                Dim objHuggg As New cHugggRequests(objThisEcr, gblOptions.szAppPath, objInterface.URL, objInterface.TimeOut, cGlobalOptions.GetOption.LocationCode,
+                                                   cGlobalOptions.GetOption.CompanyCode, objInterface.ClientID, objInterface.ClientSecret, objInterface.LocationID, objInterface.UserName, objInterface.Password, gblOptions.szVersionString)
+                Dim objResult As cHugggRequests.cReverseVoucherResult = objHuggg.ReverseVoucher(objTransItem.VoucherCodeUsed, objTransItem.StringData2)
+                If objResult Is Nothing Then
+                    szError = cUsrTxt.Txt("Failed To Reverse Voucher")
+                ElseIf objResult.m_bError Then
+                    szError = objResult.m_szError
+                End If
+                objHuggg.Dispose()
+            Case Else
+                Exit Sub
+        End Select
+        If szError Is Nothing Then szError = String.Empty
+        If szError.Length > 0 Then
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "ReverseWebVoucher " & objTransItem.VoucherCodeUsed & ": " & szError)
+            If bUnattended = False Then
+                SafeShowMsgBox(cUsrTxt.Txt("Voucher Error"), szError, 30, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The media adjustment lines of a sale that stand for the given offset (the adjustment or
+    ''' return they came with), not error corrected. Never Nothing.
+    ''' </summary>
+    Private Function MediaAdjustments(ByVal objTrans As cTransaction, ByVal lOffset As Long) As List(Of cTransItem)
+        Dim arrResult As New List(Of cTransItem)
+        If objTrans Is Nothing Then Return arrResult
+        Dim arrLines As ArrayList = objTrans.GetLineItemsNotCorrected(cTransItem.eLineTypes.eMediaAdjustment)
+        If arrLines Is Nothing Then Return arrResult
+        For Each objLine As cTransItem In arrLines
+            If objLine IsNot Nothing AndAlso objLine.Offset = lOffset Then arrResult.Add(objLine)
+        Next
+        Return arrResult
+    End Function
+
+    ''' <summary>
+    ''' When an adjustment line is corrected, the media adjustments that came with it go too, as
+    ''' correcting a media adjustment line takes them off: the loyalty swipe payments on the same
+    ''' card are removed. Attended and corrected with refunds, the user is asked first.
+    ''' </summary>
+    Private Sub ReverseMediaAdjustments(ByRef objTrans As cTransaction, ByRef objTransItem As cTransItem, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean,
+                                        ByVal objThisEcr As cECRRec, ByRef objJournal As CustomJournal, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As frmRearScreen,
+                                        ByRef objSalesBroadcast As cSalesBroadcast, ByVal eCorrectMethod As cTransItem.eCorrectionType, ByRef objRearDisplay As cRearDisplay,
+                                        ByRef objCCTVDevice As cCCTVDevice)
+        If objTrans Is Nothing OrElse objTransItem Is Nothing Then Exit Sub
+        Dim arrMediaAdjustments As List(Of cTransItem) = MediaAdjustments(objTrans, objTransItem.Offset)
+        If arrMediaAdjustments.Count = 0 Then Exit Sub
+        If bUnattended = False AndAlso eCorrectMethod = cTransItem.eCorrectionType.eCorrectWithRefunds Then
+            If SafeShowMsgBox("Warning", "Continuing with this transaction will remove the media", 30, "OK", "Cancel", String.Empty, String.Empty,
+                              frmPopupBase.eButtonSelected.eButton1) = frmPopupBase.eButtonSelected.eButton2 Then Exit Sub
+        End If
+        Dim lSecurityClerkOverride As Long = 0
+        If objKeyEventArgs IsNot Nothing Then lSecurityClerkOverride = objKeyEventArgs.SecurityClerkOverride
+        For Each objLine As cTransItem In arrMediaAdjustments
+            objTrans.RemoveMediaItems(gblOptions.szAppPath, cLog.eLogType.eNone, objJournal, objCurrentClerk, objThisEcr, objSalesBroadcast, objCCTVDevice, objRearForm, objRearDisplay,
+                                      lSecurityClerkOverride, cMediaRec.eNumMediaTypes.eLoyaltySwipe, objLine.CardNoUsed)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Gives back a StockNet (PosLink) voucher by its code, as RedeemWebVoucherStockLink used it.
+    ''' A refusal is logged, and shown when attended.
+    ''' </summary>
+    Private Sub ReverseStockNetVoucher(ByRef objTransItem As cTransItem, ByVal objThisEcr As cECRRec, ByVal bUnattended As Boolean)
+        If objTransItem Is Nothing OrElse objTransItem.VoucherCodeUsed.Length = 0 Then Exit Sub
+        Dim objVouchers As New cPosLinkVoucherRequests(objThisEcr, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName,
+                                                       cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
+        Dim objResult As SoapApis.PosLinkVouchersReference.cOnUseVoucherResult = objVouchers.ReverseVoucherCode(objTransItem.VoucherCodeUsed)
+        Dim szError As String = String.Empty
+        If objResult Is Nothing Then
+            szError = cUsrTxt.Txt("Failed To Reverse Voucher") & " " & objVouchers.LastException
+        ElseIf objResult.m_bError Then
+            szError = EposDatabase.cUtilities.StringtoString(objResult.m_szError)
+        End If
+        objVouchers.Dispose()
+        If szError.Length > 0 Then
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "ReverseStockNetVoucher " & objTransItem.VoucherCodeUsed & ": " & szError)
+            If bUnattended = False Then SafeShowMsgBox(cUsrTxt.Txt("Voucher Error"), szError, 30, cUsrTxt.Txt("OK"))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Unlocks an EagleEye reward taken off the sale, as a redeemed EagleEye voucher is unlocked:
+    ''' an UNLOCK for the code with the line's transaction reference. Errors are shown when
+    ''' attended.
+    ''' </summary>
+    Private Sub ReverseEagleEyeReward(ByRef objTrans As cTransaction, ByRef objTransItem As cTransItem, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean, ByVal objThisEcr As cECRRec)
+        If objTransItem Is Nothing Then Exit Sub
+        Dim szCode As String = objTransItem.VoucherCodeUsed
+        If szCode.Length = 0 Then szCode = objTransItem.CardNoUsed
+        If szCode.Length = 0 Then Exit Sub
+        Dim objInterface As cInterfaces.cEagleEyeInterface = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.iEagleEye, gblOptions.szAppPath)
+        If objInterface Is Nothing OrElse objInterface.URL.Length = 0 OrElse objInterface.UserName.Length = 0 Then Exit Sub
+        Dim objWebRequest As New cEagleEyeRequests(objThisEcr, gblOptions.szAppPath, objInterface.URL, objInterface.TimeOut,
+                                                   cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode,
+                                                   objInterface.UserName, objInterface.Password, objInterface.MerchantID,
+                                                   gblOptions.szVersionString, objInterface.POSConnect_URL, objInterface.POSConnect_ClientID,
+                                                   objInterface.POSConnect_Secret)
+        Dim bRefund As Boolean = objTrans IsNot Nothing AndAlso objTrans.RefundFlags.IsRefund
+        Dim objResult As cEagleEyeRequests.cCheckVoucherResult = objWebRequest.CheckVoucher(szCode, objCurrentClerk, objTransItem.ReaderType, cEagleEyeRequests.eNumMessageType.eUNLOCK, objTransItem.TransactionRef, bRefund, Me.BaseCurrency)
+        If objResult IsNot Nothing AndAlso objResult.m_bError AndAlso bUnattended = False Then
+            SafeShowMsgBox(cUsrTxt.Txt("EagleEye Error"), objResult.m_szError, 30, cUsrTxt.Txt("OK"))
+        End If
+        objWebRequest.Dispose()
+    End Sub
 End Class
 End Namespace
