@@ -254,6 +254,12 @@ CREATE TABLE CondimentOptionsSections (
     TextColour INTEGER,
 );
 
+CREATE TABLE Control (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    NextNo INTEGER,
+    SeqType TEXT,
+);
+
 CREATE TABLE CustomCashDec (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     CustomCashNo INTEGER,
@@ -1706,6 +1712,16 @@ CREATE TABLE Reservations (
     CustomerName TEXT,
     Status INTEGER,
     TableNo INTEGER,
+);
+
+CREATE TABLE RoomChargeCodeMappings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    CodeType INTEGER,
+    MappedChargeCode TEXT,
+    PosChargeCode INTEGER,
+    SeatingArea INTEGER,
+    ShiftNumber INTEGER,
+    SiteId INTEGER,
 );
 
 CREATE TABLE RoomShiftNumbers (
