@@ -546,7 +546,7 @@ Partial Public Class cEposEngine
                     Dim objItem As CustomControl.RoundedListview.RoundedListViewItem = Nothing
                     Dim objSelectedCust As cCustomerInfo = Nothing
 
-                    Dim objNewCardSearch As New frmLoyaltyCustomerSearch(PosLinkLoyaltyWebService.eCustomerSearchType.eNetLoyaltyCustomer, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowAnonymousLedgerDepositReceived), False, False)
+                    Dim objNewCardSearch As New frmLoyaltyCustomerSearch(SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.eNetLoyaltyCustomer, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eAllowAnonymousLedgerDepositReceived), False, False)
                     Dim bAddEdit As Boolean = False
 
                     Dim szError As String = String.Empty
@@ -579,14 +579,14 @@ Partial Public Class cEposEngine
                     objNewCardSearch.Dispose() : objNewCardSearch = Nothing
 
                     If bAddEdit = True Then
-                        Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, PosLinkLoyaltyWebService.eCustomerSearchType.eNetLoyaltyCustomer, cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, False, Nothing, False, PosLinkLoyaltyWebService.eUpdateMode.eCustomerAddEdit)
+                        Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.eNetLoyaltyCustomer, cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, False, Nothing, False, SoapApis.PosLinkLoyaltyWebService.eUpdateMode.eCustomerAddEdit)
                         objAddEdit.ShowDialog(m_ObjBaseForm)
                         If objAddEdit.DialogResult = DialogResult.OK Then
                             Dim objCust As cCustomerInfo = objAddEdit.SelectedCustomer
                             If objCust Is Nothing = False Then
                                 objSelectedCust = objCust
                                 Dim objReqs As New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
-                                Dim objRes As Loyalty.AddCustomerResult = objReqs.AddEditCustomer(PosLinkLoyaltyWebService.eCustomerSearchType.eNetLoyaltyCustomer, objSelectedCust, objCurrentClerk.ClerkID, gblOptions.cThisECR.BusinessDate, True, PosLinkLoyaltyWebService.eUpdateMode.eCustomerAddEdit)
+                                Dim objRes As Loyalty.AddCustomerResult = objReqs.AddEditCustomer(SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.eNetLoyaltyCustomer, objSelectedCust, objCurrentClerk.ClerkID, gblOptions.cThisECR.BusinessDate, True, SoapApis.PosLinkLoyaltyWebService.eUpdateMode.eCustomerAddEdit)
                                 If objRes Is Nothing = False Then
                                     If objRes.m_bError = True Then
                                         MyReturn.m_bError = True

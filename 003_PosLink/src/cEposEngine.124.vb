@@ -521,7 +521,7 @@ Partial Public Class cEposEngine
                                                             ' The customer is sent as a new customer, looked up
                                                             ' by site and customer ID. A Nothing result is a
                                                             ' failure.
-                                                            If br.AddEditCustomer(PosLinkLoyaltyWebService.eCustomerSearchType.BySiteAndCustomerID, objCustomerInfo, lAccount, dtLastVisit, False, PosLinkLoyaltyWebService.eUpdateMode.NewCustomer) Is Nothing Then
+                                                            If br.AddEditCustomer(SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.BySiteAndCustomerID, objCustomerInfo, lAccount, dtLastVisit, False, SoapApis.PosLinkLoyaltyWebService.eUpdateMode.NewCustomer) Is Nothing Then
                                                                 m_szLastLoyalty_ServiceException = br.LastException
                                                                 bSentOK = False
                                                                 Exit For

@@ -450,9 +450,9 @@ Partial Public Class cEposEngine
                                         ' at the Date default, and that default is still passed to
                                         ' AddEmployee.
                                         Select Case objSL.m_eValueType
-                                            Case SoapApis.Loyalty.eNumValueType.eCash
+                                            Case SoapApis.PosLinkLoyaltyWebService.eNumValueType.eCash
                                                 dtCash = objSL.m_dtEndDate
-                                            Case SoapApis.Loyalty.eNumValueType.ePoints
+                                            Case SoapApis.PosLinkLoyaltyWebService.eNumValueType.ePoints
                                                 dtPoints = objSL.m_dtEndDate
                                         End Select
                                     Next

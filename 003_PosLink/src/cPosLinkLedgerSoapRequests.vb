@@ -427,11 +427,11 @@ Public Class cPosLinkLedgerSoapRequests
     ''' Date and time go as separate day, month, year, hour and minute integers, passed straight to
     ''' the proxy.
     ''' </summary>
-    Public Function GetLedgerDepositList(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal eLedgerListMode As SoapApis.LedgerReference.enumLedgerDepositListMode, ByVal eEnabledOnPos As PosLinkLedgerDepositWebService.eNumEnabledOnPosSelection, ByVal eShowComplete As PosLinkLedgerDepositWebService.eNumShowCompleteSelection) As SoapApis.LedgerReference.cGetLedgerDepositListResult
+    Public Function GetLedgerDepositList(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal eLedgerListMode As SoapApis.LedgerReference.enumLedgerDepositListMode, ByVal eEnabledOnPos As SoapApis.LedgerReference.eNumEnabledOnPosSelection, ByVal eShowComplete As SoapApis.LedgerReference.eNumShowCompleteSelection) As SoapApis.LedgerReference.cGetLedgerDepositListResult
         Return m_objService.GetLedgerDepositList(szKey, iDay, iMonth, iYear, iHour, iMin, eLedgerListMode, eEnabledOnPos, eShowComplete)
     End Function
 
-    Public Function GetLedgerDepositListByCustomer(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal eLedgerListMode As SoapApis.LedgerReference.enumLedgerDepositListMode, ByVal eEnabledOnPos As PosLinkLedgerDepositWebService.eNumEnabledOnPosSelection, ByVal eShowComplete As PosLinkLedgerDepositWebService.eNumShowCompleteSelection) As SoapApis.LedgerReference.cGetLedgerDepositListResult
+    Public Function GetLedgerDepositListByCustomer(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal lCustomerNo As Long, ByVal eLedgerListMode As SoapApis.LedgerReference.enumLedgerDepositListMode, ByVal eEnabledOnPos As SoapApis.LedgerReference.eNumEnabledOnPosSelection, ByVal eShowComplete As SoapApis.LedgerReference.eNumShowCompleteSelection) As SoapApis.LedgerReference.cGetLedgerDepositListResult
         Return m_objService.GetLedgerDepositListByCustomer(szKey, iDay, iMonth, iYear, iHour, iMin, lCustomerNo, eLedgerListMode, eEnabledOnPos, eShowComplete)
     End Function
 

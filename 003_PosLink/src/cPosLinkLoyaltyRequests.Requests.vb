@@ -1,6 +1,6 @@
 Imports EposDatabase
 Imports SoapApis
-Imports PosLink.PosLinkLoyaltyWebService
+Imports SoapApis.PosLinkLoyaltyWebService
 
 Partial Public Class cPosLinkLoyaltyRequests
     Implements IDisposable

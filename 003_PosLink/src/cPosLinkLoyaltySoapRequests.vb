@@ -1,4 +1,5 @@
 Imports PosLink.PosLinkLoyaltyWebService
+Imports SoapApis.PosLinkLoyaltyWebService
 Imports System.Net
 Imports System.Xml
 Imports System
@@ -431,7 +432,7 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.CheckCompanyCode(szKey)
     End Function
 
-    Public Function PosLinkUpdateCustomerDetails(ByVal szKey As String, ByVal objCustomer As Global.SoapApis.Loyalty.CustomerSearchRec, ByVal eCustomerType As PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lClerkID As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bCheckEmailAddress As Boolean, ByVal eNumUpdateMode As PosLinkLoyaltyWebService.eUpdateMode) As Global.SoapApis.Loyalty.AddCustomerResult
+    Public Function PosLinkUpdateCustomerDetails(ByVal szKey As String, ByVal objCustomer As Global.SoapApis.Loyalty.CustomerSearchRec, ByVal eCustomerType As SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lClerkID As Long, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bCheckEmailAddress As Boolean, ByVal eNumUpdateMode As SoapApis.PosLinkLoyaltyWebService.eUpdateMode) As Global.SoapApis.Loyalty.AddCustomerResult
         Return Me.m_objService.PosLinkUpdateCustomerDetails(szKey, objCustomer, eCustomerType, lClerkID, iBusDay, iBusMonth, iBusYear, bCheckEmailAddress, eNumUpdateMode)
     End Function
 
@@ -443,7 +444,7 @@ Public Class cPosLinkLoyaltySoapRequests
     ''' bNoReply is ByRef and is passed straight through, so any value the proxy sets on it reaches
     ''' the caller.
     ''' </summary>
-    Public Function GivexProc(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szSendData As String, ByRef bNoReply As Boolean, ByVal szUserID As String, ByVal szPassword As String, ByVal szURL1 As String, ByVal szURL2 As String, ByVal iPort1 As Integer, ByVal iPort2 As Integer, ByVal iTimeOut As Integer) As PosLinkLoyaltyWebService.cGivexProcResult
+    Public Function GivexProc(ByVal szCompanyCode As String, ByVal szLocation As String, ByVal iTerminalNo As Integer, ByVal szSendData As String, ByRef bNoReply As Boolean, ByVal szUserID As String, ByVal szPassword As String, ByVal szURL1 As String, ByVal szURL2 As String, ByVal iPort1 As Integer, ByVal iPort2 As Integer, ByVal iTimeOut As Integer) As SoapApis.PosLinkLoyaltyWebService.cGivexProcResult
         Return Me.m_objService.GivexProc(szCompanyCode, szLocation, iTerminalNo, szSendData, bNoReply, szUserID, szPassword, szURL1, szURL2, iPort1, iPort2, iTimeOut)
     End Function
 
@@ -455,7 +456,7 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.GetCustomerTransactions(szKey, lCustomerNo, szLocation)
     End Function
 
-    Public Function GetCustomerTransactionItems(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal szLocation As String, ByVal lOffsetFilter As Long, ByVal eLineTypeFilter As PosLinkLoyaltyWebService.eNumTransLineTypes, ByVal bFilterByLineType As Boolean, ByVal iDayFrom As Integer, ByVal iMonthFrom As Integer, ByVal iYearFrom As Integer, ByVal iDayTo As Integer, ByVal iMonthTo As Integer, ByVal iYearTo As Integer) As Global.SoapApis.Loyalty.GetCustomerTransactionItemsResult
+    Public Function GetCustomerTransactionItems(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal szLocation As String, ByVal lOffsetFilter As Long, ByVal eLineTypeFilter As SoapApis.PosLinkLoyaltyWebService.eNumTransLineTypes, ByVal bFilterByLineType As Boolean, ByVal iDayFrom As Integer, ByVal iMonthFrom As Integer, ByVal iYearFrom As Integer, ByVal iDayTo As Integer, ByVal iMonthTo As Integer, ByVal iYearTo As Integer) As Global.SoapApis.Loyalty.GetCustomerTransactionItemsResult
         Return Me.m_objService.GetCustomerTransactionItems(szKey, lCustomerNo, szLocation, lOffsetFilter, eLineTypeFilter, bFilterByLineType, iDayFrom, iMonthFrom, iYearFrom, iDayTo, iMonthTo, iYearTo)
     End Function
 
@@ -463,7 +464,7 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.GetCustomerTransactionsDetail(szKey, lHeadID)
     End Function
 
-    Public Function GetMandatoryFields(ByVal szKey As String, ByVal eType As PosLinkLoyaltyWebService.eNumMandatoryType) As Global.SoapApis.Loyalty.GetMandatoryFieldsResult
+    Public Function GetMandatoryFields(ByVal szKey As String, ByVal eType As SoapApis.PosLinkLoyaltyWebService.eNumMandatoryType) As Global.SoapApis.Loyalty.GetMandatoryFieldsResult
         Return Me.m_objService.GetMandatoryFields(szKey, eType)
     End Function
 
@@ -479,7 +480,7 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.EmployeeSearch(szKey, arrFields, lClerkID, iMaxRecords)
     End Function
 
-    Public Function AddEmployeeTransaction(ByVal szKey As String, ByVal szTransGUID As String, ByVal szEmployeeID As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal lClerkID As Long, ByVal iSchemeNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal eTransType As PosLinkLoyaltyWebService.eNumTransType, ByVal dTransValue As Double, ByVal eValueType As PosLinkLoyaltyWebService.eNumValueType, ByVal iQty As Integer, ByVal szRuleGUID As String) As Global.SoapApis.Loyalty.AddEmployeeTransactionResult
+    Public Function AddEmployeeTransaction(ByVal szKey As String, ByVal szTransGUID As String, ByVal szEmployeeID As String, ByVal szLocation As String, ByVal iTillNo As Integer, ByVal lClerkID As Long, ByVal iSchemeNo As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal eTransType As SoapApis.PosLinkLoyaltyWebService.eNumTransType, ByVal dTransValue As Double, ByVal eValueType As SoapApis.PosLinkLoyaltyWebService.eNumValueType, ByVal iQty As Integer, ByVal szRuleGUID As String) As Global.SoapApis.Loyalty.AddEmployeeTransactionResult
         Return Me.m_objService.AddEmployeeTransaction(szKey, szTransGUID, szEmployeeID, szLocation, iTillNo, lClerkID, iSchemeNo, iDay, iMonth, iYear, iHour, iMin, iSec, eTransType, dTransValue, eValueType, iQty, szRuleGUID)
     End Function
 
@@ -495,7 +496,7 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.UseStamp(szKey, iDay, iMonth, iYear, lDatabaseID, lStampsUsed)
     End Function
 
-    Public Function CustomerSearch(ByVal szKey As String, ByVal arrSearchCriteria() As Global.SoapApis.Loyalty.SearchOptions, ByVal eSearchType As PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lFromCustomerNo As Long, ByVal iMaxRecs As Integer, ByVal bFilterByLocation As Boolean, ByVal bExactMatch As Boolean) As Global.SoapApis.Loyalty.CustomerSearchResult
+    Public Function CustomerSearch(ByVal szKey As String, ByVal arrSearchCriteria() As Global.SoapApis.Loyalty.SearchOptions, ByVal eSearchType As SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType, ByVal lFromCustomerNo As Long, ByVal iMaxRecs As Integer, ByVal bFilterByLocation As Boolean, ByVal bExactMatch As Boolean) As Global.SoapApis.Loyalty.CustomerSearchResult
         Return Me.m_objService.CustomerSearch(szKey, arrSearchCriteria, eSearchType, lFromCustomerNo, iMaxRecs, bFilterByLocation, bExactMatch)
     End Function
 
@@ -523,7 +524,7 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.PosLinkGetCardDetails(szKey, sCardNo, iBusDay, iBusMonth, iBusYear, bAllowAddCardIfNotFound, lClerkID)
     End Function
 
-    Public Function PosLinkGetCustomerCards(ByVal szKey As String, ByVal lCustomer As Long, ByVal bActiveOnly As Boolean, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal eSchemeType As PosLinkLoyaltyWebService.eNumSchemeType) As PosLinkLoyaltyWebService.cPosLinkGetCustomerCardsResult
+    Public Function PosLinkGetCustomerCards(ByVal szKey As String, ByVal lCustomer As Long, ByVal bActiveOnly As Boolean, ByVal iBusDay As Integer, ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal eSchemeType As SoapApis.PosLinkLoyaltyWebService.eNumSchemeType) As SoapApis.PosLinkLoyaltyWebService.cPosLinkGetCustomerCardsResult
         Return Me.m_objService.PosLinkGetCustomerCards(szKey, lCustomer, bActiveOnly, iBusDay, iBusMonth, iBusYear, eSchemeType)
     End Function
 
@@ -547,7 +548,7 @@ Public Class cPosLinkLoyaltySoapRequests
         Return Me.m_objService.AddNewCard(szKey, lClerkID, lCustomer, szCardNo, dPLUValue, lUsedSchemeNo, szSignUpCode, iDay, iMonth, iYear)
     End Function
 
-    Public Function GetSearchFields(ByVal szKey As String, ByVal eSearchType As PosLinkLoyaltyWebService.eCustomerSearchType) As Global.SoapApis.Loyalty.SearchOptions()
+    Public Function GetSearchFields(ByVal szKey As String, ByVal eSearchType As SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType) As Global.SoapApis.Loyalty.SearchOptions()
         Return Me.m_objService.GetSearchFields(szKey, eSearchType)
     End Function
 

@@ -409,7 +409,7 @@ Public Class cSendLoyaltyInfo
                                         End If
                                         ReDim Preserve m_arrLines(iLinePos)
                                         Dim objNewLine As New SoapApis.Loyalty.TransDetails
-                                        objNewLine.m_eLineType = SoapApis.Loyalty.eNumTransLineTypes.ltlPlu
+                                        objNewLine.m_eLineType = SoapApis.PosLinkLoyaltyWebService.eNumTransLineTypes.ltlPlu
                                         objNewLine.m_lOffset = objLine.Offset
                                         objNewLine.m_dQuantity = objLine.Quantity
                                         objNewLine.m_dSalValue = objLine.TotalValue
@@ -435,7 +435,7 @@ Public Class cSendLoyaltyInfo
                                         End If
                                         ReDim Preserve m_arrLines(iLinePos)
                                         Dim objNewLine As New SoapApis.Loyalty.TransDetails
-                                        objNewLine.m_eLineType = SoapApis.Loyalty.eNumTransLineTypes.ltlNeg
+                                        objNewLine.m_eLineType = SoapApis.PosLinkLoyaltyWebService.eNumTransLineTypes.ltlNeg
                                         objNewLine.m_lOffset = objLine.Offset
                                         objNewLine.m_dQuantity = objLine.Quantity
                                         objNewLine.m_dSalValue = objLine.TotalValue
@@ -454,7 +454,7 @@ Public Class cSendLoyaltyInfo
                                         End If
                                         ReDim Preserve m_arrLines(iLinePos)
                                         Dim objNewLine As New SoapApis.Loyalty.TransDetails
-                                        objNewLine.m_eLineType = SoapApis.Loyalty.eNumTransLineTypes.ltlVoucher
+                                        objNewLine.m_eLineType = SoapApis.PosLinkLoyaltyWebService.eNumTransLineTypes.ltlVoucher
                                         objNewLine.m_lOffset = objLine.Offset
                                         objNewLine.m_dQuantity = objLine.Quantity
                                         objNewLine.m_dSalValue = objLine.TotalValue
@@ -474,7 +474,7 @@ Public Class cSendLoyaltyInfo
                                         End If
                                         ReDim Preserve m_arrLines(iLinePos)
                                         Dim objNewLine As New SoapApis.Loyalty.TransDetails
-                                        objNewLine.m_eLineType = SoapApis.Loyalty.eNumTransLineTypes.ltlPayment
+                                        objNewLine.m_eLineType = SoapApis.PosLinkLoyaltyWebService.eNumTransLineTypes.ltlPayment
                                         objNewLine.m_lOffset = objLine.Offset
                                         objNewLine.m_dQuantity = objLine.Quantity
                                         objNewLine.m_dSalValue = objLine.TotalValue

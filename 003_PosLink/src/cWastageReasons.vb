@@ -31,7 +31,7 @@ Public Class cWastageReasons
         ' A Nothing reply means the request itself failed, so the error text comes from the
         ' requester's last exception.
         If Not objData Is Nothing Then
-            If objData.m_eErrorCode <> PosLink.PosLinkLoyaltyWebService.eNumErrorStatus.eError Then
+            If objData.m_eErrorCode <> SoapApis.Loyalty.eNumErrorStatus.eError Then
                 If Not objData.m_arrCodes Is Nothing Then
 
                     Dim objCodesRec As Global.SoapApis.Loyalty.CodesRec

@@ -131,7 +131,7 @@ Public Class frmRedeemEmployeePoints
         ' With no net change in points, the form closes as OK without calling the web service.
         If nTotalPointsUsed <> 0 Then
             Dim objReq As New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
-            Dim objResult As Loyalty.AddEmployeeTransactionResult = objReq.AddEmployeeTransaction(String.Empty, m_szEmployeeID, m_lClerkID, CInt(m_lSchemeNo), DateTime.Now, PosLinkLoyaltyWebService.eNumTransType.Redeem, PosLinkLoyaltyWebService.eNumValueType.Points, nTotalPointsUsed, 1, String.Empty)
+            Dim objResult As Loyalty.AddEmployeeTransactionResult = objReq.AddEmployeeTransaction(String.Empty, m_szEmployeeID, m_lClerkID, CInt(m_lSchemeNo), DateTime.Now, SoapApis.PosLinkLoyaltyWebService.eNumTransType.Redeem, SoapApis.PosLinkLoyaltyWebService.eNumValueType.Points, nTotalPointsUsed, 1, String.Empty)
             If objResult IsNot Nothing Then
                 If objResult.m_bError Then
                     ShowError("Error", objResult.m_szError)

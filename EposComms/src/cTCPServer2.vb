@@ -11,6 +11,10 @@ Public Class cTCPServer2
         ProfileUpdated
         RequestIsNewMaster
         SendBackupTracks
+        H_GET_STATUS
+        H_GET_ESN_RESP
+        S_GET_STATUS
+        RE_NEW_CARD
     End Enum
 
     Public Enum IRCKV2JobTypes

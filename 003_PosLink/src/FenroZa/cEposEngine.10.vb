@@ -230,8 +230,8 @@ Partial Public Class cEposEngine
                                                                          objCurrentClerk.ClerkID, _
                                                                          objTransItem.SchemeNoUsed, _
                                                                          Now, _
-                                                                         PosLinkLoyaltyWebService.eNumTransType.eBetweenCards, _
-                                                                         PosLinkLoyaltyWebService.eNumValueType.eCash, _
+                                                                         SoapApis.PosLinkLoyaltyWebService.eNumTransType.eBetweenCards, _
+                                                                         SoapApis.PosLinkLoyaltyWebService.eNumValueType.eCash, _
                                                                          objTransItem.TotalValue * -1, _
                                                                          1, _
                                                                          String.Empty)
@@ -292,8 +292,8 @@ Partial Public Class cEposEngine
                                                                          objCurrentClerk.ClerkID, _
                                                                          objTransItem.SchemeNoUsed, _
                                                                          Now, _
-                                                                         PosLinkLoyaltyWebService.eNumTransType.eError, _
-                                                                         PosLinkLoyaltyWebService.eNumValueType.ePoints, _
+                                                                         SoapApis.PosLinkLoyaltyWebService.eNumTransType.eError, _
+                                                                         SoapApis.PosLinkLoyaltyWebService.eNumValueType.ePoints, _
                                                                          objTransItem.CardPointsUsed, _
                                                                          1, _
                                                                          String.Empty)
@@ -550,8 +550,8 @@ Partial Public Class cEposEngine
                                                                              objCurrentClerk.ClerkID, _
                                                                              lSchemeID, _
                                                                              Now, _
-                                                                             PosLinkLoyaltyWebService.eNumTransType.eError, _
-                                                                             PosLinkLoyaltyWebService.eNumValueType.ePoints, _
+                                                                             SoapApis.PosLinkLoyaltyWebService.eNumTransType.eError, _
+                                                                             SoapApis.PosLinkLoyaltyWebService.eNumValueType.ePoints, _
                                                                              lTotalPointsToReinstate, _
                                                                              1, _
                                                                              String.Empty)

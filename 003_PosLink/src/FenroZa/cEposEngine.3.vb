@@ -159,7 +159,7 @@ Partial Public Class cEposEngine
             Dim szPhoneOrCardNo As String = String.Empty
             Dim objCustomerCache As cCustomerInfo = Nothing
 
-            Dim objSearchDialog As New frmLoyaltyCustomerSearch(PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, True, True, True)
+            Dim objSearchDialog As New frmLoyaltyCustomerSearch(SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, True, True, True)
             ' If the search dialog cannot initialise, a plain customer form is shown instead, in
             ' no update mode.
             If objSearchDialog.Init(m_ObjBaseForm, szPhoneOrCardNo) = True Then
@@ -172,8 +172,8 @@ Partial Public Class cEposEngine
                         Case frmLoyaltyCustomerSearch.eEditMode.eAddNew
 
                             Dim szSearchInfo As SoapApis.Loyalty.SearchOptions = objSearchDialog.SearchInfo
-                            Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
-                                                                     cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, szSearchInfo, False, PosLinkLoyaltyWebService.eUpdateMode.eInsert)
+                            Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
+                                                                     cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, szSearchInfo, False, SoapApis.PosLinkLoyaltyWebService.eUpdateMode.eInsert)
 
                             objAddEdit.ShowDialog(m_ObjBaseForm)
 
@@ -196,8 +196,8 @@ Partial Public Class cEposEngine
 
                                 If objCustomerCache Is Nothing = False Then
                                     objReturn.m_objCustomer = objCustomerCache
-                                    Dim objAddEdit As New frmCustomerAddEdit(objReturn.m_objCustomer, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
-cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, Nothing, False, PosLinkLoyaltyWebService.eUpdateMode.eUpdate)
+                                    Dim objAddEdit As New frmCustomerAddEdit(objReturn.m_objCustomer, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
+cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, Nothing, False, SoapApis.PosLinkLoyaltyWebService.eUpdateMode.eUpdate)
 
                                     objAddEdit.ShowDialog(m_ObjBaseForm)
 
@@ -239,8 +239,8 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, True, True, Nothing, 
                 End If
             Else
 
-                Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
-cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing, True, PosLinkLoyaltyWebService.eUpdateMode.eNone)
+                Dim objAddEdit As New frmCustomerAddEdit(Nothing, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, SoapApis.PosLinkLoyaltyWebService.eCustomerSearchType.SearchByPhoneNo, _
+cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing, True, SoapApis.PosLinkLoyaltyWebService.eUpdateMode.eNone)
 
                 objAddEdit.ShowDialog(m_ObjBaseForm)
 

@@ -66,16 +66,4 @@ Namespace PosLinkLedgerDepositWebService
 
     End Class
 
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Public Enum eNumEnabledOnPosSelection
-        _1
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkledgerdepositservice.example/")>  _
-    Public Enum eNumShowCompleteSelection
-        _TXT_YES
-    End Enum
-
 End Namespace

@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
+Imports SoapApis.PosLinkLoyaltyWebService
 
 Namespace PosLinkLoyaltyWebService
 
@@ -19,31 +20,6 @@ Namespace PosLinkLoyaltyWebService
 
         Public Sub New()
             MyBase.New()
-        End Sub
-
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/Url", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Sub Url()
-            Me.Invoke("Url", New Object() {})
-        End Sub
-
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/UserAgent", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Sub UserAgent()
-            Me.Invoke("UserAgent", New Object() {})
-        End Sub
-
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/Timeout", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Sub Timeout()
-            Me.Invoke("Timeout", New Object() {})
-        End Sub
-
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/SendChunked", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Sub SendChunked()
-            Me.Invoke("SendChunked", New Object() {})
-        End Sub
-
-        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/KeepAliveService", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Sub KeepAliveService()
-            Me.Invoke("KeepAliveService", New Object() {})
         End Sub
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/CheckCompanyCode", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
@@ -215,9 +191,10 @@ Namespace PosLinkLoyaltyWebService
         End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/GetSearchFields", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Sub GetSearchFields(ByVal szKey As String, ByVal eSearchType As eCustomerSearchType)
-            Me.Invoke("GetSearchFields", New Object() {szKey, eSearchType})
-        End Sub
+        Public Function GetSearchFields(ByVal szKey As String, ByVal eSearchType As eCustomerSearchType) As Global.SoapApis.Loyalty.SearchOptions()
+            Dim results() As Object = Me.Invoke("GetSearchFields", New Object() {szKey, eSearchType})
+            Return CType(results(0), Global.SoapApis.Loyalty.SearchOptions())
+        End Function
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkloyaltywebservice.example/GetAddressFromPostCode", RequestNamespace:="http://poslinkloyaltywebservice.example/", ResponseNamespace:="http://poslinkloyaltywebservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function GetAddressFromPostCode(ByVal szPostCode As String, ByVal bLngLatOnly As Boolean) As Global.SoapApis.Loyalty.AddressResult
@@ -256,123 +233,5 @@ Namespace PosLinkLoyaltyWebService
         End Function
 
     End Class
-
-
-
-
-
-
-
-
-
-
-
-
-
-
-
-
-
-
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Partial Public Class cGivexProcResult
-    End Class
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Partial Public Class cPosLinkGetCustomerCardsResult
-    End Class
-
-
-
-
-
-
-
-
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eCustomerSearchType
-        BySiteAndCustomerID
-        SearchByPhoneNo
-        eNetLoyaltyCustomer
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eNumErrorStatus
-        eError
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eNumMandatoryType
-        Client
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eNumSchemeType
-        Matrix
-        SB360
-        SpentToPoints
-        TPS
-        Unknown
-        eBarcodeReduction
-        eCash
-        eCashFreeSpend
-        eDays
-        eMultiStampSchemeType
-        eNoLoyaltyScheme
-        eNone
-        ePMS
-        ePoints
-        eRewardPoints
-        eSchemeCentral
-        eSpend_over_X
-        eStamps
-        eStreet_cred_Points
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eNumTransLineTypes
-        GOODS
-        ltlNeg
-        ltlPayment
-        ltlPlu
-        ltlVoucher
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eNumTransType
-        Redeem
-        eBetweenCards
-        eError
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eNumValueType
-        Points
-        eCash
-        ePoints
-    End Enum
-
-    <System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkloyaltywebservice.example/")>  _
-    Public Enum eUpdateMode
-        NewCustomer
-        eCustomerAddEdit
-        eInsert
-        eNone
-        eUpdate
-    End Enum
 
 End Namespace

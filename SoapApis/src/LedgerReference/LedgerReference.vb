@@ -85,6 +85,10 @@ Namespace LedgerReference
         eTopUp
     End Enum
 
+    Public Enum eNumEnabledOnPosSelection
+        _1
+    End Enum
+
     Public Enum eNumErrorStatus
         eNone = 0
         eOK = 0
@@ -95,6 +99,10 @@ Namespace LedgerReference
         [Error] = 3
         NotOk = 4
         Status_Errors = 5
+    End Enum
+
+    Public Enum eNumShowCompleteSelection
+        _TXT_YES
     End Enum
 
     Public Enum enumLedgerDepositListMode

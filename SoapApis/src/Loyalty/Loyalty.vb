@@ -324,7 +324,7 @@ Namespace Loyalty
         Public m_dtStartDate As Date
         Public m_dValue As Double
         Public m_eRuleType As eSpendRuleType
-        Public m_eValueType As eNumValueType
+        Public m_eValueType As PosLinkLoyaltyWebService.eNumValueType
     End Class
 
     Public Class TextItem
@@ -341,7 +341,7 @@ Namespace Loyalty
         Public m_dQuantity As Double
         Public m_dSalValue As Double
         Public m_dStockQty As Double
-        Public m_eLineType As eNumTransLineTypes
+        Public m_eLineType As PosLinkLoyaltyWebService.eNumTransLineTypes
         Public m_iModifier As Integer
         Public m_iPriceLevel As Integer
         Public m_iSeatingArea As Integer
@@ -380,18 +380,7 @@ Namespace Loyalty
         NoError = 0
         NumErrOK = 0
         Success = 0
-    End Enum
-
-    Public Enum eNumTransLineTypes
-        ltlNeg
-        ltlPayment
-        ltlPlu
-        ltlVoucher
-    End Enum
-
-    Public Enum eNumValueType
-        eCash
-        ePoints
+        eError = 1
     End Enum
 
     Public Enum ePeriodType

@@ -9,6 +9,12 @@ Namespace PosLinkLoyaltyWebService
         Public m_lAdjustmentNo As Long
     End Class
 
+    Public Class cGivexProcResult
+    End Class
+
+    Public Class cPosLinkGetCustomerCardsResult
+    End Class
+
     Public Class cSmallEmployeeRec
     End Class
 
@@ -21,16 +27,52 @@ Namespace PosLinkLoyaltyWebService
         ePlayLinkNo
         ePMS_CardInfo
         Telephone
+        BySiteAndCustomerID
+        SearchByPhoneNo
+        eNetLoyaltyCustomer
+    End Enum
+
+    Public Enum eNumMandatoryType
+        Client
+    End Enum
+
+    Public Enum eNumSchemeType
+        Matrix
+        SB360
+        SpentToPoints
+        TPS
+        Unknown
+        eBarcodeReduction
+        eCash
+        eCashFreeSpend
+        eDays
+        eMultiStampSchemeType
+        eNoLoyaltyScheme
+        eNone
+        ePMS
+        ePoints
+        eRewardPoints
+        eSchemeCentral
+        eSpend_over_X
+        eStamps
+        eStreet_cred_Points
     End Enum
 
     Public Enum eNumTransLineTypes
         GOODS
+        ltlNeg
+        ltlPayment
+        ltlPlu
+        ltlVoucher
     End Enum
 
     Public Enum eNumTransType
         eEmployeeRewards
         eSale
         Used
+        Redeem
+        eBetweenCards
+        eError
     End Enum
 
     Public Enum eNumValueType
@@ -38,6 +80,8 @@ Namespace PosLinkLoyaltyWebService
         eCreditPoints
         eMoney
         Points
+        eCash
+        ePoints
     End Enum
 
     Public Enum eUpdateMode
@@ -51,6 +95,9 @@ Namespace PosLinkLoyaltyWebService
         eFullUpdate = 7
         eNormal = 8
         eUpdate = 9
+        NewCustomer = 10
+        eCustomerAddEdit = 11
+        eInsert = 12
     End Enum
 
 End Namespace
