@@ -67,7 +67,7 @@ Partial Public Class cEposEngine
                 Dim cGetCheckedInRoomsResult As SoapApis.RoomsReference.cGetCheckedInRoomsResult = Nothing
                 Dim lSiteId As Integer
 
-                lSiteId = mainModule.StringToInt(objRoomSiteId.SiteId)
+                lSiteId = StringToInt(objRoomSiteId.SiteId)
 
                 ' This system uses the global web-service credentials. The other branches take
                 ' their URL, timeout and credentials from the room site record.
@@ -651,8 +651,8 @@ Partial Public Class cEposEngine
         Dim lRoomNo As Integer
         Dim cGetRoomInfoResult As SoapApis.RoomsReference.cGetRoomInfoResult = Nothing
 
-        lSiteId = mainModule.StringToInt(objRetValue.SiteID)
-        lRoomNo = mainModule.StringToInt(objRetValue.RoomNo)
+        lSiteId = StringToInt(objRetValue.SiteID)
+        lRoomNo = StringToInt(objRetValue.RoomNo)
         cGetRoomInfoResult = cRoomRequest.GetRoomInfo(lSiteId, lRoomNo)
 
         If cGetRoomInfoResult IsNot Nothing Then
@@ -736,7 +736,7 @@ Partial Public Class cEposEngine
 
         Dim rmInfo As SoapApis.TelvoLio.RoomInfo = Nothing
         Dim lSiteId As Integer = StringToInt(objRetValue.SiteID)
-        Dim lRoomNo As Integer = mainModule.StringToInt(objRetValue.RoomNo)
+        Dim lRoomNo As Integer = StringToInt(objRetValue.RoomNo)
 
         rmInfo = lochsAndGlen.GetRoomInfo(lRoomNo, lSiteId)
 

@@ -494,7 +494,7 @@ Partial Public Class cEposEngine
         Else
 
             m_objHelpCall = New frmHelpCall("", cUsrTxt.Txt("Help Requested"))
-            m_objHelpCall.ButtonText(1) = cUsrTxt.Txt("Cancel")
+            m_objHelpCall.ButtonText(1, cUsrTxt.Txt("Cancel"))
             Me.SendUDPHelpCall(m_objHelpCall.SessionGUID, cUsrTxt.Txt("Request From Terminal #1", gblOptions.cThisECR.EcrNo), cUsrTxt.Txt("Assistance Required"), False, False, cTransItem.eAddSource.Manual)
             m_objHelpCall.ShowDialog(m_ObjBaseForm)
             ' If nobody acknowledged the call, a cancel goes out carrying only the session GUID.

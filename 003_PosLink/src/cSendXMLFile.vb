@@ -45,7 +45,7 @@ Public Class cSendXMLFile
         If objRes IsNot Nothing Then
             If objRes.m_bTLSError Then
                 EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.SendTransXML, "Falling Back To Proxy")
-                Dim objSend As New cEPOSFileImportRequests(m_szCompanyCode, m_szLocation, gblOptions.GetOption.WebServiceUserName, gblOptions.GetOption.WebServicePassword, m_objThisEcr, m_szAppPath, m_szVersionString, gblOptions.objProxyDetails)
+                Dim objSend As New cEPOSFileImportRequests(m_szCompanyCode, m_szLocation, EposDatabase.cGlobalOptions.GetOption.WebServiceUserName, EposDatabase.cGlobalOptions.GetOption.WebServicePassword, m_objThisEcr, m_szAppPath, m_szVersionString, gblOptions.objProxyDetails)
                 objRes = objSend.ProxyRequest(objRes.m_szMethodUsed, objRes.m_szURLUsed, objRes.m_objHeaders, objRes.m_szDataToPostUsed, objRes.m_szContentTypeUsed, objRes.m_szAccecptUsed)
                 objSend.Dispose()
                 objSend = Nothing

@@ -46,6 +46,37 @@ Public Class frmAddTableRange
         AddHandler Me.OnOKPressed, AddressOf frmForm_OnOKPressed
     End Sub
 
+    ''' <summary>
+    ''' Stores the range: the row with this ID is changed, or a new row is added to the area when
+    ''' none has it (a new range opens with ID -1). A first table past the last keeps the form open.
+    ''' </summary>
+    Private Sub frmForm_OnOKPressed(ByVal sender As Object, ByVal e As frmProgramBase.ProgramOKEventArgs)
+        Dim lTableFrom As Long = cUtilities.StringToLong(txtTableFrom.Text)
+        Dim lTableTo As Long = cUtilities.StringToLong(txtTableTo.Text)
+        If lTableFrom > lTableTo Then
+            ShowError("Error", cUsrTxt.Txt("Table From Must Not Be After Table To"))
+            e.Cancel = True
+            Exit Sub
+        End If
+
+        ' Every row is read and the one with this ID looked for, so the query carries no value.
+        m_rstSeatingAreaZones.Find(String.Empty, False)
+        While m_rstSeatingAreaZones.EOF = False AndAlso m_rstSeatingAreaZones.LongValue("ID") <> m_ID
+            m_rstSeatingAreaZones.MoveNext()
+        End While
+        If m_rstSeatingAreaZones.EOF Then
+            m_rstSeatingAreaZones.AddNew()
+            m_rstSeatingAreaZones.SetFields("AreaNo", m_lAreaNo)
+        Else
+            m_rstSeatingAreaZones.Edit()
+        End If
+        m_rstSeatingAreaZones.SetFields("TableFrom", lTableFrom)
+        m_rstSeatingAreaZones.SetFields("TableTo", lTableTo)
+        m_rstSeatingAreaZones.Update()
+        m_rstSeatingAreaZones.Close()
+        m_rstSeatingAreaZones.RemoveCacheRec(m_ID)
+    End Sub
+
     Private Sub frmAddTableRange_OnDeletePressed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.OnDeletePressed
         ' Removes every row whose ID matches m_ID.
         m_rstSeatingAreaZones.DeleteALL("ID=" & m_ID)

@@ -1,4 +1,5 @@
 Imports EposDatabase
+Imports PosLink.cKeyboardInput
 
 Public Class frmAllocateClerkDevice
     Inherits frmPopupBase

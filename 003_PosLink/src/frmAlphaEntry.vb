@@ -247,7 +247,7 @@ Public Class frmAlphaEntry
         KeyPadControl1.MaxEntryLength = iMaxLen
     End Sub
 
-    Public Sub New(ByVal szTitle As String, ByVal SwipeType As cMagCardConfig.eNumCardTypes, ByVal iMaxEntryLength As Integer, ByVal bShowQtyButton As Boolean, ByVal bAddSpace As Boolean, ByVal bESCIsBackSpace As Boolean, ByVal bShowFullKeyboard As Boolean)
+    Public Sub New(ByVal szTitle As String, ByVal SwipeType As cMagCardConfig.eNumCardTypes, ByVal iMaxEntryLength As Integer, ByVal bShowQtyButton As Boolean, ByVal bAddSpace As Boolean, Optional ByVal bESCIsBackSpace As Boolean = False, Optional ByVal bShowFullKeyboard As Boolean = False)
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()

@@ -96,7 +96,7 @@ Partial Public Class frmBase
                     ' handler before the result is set and is swallowed by the Try around
                     ' HandleCopyDataMsg in WndProc.
                     Case "READBIOTEMPLATES"
-                        cEposEngine.ReadBioTemplates()
+                        cBioMetric.ReadBioTemplates()
                     Case "READBACKGROUNDIMAGES"
                         ReadBackGroundImage()
                     Case "RECACHE"
@@ -239,6 +239,7 @@ Partial Public Class frmBase
                     ' Windows can send this query more than once, for example when a shutdown is
                     ' cancelled and retried. The flag makes StoreTrackOnExit run at most once per
                     ' process, and only when a transaction is open.
+                    mainModule.CurrentServer.SystemShuttingDown = True
                     If m_bQueryEndSessionDone = False Then
                         m_bQueryEndSessionDone = True
                         If m_ProcessKeys IsNot Nothing AndAlso gblOptions.objCurrentTransaction Is Nothing = False Then
@@ -513,6 +514,7 @@ Partial Public Class frmBase
             If Not m_bRunning Then Exit Sub
             m_bRunning = False
         End SyncLock
+        mainModule.CurrentServer.SystemShuttingDown = True
 
         cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "ExitApp " & eType.ToString())
         CloseSplashScreen()

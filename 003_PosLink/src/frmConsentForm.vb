@@ -256,6 +256,6 @@ Public Class frmConsentForm
     End Sub
 
     Private Sub frmPluNotes_OnPrintButtonPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.OnPrintButtonPressed
-        PrintPLUNotes(m_objClerkRec, True, ReportView1, gblOptions.cThisECR)
+        cPrinting.PrintPLUNotes(m_objClerkRec, True, ReportView1, gblOptions.cThisECR, cPrinterTextHead.eNumTextType.eNone, cPrinterTextHead.eNumTextType.eNone)
     End Sub
 End Class

@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports CustomControl
 Imports EposDatabase
+Imports EposDatabase.cUtilities
 
 Public Class frmEndOfSession
 

@@ -58,6 +58,18 @@ Public Class frmEnquiry
         eInterVals = 40
         ePagers = 41
         eRefusalReasons = 42
+        eCustomerPaymentTypeEnquiry = 43
+        ePaid_InOut_Enquiry = 44
+        eDeposit_WithDraw_Enquiry = 45
+        eTCDepositWithDrawEnquiry = 46
+        eDiscountRateEnquiry = 47
+        eGroupEnquiry = 48
+        eMealGroupEnquiry = 49
+        eStaffClerkEnquiry = 50
+        eMemberClubsEnquiry = 51
+        eMemberStatusEnquiry = 52
+        eMemberGroupEnquiry = 53
+        eSurchargeEnquiry = 54
 
     End Enum
 

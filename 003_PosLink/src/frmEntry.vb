@@ -359,8 +359,18 @@ Public Class frmEntry
     End Sub
 
 
-    Public Sub New(ByVal szTitle As String, ByVal SwipeType As cMagCardConfig.eNumCardTypes, _
-                   ByVal iMaxEntryLength As Integer, ByVal bShowQtyButton As Boolean, ByVal bSwipeOnly As Boolean, ByVal szSwipeText As String)
+    ''' <summary>
+    ''' The longest entry of a number of the kind named (the digits its largest value takes), for
+    ''' callers that pass a kind of number as the entry length.
+    ''' </summary>
+    Public Enum eNumeric
+        [Integer] = 10
+        [Long] = 19
+        [Decimal] = 29
+    End Enum
+
+    Public Sub New(ByVal szTitle As String, Optional ByVal SwipeType As cMagCardConfig.eNumCardTypes = cMagCardConfig.eNumCardTypes.eNone, _
+                   Optional ByVal iMaxEntryLength As Integer = 0, Optional ByVal bShowQtyButton As Boolean = False, Optional ByVal bSwipeOnly As Boolean = False, Optional ByVal szSwipeText As String = "")
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()

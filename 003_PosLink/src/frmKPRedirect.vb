@@ -411,7 +411,7 @@ Public Class frmKPRedirect
                             Else
                                 ' Local Receipt yields -1 here, from the record built in
                                 ' ConstructControls.
-                                iSetKitchenNo = CType(objItem.m_objItemData, EposDatabase.cPrintersRec).m_lPrinterNo
+                                iSetKitchenNo = CInt(CType(objItem.m_objItemData, EposDatabase.cPrintersRec).m_lPrinterNo)
                             End If
                         End If
                         iDefaultKitchNo = m_rstKPKVOptions.DefaultMapping(cKPKVOptions.ePrinterRecType.ePrinter, i)
@@ -420,7 +420,7 @@ Public Class frmKPRedirect
                             If objItem.m_objItemData Is Nothing Then
                                 iSetKitchenNo = 0
                             Else
-                                iSetKitchenNo = CType(objItem.m_objItemData, EposDatabase.cKitchenVideoRec).m_lKVNo
+                                iSetKitchenNo = CInt(CType(objItem.m_objItemData, EposDatabase.cKitchenVideoRec).m_lKVNo)
                             End If
                         End If
                         iDefaultKitchNo = m_rstKPKVOptions.DefaultMapping(cKPKVOptions.ePrinterRecType.eKitchenVideo, i)
@@ -492,7 +492,7 @@ Public Class frmKPRedirect
                                     If objItem.m_objItemData Is Nothing Then
                                         iKPKVNo = 0
                                     Else
-                                        iKPKVNo = CType(objItem.m_objItemData, EposDatabase.cPrintersRec).m_lPrinterNo
+                                        iKPKVNo = CInt(CType(objItem.m_objItemData, EposDatabase.cPrintersRec).m_lPrinterNo)
                                     End If
                                 End If
                             Case eKPKVType.eKV
@@ -500,7 +500,7 @@ Public Class frmKPRedirect
                                     If objItem.m_objItemData Is Nothing Then
                                         iKPKVNo = 0
                                     Else
-                                        iKPKVNo = CType(objItem.m_objItemData, EposDatabase.cKitchenVideoRec).m_lKVNo
+                                        iKPKVNo = CInt(CType(objItem.m_objItemData, EposDatabase.cKitchenVideoRec).m_lKVNo)
                                     End If
                                 End If
                         End Select

@@ -111,7 +111,7 @@ Public Class frmListSelection
     ''' iMinEntrysForButtons entries, otherwise leaves the list showing. Entries whose text in
     ''' column iItemToShow is empty get no button.
     ''' </summary>
-    Public Sub SetDisplayType(ByVal iMinEntrysForButtons As Integer, ByVal bWantCancel As Boolean, ByVal iItemToShow As Integer, ByVal iMaxButtonCols As Integer)
+    Public Sub SetDisplayType(ByVal iMinEntrysForButtons As Integer, ByVal bWantCancel As Boolean, ByVal iItemToShow As Integer, Optional ByVal iMaxButtonCols As Integer = 0)
         If RoundedListview1.ItemsCount <= iMinEntrysForButtons Then
             RoundedListview1.Visible = False
 

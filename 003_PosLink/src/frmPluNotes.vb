@@ -91,7 +91,7 @@ Public Class frmPluNotes
         ReportView1.DefaultTextColor = cGlobalOptions.GetOption.JournalTextColour
         ReportView1.BackColor = cGlobalOptions.GetOption.JournalBackGroundColour
 
-        ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth - 200, StringAlignment.Center, 12, szFontName)
+        ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth - 200, StringAlignment.Center, 12, szFontName))
 
         If Not objHeaderRec Is Nothing AndAlso Not objHeaderRec.m_szDeliveryInstructions Is Nothing AndAlso objHeaderRec.m_szDeliveryInstructions.Length > 0 Then
             ' Instructions are split on LF only; each piece is then wrapped to the measured width.
@@ -279,7 +279,7 @@ ShowFile:
         ReportView1.DefaultTextColor = cGlobalOptions.GetOption.JournalTextColour
         ReportView1.BackColor = cGlobalOptions.GetOption.JournalBackGroundColour
 
-        ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth - 200, StringAlignment.Center, 12, szFontName)
+        ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth - 200, StringAlignment.Center, 12, szFontName))
         ReportView1.AddHeading(cUsrTxt.Txt("Nutrition For") & " " & m_objServiceRes.m_szPluDesc, cGlobalOptions.GetOption.m_ReportFontName)
 
         Dim arrLines() As String
@@ -335,7 +335,7 @@ ShowFile:
         ' arrPluAllergens and arrPluDietSuit further down instead.
         If (m_objFlags.GetFlag(FunctionFlags.cNutritionInfo.Flags.ShowAllergenAndDietry)) Then
             If cGlobalOptions.GetOption.m_eAllergenAndDietarySuitabilityMethod = cOptionsRec.eAllergenAndDietarySuitabilityMethod.cbRadio Then
-                ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName)
+                ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName))
 
                 ReDim arrLines(0)
                 Select Case m_objServiceRes.m_eSystem
@@ -352,7 +352,7 @@ ShowFile:
                     Case SoapApis.EposDataImport.enumNutSystem.cbUK
                         ' Show Allergens as text in group
                         If Not m_objServiceRes.m_arrRecs Is Nothing Then
-                            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Near, 10, szFontName)
+                            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Near, 10, szFontName))
                             For Each objThisRec As SoapApis.EposDataImport.cNutritionInfoRec In m_objServiceRes.m_arrRecs
                                 Dim objMLine As CustomControl.modColorFunctions.MeasureStringExtend_Struct = CustomControl.modColorFunctions.MeasureStringExtendEx(objG, objThisRec.m_sDescription, CustomControl.cFonts.GetFont(szFontName, 10, FontStyle.Regular), objFontSize.Width - 50, " ", ",", ".")
                                 If Not objMLine.arrLines Is Nothing Then
@@ -367,13 +367,13 @@ ShowFile:
                     Case Else
                         ' Use icons as text below line headed 'Dietary Requirement (US)
                         If Not m_objServiceRes.m_arrRecs Is Nothing Then
-                            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 10, szFontName)
+                            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 10, szFontName))
                             ReDim arrLines(0)
                             ReportView1.AddLine(Nothing, CustomControl.ReportViewLine.enumPrinterLineTypes.ptSpacer)
                             arrLines(0) = "Dietary Requirements"
                             lGroupLine = ReportView1.AddLine(arrLines, objCenter, szFontName, 10, FontStyle.Bold, Color.Red, CustomControl.ReportViewLine.enumPrinterLineTypes.ptText, False)
-                            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
-                            ReportView1.ColInfo(2) = New CustomControl.ReportViewCol(-1, objFontSize.Width - 100, StringAlignment.Near, 10, szFontName)
+                            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
+                            ReportView1.ColInfo(2, New CustomControl.ReportViewCol(-1, objFontSize.Width - 100, StringAlignment.Near, 10, szFontName))
 
                             For Each objThisRec As SoapApis.EposDataImport.cNutritionInfoRec In m_objServiceRes.m_arrRecs
                                 ReDim arrLines(1)
@@ -409,10 +409,10 @@ ShowFile:
             If m_objFlags.GetFlag(FunctionFlags.cNutritionInfo.Flags.IncludeNutritionals) Then
                 ' Four columns of 150, 100, 100 and 100 pixels: description, total, per 100 g and
                 ' RI%.
-                ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 150, StringAlignment.Near, 10, szFontName)
-                ReportView1.ColInfo(2) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
-                ReportView1.ColInfo(3) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
-                ReportView1.ColInfo(4) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
+                ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 150, StringAlignment.Near, 10, szFontName))
+                ReportView1.ColInfo(2, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
+                ReportView1.ColInfo(3, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
+                ReportView1.ColInfo(4, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
 
                 ReDim arrLines(3)
                 Dim arrAlign(3) As StringAlignment
@@ -430,10 +430,10 @@ ShowFile:
 
                 lGroupLine = ReportView1.AddLine(arrLines, arrAlign, szFontName, 10, FontStyle.Bold, Color.Red, CustomControl.ReportViewLine.enumPrinterLineTypes.ptText, False)
 
-                ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 150, arrAlign(0), 10, szFontName)
-                ReportView1.ColInfo(2) = New CustomControl.ReportViewCol(-1, 100, arrAlign(1), 10, szFontName)
-                ReportView1.ColInfo(3) = New CustomControl.ReportViewCol(-1, 100, arrAlign(2), 10, szFontName)
-                ReportView1.ColInfo(4) = New CustomControl.ReportViewCol(-1, 100, arrAlign(3), 10, szFontName)
+                ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 150, arrAlign(0), 10, szFontName))
+                ReportView1.ColInfo(2, New CustomControl.ReportViewCol(-1, 100, arrAlign(1), 10, szFontName))
+                ReportView1.ColInfo(3, New CustomControl.ReportViewCol(-1, 100, arrAlign(2), 10, szFontName))
+                ReportView1.ColInfo(4, New CustomControl.ReportViewCol(-1, 100, arrAlign(3), 10, szFontName))
 
                 For Each objThisRec As SoapApis.EposDataImport.cPLUNutritionRec In m_objServiceRes.m_arrPLUNutritionRec
                     ReDim arrLines(3)
@@ -464,14 +464,14 @@ ShowFile:
         End If
 
         If Not m_objServiceRes.m_arrNutRecs Is Nothing AndAlso m_objFlags.GetFlag(FunctionFlags.cNutritionInfo.Flags.IncludeNutritionals) Then
-            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName)
+            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName))
             ReDim arrLines(0)
 
             arrLines(0) = "Nutrition"
             lGroupLine = ReportView1.AddLine(arrLines, szFontName, 10, FontStyle.Bold, Color.Red, CustomControl.ReportViewLine.enumPrinterLineTypes.ptText, False)
 
-            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 300, StringAlignment.Near, 10, szFontName)
-            ReportView1.ColInfo(2) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Far, 10, szFontName)
+            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 300, StringAlignment.Near, 10, szFontName))
+            ReportView1.ColInfo(2, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Far, 10, szFontName))
             For Each objThisRec As SoapApis.EposDataImport.cProdNutRec In m_objServiceRes.m_arrNutRecs
                 If Not objThisRec Is Nothing Then
                     ReDim arrLines(1)
@@ -484,21 +484,21 @@ ShowFile:
         End If
         If Not m_objServiceRes.m_arrProductNutritionRec Is Nothing AndAlso m_objServiceRes.m_arrProductNutritionRec.Length > 0 Then
             If m_objFlags.GetFlag(FunctionFlags.cNutritionInfo.Flags.GetProductNutrition) Then
-                ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName)
+                ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName))
                 ReDim arrLines(0)
 
                 arrLines(0) = "Product Nutrition"
                 lGroupLine = ReportView1.AddLine(arrLines, szFontName, 10, FontStyle.Bold, Color.Red, CustomControl.ReportViewLine.enumPrinterLineTypes.ptText, False)
 
                 For Each objThisRec As SoapApis.EposDataImport.cProductNutritionRec In m_objServiceRes.m_arrProductNutritionRec
-                    ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName)
+                    ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName))
                     ReDim arrLines(0)
 
                     arrLines(0) = objThisRec.m_szDescription
                     lGroupLine = ReportView1.AddLine(arrLines, szFontName, 10, FontStyle.Bold, Color.Red, CustomControl.ReportViewLine.enumPrinterLineTypes.ptText, False)
                     If Not objThisRec.m_arrNutRecs Is Nothing AndAlso objThisRec.m_arrNutRecs.Length > 0 Then
-                        ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 300, StringAlignment.Near, 10, szFontName)
-                        ReportView1.ColInfo(2) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
+                        ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 300, StringAlignment.Near, 10, szFontName))
+                        ReportView1.ColInfo(2, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
                         For Each objNutritonal As SoapApis.EposDataImport.cProdNutRec In objThisRec.m_arrNutRecs
                             If Not objNutritonal Is Nothing Then
                                 ReDim arrLines(1)
@@ -513,8 +513,8 @@ ShowFile:
                     End If
                     If Not objThisRec.m_arrRecs Is Nothing Then
                         If objThisRec.m_arrRecs.Length > 0 Then
-                            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
-                            ReportView1.ColInfo(2) = New CustomControl.ReportViewCol(-1, objFontSize.Width - 100, StringAlignment.Near, 10, szFontName)
+                            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
+                            ReportView1.ColInfo(2, New CustomControl.ReportViewCol(-1, objFontSize.Width - 100, StringAlignment.Near, 10, szFontName))
 
                             For Each objAllergen As SoapApis.EposDataImport.cNutritionInfoRec In objThisRec.m_arrRecs
                                 ReDim arrLines(1)
@@ -535,7 +535,7 @@ ShowFile:
         End If
 
         If Not m_objServiceRes.m_arrBreakDownRecs Is Nothing AndAlso m_objFlags.GetFlag(FunctionFlags.cNutritionInfo.Flags.IncludeIngredients) Then
-            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName)
+            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName))
             ReDim arrLines(0)
 
             arrLines(0) = "Ingredients"
@@ -545,7 +545,7 @@ ShowFile:
             ' size with unit.
             Select Case m_objServiceRes.m_eSystem
                 Case SoapApis.EposDataImport.enumNutSystem.cbUK
-                    ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Near, 8, szFontName)
+                    ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Near, 8, szFontName))
                     For Each objThisRec As SoapApis.EposDataImport.cBreakDownRec In m_objServiceRes.m_arrBreakDownRecs
                         If Not objThisRec Is Nothing Then
                             ReDim arrLines(0)
@@ -567,9 +567,9 @@ ShowFile:
                     Next
 
                 Case Else
-                    ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 200, StringAlignment.Near, 10, szFontName)
-                    ReportView1.ColInfo(2) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
-                    ReportView1.ColInfo(3) = New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName)
+                    ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 200, StringAlignment.Near, 10, szFontName))
+                    ReportView1.ColInfo(2, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
+                    ReportView1.ColInfo(3, New CustomControl.ReportViewCol(-1, 100, StringAlignment.Near, 10, szFontName))
 
                     For Each objThisRec As SoapApis.EposDataImport.cBreakDownRec In m_objServiceRes.m_arrBreakDownRecs
                         If Not objThisRec Is Nothing Then
@@ -600,7 +600,7 @@ ShowFile:
 
         If (m_objFlags.GetFlag(FunctionFlags.cNutritionInfo.Flags.PluAllergens)) Then
             If cGlobalOptions.GetOption.m_eAllergenAndDietarySuitabilityMethod = cOptionsRec.eAllergenAndDietarySuitabilityMethod.cbCheckboxes Then
-                ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName)
+                ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName))
                 ReDim arrLines(0)
 
                 arrLines(0) = "PLU Allergens"
@@ -619,7 +619,7 @@ ShowFile:
         End If
         If (m_objFlags.GetFlag(FunctionFlags.cNutritionInfo.Flags.PluDietarySuitability)) Then
             If cGlobalOptions.GetOption.m_eAllergenAndDietarySuitabilityMethod = cOptionsRec.eAllergenAndDietarySuitabilityMethod.cbCheckboxes Then
-                ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName)
+                ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, objFontSize.Width, StringAlignment.Center, 8, szFontName))
                 ReDim arrLines(0)
 
                 arrLines(0) = "PLU Dietary Suitability"
@@ -712,10 +712,10 @@ ShowFile:
             ReportView1.DefaultTextColor = cGlobalOptions.GetOption.JournalTextColour
             ' The same colours are set again just before the heading is added.
             ReportView1.BackColor = cGlobalOptions.GetOption.JournalBackGroundColour
-            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, 200, StringAlignment.Near, 8, szFontName)
+            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, 200, StringAlignment.Near, 8, szFontName))
             ReportView1.AddHeading(cUsrTxt.Txt("Notes For") & " " & objPluRec.Description, cGlobalOptions.GetOption.m_ReportFontName)
             ' A single full-width, centred column holds the picture.
-            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth, StringAlignment.Center, 10, szFontName)
+            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth, StringAlignment.Center, 10, szFontName))
 
             ' Try and draw image to scale
             Dim lOW As Integer = 0
@@ -799,7 +799,7 @@ ShowFile:
 
             ReportView1.DefaultTextColor = cGlobalOptions.GetOption.JournalTextColour
             ReportView1.BackColor = cGlobalOptions.GetOption.JournalBackGroundColour
-            ReportView1.ColInfo(1) = New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth, StringAlignment.Center, 12, szFontName)
+            ReportView1.ColInfo(1, New CustomControl.ReportViewCol(-1, ReportView1.ViewWidth, StringAlignment.Center, 12, szFontName))
 
             Dim arrLines() As String
             Dim arrAlign() As StringAlignment

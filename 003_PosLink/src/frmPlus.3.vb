@@ -10,7 +10,8 @@ Partial Public Class frmPlus
 
 
 #Region "Declares"
-
+    ''' <summary>Set once SetControls has filled the lists.</summary>
+    Private m_bControlsSet As Boolean
 #End Region
 
 
@@ -662,5 +663,358 @@ Partial Public Class frmPlus
 
 #End Region
 
+
+#Region "Prices, lists and allergens"
+
+    ''' <summary>
+    ''' Shows the cached prices of the selected price level (level 1 with none selected); a level
+    ''' with no cached record shows empty fields.
+    ''' </summary>
+    Private Sub InitPrices()
+        Dim recPrice As cPluPricesRec = Nothing
+        Dim objItem As ComboBoxExItem = CType(Me.comPriceLevel.SelectedItem, ComboBoxExItem)
+        If objItem Is Nothing Then
+            m_iCurrentPriceLevel = 1
+        Else
+            m_iCurrentPriceLevel = cUtilities.ObjectToInt(objItem.ItemData)
+        End If
+
+        If m_arrPricesCache.ContainsKey(m_iCurrentPriceLevel) Then
+            recPrice = CType(m_arrPricesCache.Item(m_iCurrentPriceLevel), cPluPricesRec)
+        End If
+
+        If recPrice IsNot Nothing Then
+            Me.txtModPrice1.Text = Format(recPrice.Price(ePluModifiers.Modifier1), "#0.00")
+            Me.txtModPrice2.Text = Format(recPrice.Price(ePluModifiers.Modifier2), "#0.00")
+            Me.txtModPrice3.Text = Format(recPrice.Price(ePluModifiers.Modifier3), "#0.00")
+            Me.txtModPrice4.Text = Format(recPrice.Price(ePluModifiers.Modifier4), "#0.00")
+            Me.txtModPrice5.Text = Format(recPrice.Price(ePluModifiers.Modifier5), "#0.00")
+            Me.txtModPrice6.Text = Format(recPrice.Price(ePluModifiers.Modifier6), "#0.00")
+            Me.txtModPrice7.Text = Format(recPrice.Price(ePluModifiers.Modifier7), "#0.00")
+            Me.txtModPrice8.Text = Format(recPrice.Price(ePluModifiers.Modifier8), "#0.00")
+            Me.txtModPrice9.Text = Format(recPrice.Price(ePluModifiers.Modifier9), "#0.00")
+            Me.txtModPrice10.Text = Format(recPrice.Price(ePluModifiers.Modifier10), "#0.00")
+            Me.txtModPrice11.Text = Format(recPrice.Price(ePluModifiers.Modifier11), "#0.00")
+            Me.txtModPrice12.Text = Format(recPrice.Price(ePluModifiers.Modifier12), "#0.00")
+            Me.txtModPrice13.Text = Format(recPrice.Price(ePluModifiers.Modifier13), "#0.00")
+            Me.txtModPrice14.Text = Format(recPrice.Price(ePluModifiers.Modifier14), "#0.00")
+            Me.txtModPrice15.Text = Format(recPrice.Price(ePluModifiers.Modifier15), "#0.00")
+            Me.txtModPrice16.Text = Format(recPrice.Price(ePluModifiers.Modifier16), "#0.00")
+            Me.txtModPrice17.Text = Format(recPrice.Price(ePluModifiers.Modifier17), "#0.00")
+            Me.txtModPrice18.Text = Format(recPrice.Price(ePluModifiers.Modifier18), "#0.00")
+
+            Me.txtCondPrice01.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier1), "#0.00")
+            Me.txtCondPrice02.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier2), "#0.00")
+            Me.txtCondPrice03.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier3), "#0.00")
+            Me.txtCondPrice04.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier4), "#0.00")
+            Me.txtCondPrice05.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier5), "#0.00")
+            Me.txtCondPrice06.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier6), "#0.00")
+            Me.txtCondPrice07.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier7), "#0.00")
+            Me.txtCondPrice08.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier8), "#0.00")
+            Me.txtCondPrice09.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier9), "#0.00")
+            Me.txtCondPrice10.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier10), "#0.00")
+            Me.txtCondPrice11.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier11), "#0.00")
+            Me.txtCondPrice12.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier12), "#0.00")
+            Me.txtCondPrice13.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier13), "#0.00")
+            Me.txtCondPrice14.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier14), "#0.00")
+            Me.txtCondPrice15.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier15), "#0.00")
+            Me.txtCondPrice16.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier16), "#0.00")
+            Me.txtCondPrice17.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier17), "#0.00")
+            Me.txtCondPrice18.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier18), "#0.00")
+        Else
+            Me.txtModPrice1.Text = String.Empty
+            Me.txtModPrice2.Text = String.Empty
+            Me.txtModPrice3.Text = String.Empty
+            Me.txtModPrice4.Text = String.Empty
+            Me.txtModPrice5.Text = String.Empty
+            Me.txtModPrice6.Text = String.Empty
+            Me.txtModPrice7.Text = String.Empty
+            Me.txtModPrice8.Text = String.Empty
+            Me.txtModPrice9.Text = String.Empty
+            Me.txtModPrice10.Text = String.Empty
+            Me.txtModPrice11.Text = String.Empty
+            Me.txtModPrice12.Text = String.Empty
+            Me.txtModPrice13.Text = String.Empty
+            Me.txtModPrice14.Text = String.Empty
+            Me.txtModPrice15.Text = String.Empty
+            Me.txtModPrice16.Text = String.Empty
+            Me.txtModPrice17.Text = String.Empty
+            Me.txtModPrice18.Text = String.Empty
+
+            Me.txtCondPrice01.Text = String.Empty
+            Me.txtCondPrice02.Text = String.Empty
+            Me.txtCondPrice03.Text = String.Empty
+            Me.txtCondPrice04.Text = String.Empty
+            Me.txtCondPrice05.Text = String.Empty
+            Me.txtCondPrice06.Text = String.Empty
+            Me.txtCondPrice07.Text = String.Empty
+            Me.txtCondPrice08.Text = String.Empty
+            Me.txtCondPrice09.Text = String.Empty
+            Me.txtCondPrice10.Text = String.Empty
+            Me.txtCondPrice11.Text = String.Empty
+            Me.txtCondPrice12.Text = String.Empty
+            Me.txtCondPrice13.Text = String.Empty
+            Me.txtCondPrice14.Text = String.Empty
+            Me.txtCondPrice15.Text = String.Empty
+            Me.txtCondPrice16.Text = String.Empty
+            Me.txtCondPrice17.Text = String.Empty
+            Me.txtCondPrice18.Text = String.Empty
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Copies the price fields into the cache entry of the level shown (m_iCurrentPriceLevel),
+    ''' creating it when the PLU had none at that level. Runs before the level shown changes.
+    ''' </summary>
+    Private Sub SavePrices()
+        If m_iCurrentPriceLevel > 0 Then
+            Dim recPrice As cPluPricesRec
+            If m_arrPricesCache.ContainsKey(m_iCurrentPriceLevel) Then
+                recPrice = CType(m_arrPricesCache.Item(m_iCurrentPriceLevel), cPluPricesRec)
+            Else
+                recPrice = New cPluPricesRec
+                recPrice.m_lPluNo = m_lCurrentOffset
+                recPrice.m_iPriceLevel = m_iCurrentPriceLevel
+                m_arrPricesCache.Add(m_iCurrentPriceLevel, recPrice)
+            End If
+
+            recPrice.SetPrice(ePluModifiers.Modifier1, Me.txtModPrice1.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier2, Me.txtModPrice2.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier3, Me.txtModPrice3.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier4, Me.txtModPrice4.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier5, Me.txtModPrice5.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier6, Me.txtModPrice6.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier7, Me.txtModPrice7.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier8, Me.txtModPrice8.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier9, Me.txtModPrice9.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier10, Me.txtModPrice10.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier11, Me.txtModPrice11.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier12, Me.txtModPrice12.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier13, Me.txtModPrice13.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier14, Me.txtModPrice14.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier15, Me.txtModPrice15.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier16, Me.txtModPrice16.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier17, Me.txtModPrice17.DoubleValue)
+            recPrice.SetPrice(ePluModifiers.Modifier18, Me.txtModPrice18.DoubleValue)
+
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier1, Me.txtCondPrice01.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier2, Me.txtCondPrice02.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier3, Me.txtCondPrice03.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier4, Me.txtCondPrice04.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier5, Me.txtCondPrice05.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier6, Me.txtCondPrice06.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier7, Me.txtCondPrice07.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier8, Me.txtCondPrice08.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier9, Me.txtCondPrice09.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier10, Me.txtCondPrice10.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier11, Me.txtCondPrice11.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier12, Me.txtCondPrice12.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier13, Me.txtCondPrice13.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier14, Me.txtCondPrice14.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier15, Me.txtCondPrice15.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier16, Me.txtCondPrice16.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier17, Me.txtCondPrice17.DoubleValue)
+            recPrice.SetCondimentPrice(ePluModifiers.Modifier18, Me.txtCondPrice18.DoubleValue)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Fills the lists the PLU's fields are chosen from, the flag captions and the modifier
+    ''' captions. They are filled once: LoadRecord runs again for each PLU stepped to, and
+    ''' refilling the price levels would move the prices shown to another level.
+    ''' </summary>
+    Private Sub SetControls()
+        If m_bControlsSet Then Exit Sub
+        m_bControlsSet = True
+
+        Dim rstSalesGroups As New cSalesGroups
+        Dim rstPrintGroups As New cPrintGroup
+        Dim rstPriceLevels As New cPricelevels
+        Dim rstTrig As New cKeyboardHead
+        Dim rstPromptGroups As New cPrompGroupsHead
+        Dim rstTaxRates As New cTaxRates
+        Dim rstPlayLinkAreas As New cPlayLinkAreas
+        Dim rstPrinters As New cPrinters
+        Dim rstModifiers As New cModifiers
+
+        rstPriceLevels.InitCombo(comPriceLevel, "")
+        rstSalesGroups.InitCombo(comSalesGroup, "")
+        rstPrintGroups.InitCombo(comPrintGroup, "<<NONE>>")
+        rstPromptGroups.InitCombo(comPromptGroup, "<<NONE>>")
+        rstTaxRates.InitCombo(comTaxCode, "<<NONE>>")
+        rstPlayLinkAreas.InitCombo(comPlayLinkGroup, "<<NONE>>")
+        rstPrinters.InitCombo(comPriorityKPPrinter, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList01, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList02, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList03, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList04, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList05, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList06, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList07, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList08, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList09, "<<NONE>>")
+            rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList10, "<<NONE>>")
+
+        ' ItemData 1 takes the printer control flags from the PLU's sales group (see
+        ' comPrinterControlFlagsFrom_SelectedIndexChanged); 0 keeps the PLU's own.
+        comPrinterControlFlagsFrom.Items.Clear()
+        comPrinterControlFlagsFrom.Items.Add(New ComboBoxExItem(cUsrTxt.Txt("Plu"), 0))
+        comPrinterControlFlagsFrom.Items.Add(New ComboBoxExItem(cUsrTxt.Txt("Sales Group"), 1))
+
+        m_rstPlu.InitFlagDescriptions("KPFlag", KPFlags)
+        m_rstPlu.InitFlagDescriptions("KVFlag", KVFlags)
+        m_rstPlu.InitFlagDescriptions("Flag1", Flags1)
+        m_rstPlu.InitFlagDescriptions("Flag2", Flags2)
+        m_rstPlu.InitFlagDescriptions("PrinterFlags", PrinterControlFlags)
+
+        ' A modifier with no row keeps its designer caption.
+        If rstModifiers.Find("", True) Then
+            While rstModifiers.EOF = False
+                Select Case rstModifiers.IntValue("ModifierNo")
+                    Case 1
+                        Me.lblModDesc1.Text = rstModifiers.StringValue("Description")
+                    Case 2
+                        Me.lblModDesc2.Text = rstModifiers.StringValue("Description")
+                    Case 3
+                        Me.lblModDesc3.Text = rstModifiers.StringValue("Description")
+                    Case 4
+                        Me.lblModDesc4.Text = rstModifiers.StringValue("Description")
+                    Case 5
+                        Me.lblModDesc5.Text = rstModifiers.StringValue("Description")
+                    Case 6
+                        Me.lblModDesc6.Text = rstModifiers.StringValue("Description")
+                    Case 7
+                        Me.lblModDesc7.Text = rstModifiers.StringValue("Description")
+                    Case 8
+                        Me.lblModDesc8.Text = rstModifiers.StringValue("Description")
+                    Case 9
+                        Me.lblModDesc9.Text = rstModifiers.StringValue("Description")
+                    Case 10
+                        Me.lblModDesc10.Text = rstModifiers.StringValue("Description")
+                    Case 11
+                        Me.lblModDesc11.Text = rstModifiers.StringValue("Description")
+                    Case 12
+                        Me.lblModDesc12.Text = rstModifiers.StringValue("Description")
+                    Case 13
+                        Me.lblModDesc13.Text = rstModifiers.StringValue("Description")
+                    Case 14
+                        Me.lblModDesc14.Text = rstModifiers.StringValue("Description")
+                    Case 15
+                        Me.lblModDesc15.Text = rstModifiers.StringValue("Description")
+                    Case 16
+                        Me.lblModDesc16.Text = rstModifiers.StringValue("Description")
+                    Case 17
+                        Me.lblModDesc17.Text = rstModifiers.StringValue("Description")
+                    Case 18
+                        Me.lblModDesc18.Text = rstModifiers.StringValue("Description")
+                End Select
+                rstModifiers.MoveNext()
+            End While
+        End If
+        rstModifiers.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Builds the allergens tab for the PLU: the main answer in ComboBoxEx1 and one combo an
+    ''' allergen, named "comAllergen_" with the allergen and its linked allergen after
+    ''' underscores, as SaveAllergens reads them back. The controls of the PLU shown before are
+    ''' taken away first.
+    ''' </summary>
+    Private Sub LoadAllergens()
+        RemoveAlergenHandlers()
+        If m_arrAllergenControls IsNot Nothing Then
+            For Each objControl As Control In m_arrAllergenControls
+                tabAllergens.Controls.Remove(objControl)
+                objControl.Dispose()
+            Next
+        End If
+        m_arrAllergenControls = New ArrayList
+        m_arrAllergenCombos = New ArrayList
+
+        m_objMainAllergenCombo = ComboBoxEx1
+        m_objMainAllergenCombo.Items.Clear()
+        m_objMainAllergenCombo.Items.Add(New ComboBoxExItem("Not Specified", 0))
+        m_objMainAllergenCombo.Items.Add(New ComboBoxExItem("Yes", 1))
+        m_objMainAllergenCombo.Items.Add(New ComboBoxExItem("No", 2))
+        m_objMainAllergenCombo.SelectedIndex = 0
+
+        Dim iTop As Integer = m_objMainAllergenCombo.Bottom + 12
+        Dim objAllergens As New cAllergens
+        For Each objRec As cAllergens.cAllergenRec In objAllergens.SortedCache().Values
+            Dim lblAllergen As New Label With {.Text = objRec.Description, .Location = New Point(Label34.Left, iTop),
+                                              .Size = New Size(Label34.Width, Label34.Height), .TextAlign = ContentAlignment.MiddleRight}
+            Dim comAllergen As New ComboBoxEx With {.Name = "comAllergen_" & objRec.m_lOffset & "_" & objRec.m_lLinkedAllergen,
+                                                    .DrawMode = DrawMode.OwnerDrawFixed, .DropDownStyle = ComboBoxStyle.DropDownList,
+                                                    .Location = New Point(m_objMainAllergenCombo.Left, iTop), .Size = m_objMainAllergenCombo.Size}
+            ' The text chosen is what IsAllergenPresent stores.
+            comAllergen.Items.Add(New ComboBoxExItem("Not Specified", "Not Specified"))
+            comAllergen.Items.Add(New ComboBoxExItem("Yes", "Yes"))
+            comAllergen.Items.Add(New ComboBoxExItem("No", "No"))
+            comAllergen.SelectedIndex = 0
+            tabAllergens.Controls.Add(lblAllergen)
+            tabAllergens.Controls.Add(comAllergen)
+            m_arrAllergenControls.Add(lblAllergen)
+            m_arrAllergenControls.Add(comAllergen)
+            m_arrAllergenCombos.Add(comAllergen)
+            iTop += m_objMainAllergenCombo.Height + 6
+        Next
+
+        ' The PLU's saved answers. All rows are read and this PLU's picked out, so the query
+        ' carries no value.
+        Dim objPLUAllergens As New cPLUAllergens
+        If objPLUAllergens.Find(String.Empty, True) Then
+            While objPLUAllergens.EOF = False
+                If objPLUAllergens.LongValue("Plu") = m_lCurrentOffset Then
+                    Dim szName As String = "comAllergen_" & objPLUAllergens.LongValue("Offset") & "_" & objPLUAllergens.LongValue("LinkedAllergen")
+                    For Each comAllergen As ComboBoxEx In m_arrAllergenCombos
+                        If comAllergen.Name = szName Then
+                            comAllergen.SelectedItemData = objPLUAllergens.StringValue("IsAllergenPresent")
+                        End If
+                    Next
+                    Select Case objPLUAllergens.StringValue("ContainsAllergens")
+                        Case "Yes"
+                            m_objMainAllergenCombo.SelectedItemData = 1
+                        Case "No"
+                            m_objMainAllergenCombo.SelectedItemData = 2
+                        Case Else
+                            m_objMainAllergenCombo.SelectedItemData = 0
+                    End Select
+                End If
+                objPLUAllergens.MoveNext()
+            End While
+        End If
+        objPLUAllergens.Close()
+
+        ShowAllergenCombos()
+        AddHandler m_objMainAllergenCombo.SelectedIndexChanged, AddressOf MainAllergenCombo_SelectedIndexChanged
+    End Sub
+
+    ''' <summary>
+    ''' Takes off the handler LoadAllergens put on the main allergen combo.
+    ''' </summary>
+    Private Sub RemoveAlergenHandlers()
+        If m_objMainAllergenCombo IsNot Nothing Then
+            RemoveHandler m_objMainAllergenCombo.SelectedIndexChanged, AddressOf MainAllergenCombo_SelectedIndexChanged
+        End If
+    End Sub
+
+    Private Sub MainAllergenCombo_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        ShowAllergenCombos()
+    End Sub
+
+    ''' <summary>
+    ''' The allergen combos can be set only while the main answer is Yes (ItemData 1), as the
+    ''' dietary suitability list shows only then.
+    ''' </summary>
+    Private Sub ShowAllergenCombos()
+        Dim bYes As Boolean = False
+        Dim objItem As ComboBoxExItem = CType(m_objMainAllergenCombo.SelectedItem, ComboBoxExItem)
+        If objItem IsNot Nothing Then bYes = (cUtilities.ObjectToInt(objItem.ItemData) = 1)
+        For Each comAllergen As ComboBoxEx In m_arrAllergenCombos
+            comAllergen.Enabled = bYes
+        Next
+    End Sub
+
+#End Region
 
 End Class

@@ -61,6 +61,109 @@ Partial Public Class frmPlus
         Next
 
     End Sub
+    ''' <summary>
+    ''' Creates the recordsets and lists LoadRecord reads; the variants list keeps one row a
+    ''' variant PLU (column 1) with its description (column 2).
+    ''' </summary>
+    Public Sub New()
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        m_rstPlu = New cPlu
+        m_rstPluPrices = New cPluPrices
+        m_arrPricesCache = New Hashtable
+        m_rstBarCodes = New cBarcodes
+        m_rstPluInfo = New cPluInfo
+        m_rstPluStock = New cPluStock
+        m_arrDeletedTaxGroups = New ArrayList
+        m_rstPluCondimentOptionsHeader = New cCondimentOptionsHeader
+        m_rstVariants = New cPLUVariants
+        m_rstPluOptions = New cPluOptions
+        m_arrAllergenControls = New ArrayList
+        m_arrAllergenCombos = New ArrayList
+
+        m_objVariantsList = New cListHandler(m_rstVariants, "VariantPlu", lstVariants, btnAddNewVariants, btnDeleteVariants)
+        m_objVariantsList.SetCol(1, "Variant Plu", "VariantPlu", 100, HorizontalAlignment.Left)
+        m_objVariantsList.SetCol(2, "Description", String.Empty, 450, HorizontalAlignment.Left)
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the prices typed under the level that was shown, then shows the level chosen.
+    ''' </summary>
+    Private Sub comPriceLevel_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comPriceLevel.SelectedIndexChanged
+        SavePrices()
+        InitPrices()
+    End Sub
+
+    ''' <summary>
+    ''' Adds a barcode to the list; one already listed, or carried by another PLU, is refused.
+    ''' </summary>
+    Private Sub btnAddBarcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddBarcode.Click
+        Dim frmChild As New frmAddBarcode()
+        frmChild.StartPosition = FormStartPosition.CenterParent
+        frmChild.ShowDialog(Me)
+
+        If frmChild.DialogResult = DialogResult.OK AndAlso frmChild.m_szBarcode.Length > 0 Then
+            Dim szBarcode As String = frmChild.m_szBarcode
+            Dim lOnPlu As Long = 0
+            For Each objItem As CustomControl.ListBoxEx.ListBoxExItem In ListBoxExBarcodes.Items
+                If objItem IsNot Nothing AndAlso cUtilities.ObjectToString(objItem.Item(1, 1)) = szBarcode Then
+                    lOnPlu = m_lCurrentOffset
+                End If
+            Next
+            If lOnPlu = 0 Then
+                Dim objRec As cBarcodeRec = m_rstBarCodes.FindCache(szBarcode)
+                If objRec IsNot Nothing AndAlso objRec.m_lPluNo <> m_lCurrentOffset Then
+                    lOnPlu = objRec.m_lPluNo
+                End If
+            End If
+
+            If lOnPlu = 0 Then
+                Dim objBarcodeRecord As New CustomControl.ListBoxEx.ListBoxExItem
+                objBarcodeRecord.SetItem(1, 1, szBarcode)
+                ListBoxExBarcodes.Items.Add(objBarcodeRecord)
+            Else
+                ShowError("Error", "Barcode Already Exists On Plu " & lOnPlu)
+            End If
+        End If
+
+        frmChild.Dispose()
+        frmChild = Nothing
+    End Sub
+
+    Private Sub btnRemoveBarcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRemoveBarcode.Click
+        Dim objItem As CustomControl.ListBoxEx.ListBoxExItem = ListBoxExBarcodes.SelectedItem
+        If objItem IsNot Nothing Then
+            ListBoxExBarcodes.Items.Remove(objItem)
+        Else
+            ShowError("Error", "No Barcode Selected")
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Edits the tax group link double-clicked; Abort from the dialog removes it, and SaveTaxGroupLinks
+    ''' then deletes its row.
+    ''' </summary>
+    Private Sub treeTaxGroupLinks_NodeMouseDoubleClick(ByVal sender As Object, ByVal e As TreeNodeMouseClickEventArgs) Handles treeTaxGroupLinks.NodeMouseDoubleClick
+        Dim objNode As TreeNode = treeTaxGroupLinks.SelectedNode
+        If objNode Is Nothing OrElse Not TypeOf objNode.Tag Is EposDatabase.cTaxGroupLinks.cTaxGroupsLinksTreeRec Then Exit Sub
+
+        Dim objLink As EposDatabase.cTaxGroupLinks.cTaxGroupsLinksTreeRec = DirectCast(objNode.Tag, EposDatabase.cTaxGroupLinks.cTaxGroupsLinksTreeRec)
+        If objLink.m_eNodeType <> EposDatabase.cTaxGroupLinks.cTaxGroupsLinksTreeRec.eTaxGroupLinkNodeType.TaxGroupLink Then Exit Sub
+
+        Dim frmChild As New frmTaxGroupLinksAdd(False, objLink, treeTaxGroupLinks, objNode)
+        frmChild.ShowDialog()
+        Select Case frmChild.DialogResult
+            Case DialogResult.OK
+                objNode.Text = objLink.NodeText
+            Case DialogResult.Abort
+                m_arrDeletedTaxGroups.Add(objNode)
+                objNode.Remove()
+        End Select
+        frmChild.Dispose()
+        treeTaxGroupLinks.Focus()
+    End Sub
+
     Private Sub btnDeleteRule_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim Node As TreeNode
         Dim TaxGroupLink As EposDatabase.cTaxGroupLinks.cTaxGroupsLinksTreeRec = Nothing

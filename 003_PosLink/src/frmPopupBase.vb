@@ -45,6 +45,20 @@ Public Class frmPopupBase
         eSlideLeftToMiddle = 2
         eOpenFromCentre = 3
     End Enum
+    ' The engine passes a member of each of the next four enums where SafeShowMsgBox takes its
+    ' time-out in seconds; each member is 0, so such a box stays open until a button is pressed.
+    Enum ePopupPosition
+        eCenter = 0
+    End Enum
+    Enum eButtonEnableFlags
+        eButton2 = 0
+    End Enum
+    Enum ePWDIconType
+        eStockNet = 0
+    End Enum
+    Enum enumDialogButtons
+        eCancel = 0
+    End Enum
 
     ''' <summary>
     ''' The button the auto close stands for. It is copied into m_eSelected when the timeout fires.
@@ -993,7 +1007,7 @@ Public Class frmPopupBase
     ''' Returns False and adds nothing for Nothing or empty text. The rectangle is in client pixels,
     ''' and the text is centred vertically in it with the given horizontal alignment.
     ''' </summary>
-    Public Function AddText(ByVal x As Integer, ByVal y As Integer, ByVal iWidth As Integer, ByVal iHeight As Integer, ByVal szText As String, ByVal eAlign As StringAlignment) As Boolean
+    Public Function AddText(ByVal x As Integer, ByVal y As Integer, ByVal iWidth As Integer, ByVal iHeight As Integer, ByVal szText As String, Optional ByVal eAlign As StringAlignment = StringAlignment.Near) As Boolean
         If szText IsNot Nothing Then
             If szText.Length > 0 Then
                 Dim m_Ctext As New cText(cText.eNumobjectType.eTEXT, x, y, iWidth, iHeight, szText, eAlign)
@@ -1889,6 +1903,10 @@ Public Class frmPopupBase
                 PaintIt(e.Graphics, e.ClipRectangle, bSaveBackSkin)
             End If
         End If
+    End Sub
+    ''' <summary>Copies the offscreen bitmap, drawn at the form's client origin, to the screen.</summary>
+    Private Sub DrawImage(ByVal objGraphics As Graphics, ByVal bmpImage As Bitmap)
+        objGraphics.DrawImageUnscaled(bmpImage, 0, 0)
     End Sub
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         Try

@@ -97,7 +97,7 @@ Public Class frmPrinterText
       Dim objDic As Hashtable = New cMedia().GetCache
       For Each dEntry As DictionaryEntry In objDic
          rstRec1 = dEntry.Value
-         If rstRec1.MediaType = eMediaType.eCash AndAlso rstRec1.Description.Length > 0 Then
+         If rstRec1.MediaType = cMediaRec.eNumMediaTypes.eCash AndAlso rstRec1.Description.Length > 0 Then
             ' Each chosen cash media tenders the whole transaction total.
             cTrans.AddMedia(Nothing, objCurrencySet.CurrencySymbolFormatted, rstRec1, dblTransTotal, gblOptions.objCurrentClerk, gblOptions.cThisECR, _
                             Nothing, Nothing, Nothing, 0, String.Empty, 0, Nothing, Now, String.Empty, 0, String.Empty, String.Empty, String.Empty, _

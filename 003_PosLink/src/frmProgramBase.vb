@@ -46,6 +46,7 @@ Public Class frmProgramBase
         eNumCancel
         eNumOK
         eNumDelete
+        eNumCancelled = eNumCancel
     End Enum
 
     ''' <summary>

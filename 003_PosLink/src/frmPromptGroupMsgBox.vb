@@ -202,9 +202,8 @@ Public Class frmPromptGroupMsgBox
 
         objEventRecs = objTevent.InEvents(EposDatabase.cTimedEventRec.eEventTypes.ePLU, mainModule.gblOptions.cThisECR.EcrLocation)
         If Not objEventRecs Is Nothing Then
-            Dim objSalesGrpRec As EposDatabase.cSalesGroups
-            objSalesGrpRec = New EposDatabase.cSalesGroups
-            objSalesGrpRec = objSalesGrpRec.FindCache(objPluRec.m_iSalesGroup)
+            Dim objSalesGroups As New EposDatabase.cSalesGroups
+            Dim objSalesGrpRec As EposDatabase.cSalesGroupRec = objSalesGroups.FindCache(objPluRec.m_iSalesGroup)
 
             Dim objGroupDetailObj As EposDatabase.cAdjustMentGroupsDetail
             objGroupDetailObj = New EposDatabase.cAdjustMentGroupsDetail

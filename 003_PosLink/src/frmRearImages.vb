@@ -280,6 +280,13 @@ Public Class frmRearImages
     End Sub
 
 
+    ''' <summary>
+    ''' Keeps the focus on the list after a click, as the move buttons hand it back.
+    ''' </summary>
+    Private Sub lstLines_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lstLines.MouseUp
+        lstLines.Focus()
+    End Sub
+
     Private Sub lstWatches_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstLines.DoubleClick
         Dim oItem As ListViewItem = Nothing
         If lstLines.SelectedItems.Count > 0 Then

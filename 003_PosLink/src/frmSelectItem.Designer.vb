@@ -19,14 +19,36 @@ Partial Class frmSelectItem
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
+        Me.RoundedListview1 = New CustomControl.RoundedListview
         Me.SuspendLayout()
+        '
+        'RoundedListview1
+        '
+        Me.RoundedListview1.AllowHilightItem = True
+        Me.RoundedListview1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+        Me.RoundedListview1.BackColor = System.Drawing.Color.Transparent
+        Me.RoundedListview1.DefaultFontName = "Microsoft Sans Serif"
+        Me.RoundedListview1.DefaultFontSize = 12.0!
+        Me.RoundedListview1.ItemPadding = 12
+        Me.RoundedListview1.Location = New System.Drawing.Point(13, 54)
+        Me.RoundedListview1.Name = "RoundedListview1"
+        Me.RoundedListview1.ShowOkCancelKeys = True
+        Me.RoundedListview1.ShowScrollKeys = True
+        Me.RoundedListview1.Size = New System.Drawing.Size(607, 403)
+        Me.RoundedListview1.TabIndex = 5
         '
         'frmSelectItem
         '
         Me.ClientSize = New System.Drawing.Size(633, 470)
         Me.Margin = New System.Windows.Forms.Padding(2)
         Me.Name = "frmSelectItem"
+        Me.Controls.Add(Me.RoundedListview1)
+        Me.WantExitButton = False
+        Me.WantOKButton = False
         Me.ResumeLayout(False)
 
     End Sub
+    Friend WithEvents RoundedListview1 As CustomControl.RoundedListview
 End Class

@@ -19,6 +19,11 @@ Public Class frmSelectProgram
 		eSelectProgram
 		eSelectOffset
 	End Enum
+	''' <summary>The list's columns, numbered as AddCol adds them.</summary>
+	Public Enum ProgramColumns
+		eNumber = 1
+		eDescription = 2
+	End Enum
 
 	Private m_objSelectedProg As EposDatabase.cRecordset.cProgInfo
 	Private m_eCurrentMode As eMode

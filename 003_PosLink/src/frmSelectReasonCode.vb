@@ -66,7 +66,7 @@ Public Class frmSelectReasonCode
     ''' Sets a title for the reason type and leaves filling the list to cReasonCodes. The result of
     ''' InitListView is passed straight back.
     ''' </summary>
-    Public Function InitList(ByVal eReasonType As cReasonCodes.eReasonCodes, ByVal objTransItem As cTransItem) As Long
+    Public Function InitList(ByVal eReasonType As cReasonCodes.eReasonCodes, Optional ByVal objTransItem As cTransItem = Nothing) As Long
         Me.RoundedListview1.ClearItems()
 
         Me.RoundedListview1.AddCol(1, 1, 60, StringAlignment.Near, "")

@@ -10,6 +10,14 @@ Public Class frmStockNetSelectLedgerDeposit
         eDepositUse = 1
         eDepositAdd = 2
         eLedgerSettlement = 4
+        ' The names the engine gives the modes: paying on account and viewing ledgers are ledger
+        ' sales, taking a deposit (for a PLU too) adds one, taking an amount uses one.
+        eMakePayment = eLedgerSale
+        eSelectLedgerCodeMisc = eLedgerSale
+        eSettlement = eLedgerSettlement
+        eDeposit = eDepositAdd
+        eMTMIngredientListMode = eDepositAdd
+        eTakeAmount = eDepositUse
     End Enum
 
     Public Enum ePrintType As Integer

@@ -1,5 +1,6 @@
 Imports EposDatabase
 Imports EposDatabase.cKeyboardWedge
+Imports PosLink.cKeyboardInput
 
 Public Class frmViewTrackData
 

@@ -1337,8 +1337,8 @@ Public Class frmWebOrders
                     If Not printResult.Printed Then
                         'Display Error Message
                         Dim objMsgForm As New frmMsgBox("Printer Eror", printResult.ErrorMessage)
-                        objMsgForm.ButtonText(1) = EposDatabase.cUsrTxt.Txt("OK")
-                        objMsgForm.ButtonText(2) = EposDatabase.cUsrTxt.Txt("Preview")
+                        objMsgForm.ButtonText(1, EposDatabase.cUsrTxt.Txt("OK"))
+                        objMsgForm.ButtonText(2, EposDatabase.cUsrTxt.Txt("Preview"))
                         objMsgForm.SetAutoCloseTimeOut(20, eButtonSelected.eButton1)
                         objMsgForm.ShowDialog(Me)
 

@@ -32,7 +32,7 @@ Public Class frmZoomTable
         ' The cut-out is the table's rectangle plus 10 pixels on every side, which is why the
         ' source starts at m_X1 - 10, m_Y1 - 10. Both sizes must come out positive or New Bitmap
         ' throws.
-        m_CutOutBmp = New Bitmap(m_objInfo.m_lWidth + 20, m_objInfo.m_lHeight + 20)
+        m_CutOutBmp = New Bitmap(CInt(m_objInfo.m_lWidth + 20), CInt(m_objInfo.m_lHeight + 20))
         Dim gr As Graphics = Graphics.FromImage(m_CutOutBmp)
 
         Try

@@ -30,9 +30,9 @@ Partial Class frmviewRawTrackData
         '
         'Label2
         '
-        Me.Label2.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top  _
+        Me.Label2.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top  _
                     Or System.Windows.Forms.AnchorStyles.Left)  _
-                    Or System.Windows.Forms.AnchorStyles.Right),System.Windows.Forms.AnchorStyles),System.Windows.Forms.AnchorStyles)
+                    Or System.Windows.Forms.AnchorStyles.Right),System.Windows.Forms.AnchorStyles)
         Me.Label2.BackColor = System.Drawing.Color.Transparent
         Me.Label2.Font = New System.Drawing.Font("Microsoft Sans Serif", 14.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0,Byte))
         Me.Label2.Location = New System.Drawing.Point(1, 49)

@@ -125,6 +125,18 @@ Public Module mainModule
 
     Public CommandLineArgs() As String = Nothing
 
+    ''' <summary>
+    ''' State of this till process that any thread may read.
+    ''' </summary>
+    Public Class cCurrentServer
+        ''' <summary>
+        ''' Set when Windows asks to end the session or the till begins to exit; never cleared.
+        ''' </summary>
+        Public SystemShuttingDown As Boolean
+    End Class
+
+    Public CurrentServer As New cCurrentServer
+
 
     ''' <summary>
     ''' Tracks whether one network link is up and, if not, since when.

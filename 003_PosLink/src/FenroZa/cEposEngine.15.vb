@@ -714,8 +714,8 @@ Namespace Global.PosLink
                             ' When KioskAdminKeyboard is zero or less, it never matches the
                             ' current keyboard level. bKioskAdmin then stays False, and the
                             ' store-logon prompt below is shown.
-                            If gblOptions.cGlobalOptions.KioskAdminKeyboard > 0 Then
-                                If MainKeyboard.KeyboardLevel = gblOptions.cGlobalOptions.KioskAdminKeyboard Then
+                            If cGlobalOptions.GetOption.KioskAdminKeyboard > 0 Then
+                                If MainKeyboard.KeyboardLevel = cGlobalOptions.GetOption.KioskAdminKeyboard Then
                                     bKioskAdmin = True
                                 End If
                             End If
