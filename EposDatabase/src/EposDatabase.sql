@@ -131,6 +131,13 @@ CREATE TABLE BatchReportsHead (
     ZResetAllReports BIT,
 );
 
+CREATE TABLE BioConsent (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    ClerkID INTEGER,
+    ConsentDate DATETIME,
+    LastReadDate DATETIME,
+);
+
 CREATE TABLE CashOffTables (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
     BillNo INTEGER,
@@ -1889,6 +1896,12 @@ CREATE TABLE StockTakingCountValues (
     SKUnit TEXT,
 );
 
+CREATE TABLE StockTakingLocations (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Location TEXT,
+);
+
 CREATE TABLE StockTakingOrderDetail (
     Category INTEGER,
     DelSize DOUBLE,
@@ -1959,6 +1972,36 @@ CREATE TABLE StockTakingRecipies (
     PortionQty DOUBLE,
     PortionUnit TEXT,
     RecipieNo INTEGER,
+);
+
+CREATE TABLE StockTakingSubCategories (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Category INTEGER,
+    Description TEXT,
+    SubCat INTEGER,
+);
+
+CREATE TABLE StockTakingTaxRates (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    Rate DOUBLE,
+    TaxCode INTEGER,
+);
+
+CREATE TABLE StockTakingTransferLocations (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    FromLocation TEXT,
+    ToLocation TEXT,
+);
+
+CREATE TABLE TableBookings (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    BookingDate DATETIME,
+    BookingRef TEXT,
+    Covers INTEGER,
+    CustomerName TEXT,
+    TableNo INTEGER,
 );
 
 CREATE TABLE TablePlanDet (
@@ -2182,6 +2225,35 @@ CREATE TABLE UpSellRulesHead (
 CREATE TABLE USBPortMappings (
     PortNo INTEGER,
     USBPort TEXT,
+);
+
+CREATE TABLE WaitingList (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    AreaNo INTEGER,
+    BillNo TEXT,
+    Covers INTEGER,
+    CustomerName TEXT,
+    DateAdded DATETIME,
+    GUID TEXT,
+    Notes TEXT,
+    PagerID INTEGER,
+    PhoneNo TEXT,
+    TableNo INTEGER,
+);
+
+CREATE TABLE WastageBookDet (
+    ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Description TEXT,
+    HeaderID INTEGER,
+    ModifierFactor DOUBLE,
+    ModifierNo INTEGER,
+    PluNo INTEGER,
+    PriceLevel INTEGER,
+    Quantity INTEGER,
+    RetailPrice DOUBLE,
+    StockQty DOUBLE,
+    TotalValue DOUBLE,
+    Weight DOUBLE,
 );
 
 CREATE TABLE WastageBookHead (

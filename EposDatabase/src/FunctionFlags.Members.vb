@@ -512,6 +512,8 @@ Namespace FunctionFlags
         Inherits cBaseFunctionFlags
 
         Public m_eOption As cECRRec.eChangeFlagOptions
+        ''' <summary>The option's text value (the value it sets, where the option takes text).</summary>
+        Public m_szStringVal1 As String = String.Empty
 
         <Flags> Public Enum Flags
             ePermanentChange = 1
@@ -524,6 +526,7 @@ Namespace FunctionFlags
         Public Sub New(ByVal objRec As cFunctionsRec)
             MyBase.New(objRec)
             Map(eSlot.eDropDown1, "m_eOption", "Option")
+            Map(eSlot.eStringValue1, "m_szStringVal1", "Value")
         End Sub
 
     End Class
@@ -1605,6 +1608,8 @@ Namespace FunctionFlags
         Inherits cBaseFunctionFlags
 
         Public m_eModule As eStockTakingType
+        ''' <summary>The units counts are entered in.</summary>
+        Public m_eEntryMethod As eEntryMethod
 
         Public Enum eStockTakingType
             eStockCount
@@ -1623,6 +1628,7 @@ Namespace FunctionFlags
         Public Sub New(ByVal objRec As cFunctionsRec)
             MyBase.New(objRec)
             Map(eSlot.eDropDown1, "m_eModule", "Module")
+            Map(eSlot.eDropDown2, "m_eEntryMethod", "Entry Method")
         End Sub
 
     End Class

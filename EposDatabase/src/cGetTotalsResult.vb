@@ -27,6 +27,10 @@ Public Class cGetTotalsResult
     Public m_lMainMedia As Long
     Public m_lPluCount As Long
     Public m_lSubTotalItemsCount As Long
+    ''' <summary>The room charges on the sale, each with the extra printer its room posting prints on.</summary>
+    Public m_arrRoomsUsed As New List(Of cRoomsUsed)
+    ''' <summary>The kind of sale the lines make (refund, fuel ...).</summary>
+    Public m_eTransactionSalestype As cTransItem.eLineSaleType
 
     Public Class cRoomsUsed
 

@@ -1,4 +1,4 @@
-Public Class cImages
+Partial Public Class cImages
 
     Public Enum eImageType
         All

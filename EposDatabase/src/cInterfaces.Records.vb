@@ -637,11 +637,27 @@ Partial Public Class cInterfaces
         Public Sub New(ByVal eType As eInterfaceType)
             MyBase.New(eType)
             AddChoice(1, "Order Sequence", 1, GetType(eOrderSequence))
+            AddNumber(2, "Port No", 2)
+            AddText(3, "SSL Certificate Name", 1)
         End Sub
 
         Public ReadOnly Property OrderSequence As eOrderSequence
             Get
                 Return CType(Number(1), eOrderSequence)
+            End Get
+        End Property
+
+        ''' <summary>The port the kiosks' order server listens on (0: not started).</summary>
+        Public ReadOnly Property PortNo As Integer
+            Get
+                Return CInt(Number(2))
+            End Get
+        End Property
+
+        ''' <summary>The friendly name of the certificate the order server uses for HTTPS (empty: plain HTTP).</summary>
+        Public ReadOnly Property SSLFriendlyName As String
+            Get
+                Return Text(1)
             End Get
         End Property
 

@@ -3,8 +3,8 @@
 ''' reports, end of day ...). An entry is written as a .JNL file under ReportTotals, which the
 ''' background sales task appends (AppendJournal) to the business day's journal
 ''' Journal\yyyyMMdd.txt and queues in JournalDataToSend for head office. A journal line is
-''' tab-separated: date and time, terminal, session, clerk number, clerk, entry type, seat,
-''' reference, text. Failures to write are logged, never raised.
+''' tab-separated: date and time, terminal, session, clerk number, clerk, entry type, offset
+''' (the function or item it concerns), value, text. Failures to write are logged, never raised.
 ''' </summary>
 Public Class cJournalFile
 
@@ -15,10 +15,10 @@ Public Class cJournalFile
     End Function
 
     Private Shared Function MakeLine(ByVal szText As String, ByVal eType As cTransaction.eManualJournalTypes, ByVal objThisEcr As cECRRec, ByVal objClerk As cClerkRec,
-                                     ByVal iSessionNo As Integer, ByVal iSeatNo As Integer, ByVal lReference As Long) As String
+                                     ByVal iSessionNo As Integer, ByVal lOffset As Long, ByVal lValue As Long) As String
         Return String.Join(vbTab, {DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"), If(objThisEcr Is Nothing, "0", CStr(objThisEcr.EcrNo)), CStr(iSessionNo),
                                    If(objClerk Is Nothing, "0", CStr(objClerk.ClerkID)), If(objClerk Is Nothing, String.Empty, objClerk.Description),
-                                   CStr(CInt(eType)), CStr(iSeatNo), CStr(lReference), If(szText, String.Empty).Replace(vbTab, " ").Replace(vbCr, " ").Replace(vbLf, " ")})
+                                   CStr(CInt(eType)), CStr(lOffset), CStr(lValue), If(szText, String.Empty).Replace(vbTab, " ").Replace(vbCr, " ").Replace(vbLf, " ")})
     End Function
 
     ''' <summary>Queues lines as a .JNL file for the business day, terminal and session (name as the sales files').</summary>
@@ -34,16 +34,16 @@ Public Class cJournalFile
 
     ''' <summary>
     ''' Writes an entry to the journal of the terminal's business day; with bAddToSale it is also
-    ''' kept in objTrans (as a hidden line, with its seat and reference). objPosError is not used
-    ''' (a failure is logged).
+    ''' kept in objTrans (as a hidden line, lOffset its reference). objPosError is not used (a
+    ''' failure is logged).
     ''' </summary>
     Public Shared Function AddJournalEntry(ByVal szAppPath As String, ByVal szText As String, ByVal eType As cTransaction.eManualJournalTypes, ByVal objThisEcr As cECRRec,
                                            ByVal objClerk As cClerkRec, ByVal objTrans As cTransaction, Optional ByVal bAddToSale As Boolean = False,
-                                           Optional ByVal iSeatNo As Integer = 0, Optional ByVal lReference As Long = 0, Optional ByVal objPosError As cPosError = Nothing,
+                                           Optional ByVal lOffset As Long = 0, Optional ByVal lValue As Long = 0, Optional ByVal objPosError As cPosError = Nothing,
                                            Optional ByVal iSessionNo As Integer = 0, Optional ByVal lThreadID As Long = 0) As Boolean
-        If bAddToSale AndAlso objTrans IsNot Nothing Then objTrans.AddJournalEntry(szText, eType, objThisEcr, objClerk, iSeatNo, lReference)
+        If bAddToSale AndAlso objTrans IsNot Nothing Then objTrans.AddJournalEntry(szText, eType, objThisEcr, objClerk, 0, lOffset)
         Dim dtBusDate As Date = If(objThisEcr Is Nothing, DateTime.Today, objThisEcr.BusinessDate)
-        If QueueLines(szAppPath, {MakeLine(szText, eType, objThisEcr, objClerk, iSessionNo, iSeatNo, lReference)}, dtBusDate, If(objThisEcr Is Nothing, 0, objThisEcr.EcrNo), iSessionNo) Then Return True
+        If QueueLines(szAppPath, {MakeLine(szText, eType, objThisEcr, objClerk, iSessionNo, lOffset, lValue)}, dtBusDate, If(objThisEcr Is Nothing, 0, objThisEcr.EcrNo), iSessionNo) Then Return True
         If lThreadID <> 0 Then cLog.Log(szAppPath, cLog.eLogType.Application, "Journal Entry Failed On Thread " & lThreadID)
         Return False
     End Function
@@ -53,17 +53,17 @@ Public Class cJournalFile
     ''' There is no sale here, so bAddToSale has nothing to add to; objPosError is not used.
     ''' </summary>
     Public Shared Function AddJournalEntryForBusDate(ByVal szAppPath As String, ByVal szText As String, ByVal eType As cTransaction.eManualJournalTypes, ByVal objThisEcr As cECRRec,
-                                                     ByVal objClerk As cClerkRec, ByVal bAddToSale As Boolean, ByVal iSeatNo As Integer, ByVal lReference As Long,
+                                                     ByVal objClerk As cClerkRec, ByVal bAddToSale As Boolean, ByVal lOffset As Long, ByVal lValue As Long,
                                                      ByVal objPosError As cPosError, ByVal dtBusDate As Date, ByVal iSessionNo As Integer) As Boolean
-        Return QueueLines(szAppPath, {MakeLine(szText, eType, objThisEcr, objClerk, iSessionNo, iSeatNo, lReference)}, dtBusDate, If(objThisEcr Is Nothing, 0, objThisEcr.EcrNo), iSessionNo)
+        Return QueueLines(szAppPath, {MakeLine(szText, eType, objThisEcr, objClerk, iSessionNo, lOffset, lValue)}, dtBusDate, If(objThisEcr Is Nothing, 0, objThisEcr.EcrNo), iSessionNo)
     End Function
 
     ''' <summary>Writes each line of arrLines (a report, device details ...) as an entry; bQueue False writes them straight into the day's journal.</summary>
     Public Shared Function AddJournalEntryArray(ByVal szAppPath As String, ByVal arrLines As ArrayList, ByVal eType As cTransaction.eManualJournalTypes, ByVal objThisEcr As cECRRec,
                                                 ByVal objClerk As cClerkRec, ByVal bQueue As Boolean, Optional ByVal objPosError As cPosError = Nothing,
-                                                Optional ByVal iSeatNo As Integer = 0, Optional ByVal lReference As Long = 0) As Boolean
+                                                Optional ByVal lOffset As Long = 0, Optional ByVal lValue As Long = 0) As Boolean
         If arrLines Is Nothing OrElse arrLines.Count = 0 Then Return True
-        Dim arrEntries As List(Of String) = arrLines.Cast(Of Object).Select(Function(o) MakeLine(CStr(o), eType, objThisEcr, objClerk, 0, iSeatNo, lReference)).ToList
+        Dim arrEntries As List(Of String) = arrLines.Cast(Of Object).Select(Function(o) MakeLine(CStr(o), eType, objThisEcr, objClerk, 0, lOffset, lValue)).ToList
         Dim dtBusDate As Date = If(objThisEcr Is Nothing, DateTime.Today, objThisEcr.BusinessDate)
         If bQueue Then Return QueueLines(szAppPath, arrEntries, dtBusDate, If(objThisEcr Is Nothing, 0, objThisEcr.EcrNo), 0)
         SyncLock m_objLock

@@ -1,4 +1,14 @@
+''' <summary>The main menu's options a key can carry.</summary>
 Public Class cMainMenuProgOptions
+
+    ''' <summary>Lists the options (number and name; the number is the key's offset).</summary>
+    Public Sub InitListView(ByVal objList As Object)
+        StartList(objList)
+        For Each eOption As eOptions In [Enum].GetValues(GetType(eOptions))
+            If eOption = eOptions.None Then Continue For
+            AddListItem(objList, CInt(eOption), EnumText(eOption))
+        Next
+    End Sub
 
     Public Enum eOptions
         None

@@ -12,6 +12,9 @@ Public Class cPlayLinkBookingsDet
         Public m_lLineKey As Long
         Public m_lOffset As Long
         Public m_szDescription As String
+        Public m_lBookingRef As Long
+        ''' <summary>The kind of sale line the detail came from.</summary>
+        Public m_eItemType As cTransItem.eLineTypes
 
     End Class
 
