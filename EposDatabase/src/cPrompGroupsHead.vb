@@ -31,6 +31,11 @@ Public Class cPrompGroupsHead
         m_objCache.Clear()
     End Sub
 
+    ''' <summary>The prompt group of that number, or Nothing.</summary>
+    Public Function FindCache(ByVal lPromptGroupNo As Long) As cPrompGroupsHeadRec
+        Return m_objCache.Find(lPromptGroupNo)
+    End Function
+
     ''' <summary>Lists the prompt groups (ItemData their number), after szNoneText (ItemData 0) when it is given.</summary>
     Public Sub InitCombo(ByVal objCombo As CustomControl.ComboBoxEx, ByVal szNoneText As String)
         StartCombo(objCombo.Items, szNoneText)

@@ -59,4 +59,50 @@ Public Class cStockTakingProducts
         eRecipies_Mods_SubMods
     End Enum
 
+    ''' <summary>
+    ''' Lists the counted items of a stock count that pass the filters (sub category 0 and item type -1 mean all):
+    ''' product number and description, then for the entry mode the stock unit and count, the retail unit and count
+    ''' and the total in stock units (both units), or the one unit and its count.
+    ''' </summary>
+    Public Sub InitRoundedListView(ByVal objList As CustomControl.RoundedListview, ByVal arrItems As ArrayList, ByVal lSubCatFilter As Long, ByVal eEntryMode As FunctionFlags.cStockTaking.eEntryMethod, ByVal lItemType As Long)
+        Dim objUnits As New cStockTakingUnits
+        objList.ClearItems()
+        objList.ClearCols()
+        objList.AddCol(1, 1, "0000000", StringAlignment.Near, cUsrTxt.Txt("Product"))
+        objList.AddCol(2, 1, "WWWWWWWWWWWWWWWWWWWW", StringAlignment.Near, cUsrTxt.Txt("Description"))
+        If eEntryMode = FunctionFlags.cStockTaking.eEntryMethod.eRetail_Stock_Unit Then
+            objList.AddCol(3, 1, "WWWWWWWWWW", StringAlignment.Near, cUsrTxt.Txt("Stock Unit"))
+            objList.AddCol(4, 1, "000000.00", StringAlignment.Far, cUsrTxt.Txt("Count"))
+            objList.AddCol(5, 1, "WWWWWWWWWW", StringAlignment.Near, cUsrTxt.Txt("Retail Unit"))
+            objList.AddCol(6, 1, "000000.00", StringAlignment.Far, cUsrTxt.Txt("Count"))
+            objList.AddCol(7, 1, "000000.00", StringAlignment.Far, cUsrTxt.Txt("Total"))
+        Else
+            objList.AddCol(3, 1, "WWWWWWWWWW", StringAlignment.Near, cUsrTxt.Txt("Unit"))
+            objList.AddCol(4, 1, "000000.00", StringAlignment.Far, cUsrTxt.Txt("Count"))
+        End If
+        For Each objRec As cStockTakingItemRec In arrItems
+            If lSubCatFilter <> 0 AndAlso objRec.m_lSubCat <> lSubCatFilter Then Continue For
+            If lItemType <> -1 AndAlso CLng(objRec.m_eItemType) <> lItemType Then Continue For
+            Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+            objItem.SetItem(1, 1, objRec.m_lProductNo)
+            objItem.SetItem(2, 1, objRec.m_szDescription)
+            Select Case eEntryMode
+                Case FunctionFlags.cStockTaking.eEntryMethod.eRetail_Stock_Unit
+                    objItem.SetItem(3, 1, objUnits.FormatUnit(objRec.SKSize, objRec.SKUnitName, ""))
+                    objItem.SetItem(4, 1, objRec.SKCountQty)
+                    objItem.SetItem(5, 1, objUnits.FormatUnit(objRec.RUSize, objRec.RUUnitName, ""))
+                    objItem.SetItem(6, 1, objRec.RUCountQty)
+                    objItem.SetItem(7, 1, objRec.SKUTotal)
+                Case FunctionFlags.cStockTaking.eEntryMethod.eRetailUnit
+                    objItem.SetItem(3, 1, objUnits.FormatUnit(objRec.RUSize, objRec.RUUnitName, ""))
+                    objItem.SetItem(4, 1, objRec.RUCountQty)
+                Case Else
+                    objItem.SetItem(3, 1, objUnits.FormatUnit(objRec.SKSize, objRec.SKUnitName, ""))
+                    objItem.SetItem(4, 1, objRec.SKCountQty)
+            End Select
+            objItem.ItemData = objRec
+            objList.AddItem(objItem)
+        Next
+    End Sub
+
 End Class
