@@ -210,7 +210,7 @@ Partial Public Class cEposEngine
                         objBookingResult = AllocateTableBooking(objTrans, objResult, 0, "")
                     End If
                     ' Reservation info is updated only when the booking call reports NoError.
-                    If objBookingResult IsNot Nothing AndAlso objBookingResult.ErrorState = cResTableInterface.eErrorState.NoError Then
+                    If objBookingResult IsNot Nothing AndAlso objBookingResult.ErrorState = cResTableInterface.eNumErrorState.eNoError Then
                         UpdateResInfo(objThisEcr, objBookingResult, objTrans, objJournal, objCurrentClerk, objKeyEventArgs, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, bUnattended)
                         ' Booking covers are added only when the destination has no covers yet, so
                         ' an existing count is never overwritten.

@@ -714,7 +714,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
                                                         End If
                                                         ' Reservation details are written to the track only
                                                         ' when allocating the booking succeeded.
-                                                        If objTableBookings IsNot Nothing AndAlso objTableBookings.ErrorState = cResTableInterface.cResult.eResults.Success Then
+                                                        If objTableBookings IsNot Nothing AndAlso objTableBookings.ErrorState = cResTableInterface.eNumErrorState.eNoError Then
                                                             UpdateResInfo(gblOptions.cThisECR, objTableBookings, objTrans, objJournal, objCurrentClerk, objKeyEventArgs, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, True, bUnattended)
                                                         End If
                                                         ' A loaded track that carries a seating area is

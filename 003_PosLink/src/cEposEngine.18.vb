@@ -286,7 +286,7 @@ Partial Public Class cEposEngine
 
                                                 Dim objUpdateStatusResult As cResTableInterface.cUpdateStatusResult
                                                 objUpdateStatusResult = m_objResInterface.UpdateStatus(objTransaction, objCurrentClerk, cTransaction.eNumResStatus.ResBillPrinted, True)
-                                                If objUpdateStatusResult.m_eErrorState = cResTableInterface.eNumUpdateStatusError.eNone Then
+                                                If objUpdateStatusResult.m_eErrorState = cResTableInterface.eNumErrorState.eNoError Then
                                                     objTransaction.ResStatus = objUpdateStatusResult.m_eResState
                                                 End If
                                             End If

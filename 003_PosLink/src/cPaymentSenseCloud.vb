@@ -749,7 +749,7 @@ EndProcessing:
                                 End If
                             End If
                             If (bOK = True) Then
-                                objBillItem.AddTrans(objTrans, cPaymentSenseCloudBillItem.ePaySenseCloudBillDetails.BillDetails)
+                                objBillItem.AddTrans(objTrans, 0)
                                 bAddTrack = False
                                 ' A track is listed only when its type is enabled by the show
                                 ' flags. Engineer clerk tracks are never listed.
@@ -822,7 +822,7 @@ EndProcessing:
                 Dim objTrackMasterRec As EposDatabase.cTrackMasterRec = Nothing
                 Dim objTrans As EposDatabase.cTransaction
                 Dim objCurrencySettings As EposDatabase.cGlobalSettings.cCurrencySettings = New EposDatabase.cGlobalSettings().GetInterFace(EposDatabase.cGlobalSettings.eGlobalSettingsType.eCurrency)
-                Dim objSess As EposDatabase.cSession = m_objEngine.GetCurrentSession
+                Dim iSessionNo As Integer = m_objEngine.GetCurrentSession
                 If (objTrackMaster.Open("Select * From " & objTrackMaster.TableName & " Where Offset=" & CStr(objTrackInfo.m_lOffset) & " AND TrackType=" & CStr(objTrackInfo.m_eTrackType) & SQLPARAM & " Order By Offset", False) = True) Then
                     If (objTrackMaster.EOF = False) Then
                         objTrackMasterRec = New EposDatabase.cTrackMasterRec
@@ -988,7 +988,7 @@ EndProcessing:
                                                     objProcessRes.m_szReceiptText = objFinalRes.m_szReceiptText
                                                     ' A non-OK ProcessMediaFinal result is only logged;
                                                     ' the remaining payments are still applied.
-                                                    If (objFinalRes.m_iRetCode <> cOciusResultRec.eRetCode.eNoError) Then
+                                                    If (objFinalRes.m_iRetCode <> EngineEnums.eNumRetCode.ResultOK) Then
                                                         EposDatabase.cLog.Log(m_szAppPath, m_eLogId, " **** WARNING  ProcessMediaFinal Returned: " & CStr(objFinalRes.m_iRetCode) & " " & objFinalRes.m_szText & " ****")
                                                     Else
                                                         EposDatabase.cLog.Log(m_szAppPath, m_eLogId, " ProcessPaySenseBillResult ProcessMediaFinal Returned OK")

@@ -56,6 +56,25 @@ Partial Public Class cResTableInterface
         Public m_arrAssignedAreas() As cAssignedAreaRec
         Public m_arrPreOrders() As cPreorderRec
 
+        ''' <summary>The booking's stage at the venue ("arrived", "seated", "left"...); empty when unset.</summary>
+        Public ReadOnly Property CurrentStage As String
+            Get
+                Return If(m_szCurrentStage, String.Empty)
+            End Get
+        End Property
+
+        Public ReadOnly Property CustomFieldValue As String
+            Get
+                Return If(m_szCustomFieldValue, String.Empty)
+            End Get
+        End Property
+
+        Public ReadOnly Property Info As String
+            Get
+                Return If(m_szInfo, String.Empty)
+            End Get
+        End Property
+
         ''' <summary>
         ''' Decodes a booking found under a named root. It reads no labels, notes, comments,
         ''' deposits, table name or pre-orders; those are filled only by the index-based Decode.
@@ -321,7 +340,7 @@ Partial Public Class cResTableInterface
             If Not (objPair Is Nothing) Then m_lBooking_id = objPair.LongValue
 
             objPair = objReader.GetValue("payload.bookings", x, "labels")
-            If Not (objPair Is Nothing) Then m_arrLabels = objPair.m_arrArrayVals
+            If Not (objPair Is Nothing) Then m_arrLabels = New ArrayList(objPair.m_arrArrayVals)
 
             objPair = objReader.GetValue("payload.bookings", x, "source")
             If Not (objPair Is Nothing) Then m_szSource = objPair.StringValue

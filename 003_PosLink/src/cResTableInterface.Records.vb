@@ -6,6 +6,11 @@ Partial Public Class cResTableInterface
     Public Class cRoomDepositRec
         Public m_szID As String = String.Empty
         Public m_szRef As String = String.Empty
+        Public ReadOnly Property Ref As String
+            Get
+                Return m_szRef
+            End Get
+        End Property
         Public m_szType As String = String.Empty
         Public m_szStatus As String = String.Empty
         Public m_szNotes As String = String.Empty
@@ -28,6 +33,10 @@ Partial Public Class cResTableInterface
         Public m_iPriceLevel As Integer
         Public m_dPrice As Double
         Public m_dTotalValue As Double
+        ''' <summary>The m_szId of the line this option hangs from; empty for a line of its own.</summary>
+        Public Property LinkedId As String = String.Empty
+        ''' <summary>The PLU's modifier (its option group) the line is sold at.</summary>
+        Public Property Modifier As Integer
     End Class
 
     ''' <summary>
@@ -35,6 +44,7 @@ Partial Public Class cResTableInterface
     ''' </summary>
     Public Class cPromotionsRec
         Public m_lPromotionID As Long
+        Public Description As String = String.Empty
         Public m_iQuantity As Integer
     End Class
 
@@ -43,6 +53,7 @@ Partial Public Class cResTableInterface
     ''' </summary>
     Public Class cExtrasRec
         Public m_lID As Long
+        Public Description As String = String.Empty
         Public m_iQuantity As Integer
     End Class
 

@@ -254,7 +254,7 @@ Partial Public Class cTracking
                     If objTrans.ResStatus <> eNewState Then
                         Dim objResult As cResTableInterface.cUpdateStatusResult
                         objResult = objResInterface.UpdateStatus(objTrans, objCurrentClerk, eNewState, False)
-                        If objResult.m_eErrorState = cResTableInterface.cUpdateStatusResult.eNumRestablErrorState.eNoError Then
+                        If objResult.m_eErrorState = cResTableInterface.eNumErrorState.eNoError Then
                             objTrans.ResStatus = objResult.m_eResState
                         End If
                     End If
