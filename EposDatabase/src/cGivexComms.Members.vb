@@ -29,6 +29,11 @@ Partial Public Class cGivexComms
 
     Private Shared ReadOnly m_objJsonTypes As New Newtonsoft.Json.JsonSerializerSettings With {.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Objects}
 
+    ''' <summary>An instance that only reads back the replies kept on sale lines (DecodeClass): no account, no connection.</summary>
+    Public Sub New()
+        MyClass.New(String.Empty, String.Empty, eLanguage.English, String.Empty, String.Empty, False, String.Empty, String.Empty)
+    End Sub
+
     Public Sub New(ByVal szUserID As String, ByVal szPassword As String, ByVal eLang As eLanguage, ByVal szGiftCardDescription As String, ByVal szLoyaltyDescription As String, ByVal bIgnoreSSLErrors As Boolean, ByVal szAppPath As String, ByVal szVersion As String)
         UserID = szUserID
         Password = szPassword

@@ -47,6 +47,10 @@ Partial Public Class cInterfaces
         Select Case eType
             Case eInterfaceType.e5Loyalty, eInterfaceType.c5LoyaltyInterface, eInterfaceType.e5LoyaltyEngine, eInterfaceType.e5LoyaltyInterface, eInterfaceType.eLoyalty5, eInterfaceType.FiveLoyalty, eInterfaceType.i5Loyalty, eInterfaceType.Loyalty
                 Return New c5LoyaltyInterface(eInterfaceType.e5Loyalty)
+            Case eInterfaceType.eAdyen
+                Return New cAdyen(eInterfaceType.eAdyen)
+            Case eInterfaceType.eGuestPay
+                Return New cGuestPayInterface(eInterfaceType.eGuestPay)
             Case eInterfaceType.eAcrelecKiosk, eInterfaceType.AcrelecKioskInterface, eInterfaceType.ePOSLink_AcrelecKiosk
                 Return New cAcrelecKioskInterface(eInterfaceType.eAcrelecKiosk)
             Case eInterfaceType.eAtreemo, eInterfaceType.Atreemo, eInterfaceType.eAtreemoInterface, eInterfaceType.iAtreemo

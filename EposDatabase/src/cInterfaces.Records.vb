@@ -1277,6 +1277,68 @@ Partial Public Class cInterfaces
 
     End Class
 
+    ''' <summary>The Adyen card payment platform: its address, API key and time-out.</summary>
+    Public Class cAdyen
+        Inherits cBaseInterfaceRec
+
+        Public Sub New(ByVal eType As eInterfaceType)
+            MyBase.New(eType)
+            AddText(1, "URL", 1)
+            AddText(2, "API Key", 2, True)
+            AddNumber(3, "Time Out (Seconds)", 1)
+        End Sub
+
+        Public ReadOnly Property URL As String
+            Get
+                Return Text(1)
+            End Get
+        End Property
+
+        Public ReadOnly Property APIKey As String
+            Get
+                Return Text(2)
+            End Get
+        End Property
+
+        Public ReadOnly Property TimeOut As Integer
+            Get
+                Return CInt(Number(1))
+            End Get
+        End Property
+
+    End Class
+
+    ''' <summary>GuestPay card payments: the environment (whose address and key head office gives), the site and time-out.</summary>
+    Public Class cGuestPayInterface
+        Inherits cBaseInterfaceRec
+
+        Public Sub New(ByVal eType As eInterfaceType)
+            MyBase.New(eType)
+            AddText(1, "Environment", 1)
+            AddText(2, "Site ID", 2)
+            AddNumber(3, "Time Out (Seconds)", 1)
+        End Sub
+
+        Public ReadOnly Property Enviroment As String
+            Get
+                Return Text(1)
+            End Get
+        End Property
+
+        Public ReadOnly Property SiteID As String
+            Get
+                Return Text(2)
+            End Get
+        End Property
+
+        Public ReadOnly Property TimeOut As Integer
+            Get
+                Return CInt(Number(1))
+            End Get
+        End Property
+
+    End Class
+
     Partial Public Class cPepperInterface
         Inherits cBaseInterfaceRec
 

@@ -14,6 +14,13 @@ Partial Public Class cPostToRoomData
         Public m_dServiceCharge As Double
     End Class
 
+    ''' <summary>The room the sale is posted to.</summary>
+    Public ReadOnly m_szRoomNo As String
+
+    Public Sub New(ByVal szRoomNo As String)
+        m_szRoomNo = If(szRoomNo, String.Empty)
+    End Sub
+
     Public Property SiteID As Long
     Public Property AreaID As Long
     Public m_dTipTotal As Double
