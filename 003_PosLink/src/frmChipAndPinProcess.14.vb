@@ -378,7 +378,7 @@ Partial Public Class frmChipAndPinProcess
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUseRec.m_lTransPort)
 
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -490,7 +490,7 @@ Partial Public Class frmChipAndPinProcess
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUseRec.m_lTransPort)
 
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -578,7 +578,7 @@ Partial Public Class frmChipAndPinProcess
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUseRec.m_lTransPort)
 
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -590,7 +590,7 @@ Partial Public Class frmChipAndPinProcess
                                     Case eOciusReports.eEndOfShiftSelectReport
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUseRec.m_lTransPort)
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -692,7 +692,7 @@ Partial Public Class frmChipAndPinProcess
                             Case cChipAndPin.enumChipPinMode.eGetTokenVerificationOnly
                                 Dim objResult As TCP_REPLY_STRUCT
                                 objResult = WorldPayRequest(objUsedRec.m_lTransPort)
-                                If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                     SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                     m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                     m_objResult.ErrorText = objResult.Data
@@ -753,7 +753,7 @@ Partial Public Class frmChipAndPinProcess
                             Case cChipAndPin.enumChipPinMode.eGetTokenWithValue
                                 Dim objResult As TCP_REPLY_STRUCT
                                 objResult = WorldPayRequest(objUsedRec.m_lTransPort)
-                                If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                     SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                     m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                     m_objResult.ErrorText = objResult.Data
@@ -804,7 +804,7 @@ Partial Public Class frmChipAndPinProcess
                             Case cChipAndPin.enumChipPinMode.eTransaction
                                 Dim objResult As TCP_REPLY_STRUCT = WorldPayRequest(objUsedRec.m_lTransPort)
 
-                                If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                     SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                     m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                     m_objResult.ErrorText = objResult.Data
@@ -866,7 +866,7 @@ Partial Public Class frmChipAndPinProcess
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUsedRec.m_lTransPort)
 
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -950,7 +950,7 @@ Partial Public Class frmChipAndPinProcess
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUsedRec.m_lTransPort)
 
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -1032,7 +1032,7 @@ Partial Public Class frmChipAndPinProcess
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUsedRec.m_lTransPort)
 
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -1044,7 +1044,7 @@ Partial Public Class frmChipAndPinProcess
                                     Case eOciusReports.eEndOfShiftSelectReport
                                         Dim objResult As TCP_REPLY_STRUCT
                                         objResult = WorldPayRequest(objUsedRec.m_lTransPort)
-                                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = objResult.Data
@@ -1097,7 +1097,7 @@ Partial Public Class frmChipAndPinProcess
                 For i As Integer = 1 To 2
                     Dim objResult As TCP_REPLY_STRUCT = CommideaRequest(eOciusOperation.eSendTRecord, True, True)
 
-                    If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                    If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                         ' If the operator pressed cancel, the failure ends quietly: the amounts
                         ' and card type are zeroed, no message is shown, and the form closes with
                         ' OK while the error code is set.
@@ -1127,7 +1127,7 @@ Partial Public Class frmChipAndPinProcess
                         Thread.Sleep(DELAY_AFTERLOGON)
                         objResult = CommideaRequest(eOciusOperation.eLogon, True, True)
 
-                        If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                        If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                             SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                             ' On a failed logon the stored error comes from the decoded T record,
@@ -1650,7 +1650,7 @@ Partial Public Class frmChipAndPinProcess
                         ' message is requested and decoded as the reply.
                         Case eTCPErrorCodes.eTimeOut
                             objResult = CommideaRequest(eOciusOperation.eRequestLastMessage, False, True)
-                            If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                            If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                 SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                 m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                 m_objResult.ErrorText = m_objOciusTRecord.TransactionError
@@ -1709,14 +1709,14 @@ Partial Public Class frmChipAndPinProcess
                             End If
 
 
-                        Case eTCPErrorCodes.eSuccess
+                        Case eTCPErrorCodes.eNOERROR
                             m_objOciusTRecord.DecodeReply(objResult.Data)
                             ' The logon is sent after 700 ms, followed by a one-second pause
                             ' before the second pass.
                             If m_objOciusTRecord.NeedLogon Then
                                 Thread.Sleep(700)
                                 objResult = CommideaRequest(eOciusOperation.eLogon, False, True)
-                                If objResult.eErrorCode <> eTCPErrorCodes.eSuccess Then
+                                If objResult.eErrorCode <> eTCPErrorCodes.eNOERROR Then
                                     SafeUpdateLabel(cUsrTxt.Txt("Error"), objResult.Data)
                                     m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                     m_objResult.ErrorText = m_objOciusTRecord.TransactionError

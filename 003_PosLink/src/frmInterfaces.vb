@@ -192,6 +192,20 @@ Public Class frmInterfaces
         SaveRecord()
     End Sub
 
+    ''' <summary>
+    ''' The test button's check: a StockLink interface tries the web socket of each service
+    ''' TestSocket knows and reports each outcome. Other interfaces have no test here.
+    ''' </summary>
+    Private Sub Test()
+        If TypeOf m_objLoadedInterface Is cInterfaces.cStockLinkInterface Then
+            Dim objStockLinkInterface As cInterfaces.cStockLinkInterface = DirectCast(m_objLoadedInterface, cInterfaces.cStockLinkInterface)
+            TestSocket(objStockLinkInterface, cInterfaces.cStockLinkInterface.UrlType.EposManager)
+            TestSocket(objStockLinkInterface, cInterfaces.cStockLinkInterface.UrlType.OrdersApi)
+            TestSocket(objStockLinkInterface, cInterfaces.cStockLinkInterface.UrlType.PosServicesApi)
+            TestSocket(objStockLinkInterface, cInterfaces.cStockLinkInterface.UrlType.StockNetApi)
+        End If
+    End Sub
+
     Private Sub btnTest_Click(sender As Object, e As EventArgs) Handles btnTest.Click
 
         Test()
