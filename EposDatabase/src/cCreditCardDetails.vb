@@ -25,11 +25,7 @@ Public Class cCreditCardDetails
 
     ''' <summary>Takes the details a line's EncodedString holds; other text leaves them as they are.</summary>
     Public Sub DedcodeString(ByVal szEncoded As String)
-        If String.IsNullOrEmpty(szEncoded) OrElse Not szEncoded.TrimStart.StartsWith("{") Then Return
-        Try
-            Newtonsoft.Json.JsonConvert.PopulateObject(szEncoded, Me)
-        Catch ex As Newtonsoft.Json.JsonException
-        End Try
+        cUtilities.PopulateFromJSON(szEncoded, Me)
     End Sub
 
 End Class

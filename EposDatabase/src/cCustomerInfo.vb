@@ -93,11 +93,7 @@ Public Class cCustomerInfo
 
     ''' <summary>Takes the customer a details line's JSON holds; other text leaves it as it is.</summary>
     Public Sub DecodeString(ByVal szEncoded As String)
-        If String.IsNullOrEmpty(szEncoded) OrElse Not szEncoded.TrimStart.StartsWith("{") Then Return
-        Try
-            Newtonsoft.Json.JsonConvert.PopulateObject(szEncoded, Me)
-        Catch ex As Newtonsoft.Json.JsonException
-        End Try
+        cUtilities.PopulateFromJSON(szEncoded, Me)
     End Sub
 
 End Class

@@ -16,8 +16,12 @@ Public Class cSeatingAreaDefaultKeyboards
 
     End Class
 
-    Private Shared ReadOnly m_objLock As New Object
-    Private Shared m_colCache As Dictionary(Of String, cSeatingAreaDefaultKeyboardsRec)
+    Private Shared ReadOnly m_objCache As New cTableCache(Of cSeatingAreaDefaultKeyboardsRec)(Function() New cSeatingAreaDefaultKeyboards, Function(objRec) Key(objRec.m_lAreaNo, objRec.m_iPosition),
+        Sub(objRec, objRs)
+            objRec.m_lAreaNo = objRs.LongValue("AreaNo")
+            objRec.m_iPosition = objRs.IntValue("Position")
+            objRec.m_lKeyboardNo = objRs.LongValue("KeyboardNo")
+        End Sub, True)
 
     Public Sub New()
         MyBase.New("SeatingAreaDefaultKeyboards")
@@ -28,35 +32,16 @@ Public Class cSeatingAreaDefaultKeyboards
     End Function
 
     Public Overrides Sub Cache()
-        Dim colCache As New Dictionary(Of String, cSeatingAreaDefaultKeyboardsRec)
-        Dim objRs As New cSeatingAreaDefaultKeyboards
-        If objRs.Find(String.Empty, True) Then
-            Do While Not objRs.EOF
-                Dim objRec As New cSeatingAreaDefaultKeyboardsRec With {.m_lAreaNo = objRs.LongValue("AreaNo"), .m_iPosition = objRs.IntValue("Position"), .m_lKeyboardNo = objRs.LongValue("KeyboardNo")}
-                colCache(Key(objRec.m_lAreaNo, objRec.m_iPosition)) = objRec
-                objRs.MoveNext()
-            Loop
-        End If
-        objRs.Close()
-        SyncLock m_objLock
-            m_colCache = colCache
-        End SyncLock
+        m_objCache.Load()
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
-        SyncLock m_objLock
-            m_colCache = Nothing
-        End SyncLock
+        m_objCache.Clear()
     End Sub
 
     ''' <summary>The keyboard set for the area's position, or Nothing.</summary>
     Public Function FindCache(ByVal lAreaNo As Long, ByVal iPosition As Integer) As cSeatingAreaDefaultKeyboardsRec
-        SyncLock m_objLock
-            If m_colCache Is Nothing Then Cache()
-            Dim objRec As cSeatingAreaDefaultKeyboardsRec = Nothing
-            m_colCache.TryGetValue(Key(lAreaNo, iPosition), objRec)
-            Return objRec
-        End SyncLock
+        Return m_objCache.Find(Key(lAreaNo, iPosition))
     End Function
 
     ''' <summary>Lists the area's positions, each with its keyboard (none shown as 0).</summary>

@@ -317,4 +317,15 @@ Partial Public Class cUtilities
         Return objRet
     End Function
 
+    ''' <summary>Fills objTarget's members from a JSON object (text not starting "{", or bad JSON, leaves it as it is); False when nothing was taken.</summary>
+    Public Shared Function PopulateFromJSON(ByVal szJson As String, ByVal objTarget As Object) As Boolean
+        If String.IsNullOrEmpty(szJson) OrElse Not szJson.TrimStart.StartsWith("{") Then Return False
+        Try
+            Newtonsoft.Json.JsonConvert.PopulateObject(szJson, objTarget)
+            Return True
+        Catch ex As Newtonsoft.Json.JsonException
+            Return False
+        End Try
+    End Function
+
 End Class
