@@ -267,10 +267,17 @@ Partial Public Class cEposEngine
         Return iOption
     End Function
 
+    ''' <summary>
+    ''' True until the start-up load has completed (LoadComplete), while nothing may free memory
+    ''' behind it.
+    ''' </summary>
+    Private m_bLoading As Boolean = True
+
     Public Sub LoadComplete()
         ' The flag is read once here, so later changes to it are not picked up until this runs
         ' again.
         m_bAdvancedStockCountDown = cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.Stock_CountDown)
+        m_bLoading = False
     End Sub
 
 

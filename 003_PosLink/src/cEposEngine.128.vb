@@ -511,4 +511,112 @@ Partial Public Class cEposEngine
 #End Region
 
 
+
+    ''' <summary>
+    ''' Loads this terminal's configuration again, as start-up reads it: the terminal record is
+    ''' read into the current terminal when bReadTerminal is set; a terminal with no record yet is
+    ''' reported as a new install. The terminal configuration screen is shown when asked for, or
+    ''' for a new install, and a cancel there is reported.
+    ''' </summary>
+    Private Function InitConfiguration(ByVal bShowConfigScreen As Boolean, ByVal bReadTerminal As Boolean, ByRef objCurrentClerk As cClerkRec, ByVal bNewInstall As Boolean) As cInitConfigurationResult
+        Dim objResult As New cInitConfigurationResult
+        objResult.m_bResult = True
+        objResult.m_bNewInstall = bNewInstall
+        If bReadTerminal Then
+            Dim objTerminal As New cTerminalConfig
+            If objTerminal.Find(String.Empty, True) Then
+                objTerminal.LoadEcrRec(gblOptions.szAppPath, gblOptions.cThisECR)
+            ElseIf objTerminal.GetLastError.Description.Length > 0 Then
+                objResult.m_bResult = False
+                cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "InitConfiguration: " & objTerminal.GetLastError.Description)
+            Else
+                objResult.m_bNewInstall = True
+            End If
+            objTerminal.Close()
+        End If
+        If bShowConfigScreen OrElse objResult.m_bNewInstall Then
+            Dim objConfig As New frmConfig
+            objConfig.ShowDialog(m_ObjBaseForm)
+            objResult.m_bCancelPressed = (objConfig.DialogResult <> DialogResult.OK)
+            objConfig.Dispose()
+        End If
+        Return objResult
+    End Function
+
+    ''' <summary>
+    ''' Loads an order the Steltronic system posted to this till onto the sale: the held orders
+    ''' are listed by reference and time received, and the chosen one's order JSON is decoded and
+    ''' its items added through AddJSONItemsToTransaction, as other posted orders are. A cancel
+    ''' returns an error without text.
+    ''' </summary>
+    Private Function OpenSteltronicOrder_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec,
+                                                  ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean,
+                                                  ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice) As KEYRETURN_STRUCT
+        Dim K As New KEYRETURN_STRUCT
+        K.iRetCode = EngineEnums.eNumRetCode.ResultOK
+        K.szText = String.Empty
+        K.szJournalText = String.Empty
+        If objTrans Is Nothing Then
+            K.iRetCode = EngineEnums.eNumRetCode.ResultError
+            K.szText = cUsrTxt.NoTransaction
+            Return K
+        End If
+        If bUnattended Then
+            K.iRetCode = EngineEnums.eNumRetCode.ResultError
+            K.szText = cUsrTxt.Txt("Not Allowed Unattended")
+            Return K
+        End If
+
+        Dim objList As New frmListSelection
+        objList.Title = cUsrTxt.Txt("External Orders")
+        objList.ShowHeaders = True
+        objList.AddCol(1, "ReferenceXXXXXXXXXX", cUsrTxt.Txt("Reference"))
+        objList.AddCol(2, "ReceivedXXXXXXXX", cUsrTxt.Txt("Received"))
+        Dim iOrders As Integer = 0
+        Dim objOrders As New EposDatabase.cSteltronicOrdersHead
+        objOrders.OrderBy = "DateReceived"
+        If objOrders.Find(String.Empty, True) Then
+            Do While Not objOrders.EOF
+                Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+                objItem.SetItem(1, 1, objOrders.StringValue("OrderRef"))
+                objItem.SetItem(2, 1, objOrders.DateValue("DateReceived").ToString("g"))
+                objItem.ItemData = objOrders.StringValue("OrderJson")
+                objList.AddItem(objItem)
+                iOrders += 1
+                objOrders.MoveNext()
+            Loop
+        End If
+        objOrders.Close()
+        If iOrders = 0 Then
+            objList.Dispose()
+            K.iRetCode = EngineEnums.eNumRetCode.ResultError
+            K.szText = cUsrTxt.Txt("No Orders")
+            Return K
+        End If
+        objList.ShowDialog(m_ObjBaseForm)
+        Dim szJson As String = String.Empty
+        If objList.DialogResult = DialogResult.OK AndAlso objList.SelectedItem() IsNot Nothing Then szJson = CStr(objList.SelectedItem())
+        objList.Dispose()
+        If szJson.Length = 0 Then
+            K.iRetCode = EngineEnums.eNumRetCode.ResultError
+            K.bResetFunctionBarPage = False
+            Return K
+        End If
+
+        Dim objThisEcr As cECRRec = gblOptions.cThisECR
+        Dim objOrder As New cPepperRequests.cPosLinkOrder
+        Dim objDecode As cPepperRequests.cPosLinkOrder.cDecodePosLinkJSONResult = objOrder.DecodeOrderJSON(szJson, objThisEcr, objCurrentClerk)
+        If objDecode.m_bError Then
+            K.iRetCode = EngineEnums.eNumRetCode.ResultError
+            K.szText = objDecode.m_szError
+            Return K
+        End If
+        Dim objAdded As cAddJSONItemsToTransactionResult = AddJSONItemsToTransaction(objOrder, gblOptions.szAppPath, objTrans, objCurrentClerk, objThisEcr, objKeyEventArgs, Nothing,
+                                                                                     objRearDisplay, objSalesBroadcast, objCCTVDevice, Nothing, cLog.eLogType.eGeneral, False, False, True)
+        If objAdded.HasError Then
+            K.iRetCode = EngineEnums.eNumRetCode.ResultError
+            K.szText = objAdded.m_szError
+        End If
+        Return K
+    End Function
 End Class

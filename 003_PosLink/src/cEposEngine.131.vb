@@ -751,4 +751,78 @@ Partial Public Class cEposEngine
         m_objTablePlanKey.TableText = szText
         If m_objTablePlan IsNot Nothing Then m_objTablePlanKey.LevelName = m_objTablePlan.CurrentLevelName
     End Sub
+
+    ''' <summary>
+    ''' Tells the file import service this terminal is alive, with the terminal's details, and
+    ''' returns its answer (updates, commands and messages waiting, suspension, the company and
+    ''' location names). Nothing when the service gave no answer.
+    ''' </summary>
+    Private Function SendHeartBeat() As cEPOSFileImportRequests.HeartbeatResult
+        Dim objThisEcr As cECRRec = gblOptions.cThisECR
+        Dim objInfo As New cEPOSFileImportRequests.TerminalInfoRec
+        With objInfo
+            .Description = objThisEcr.Description
+            .IpAddress = objThisEcr.IPAddress
+            .HostName = objThisEcr.HostName
+            .ReceiptPrinter = objThisEcr.ReceiptPrinter
+            .IsMaster = objThisEcr.IsMaster
+            .PosLocation = objThisEcr.EcrLocation
+            .DefaultKeyboardLevel = CInt(objThisEcr.DefaultKeyboardLevel)
+            .DefaultPriceLevel = objThisEcr.DefaultPriceLevel
+            .DefaultSeatArea = objThisEcr.DefaultSeatArea
+            .LicenceNo = gblOptions.objLicenceInfo.m_lLicenceNo
+            .CurrentVersion = gblOptions.szVersionString
+            .BusinessDate = objThisEcr.BusinessDate
+        End With
+
+        Dim objRequest As New cEPOSFileImportRequests(cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName,
+                                                      cGlobalOptions.GetOption.WebServicePassword, objThisEcr, gblOptions.szAppPath, gblOptions.szVersionString, gblOptions.objProxyDetails)
+        Dim objResult As cEPOSFileImportRequests.HeartbeatResult = Nothing
+        Try
+            objResult = objRequest.Heartbeat(objInfo)
+        Catch ex As Exception
+            DoAssert(ex)
+        End Try
+        objRequest.Dispose()
+        If objResult IsNot Nothing AndAlso objResult.IsError Then
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "SendHeartBeat: " & objResult.Errormessage)
+        End If
+        Return objResult
+    End Function
+
+    ''' <summary>
+    ''' Takes the terminal lock off the screen where it is up, and shows the main keyboard again
+    ''' if it was showing when the terminal was locked.
+    ''' </summary>
+    Public Sub UnlockScreen(ByVal objThisEcr As cECRRec)
+        If m_objTerminalLock Is Nothing OrElse m_objTerminalLock.TerminalLocked = False Then Exit Sub
+        m_objTerminalLock.TerminalLocked = False
+        m_objTerminalLock.Visible = False
+        If CBool(m_objTerminalLock.MainKeyboardVisible) AndAlso MainKeyboard IsNot Nothing Then MainKeyboard.Visible = True
+    End Sub
+
+    ''' <summary>
+    ''' Stops the printer error watcher, if one runs.
+    ''' </summary>
+    Public Sub StopWatchingPrinterErrors()
+        If m_objPrinterErrors IsNot Nothing Then m_objPrinterErrors.StopWatcher()
+    End Sub
+
+    ''' <summary>
+    ''' Another program has set the session number: it is read again from the session table.
+    ''' </summary>
+    Public Sub OnSetSessionNo()
+        m_objSession = New EposDatabase.cSession(gblOptions.szAppPath)
+    End Sub
+
+    ''' <summary>
+    ''' Called when the main menu leaves for sales (or the table plan): the sale takes the
+    ''' terminal's default seating area when it has none, and the price level in force is shown.
+    ''' </summary>
+    Public Sub OnAfterMainMenuMode(ByVal eNewMode As EngineEnums.eMode, ByRef objTrans As cTransaction)
+        If objTrans IsNot Nothing AndAlso objTrans.SeatingArea < 1 AndAlso gblOptions.cThisECR.DefaultSeatArea > 0 Then
+            ChangeSeatingArea(m_ObjJournal, CInt(gblOptions.cThisECR.DefaultSeatArea), objTrans, gblOptions.objCurrentClerk, gblOptions.cThisECR)
+        End If
+        UpdatePriceLevelStatus(m_ObjJournal, objTrans, True, gblOptions.objCurrentClerk, m_objRearForm, gblOptions.objRearDisplay, gblOptions.objCCTVDevice, gblOptions.objSalesBroadcast)
+    End Sub
 End Class

@@ -501,6 +501,57 @@ Partial Public Class cEposEngine
         Return objGetPepperOrdersResult
     End Function
 
+    ''' <summary>
+    ''' Finds an in-store order by its order ID, as GetOrders finds tracked ones: the order's row
+    ''' gives the file that holds its sale, and the sale is returned as the one found order. An
+    ''' order open on a terminal, a refund, or one whose sale can't be read gives an error.
+    ''' </summary>
+    Private Function GetInStoreOrders(ByVal szOrderID As String, ByVal bIsTraining As Boolean) As cGetPepperOrdersResult
+        Dim objResult As New cGetPepperOrdersResult
+        If szOrderID Is Nothing OrElse szOrderID.Length = 0 Then
+            objResult.m_bError = True
+            objResult.m_szError = "No Order ID"
+            Return objResult
+        End If
+        Dim objRec As cInStoreOrders.cInStoreOrdersRec = New cInStoreOrders().GetOrder(szOrderID, bIsTraining)
+        If objRec Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szError = "Order Not Found"
+            Return objResult
+        End If
+        Dim objTrans As cTransaction = cTransaction.Deserialize(cInStoreOrders.GetFileName(gblOptions.szAppPath, objRec.TrackGUID), False, Nothing)
+        If objTrans Is Nothing Then
+            objResult.m_bError = True
+            objResult.m_szError = "Failed To Get Transaction"
+            Return objResult
+        End If
+        If objRec.m_iOnEcr > 0 Then
+            objResult.m_bError = True
+            objResult.m_szError = "Transaction In use on ECR " & objRec.m_iOnEcr
+            Return objResult
+        End If
+        If objTrans.RefundFlags.IsRefund Then
+            objResult.m_bError = True
+            objResult.m_szError = "Cannot Interact With Refund Transactions"
+            Return objResult
+        End If
+        Dim objFound As New cTransaction.cGetPepperOrderJsonResult
+        objFound.m_iPosLocation = gblOptions.cThisECR.EcrLocation
+        objFound.m_lBillNo = objRec.m_lBillNo
+        objFound.m_eTrackType = objRec.m_eTrackType
+        objFound.m_lTrackOffset = objRec.m_lTrackOffset
+        objFound.m_iTransPos = objTrans.TransactionPos
+        objFound.m_objTrans = objTrans
+        objFound.m_bIsTraining = objRec.m_bTraining
+        objFound.m_bIsLocal = True
+        objResult.m_arrFoundOrders.Add(objFound)
+        objResult.m_eFoundType = objTrans.TrackType
+        objResult.m_lFoundOffset = objTrans.Offset
+        objResult.m_iFoundTransPOS = objFound.m_iTransPos
+        objResult.m_iFoundLocation = objFound.m_iPosLocation
+        Return objResult
+    End Function
+
 #End Region
 
 

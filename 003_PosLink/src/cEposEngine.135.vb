@@ -635,4 +635,21 @@ Partial Public Class cEposEngine
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' Puts the current sale in this terminal's default seating area, on the form's thread.
+    ''' Nothing changes without a sale or a default area.
+    ''' </summary>
+    Private Sub SelectDefaultSeatingArea()
+        If m_ObjBaseForm IsNot Nothing AndAlso m_ObjBaseForm.InvokeRequired Then
+            Try
+                m_ObjBaseForm.Invoke(InvokeSelectDefaultSeatingArea)
+            Catch ex As Exception
+                DoAssert(ex)
+            End Try
+            Exit Sub
+        End If
+        If gblOptions.cThisECR Is Nothing OrElse gblOptions.cThisECR.DefaultSeatArea < 1 Then Exit Sub
+        ChangeSeatingArea(m_ObjJournal, CInt(gblOptions.cThisECR.DefaultSeatArea), gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, gblOptions.cThisECR)
+    End Sub
 End Class

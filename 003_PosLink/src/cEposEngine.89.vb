@@ -685,4 +685,50 @@ Partial Public Class cEposEngine
 #End Region
 
 
+
+    ''' <summary>
+    ''' Checks a pick ticket from an ordering app: the ticket's code is looked up as the order ID
+    ''' of an order held in tracking, as GetOrders finds app orders. True when the order is there
+    ''' and free; otherwise False, with the reason shown when attended and not only checking.
+    ''' Nothing is opened or changed here.
+    ''' </summary>
+    Private Function ProcessGenericPickTicket(ByVal szTicket As String, ByVal bCheckOnly As Boolean, ByVal bUnattended As Boolean, ByRef clsClerk As cClerkRec, ByRef lClerkID As Long,
+                                              ByRef lBarrelAuthID As Long, ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
+                                              ByRef iFuncCode As Integer, ByRef objRearForm As CustomControl.frmRearScreen, ByRef objRearDisplay As cRearDisplay, ByVal objCCTVDevice As cCCTVDevice,
+                                              ByRef bPreAuthLoadCheck As Boolean, ByVal bWantSubTotal As Boolean, ByVal bEnter As Boolean, ByVal objSalesBroadcast As cSalesBroadcast,
+                                              ByRef objECR As cECRRec, ByVal eMediaType As cSalesBroadcast.eNumMediaTypes) As Object
+        If szTicket Is Nothing OrElse szTicket.Length = 0 Then Return False
+        Dim bTraining As Boolean = clsClerk IsNot Nothing AndAlso clsClerk.TrainingClerk
+        Dim objOrders As cGetPepperOrdersResult = GetOrders(szTicket, cTransItem.eLineTypes.eKioskItem, bTraining)
+        Dim bFound As Boolean = objOrders.m_bError = False AndAlso objOrders.m_arrFoundOrders.Count > 0
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.PepperOrdering, "Pick Ticket " & szTicket & " Found: " & CStr(bFound) & " Media: " & CStr(eMediaType))
+        If Not bFound AndAlso Not bCheckOnly AndAlso Not bUnattended Then
+            Dim szError As String = objOrders.m_szError
+            If szError Is Nothing OrElse szError.Length = 0 Then szError = cUsrTxt.Txt("Order Not Found")
+            SafeShowMsgBox(cUsrTxt.Txt("Pick Ticket"), szError, 30, cUsrTxt.Txt("OK"))
+        End If
+        Return bFound
+    End Function
+
+    ''' <summary>
+    ''' A pick ticket entered by hand: asked for when none is given (attended only) and then
+    ''' checked as ProcessGenericPickTicket checks a scanned one.
+    ''' </summary>
+    Private Function ProcessEnteredMobilePickTicket(ByVal objOrder As Object, ByVal szTicket As String, ByVal bCheckOnly As Boolean, ByVal bUnattended As Boolean, ByRef clsClerk As cClerkRec,
+                                                    ByRef lClerkID As Long, ByRef lBarrelAuthID As Long, ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction,
+                                                    ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef iFuncCode As Integer, ByRef objRearForm As CustomControl.frmRearScreen,
+                                                    ByRef objRearDisplay As cRearDisplay, ByVal objCCTVDevice As cCCTVDevice, ByRef bPreAuthLoadCheck As Boolean, ByVal bWantSubTotal As Boolean,
+                                                    ByVal bEnter As Boolean, ByVal objSalesBroadcast As cSalesBroadcast, ByRef objECR As cECRRec) As Object
+        If szTicket Is Nothing Then szTicket = String.Empty
+        If szTicket.Length = 0 Then
+            If bUnattended Then Return False
+            Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Pick Ticket"), cMagCardConfig.eNumCardTypes.eNone, 0, False, False, String.Empty)
+            objEntry.ShowDialog(m_ObjBaseForm)
+            If objEntry.DialogResult = DialogResult.OK Then szTicket = Trim(objEntry.ReturnString)
+            objEntry.Dispose()
+            If szTicket.Length = 0 Then Return False
+        End If
+        Return ProcessGenericPickTicket(szTicket, bCheckOnly, bUnattended, clsClerk, lClerkID, lBarrelAuthID, objJournal, objTrans, objKeyEventArgs, iFuncCode, objRearForm, objRearDisplay,
+                                        objCCTVDevice, bPreAuthLoadCheck, bWantSubTotal, bEnter, objSalesBroadcast, objECR, cSalesBroadcast.eNumMediaTypes.MobilePayment)
+    End Function
 End Class

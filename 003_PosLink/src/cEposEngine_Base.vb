@@ -392,4 +392,64 @@ Partial Public Class cEposEngine
 
     End Function
 
+
+    ''' <summary>
+    ''' Runs the macro the key names (its KeyOffset): the macro's lines, in line order, are pressed
+    ''' in turn through HandleKey as keys of their key type and offset, marked as from a macro. The
+    ''' keypad value goes with the first line only. The first line that fails ends the macro and
+    ''' its result is returned.
+    ''' </summary>
+    Private Function Macro_Keyaction(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByRef objKey As CustomControl.KeyboardControl.cButton,
+                                     ByVal bFromMacro As Boolean, ByRef objKeyboard As CustomControl.KeyboardControl, ByVal bFromKeySim As Boolean, ByVal szKeypadValue As String,
+                                     ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean, ByVal objRearDisplay As cRearDisplay,
+                                     ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByRef objCurrentClerk As cClerkRec,
+                                     ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
+        Dim K As New KEYRETURN_STRUCT
+        K.iRetCode = eNumRetCode.ResultOK
+        K.szText = String.Empty
+        If objKey Is Nothing Then Return K
+
+        ' The lines are read in macro and line order and those of this macro kept.
+        Dim arrLines As New List(Of KeyValuePair(Of Integer, Long))
+        Dim objMacroDet As New cMacroDet
+        objMacroDet.OrderBy = "MacroNo, MacroLineNo"
+        If objMacroDet.Find(String.Empty, True) Then
+            Do While Not objMacroDet.EOF
+                If objMacroDet.LongValue("MacroNo") = objKey.KeyOffset Then
+                    arrLines.Add(New KeyValuePair(Of Integer, Long)(objMacroDet.IntValue("KeyType"), objMacroDet.LongValue("KeyOffset")))
+                End If
+                objMacroDet.MoveNext()
+            Loop
+        End If
+        objMacroDet.Close()
+        If arrLines.Count = 0 Then
+            K.iRetCode = eNumRetCode.ResultError
+            K.szText = cUsrTxt.Txt("Macro #1 Not Found", CStr(objKey.KeyOffset))
+            Return K
+        End If
+
+        Dim szValue As String = szKeypadValue
+        For Each objLine As KeyValuePair(Of Integer, Long) In arrLines
+            Dim objMacroKey As New CustomControl.KeyboardControl.cButton(Color.LightGray, 0, 0, 1, 1, CustomControl.KeyboardControl.cButton.eKeyBoardType.eGeneralKeypad)
+            objMacroKey.KeyType = CType(objLine.Key, CustomControl.KeyboardControl.cButton.enumKeyTypes)
+            objMacroKey.KeyOffset = CInt(objLine.Value)
+            K = HandleKey(objJournal, objTrans, objMacroKey, True, objKeyboard, bFromKeySim, szValue, String.Empty, Nothing, bUnattended, objRearDisplay,
+                          objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
+            szValue = String.Empty
+            If K.iRetCode <> eNumRetCode.ResultOK Then Exit For
+        Next
+        Return K
+    End Function
+
+    ''' <summary>
+    ''' The program options key opens the program its offset names, as a program key does.
+    ''' </summary>
+    Private Function ProgramOptionsManager_Keyaction(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByRef objKey As CustomControl.KeyboardControl.cButton,
+                                                     ByRef objKeyboard As CustomControl.KeyboardControl, ByVal bFromMacro As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
+                                                     ByRef objRearForm As CustomControl.frmRearScreen, ByRef objCurrentClerk As cClerkRec, ByVal bUnattended As Boolean,
+                                                     ByVal objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice,
+                                                     ByVal objThisEcr As cECRRec) As KEYRETURN_STRUCT
+        Return Program_Keyaction(objJournal, objTrans, CType(objKey.KeyOffset, cProgramItems.enumProgramOptions), objKeyboard, bFromMacro, objRearForm, bUnattended,
+                                 objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
+    End Function
 End Class

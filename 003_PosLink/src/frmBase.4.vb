@@ -96,7 +96,7 @@ Partial Public Class frmBase
                     ' handler before the result is set and is swallowed by the Try around
                     ' HandleCopyDataMsg in WndProc.
                     Case "READBIOTEMPLATES"
-                        cEposEngine.ReadBioTemplates()
+                        cBioMetric.ReadBioTemplates()
                     Case "READBACKGROUNDIMAGES"
                         ReadBackGroundImage()
                     Case "RECACHE"
