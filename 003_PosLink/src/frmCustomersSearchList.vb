@@ -234,8 +234,8 @@ Public Class frmCustomersSearchList
                             objCustomerImage = Nothing
                         End If
 
-                        objItem.Item(1, 1) = objCustomerImage
-                        objItem.Item(2, 1) = EposDatabase.cUtilities.MakeName(0, Nothing, objCustomer.Surname, objCustomer.Forename)
+                        objItem.SetItem(1, 1, objCustomerImage)
+                        objItem.SetItem(2, 1, EposDatabase.cUtilities.MakeName(0, Nothing, objCustomer.Surname, objCustomer.Forename))
                         ' Callers read the chosen customer's CustomerData from ItemData of
                         ' SelectedListItem.
                         objItem.ItemData = objCustomer
