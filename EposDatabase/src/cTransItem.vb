@@ -418,6 +418,7 @@ Public Class cTransItem
         objCopy.m_arrRedemptions = New List(Of cEmployeeRedemption)(m_arrRedemptions)
         objCopy.m_arrLoyaltyRewards = New List(Of cTransactionItems.cLoyaltyInfo.cCounterResult)(m_arrLoyaltyRewards)
         objCopy.m_arrAdjustments = New List(Of cAdjustmentTotal)(m_arrAdjustments)
+        objCopy.m_objCondiments = Nothing
         objCopy.m_arrMediaShares = New List(Of cAddAdjustmentTotal)(m_arrMediaShares)
         objCopy.m_arrTaxes = New List(Of cTaxRatesRec)(m_arrTaxes)
         If AssignedBaskets IsNot Nothing Then objCopy.AssignedBaskets = New List(Of Integer)(AssignedBaskets)
@@ -472,6 +473,100 @@ Public Class cTransItem
                            TotalValue.ToString("0.00", Globalization.CultureInfo.InvariantCulture), ClerkSoldItem, DateTimeSold.ToString("yyyyMMddHHmmss"))
     End Function
 
+#Region "Condiment lists"
+    ' The condiment lists offered with the item while it is being sold (not kept with a stored track).
+    Private m_objCondiments As cCondimentLists
+
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property NewCondiments As cCondimentLists
+        Get
+            If m_objCondiments Is Nothing Then m_objCondiments = New cCondimentLists
+            Return m_objCondiments
+        End Get
+    End Property
+
+    ' The item's condiment lists in the order they are offered, the one shown (ListPos, from 1) and
+    ' what was chosen from each.
+    Public Class cCondimentLists
+
+        Private ReadOnly m_arrLists As New List(Of cCondiment)
+        Private m_iListPos As Integer
+
+        ' A list is offered (once for each list number).
+        Public Function AddList(ByVal lListNo As Long, ByVal szDescription As String, ByVal iMinItems As Integer, ByVal iMaxItems As Integer,
+                                ByVal bStayDownUnitMax As Boolean) As cCondiment
+            Dim objList As cCondiment = GetList(lListNo)
+            If objList Is Nothing Then
+                objList = New cCondiment(lListNo, szDescription, iMinItems, iMaxItems, bStayDownUnitMax)
+                m_arrLists.Add(objList)
+                If m_iListPos = 0 Then m_iListPos = 1
+            End If
+            Return objList
+        End Function
+
+        Public ReadOnly Property ListCount As Integer
+            Get
+                Return m_arrLists.Count
+            End Get
+        End Property
+
+        ' The condiments chosen over all the lists.
+        Public ReadOnly Property AllListCount As Integer
+            Get
+                Return CInt(m_arrLists.Sum(Function(o) o.SoldCount))
+            End Get
+        End Property
+
+        Public ReadOnly Property ListPos As Integer
+            Get
+                Return m_iListPos
+            End Get
+        End Property
+
+        Public ReadOnly Property CurrentCondiment As cCondiment
+            Get
+                Return If(m_iListPos >= 1 AndAlso m_iListPos <= m_arrLists.Count, m_arrLists(m_iListPos - 1), Nothing)
+            End Get
+        End Property
+
+        ' On to the next list; False at the last one.
+        Public Function NextList() As Boolean
+            If m_iListPos >= m_arrLists.Count Then Return False
+            m_iListPos += 1
+            Return True
+        End Function
+
+        Public Function PrevList() As Boolean
+            If m_iListPos <= 1 Then Return False
+            m_iListPos -= 1
+            Return True
+        End Function
+
+        ' The list at a position (from 1) becomes the one shown; Nothing when there is none.
+        Public Function SetList(ByVal iPos As Integer) As cCondiment
+            If iPos < 1 OrElse iPos > m_arrLists.Count Then Return Nothing
+            m_iListPos = iPos
+            Return CurrentCondiment
+        End Function
+
+        Public Function GetList(ByVal lListNo As Long) As cCondiment
+            Return m_arrLists.Find(Function(o) o.ListNo = lListNo)
+        End Function
+
+        ' The list of a condiment keyboard becomes the one shown.
+        Public Sub SetListPosFromKeyboard(ByVal lKeyboardNo As Long)
+            Dim iIndex As Integer = m_arrLists.FindIndex(Function(o) o.ListNo = lKeyboardNo)
+            If iIndex >= 0 Then m_iListPos = iIndex + 1
+        End Sub
+
+        ' The first list short of its minimum, or Nothing when every list is complete.
+        Public Function CheckForNonCompleteList() As String
+            Dim objList As cCondiment = m_arrLists.Find(Function(o) Not o.MinItemsReached)
+            Return If(objList Is Nothing, Nothing, objList.ListDescription)
+        End Function
+
+    End Class
+#End Region
+
 #Region "Adjustments and taxes"
     Friend ReadOnly Property AdjustmentList As List(Of cAdjustmentTotal)
         Get
@@ -482,6 +577,19 @@ Public Class cTransItem
     Friend ReadOnly Property TaxList As List(Of cTaxRatesRec)
         Get
             Return m_arrTaxes
+        End Get
+    End Property
+
+    ' The adjustments on the line (corrected ones too), by their line's key, and its taxes by rate.
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property AdjustMentKeys As cCollection
+        Get
+            Return cTransaction.ToCollection(m_arrAdjustments, Function(o) o.szKey)
+        End Get
+    End Property
+
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property Taxes As cCollection
+        Get
+            Return cTransaction.ToCollection(m_arrTaxes, Function(o) CStr(o.m_lTaxNo))
         End Get
     End Property
 

@@ -56,7 +56,7 @@ Partial Public Class cTransaction
         Next
         If bPrintExtraReceiptWithSignature AndAlso arrCorrected.Count > 0 Then PrintExtraReceipt = True
         FillJournal(objJournal, True, objThisEcr, False, eJournalAddTypes.eNone, objRearForm)
-        'STAGE ShowOnDisplays(objItem.Description, szCurrencySymbol, -objItem.Quantity, -objItem.TotalValue, objRearForm, objRearDisplay)
+        ShowOnDisplays(objItem.Description, szCurrencySymbol, -objItem.Quantity, -objItem.TotalValue, objRearForm, objRearDisplay)
         cLog.Log(szAppPath, eLogType, "ErrorCorrect " & objItem.Description & " " & objItem.TotalValue & " (" & arrCorrected.Count & " lines)")
         Return New ArrayList(arrCorrected)
     End Function

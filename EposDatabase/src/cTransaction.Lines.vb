@@ -77,7 +77,7 @@ Partial Public Class cTransaction
             objJournal.AddItem(JournalItem(objItem), objItem.Key, objItem.Quantity, objItem.TotalValueIgnoreComps, objItem.ErrorCorrected, True, True, False)
             objJournal.SubTotal = TotalToPay()
         End If
-        'STAGE ShowOnDisplays(objItem.Description, objItem.CurrencySymbol, objItem.Quantity, objItem.TotalValue, objRearForm, objRearDisplay)
+        ShowOnDisplays(objItem.Description, objItem.CurrencySymbol, objItem.Quantity, objItem.TotalValue, objRearForm, objRearDisplay)
     End Sub
 #End Region
 

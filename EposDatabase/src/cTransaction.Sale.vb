@@ -492,4 +492,34 @@ Partial Public Class cTransaction
     End Function
 #End Region
 
+#Region "The lists as collections"
+    ' Values in order under their keys, as the till's code walks them.
+    Friend Shared Function ToCollection(Of T)(ByVal arrValues As IEnumerable(Of T), ByVal fnKey As Func(Of T, String)) As cCollection
+        Dim colRet As New cCollection
+        For Each objValue As T In arrValues
+            colRet.AddItem(fnKey(objValue), objValue)
+        Next
+        Return colRet
+    End Function
+
+    ' The lines of the bill being worked on, in sale order, by key.
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property TransItems As cCollection
+        Get
+            Return ToCollection(Lines, Function(o) o.Key)
+        End Get
+    End Property
+
+    ' The bills, by their position.
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property Transactions As cCollection
+        Get
+            Return ToCollection(m_colBills.Values, Function(o) CStr(o.TransPos))
+        End Get
+    End Property
+
+    ' The payments, of the bill being worked on or of every bill.
+    Public Function Medias(ByVal bAllBills As Boolean) As cCollection
+        Return ToCollection(If(bAllBills, AllLines, Lines).Where(Function(o) o.LineType = cTransItem.eLineTypes.eMedia), Function(o) o.Key)
+    End Function
+#End Region
+
 End Class

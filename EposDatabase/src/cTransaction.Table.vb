@@ -105,6 +105,10 @@ Partial Public Class cTransaction
         End Get
     End Property
 
+    Public Function GetSeats() As cCollection
+        Return ToCollection(m_colSeats.Values, Function(o) CStr(o.SeatNo))
+    End Function
+
     Public Function GetSeat(ByVal iSeatNo As Integer) As cSeatInfo
         Dim objSeat As cSeatInfo = Nothing
         m_colSeats.TryGetValue(iSeatNo, objSeat)

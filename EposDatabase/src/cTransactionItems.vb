@@ -16,6 +16,13 @@ Public Class cTransactionItems
     Public Property NeedSubAdjustmentRecalc As Boolean
     Public Property LastBillPrintTime As Date
 
+    ' The bill's lines, in sale order, by key.
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property Items As cCollection
+        Get
+            Return cTransaction.ToCollection(m_arrLines, Function(o) o.Key)
+        End Get
+    End Property
+
     ' What is still to pay on this bill: sales and adjustments less the media, change given back.
     Public ReadOnly Property SubTotal As Double
         Get
@@ -25,7 +32,7 @@ Public Class cTransactionItems
                 Select Case objLine.LineType
                     Case cTransItem.eLineTypes.eMedia : dTotal -= objLine.TotalValue
                     Case cTransItem.eLineTypes.eChange : dTotal += objLine.TotalValue
-                    Case Else : If objLine.AddToSubTotal Then dTotal += objLine.TotalValue
+                    Case Else : If objLine.AddToSubTotal Then dTotal += objLine.SaleValue
                 End Select
             Next
             Return Math.Round(dTotal, 2)
