@@ -637,11 +637,27 @@ Partial Public Class cInterfaces
         Public Sub New(ByVal eType As eInterfaceType)
             MyBase.New(eType)
             AddChoice(1, "Order Sequence", 1, GetType(eOrderSequence))
+            AddNumber(2, "Port No", 2)
+            AddText(3, "SSL Certificate Name", 1)
         End Sub
 
         Public ReadOnly Property OrderSequence As eOrderSequence
             Get
                 Return CType(Number(1), eOrderSequence)
+            End Get
+        End Property
+
+        ''' <summary>The port the kiosks' order server listens on (0: not started).</summary>
+        Public ReadOnly Property PortNo As Integer
+            Get
+                Return CInt(Number(2))
+            End Get
+        End Property
+
+        ''' <summary>The friendly name of the certificate the order server uses for HTTPS (empty: plain HTTP).</summary>
+        Public ReadOnly Property SSLFriendlyName As String
+            Get
+                Return Text(1)
             End Get
         End Property
 
@@ -1250,6 +1266,68 @@ Partial Public Class cInterfaces
         Public ReadOnly Property InstallerId As String
             Get
                 Return Text(4)
+            End Get
+        End Property
+
+        Public ReadOnly Property TimeOut As Integer
+            Get
+                Return CInt(Number(1))
+            End Get
+        End Property
+
+    End Class
+
+    ''' <summary>The Adyen card payment platform: its address, API key and time-out.</summary>
+    Public Class cAdyen
+        Inherits cBaseInterfaceRec
+
+        Public Sub New(ByVal eType As eInterfaceType)
+            MyBase.New(eType)
+            AddText(1, "URL", 1)
+            AddText(2, "API Key", 2, True)
+            AddNumber(3, "Time Out (Seconds)", 1)
+        End Sub
+
+        Public ReadOnly Property URL As String
+            Get
+                Return Text(1)
+            End Get
+        End Property
+
+        Public ReadOnly Property APIKey As String
+            Get
+                Return Text(2)
+            End Get
+        End Property
+
+        Public ReadOnly Property TimeOut As Integer
+            Get
+                Return CInt(Number(1))
+            End Get
+        End Property
+
+    End Class
+
+    ''' <summary>GuestPay card payments: the environment (whose address and key head office gives), the site and time-out.</summary>
+    Public Class cGuestPayInterface
+        Inherits cBaseInterfaceRec
+
+        Public Sub New(ByVal eType As eInterfaceType)
+            MyBase.New(eType)
+            AddText(1, "Environment", 1)
+            AddText(2, "Site ID", 2)
+            AddNumber(3, "Time Out (Seconds)", 1)
+        End Sub
+
+        Public ReadOnly Property Enviroment As String
+            Get
+                Return Text(1)
+            End Get
+        End Property
+
+        Public ReadOnly Property SiteID As String
+            Get
+                Return Text(2)
             End Get
         End Property
 

@@ -159,6 +159,7 @@ Namespace Loyalty
 
         Public m_arrCodes As CodesRec()
         Public m_eErrorCode As eNumErrorStatus
+        Public m_szError As String
     End Class
 
     Public Class GetCustomerTransactionItemsResult
@@ -251,11 +252,14 @@ Namespace Loyalty
 
     Public Class RedeemStruct
 
+        Public m_arrAdvertText As String()
+        Public m_arrBonusItems As LoyaltyBonusRewardRec()
         Public m_bError As Boolean
         Public m_dCashGained As Double
         Public m_dCashUsed As Double
         Public m_iPointsGained As Integer
         Public m_iPointsUsed As Integer
+        Public m_lBonusOfferPoints As Long
         Public m_lRef As Long
         Public m_szError As String
     End Class
@@ -320,7 +324,7 @@ Namespace Loyalty
         Public m_dtStartDate As Date
         Public m_dValue As Double
         Public m_eRuleType As eSpendRuleType
-        Public m_eValueType As eNumValueType
+        Public m_eValueType As PosLinkLoyaltyWebService.eNumValueType
     End Class
 
     Public Class TextItem
@@ -337,7 +341,7 @@ Namespace Loyalty
         Public m_dQuantity As Double
         Public m_dSalValue As Double
         Public m_dStockQty As Double
-        Public m_eLineType As eNumTransLineTypes
+        Public m_eLineType As PosLinkLoyaltyWebService.eNumTransLineTypes
         Public m_iModifier As Integer
         Public m_iPriceLevel As Integer
         Public m_iSeatingArea As Integer
@@ -376,18 +380,7 @@ Namespace Loyalty
         NoError = 0
         NumErrOK = 0
         Success = 0
-    End Enum
-
-    Public Enum eNumTransLineTypes
-        ltlNeg
-        ltlPayment
-        ltlPlu
-        ltlVoucher
-    End Enum
-
-    Public Enum eNumValueType
-        eCash
-        ePoints
+        eError = 1
     End Enum
 
     Public Enum ePeriodType
