@@ -3,7 +3,7 @@ Imports EposDatabase
 Imports SoapApis.SoapApis
 Imports SoapApis.GiftCardReference
 
-Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements IDisposable
+Partial Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements IDisposable
 
   Private m_objService As cGiftCardSoapRequests = Nothing
   Private Shared m_objGiftToken As cRequestTokenResult = Nothing

@@ -85,6 +85,77 @@ Public Class cToggleRequests
         m_objWebRequests.TimeOutSeconds = m_iTimeOut
     End Sub
 
+#Region "Requests"
+    ''' <summary>
+    ''' Sends one call (JSON, under the user's basic authorisation) to szPath below the service's
+    ''' address and reads the reply: error_code (0 is success) and message. A failed call gives
+    ''' error -1 with the comms error.
+    ''' </summary>
+    Private Function CallService(ByVal szMethod As String, ByVal szPath As String, ByVal objBody As Newtonsoft.Json.Linq.JObject, ByRef iErrorCode As Integer, ByRef szError As String) As EposDatabase.cSimpleJSONRead
+        Dim objHeaders As New EposWebComms.cWebRequest.cHeaderInfo
+        objHeaders.AddHeader("Authorization", "Basic " & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(m_szUserName & ":" & m_szPassword)))
+        Dim szURL As String = m_szURL.TrimEnd("/"c) & "/" & szPath
+        Dim objReply As EposWebComms.cWebRequest.cWebRequestResult
+        If szMethod = "GET" Then
+            objReply = m_objWebRequests.DoGETRequest(szURL & "?merchant_ref=" & Uri.EscapeDataString(m_szMerchantRef) & "&unit_id=" & Uri.EscapeDataString(m_szUnitID), objHeaders, "application/json", "application/json")
+        Else
+            objBody("merchant_ref") = m_szMerchantRef
+            objBody("unit_id") = m_szUnitID
+            objReply = m_objWebRequests.DoPostRequest(szURL, objHeaders, objBody.ToString(Newtonsoft.Json.Formatting.None), "application/json", "application/json")
+        End If
+        EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.General, "Toggle " & szMethod & " " & szPath & ": " & If(objReply.m_szData, objReply.m_szError))
+        Dim objJSON As New EposDatabase.cSimpleJSONRead(objReply.m_szData)
+        If objReply.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError AndAlso Not objJSON.HasField("error_code") Then
+            iErrorCode = -1
+            szError = objReply.m_szError
+        Else
+            iErrorCode = objJSON.GetInteger("error_code")
+            szError = If(iErrorCode = 0, String.Empty, objJSON.GetString("message"))
+        End If
+        Return objJSON
+    End Function
+
+    Private Function CreditDebitResult(ByVal objJSON As EposDatabase.cSimpleJSONRead, ByVal iErrorCode As Integer, ByVal szError As String) As cGiftCardCreditDebitResult
+        Dim objResult As New cGiftCardCreditDebitResult With {.m_iErrorCode = iErrorCode, .m_szError = szError}
+        If iErrorCode = eErrorCodes.eNoErrorSuccess Then
+            objResult.m_szMessage = objJSON.GetString("message")
+            objResult.m_dBalance = objJSON.GetDouble("balance")
+            objResult.m_dLast_Transaction_Value = objJSON.GetDouble("last_transaction_value")
+            objResult.m_szLastOriginator_txn_ref = objJSON.GetString("originator_txn_ref")
+        End If
+        Return objResult
+    End Function
+
+    ''' <summary>The card's balance (error 517: no such card).</summary>
+    Public Function GetGiftCardDetails(ByVal szCardNo As String) As cGetGiftCardDetailsResult
+        Dim objResult As New cGetGiftCardDetailsResult
+        Dim objJSON As EposDatabase.cSimpleJSONRead = CallService("GET", "cards/" & Uri.EscapeDataString(szCardNo), Nothing, objResult.m_iErrorCode, objResult.m_szError)
+        If objResult.m_iErrorCode = eErrorCodes.eNoErrorSuccess Then objResult.m_dBalance = objJSON.GetDouble("balance")
+        Return objResult
+    End Function
+
+    ''' <summary>
+    ''' Moves dValue on the card: eCredit puts it on, eDebit takes it off. Each call carries a new
+    ''' originator reference, which the reply gives back for a later reversal.
+    ''' </summary>
+    Public Function DebitGiftCard(ByVal szCardNo As String, ByVal dValue As Double, ByVal eType As eTransactionType) As cGiftCardCreditDebitResult
+        Dim iErrorCode As Integer
+        Dim szError As String = String.Empty
+        Dim objBody As New Newtonsoft.Json.Linq.JObject From {{"type", If(eType = eTransactionType.eCredit, "credit", "debit")}, {"amount", Math.Round(Math.Abs(dValue), 2)}, {"originator_txn_ref", Guid.NewGuid.ToString}}
+        Dim objJSON As EposDatabase.cSimpleJSONRead = CallService("POST", "cards/" & Uri.EscapeDataString(szCardNo) & "/transactions", objBody, iErrorCode, szError)
+        Return CreditDebitResult(objJSON, iErrorCode, szError)
+    End Function
+
+    ''' <summary>Reverses the card's transaction szTransRef (its originator reference) of dValue.</summary>
+    Public Function ReverseTransaction(ByVal szCardNo As String, ByVal szTransRef As String, ByVal dValue As Double) As cGiftCardCreditDebitResult
+        Dim iErrorCode As Integer
+        Dim szError As String = String.Empty
+        Dim objBody As New Newtonsoft.Json.Linq.JObject From {{"amount", Math.Round(Math.Abs(dValue), 2)}}
+        Dim objJSON As EposDatabase.cSimpleJSONRead = CallService("POST", "cards/" & Uri.EscapeDataString(szCardNo) & "/transactions/" & Uri.EscapeDataString(szTransRef) & "/reverse", objBody, iErrorCode, szError)
+        Return CreditDebitResult(objJSON, iErrorCode, szError)
+    End Function
+#End Region
+
 #Region "IDisposable Support"
     Private m_bdisposedValue As Boolean = False
 

@@ -69,12 +69,19 @@ Namespace GiftCardWebService
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
     Partial Public Class cWebServiceResult
+        Public m_iErrorCode As Integer
+        Public m_szError As String
+        ''' <summary>The answer's fields, joined by Chr(3) and encrypted with the request's token.</summary>
+        Public m_szData As String
     End Class
 
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://giftcardwebservice.example/")>  _
     Public Enum eNumGiftCardProcType
         eNone
+        eGetGiftCardDetails
+        eCreditGiftCard
+        eDebitGiftCard
     End Enum
 
 End Namespace
