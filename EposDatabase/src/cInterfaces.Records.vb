@@ -1223,11 +1223,46 @@ Partial Public Class cInterfaces
         Public Sub New(ByVal eType As eInterfaceType)
             MyBase.New(eType)
             AddNumber(1, "Integration Type", 1)
+            AddText(2, "URL", 1)
+            AddNumber(3, "Time Out (Seconds)", 2)
+            AddText(4, "Merchant ID", 2)
+            AddText(5, "Merchant Key", 3, True)
+            AddText(6, "Store Location ID", 4)
         End Sub
 
         Public ReadOnly Property IntegrationType As Integer
             Get
                 Return CInt(Number(1))
+            End Get
+        End Property
+
+        Public ReadOnly Property URL As String
+            Get
+                Return Text(1)
+            End Get
+        End Property
+
+        Public ReadOnly Property TimeOut As Integer
+            Get
+                Return CInt(Number(2))
+            End Get
+        End Property
+
+        Public ReadOnly Property MerchantID As String
+            Get
+                Return Text(2)
+            End Get
+        End Property
+
+        Public ReadOnly Property MerchantKey As String
+            Get
+                Return Text(3)
+            End Get
+        End Property
+
+        Public ReadOnly Property StoreLocationID As String
+            Get
+                Return Text(4)
             End Get
         End Property
 

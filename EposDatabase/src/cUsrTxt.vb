@@ -10,6 +10,14 @@ Partial Public Class cUsrTxt
 
     End Class
 
+    ''' <summary>What a card terminal's service buttons on the keypad stand for (kept on the key).</summary>
+    Public Enum cExtendedInputCodes
+        eeActionServiceButtonBack = 1
+        eeActionServiceButtonCancel = 2
+        eeActionServiceButtonValue = 3
+        eeActionServiceButtonNextOrDone = 4
+    End Enum
+
     Public Enum eCountrys
         eUnknown
         eEnglish
