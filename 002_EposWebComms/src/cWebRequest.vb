@@ -166,7 +166,7 @@ Public Class cWebRequest
     ''' overwrites the URL, headers and other fields in place, but keeps the entry's type, its
     ''' thread and any result already obtained.
     ''' </summary>
-    Public Sub AddThreadRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szContent As String, ByVal szAccept As String, ByVal szKey As String, ByVal eLogID As EposDatabase.cLog.eLogType)
+    Public Sub AddThreadRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, Optional ByVal szContent As String = "", Optional ByVal szAccept As String = "", Optional ByVal szKey As String = "", Optional ByVal eLogID As EposDatabase.cLog.eLogType = EposDatabase.cLog.eLogType.eWebRequest)
 
         If m_arrThreadRequests Is Nothing Then
             m_arrThreadRequests = New Hashtable
@@ -191,6 +191,13 @@ Public Class cWebRequest
         objReq.m_szAccept = szAccept
         objReq.m_eLogID = eLogID
 
+    End Sub
+
+    ''' <summary>
+    ''' POST overload logged as web requests.
+    ''' </summary>
+    Public Sub AddThreadRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szContent As String, ByVal szAccept As String, ByVal szKey As String, ByVal szPostData As String, ByVal bInstantStart As Boolean)
+        AddThreadRequest(sURL, objHeaderInfo, szContent, szAccept, szKey, EposDatabase.cLog.eLogType.eWebRequest, szPostData, bInstantStart)
     End Sub
 
     ''' <summary>

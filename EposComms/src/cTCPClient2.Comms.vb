@@ -45,6 +45,11 @@ Partial Public Class cTCPClient2
         Return ConnectWithTimeout(objEcr, CONNECT_SECONDS, iPort)
     End Function
 
+    ''' <summary>Connects to the job server at an address (a kitchen screen or this machine).</summary>
+    Public Function Connect(ByVal szIP As String, ByVal iPort As Integer) As Boolean
+        Return ConnectWithTimeout(szIP, iPort, CONNECT_SECONDS)
+    End Function
+
     ''' <summary>As Connect; with bLogFailure False a failed connection is not logged.</summary>
     Public Function Connect(ByVal objEcr As cECRRec, ByVal bLogFailure As Boolean, ByVal iPort As Integer) As Boolean
         Dim szLogKeep As String = m_szAppPath

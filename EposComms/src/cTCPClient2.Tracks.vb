@@ -207,8 +207,12 @@ Partial Public Class cTCPClient2
         Return objResult
     End Function
 
-    Public Function ResetRandomCodes(ByVal szType As String) As Boolean
-        Return Done(DoJob("ResetRandomCodes", szType))
+    ''' <summary>Clears the master's codes of szType; the result says whether it could.</summary>
+    Public Function ResetRandomCodes(ByVal szType As String) As cGetRandomCodesResult
+        Dim objResult As New cGetRandomCodesResult
+        objResult.m_bError = Not Done(DoJob("ResetRandomCodes", szType))
+        If objResult.m_bError Then objResult.m_szError = m_szLastError
+        Return objResult
     End Function
 
     Public Function SetClerkStatus(ByVal iLocation As Integer, ByVal lClerkID As Long, ByVal bLoggedOn As Boolean) As Boolean
@@ -404,10 +408,10 @@ Partial Public Class cTCPClient2
     End Function
 
     ''' <summary>
-    ''' Receipts the master holds between the dates and times for the filters, added to oResult
-    ''' with their GUID:position keys.
+    ''' Receipts the master (terminal iMasterEcrNo) holds between the dates and times for the
+    ''' filters, added to oResult with their GUID:position keys.
     ''' </summary>
-    Public Sub GetReceiptsList(ByVal szDateFrom As String, ByVal szDateTo As String, ByVal szTimeFrom As String, ByVal szTimeTo As String, ByVal lTerminalNo As Long, ByVal lClerkNo As Long, ByVal lTrackType As Long, ByVal lTrackOffset As Long, ByVal lMediaNo As Long, ByVal bAdjustedOnly As Boolean, ByVal oResult As cGetReceiptsListResult, ByVal objMasterEcr As cECRRec)
+    Public Sub GetReceiptsList(ByVal szDateFrom As String, ByVal szDateTo As String, ByVal szTimeFrom As String, ByVal szTimeTo As String, ByVal lTerminalNo As Long, ByVal lClerkNo As Long, ByVal lTrackType As Long, ByVal lTrackOffset As Long, ByVal lMediaNo As Long, ByVal bAdjustedOnly As Boolean, ByVal oResult As cGetReceiptsListResult, ByVal iMasterEcrNo As Integer)
         Dim arrReply() As String = DoJob("GetReceiptsList", szDateFrom, szDateTo, szTimeFrom, szTimeTo, lTerminalNo, lClerkNo, lTrackType, lTrackOffset, lMediaNo, bAdjustedOnly)
         If oResult.m_arrResults Is Nothing Then oResult.m_arrResults = New ArrayList
         If oResult.m_arrGotKeys Is Nothing Then oResult.m_arrGotKeys = New Hashtable
@@ -418,7 +422,7 @@ Partial Public Class cTCPClient2
         Dim arrRecs() As cReceiptHistoryRec = DecodeRecords(Of cReceiptHistoryRec)(Value(arrReply, 1))
         If arrRecs Is Nothing Then Exit Sub
         For Each objRec As cReceiptHistoryRec In arrRecs
-            If objMasterEcr IsNot Nothing Then objRec.m_iGotFromTerminal = objMasterEcr.EcrNo
+            objRec.m_iGotFromTerminal = iMasterEcrNo
             Dim szKey As String = objRec.m_szTransGUID & ":" & objRec.m_lTransPos
             If Not oResult.m_arrGotKeys.ContainsKey(szKey) Then
                 oResult.m_arrGotKeys.Add(szKey, Nothing)

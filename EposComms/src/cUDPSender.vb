@@ -220,7 +220,7 @@ Public Class cUDPSender
     ''' Data of a SetPluStockQty or PluStockUpdate job: the fields in argument order, one a line
     ''' (flags as 1 or 0, the date as its parts).
     ''' </summary>
-    Public Shared Function FormatSetPLUStockData(ByVal eMode As Integer, ByVal lOffset As Long, ByVal dQtyToDeduct As Double, ByVal bEnableCountdown As Boolean, ByVal bProhibitSaleBelowZero As Boolean, ByVal dCountDownQty As Double, ByVal eType As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal bFlag1 As Boolean, ByVal bAdvancedSystem As Boolean, ByVal bFlag3 As Boolean, ByVal bFlag4 As Boolean, ByVal dValue As Double, ByVal eNotifyApiState As Integer, ByVal eKeyboardChange As Integer) As String
+    Public Shared Function FormatSetPLUStockData(ByVal eMode As Integer, ByVal lOffset As Long, ByVal dQtyToDeduct As Double, ByVal bEnableCountdown As Boolean, ByVal bProhibitSaleBelowZero As Boolean, ByVal dCountDownQty As Double, ByVal eType As Integer, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal iHour As Integer, ByVal iMin As Integer, ByVal iSec As Integer, ByVal bFlag1 As Boolean, Optional ByVal bAdvancedSystem As Boolean = False, Optional ByVal bFlag3 As Boolean = False, Optional ByVal bFlag4 As Boolean = False, Optional ByVal dValue As Double = 0, Optional ByVal eNotifyApiState As Integer = 0, Optional ByVal eKeyboardChange As Integer = 0) As String
         Return JoinFields(eMode, lOffset, dQtyToDeduct, bEnableCountdown, bProhibitSaleBelowZero, dCountDownQty, eType, iDay, iMonth, iYear, iHour, iMin, iSec, bFlag1, bAdvancedSystem, bFlag3, bFlag4, dValue, eNotifyApiState, eKeyboardChange)
     End Function
 

@@ -1,5 +1,9 @@
 Namespace EposDataImport
 
+    ''' <summary>
+    ''' A file-sending call's answer: its status. eNumReturnStatus, what the calls return, adds the
+    ''' message; the end-of-day file send reads it under this name.
+    ''' </summary>
     Public Class EOD_RESPONSE
 
         Public m_eErrorCode As eNumErrorStatus
@@ -644,8 +648,8 @@ Namespace EposDataImport
     End Enum
 
     Public Class eNumReturnStatus
+        Inherits EOD_RESPONSE
 
-        Public m_eErrorCode As eNumErrorStatus
         Public m_szMessage As String
     End Class
 
