@@ -15,14 +15,14 @@ Public Class frmNeonCustomersSearchList
         eManualCheckedInCustomer
     End Enum
 
-    Private m_arFields() As SoapApis.PosLinkLoyaltyWebService.cEmployeeSearchField = Nothing
+    Private m_arFields() As SoapApis.Loyalty.EmployeeSearchField = Nothing
     Private m_lClerkID As Long
     Private m_bShowWithoutPhoto As Boolean
     Private m_szForename As String = ""
     Private m_szSurname As String = ""
     Private objPlaytechNeonResult As cPlaytechNeonRequests.cGetCustomersInCasinoResult = Nothing
     Private objNeonGetCustomerImageResult As cPlaytechNeonRequests.cGetCustomerImageResult = Nothing
-    Private m_SelectedItem As SoapApis.PosLinkLoyaltyWebService.cSmallEmployeeRec = Nothing
+    Private m_SelectedItem As SoapApis.Loyalty.SmallEmployeeRec = Nothing
     Private m_objSelListItem As CustomControl.RoundedListview.RoundedListViewItem = Nothing
     Private m_objLoadThread As Threading.Thread = Nothing
     Private m_objLoadThread2 As Threading.Thread = Nothing
@@ -31,7 +31,7 @@ Public Class frmNeonCustomersSearchList
     Private m_arrPinCodeTracks As New Hashtable
     Private m_eSystem As eSystem
 
-    Public ReadOnly Property SelectedItem() As SoapApis.PosLinkLoyaltyWebService.cSmallEmployeeRec
+    Public ReadOnly Property SelectedItem() As SoapApis.Loyalty.SmallEmployeeRec
         Get
             Return m_SelectedItem
         End Get

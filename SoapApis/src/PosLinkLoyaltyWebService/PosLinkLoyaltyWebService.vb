@@ -1,8 +1,5 @@
 Namespace PosLinkLoyaltyWebService
 
-    Public Class cEmployeeSearchField
-    End Class
-
     Public Class cGetBopzyAdjustmentCodeResult
 
         Public m_bError As Boolean
@@ -13,9 +10,6 @@ Namespace PosLinkLoyaltyWebService
     End Class
 
     Public Class cPosLinkGetCustomerCardsResult
-    End Class
-
-    Public Class cSmallEmployeeRec
     End Class
 
     Public Enum eCustomerSearchType
