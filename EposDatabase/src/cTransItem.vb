@@ -662,6 +662,25 @@ Public Class cTransItem
         Return arrRet
     End Function
 
+    ' Taxes given with the line (taken from the sale it refunds) stay as given.
+    <Newtonsoft.Json.JsonProperty> Friend Property ManualTax As Boolean
+
+    ' A tax taken as given (by rate, its add-on and included parts), in the seating area it was sold in.
+    Public Sub AddManualTax(ByVal iTaxNo As Integer, ByVal dAddOnValue As Double, ByVal dNonAddOnValue As Double, ByVal iSeatingArea As Integer)
+        Dim objRate As cTaxRatesRec = New cTaxRates().FindCache(iTaxNo)
+        Dim objTax As New cTaxRatesRec With {.m_lTaxNo = iTaxNo, .m_dTotalAddOnTax = dAddOnValue, .m_dTotalNonAddOnTax = dNonAddOnValue}
+        If objRate IsNot Nothing Then
+            objTax.Description = objRate.Description
+            objTax.TaxRate = objRate.TaxRate
+            objTax.m_bAddOn = objRate.m_bAddOn
+            objTax.ShowOnReceipt = objRate.ShowOnReceipt
+        End If
+        m_arrTaxes.RemoveAll(Function(o) o.m_lTaxNo = iTaxNo)
+        m_arrTaxes.Add(objTax)
+        ManualTax = True
+        If iSeatingArea > 0 Then SeatingArea = iSeatingArea
+    End Sub
+
     ' The tax on the line, over its rates.
     Public ReadOnly Property TotalTax As Double
         Get

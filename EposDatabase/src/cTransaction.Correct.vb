@@ -157,6 +157,14 @@ Partial Public Class cTransaction
         Return Lines.Where(Function(o) (o.LineType = cTransItem.eLineTypes.eAdjustment OrElse o.LineType = cTransItem.eLineTypes.eServiceCharge) AndAlso Not o.ErrorCorrected)
     End Function
 
+    ' The adjustments of the numbers held (as the table's keys) taken off.
+    Public Sub RemoveAdjustmentLines(ByVal szAppPath As String, ByVal colAdjustmentNos As Hashtable, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal,
+                                     ByVal szCurrencySymbol As String, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast,
+                                     ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay, ByVal objCCTVDevice As cCCTVDevice,
+                                     ByVal lSecurityClerkOverride As Long)
+        CorrectLines(AdjustmentLines.Where(Function(o) colAdjustmentNos.ContainsKey(o.Offset) OrElse colAdjustmentNos.ContainsKey(CInt(o.Offset))).ToList, objJournal, szAppPath, "RemoveAdjustmentLines")
+    End Sub
+
     ' Adjustments taken off: those listed (numbers split by commas), or every one.
     Public Sub RemoveAllAdjustments(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String,
                                     ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast,

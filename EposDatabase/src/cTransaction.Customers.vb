@@ -434,6 +434,29 @@ Partial Public Class cTransaction
             Return New ArrayList(Lines.Where(Function(o) o.LineType = cTransItem.eLineTypes.eItem AndAlso Not o.ErrorCorrected AndAlso o.EmployeeRedemptionQty > 0).ToList)
         End Get
     End Property
+    ' An Eagle Eye reward customer: the wallet, its reference and the stamps it holds.
+    Public Function AddEagleEyeRewardCustomer(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal szCardNo As String,
+                                              ByVal szDescription As String, ByVal szWalletId As String, ByVal szReference As String, ByVal iStampBalance As Integer,
+                                              ByVal objThisEcr As cECRRec, ByVal objCurrentClerk As cClerkRec, ByVal objRearForm As CustomControl.frmRearScreen,
+                                              ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice,
+                                              ByVal lSecurityClerkOverride As Long, ByVal bManualEntry As Boolean) As cTransItem
+        Dim objItem As cTransItem = NewCustomerLine(cTransItem.eLineTypes.eEagleEyeRewardCustomer, szDescription, szCardNo, objCurrentClerk, objThisEcr)
+        objItem.WalletId = If(szWalletId, String.Empty)
+        objItem.Reference = If(szReference, String.Empty)
+        objItem.OpeningBalance = iStampBalance
+        objItem.ManualCardEntry = bManualEntry
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
+
+    ' An Eagle Eye token (a code the customer showed) kept with the sale.
+    Public Function AddEagleEyeToken(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal szCardNo As String, ByVal objThisEcr As cECRRec,
+                                     ByVal objCurrentClerk As cClerkRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
+                                     ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long,
+                                     ByVal bManualEntry As Boolean) As cTransItem
+        Dim objItem As cTransItem = NewCustomerLine(cTransItem.eLineTypes.EagleEyeToken, cUsrTxt.Txt("Token") & " " & szCardNo, szCardNo, objCurrentClerk, objThisEcr)
+        objItem.ManualCardEntry = bManualEntry
+        Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+    End Function
 #End Region
 
 End Class

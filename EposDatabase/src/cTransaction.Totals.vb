@@ -247,4 +247,51 @@ Partial Public Class cTransaction
     End Function
 #End Region
 
+#Region "Taxes"
+    ' The taxes worked out go (a given tax stays).
+    Public Sub ClearTaxes()
+        For Each objLine As cTransItem In AllLines().Where(Function(o) Not o.ManualTax)
+            objLine.TaxList.Clear()
+        Next
+    End Sub
+
+    ' The sale's taxes by rate: what its lines (not corrected) carry at each.
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property GetTaxTotals As cCollection
+        Get
+            Return cTransaction.ToCollection(TaxTotals(AllLines).Values, Function(o) CStr(o.m_lTaxNo))
+        End Get
+    End Property
+
+    ' Every rate's tax in one (of the bill being worked on, or of every bill).
+    Public Function TaxTotal(ByVal bAllBills As Boolean) As cTaxRatesRec
+        Dim objRet As New cTaxRatesRec With {.Description = cUsrTxt.Txt("Tax")}
+        For Each objTax As cTaxRatesRec In TaxTotals(If(bAllBills, AllLines, Lines)).Values
+            objRet.m_dTotalAddOnTax += objTax.m_dTotalAddOnTax
+            objRet.m_dTotalNonAddOnTax += objTax.m_dTotalNonAddOnTax
+            objRet.TotalNet += objTax.TotalNet
+            objRet.TotalTaxSub += objTax.TotalTaxSub
+        Next
+        Return objRet
+    End Function
+
+    Private Shared Function TaxTotals(ByVal arrLines As IEnumerable(Of cTransItem)) As SortedList(Of Long, cTaxRatesRec)
+        Dim colRet As New SortedList(Of Long, cTaxRatesRec)
+        For Each objLine As cTransItem In arrLines.Where(Function(o) Not o.ErrorCorrected)
+            For Each objTax As cTaxRatesRec In objLine.TaxList
+                Dim objTotal As cTaxRatesRec = Nothing
+                If Not colRet.TryGetValue(objTax.m_lTaxNo, objTotal) Then
+                    objTotal = New cTaxRatesRec With {.m_lTaxNo = objTax.m_lTaxNo, .Description = objTax.Description, .TaxRate = objTax.TaxRate,
+                                                      .m_bAddOn = objTax.m_bAddOn, .ShowOnReceipt = objTax.ShowOnReceipt}
+                    colRet.Add(objTax.m_lTaxNo, objTotal)
+                End If
+                objTotal.m_dTotalAddOnTax += objTax.m_dTotalAddOnTax
+                objTotal.m_dTotalNonAddOnTax += objTax.m_dTotalNonAddOnTax
+                objTotal.TotalNet += objTax.TotalNet
+                objTotal.TotalTaxSub += objTax.TotalTaxSub
+            Next
+        Next
+        Return colRet
+    End Function
+#End Region
+
 End Class

@@ -175,6 +175,18 @@ Partial Public Class cTransaction
         Return String.Concat(szLocation, iEcrNo.ToString("D2"), dtBusDate.ToString("yyMMdd"), (MediaSeqNo Mod 1000).ToString("D3"))
     End Function
 
+    ' The same for a terminal that takes no date in it: the till and a longer sequence.
+    Public Function GenerateVerifoneSeqNo_NoDate(ByVal iEcrNo As Integer) As String
+        MediaSeqNo += 1
+        Return String.Concat(iEcrNo.ToString("D2"), (MediaSeqNo Mod 1000000).ToString("D6"))
+    End Function
+
+    ' The sale's transaction number: the one it has, else the next one issued (kept with the sale).
+    Public Function GenerateTransactionNo() As Long
+        If TransNo <= 0 Then TransNo = New cControl().NextNumber(cControl.ControlTypes.eTransactionId)
+        Return TransNo
+    End Function
+
     ' A check number for the fish bowl draw: the till and the sale's bill, or the time.
     Public Function GenerateFishBowlCheckNo(ByVal iEcrNo As Integer) As Integer
         Return CInt((iEcrNo Mod 100) * 100000 + If(BillNo > 0, BillNo Mod 100000, CLng(Date.Now.ToString("HHmmss")) Mod 100000))
