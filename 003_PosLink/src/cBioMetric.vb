@@ -180,7 +180,7 @@ Public Class cBioMetric
         ' An empty clerk list, or a Clerks table that could not be opened, skips deletion
         ' entirely. Otherwise every template file would count as belonging to a removed clerk.
         If hshClerks.Count >= 1 Then
-            Dim arrResults As ArrayList = cUtilities.GetFiles(szAppPath & "BioTemplates", "*.*", clsCompareFileInfo.eSortOrder.eLastWriteAsc)
+            Dim arrResults As ArrayList = EposDatabase.cUtilities.GetFiles(szAppPath & "BioTemplates", "*.*", clsCompareFileInfo.eSortOrder.eLastWriteAsc)
 
             If arrResults Is Nothing = False Then
                 For Each szThis As String In arrResults
@@ -200,7 +200,7 @@ Public Class cBioMetric
                             If lClerkID > 0 Then
                                 If hshClerks.ContainsKey(lClerkID) = False Then
                                     cLog.Log(szAppPath, cLog.eLogType.eCleanErrors, "Remove File: " & szThis & " As Clerk No Longer Exists")
-                                    cUtilities.DeleteFile(szThis)
+                                    EposDatabase.cUtilities.DeleteFile(szThis)
                                     ' Records consent for each clerk whose template is removed.
                                     objBioConsent.LogConsent(lClerkID, #01/01/1900#)
                                     iRet += 1
@@ -368,7 +368,7 @@ Public Class cBioMetric
     Public Shared Sub StopMonitor()
         If m_objCheckThread Is Nothing = False Then
             m_bCheckThreadRunning = False
-            cUtilities.AbortThread(m_objCheckThread)
+            EposDatabase.cUtilities.AbortThread(m_objCheckThread)
         End If
     End Sub
 

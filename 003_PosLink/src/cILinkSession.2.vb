@@ -559,6 +559,22 @@ Partial Public Class cILinkSession
 
     End Sub
 
+    ''' <summary>
+    ''' Applies a bill result sent by a terminal: the bill is the one its tracker holds (found by
+    ''' the result's bill reference, else by the sending terminal), and its reference is cleared
+    ''' once the result is stored, as the pay-manager path does.
+    ''' </summary>
+    Private Function ProcessBillResult(ByVal eResultType As ciLinkResRec.eResultRecordType, ByVal szDataString As String) As cProcessBillResult
+        Dim objRes As New ciLinkResRec
+        objRes.ResultType = eResultType
+        objRes.DecodeReply(szDataString)
+        Dim objTerminal As cVxTerminalTracker = GetVXRecordFromBillRef(objRes.BillRef)
+        If objTerminal Is Nothing Then objTerminal = GetVXRecord(ClientIP)
+        Dim objResult As cProcessBillResult = ProcessBillResultPayMgr(eResultType, szDataString, objTerminal.TrackMasterID, objTerminal.BillPos)
+        If objTerminal.TrackMasterID > 0 Then objTerminal.BillReference = String.Empty
+        Return objResult
+    End Function
+
     ' Honeywell override
     Private Function GetVXRecordFromBillRef(szBillRef As String) As cVxTerminalTracker
         Dim objThisTerminal As cVxTerminalTracker = Nothing

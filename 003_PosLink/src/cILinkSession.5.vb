@@ -191,11 +191,11 @@ Partial Public Class cILinkSession
                                                     dTotalPaidIn = Math.Round(dTotalPaidIn, 2)
 
                                                     If objSwapMedia Is Nothing Then
-                                                        m_objEngine.HandleTopUpServices(m_objThisEcr, Nothing, objTransaction, False, iTopUpParam1, iTopUpParam2, iTopUpParam3, True, objPayMedia, objClerk, objKeyArgs, Nothing, True)
+                                                        m_objEngine.HandleTopUpServices(m_objThisEcr, Nothing, objTransaction, False, iTopUpParam1, iTopUpParam2, iTopUpParam3, True, objPayMedia, objClerk, objKeyArgs, Nothing, True, Nothing, Nothing, Nothing)
 
                                                         objTrackItem = objTransaction.AddMedia(Nothing, objGlobalSettings.CurrencySymbol, objPayMedia, dTotalPaidIn, objClerk, m_objThisEcr, Nothing, Nothing, Nothing, -1, String.Empty, 0, Nothing, Nothing, sGuestName, 0, String.Empty, String.Empty, String.Empty, 0, 0, 0, 0, sGUID, 1, False, lEcrUsed, 0, cTransItem.eAddSource.SecurityPED, String.Empty, String.Empty, 0, String.Empty, 0, 0, cKeyboardWedge.ReaderTypes.None, String.Empty, objGlobalSettings.BaseCurrency)
                                                     Else
-                                                        m_objEngine.HandleTopUpServices(m_objThisEcr, Nothing, objTransaction, False, iTopUpParam1, iTopUpParam2, iTopUpParam3, True, objSwapMedia, objClerk, objKeyArgs, Nothing, True)
+                                                        m_objEngine.HandleTopUpServices(m_objThisEcr, Nothing, objTransaction, False, iTopUpParam1, iTopUpParam2, iTopUpParam3, True, objSwapMedia, objClerk, objKeyArgs, Nothing, True, Nothing, Nothing, Nothing)
 
                                                         objTrackItem = objTransaction.AddMedia(Nothing, objGlobalSettings.CurrencySymbol, objSwapMedia, dTotalPaidIn, objClerk, m_objThisEcr, Nothing, Nothing, Nothing, -1, String.Empty, 0, Nothing, Nothing, String.Empty, 0, String.Empty, String.Empty, String.Empty, 0, 0, 0, 0, sGUID, 1, False, lEcrUsed, 0, cTransItem.eAddSource.SecurityPED, String.Empty, String.Empty, 0, String.Empty, 0, 0, cKeyboardWedge.ReaderTypes.None, String.Empty, objGlobalSettings.BaseCurrency)
                                                     End If

@@ -357,12 +357,13 @@ Partial Public Class cKVDocument
   ''' </summary>
   Private Function ConvertStringToByteArray(ByVal stringToConvert As String) As Byte()
     Dim iIndex As Long, t As Char
-    ConvertStringToByteArray = New Byte(stringToConvert.Length - 1) {}
+    Dim arrBytes As Byte() = New Byte(stringToConvert.Length - 1) {}
     iIndex = 0
     For Each t In stringToConvert
-      ConvertStringToByteArray(iIndex) = CByte(Asc(t))
+      arrBytes(iIndex) = CByte(Asc(t))
       iIndex += 1
     Next
+    Return arrBytes
   End Function
 
   Private Function GetNewKPPluArray() As ArrayList

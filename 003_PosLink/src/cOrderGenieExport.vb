@@ -1240,7 +1240,7 @@ Public Class cOrderGenieExport
             Next
         Next
 
-        objRetVal.m_szJson = EposDatabase.cUtilities.ToJson(Of MenuRec)(objMenu)
+        objRetVal.m_szJson = EposDatabase.cUtilities.ToJson(Of MenusRec)(objMenu)
 
         ' An empty JSON string counts as failure. The file is written only on success.
         If String.IsNullOrEmpty(objRetVal.m_szJson) = True Then

@@ -353,7 +353,7 @@ Partial Public Class cPepperRequests
 
     End Function
 
-    Private Function AddJSONField(ByVal szField As String, ByVal szVal As String, ByVal bString As Boolean) As String
+    Private Function AddJSONField(ByVal szField As String, ByVal szVal As String, ByVal bString As Boolean, Optional ByVal bAddComma As Boolean = False) As String
 
         Dim szData As String = String.Empty
 
@@ -392,6 +392,9 @@ Partial Public Class cPepperRequests
             szData &= szVal
 
         End If
+
+        ' bAddComma puts the separator for a following field after this one.
+        If bAddComma Then szData &= ","
 
         Return szData
 

@@ -415,7 +415,7 @@ Partial Public Class cPrintDocLine
 #Region "********************************** SUB /FUNC / PROP  ***********************************"
     'PURPOSE: Adds a dashes line
 #Region "Procedure : AddDashesLine"
-    Public Sub AddDashesLine(ByVal bFullWidthDash As Boolean, ByVal eJustify As enumJustify, _
+    Public Sub AddDashesLine(ByVal bFullWidthDash As Boolean, Optional ByVal eJustify As enumJustify = enumJustify.eCentre, _
            Optional ByVal TemplateLineType As eTemplateLineType = eTemplateLineType.eNone)
 
         ' A full-width dash uses one column. A part dash puts an empty first column before the

@@ -724,8 +724,8 @@ Partial Public Class cPrintDocLine
   ''' </summary>
   Public Sub AddItem(ByVal szCurrencySymbol As String, ByVal dQty As Double, _
                      ByVal szDesc As String, ByVal dValue As Double, _
-                     ByVal bBold As Boolean, ByVal bDBLHeight As Boolean, ByVal bShowQty As Boolean, _
-                     ByVal bShowValue As Boolean, ByVal szSecondaryDesc As String)
+                     Optional ByVal bBold As Boolean = False, Optional ByVal bDBLHeight As Boolean = False, Optional ByVal bShowQty As Boolean = True, _
+                     Optional ByVal bShowValue As Boolean = True, Optional ByVal szSecondaryDesc As String = "")
 
     ReDim m_Colls(2)
     Dim szQty As String = String.Empty

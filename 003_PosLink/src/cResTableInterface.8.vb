@@ -452,7 +452,7 @@ Partial Public Class cResTableInterface
             Case cInterfaces.cTableResInterface.enumReservationInterface.eRCloud
                 ' A fresh request object is built for each open and disposed once the check is
                 ' done.
-                Dim objRC As New cRCloudRequests(gblOptions.cThisECR(), m_szAppPath, m_szIP, m_iTimeout, m_szAppID, TableLocation, m_szCompanyCode, String.Empty)
+                Dim objRC As New cRCloudRequests(gblOptions.cThisECR, m_szAppPath, m_szIP, m_iTimeout, m_szAppID, TableLocation, m_szCompanyCode, String.Empty)
 
                 ' Fetching reservations for the current business date serves as the online check.
                 ' Only a TLS error earns a single retry.

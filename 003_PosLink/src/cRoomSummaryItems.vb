@@ -439,7 +439,7 @@ Public Class cRoomSummaryItems
                 m_lPriceLevel = objItem.PriceLevel
                 m_lOffset = objItem.Offset
                 m_szDescription = objItem.Description
-                m_iSalesGroupNo = objItem.SalesGroup
+                m_iSalesGroupNo = CInt(objItem.SalesGroup)
 
                 ' Only PLU lines look up a tax rate. Every other line type, and a line without an
                 ' item, keeps m_dTaxRateUsed at 0.

@@ -207,7 +207,7 @@ Partial Public Class cTracking
 					objStoreTrackResult.m_szError = "Cannot Serialize Track " + szTempPath
 				End If
 
-				cUtilities.CloseMemoryStream(objTrackStream)
+				EposDatabase.cUtilities.CloseMemoryStream(objTrackStream)
 
 			Else
 				objStoreTrackResult.m_eStatus = cStoreTrackResult.eStoreTrackStatus.eError

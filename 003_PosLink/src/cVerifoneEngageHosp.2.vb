@@ -234,7 +234,7 @@ Partial Public Class cVerifoneEngageHosp
 
                                 ' A failed ProcessMediaFinal is only logged. The bill is still
                                 ' saved below and the receipt text is still handed back.
-                                If objMediaResult.m_iRetCode <> eReturnCodes.eOK Then
+                                If objMediaResult.m_iRetCode <> EngineEnums.eNumRetCode.ResultOK Then
                                     cLog.Log(m_szAppPath, m_eLogID, args.m_szClientIP & " **** WARNING  ProcessMediaFinal Returned: " & objMediaResult.m_iRetCode & " " & objMediaResult.m_szText & " ****")
                                 Else
                                     cLog.Log(m_szAppPath, m_eLogID, args.m_szClientIP & " ProcessMediaFinal Returned OK")

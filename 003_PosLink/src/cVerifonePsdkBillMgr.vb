@@ -20,6 +20,13 @@ Public Class cVerifonePsdkBillMgr
     Private WithEvents m_objEFTConnectv3TransactionStatus As EposComms.cSimpleTCPServer
     Private Const LISTEN_PORT_NO As Integer = 29002
 
+    ''' <summary>The session type the SPI client is told to run (see cPsdkSession).</summary>
+    Private Enum eMainMode
+        PayAtTable = 0
+        InStoreEnquiry = 1
+        InStoreSaleRefund = 2
+    End Enum
+
     Private m_objDeviceTimer As System.Threading.Timer
     Private m_bRunning As Boolean = False
     Private m_bInTimer As Boolean

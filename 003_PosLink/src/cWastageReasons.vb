@@ -47,8 +47,8 @@ Public Class cWastageReasons
                            Not objCodesRec.m_szCode Is Nothing Then
 
                             lvItem = New CustomControl.RoundedListview.RoundedListViewItem
-                            lvItem.Item(1, 1) = objCodesRec.m_szCode
-                            lvItem.Item(2, 1) = objCodesRec.m_szTranslation
+                            lvItem.SetItem(1, 1, objCodesRec.m_szCode)
+                            lvItem.SetItem(2, 1, objCodesRec.m_szTranslation)
                             ' ItemData keeps the code string so the selected row can be turned
                             ' back into a code number.
                             lvItem.ItemData = objCodesRec.m_szCode

@@ -388,7 +388,7 @@ Namespace Classes.OrderGenie
 
                 ' If serialisation yields Nothing or an empty string, the run is marked as an
                 ' error and no file is written or upload attempted.
-                objReturn.m_szJson = EposDatabase.cUtilities.ToJson(Of MenuRec)(objMenus)
+                objReturn.m_szJson = EposDatabase.cUtilities.ToJson(Of MenusRec)(objMenus)
 
                 If String.IsNullOrEmpty(objReturn.m_szJson) Then
                     objReturn.m_bError = True
