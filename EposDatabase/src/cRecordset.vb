@@ -1082,7 +1082,7 @@ Public Class cRecordset
             If Not Execute(szLine) Then
                 objResult.lErrors += 1
                 objResult.szLastErr = m_objLastError.Description
-                If bLogErrors Then cLog.Log(AppPath, cLog.eLogType.GlobalError, szFile & ": " & m_objLastError.Description & " " & szLine)
+                If bLogErrors Then cLog.Log(AppPath, cLog.eLogType.GlobalError, "Terminal " & objThisEcr.EcrNo & " " & szFile & ": " & m_objLastError.Description & " " & szLine)
             End If
             If objProgress IsNot Nothing Then objProgress.Value = Math.Min(iLine + 1, objProgress.Maximum)
         Next
