@@ -7,6 +7,7 @@ Public Class cPLUAllergens
 
     ''' <summary>The allergens one PLU contains.</summary>
     Public Class cPluDietReqHead
+        Implements IPluDietReq
 
         Public Class cPLUAllergensRec
 
@@ -37,7 +38,7 @@ Public Class cPLUAllergens
         Public m_arrRecs As New SortedList
 
         ''' <summary>Whether the PLU contains an allergen (itself or through the allergen it is linked to).</summary>
-        Public Function HasAllergen(ByVal lAllergen As Long) As Boolean
+        Public Function HasAllergen(ByVal lAllergen As Long) As Boolean Implements IPluDietReq.HasAllergen
             For Each objRec As cPLUAllergensRec In m_arrRecs.Values
                 If objRec.m_lOffset = lAllergen OrElse objRec.m_lLinkedAllergen = lAllergen Then Return True
             Next
@@ -45,7 +46,7 @@ Public Class cPLUAllergens
         End Function
 
         ''' <summary>The names of the allergens in szDietReqData (allergen offsets separated by commas) that the PLU contains.</summary>
-        Public Function CheckRequirements(ByVal szDietReqData As String) As ArrayList
+        Public Function CheckRequirements(ByVal szDietReqData As String) As ArrayList Implements IPluDietReq.CheckRequirements
             Dim arrIssues As New ArrayList
             Dim objAllergens As New cAllergens
             For Each szOffset As String In szDietReqData.Split(","c, ";"c)

@@ -4,17 +4,18 @@ Public Class cPLUDietReq
 
     ''' <summary>The dietary requirements one PLU breaks.</summary>
     Public Class cPluDietReqHead
+        Implements IPluDietReq
 
         Public m_lPluNo As Long
         ''' <summary>The requirements' offsets, by offset.</summary>
         Public m_arrRecs As New SortedList
 
-        Public Function HasAllergen(ByVal lDietReq As Long) As Boolean
+        Public Function HasAllergen(ByVal lDietReq As Long) As Boolean Implements IPluDietReq.HasAllergen
             Return m_arrRecs.ContainsKey(lDietReq)
         End Function
 
         ''' <summary>The names of the requirements in szDietReqData (requirement offsets separated by commas) that the PLU breaks.</summary>
-        Public Function CheckRequirements(ByVal szDietReqData As String) As ArrayList
+        Public Function CheckRequirements(ByVal szDietReqData As String) As ArrayList Implements IPluDietReq.CheckRequirements
             Dim arrIssues As New ArrayList
             Dim objRequirements As New cDietaryRequirements
             For Each szOffset As String In szDietReqData.Split(","c, ";"c)
