@@ -501,11 +501,11 @@ Partial Public Class cEposEngine
                     ' instead.
                     If m_objBillLodege Is Nothing = True Then
                         m_objBillLodege = New cBillLodgeProcess()
-                        m_objBillLodege.Init(EposDatabase.gblOptions.szAppPath, _
+                        m_objBillLodege.Init(gblOptions.szAppPath, _
                                     eBillType, _
-                                   EposDatabase.gblOptions.cThisECR.BillManagerCashMediaNo, _
-                                   EposDatabase.gblOptions.cThisECR.BillManagerEFTMediaNo, _
-                                   EposDatabase.gblOptions.cThisECR.BillManagerTimeout, gblOptions.cThisECR.BillManagerRetrys, cGlobalOptions.GetOption.LocationCode, InterNetOK, Me)
+                                   gblOptions.cThisECR.BillManagerCashMediaNo, _
+                                   gblOptions.cThisECR.BillManagerEFTMediaNo, _
+                                   gblOptions.cThisECR.BillManagerTimeout, gblOptions.cThisECR.BillManagerRetrys, cGlobalOptions.GetOption.LocationCode, InterNetOK, Me)
 
                     End If
 
