@@ -505,7 +505,7 @@ Partial Public Class cEposEngine
                                     eBillType, _
                                    gblOptions.cThisECR.BillManagerCashMediaNo, _
                                    gblOptions.cThisECR.BillManagerEFTMediaNo, _
-                                   gblOptions.cThisECR.BillManagerTimeout, gblOptions.cThisECR.BillManagerRetrys, cGlobalOptions.GetOption.LocationCode, InterNetOK, Me)
+                                   gblOptions.cThisECR.BillManagerTimeout, cGlobalOptions.GetOption.LocationCode, InterNetOK, Me, gblOptions.cThisECR.BillManagerRetrys)
 
                     End If
 
