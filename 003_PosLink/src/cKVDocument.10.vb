@@ -27,6 +27,15 @@ Partial Public Class cKVDocument
         eCustomerCollected = 13
     End Enum
 
+    ''' <summary>
+    ''' The order status sent with eSetOrderStatus: 2 when an order is ready (dispensed), 3 when it
+    ''' is collected, as the kiosk orders' screen sends them.
+    ''' </summary>
+    Public Enum enumQSRStatusValue
+        eOrderRollACorn = 2
+        eRollASale = 3
+    End Enum
+
     Public Class cQSRStatus
 
         Public m_eStatusType As enumQSRStatus
