@@ -21,6 +21,18 @@ Public Class cCollection
         Return objValue
     End Function
 
+    ''' <summary>The value at a position (0 the first added), or Nothing past the end.</summary>
+    Public Function Item(ByVal iIndex As Integer) As Object
+        If iIndex < 0 OrElse iIndex >= m_arrKeys.Count Then Return Nothing
+        Return m_colItems(m_arrKeys(iIndex))
+    End Function
+
+    ''' <summary>The key at a position (0 the first added), or Nothing past the end.</summary>
+    Public Function GetKey(ByVal iIndex As Integer) As String
+        If iIndex < 0 OrElse iIndex >= m_arrKeys.Count Then Return Nothing
+        Return m_arrKeys(iIndex)
+    End Function
+
     Public Sub Remove(ByVal szKey As String)
         If Not Contains(szKey) Then Return
         m_colItems.Remove(szKey)
