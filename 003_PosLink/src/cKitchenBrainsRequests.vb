@@ -69,6 +69,43 @@ Public Class cKitchenBrainsRequests
             m_iTimeOut = iTimeOut
             m_bThreaded = bThreaded
         End Sub
+
+        ''' <summary>Sends a bill's product event (on its own thread when made threaded).</summary>
+        Public Sub StartSend(ByVal objEvent As ProductEventRec)
+            Start(Newtonsoft.Json.JsonConvert.SerializeObject(objEvent), "ProductEvent " & objEvent.EventID & " " & objEvent.Stage.ToString)
+        End Sub
+
+        ''' <summary>Sends the closed day's sales summary (on its own thread when made threaded).</summary>
+        Public Sub StartEndOfDay(ByVal objSummary As SaleSummaryRec)
+            Start(Newtonsoft.Json.JsonConvert.SerializeObject(objSummary), "SaleSummary " & objSummary.DateAndTime.ToString("yyyy-MM-dd"))
+        End Sub
+
+        Private Sub Start(ByVal szJSON As String, ByVal szWhat As String)
+            If m_bThreaded Then
+                Dim objThread As New System.Threading.Thread(Sub() Send(szJSON, szWhat))
+                objThread.IsBackground = True
+                objThread.Name = "KitchenBrains Send"
+                objThread.Start()
+            Else
+                Send(szJSON, szWhat)
+            End If
+        End Sub
+
+        ''' <summary>Posts the event as JSON to the interface URL; the outcome is logged.</summary>
+        Private Sub Send(ByVal szJSON As String, ByVal szWhat As String)
+            Try
+                Dim objRequest As New EposWebComms.cWebRequest(m_szAppPath, gblOptions.szVersionString)
+                If m_iTimeOut > 0 Then objRequest.TimeOutSeconds = m_iTimeOut
+                Dim objReply As EposWebComms.cWebRequest.cWebRequestResult = objRequest.DoPostRequest(m_szURL, New EposWebComms.cWebRequest.cHeaderInfo, szJSON, "application/json", "application/json")
+                If objReply.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
+                    EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.Interfaces, "KitchenBrains " & szWhat & " Error: " & objReply.m_szError)
+                Else
+                    EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.Interfaces, "KitchenBrains " & szWhat & " Sent")
+                End If
+            Catch ex As Exception
+                EposDatabase.cUtilities.DoAssert(ex, EposDatabase.cLog.eLogType.Interfaces, m_szAppPath, "KitchenBrains " & szWhat)
+            End Try
+        End Sub
     End Class
 
 End Class
