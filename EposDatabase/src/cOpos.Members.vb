@@ -139,14 +139,16 @@ Partial Public Class cOpos
     End Function
 
     ''' <summary>Prints the bytes (from lOffset, lCount of them; all by default) on the receipt station.</summary>
-    Public Function PrintNormal(ByVal arrData() As Byte, Optional ByVal lOffset As Long = 0, Optional ByVal lCount As Long = -1) As Boolean
-        If m_objControl Is Nothing OrElse arrData Is Nothing Then Return False
+    Public Function PrintNormal(ByVal arrData() As Byte, Optional ByVal lOffset As Long = 0, Optional ByVal lCount As Long = -1) As cOposRes
+        Dim objRet As New cOposRes
+        If m_objControl Is Nothing OrElse arrData Is Nothing Then Return objRet
         If lCount < 0 Then lCount = arrData.Length - lOffset
         Try
-            Return CInt(m_objControl.PrintNormal(PTR_S_RECEIPT, System.Text.Encoding.Default.GetString(arrData, CInt(lOffset), CInt(lCount)))) = 0
+            objRet.m_bOK = CInt(m_objControl.PrintNormal(PTR_S_RECEIPT, System.Text.Encoding.Default.GetString(arrData, CInt(lOffset), CInt(lCount)))) = 0
         Catch ex As Exception
-            Return False
+            objRet.m_bOK = False
         End Try
+        Return objRet
     End Function
 
     ''' <summary>Prints the image file on the station, centred.</summary>
