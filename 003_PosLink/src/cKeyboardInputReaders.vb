@@ -17,7 +17,15 @@ End Class
 ''' </summary>
 Public Class cZonalMagReader
 
+    ''' <summary>One read: tracks 1 to 3 (index 0 to 2), empty where the card had none.</summary>
     Public Class cTrackResult
+        Public m_arrTrackData() As String = {String.Empty, String.Empty, String.Empty}
+
+        Public ReadOnly Property HasData As Boolean
+            Get
+                Return m_arrTrackData.Any(Function(t) Not String.IsNullOrEmpty(t))
+            End Get
+        End Property
     End Class
 
 End Class
@@ -27,8 +35,14 @@ End Class
 ''' </summary>
 Public Class cSharpX500MagReader
 
+    ''' <summary>One read: tracks 1 to 3 (index 0 to 2), each with its data.</summary>
     Public Class cTrackResult
+        Public Class cTrackData
+            Public m_szData As String = String.Empty
+        End Class
+
         Public m_bHasData As Boolean
+        Public m_arrTrackData() As cTrackData = {New cTrackData, New cTrackData, New cTrackData}
     End Class
 
 End Class

@@ -6,10 +6,21 @@ Public Class cMagSwipeVerifonePort
 
     Public Class MagSwipeEventArgs
         Inherits EventArgs
+        ''' <summary>The card's track data as the PED sent it.</summary>
+        Public Property CardString As String = String.Empty
+
+        Public Sub New(ByVal szCardString As String)
+            CardString = szCardString
+        End Sub
     End Class
 
     Public Class ProgressMessageEventArgs
         Inherits EventArgs
+        Public Property MessageString As String = String.Empty
+
+        Public Sub New(ByVal szMessage As String)
+            MessageString = szMessage
+        End Sub
     End Class
 
     Public Event OnCardDataRecieved(ByVal sender As Object, ByVal e As MagSwipeEventArgs)

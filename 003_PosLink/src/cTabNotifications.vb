@@ -17,6 +17,7 @@ Public Class cTabNotifications
     Public Event onCompleteNotification(ByVal sender As Object, ByVal e As TabNotificationArgs)
 
     Public Class cPepperNotificationItem
+        Public PepperOrderID As String = String.Empty
     End Class
 
     Public Class c5LoyaltyNotificationItem
