@@ -12,6 +12,14 @@ Partial Public Class cReportTotals
             m_arrOffsetTypes = arrOffsetTypes
         End Sub
 
+        ' A report named by the caller, with its settings: its offsets are the first three kinds of
+        ' offset among them.
+        Public Sub New(ByVal eReportNo As eNumReports, ByVal szDescription As String, ByVal ParamArray arrSettings() As Object)
+            ReportNo = eReportNo
+            Description = szDescription
+            m_arrOffsetTypes = arrSettings.OfType(Of eNumMainOffsetTypes).Take(3).ToArray
+        End Sub
+
         Public ReadOnly Property ReportNo As eNumReports
         Public ReadOnly Property Description As String
 

@@ -23,8 +23,8 @@ Partial Public Class cTransaction
     End Sub
 
     Public Function AddTip(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal dTip As Double, ByVal objCurrentClerk As cClerkRec,
-                           ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
-                           ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, Optional ByVal lTipClerk As Long = 0, Optional ByVal lSecurityClerkOverride As Long = 0,
+                           ByVal objThisEcr As cECRRec, Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing, Optional ByVal objRearDisplay As cRearDisplay = Nothing,
+                           Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing, Optional ByVal objCCTVDevice As cCCTVDevice = Nothing, Optional ByVal lTipClerk As Long = 0, Optional ByVal lSecurityClerkOverride As Long = 0,
                            Optional ByVal lEcrLocation As Long = 0, Optional ByVal eSource As cTransItem.eAddSource = cTransItem.eAddSource.eNone) As cTransItem
         Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.eTip, cUsrTxt.Txt("Tip"), dTip, objCurrentClerk, objThisEcr)
         If lTipClerk > 0 Then objItem.Offset = lTipClerk

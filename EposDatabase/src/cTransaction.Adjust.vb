@@ -49,9 +49,9 @@ Partial Public Class cTransaction
 
     ' A discount of the value keyed or sent by a voucher service, over the items given (or all).
     Public Function AddDiscount(ByVal objJournal As CustomControl.CustomJournal, ByVal objCurrentClerk As cClerkRec, ByVal lAdjustMentNo As Long, ByVal szDescription As String,
-                                ByVal dValue As Double, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
-                                ByVal objCCTVDevice As cCCTVDevice, ByVal objSalesBroadcast As cSalesBroadcast, ByVal arrItems As ArrayList, ByVal lEcrLocation As Long,
-                                ByVal eSource As cTransItem.eAddSource, ByVal szCurrencySymbol As String, Optional ByVal szPepperRewardID As String = "",
+                                ByVal dValue As Double, ByVal objThisEcr As cECRRec, Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing, Optional ByVal objRearDisplay As cRearDisplay = Nothing,
+                                Optional ByVal objCCTVDevice As cCCTVDevice = Nothing, Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing, Optional ByVal arrItems As ArrayList = Nothing, Optional ByVal lEcrLocation As Long = 0,
+                                Optional ByVal eSource As cTransItem.eAddSource = Nothing, Optional ByVal szCurrencySymbol As String = "", Optional ByVal szPepperRewardID As String = "",
                                 Optional ByVal eVoucherSystem As FunctionFlags.cRedeemWebVoucher.enumVoucherSystem = Nothing, Optional ByVal szVoucherCode As String = "",
                                 Optional ByVal eRewardType As cTransItem.enumAdjustmentRewardType = Nothing, Optional ByVal bRedeemVoucherAtEnd As Boolean = False, Optional ByVal szAppPath As String = "",
                                 Optional ByVal szFrom As String = "") As AddDiscountResult
