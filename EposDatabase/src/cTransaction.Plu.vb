@@ -95,7 +95,7 @@ Partial Public Class cTransaction
                 objItem.WantKVSend(iSlot) = (objPluRec.m_lKVFlag And (1L << (iSlot - 1))) <> 0
             Next
         End If
-        If (bRefund AndAlso Not bRefundsGotoKP) OrElse (WastageFlags IsNot Nothing AndAlso Not bWastageGotoKP) Then
+        If (bRefund AndAlso Not bRefundsGotoKP) OrElse (WastageFlags.IsWastage AndAlso Not bWastageGotoKP) Then
             For iSlot As Integer = 1 To 16
                 objItem.WantKPSend(iSlot) = False
                 objItem.WantKVSend(iSlot) = False

@@ -127,7 +127,7 @@ Partial Public Class cTransaction
     Public Property Allergens As New cAllergenList
     Public Property AllergenShowWarnings As Boolean
     Public Property RefundFlags As New cRefundFlags
-    Public Property WastageFlags As FunctionFlags.cWastage
+    Public Property WastageFlags As New cWastageFlags
     Public Property IntervalFlags As New cIntervalFlags
     Public Property ActiveCondiment As New cActiveCondiment
     Public Property CurrentModifier As New cCurrentModifier

@@ -12,7 +12,7 @@ Partial Public Class cTransaction
     ' media; a paid in or out its reason. A refunded line counts against them; a corrected one not at all.
     Private Function SalesRows(ByVal iTerminal As Integer) As Dictionary(Of String, cReportTotals.cReportTotalsDatabaseRec)
         Dim colRows As New Dictionary(Of String, cReportTotals.cReportTotalsDatabaseRec)
-        If TrainingTrack OrElse EngineerTrack Then Return colRows
+        If TrainingTrack OrElse IsEngineerOrWastage Then Return colRows
         For Each objLine As cTransItem In AllLines().Where(Function(o) Not o.ErrorCorrected)
             Dim iSign As Integer = If(objLine.Refunded, -1, 1)
             Dim dQty As Double = If(objLine.IgnoreQtyForReports, 0, iSign * objLine.Quantity)

@@ -247,6 +247,13 @@ Partial Public Class cTransaction
     End Function
 #End Region
 
+    ' A sale that books no sales: an engineer's, or wastage.
+    Public ReadOnly Property IsEngineerOrWastage As Boolean
+        Get
+            Return EngineerTrack OrElse WastageFlags.IsWastage
+        End Get
+    End Property
+
 #Region "Taxes"
     ' The taxes worked out go (a given tax stays).
     Public Sub ClearTaxes()

@@ -222,6 +222,43 @@ Public Class cTransaction
 
     End Class
 
+    ' The sale is booked as wastage: why, how, under which number, and what its receipt shows.
+    Public Class cWastageFlags
+
+        Public Property IsWastage As Boolean
+        Public Property RequestGuid As String = String.Empty
+        Public m_bDontShowPricesOnReceipt As Boolean
+        Public m_bExtraReceipt As Boolean
+        Public m_bPromptForComments As Boolean
+        Public m_iMethod As FunctionFlags.cWastage.eWastageMethod
+        Public m_lPosReference As Long
+        Public m_lSelectedReason As Long
+        Public m_lWastageNo As Long
+        Public m_szReasonDesc As String = String.Empty
+
+        Public ReadOnly Property JournalText As String
+            Get
+                If Not IsWastage Then Return String.Empty
+                Return cUsrTxt.Txt("WASTAGE") & If(m_szReasonDesc.Length > 0, " " & m_szReasonDesc, String.Empty)
+            End Get
+        End Property
+
+        ' Back to a sale that is not wastage.
+        Public Sub Reset()
+            IsWastage = False
+            RequestGuid = String.Empty
+            m_bDontShowPricesOnReceipt = False
+            m_bExtraReceipt = False
+            m_bPromptForComments = False
+            m_iMethod = Nothing
+            m_lPosReference = 0
+            m_lSelectedReason = 0
+            m_lWastageNo = 0
+            m_szReasonDesc = String.Empty
+        End Sub
+
+    End Class
+
     Public Class cRefundFlags
 
         Public Class cMediaAllowedTotals
