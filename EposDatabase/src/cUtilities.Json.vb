@@ -198,10 +198,18 @@ Partial Public Class cUtilities
     End Function
 
     ''' <summary>The text of the first node with the given name in the list, or an empty string.</summary>
-    Public Shared Function GetXMLValue(ByVal objNodes As XmlNodeList, ByVal szName As String) As String
-        Dim objNode As XmlNode = FindNode(objNodes, szName)
+    Public Shared Function GetXMLValue(ByVal childNodes As XmlNodeList, ByVal szFieldName As String) As String
+        Dim objNode As XmlNode = FindNode(childNodes, szFieldName)
         If objNode Is Nothing Then Return String.Empty
         Return objNode.InnerText
+    End Function
+
+    ''' <summary>The text of the document's first element with that (qualified) name, or an empty string.</summary>
+    Public Shared Function GetXMLValue(ByVal objDoc As XmlDocument, ByVal szName As String) As String
+        If objDoc Is Nothing Then Return String.Empty
+        Dim objNodes As XmlNodeList = objDoc.GetElementsByTagName(szName)
+        If objNodes.Count = 0 Then Return String.Empty
+        Return objNodes(0).InnerText
     End Function
 
     ''' <summary>An attribute of the first node with the given name in the list, or an empty string.</summary>
