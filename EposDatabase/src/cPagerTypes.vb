@@ -65,6 +65,33 @@ Public Class cPagerTypes
         Next
     End Sub
 
+    ''' <summary>Lists the ways a pager system is reached (ItemData the value), one line a value.</summary>
+    Public Shared Sub InitPagerCommsType(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        AddComboItem(objCombo.Items, cUsrTxt.Txt("Com Port"), CInt(ePagerCommsType.ComPort))
+        AddComboItem(objCombo.Items, cUsrTxt.Txt("Network"), CInt(ePagerCommsType.Network))
+    End Sub
+
+    ''' <summary>Lists the kinds of pager system (ItemData the value).</summary>
+    Public Shared Sub InitPagerTypeCombo(ByVal objCombo As CustomControl.ComboBoxEx)
+        StartCombo(objCombo.Items, String.Empty)
+        AddEnumItems(objCombo.Items, GetType(ePagerDeviceType))
+    End Sub
+
+    ''' <summary>
+    ''' Lists the pager modes of a kind of system: none, and for the systems that send the mode as the page's
+    ''' message number (PlusPaging, classic pagers) the numbers 1 to MAX_PAGER_MODE.
+    ''' </summary>
+    Public Shared Sub InitPagerModeCombo(ByVal objCombo As CustomControl.ComboBoxEx, ByVal eDeviceType As ePagerDeviceType)
+        StartCombo(objCombo.Items, String.Empty)
+        AddComboItem(objCombo.Items, EnumText(ePagerMode.None), CInt(ePagerMode.None))
+        If eDeviceType = ePagerDeviceType.PlusPaging OrElse eDeviceType = ePagerDeviceType.classicPager Then
+            For iMode As Integer = 1 To MAX_PAGER_MODE
+                AddComboItem(objCombo.Items, cUsrTxt.Txt("Mode") & " " & iMode, iMode)
+            Next
+        End If
+    End Sub
+
     ' How a pager system is reached; the names of one way share its value.
     Public Enum ePagerCommsType
         ComPort = 0
@@ -83,7 +110,10 @@ Public Class cPagerTypes
         standardCPG
     End Enum
 
-    ' 003 names no member of this enum: it holds only the zero value.
+    ''' <summary>The highest pager mode offered: the mode is sent as the page's message number.</summary>
+    Public Const MAX_PAGER_MODE As Integer = 9
+
+    ' 003 names no member of this enum but the zero value; the other modes are numbers.
     Public Enum ePagerMode
         None
     End Enum
