@@ -330,6 +330,11 @@ Public Class cEagleEyeRequests
         End Sub
 
     End Class
+    ''' <summary>The voucher types the till handles: 8, a cashback voucher (the ECOUPON path sets it).</summary>
+    Public Enum eNumDiscountType
+        eCashback = 8
+    End Enum
+
     Public Enum eNumTransactionType
         eUnknown
         eStoredValue

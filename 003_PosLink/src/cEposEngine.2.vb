@@ -211,7 +211,7 @@ Partial Public Class cEposEngine
                             Select Case objVoucherItem.m_szVoucherType.ToUpper
                                 Case "EAGLEEYE"
                                     Dim objVoucherResult As cRedeemVoucherResult = RedeemWebVoucherEagleEye(Nothing, Nothing, e.m_objKioskOrderResult.m_objTransaction, objVoucherItem.m_szVoucherCode, False, e.m_objKioskClerk, Nothing, Nothing, True, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.CompanyCode, e.m_objKioskOrder.m_iOnEcr, Nothing, Nothing, Nothing, cKeyboardWedge.ReaderTypes.NotSet, bIsSuspended, objECR)
-                                    If objVoucherResult.iRetCode = cRedeemVoucherResult.eRetCode.Success Then
+                                    If objVoucherResult.iRetCode = eNumRetCode.ResultOK Then
                                         objVoucherItem.m_eStatus = cKioskOrders.cKioskOrdersRec.cKioskOrderVoucherItem.eVoucherStatus.Processed
                                         objVoucherItem.m_dValue = CDbl(objVoucherResult.TotalDisc)
                                         ' Both voucher systems go into this list. The reversal
@@ -226,7 +226,7 @@ Partial Public Class cEposEngine
                                     e.VoucherLines.Add(objVoucherItem)
                                 Case "STOCKNET"
                                     Dim objVoucherResult As cRedeemVoucherResult = RedeemWebVoucherStockLink(Nothing, Nothing, e.m_objKioskOrderResult.m_objTransaction, objVoucherItem.m_szVoucherCode, False, e.m_objKioskClerk, Nothing, Nothing, True, 0, Nothing, Nothing, Nothing, Nothing, objECR, bIsSuspended, cKeyboardWedge.ReaderTypes.NotSet)
-                                    If objVoucherResult.iRetCode = cRedeemVoucherResult.eRetCode.Success Then
+                                    If objVoucherResult.iRetCode = eNumRetCode.ResultOK Then
                                         objVoucherItem.m_eStatus = cKioskOrders.cKioskOrdersRec.cKioskOrderVoucherItem.eVoucherStatus.Processed
                                         objVoucherItem.m_dValue = CDbl(objVoucherResult.TotalDisc)
                                         arrEagleEyeVouchersToReverse.Add(objVoucherResult)

@@ -48,6 +48,10 @@ Public Class cRezlynxSoapRequests
         Cancelled       ' 2
         CheckedOut      ' 3
         NoShow          ' 4
+        ' The names the booking searches use: a confirmed booking is still to arrive, a checked-in
+        ' one is resident.
+        Confirmed = PreArrival
+        CHECKED_IN = Resident
     End Enum
 
     Public Enum BookingSearchSystemSource
@@ -334,6 +338,8 @@ Public Class cRezlynxSoapRequests
         RetrievalMethod_RoomID
         RetrievalMethod_Booking_RoomRef
         RetrievalMethod_TelExtNo
+        ''' <summary>By the room's number: the room ID.</summary>
+        RoomNumber = RetrievalMethod_RoomID
     End Enum
 
     ''' <summary>
