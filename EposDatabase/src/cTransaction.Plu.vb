@@ -94,6 +94,7 @@ Partial Public Class cTransaction
                 objItem.WantKPSend(iSlot) = (objPluRec.m_lKPFlag And (1L << (iSlot - 1))) <> 0
                 objItem.WantKVSend(iSlot) = (objPluRec.m_lKVFlag And (1L << (iSlot - 1))) <> 0
             Next
+            IntervalFlags.Apply(objItem)
         End If
         If (bRefund AndAlso Not bRefundsGotoKP) OrElse (WastageFlags.IsWastage AndAlso Not bWastageGotoKP) Then
             For iSlot As Integer = 1 To 16
