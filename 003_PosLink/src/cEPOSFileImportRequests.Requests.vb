@@ -97,6 +97,13 @@ Partial Public Class cEPOSFileImportRequests
         Return RestRequest(Of CheckSuspendedStatusResult)("terminal/suspended/" & Uri.EscapeDataString(CompanyCode) & "/" & Uri.EscapeDataString(LocationCode) & "/" & iEcrNo, False)
     End Function
 
+    ''' <summary>Tells the service this terminal is alive, with its details, and returns what waits for it.</summary>
+    Public Function Heartbeat(ByVal objInfo As TerminalInfoRec) As HeartbeatResult
+        Dim objResult As HeartbeatResult = RestRequest(Of HeartbeatResult)(TerminalPath("terminal/heartbeat"), True, objInfo)
+        If objResult Is Nothing Then objResult = New HeartbeatResult With {.IsError = True, .Errormessage = LastException}
+        Return objResult
+    End Function
+
     ''' <summary>Tells the service this terminal needs no further heartbeat answer for the application.</summary>
     Public Sub RemoveBeatRequest(ByVal eAppID As SoapApis.FileImport.eApplicationID)
         RestRequest(Of Result)(TerminalPath("terminal/removebeat") & "?appid=" & CInt(eAppID), True)

@@ -1,4 +1,10 @@
 Public Class cEnterRoomResult
+    ''' <summary>The kind of room request m_iRequestType holds.</summary>
+    Public Enum eRequestType
+        eNone
+        ePostToRoom
+    End Enum
+
     Public m_bError As Boolean
     Public m_szError As String = String.Empty
     Public m_szMsgBoxTitleText As String = String.Empty

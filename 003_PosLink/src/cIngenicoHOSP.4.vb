@@ -46,7 +46,7 @@ Partial Public Class cIngenicoHosp
                                  Do While szData.Length > 0
                                     Dim szTVL As String = ""
                                     Dim szValue As String
-                                    szValue = GetTVL(szData, szTVL)
+                                    szValue = EposDatabase.cUtilities.GetTVL(szData, szTVL)
                                     If szTVL.Length > 0 Then
                                        Select Case szTVL.ToUpper
                                           Case "O"
@@ -172,7 +172,7 @@ Partial Public Class cIngenicoHosp
                                  'Extended request for a table at the POS using tlv
                                  LogData("Using Extended Lock Request TermParam 21 - 540")
                                  Do While szData.Length > 0
-                                    szValue = GetTVL(szData, szTVL)
+                                    szValue = EposDatabase.cUtilities.GetTVL(szData, szTVL)
                                     If szTVL.Length > 0 Then
                                        Select Case szTVL.ToUpper
                                           Case "O"

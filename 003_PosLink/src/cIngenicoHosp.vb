@@ -23,9 +23,178 @@ Partial Public Class cIngenicoHosp
     ''' Shared by all instances, so the lock and result handlers run one at a time across every
     ''' terminal. This is a separate object from cSession's field of the same name.
     ''' </summary>
-    Private Shared m_TrackUpdateLock As Object
+    Private Shared m_TrackUpdateLock As New Object
+    Private m_szCurrencyCode As String = String.Empty
+    Private m_iPortNo As Integer
+    Private m_bInternetOK As Boolean
+    Private m_bBillManagerReceiptOnPED As Boolean
+    Private m_bSendLogo As Boolean
+    ''' <summary>
+    ''' One listener serves the till: the bill manager and the card payment form share it and its
+    ''' sessions, one session a terminal IP, so a terminal that reconnects keeps its session.
+    ''' </summary>
+    Private Shared m_objListener As TcpListener
+    Private Shared m_objListenThread As Thread
+    Private Shared m_bServerRunning As Boolean
+    Private Shared ReadOnly m_arrSessions As New ArrayList
 
     Public Event OnTransactionResultEvent As OnTransactionResultEventEventHandler
+
+    ''' <summary>
+    ''' Keeps the settings that Start and each terminal's session use; must run before Start.
+    ''' </summary>
+    Public Sub InIt(ByVal szAppPath As String, ByVal objEngine As cEposEngine, ByVal objThisEcr As cECRRec, ByVal szCurrencyCode As String, ByVal iPortNo As Integer, ByVal iCashMediaNo As Integer, ByVal iEFTMediaNo As Integer, ByVal bReceiptAlwaysOn As Boolean, ByVal bReceiptOn As Boolean, ByVal iBillManagerPrinterNo As Integer, ByVal bInternetOK As Boolean, ByVal bBillManagerReceiptOnPED As Boolean, ByVal bSendLogo As Boolean)
+        m_szAppPath = szAppPath
+        m_objEngine = objEngine
+        m_objThisEcr = objThisEcr
+        m_szCurrencyCode = szCurrencyCode
+        m_iPortNo = iPortNo
+        m_iCashMediaNo = iCashMediaNo
+        m_iEFTMediaNo = iEFTMediaNo
+        m_bReceiptAlwaysOn = bReceiptAlwaysOn
+        m_bReceiptOn = bReceiptOn
+        m_iBillManagerPrinterNo = iBillManagerPrinterNo
+        m_bInternetOK = bInternetOK
+        m_bBillManagerReceiptOnPED = bBillManagerReceiptOnPED
+        m_bSendLogo = bSendLogo
+        m_eLogID = cLog.eLogType.EFTIngenico
+        If objThisEcr IsNot Nothing Then m_iSendSalesToTerminal = objThisEcr.SendSalesToTerminal
+    End Sub
+
+    ''' <summary>True while the listener is accepting terminals.</summary>
+    Public Shared ReadOnly Property ServerRunning As Boolean
+        Get
+            Return m_bServerRunning
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Opens the listener on the port InIt gave and accepts terminals on a thread of its own. A
+    ''' listener already running is left as it is.
+    ''' </summary>
+    Public Function Start() As cStartServerResult
+        Dim objResult As New cStartServerResult
+        If m_bServerRunning Then Return objResult
+        Try
+            m_objListener = New TcpListener(Net.IPAddress.Any, m_iPortNo)
+            m_objListener.Start()
+            m_bServerRunning = True
+            m_objListenThread = New Thread(AddressOf DoListen)
+            m_objListenThread.Name = "Ingenico TCP Listen Thread"
+            m_objListenThread.IsBackground = True
+            m_objListenThread.Start()
+            LogData("Listening On Port: " & m_iPortNo, String.Empty, m_iPortNo, m_eLogID)
+        Catch ex As Exception
+            objResult.m_bError = True
+            objResult.m_szError = ex.Message
+            LogData("Start Failed: " & ex.Message, String.Empty, m_iPortNo, m_eLogID)
+            Close()
+        End Try
+        Return objResult
+    End Function
+
+    Private Sub DoListen()
+        Do While m_bServerRunning
+            Dim objClient As Socket
+            Try
+                objClient = m_objListener.AcceptSocket()
+            Catch ex As Exception
+                If m_bServerRunning Then LogData("AcceptSocket EX: " & ex.Message, String.Empty, m_iPortNo, m_eLogID)
+                Exit Do
+            End Try
+            Dim objEndPoint As Net.IPEndPoint = CType(objClient.RemoteEndPoint, Net.IPEndPoint)
+            Dim szIP As String = objEndPoint.Address.ToString
+            Dim bShowClerks As Boolean = m_objThisEcr.GetFlag2(cECRRec.eFlags2.FLAG2_BILLMANAGER_SHOW_CLERKS_IN_ROUNDS)
+            Dim bShowTables As Boolean = m_objThisEcr.GetFlag2(cECRRec.eFlags2.FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS)
+            Dim bShowTabs As Boolean = m_objThisEcr.GetFlag2(cECRRec.eFlags2.FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS)
+            Dim bBillPrinted As Boolean = m_objThisEcr.GetFlag2(cECRRec.eFlags2.FLAG2_ONLY_SHOW_TRACKS_IN_ROUNDS_WITH_BILL_PRINTED)
+            Dim objSession As cSession = FindSession(szIP)
+            If objSession Is Nothing Then
+                objSession = New cSession(m_szAppPath, bBillPrinted, bShowClerks, bShowTables, bShowTabs, m_objThisEcr.BusinessDate, cGlobalOptions.GetOption.LocationCode, m_objThisEcr.EcrNo, m_szCurrencyCode, m_iCashMediaNo, 2, 3, m_bInternetOK, m_iBillManagerPrinterNo, m_objThisEcr, m_bBillManagerReceiptOnPED, m_bSendLogo, m_eLogID)
+                AddHandler objSession.OnPacketRecieved, AddressOf OnPacketRecieved
+                AddHandler objSession.OnTransactionLock, AddressOf OnTransactionLock
+                AddHandler objSession.OnTransactionResult, AddressOf OnTransactionResult
+                AddHandler objSession.OnSessionEnd, AddressOf OnSessionEnd
+                SyncLock m_arrSessions
+                    m_arrSessions.Add(objSession)
+                End SyncLock
+            Else
+                objSession.Join(False, m_szAppPath, bBillPrinted, bShowClerks, bShowTables, bShowTabs, m_objThisEcr.BusinessDate, cGlobalOptions.GetOption.LocationCode, m_objThisEcr.EcrNo, m_szCurrencyCode, m_iCashMediaNo, 2, 3, m_bInternetOK, m_iBillManagerPrinterNo, m_objThisEcr, m_bBillManagerReceiptOnPED, m_bSendLogo, m_eLogID)
+            End If
+            objSession.Start(objClient, szIP, objEndPoint.Port)
+        Loop
+    End Sub
+
+    ''' <summary>The session of the terminal at szIP, or Nothing while that terminal has not connected.</summary>
+    Public Function FindSession(ByVal szIP As String) As cSession
+        SyncLock m_arrSessions
+            For Each objSession As cSession In m_arrSessions
+                If objSession.ClientIP = szIP Then Return objSession
+            Next
+        End SyncLock
+        Return Nothing
+    End Function
+
+    ''' <summary>Stops the listener and ends every terminal's session.</summary>
+    Public Sub Close()
+        m_bServerRunning = False
+        If m_objListener IsNot Nothing Then
+            Try
+                m_objListener.Stop()
+            Catch ex As Exception
+            End Try
+            m_objListener = Nothing
+        End If
+        SyncLock m_arrSessions
+            For Each objSession As cSession In m_arrSessions
+                objSession.Abort()
+            Next
+            m_arrSessions.Clear()
+        End SyncLock
+        m_objListenThread = Nothing
+    End Sub
+
+    Private Sub LogData(ByVal szLogDta As String, ByVal szClientIP As String, ByVal iClientPort As Integer, ByVal eLogID As cLog.eLogType)
+        cLog.Log(m_szAppPath, eLogID, szClientIP.PadLeft(15, " "c) & ":" & iClientPort.ToString.PadLeft(5, "0"c) & "|" & szLogDta)
+    End Sub
+
+    ''' <summary>
+    ''' The clerk the bill manager's clerk setting picks: the track owner where it asks for one and
+    ''' the owner is known, else the transaction's last active clerk (which may be Nothing).
+    ''' </summary>
+    Private Function GetClerkForTrans(ByVal objTrans As cTransaction, ByVal objTrackRec As cTrackMasterRec, ByVal eLogID As cLog.eLogType, ByVal szClientIP As String, ByVal iClientPort As Integer) As cClerkRec
+        Dim objClerk As cClerkRec = Nothing
+        If m_objThisEcr IsNot Nothing AndAlso m_objThisEcr.BillManagerClerkType = cECRRec.eBillMgrClerkType.TRACK_OWNER AndAlso objTrackRec IsNot Nothing AndAlso objTrackRec.m_lFirstClerkSoldItem > 0 Then
+            objClerk = New cClerk().FindCache(objTrackRec.m_lFirstClerkSoldItem)
+            If objClerk Is Nothing Then LogData("Clerk Not Found For TrackOwner: " & objTrackRec.m_lFirstClerkSoldItem, szClientIP, iClientPort, eLogID)
+        End If
+        If objClerk Is Nothing Then objClerk = objTrans.LastActiveClerk
+        If objClerk Is Nothing Then
+            LogData("Clerk NULL In GetClerkForTrans", szClientIP, iClientPort, eLogID)
+        Else
+            LogData("GetClerkForTrans = " & objClerk.ClerkNumberAndName, szClientIP, iClientPort, eLogID)
+        End If
+        Return objClerk
+    End Function
+
+    ''' <summary>
+    ''' Saves the bill to its track file and reads it back; True once a read-back succeeds, after at
+    ''' most five tries.
+    ''' </summary>
+    Private Function SerializeWithVerify(ByVal szModule As String, ByVal objTrans As cTransaction, ByVal szFileNameForTrack As String, ByVal szClientIP As String, ByVal iClientPort As Integer, ByVal eLogID As cLog.eLogType) As Boolean
+        If objTrans Is Nothing Then
+            LogData(szModule & " SerializeWithVerify NO TRANSACTION", szClientIP, iClientPort, eLogID)
+            Return False
+        End If
+        For iTry As Integer = 1 To 5
+            Dim szReason As String = String.Empty
+            Dim lLen As Long = objTrans.Serialize(szFileNameForTrack, szReason)
+            If lLen >= 1 AndAlso cTransaction.Deserialize(szFileNameForTrack) IsNot Nothing Then Return True
+            LogData(szModule & " Serialize Error " & szReason & " Len: " & lLen & " Try = " & iTry, szClientIP, iClientPort, eLogID)
+        Next
+        LogData(szModule & " SerializeWithVerify Returns FALSE", szClientIP, iClientPort, eLogID)
+        Return False
+    End Function
 
     ''' <summary>
     ''' Runs when a terminal locks a bill: reloads the track record by ID, subtotals the bill and

@@ -564,6 +564,65 @@ Partial Public Class cKVDocument
 
     End Function
 
+    ''' <summary>
+    ''' Prints the document as a kitchen ticket on printer lPrinterNo of this till instead of its
+    ''' screen (the screen failed): its track, bill and covers, then each item line. False, with
+    ''' LastError, when it did not print.
+    ''' </summary>
+    Public Function SendToKVsLocalReceipt(ByVal lPrinterNo As Long, ByVal szCurrencySymbol As String) As Boolean
+        Dim objDoc As New cPrintDocument
+        objDoc.PrinterNo = lPrinterNo
+        objDoc.CurrencyChar = szCurrencySymbol
+        objDoc.DocDesc = "KV " & Me.KVNo
+        Dim objLine As New cPrintDocLine
+        Select Case Me.TransType
+            Case cTransaction.eTrackType.CT_TABLE
+                objLine.AddTableLine(cUsrTxt.Txt("Table") & ":", CStr(Me.TransOffset), Me.TransOffset, False, True, True)
+                objDoc.AddLine = objLine
+            Case cTransaction.eTrackType.CT_TAB
+                objLine.AddTabLine(cUsrTxt.Txt("Tab") & ":", Me.TransOffset, False, True, True)
+                objDoc.AddLine = objLine
+        End Select
+        If Me.TrackName.Length > 0 Then
+            objLine = New cPrintDocLine
+            objLine.AddTrackNameLine(Me.TrackName)
+            objDoc.AddLine = objLine
+        End If
+        If Me.BillNo > 0 Then
+            objLine = New cPrintDocLine
+            objLine.AddBillNoLine(cUsrTxt.Txt("Bill") & ":", Me.BillNo, True)
+            objDoc.AddLine = objLine
+        End If
+        If Me.Covers > 0 Then
+            objLine = New cPrintDocLine
+            objLine.AddCoversLine(cUsrTxt.Txt("Covers") & ":", Me.Covers, False)
+            objDoc.AddLine = objLine
+        End If
+        objDoc.AddBlankLine()
+        For Each objKVLine As cKVLine In m_arrLines
+            If objKVLine.IsKPItemLine Then
+                objLine = New cPrintDocLine
+                objLine.AddKPItem(szCurrencySymbol, objKVLine.m_szDesc, objKVLine.m_iQty, objKVLine.m_dValue, objKVLine.m_bSoldAsCondiment, CInt(objKVLine.m_lPrintGroup), objKVLine.m_lPluNo,
+                                  objKVLine.m_bErrorCorrected, False, 0, CInt(objKVLine.m_lModifierNo), objKVLine.m_bHasCondiments, objKVLine.m_bDBLHeight, objKVLine.m_bDBLWidth,
+                                  objKVLine.m_bRed, False, objKVLine.m_bBold, False, False, 0, 0, False, 0, 0)
+                objDoc.AddLine = objLine
+            End If
+        Next
+        For Each objKV2Line As cKVLine2 In m_arrKV2Lines
+            If objKV2Line.m_eLineType = cKVLine2.eNumKV2LineType.eLine Then
+                objLine = New cPrintDocLine
+                objLine.AddKPItem(szCurrencySymbol, objKV2Line.Description, objKV2Line.m_iQty, objKV2Line.m_dValue, objKV2Line.m_bSoldAsCondiment, CInt(objKV2Line.m_lPrintGroup), objKV2Line.m_lPluNo,
+                                  objKV2Line.m_bErrorCorrected, False, 0, CInt(objKV2Line.m_lModifierNo), objKV2Line.m_bHasCondiments, objKV2Line.m_bDBLHeight, objKV2Line.m_bDBLWidth,
+                                  objKV2Line.m_bRed, False, objKV2Line.m_bBold, False, False, objKV2Line.m_dWeight, objKV2Line.m_iSeatNo, objKV2Line.m_bAdHocCondiment, objKV2Line.m_dCompValue, objKV2Line.m_dTotalValueExcludingComps)
+                objDoc.AddLine = objLine
+            End If
+        Next
+        Dim szError As String = String.Empty
+        Dim bPrinted As Boolean = objDoc.Print(m_szAppPath, m_objThisEcr, False, szError, 1)
+        Me.LastError = If(bPrinted, String.Empty, szError)
+        Return bPrinted
+    End Function
+
     'Handles the call in a separate thread to finish 
     Public Sub UpdateOrderStatusThread(szAppPath As String, objThisEcr As cECRRec, ByVal eStatus As cKVDocHeadRec.eOrderStatus)
 

@@ -1395,7 +1395,7 @@ Public Class cKeyboardInput
     ''' Creates the port if needed and applies the device record. Each setting has its own Try, so
     ''' one rejected value does not stop the rest. Success is judged only by IsOpen after Open.
     ''' </summary>
-    Private Shared Function InitPortFromRec(ByRef objSerialPort As cSerialPortEx, ByVal objExternalDeviceRec As cExternalDevicesRec, ByRef szError As String) As Boolean
+    Friend Shared Function InitPortFromRec(ByRef objSerialPort As cSerialPortEx, ByVal objExternalDeviceRec As cExternalDevicesRec, ByRef szError As String) As Boolean
         Dim bOK As Boolean = False
 
         ' The port is passed ByRef, so the shared field holds the object even when opening fails.

@@ -233,6 +233,11 @@ Partial Public Class cPepperRequests
   End Class
 #End Region
 
+  ''' <summary>The order type of a transaction's order JSON when no app order stands behind it.</summary>
+  Public Enum eStockNetOrderType
+    eNewOrder = cStockNetConnection.enumOrderType.ePosTransaction
+  End Enum
+
 #Region "cPepperCheckinRec"
   ''' <summary>
   ''' Pepper checkin record class to hold account type trigger and record type user id and location id
@@ -255,11 +260,6 @@ Partial Public Class cPepperRequests
     Public m_szPhotoURL As String
     Public m_arrRewards() As cTransactionItems.cLoyaltyInfo.cCounterResult
     Private m_eSortOrder As eSortOrder
-
-    ''' <summary>The order type of a transaction's order JSON when no app order stands behind it.</summary>
-    Public Enum eStockNetOrderType
-        eNewOrder = cStockNetConnection.enumOrderType.ePosTransaction
-    End Enum
 
     Public Enum eSortOrder As Integer
       eNone = 0

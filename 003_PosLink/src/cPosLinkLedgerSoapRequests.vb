@@ -435,6 +435,11 @@ Public Class cPosLinkLedgerSoapRequests
         Return m_objService.GetLedgerDepositListByCustomer(szKey, iDay, iMonth, iYear, iHour, iMin, lCustomerNo, eLedgerListMode, eEnabledOnPos, eShowComplete)
     End Function
 
+    ''' <summary>The deposits whose description matches szDescription, as of the given day.</summary>
+    Public Function GetLedgerDepositListByDescription(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal eLedgerListMode As SoapApis.LedgerReference.enumLedgerDepositListMode, ByVal eEnabledOnPos As SoapApis.LedgerReference.eNumEnabledOnPosSelection, ByVal szDescription As String) As SoapApis.LedgerReference.cGetLedgerDepositListResult
+        Return m_objService.GetLedgerDepositListByDescription(szKey, iDay, iMonth, iYear, eLedgerListMode, eEnabledOnPos, szDescription)
+    End Function
+
     ''' <summary>
     ''' Parameter order here is year, month, day, unlike the day, month, year order of the other
     ''' webmethods.

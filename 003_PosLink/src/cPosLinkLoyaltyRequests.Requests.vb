@@ -121,6 +121,20 @@ Partial Public Class cPosLinkLoyaltyRequests
         Return RestRequest(Of GetCardDetailsResult)(SetupService(), szPath, False)
     End Function
 
+    ''' <summary>
+    ''' The details of the card of the customer with this email (and name, phone and birth date),
+    ''' added when not found and bAllowAddCardIfNotFound is set.
+    ''' </summary>
+    Public Function PosLinkGetCardDetailsByEmail(ByVal szEmail As String, ByVal szFirstName As String, ByVal szLastName As String, ByVal szPhone As String,
+                                                 ByVal iDOBDay As Integer, ByVal iDOBMonth As Integer, ByVal iDOBYear As Integer, ByVal iBusDay As Integer,
+                                                 ByVal iBusMonth As Integer, ByVal iBusYear As Integer, ByVal bAllowAddCardIfNotFound As Boolean, ByVal lClerkID As Long) As GetCardDetailsResult
+        Dim szPath As String = "loyalty/carddetailsbyemail/" & Uri.EscapeDataString(CompanyCode) & "/" & Uri.EscapeDataString(LocationCode) & "/" & TerminalNo &
+                               "?email=" & Uri.EscapeDataString(szEmail) & "&firstname=" & Uri.EscapeDataString(szFirstName) & "&lastname=" & Uri.EscapeDataString(szLastName) &
+                               "&phone=" & Uri.EscapeDataString(szPhone) & "&dob=" & iDOBYear & "-" & iDOBMonth & "-" & iDOBDay &
+                               "&busdate=" & iBusYear & "-" & iBusMonth & "-" & iBusDay & "&allowadd=" & bAllowAddCardIfNotFound & "&clerk=" & lClerkID
+        Return RestRequest(Of GetCardDetailsResult)(SetupService(), szPath, False)
+    End Function
+
     ''' <summary>A customer's cards (active only when asked) and dietary requirements.</summary>
     Public Function PosLinkGetCustomerCards(ByVal lCustomer As Long, ByVal bActiveOnly As Boolean, ByVal dtBusDate As Date, ByVal eSchemeType As eNumSchemeType) As GetCardsResult
         Dim szPath As String = "loyalty/customercards/" & Uri.EscapeDataString(CompanyCode) & "/" & Uri.EscapeDataString(LocationCode) & "/" & TerminalNo &

@@ -84,6 +84,21 @@ Public Class cRetailForceRequests
 		GrantUnreal
 	End Enum
 
+	''' <summary>
+	''' The fiscal engine's names for a line's business transaction, each sent as the
+	''' eBusinessTransType number it is: a refund or a cancelled stored-value card is revenue or a
+	''' multi-purpose voucher with a negative value.
+	''' </summary>
+	Public Enum eBusinessTransactionTypes
+		Sale = eBusinessTransType.Revenue
+		Refund = eBusinessTransType.Revenue
+		Deposit = eBusinessTransType.Deposit
+		CashWithdrawal = eBusinessTransType.PayOut
+		CashDeposit = eBusinessTransType.PayIn
+		StoredValueCard = eBusinessTransType.MultiPurposeVoucher
+		StoredValueCardCancellation = eBusinessTransType.MultiPurposeVoucher
+	End Enum
+
 	Public Class IdentificationRec
 		Public Type As String
 		Public Identification As String = ""

@@ -40,6 +40,7 @@ Public Class cRezlynxSoapRequests
         [Function]      ' 1
         Nra             ' 2
         Master          ' 3
+        FutureBooking   ' 4
     End Enum
 
     Public Enum BookingSearchBookingStatus
@@ -350,6 +351,8 @@ Public Class cRezlynxSoapRequests
         PostingMethod_RoomID
         PostingMethod_Booking_RoomRef
         PostingMethod_TelExtNo
+        rfpmCurrentVariableDate
+        EMPOSTM_WITH_AUTHORISATION
     End Enum
 
 #Region "pmscfg_AnalList"
@@ -357,6 +360,7 @@ Public Class cRezlynxSoapRequests
         acr_NoRestrictions
         acr_InternalPostingsOnly
         acr_ExternalPostingsOnly
+        eForSalesOnly
     End Enum
 
     Public Class cpmscfg_AnalList_AnalItem

@@ -34,6 +34,12 @@ Namespace PosLinkLedgerDepositWebService
             Return CType(results(0), cGetLedgerDepositListResult)
         End Function
 
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkledgerdepositservice.example/GetLedgerDepositListByDescription", RequestNamespace:="http://poslinkledgerdepositservice.example/", ResponseNamespace:="http://poslinkledgerdepositservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function GetLedgerDepositListByDescription(ByVal szKey As String, ByVal iDay As Integer, ByVal iMonth As Integer, ByVal iYear As Integer, ByVal eLedgerListMode As enumLedgerDepositListMode, ByVal eEnabledOnPos As eNumEnabledOnPosSelection, ByVal szDescription As String) As cGetLedgerDepositListResult
+            Dim results() As Object = Me.Invoke("GetLedgerDepositListByDescription", New Object() {szKey, iDay, iMonth, iYear, eLedgerListMode, eEnabledOnPos, szDescription})
+            Return CType(results(0), cGetLedgerDepositListResult)
+        End Function
+
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://poslinkledgerdepositservice.example/CreateLedgerForCustomer", RequestNamespace:="http://poslinkledgerdepositservice.example/", ResponseNamespace:="http://poslinkledgerdepositservice.example/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function CreateLedgerForCustomer(ByVal szKey As String, ByVal lCustomerNo As Long, ByVal iYear As Integer, ByVal iMonth As Integer, ByVal iDay As Integer) As cCreateLedgerForCustomerResult
             Dim results() As Object = Me.Invoke("CreateLedgerForCustomer", New Object() {szKey, lCustomerNo, iYear, iMonth, iDay})

@@ -210,8 +210,11 @@ Namespace Rezlynx
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://rezlynx.example/")>  _
     Public Enum epmsbkg_RoomFreePostingMethod
-        EMPOSTM_WITH_AUTHORISATION
+        PostingMethod_RoomID
+        PostingMethod_Booking_RoomRef
+        PostingMethod_TelExtNo
         rfpmCurrentVariableDate
+        EMPOSTM_WITH_AUTHORISATION
     End Enum
 
 End Namespace
