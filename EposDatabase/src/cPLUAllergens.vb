@@ -60,51 +60,33 @@ Public Class cPLUAllergens
 
     End Class
 
-    Private Shared ReadOnly m_objLock As New Object
-    Private Shared m_colCache As Dictionary(Of Long, cPluDietReqHead)
+    Private Shared ReadOnly m_objCache As New cGroupedTableCache(Of Long, cPluDietReqHead)(Function() New cPLUAllergens, Function(objRs) objRs.LongValue("Plu"), AddressOf AddRow)
 
     Public Sub New()
         MyBase.New("PLUAllergens")
     End Sub
 
+    ''' <summary>Adds a row to its PLU's allergens when the allergen is present.</summary>
+    Private Shared Sub AddRow(ByVal objHead As cPluDietReqHead, ByVal objRs As cRecordset)
+        Dim objRec As New cPluDietReqHead.cPLUAllergensRec
+        objRec.InitFromDatabase(objRs)
+        objHead.m_lPluNo = objRec.m_lPluNo
+        If objRec.IsPresent Then objHead.m_arrRecs(objRec.m_lOffset) = objRec
+    End Sub
+
     ''' <summary>Reads the PLUs' allergens again into the cache, the allergens present of each PLU.</summary>
     Public Overrides Sub Cache()
-        Dim colCache As New Dictionary(Of Long, cPluDietReqHead)
-        Dim objRs As New cPLUAllergens
-        If objRs.Find(String.Empty, True) Then
-            Do While Not objRs.EOF
-                Dim objRec As New cPluDietReqHead.cPLUAllergensRec
-                objRec.InitFromDatabase(objRs)
-                If objRec.IsPresent Then
-                    Dim objHead As cPluDietReqHead = Nothing
-                    If Not colCache.TryGetValue(objRec.m_lPluNo, objHead) Then
-                        objHead = New cPluDietReqHead With {.m_lPluNo = objRec.m_lPluNo}
-                        colCache(objRec.m_lPluNo) = objHead
-                    End If
-                    objHead.m_arrRecs(objRec.m_lOffset) = objRec
-                End If
-                objRs.MoveNext()
-            Loop
-        End If
-        objRs.Close()
-        SyncLock m_objLock
-            m_colCache = colCache
-        End SyncLock
+        m_objCache.Load()
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
-        SyncLock m_objLock
-            m_colCache = Nothing
-        End SyncLock
+        m_objCache.Clear()
     End Sub
 
     ''' <summary>The allergens a PLU contains, or Nothing when it has none.</summary>
     Public Function FindCache(ByVal lPluNo As Long) As cPluDietReqHead
-        Dim objHead As cPluDietReqHead = Nothing
-        SyncLock m_objLock
-            If m_colCache Is Nothing Then Cache()
-            m_colCache.TryGetValue(lPluNo, objHead)
-        End SyncLock
+        Dim objHead As cPluDietReqHead = m_objCache.Find(lPluNo)
+        If objHead Is Nothing OrElse objHead.m_arrRecs.Count = 0 Then Return Nothing
         Return objHead
     End Function
 

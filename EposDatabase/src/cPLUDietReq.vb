@@ -29,49 +29,30 @@ Public Class cPLUDietReq
 
     End Class
 
-    Private Shared ReadOnly m_objLock As New Object
-    Private Shared m_colCache As Dictionary(Of Long, cPluDietReqHead)
+    Private Shared ReadOnly m_objCache As New cGroupedTableCache(Of Long, cPluDietReqHead)(Function() New cPLUDietReq, Function(objRs) objRs.LongValue("PluNo"), AddressOf AddRow)
 
     Public Sub New()
         MyBase.New("PLUDietReq")
     End Sub
 
+    ''' <summary>Adds a row's requirement to its PLU's.</summary>
+    Private Shared Sub AddRow(ByVal objHead As cPluDietReqHead, ByVal objRs As cRecordset)
+        objHead.m_lPluNo = objRs.LongValue("PluNo")
+        objHead.m_arrRecs(objRs.LongValue("DietRecOffset")) = objRs.LongValue("DietRecOffset")
+    End Sub
+
     ''' <summary>Reads the PLUs' requirements again into the cache.</summary>
     Public Overrides Sub Cache()
-        Dim colCache As New Dictionary(Of Long, cPluDietReqHead)
-        Dim objRs As New cPLUDietReq
-        If objRs.Find(String.Empty, True) Then
-            Do While Not objRs.EOF
-                Dim lPluNo As Long = objRs.LongValue("PluNo")
-                Dim objHead As cPluDietReqHead = Nothing
-                If Not colCache.TryGetValue(lPluNo, objHead) Then
-                    objHead = New cPluDietReqHead With {.m_lPluNo = lPluNo}
-                    colCache(lPluNo) = objHead
-                End If
-                objHead.m_arrRecs(objRs.LongValue("DietRecOffset")) = objRs.LongValue("DietRecOffset")
-                objRs.MoveNext()
-            Loop
-        End If
-        objRs.Close()
-        SyncLock m_objLock
-            m_colCache = colCache
-        End SyncLock
+        m_objCache.Load()
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
-        SyncLock m_objLock
-            m_colCache = Nothing
-        End SyncLock
+        m_objCache.Clear()
     End Sub
 
     ''' <summary>The requirements a PLU breaks, or Nothing when it breaks none.</summary>
     Public Function FindCache(ByVal lPluNo As Long) As cPluDietReqHead
-        Dim objHead As cPluDietReqHead = Nothing
-        SyncLock m_objLock
-            If m_colCache Is Nothing Then Cache()
-            m_colCache.TryGetValue(lPluNo, objHead)
-        End SyncLock
-        Return objHead
+        Return m_objCache.Find(lPluNo)
     End Function
 
     ''' <summary>Deletes the current row (a PLU's link to a requirement); False when there is none.</summary>

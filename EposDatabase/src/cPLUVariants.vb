@@ -27,50 +27,32 @@ Public Class cPLUVariants
 
     End Class
 
-    Private Shared ReadOnly m_objLock As New Object
-    Private Shared m_colCache As Dictionary(Of Long, PluVarientCacheRec)
+    Private Shared ReadOnly m_objCache As New cGroupedTableCache(Of Long, PluVarientCacheRec)(Function() New cPLUVariants, Function(objRs) objRs.LongValue("PLUNo"), AddressOf AddRow)
 
     Public Sub New()
         MyBase.New("PLUVariants")
     End Sub
 
-    ''' <summary>Reads the variants again into the cache, grouped by PLU in the order they were entered.</summary>
+    ''' <summary>Adds a row's variant to its PLU's, in the order they were entered.</summary>
+    Private Shared Sub AddRow(ByVal objHead As PluVarientCacheRec, ByVal objRs As cRecordset)
+        Dim objRec As New cPLUVariantsRec
+        objRec.InitFromDatabase(objRs)
+        objHead.m_lPluNo = objRec.m_lPluNo
+        objHead.m_arrPlus.Add(objRec.m_lVariantPlu)
+    End Sub
+
+    ''' <summary>Reads the variants again into the cache, grouped by PLU.</summary>
     Public Overrides Sub Cache()
-        Dim colCache As New Dictionary(Of Long, PluVarientCacheRec)
-        Dim objRs As New cPLUVariants
-        If objRs.Find(String.Empty, True) Then
-            Do While Not objRs.EOF
-                Dim objRec As New cPLUVariantsRec
-                objRec.InitFromDatabase(objRs)
-                Dim objHead As PluVarientCacheRec = Nothing
-                If Not colCache.TryGetValue(objRec.m_lPluNo, objHead) Then
-                    objHead = New PluVarientCacheRec With {.m_lPluNo = objRec.m_lPluNo}
-                    colCache(objRec.m_lPluNo) = objHead
-                End If
-                objHead.m_arrPlus.Add(objRec.m_lVariantPlu)
-                objRs.MoveNext()
-            Loop
-        End If
-        objRs.Close()
-        SyncLock m_objLock
-            m_colCache = colCache
-        End SyncLock
+        m_objCache.Load()
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
-        SyncLock m_objLock
-            m_colCache = Nothing
-        End SyncLock
+        m_objCache.Clear()
     End Sub
 
     ''' <summary>The variants of a PLU, or Nothing when it has none.</summary>
     Public Function GetPLUVariants(ByVal lPluNo As Long) As PluVarientCacheRec
-        Dim objHead As PluVarientCacheRec = Nothing
-        SyncLock m_objLock
-            If m_colCache Is Nothing Then Cache()
-            m_colCache.TryGetValue(lPluNo, objHead)
-        End SyncLock
-        Return objHead
+        Return m_objCache.Find(lPluNo)
     End Function
 
 End Class

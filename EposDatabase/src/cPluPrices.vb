@@ -2,8 +2,7 @@
 Public Class cPluPrices
     Inherits cRecordset
 
-    Private Shared ReadOnly m_objLock As New Object
-    Private Shared m_colCache As Dictionary(Of String, cPluPricesRec)
+    Private Shared ReadOnly m_objCache As New cGroupedTableCache(Of String, cPluPricesRec)(Function() New cPluPrices, Function(objRs) Key(objRs.LongValue("PluNo"), objRs.IntValue("PriceLevel")), Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
 
     Public Sub New()
         MyBase.New("PluPrices")
@@ -15,39 +14,16 @@ Public Class cPluPrices
 
     ''' <summary>Reads every price row again into the cache, one record a PLU and level.</summary>
     Public Overrides Sub Cache()
-        Dim colCache As New Dictionary(Of String, cPluPricesRec)
-        Dim objRs As New cPluPrices
-        If objRs.Find(String.Empty, True) Then
-            Do While Not objRs.EOF
-                Dim szKey As String = Key(objRs.LongValue("PluNo"), objRs.IntValue("PriceLevel"))
-                Dim objRec As cPluPricesRec = Nothing
-                If Not colCache.TryGetValue(szKey, objRec) Then
-                    objRec = New cPluPricesRec
-                    colCache(szKey) = objRec
-                End If
-                objRec.InitFromDatabase(objRs)
-                objRs.MoveNext()
-            Loop
-        End If
-        objRs.Close()
-        SyncLock m_objLock
-            m_colCache = colCache
-        End SyncLock
+        m_objCache.Load()
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)
-        SyncLock m_objLock
-            m_colCache = Nothing
-        End SyncLock
+        m_objCache.Clear()
     End Sub
 
     ''' <summary>The PLU's prices at a level; with bCreate a record of zero prices when it has none, else Nothing.</summary>
     Public Function FindCache(ByVal lPluNo As Long, ByVal iPriceLevel As Integer, ByVal bCreate As Boolean) As cPluPricesRec
-        Dim objRec As cPluPricesRec = Nothing
-        SyncLock m_objLock
-            If m_colCache Is Nothing Then Cache()
-            m_colCache.TryGetValue(Key(lPluNo, iPriceLevel), objRec)
-        End SyncLock
+        Dim objRec As cPluPricesRec = m_objCache.Find(Key(lPluNo, iPriceLevel))
         If objRec Is Nothing AndAlso bCreate Then
             objRec = New cPluPricesRec
             objRec.m_lPluNo = lPluNo
@@ -58,9 +34,7 @@ Public Class cPluPrices
 
     ''' <summary>Makes objRec the cached prices of its PLU and level.</summary>
     Public Shared Sub UpdateCacheRec(ByVal objRec As cPluPricesRec)
-        SyncLock m_objLock
-            If m_colCache IsNot Nothing Then m_colCache(Key(objRec.m_lPluNo, objRec.m_iPriceLevel)) = objRec
-        End SyncLock
+        m_objCache.Put(Key(objRec.m_lPluNo, objRec.m_iPriceLevel), objRec)
     End Sub
 
     ''' <summary>Opens the row of a PLU's price at a level and modifier; True when it exists.</summary>
