@@ -3,6 +3,7 @@ Option Explicit On
 
 Imports EposDatabase
 Imports EposDatabase.cRecordset
+Imports EposDatabase.cUtilities
 Imports EposComms
 Imports CustomControl.CustomTextbox
 

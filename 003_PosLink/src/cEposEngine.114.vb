@@ -366,7 +366,7 @@ Partial Public Class cEposEngine
             If bIsCatchupProc = False Then
 
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.Interfaces, "ResetNumbers")
-                cTransNo.ResetTransNo()
+                Call New EposDatabase.cControl().UpDateNextNo(EposDatabase.cControl.ControlTypes.eTransactionId, 1)
 
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.Interfaces, "ClearCompleteWebOrders")
                 ClearCompleteWebOrders(dtNewBusDate)

@@ -73,7 +73,6 @@ Partial Public Class cEposEngine
         Dim objEntry As DictionaryEntry
         Dim objCancel As cTransItem
         Dim WaitingListRec2 As EposDatabase.cWaitingList.cWaitingListRec
-        Dim objKVResult As cPrinting.cKVResult
         Dim objLoyaltyCard As cTransactionItems.cLoyaltyInfo
         Dim objTaxLine As EposDatabase.cTaxRatesRec
         Dim lLoyaltyCustomerNo As Long
@@ -772,7 +771,7 @@ Partial Public Class cEposEngine
                         End If
 
                         If bIgnoreKPKVSending = False Then
-                            objKVResult = cPrinting.UpdateKVStatus(szAppPath, objTransaction, cKVDocument.enumQSRStatus.eClosed, objThisECR, objCurrentClerk, Nothing, False)
+                            cPrinting.UpdateKVStatus(szAppPath, objTransaction, cKVDocument.enumQSRStatus.eClosed, objThisECR, objCurrentClerk, Nothing, False)
                         End If
 
                         CompleteTableInterfaceTransaction(objThisECR, objTransaction, objGetTotalsResult.m_dSaleTotal, objCurrentClerk, bUnattended, lTransactionNo)

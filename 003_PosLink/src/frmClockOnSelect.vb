@@ -107,13 +107,13 @@ Public Class frmClockOnSelect
                     objMsgBox.Dispose()
                     ' Only eButton1 goes ahead. Any other choice leaves the clerk clocked on.
                     If (objRes = PosLink.frmPopupBase.eButtonSelected.eButton1) Then
-                        Dim objReply As EposComms.cTimeAttendanceLogoffResult
+                        Dim objReply As cClockingOnOff.cClockOnResult
                         ' The clock-off time comes from the local clock at the moment of
                         ' confirmation.
                         objReply = cClockingOnOff.TALogoffByID(objTARec, Date.Now.Day, Date.Now.Month, Date.Now.Year, Date.Now.Hour, Date.Now.Minute)
-                        ' The row is removed and the confirmation printed only on eOK. Any other
+                        ' The row is removed and the confirmation printed only on ResultOK. Any other
                         ' return code leaves the row listed.
-                        If (objReply.ReturnCode = EposComms.cTimeAttendanceLogoffResult.eReturnCode.eOK) Then
+                        If (objReply.ReturnCode = cClockingOnOff.cClockOnResult.eNumRetCode.ResultOK) Then
                             Me.RoundedListview1.RemoveItem(objItem)
                             If (m_bPrintConfirmation) Then
                                 cPrinting.PrintTAData(objTARec, gblOptions.cThisECR, gblOptions.objCurrentClerk)

@@ -187,18 +187,13 @@ Public Class frmCustomersSearchList
     Private Sub DoWork()
         Dim objLoyalties As EposDatabase.cInterfaces = New EposDatabase.cInterfaces()
         Dim objNeonInterface As EposDatabase.cInterfaces.cPlaytechNeonInterface = objLoyalties.GetInterFace(EposDatabase.cInterfaces.eInterfaceType.INT_PLAYTECHNEON)
-        Dim neon As New cPlaytechNeonRequests(gblOptions.cThisECR, gblOptions.szAppPath, objNeonInterface.URL, objNeonInterface.TimeOut, EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.PlaytechNeonUseStagingCasinoID), EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.PlaytechNeonUseStagingCashDeskID), objNeonInterface.UserName, objNeonInterface.Password, EposDatabase.cGlobalOptions.GetOption.LocationCode)
-        ' Builds the cash desk ID from the till number and description, so till 3 described as
-        ' "Bar" gives "3-Bar".
-        Dim szCashDeskID As String = String.Format("{0}-{1}", gblOptions.cThisECR.EcrNo, gblOptions.cThisECR.Description)
-        ' Local time to the second, with no time zone offset.
-        Dim szGetTime As String = Date.Now.ToString("yyyy-MM-dd'T'HH:mm:ss")
+        Dim neon As New cPlaytechNeonRequests(gblOptions.cThisECR, gblOptions.szAppPath, objNeonInterface.URL, objNeonInterface.TimeOut, EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.PlaytechNeonUseStagingCasinoID), EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.PlaytechNeonUseStagingCashDeskID), objNeonInterface.UserName, objNeonInterface.Password, EposDatabase.cGlobalOptions.GetOption.LocationCode, objNeonInterface.CasinoID)
 
         Select Case m_eSystem
             Case eSystem.eCustomers
-                objPlaytechNeonResult = neon.GetNeonCustomersInCasino(objNeonInterface.URL, szCashDeskID, szGetTime)
+                objPlaytechNeonResult = neon.GetNeonCustomersInCasino()
             Case eSystem.eManualCheckedInCustomer
-                objPlaytechNeonResult = neon.FindNeonCustomers(objNeonInterface.URL, szCashDeskID, m_szForename, m_szSurname)
+                objPlaytechNeonResult = neon.FindNeonCustomers(m_szForename, m_szSurname)
         End Select
 
         ShowWaitCursor(False)
@@ -217,7 +212,7 @@ Public Class frmCustomersSearchList
                         objItem = New CustomControl.RoundedListview.RoundedListViewItem
                         Dim objCustomerImage As Image = Nothing
 
-                        objNeonGetCustomerImageResult = neon.GetNeonCustomerImage(objNeonInterface.URL, szCashDeskID, objCustomer.Number)
+                        objNeonGetCustomerImageResult = neon.GetNeonCustomerImage(objCustomer.Number)
 
                         If objNeonGetCustomerImageResult IsNot Nothing Then
                             If objNeonGetCustomerImageResult.m_arrImage IsNot Nothing Then

@@ -401,7 +401,7 @@ Public Class frmIPSelect
                         .IPAddress = szIP
                     End With
                     .AddTestPrintLines(gblOptions.cThisECR, objKV)
-                    Dim objRetVal As EposDatabase.cReturnVal = .SendToKV(gblOptions.szAppPath, gblOptions.cThisECR, False, False, False)
+                    Dim objRetVal As cKVDocument.cSendToKVResult = .SendToKV(gblOptions.szAppPath, gblOptions.cThisECR, False, False, False)
                     If objRetVal.m_bOK Then bWorked = True
                 End With
         End Select

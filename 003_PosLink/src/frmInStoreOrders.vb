@@ -817,7 +817,7 @@ Public Class frmInStoreOrders
                 If objTrans Is Nothing = False Then
 
                     ' The number of copies comes from the web-order receipt option.
-                    Dim objPrintResult As cPrinting.cPrintResult = cPrinting.PrintReceipt(objTrans, True, True, False, Nothing, 0, cGlobalOptions.GetOption.WebOrderReceiptCopies, 0, cGlobalOptions.GetOption.m_eReceiptTaxFormat, gblOptions.cThisECR.ReceiptPrinter, False, True, False, gblOptions.cThisECR, cPrinting.eNumSendType.ePrinter, String.Empty, Date.Now, True)
+                    Dim objPrintResult As cPrinting.cPrintResult = cPrinting.PrintReceipt(objTrans, True, True, False, Nothing, 0, cGlobalOptions.GetOption.WebOrderReceiptCopies, 0, CType(cGlobalOptions.GetOption.m_eReceiptTaxFormat, cPrinting.eNumTaxFormat), gblOptions.cThisECR.ReceiptPrinter, False, True, False, gblOptions.cThisECR, cPrinting.eNumSendType.ePrinter, String.Empty, Date.Now, True, Nothing, Nothing, Nothing, False)
                     If objPrintResult.Printed = False Then
                         ShowError("Printer Eror", objPrintResult.ErrorMessage)
                     End If

@@ -864,7 +864,7 @@ Public Class frmKioskOrders
                               ' receipt copy count and this terminal's receipt printer.
                               Dim objResult As cPrinting.cPrintResult = cPrinting.PrintReceipt(objTrans, True,
                                     True, False, Nothing, 0, cGlobalOptions.GetOption.WebOrderReceiptCopies, 0, cGlobalOptions.GetOption.m_eReceiptTaxFormat,
-                                    gblOptions.cThisECR.ReceiptPrinter, False, True, False, gblOptions.cThisECR, cPrinting.eNumSendType.ePrinter, String.Empty, Date.Now, True)
+                                    gblOptions.cThisECR.ReceiptPrinter, False, True, False, gblOptions.cThisECR, cPrinting.eNumSendType.ePrinter, String.Empty, Date.Now, True, Nothing, Nothing, Nothing, False)
                               If Not objResult.Printed Then
                                     ShowError("Printer Eror", objResult.ErrorMessage)
                               End If

@@ -9,7 +9,7 @@ Public Class frmProgramKeyboardSetup
     Private m_objKeyboardSetup As cKeyboardSetupBase
 
     Public Overrides Function SaveRecord() As Boolean
-        Return m_objKeyboardSetup.SaveRecord(KeyboardControl1, EposDatabase.cKeyboardHeadRec.eKeyBoardType.Mbrs, m_iCurrentKeyboard, "", comtheme.SelectedItemData, 0, 0, 0, m_KeyDet)
+        Return m_objKeyboardSetup.SaveRecord(KeyboardControl1, EposDatabase.cKeyboardHeadRec.eKeyBoardType.Mbrs, m_iCurrentKeyboard, "", comtheme.SelectedItemData, 0, 0, 0, m_KeyDet, False, String.Empty, String.Empty, EposDatabase.cKeyboardHeadRec.eScreenMode.eDefault, 0, cKeyboardSetupBase.eImageScaleMode.eNone, False)
     End Function
     ''' <summary>
     ''' The setup helper takes the designer's controls, so it must be built after
@@ -23,7 +23,7 @@ Public Class frmProgramKeyboardSetup
         ' Add any initialization after the InitializeComponent() call.
         m_objKeyboardSetup = New cKeyboardSetupBase(EposDatabase.cFunctions.ScreenType.Program, KeyboardControl1, comtheme, comboTypes, lstItems, _
                                                        btnEditKey, btnMakeBig, btnResetKey, btnResetAllSizes, _
-                                                       btnCopyColour, btnPasteColour, EposDatabase.cKeyboardHeadRec.eKeyBoardType.Mbrs, 1, Nothing, gblOptions.szImageFolders)
+                                                       btnCopyColour, btnPasteColour, EposDatabase.cKeyboardHeadRec.eKeyBoardType.Mbrs, 1, Nothing, gblOptions.szImageFolders, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
     End Sub
     Public Overrides Function LoadRecord(ByVal lOffset As Long, ByVal szItemData As String) As Boolean

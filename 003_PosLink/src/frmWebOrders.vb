@@ -1329,7 +1329,7 @@ Public Class frmWebOrders
                     True, _
                     gblOptions.cThisECR, _
                     cPrinting.eNumSendType.ePrinter, _
-                    m_bInternetOK)
+                    m_bInternetOK, Nothing, Nothing, Nothing)
 
 
                     ' A failed print offers a preview of the receipt document. The prompt closes
