@@ -522,8 +522,8 @@ Partial Public Class cKVDocument
     End Class
 
     Public Class cSendToKVResult
-        Inherits cReturnVal
 
+        Public m_bOK As Boolean
         Public m_szError As String
         Public m_bOKToPrint As Boolean
 
