@@ -358,7 +358,7 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' A terminal's reply to a job this terminal sent over UDP is handled as any other packet.
     ''' </summary>
-    Private Sub m_UDPServer_DataRecieved(ByVal sender As Object, ByVal e As EposComms.cUDPSender.UDPSenderEventArgs)
+    Private Sub m_UDPServer_DataRecieved(ByVal sender As Object, ByVal e As EposComms.cUDPSender.UDPSenderEventArgs) Handles m_UDPServer.DataRecieved
         If e Is Nothing OrElse e.Packet Is Nothing Then Exit Sub
         HandleUDPPacket(gblOptions.objCurrentTransaction, e.Packet, e.RemoteEndPoint)
     End Sub

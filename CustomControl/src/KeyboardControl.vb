@@ -282,7 +282,7 @@ Public Class KeyboardControl
         Public Property IgnoreCondiments As Boolean
         Public Property ImagePosition As Theme.ImagePosition
         Public Property KeyHidden As Boolean
-        Public Property KeyOffset As Integer
+        Public Property KeyOffset As Long
         Public Property KeysRight As Integer = 1
         Public Property KeyText As String = String.Empty
         Public Property KeyType As enumKeyTypes
@@ -691,19 +691,20 @@ Public Class KeyboardControl
     ''' no page, column or row is not added and Nothing comes back.
     ''' </summary>
     Public Function Init(ByVal szAppPath As String, ByVal lKeyboardNo As Long, ByVal iPage As Integer, ByVal iCol As Integer, ByVal iRow As Integer,
-                         ByVal lTextColour As Integer, ByVal lKeyColour As Integer, ByVal eKeyType As cButton.enumKeyTypes, ByVal szKeyText As String,
+                         ByVal lTextColour As Long, ByVal lKeyColour As Long, ByVal eKeyType As cButton.enumKeyTypes, ByVal szKeyText As String,
                          ByVal lKeyOffset As Long, ByVal iKeysRight As Integer, ByVal iKeysDown As Integer, ByVal bSecurityEnabled As Boolean,
                          ByVal szSecurityGroups As String, ByVal eImagePos As Theme.ImagePosition, ByVal szImageFileName As String,
                          ByVal szFontName As String, ByVal sFontSize As Single, ByVal eFontStyle As FontStyle, ByVal bUseItemDescription As Boolean,
-                         ByVal lButtonGroup As Long, ByVal szItemData As Object, ByVal eKeyBoardType As cButton.eKeyBoardType,
-                         ByVal szBottomLeftText As String, Optional ByVal eTextAlignment As Theme.TextAlignment = Theme.TextAlignment.Center,
+                         ByVal lButtonGroup As Long, ByVal szItemData As Object,
+                         Optional ByVal eKeyBoardType As cButton.eKeyBoardType = cButton.eKeyBoardType.NotSpecified,
+                         Optional ByVal szBottomLeftText As String = "", Optional ByVal eTextAlignment As Theme.TextAlignment = Theme.TextAlignment.Center,
                          Optional ByVal iModifier As Integer = 0, Optional ByVal iPromptGroup As Integer = 0) As cButton
         If iPage < 1 OrElse iCol < 1 OrElse iRow < 1 Then Return Nothing
-        Dim objKey As New cButton(Color.FromArgb(lKeyColour), iCol, iRow, iPage, lKeyboardNo, eKeyBoardType)
-        objKey.TextColour = Color.FromArgb(lTextColour)
+        Dim objKey As New cButton(Color.FromArgb(CInt(lKeyColour)), iCol, iRow, iPage, lKeyboardNo, eKeyBoardType)
+        objKey.TextColour = Color.FromArgb(CInt(lTextColour))
         objKey.KeyType = eKeyType
         objKey.KeyText = If(szKeyText, String.Empty)
-        objKey.KeyOffset = CInt(lKeyOffset)
+        objKey.KeyOffset = lKeyOffset
         objKey.KeysRight = iKeysRight
         objKey.KeysDown = iKeysDown
         objKey.SecurityEnabled = bSecurityEnabled
@@ -800,7 +801,7 @@ Public Class KeyboardControl
         End If
         objKey.KeyText = If(szKeyText, String.Empty)
         objKey.KeyType = eKeyType
-        objKey.KeyOffset = CInt(lKeyOffset)
+        objKey.KeyOffset = lKeyOffset
         SafeInvalidate()
     End Sub
 

@@ -211,6 +211,19 @@ Public Class RoundedListview
         m_arrCols.Add(objCol)
     End Sub
 
+    ''' <summary>Adds a text column of the kind eType (an entry, spin button or number column ...).</summary>
+    Public Sub AddCol(ByVal iCol As Integer, ByVal iLine As Integer, ByVal szSizeText As String, ByVal eAlign As StringAlignment, ByVal szHeader As String,
+                      ByVal eType As eColType)
+        AddCol(iCol, iLine, szSizeText, eAlign, szHeader, enumDataType.eString, eType)
+    End Sub
+
+    ''' <summary>Adds a column iWidth pixels wide; fitting the columns to the view keeps that width.</summary>
+    Public Sub AddCol(ByVal iCol As Integer, ByVal iLine As Integer, ByVal iWidth As Integer, ByVal eAlign As StringAlignment, ByVal szHeader As String)
+        AddCol(iCol, iLine, String.Empty, eAlign, szHeader)
+        SetColSize(iCol, iWidth)
+        FixedColWidth(iCol)
+    End Sub
+
     Private Function FindCol(ByVal iCol As Integer) As cColumn
         For Each objCol As cColumn In m_arrCols
             If objCol.m_iCol = iCol Then Return objCol

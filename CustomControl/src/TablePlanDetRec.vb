@@ -23,7 +23,7 @@ Public Class TablePlanDetRec
         eReserved
     End Enum
 
-    Public Property Caption As Object
+    Public Property Caption As String = String.Empty
     Public Property CustomerName As String = String.Empty
     Public Property DeliveryCode As Object
     Public Property DeliveryLocation As Object

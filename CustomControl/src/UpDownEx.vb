@@ -25,10 +25,11 @@ Public Class UpDownEx
     Private m_lMin As Long = 0
     Private m_lMax As Long = 0
 
-    ''' <summary>The values the control steps through, lowest and highest included.</summary>
-    Public Sub InitRange(ByVal lMin As Long, ByVal lMax As Long)
+    ''' <summary>The values the control steps through, lowest and highest included, and the value it starts at when given.</summary>
+    Public Sub InitRange(ByVal lMin As Long, ByVal lMax As Long, Optional ByVal lValue As Long? = Nothing)
         m_lMin = lMin
         m_lMax = lMax
+        If lValue.HasValue Then Value = lValue.Value
         If Value < m_lMin Then Value = m_lMin
         If Value > m_lMax Then Value = m_lMax
     End Sub

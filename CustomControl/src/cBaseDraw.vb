@@ -24,6 +24,13 @@ Public Class cBaseDraw
         objGraphics.DrawString(szText, objFont, objBrush, objRect, objFormat)
     End Sub
 
+    ''' <summary>Draws szText with its top left corner at (sX, sY); nothing when there is no text.</summary>
+    Public Shared Sub DrawString(ByVal objGraphics As Graphics, ByVal szText As String, ByVal objFont As Font, ByVal objBrush As Brush,
+                                 ByVal sX As Single, ByVal sY As Single)
+        If objGraphics Is Nothing OrElse String.IsNullOrEmpty(szText) Then Exit Sub
+        objGraphics.DrawString(szText, objFont, objBrush, sX, sY)
+    End Sub
+
     ''' <summary>Makes the drawing bitmap ready for a form of the given size.</summary>
     Public Sub Init(ByVal iHeight As Integer, ByVal iWidth As Integer)
         Reset()

@@ -21,12 +21,13 @@ Public Class frmPopupKeyboard
     ''' <summary>
     ''' objTextBox: the box whose text is edited, or Nothing; bCapsLock starts the keyboard in
     ''' capitals; iMaxChars limits the entry (0: no limit); bSelectText selects the prefilled text
-    ''' so that typing replaces it.
+    ''' so that typing replaces it; iLookAndFeel is the till's look and feel (0 standard, 1 dialog
+    ''' colours, 2 Windows 10: flat buttons).
     ''' </summary>
     Public Sub New(ByVal objTextBox As TextBox, ByVal objBackColour1 As Color, ByVal objBackColour2 As Color, ByVal objButtonColour As Color,
                    ByVal objTextColour As Color, ByVal eTheme As fsButton.Themes, ByVal bCapsLock As Boolean, Optional ByVal iMaxChars As Integer = 0,
                    Optional ByVal bSelectText As Boolean = False, Optional ByVal szTitle As String = "", Optional ByVal objButtonTextColour As Color = Nothing,
-                   Optional ByVal eLookAndFeel As InputBox.enumLookAndFeel = InputBox.enumLookAndFeel.Normal)
+                   Optional ByVal iLookAndFeel As Integer = 0)
         m_objTarget = objTextBox
         m_bSelectText = bSelectText
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
@@ -59,7 +60,7 @@ Public Class frmPopupKeyboard
             objButton.BackColor = objButtonColour
             objButton.ForeColor = m_objKeyboard.ForeColor
             objButton.ButtonTheme = eTheme
-            If eLookAndFeel = InputBox.enumLookAndFeel.Flat Then objButton.FlatStyle = FlatStyle.Flat
+            If iLookAndFeel = 2 Then objButton.FlatStyle = FlatStyle.Flat
         Next
         m_btnOK.Text = "OK"
         m_btnOK.SetBounds(560, 390, 120, 42)

@@ -127,7 +127,7 @@ Partial Public Class cTCPClient2
 #Region "Files, images and programs"
 
     ''' <summary>Sends a file to the other terminal's folder szFolder (its own name kept).</summary>
-    Public Function SendFile(ByVal szFileName As String, ByVal lblMessage As Label, ByVal objProgress As ProgressBar, ByVal szFolder As String, ByVal bDeleteAfter As Boolean, ByVal objEcr As cECRRec) As Boolean
+    Public Function SendFile(ByVal szFileName As String, ByVal objProgress As ProgressBar, ByVal lblMessage As Label, ByVal szFolder As String, ByVal bDeleteAfter As Boolean, ByVal objEcr As cECRRec) As Boolean
         ShowMessage(lblMessage, "Sending " & Path.GetFileName(szFileName))
         If Not File.Exists(szFileName) Then Return False
         Dim bOK As Boolean = Done(DoJob("SendFile", Path.GetFileName(szFileName), szFolder, File.ReadAllBytes(szFileName)))

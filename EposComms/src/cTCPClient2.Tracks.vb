@@ -326,24 +326,25 @@ Partial Public Class cTCPClient2
         Return objTillRec
     End Function
 
-    ''' <summary>Each wastage entry is kept as its fields by name.</summary>
+    ''' <summary>
+    ''' The wastage book headers of the answer, each followed by its lines: field 1 the first header,
+    ''' field 2 its lines, field 3 the next header, and so on.
+    ''' </summary>
     Private Sub ReadWastage(ByVal arrReply() As String, ByVal objTillRec As cWasteageTillRec)
         objTillRec.m_bError = Not Done(arrReply)
         If objTillRec.m_bError Then
             objTillRec.m_szError = m_szLastError
             Exit Sub
         End If
-        Dim szText As String = Value(arrReply, 1)
-        If szText.Length = 0 Then Exit Sub
-        Dim arrEntries() As String = szText.Split(ITEM_SEPARATOR)
-        ReDim objTillRec.m_arrRecords(arrEntries.Length - 1)
-        For i As Integer = 0 To arrEntries.Length - 1
-            objTillRec.m_arrRecords(i) = New Hashtable
-            For Each szPair As String In arrEntries(i).Split(PAIR_SEPARATOR)
-                Dim iEquals As Integer = szPair.IndexOf("="c)
-                If iEquals > 0 Then objTillRec.m_arrRecords(i)(szPair.Substring(0, iEquals)) = szPair.Substring(iEquals + 1)
-            Next
+        Dim arrHeaders As New List(Of cWastageBookHead.cWastageBookHeadRec)
+        For i As Integer = 1 To arrReply.Length - 1 Step 2
+            Dim objHeader As cWastageBookHead.cWastageBookHeadRec = DecodeRecord(arrReply(i), New cWastageBookHead.cWastageBookHeadRec)
+            objHeader.m_arrLines = New ArrayList
+            Dim arrLines() As cWastageBookDet.cWastageBookDetRec = DecodeRecords(Of cWastageBookDet.cWastageBookDetRec)(Value(arrReply, i + 1))
+            If arrLines IsNot Nothing Then objHeader.m_arrLines.AddRange(arrLines)
+            arrHeaders.Add(objHeader)
         Next
+        objTillRec.m_arrRecords = arrHeaders.ToArray()
     End Sub
 
     Public Function GetKioskTransaction(ByVal szTrackGUID As String) As cGetKioskTransactionResult

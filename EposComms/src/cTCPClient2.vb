@@ -282,7 +282,7 @@ Partial Public Class cTCPClient2
 
     Public Class cWasteageTillRec
 
-        Public m_arrRecords As Hashtable()
+        Public m_arrRecords As cWastageBookHead.cWastageBookHeadRec()
         Public m_bError As Boolean
         Public m_iTerminalNo As Integer
         Public m_szError As String

@@ -1,9 +1,12 @@
 ''' <summary>
 ''' Listens for the other terminals' packets on the IRC port. A presence broadcast is answered at
 ''' once with this terminal's details (a VLan scan with its VLan); packets of this VLan (or of VLan
-''' 0) are queued for the engine, which takes them with GetNextPumpQueItem.
+''' 0) are queued for the engine, which takes them with GetNextPumpQueItem, or, when the server was
+''' started without the queue, handed on at once by DataRecieved.
 ''' </summary>
 Public Class cUDPServer
+
+    Public Event DataRecieved(ByVal sender As Object, ByVal e As cUDPSender.UDPSenderEventArgs)
 
     Private m_objBase As Object
     Private m_szAppPath As String = String.Empty
@@ -130,6 +133,9 @@ Public Class cUDPServer
             SyncLock m_objQueue
                 m_objQueue.Enqueue(objItem)
             End SyncLock
+        Else
+            RaiseEvent DataRecieved(Me, New cUDPSender.UDPSenderEventArgs(objPacket, objRemote))
+            objSession.Close()
         End If
     End Sub
 

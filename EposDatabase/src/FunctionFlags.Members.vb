@@ -179,6 +179,40 @@ Namespace FunctionFlags
 
     End Class
 
+    ''' <summary>The program backup key: the folder the backup is written to (the key's first text value).</summary>
+    Public Class cBackupProgram
+        Inherits cBaseFunctionFlags
+
+        Public m_szFolder As String = String.Empty
+
+        Public Sub New()
+            MyClass.New(Nothing)
+        End Sub
+
+        Public Sub New(ByVal objRec As cFunctionsRec)
+            MyBase.New(objRec)
+            Map(eSlot.eStringValue1, "m_szFolder", "Folder")
+        End Sub
+
+    End Class
+
+    ''' <summary>The database backup key: the folder the backup is written to (the key's first text value).</summary>
+    Public Class cBackupSQLDatabase
+        Inherits cBaseFunctionFlags
+
+        Public m_szFolder As String = String.Empty
+
+        Public Sub New()
+            MyClass.New(Nothing)
+        End Sub
+
+        Public Sub New(ByVal objRec As cFunctionsRec)
+            MyBase.New(objRec)
+            Map(eSlot.eStringValue1, "m_szFolder", "Folder")
+        End Sub
+
+    End Class
+
     Partial Public Class cBrightNess
         Inherits cBaseFunctionFlags
 
@@ -334,7 +368,7 @@ Namespace FunctionFlags
     Partial Public Class cCheckCashLessBalance
         Inherits cBaseFunctionFlags
 
-        Public m_eCashLessType As Long
+        Public m_eCashLessType As cOptionsRec.eCashLessSystem
 
         Public Sub New()
             MyClass.New(Nothing)
@@ -641,12 +675,15 @@ Namespace FunctionFlags
     Partial Public Class cExternalAPIFunction
         Inherits cBaseFunctionFlags
 
+        Public m_eMethod As eAPIMethod
+
         Public Sub New()
             MyClass.New(Nothing)
         End Sub
 
         Public Sub New(ByVal objRec As cFunctionsRec)
             MyBase.New(objRec)
+            Map(eSlot.eDropDown1, "m_eMethod", "Method")
         End Sub
 
     End Class
@@ -1782,12 +1819,15 @@ Namespace FunctionFlags
     Partial Public Class cUpdateTableStatus
         Inherits cBaseFunctionFlags
 
+        Public m_eStatus As cTransaction.eNumResStatus
+
         Public Sub New()
             MyClass.New(Nothing)
         End Sub
 
         Public Sub New(ByVal objRec As cFunctionsRec)
             MyBase.New(objRec)
+            Map(eSlot.eDropDown1, "m_eStatus", "Status")
         End Sub
 
     End Class

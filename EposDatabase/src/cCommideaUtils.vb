@@ -6,6 +6,8 @@
 Public Class cCommideaUtils
 
     Public Const SETTINGS_FILE As String = "VerifoneSettings.ini"
+    ''' <summary>Start of text: ends each field of a reply gathered from several terminal requests.</summary>
+    Public Const vbStx As Char = ChrW(2)
 
     Public Class cGetIntegrationVersionResult
 

@@ -1,6 +1,7 @@
 ''' <summary>An EFT payment device: its system, mode, address, logon details, printing and the Flags1 options that cEFTDevices names.</summary>
 Public Class cEFTDeviceRec
 
+    Public m_bEnablePinByPass As Boolean
     Public m_bPromptForCustomerPresent As Boolean
     Public m_bPromptForGratuityOnPED As Boolean
     Public m_bPromptForGratuityOnPOS As Boolean
@@ -58,6 +59,8 @@ Public Class cEFTDeviceRec
     Public Property SendOffLineTransactionsAtBootEOD As Boolean
     ''' <summary>No "Transaction Complete" pause before the card payment screen closes.</summary>
     Public Property DisableChipAndPinConfirm As Boolean
+    ''' <summary>The card payment screen offers a keyed (card details typed on the PED) transaction.</summary>
+    Public Property EnableKeyedTransaction As Boolean
     ''' <summary>What the device last said when it could not be reached, and the address it was last reached on.</summary>
     Public Property DeviceConnectError As String = String.Empty
     Public Property LastConnectedIp As String = String.Empty
@@ -101,6 +104,8 @@ Public Class cEFTDeviceRec
         DisableNewTransaction = BitSet(lFlags, 9)
         SendOffLineTransactionsAtBootEOD = BitSet(lFlags, 10)
         DisableChipAndPinConfirm = BitSet(lFlags, 11)
+        m_bEnablePinByPass = BitSet(lFlags, 12)
+        EnableKeyedTransaction = BitSet(lFlags, 13)
         LastLoggedInUser = objRs.StringValue("LastLoggedInUser")
         LastLoggedInPass = objRs.StringValue("LastLoggedInPass")
     End Sub

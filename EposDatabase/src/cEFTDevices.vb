@@ -109,7 +109,7 @@ Public Class cEFTDevices
     ''' <summary>The option each bit of an EFT device's Flags1 holds, bit 1 first (read by cEFTDeviceRec).</summary>
     Private Shared ReadOnly m_arrFlags1() As String = {"Prompt For Cash Back", "Confirm Cash Back", "Prompt For EFT Customer Receipt", "Prompt For EFT Merchant Receipt",
         "Prompt For Gratuity On POS", "Prompt For Gratuity On PED", "Prompt For Customer Present", "Disable Cancel Transaction", "Disable New Transaction",
-        "Send Off Line Transactions At Boot And EOD", "Disable Chip And Pin Confirm"}
+        "Send Off Line Transactions At Boot And EOD", "Disable Chip And Pin Confirm", "Enable Pin ByPass", "Enable Keyed Transaction"}
 
     Private Shared ReadOnly m_objCache As New cTableCache(Of cEFTDeviceRec)(Function() New cEFTDevices, Function(objRec) objRec.m_EFTNo, Sub(objRec, objRs) objRec.InitFromDatabase(objRs))
 

@@ -109,11 +109,11 @@ Partial Public Class cExternalDeviceRoomComms
         Return If(objAttribute Is Nothing, String.Empty, objAttribute.Value)
     End Function
 
-    Public Function GetGuestInfo(ByVal szRoomNo As String, ByVal iEcrNo As Integer, ByVal lSiteID As Long, ByVal lAreaID As Long, ByVal szLocation As String, ByVal lClerkID As Long,
+    Public Function GetGuestInfo(ByVal szRoomNo As String, ByVal iEcrNo As Integer, ByVal szSiteID As String, ByVal szAreaID As String, ByVal szLocation As String, ByVal lClerkID As Long,
                                  ByVal iProfitCentre As Integer, ByVal szPaymentMethod As String, ByVal szInquiry As String, ByVal iMaxMatches As Integer, ByVal iRequestType As Integer, ByVal iTimeOut As Integer) As cRoomResult
         Dim objRet As New cRoomResult With {.m_szRoomNo = szRoomNo, .m_szErrorDesc = String.Empty}
-        Dim objRequest As New XElement("GuestInfoRequest", New XAttribute("RoomNo", cUtilities.StringtoString(szRoomNo)), New XAttribute("EcrNo", iEcrNo), New XAttribute("SiteID", lSiteID),
-            New XAttribute("AreaID", lAreaID), New XAttribute("Location", cUtilities.StringtoString(szLocation)), New XAttribute("ClerkID", lClerkID), New XAttribute("ProfitCentre", iProfitCentre),
+        Dim objRequest As New XElement("GuestInfoRequest", New XAttribute("RoomNo", cUtilities.StringtoString(szRoomNo)), New XAttribute("EcrNo", iEcrNo), New XAttribute("SiteID", cUtilities.StringtoString(szSiteID)),
+            New XAttribute("AreaID", cUtilities.StringtoString(szAreaID)), New XAttribute("Location", cUtilities.StringtoString(szLocation)), New XAttribute("ClerkID", lClerkID), New XAttribute("ProfitCentre", iProfitCentre),
             New XAttribute("PaymentMethod", cUtilities.StringtoString(szPaymentMethod)), New XAttribute("Inquiry", cUtilities.StringtoString(szInquiry)), New XAttribute("MaxMatches", iMaxMatches),
             New XAttribute("RequestType", iRequestType))
         Dim objReply As XElement = Exchange(objRequest, iTimeOut, objRet.m_szErrorDesc)

@@ -294,6 +294,11 @@ Public Class cInterfaces
     Public Class cTableResInterface
         Inherits cBaseInterfaceRec
 
+        ''' <summary>How a reservation system's request ended, as the booking screens test it (Success: no error).</summary>
+        Public Enum ceErrorState
+            Success
+        End Enum
+
         Public Enum enumLoyaltySystem
             eNone
             None

@@ -20,7 +20,7 @@ Public Class cKeyboardGroups
     Public Sub InitListView(ByVal objList As Object)
         StartList(objList)
         For Each objRec As cKeyboardGroupsRec In m_objCache.Items.Values
-            AddListItem(objList, objRec.m_lGroupNo, objRec.m_szDescription)
+            AddListItem(objList, objRec.m_lGroupNo, objRec.Description)
         Next
     End Sub
 

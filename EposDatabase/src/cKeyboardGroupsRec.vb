@@ -2,7 +2,7 @@
 Public Class cKeyboardGroupsRec
 
     Public m_lGroupNo As Long
-    Public m_szDescription As String = String.Empty
+    Public Property Description As String = String.Empty
     Public m_ButtonColour As Color
     Public m_ButtonTextColour As Color
     Public m_eKeybTheme As CustomControl.fsButton.Themes
@@ -12,7 +12,7 @@ Public Class cKeyboardGroupsRec
 
     Public Sub InitFromDatabase(ByVal objRs As cRecordset)
         m_lGroupNo = objRs.LongValue("GroupNo")
-        m_szDescription = objRs.StringValue("Description")
+        Description = objRs.StringValue("Description")
         m_ButtonColour = Color.FromArgb(objRs.IntValue("ButtonColour"))
         m_ButtonTextColour = Color.FromArgb(objRs.IntValue("ButtonTextColour"))
         m_eKeybTheme = CType(objRs.IntValue("KeybTheme"), CustomControl.fsButton.Themes)

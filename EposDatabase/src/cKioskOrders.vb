@@ -314,7 +314,7 @@ Public Class cKioskOrders
         ''' The reply to the kiosk: OrderID, Reason, EventTime, Receipt, OrderPOSNumber, Totals (AmountDue,
         ''' AmountPaid, in hundredths), Taxes (TaxID, TaxAmount, TaxRate, in hundredths) and Vouchers with their status.
         ''' </summary>
-        Public ReadOnly Property JsonResponse() As Byte()
+        Public ReadOnly Property JsonResponse() As String
             Get
                 Dim objReply As New Newtonsoft.Json.Linq.JObject From {
                     {"OrderID", m_szOrderID}, {"Reason", m_szReason},
@@ -332,7 +332,7 @@ Public Class cKioskOrders
                                                                           {"Value", objVoucher.m_dValue}, {"Error", objVoucher.m_szError}})
                 Next
                 objReply.Add("Vouchers", objVouchers)
-                Return System.Text.Encoding.UTF8.GetBytes(objReply.ToString(Newtonsoft.Json.Formatting.None))
+                Return objReply.ToString(Newtonsoft.Json.Formatting.None)
             End Get
         End Property
 

@@ -264,6 +264,12 @@ Public Class cOptionsRec
         eRequirements
     End Enum
 
+    ''' <summary>The cashless card systems a balance check (FunctionFlags.cCheckCashLessBalance) can ask.</summary>
+    Public Enum eCashLessSystem
+        None
+        ePayPoint
+    End Enum
+
     ' 003 names no member of this enum: it holds only the zero value.
     Public Enum eEmailReceiptType
         None

@@ -146,18 +146,18 @@ Partial Public Class cRawKeyboardInput
         End Try
     End Function
 
-    ''' <summary>Reads a WM_INPUT message the registered window received: raises the key, and a filtered device's buffer at its terminator.</summary>
-    Public Sub ProcessMessage(ByRef m As Message)
-        If Not IsOpen OrElse m.Msg <> WM_INPUT Then Return
+    ''' <summary>Reads a WM_INPUT message the registered window received: raises the key, and a filtered device's buffer at its terminator; True when the key came from a filtered device (the message was used).</summary>
+    Public Function ProcessMessage(ByRef m As Message) As Boolean
+        If Not IsOpen OrElse m.Msg <> WM_INPUT Then Return False
         Dim iHeader As Integer = Marshal.SizeOf(GetType(RAWINPUTHEADER))
         Dim iSize As Integer = 0
         GetRawInputData(m.LParam, RID_INPUT, IntPtr.Zero, iSize, iHeader)
-        If iSize <= 0 Then Return
+        If iSize <= 0 Then Return False
         Dim pData As IntPtr = Marshal.AllocHGlobal(iSize)
         Try
-            If GetRawInputData(m.LParam, RID_INPUT, pData, iSize, iHeader) <> iSize Then Return
+            If GetRawInputData(m.LParam, RID_INPUT, pData, iSize, iHeader) <> iSize Then Return False
             Dim objHeader As RAWINPUTHEADER = CType(Marshal.PtrToStructure(pData, GetType(RAWINPUTHEADER)), RAWINPUTHEADER)
-            If objHeader.dwType <> RIM_TYPEKEYBOARD Then Return
+            If objHeader.dwType <> RIM_TYPEKEYBOARD Then Return False
             Dim objKey As RAWKEYBOARD = CType(Marshal.PtrToStructure(pData + iHeader, GetType(RAWKEYBOARD)), RAWKEYBOARD)
             Dim objEvent As New cKeyboardEvent With {.deviceHandle = objHeader.hDevice, .deviceName = DeviceName(objHeader.hDevice), .vKey = objKey.VKey,
                 .key = CType(objKey.VKey, Keys), .AsciiVal = MapVirtualKey(objKey.VKey, 2), .Name = m_szName, .source = objHeader.hDevice.ToString()}
@@ -168,10 +168,11 @@ Partial Public Class cRawKeyboardInput
                 If Not bKeyUp Then CollectKey(objFilter, objEvent)
             End If
             If Not bKeyUp Then RaiseEvent KeyPressed(Me, New KeyControlEventArgs(objEvent))
+            Return objFilter IsNot Nothing
         Finally
             Marshal.FreeHGlobal(pData)
         End Try
-    End Sub
+    End Function
 
     Private Sub CollectKey(ByVal objFilter As cFilter, ByVal objEvent As cKeyboardEvent)
         Dim chKey As Char = ChrW(objEvent.AsciiVal)

@@ -449,7 +449,7 @@ Public Class cRecordset
     End Function
 
     ''' <summary>Opens every row of the table that matches szWhere (all when empty), in OrderBy's order; True when one is found.</summary>
-    Public Function Find(ByVal szWhere As String, Optional ByVal bReadOnly As Boolean = False) As Boolean
+    Public Function Find(Optional ByVal szWhere As String = "", Optional ByVal bReadOnly As Boolean = False) As Boolean
         Dim szSql As String = "SELECT * FROM " & m_szTableName
         If Not String.IsNullOrEmpty(szWhere) Then szSql &= " WHERE " & szWhere
         If m_szOrderBy.Length > 0 Then szSql &= " ORDER BY " & m_szOrderBy
