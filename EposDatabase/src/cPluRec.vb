@@ -53,6 +53,10 @@ Public Class cPluRec
     Public m_dCoversFactor As Double
     Public m_iTicketsToPrint As Integer
     Public m_iQSRItemType As Integer
+    ''' <summary>The PLU's tax code: the tax rate it links to its seating area's tax group by, else is taxed at.</summary>
+    Public m_lTaxCode As Long
+    ''' <summary>The PLU's deposit return charge: the Offset of its DRSValues row (0: none).</summary>
+    Public m_lDRSValue As Long
 
     Public Property Description As String = String.Empty
     Public Property AltReceiptDescription As String = String.Empty
@@ -101,6 +105,8 @@ Public Class cPluRec
         m_dCoversFactor = rst.DoubleValue("CoversFactor")
         m_iTicketsToPrint = rst.IntValue("TicketsToPrint")
         m_iQSRItemType = rst.IntValue("QSRItemType")
+        m_lTaxCode = rst.LongValue("TaxCode")
+        m_lDRSValue = rst.LongValue("DRSValue")
         Modifier1Prefix = rst.StringValue("Modifier1Prefix")
         Modifier1Suffix = rst.StringValue("Modifier1Suffix")
         EmployeePoints = rst.LongValue("EmployeePoints")
@@ -114,6 +120,13 @@ Public Class cPluRec
             TriggerList(iList) = rst.LongValue("TriggerList" & iList.ToString("00"))
         Next
     End Sub
+
+    ''' <summary>The deposit return charge of one unit (the rate of its DRSValues row), 0 when it has none.</summary>
+    Public ReadOnly Property m_dDRSValue As Decimal
+        Get
+            Return New cDRSValues().GetRate(m_lDRSValue)
+        End Get
+    End Property
 
     Public ReadOnly Property ReceiptDescription As String
         Get

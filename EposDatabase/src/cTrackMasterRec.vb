@@ -26,6 +26,7 @@ Public Class cTrackMasterRec
     Public m_lLockedToClerk As Long
     Public m_szFileName As String
     Public m_szSeatsAssigned As String = String.Empty
+    Private m_szTrackName As String = String.Empty
     Public Property m_Offset As Long
     Public Property m_Type As cTransaction.eTrackType
     Public Property m_ObjTransaction As cTransaction
@@ -84,10 +85,15 @@ Public Class cTrackMasterRec
         End Get
     End Property
 
-    Public ReadOnly Property TrackDescription As String
+    ' The track as the till shows it: its kind and number, and its name when it has one (what is set is the name).
+    Public Property TrackDescription As String
         Get
-            Return cTransaction.TrackTypeDescription(m_Type, m_Offset)
+            Dim szDesc As String = cTransaction.TrackTypeDescription(m_Type, m_Offset)
+            Return If(m_szTrackName.Length > 0, (szDesc & " " & m_szTrackName).Trim, szDesc)
         End Get
+        Set(ByVal value As String)
+            m_szTrackName = If(value, String.Empty)
+        End Set
     End Property
 
     Public ReadOnly Property HasPasscodeorPassphrase As Boolean
@@ -137,6 +143,7 @@ Public Class cTrackMasterRec
         m_dtTimeLastStored = objRs.DateValue("TimeLastStored")
         m_dtTimeBillPrinted = objRs.DateValue("TimeBillPrinted")
         m_szSeatsAssigned = objRs.StringValue("SeatsAssigned")
+        m_szTrackName = objRs.StringValue("TrackDesc")
     End Sub
 
     ' The track as its sale stands (the bill at iTransPos, 0 the current one).
@@ -145,6 +152,7 @@ Public Class cTrackMasterRec
         m_szFileName = objTrans.TransactionGUID
         m_Type = objTrans.TrackType
         m_Offset = objTrans.Offset
+        m_szTrackName = objTrans.TrackName
         m_lBillNo = objTrans.BillNo
         m_lCovers = objTrans.Covers(False)
         m_lLocation = objTrans.Location

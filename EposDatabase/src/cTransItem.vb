@@ -668,11 +668,10 @@ Public Class cTransItem
     ' A tax taken as given (by rate, its add-on and included parts), in the seating area it was sold in.
     Public Sub AddManualTax(ByVal iTaxNo As Integer, ByVal dAddOnValue As Double, ByVal dNonAddOnValue As Double, ByVal iSeatingArea As Integer)
         Dim objRate As cTaxRatesRec = New cTaxRates().FindCache(iTaxNo)
-        Dim objTax As New cTaxRatesRec With {.m_lTaxNo = iTaxNo, .m_dTotalAddOnTax = dAddOnValue, .m_dTotalNonAddOnTax = dNonAddOnValue}
+        Dim objTax As New cTaxRatesRec With {.m_lTaxNo = iTaxNo, .m_dTotalAddOnTax = dAddOnValue, .m_dTotalNonAddOnTax = dNonAddOnValue, .m_bAddOn = dAddOnValue <> 0}
         If objRate IsNot Nothing Then
             objTax.Description = objRate.Description
             objTax.TaxRate = objRate.TaxRate
-            objTax.m_bAddOn = objRate.m_bAddOn
             objTax.ShowOnReceipt = objRate.ShowOnReceipt
         End If
         m_arrTaxes.RemoveAll(Function(o) o.m_lTaxNo = iTaxNo)
@@ -687,6 +686,16 @@ Public Class cTransItem
             Return Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalAddOnTax + o.m_dTotalNonAddOnTax), 2)
         End Get
     End Property
+
+    ' The tax a value of the line carries at its rates (in its seating area, else the default one), at one rate when iTaxNo is given.
+    Public Function CalcTaxForValue(ByVal dValue As Double, ByVal bTaxOnDiscount As Boolean, ByVal lDefaultSeatArea As Long, ByVal bAdjustRate As Boolean,
+                                    ByVal iDefaultTaxRate As Integer, ByVal bIncludedRate As Boolean, ByVal iTaxNo As Integer,
+                                    ByVal eTaxCalcSystem As cOptionsRec.eTaxCalcSystem) As cCalcTaxValueResult
+        Dim arrRates As List(Of cTaxRatesRec) = cTransaction.RatesFor(Me, lDefaultSeatArea, iDefaultTaxRate)
+        If iTaxNo > 0 Then arrRates = arrRates.Where(Function(o) o.m_lTaxNo = iTaxNo).ToList
+        Return New cCalcTaxValueResult With {.m_dTaxRateUsed = arrRates.Sum(Function(o) o.TaxRate),
+                                             .m_dTotalTax = cTransaction.TaxesOf(dValue, arrRates).Sum(Function(o) o.TotalTax)}
+    End Function
 #End Region
 
     Public Function CreateCopy() As cTransItem

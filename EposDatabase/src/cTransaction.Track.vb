@@ -34,6 +34,19 @@ Partial Public Class cTransaction
         End Try
     End Function
 
+    ' Writes the sale to a stream as its track file holds it (a track sent to the master); the bytes written, 0 with szError on failure.
+    Public Function Serialize(ByVal objStream As IO.Stream, Optional ByRef szError As String = "") As Long
+        Try
+            Dim arrBytes() As Byte = Text.Encoding.UTF8.GetBytes(ToJson())
+            objStream.Write(arrBytes, 0, arrBytes.Length)
+            szError = String.Empty
+            Return arrBytes.Length
+        Catch ex As Exception
+            szError = ex.Message
+            Return 0
+        End Try
+    End Function
+
     ' Reads a sale from its track file (removing the file when asked); Nothing with szError on failure.
     Public Shared Function Deserialize(ByVal szFileName As String, Optional ByVal bDeleteAfterReading As Boolean = False, Optional ByRef szError As String = "") As cTransaction
         Try

@@ -41,6 +41,8 @@ Public Class cTransactionItems
 
     Public Class cLoyaltyInfo
 
+        Public Const MESSAGE_LINES As Integer = 5
+
         Public m_bAddPointsOnRedeem As Boolean
         Public m_bEMailValidated As Boolean
         Public m_bOffLine As Boolean
@@ -67,8 +69,9 @@ Public Class cTransactionItems
         Public m_lRewardUsedPoints As Long
         Public m_lSchemeNo As Long
         Public m_lUsedPoints As Long
-        Public m_szMessage As String
-        Public m_szSignUpMessage As String
+        ' The scheme's message and sign-up lines for the receipt, a slot a line (as many as a scheme's five message lines).
+        Public m_szMessage(MESSAGE_LINES - 1) As String
+        Public m_szSignUpMessage(MESSAGE_LINES - 1) As String
         Public m_dpercOfSaleAllowedToRedeem As Double
         Public m_eLoyaltySchemeType As eNumSchemeType
         Public m_arrAdjustments() As cCounterResult
