@@ -39,16 +39,22 @@ Namespace QuinyxWebService
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.SoapTypeAttribute([Namespace]:="https://rc.quinyx.com/soap/FlexForce")>  _
     Partial Public Class PunchValidation
+        ''' <summary>Why the punch was refused, as TimeRecord reports it; none when it was taken.</summary>
+        Public validationErrors() As String
     End Class
 
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.SoapTypeAttribute([Namespace]:="https://rc.quinyx.com/soap/FlexForce")>  _
     Partial Public Class getTimePunchesRequest
+        Public badgeNumber As String
+        Public fromDate As Date
+        Public toDate As Date
     End Class
 
     <System.SerializableAttribute(),  _
      System.Xml.Serialization.SoapTypeAttribute([Namespace]:="https://rc.quinyx.com/soap/FlexForce")>  _
     Partial Public Class GetTimePunchesResponse
+        Public timePunches() As TimeRecord
     End Class
 
     <System.SerializableAttribute(),  _
