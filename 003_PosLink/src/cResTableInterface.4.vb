@@ -633,4 +633,146 @@ Partial Public Class cResTableInterface
 
     End Function
 
+    ''' <summary>The day's bookings seen while opening tables, by booking reference.</summary>
+    Private ReadOnly m_arrTodaysBookings As New Hashtable
+
+    ''' <summary>
+    ''' Keeps a booking the service reported while a table was opened (szTableList: its tables'
+    ''' numbers, comma separated, where the service gave them), for GetTodaysBookings. The same
+    ''' reference seen again replaces the one kept.
+    ''' </summary>
+    Public Sub AddBooking(ByVal szBookingRef As String, ByVal szTableList As String, ByVal dtBookingTime As Date, ByVal szGuestName As String, ByVal iCovers As Integer)
+        Dim objBooking As New cCheckStatusInfo
+        objBooking.BookingRef = szBookingRef
+        objBooking.TableNo = szTableList
+        objBooking.GuestName = szGuestName
+        objBooking.m_iCovers = iCovers
+        objBooking.m_dtBookingTime = dtBookingTime
+        SyncLock m_arrTodaysBookings
+            m_arrTodaysBookings(szBookingRef) = objBooking
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' The bookings kept by AddBooking in time order; with bTodayOnly those of today only (the
+    ''' others are dropped).
+    ''' </summary>
+    Public Function GetTodaysBookings(ByVal bTodayOnly As Boolean) As cGetTodaysBookingsResult
+        Dim objResult As New cGetTodaysBookingsResult
+        SyncLock m_arrTodaysBookings
+            For Each szRef As String In m_arrTodaysBookings.Keys.Cast(Of String).ToList
+                If bTodayOnly AndAlso CType(m_arrTodaysBookings(szRef), cCheckStatusInfo).m_dtBookingTime.Date <> Date.Today Then m_arrTodaysBookings.Remove(szRef)
+            Next
+            objResult.m_arrBookings.AddRange(m_arrTodaysBookings.Values.Cast(Of cCheckStatusInfo).OrderBy(Function(o) o.m_dtBookingTime).ToList)
+        End SyncLock
+        Return objResult
+    End Function
+
+    ''' <summary>The service's tables, each as its reference and its area and number, for mapping the table plan to them.</summary>
+    Public Function GetTables() As ArrayList
+        If m_bInit = False Then OpenInterfaceProc()
+        Dim arrTables As New ArrayList
+        For Each DE As DictionaryEntry In m_arrAreas
+            Dim objArea As cAreaRec = CType(DE.Value, cAreaRec)
+            For Each objTable As cTableInfo In objArea.m_arrTables.Values
+                arrTables.Add(New TableDisplayRec(CStr(objTable.TableID), (objArea.Description & " " & objTable.TableNo).Trim))
+            Next
+        Next
+        Return arrTables
+    End Function
+
+    Private Shared Sub FillReply(ByVal objReply As cResult, ByVal objBooking As cCheckStatusInfo, ByVal lTableNo As Long, ByVal bLoadPreOrder As Boolean)
+        objReply.ResCheckID = objBooking.ResCheckID
+        objReply.BookingRef = objBooking.BookingRef
+        objReply.GuestName = objBooking.GuestName
+        objReply.Covers = objBooking.m_iCovers
+        objReply.EMailAddress = objBooking.EMailAddress
+        objReply.LoyaltyCardNo = objBooking.LoyaltyCardNo
+        objReply.ResTableRef = objBooking.ResTableRef
+        objReply.AreaID = objBooking.AreaID
+        objReply.ResType = objBooking.m_eResType
+        objReply.PosTableNo = lTableNo
+        objReply.m_arrDeposits = objBooking.m_arrDeposits
+        If bLoadPreOrder Then objReply.m_arrPreOrders = objBooking.m_arrPreOrders
+    End Sub
+
+    ''' <summary>
+    ''' Picks the booking table lTableNo opens with: the one it already holds (szReservationCheckID,
+    ''' found among the day's arrItems), else the one the clerk chooses from arrBookings (a single
+    ''' one when unattended), or a walk-in when there is none or the clerk asks for one. With
+    ''' bAllocate the booking is stored against the table.
+    ''' </summary>
+    Private Sub SelectBookingProc(ByVal objBaseForm As frmBase, ByVal objReply As cResult, ByVal arrBookings As ArrayList, ByVal lTableNo As Long, ByVal bLoadPreOrder As Boolean,
+                                  ByVal szReservationCheckID As String, ByVal szTableReservationRef As String, ByVal bAllocate As Boolean, ByVal arrItems As ArrayList, ByVal bUnattended As Boolean)
+        Dim objChosen As cCheckStatusInfo = Nothing
+        If szReservationCheckID.Length > 0 Then
+            objChosen = arrItems.Cast(Of cCheckStatusInfo).FirstOrDefault(Function(o) o.ResCheckID = szReservationCheckID)
+        End If
+        If objChosen Is Nothing AndAlso arrBookings.Count > 0 Then
+            If bUnattended Then
+                If arrBookings.Count = 1 Then objChosen = CType(arrBookings(0), cCheckStatusInfo)
+            Else
+                Dim objList As New frmListSelection
+                objList.Title = cUsrTxt.Txt("Select Booking")
+                objList.ShowHeaders = True
+                objList.AddCol(1, "XXXXXX", cUsrTxt.Txt("Time"))
+                objList.AddCol(2, "XXXXXXXXXXXXXXXXXXXX", cUsrTxt.Txt("Guest Name"))
+                objList.AddCol(3, "XXXXXX", cUsrTxt.Txt("Covers"))
+                For Each objBooking As cCheckStatusInfo In arrBookings
+                    Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+                    objItem.ItemData = objBooking
+                    objItem.SetItem(1, 1, cUtilities.FormatTime(objBooking.m_dtBookingTime, False))
+                    objItem.SetItem(2, 1, objBooking.GuestName)
+                    objItem.SetItem(3, 1, CStr(objBooking.m_iCovers))
+                    objList.AddItem(objItem)
+                Next
+                Dim objWalkIn As New CustomControl.RoundedListview.RoundedListViewItem
+                objWalkIn.SetItem(2, 1, cUsrTxt.Txt("Walk In"))
+                objList.AddItem(objWalkIn)
+                objList.ShowDialog(objBaseForm)
+                If objList.DialogResult <> DialogResult.OK Then
+                    objReply.UserPressedCancel = True
+                    Exit Sub
+                End If
+                objChosen = TryCast(objList.SelectedItem(), cCheckStatusInfo)
+            End If
+        End If
+        If objChosen Is Nothing Then
+            PromptForWalkInProc(objBaseForm, objReply, lTableNo, szReservationCheckID, szTableReservationRef, Nothing, bUnattended)
+            Exit Sub
+        End If
+        FillReply(objReply, objChosen, lTableNo, bLoadPreOrder)
+        If bAllocate AndAlso objChosen.ResCheckID.Length > 0 Then
+            Dim objStore As cResult = StoreTable(objChosen.ResCheckID, lTableNo)
+            If objStore.ErrorState = eNumErrorState.eError Then
+                objReply.ErrorState = objStore.ErrorState
+                objReply.ErrorMessage = objStore.ErrorMessage
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' With no booking for table lTableNo, asks the clerk for a walk-in (covers, name and the tables
+    ''' it takes) and books it with the service; unattended, the table opens with no booking.
+    ''' </summary>
+    Private Sub PromptForWalkInProc(ByVal objBaseForm As frmBase, ByVal objReply As cResult, ByVal lTableNo As Long, ByVal szReservationCheckID As String,
+                                    ByVal szTableReservationRef As String, ByVal objTrans As cTransaction, ByVal bUnattended As Boolean)
+        If bUnattended Then Exit Sub
+        Dim objTable As cTableInfo = FindTable(-1, CStr(lTableNo), szTableReservationRef)
+        Dim objWalkIn As New frmResWalkin(Me, If(objTable Is Nothing, 0, objTable.Covers), lTableNo, MakeNextBookingTime(), szTableReservationRef)
+        objWalkIn.ShowDialog(objBaseForm)
+        If objWalkIn.DialogResult <> DialogResult.OK Then
+            objReply.UserPressedCancel = True
+            Exit Sub
+        End If
+        Dim objBooking As cCreateBookingResult = CreateJoinedBooking(objWalkIn.BookingTime, objWalkIn.Covers, objWalkIn.SelectedTables, objWalkIn.CustomerName, lTableNo)
+        If objBooking.m_eErrorState = eNumErrorState.eError OrElse objBooking.m_objBooking Is Nothing Then
+            objReply.ErrorState = eNumErrorState.eError
+            objReply.ErrorMessage = objBooking.m_szError
+        Else
+            FillReply(objReply, objBooking.m_objBooking, lTableNo, False)
+            objReply.ResType = cTransaction.eNumResType.eWalkIn
+        End If
+    End Sub
+
 End Class
