@@ -6,6 +6,8 @@ Public Class cAdjustMentGroups
 
     Public Sub New()
         MyBase.New("AdjustMentGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramAdjustmentGroups, .Description = "Adjustment Groups", .SetupForm = "frmAdjustmentGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "AdjustMentNo"
     End Sub
 
     Public Function FindCache(ByVal lAdjustMentNo As Long) As cAdjustMentGroupsRec

@@ -9,6 +9,8 @@ Public Class cAdjustMentGroupsDetail
 
     Public Sub New()
         MyBase.New("AdjustMentGroupsDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramAdjustmentGroups, .Description = "Adjustment Group Lines", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "AdjustMentNo"
     End Sub
 
     ''' <summary>Reads every line into one cache record a group.</summary>

@@ -28,6 +28,8 @@ Public Class cAllergens
 
     Public Sub New()
         MyBase.New("Allergens")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramAllergens, .Description = "Allergens", .SetupForm = "frmAllergens", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Function FindCache(ByVal lOffset As Long) As cAllergenRec

@@ -7,5 +7,6 @@ Public Class cBackgroundImages
 
     Public Sub New()
         MyBase.New()
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgBackgroundImages, .Description = "Background Images", .CanSend = True, .IsImageProgram = True})
     End Sub
 End Class

@@ -12,6 +12,8 @@ Public Class cBarcodes
 
     Public Sub New()
         MyBase.New("Barcodes")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Barcodes", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PLUNo"
     End Sub
 
     ''' <summary>Reads the barcodes again into the cache.</summary>

@@ -4,6 +4,8 @@ Public Class cBatchReportsDet
 
     Public Sub New()
         MyBase.New("BatchReportsDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramBatchReports, .Description = "Batch Report Lines", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "ReportNo"
     End Sub
 
     Public Sub initCustomOperatorCombo(ByVal objCombo As CustomControl.ComboBoxEx)

@@ -15,6 +15,8 @@ Public Class cBatchReportsHead
 
     Public Sub New()
         MyBase.New("BatchReportsHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramBatchReports, .Description = "Batch Reports", .SetupForm = "frmBatchReports", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "ReportNo"
     End Sub
 
     ''' <summary>Reads each batch report in number order and hands it to addItem with its number and description.</summary>

@@ -4,6 +4,8 @@ Public Class cCIDTypes
 
     Public Sub New()
         MyBase.New("CIDTypes")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramCIDTypes, .Description = "CID Types", .SetupForm = "frmCID", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "CIDNo"
     End Sub
 
     ''' <summary>Lists the CID totals after szNoneText (ItemData 0); ItemData is the CID number.</summary>

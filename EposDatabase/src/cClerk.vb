@@ -6,6 +6,8 @@ Public Class cClerk
 
     Public Sub New()
         MyBase.New("Clerks")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Clerks, .Description = "Clerks", .SetupForm = "frmClerk", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "ClerkID"
     End Sub
 
     ''' <summary>The fields the clerk list can be filtered by (security level, till location).</summary>

@@ -24,6 +24,8 @@ Public Class cClerkSecurity
 
     Public Sub New()
         MyBase.New("ClerkSecurity")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.security, .Description = "Clerk Security", .SetupForm = "frmClerkSecurity", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "SecurityLevel"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -4,6 +4,8 @@ Public Class cCondimentOptionsDetail
 
     Public Sub New()
         MyBase.New("CondimentOptionsDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPLUOptions, .Description = "PLU Option Keys", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>A colour column of the current row (kept as its ARGB number).</summary>

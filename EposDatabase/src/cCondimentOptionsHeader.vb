@@ -19,6 +19,8 @@ Public Class cCondimentOptionsHeader
 
     Public Sub New()
         MyBase.New("CondimentOptionsHeader")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPLUOptions, .Description = "PLU Options", .SetupForm = "frmPLUOptionsSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>The sections of option list lOffset, in section order, each with its buttons by row and button number.</summary>

@@ -25,6 +25,8 @@ Public Class cCondimentOptionsSections
 
     Public Sub New()
         MyBase.New("CondimentOptionsSections")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPLUOptions, .Description = "PLU Option Sections", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>A colour column of the current row (kept as its ARGB number).</summary>

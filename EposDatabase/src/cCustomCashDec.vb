@@ -4,6 +4,8 @@ Public Class cCustomCashDec
 
     Public Sub New()
         MyBase.New("CustomCashDec")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramCustomCashDec, .Description = "Custom Cash Declaration", .SetupForm = "frmCustomCashDec", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "CustomCashNo"
     End Sub
 
 End Class

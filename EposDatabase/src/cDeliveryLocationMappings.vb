@@ -29,6 +29,8 @@ Public Class cDeliveryLocationMappings
 
     Public Sub New()
         MyBase.New("DeliveryLocationMappings")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramDeliveryLocationMappings, .Description = "Delivery Location Mappings", .SetupForm = "frmDeliveryLocationMappings", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -6,6 +6,8 @@ Public Class cDietaryRequirements
 
     Public Sub New()
         MyBase.New("DietaryRequirements")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramDietaryRequirements, .Description = "Dietary Requirements", .SetupForm = "frmDietaryRequirements", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Function FindCache(ByVal lOffset As Long) As cDietaryRequirementsRec

@@ -4,6 +4,8 @@ Public Class cDietarySuitability
 
     Public Sub New()
         MyBase.New("DietarySuitability")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramDietarySuitability, .Description = "Dietary Suitability", .SetupForm = "frmDietarySuitability", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
 End Class

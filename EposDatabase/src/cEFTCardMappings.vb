@@ -29,6 +29,8 @@ Public Class cEFTCardMappings
 
     Public Sub New()
         MyBase.New("EFTCardMappings")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramEFTCardMappings, .Description = "EFT Card Mappings", .SetupForm = "frmEFTCardMappings", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "MappingNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

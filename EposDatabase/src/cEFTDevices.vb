@@ -115,6 +115,8 @@ Public Class cEFTDevices
 
     Public Sub New()
         MyBase.New("EFTDevices")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramEFTDevices, .Description = "EFT Devices", .SetupForm = "frmEFTDevices", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "EFTNo"
     End Sub
 
     ''' <summary>A recordset for the EFT device screen: fills its lists of logoff modes, systems, printing, PaySense terminals, comms types and modes, and names the bits of its flags control iFlagsNo.</summary>

@@ -36,6 +36,8 @@ Public Class cExternalAppConfiguration
 
     Public Sub New()
         MyBase.New("ExternalAppConfig")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramExternalAppConfig, .Description = "External Applications", .SetupForm = "frmExternalAppConfig", .HasOffsets = True, .CanSend = True, .CanAddTo = True})
+        m_szOffsetField = "AppType"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -4,6 +4,8 @@ Public Class cExternalDevices
 
     Public Sub New()
         MyBase.New("ExternalDevices")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramExtDevices, .Description = "External Devices", .SetupForm = "frmExternalDevices", .HasOffsets = True, .CanAddTo = True})
+        m_szOffsetField = "DeviceType"
     End Sub
 
     ''' <summary>The settings of the device type; a device not set up comes back with comms mode eNone.</summary>

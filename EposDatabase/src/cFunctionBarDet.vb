@@ -6,6 +6,8 @@ Public Class cFunctionBarDet
 
     Public Sub New()
         MyBase.New("FunctionBarDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.FunctionKey, .Description = "Function Bar Keys", .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "KeyboardNo"
     End Sub
 
     ''' <summary>

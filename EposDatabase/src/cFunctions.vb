@@ -25,6 +25,8 @@ Public Class cFunctions
 
     Public Sub New()
         MyBase.New("Functions")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramFunctions, .Description = "Functions", .SetupForm = "frmFunctions", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "FunctionNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -11,6 +11,7 @@ Public Class cGlobalFlags
 
     Public Sub New()
         MyBase.New("GlobalFlags")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramGlobalFlagDetails, .Description = "Global Flags", .LinkedItem = True, .CanSend = True})
     End Sub
 
     Private Shared Function Load() As HashSet(Of String)

@@ -9,6 +9,7 @@ Public Class cGlobalOptions
 
     Public Sub New()
         MyBase.New("Options")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramGlobalFlagDetails, .Description = "Global Options", .SetupForm = "frmGlobalFlags", .CanSend = True, .CanDelete = True, .CanAddTo = True})
     End Sub
 
     ''' <summary>True once the options have been read from the database.</summary>

@@ -7,6 +7,8 @@ Partial Public Class cGlobalSettings
 
     Public Sub New()
         MyBase.New("GlobalSettings")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramGlobalSettings, .Description = "Global Settings", .SetupForm = "frmGlobalSettings", .HasOffsets = True, .CanSend = True, .CanAddTo = True})
+        m_szOffsetField = "SettingsType"
     End Sub
 
     ''' <summary>The settings of that kind (a cBaseGlobalSettingsRec kind), or Nothing for a kind with no settings.</summary>

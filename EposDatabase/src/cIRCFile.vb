@@ -22,6 +22,8 @@ Public Class cIRCFile
 
     Public Sub New()
         MyBase.New("IRC")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramIRCLocation, .Description = "Terminals", .SetupForm = "frmIRC", .HasOffsets = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "EcrNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -7,6 +7,8 @@ Partial Public Class cImages
 
     Public Sub New()
         MyBase.New()
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgTenderImages, .Description = "Tender Images", .CanSend = True, .IsImageProgram = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgParkingImages, .Description = "Parking Images", .CanSend = True, .IsImageProgram = True})
     End Sub
 
     ''' <summary>The folder (ending with "\") the images of a kind are kept in, under szAppPath.</summary>

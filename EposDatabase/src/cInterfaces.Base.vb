@@ -7,6 +7,8 @@ Partial Public Class cInterfaces
 
     Public Sub New()
         MyBase.New("Interfaces")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramGlobalServers, .Description = "Interfaces", .SetupForm = "frmInterfaces", .HasOffsets = True, .CanSend = True, .CanAddTo = True})
+        m_szOffsetField = "InterfaceType"
     End Sub
 
     ''' <summary>The settings of that interface type (a cBaseInterfaceRec kind), or Nothing for a type with no settings.</summary>

@@ -6,6 +6,8 @@ Public Class cIntervalAreas
 
     Public Sub New()
         MyBase.New("IntervalAreas")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramIntervalAreas, .Description = "Interval Areas", .SetupForm = "frmIntervalAreas", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "AreaNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -12,6 +12,9 @@ Public Class cKPKVOptions
 
     Public Sub New()
         MyBase.New("KPKVOptions")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.KPProgramOptions, .Description = "KP Options", .SetupForm = "frmKPKVOptions", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "RecType=" & CInt(cKPKVOptions.ePrinterRecType.KP)})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.KVProgramOptions, .Description = "KV Options", .SetupForm = "frmKPKVOptions", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "RecType=" & CInt(cKPKVOptions.ePrinterRecType.KV)})
+        m_szOffsetField = "Offset"
     End Sub
 
     Private Shared Function OptionKey(ByVal eType As ePrinterRecType, ByVal lOffset As Long) As String

@@ -15,6 +15,9 @@ Public Class cKeyboardDet
 
     Public Sub New()
         MyBase.New("KeyboardDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Keys, .Description = "Keyboard Keys", .HasOffsets = True, .CanSend = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.KeyboardLevels, .Description = "Main Keyboard Keys", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "KeyboardNo"
     End Sub
 
     Protected Sub New(ByVal szTableName As String)

@@ -6,6 +6,8 @@ Public Class cKeyboardGroups
 
     Public Sub New()
         MyBase.New("KeyboardGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramKeyboardGroups, .Description = "Keyboard Groups", .SetupForm = "frmKeyboardGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "GroupNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -5,6 +5,13 @@ Public Class cKeyboardHead
 
     Public Sub New()
         MyBase.New("KeyboardHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.KeyboardLevels, .Description = "Main Keyboards", .SetupForm = "frmMainKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.MainKeyboard)})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.BottomKeyboard, .Description = "Quick Service Keyboards", .SetupForm = "frmQuickServiceKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.QuickServiceKeyboard)})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMainMenuKeyboard, .Description = "Main Menu Keyboards", .SetupForm = "frmMainMenuKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.eMainMenu)})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPaymentsKeyboard, .Description = "Payment Keyboards", .SetupForm = "frmPaymentsKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.kbPayments)})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramReportsKeyboard, .Description = "Report Keyboards", .SetupForm = "frmReportKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.eMenusButtonsKeyboard)})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramProgramKeyboard, .Description = "Program Keyboards", .SetupForm = "frmProgramKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.Mbrs)})
+        m_szOffsetField = "KeyboardNo"
     End Sub
 
     Private Shared Function HeadKey(ByVal eType As cKeyboardHeadRec.eKeyBoardType, ByVal lKeyboardNo As Long) As String

@@ -7,6 +7,8 @@ Public Class cKitchenVideo
 
     Public Sub New()
         MyBase.New("KitchenVideoNetwork")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramKitchenVideo, .Description = "Kitchen Videos", .SetupForm = "frmKitchenVideoNetwork", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "KVNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -6,6 +6,8 @@ Public Class cLocations
 
     Public Sub New()
         MyBase.New("Locations")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Locations, .Description = "Locations", .SetupForm = "frmLocations", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "LocationNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

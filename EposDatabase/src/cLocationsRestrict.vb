@@ -20,6 +20,8 @@ Public Class cLocationsRestrict
 
     Public Sub New()
         MyBase.New("LocationsRestrict")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Locations, .Description = "Location Restrictions", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "LocationNo"
     End Sub
 
     Private Shared Function RestrictKey(ByVal lLocationNo As Long, ByVal eType As eRestrictType, ByVal lOffset As Long) As String

@@ -85,6 +85,8 @@ Public Class cLoyaltyBonusOffer
 
     Public Sub New()
         MyBase.New("LoyaltyBonusOffer")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramLoyaltyBonusOffers, .Description = "Loyalty Bonus Offers", .SetupForm = "frmLoyaltyBonusOffers", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub Cache()

@@ -60,6 +60,8 @@ Public Class cLoyaltyScheme
 
     Public Sub New()
         MyBase.New("LoyaltyScheme")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramLoyaltySchemes, .Description = "Loyalty Schemes", .SetupForm = "frmLoyaltySchemes", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "SchemeNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -6,6 +6,8 @@ Public Class cLoyaltySchemeCardRange
 
     Public Sub New()
         MyBase.New("LoyaltySchemeCardRange")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramLoyaltySchemes, .Description = "Loyalty Scheme Card Ranges", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "SchemeNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -6,6 +6,8 @@ Public Class cLoyaltySchemeStampOffers
 
     Public Sub New()
         MyBase.New("LoyaltySchemeStampOffers")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramLoyaltySchemes, .Description = "Loyalty Scheme Stamp Offers", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "SchemeNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -11,6 +11,8 @@ Public Class cLoyaltyStampCardHeader
 
     Public Sub New()
         MyBase.New("LoyaltyStampCardHeader")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramLoyaltyStampCards, .Description = "Loyalty Stamp Cards", .SetupForm = "frmLoyaltyStampCards", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub Cache()

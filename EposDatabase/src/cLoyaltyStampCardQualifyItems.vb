@@ -6,6 +6,8 @@ Public Class cLoyaltyStampCardQualifyItems
 
     Public Sub New()
         MyBase.New("LoyaltyStampCardQualifyItems")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramLoyaltyStampCards, .Description = "Loyalty Stamp Card Qualifying Items", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

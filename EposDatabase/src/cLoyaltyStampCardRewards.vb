@@ -6,6 +6,8 @@ Public Class cLoyaltyStampCardRewards
 
     Public Sub New()
         MyBase.New("LoyaltyStampCardRewards")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramLoyaltyStampCards, .Description = "Loyalty Stamp Card Rewards", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -4,6 +4,8 @@ Public Class cMacroDet
 
     Public Sub New()
         MyBase.New("MacroDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMacros, .Description = "Macro Lines", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "MacroNo"
     End Sub
 
 End Class

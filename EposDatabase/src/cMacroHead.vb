@@ -4,6 +4,8 @@ Public Class cMacroHead
 
     Public Sub New()
         MyBase.New("MacroHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMacros, .Description = "Macros", .SetupForm = "frmMacros", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "MacroNo"
     End Sub
 
     ''' <summary>Reads each macro in number order and hands it to addItem with its number and description.</summary>

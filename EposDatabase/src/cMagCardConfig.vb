@@ -9,6 +9,8 @@ Public Class cMagCardConfig
 
     Public Sub New()
         MyBase.New("MagCardConfig")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMagCardConfig, .Description = "Mag Card Config", .SetupForm = "frmMagCardConfig", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "RuleNo"
     End Sub
 
     ''' <summary>Every rule a swipe matches (in rule number order), as cMagCardConfigRec.</summary>

@@ -4,6 +4,8 @@ Public Class cMainMenuKeybDet
 
     Public Sub New()
         MyBase.New("MainMenuKeybDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMainMenuKeyboard, .Description = "Main Menu Keys", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "KeyboardNo"
     End Sub
 
 End Class

@@ -6,6 +6,8 @@ Public Class cMajorGroups
 
     Public Sub New()
         MyBase.New("MajorGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMajorGroups, .Description = "Major Groups", .SetupForm = "frmMajorGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "MajorGroupNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

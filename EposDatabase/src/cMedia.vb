@@ -27,6 +27,8 @@ Public Class cMedia
 
     Public Sub New()
         MyBase.New("Medias")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMedias, .Description = "Medias", .SetupForm = "frmMedias", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "MediaNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -35,6 +35,8 @@ Public Class cMediaPrompGroupsDetail
 
     Public Sub New()
         MyBase.New("MediaPromptGroupsDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMediaPromptGroups, .Description = "Media Prompt Group Buttons", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PromptGroupNo"
     End Sub
 
     Public Sub InitPromptTypesCombo(ByVal objCombo As CustomControl.ComboBoxEx)

@@ -20,6 +20,8 @@ Public Class cMediaPrompGroupsHead
 
     Public Sub New()
         MyBase.New("MediaPromptGroupsHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMediaPromptGroups, .Description = "Media Prompt Groups", .SetupForm = "frmMediaPromptGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PromptGroupNo"
     End Sub
 
     ''' <summary>The prompt group (Nothing when there is none).</summary>

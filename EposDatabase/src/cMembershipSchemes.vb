@@ -20,6 +20,8 @@ Public Class cMembershipSchemes
 
     Public Sub New()
         MyBase.New("MembershipSchemes")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMembershipSchemes, .Description = "Membership Schemes", .SetupForm = "frmMembershipSchemes", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>The schemes of a member type (scheme code, case ignored), each with its adjustments.</summary>

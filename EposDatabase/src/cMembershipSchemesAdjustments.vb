@@ -18,6 +18,8 @@ Public Class cMembershipSchemesAdjustments
 
     Public Sub New()
         MyBase.New("MembershipSchemesAdjustments")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramMembershipSchemes, .Description = "Membership Scheme Adjustments", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Offset"
     End Sub
 
 End Class

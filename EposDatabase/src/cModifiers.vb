@@ -6,6 +6,8 @@ Public Class cModifiers
 
     Public Sub New()
         MyBase.New("Modifiers")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramModifiers, .Description = "Modifiers", .SetupForm = "frmModifers", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "ModifierNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

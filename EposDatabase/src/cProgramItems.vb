@@ -11,11 +11,8 @@ Public Class cProgramItems
         DeletePriceMix
         DeletePriceOffers
         eCompanyConfig
-        ePLUs
         eProgParkingImages
         eProgramAfterTermEdit
-        eProgramClerkPrivs
-        eProgramClerks
         eProgramCurrencyDetails
         eProgramEFTDevices
         eProgramExtDevices
@@ -25,7 +22,6 @@ Public Class cProgramItems
         eProgramIRCLocation
         eProgramKitchenVideo
         eProgramPassword
-        eProgramPLUEntry
         eProgramPoleDisplay
         eProgramReCacheGlobals
         eProgramScreenConfig
@@ -57,6 +53,84 @@ Public Class cProgramItems
         Status_TableLayout
         StockInstruction
         Tablelevels
+        ' The programs of the tables whose forms 003 opens by name (cRecordset.cProgInfo.SetupForm).
+        eProgramAdjustmentGroups
+        eProgramAllergens
+        eProgramBatchReports
+        eProgramCIDTypes
+        eProgramCustomCashDec
+        eProgramDeliveryLocationMappings
+        eProgramDietaryRequirements
+        eProgramDietarySuitability
+        eProgramEFTCardMappings
+        eProgramExternalAppConfig
+        eProgramFunctions
+        eProgramIntervalAreas
+        eProgramKeyboardGroups
+        eProgramLoyaltyBonusOffers
+        eProgramLoyaltySchemes
+        eProgramLoyaltyStampCards
+        eProgramMacros
+        eProgramMagCardConfig
+        eProgramMainMenuKeyboard
+        eProgramMajorGroups
+        eProgramMedias
+        eProgramMediaPromptGroups
+        eProgramMembershipSchemes
+        eProgramModifiers
+        eProgramPaymentsKeyboard
+        eProgramPLUOptions
+        eProgramProgramKeyboard
+        eProgramReportsKeyboard
+        eProgBackgroundImages
+        eProgramAdjustmentReasons
+        eProgramCompReasons
+        eProgramErrorCorrectReasons
+        eProgramKPMessages
+        eProgramKVTicketTypes
+        eProgramNoSaleReasons
+        eProgramPaidInReasons
+        eProgramPaidOutReasons
+        eProgramRefundReasons
+        eProgramRefusalReasons
+        eProgramRoomChargeCodes
+        eProgramRoomMediaChargeCodes
+        eProgramSeatNames
+        eProgramTAJobCodes
+        eProgramTableStatusCodes
+        eProgramTrackNames
+        eProgramVoidReasons
+        eProgramPagerTypes
+        eProgramPagers
+        eProgramPlayLinkAreas
+        eProgramPlayLinkGroups
+        eProgramPLUCountDownGroups
+        eProgramPresetItems
+        eProgramPrimaryGroups
+        eProgramPrinterText
+        eProgramPrintingGroups
+        eProgramPromptGroups
+        eProgramRearImages
+        eProgramReceiptDesign
+        eProgramRoomSiteIds
+        eProgramSalesGroups
+        eProgramSeatingAreas
+        eProgramStockBuffers
+        eProgramTaxGroupLinks
+        eProgramTaxGroups
+        eProgramTaxRates
+        eProgramUpSelling
+        eProgramUSBPortMappings
+        eProgramWIFIAccessPoints
+        eProgramAdjustments
+        eProgramAdjustmentWatches
+        eProgramDRSValues
+        eProgramVoucherDesign
+        ' One program under the names 003 gives it in different places.
+        eProgramClerks = Clerks
+        eProgramClerkPrivs = security
+        ePLUs = PLU
+        eProgramPLUEntry = PLU
     End Enum
 
 End Class

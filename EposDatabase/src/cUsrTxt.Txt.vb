@@ -107,6 +107,23 @@ Partial Public Class cUsrTxt
         Return Nothing
     End Function
 
+    ''' <summary>The user text program: its texts, edited by number and sent to other tills as the file.</summary>
+    Public Sub New()
+        MyBase.New()
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgUserText, .Description = "User Text", .SetupForm = "frmUserText", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .IsImageProgram = True})
+    End Sub
+
+    ''' <summary>Lists the texts by number: column 1 the number (also the row's data), 2 the text.</summary>
+    Public Overrides Sub InitProgramView(ByVal objList As CustomControl.RoundedListview, ByVal eProgNo As cProgramItems.enumProgramOptions,
+                                         ByVal szFilterField As String, ByVal szFilterValue As String, ByVal szAppPath As String)
+        StartList(objList)
+        SyncLock m_objLock
+            For Each objRec As cUserTextRec In Texts().Values.OrderBy(Function(objText) objText.m_lOffset)
+                AddListItem(objList, objRec.m_lOffset, objRec.m_szOrigText)
+            Next
+        End SyncLock
+    End Sub
+
     ''' <summary>The text numbered lOffset, or Nothing.</summary>
     Public Shared Function GetTextRec(ByVal lOffset As Long) As cUserTextRec
         SyncLock m_objLock
