@@ -196,11 +196,9 @@ Namespace FunctionFlags
 
     End Class
 
-    ''' <summary>The database backup key: the folder the backup is written to (the key's first text value).</summary>
+    ''' <summary>The database backup key: like the program backup key, the folder the backup is written to.</summary>
     Public Class cBackupSQLDatabase
-        Inherits cBaseFunctionFlags
-
-        Public m_szFolder As String = String.Empty
+        Inherits cBackupProgram
 
         Public Sub New()
             MyClass.New(Nothing)
@@ -208,7 +206,6 @@ Namespace FunctionFlags
 
         Public Sub New(ByVal objRec As cFunctionsRec)
             MyBase.New(objRec)
-            Map(eSlot.eStringValue1, "m_szFolder", "Folder")
         End Sub
 
     End Class
