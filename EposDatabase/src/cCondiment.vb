@@ -76,6 +76,13 @@ Public Class cCondiment
         If objKeyboard IsNot Nothing Then objKeyboard.SetButtonState(objKey, Theme.States.Sticky)
     End Sub
 
+    ''' <summary>The item sold under the line key szOldKey is objNewItem now (a split bill's copy), from the same key.</summary>
+    Public Sub ReplaceItemSold(ByVal szOldKey As String, ByVal objNewItem As cTransItem)
+        For Each iKey As Integer In m_dictSold.Keys.ToList
+            If m_dictSold(iKey).Value.Key = szOldKey Then m_dictSold(iKey) = New KeyValuePair(Of KeyboardControl.cButton.enumKeyTypes, cTransItem)(m_dictSold(iKey).Key, objNewItem)
+        Next
+    End Sub
+
     Public Sub RemovePlu(ByVal objKey As KeyboardControl.cButton, ByVal objFromKeyboard As KeyboardControl)
         If objKey Is Nothing Then Return
         m_dictSold.Remove(objKey.KeyOffset)

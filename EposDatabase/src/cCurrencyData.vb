@@ -5,5 +5,7 @@ Public Class cCurrencyData
     Public Property TargetCode As String = String.Empty
     Public Property Rate As Double
     Public Property TradeDate As Date
+    ''' <summary>A rate came back (cCurrencyConverter.GetCurrencyData).</summary>
+    <Xml.Serialization.XmlIgnore> Public Property GotData As Boolean
 
 End Class

@@ -73,6 +73,8 @@ Partial Public Class cECRRec
     Public Property ThisEcrButtonTheme As CustomControl.fsButton.Themes
     Public Property LocalApp1 As String = String.Empty
 
+    ''' <summary>Whether this terminal's sales must be on a table (TerminalConfig.CompulsoryTables).</summary>
+    Public Property CompulsoryTables As cTerminalConfig.eCompulsoryTables
     Public Property BillManagerEFTSystem As eEFTBillSystem
     Public Property BillManagerClerkType As eBillMgrClerkType
     Public Property BillManagerCashMediaNo As Integer

@@ -347,6 +347,11 @@ Partial Public Class cECRRec
         fNetworkFunctions
         NoWebOrdersPoll
         OnlyTimeSheetOnPrevDay
+        ' The entries this terminal makes compulsory on a sale (cTransaction.CompulsoryBills ...).
+        CompulsoryBillNo
+        CompulsoryTrackNumber
+        CompulsoryPagerNo
+        CompulsoryMobileNo
     End Enum
 
     ' 003 names no member of this enum: it holds only the zero value.

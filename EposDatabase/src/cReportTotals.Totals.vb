@@ -212,6 +212,8 @@ Partial Public Class cReportTotals
                 Return {eNumMainOffsetTypes.PLUS, eNumMainOffsetTypes.MODIFIER, eNumMainOffsetTypes.PRICELEVELSOLD}
             Case eNumReports.Sales
                 Return {eNumMainOffsetTypes.SALESGROUP}
+            Case eNumReports.IntervalDrinks
+                Return {eNumMainOffsetTypes.e_NumOffset_Interval, eNumMainOffsetTypes.PLUS, eNumMainOffsetTypes.MODIFIER}
             Case eNumReports.FOOD_ANALYSIS, eNumReports.FOOD_ANALYSIS_ALL
                 Return {eNumMainOffsetTypes.MAJORGROUP}
             Case eNumReports.Cash, eNumReports.eMediaSales, eNumReports.MediaCashIn, eNumReports.MediaBalanceValueWithoutCashlessTips,

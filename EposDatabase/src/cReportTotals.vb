@@ -269,6 +269,8 @@ Partial Public Class cReportTotals
         TCDEP_WD_REPORT_ALL
         TrackReport
         Weighing
+        ' The items sold for an interval, by interval, PLU and modifier (cTransaction.RecordIntervalDrinksTotals).
+        IntervalDrinks
     End Enum
 
     Public Enum eNumStockNetCommands

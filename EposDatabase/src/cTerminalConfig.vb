@@ -4,9 +4,8 @@ Public Class cTerminalConfig
 
     ''' <summary>Whether sales at this terminal must be on a table.</summary>
     Public Enum eCompulsoryTables
-        eUseGlobalSetting
-        eAlwaysCompulsory
-        eNeverCompulsory
+        eNotCompulsory
+        eCompulsory
     End Enum
 
     ''' <summary>The customer display at the rear of this terminal.</summary>
@@ -49,6 +48,7 @@ Public Class cTerminalConfig
             .m_lDefaultEFTDeviceNo = LongValue("DefaultEFTDevice")
             .ClerkLogoffAfterSale = CType(IntValue("ClerkLogoffAfterSale"), cECRRec.eClerkLogoffAfterSale)
             .ClerkLogonLoadsTablePlan = CType(IntValue("ClerkLogonLoadsTablePlan"), cECRRec.eClerkLogonLoadsTablePlan)
+            .CompulsoryTables = CType(IntValue("CompulsoryTables"), eCompulsoryTables)
             .ScreenSaverTimeout = IntValue("ScreenSaverStartTime")
             .HandHeldQtrScreen = BoolValue("HandHeldQtrScreen")
             .KeyGap = IntValue("KeyGap")
@@ -115,6 +115,7 @@ Public Class cTerminalConfig
             SetFields("DefaultEFTDevice", .m_lDefaultEFTDeviceNo)
             SetFields("ClerkLogoffAfterSale", .ClerkLogoffAfterSale)
             SetFields("ClerkLogonLoadsTablePlan", .ClerkLogonLoadsTablePlan)
+            SetFields("CompulsoryTables", .CompulsoryTables)
             SetFields("ScreenSaverStartTime", .ScreenSaverTimeout)
             SetFields("HandHeldQtrScreen", .HandHeldQtrScreen)
             SetFields("KeyGap", .KeyGap)

@@ -129,6 +129,20 @@ Public Class cTrackingMaster
         Return bOK
     End Function
 
+    ' An open track whose bill head office has (TrackFileSent) is sent again as it stands now, as a
+    ' printed bill is sent (TransactionsToSend, .BIL), so the bill there follows the track.
+    Public Shared Sub SendTrackUpdateMessage(ByVal szAppPath As String, ByVal objTrans As cTransaction, ByVal objThisEcr As cECRRec, ByVal iSessionNo As Integer)
+        If objTrans Is Nothing OrElse objTrans.TrackFileSent.Length = 0 Then Return
+        objTrans.CreateSendTransaction(szAppPath, objThisEcr, 0, True, ".BIL", cGlobalOptions.GetOption.LocationCode,
+                                       cGlobalOptions.GetOption(cGlobalFlags.eFlagOptions.Anywhere_SendTransFileCompressed), False, iSessionNo, cTransItem.eAddSource.Unknown)
+    End Sub
+
+    ' A completed track's last state goes the same way (its sale as this till holds it, else its file).
+    Public Shared Sub SendTrackCompleteMessage(ByVal szAppPath As String, ByVal objTrack As cTrackMasterRec, ByVal objThisEcr As cECRRec, ByVal iSessionNo As Integer)
+        If objTrack Is Nothing Then Return
+        SendTrackUpdateMessage(szAppPath, If(objTrack.m_ObjTransaction, cTransaction.Deserialize(objTrack.GetTrackPath(szAppPath))), objThisEcr, iSessionNo)
+    End Sub
+
     ' Tracks open on the till for another clerk (other than the one named): how many.
     Public Function TrackInUse(ByVal iEcrNo As Integer, Optional ByVal lClerkID As Long = 0) As Long
         If EOF Then Return 0

@@ -558,6 +558,15 @@ Public Class cTransItem
             If iIndex >= 0 Then m_iListPos = iIndex + 1
         End Sub
 
+        ' The items sold from the lists under the old line keys are the new items now, each in turn.
+        Public Sub ReplaceItemSold(ByVal arrOldKeys As IList, ByVal arrNewItems As IList)
+            For i As Integer = 0 To arrOldKeys.Count - 1
+                For Each objList As cCondiment In m_arrLists
+                    objList.ReplaceItemSold(CStr(arrOldKeys(i)), CType(arrNewItems(i), cTransItem))
+                Next
+            Next
+        End Sub
+
         ' The first list short of its minimum, or Nothing when every list is complete.
         Public Function CheckForNonCompleteList() As String
             Dim objList As cCondiment = m_arrLists.Find(Function(o) Not o.MinItemsReached)

@@ -139,6 +139,23 @@ Partial Public Class cTransaction
         cLog.Log(szAppPath, eLogType, "WritePendingSales " & TransactionGUID & " transaction " & lTransactionNo & ": " & arrDelta.Count & " rows, " & objRet.m_arrItemsWritten.Count & " lines")
         Return objRet
     End Function
+    ' The items the sale has sold for an interval go to the interval drinks report (by interval, PLU and
+    ' modifier) of the terminal it was made on; False, logged, when the report's rows cannot be written.
+    Public Function RecordIntervalDrinksTotals(ByVal objCurrentClerk As cClerkRec, ByVal szAppPath As String) As Boolean
+        If TrainingTrack OrElse IsEngineerOrWastage Then Return True
+        Dim objReport As New cReportTotals
+        For Each objLine As cTransItem In AllLines().Where(Function(o) o.LineType = cTransItem.eLineTypes.eItem AndAlso o.IntervalNumber > 0 AndAlso Not o.ErrorCorrected)
+            Dim iSign As Integer = If(objLine.Refunded, -1, 1)
+            Dim szError As String = objReport.UpdateQtyVal(cReportTotals.eNumReports.IntervalDrinks, EcrCreatedSale, objLine.IntervalNumber, objLine.Offset, objLine.ModifierNo,
+                                                           iSign * objLine.Quantity, iSign * objLine.TotalValue, 0, 0).m_szError
+            If szError.Length > 0 Then
+                cLog.Log(szAppPath, cLog.eLogType.ePosLink, "RecordIntervalDrinksTotals " & TransactionGUID & " " & szError)
+                Return False
+            End If
+        Next
+        Return True
+    End Function
+
     ' The bill is finished: its covers settled (one when none were given, none on a sale of no
     ' value when asked), its number and time set, its sales written and the bill (with the sale,
     ' when no other bill is open) cashed off; sent on to StockNet when asked.
@@ -177,7 +194,7 @@ Partial Public Class cTransaction
     ' The sale goes to TransactionsToSend for the sales posting service: a bill (.BIL) or a
     ' transaction (the extension given), named by business date, terminal and session, holding the
     ' location, number, source and the sale itself (compressed when asked). A sale with no items is
-    ' sent only when asked (a clock on or off).
+    ' sent only when asked (a clock on or off). A bill sent is noted in TrackFileSent.
     Public Function CreateSendTransaction(ByVal szAppPath As String, ByVal objThisEcr As cECRRec, ByVal lTransNo As Long, ByVal bBill As Boolean,
                                           ByVal szExtension As String, ByVal szLocationCode As String, ByVal bCompressed As Boolean, ByVal bSendWithoutItems As Boolean,
                                           ByVal iSessionNo As Integer, ByVal eSource As cTransItem.eAddSource) As Boolean
@@ -203,6 +220,7 @@ Partial Public Class cTransaction
             IO.File.WriteAllBytes(szName & ".{D}", arrBytes)
             If IO.File.Exists(szName & szExt) Then IO.File.Delete(szName & szExt)
             IO.File.Move(szName & ".{D}", szName & szExt)
+            If bBill Then TrackFileSent = IO.Path.GetFileName(szName & szExt)
             Return True
         Catch ex As Exception
             cLog.Log(szAppPath, cLog.eLogType.PosLink_Error, "CreateSendTransaction " & TransactionGUID & " " & ex.Message)

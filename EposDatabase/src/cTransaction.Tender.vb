@@ -150,6 +150,33 @@ Partial Public Class cTransaction
     Public Function NeedCovers(ByVal bCompulsoryCovers As Boolean, ByVal objCurrentPlu As cPluRec, ByVal objThisEcr As cECRRec) As Boolean
         Return bCompulsoryCovers AndAlso Covers(False) < 1
     End Function
+
+    ' The entries the terminal makes compulsory that the sale still lacks: a bill number (asked for at
+    ' once); a track number, pager or mobile number (asked for when the sale is stored or paid, and
+    ' already at an item sold when always prompted for); a table for its items.
+    Public Function CompulsoryBills(ByVal objClerkSecurity As cClerkSecurityRec, ByVal objCurrentPlu As cPluRec, ByVal objThisEcr As cECRRec) As Boolean
+        Return Compulsory(objThisEcr, cECRRec.eFlags3.CompulsoryBillNo, Nothing, False) AndAlso BillNo < 1
+    End Function
+
+    Public Function CompulsoryTrackNumber(ByVal objClerkSecurity As cClerkSecurityRec, ByVal objCurrentPlu As cPluRec, ByVal bAlwaysPrompt As Boolean, ByVal objThisEcr As cECRRec) As Boolean
+        Return Compulsory(objThisEcr, cECRRec.eFlags3.CompulsoryTrackNumber, objCurrentPlu, bAlwaysPrompt) AndAlso TrackNumber < 1
+    End Function
+
+    Public Function CompulsoryPagerNo(ByVal objClerkSecurity As cClerkSecurityRec, ByVal objCurrentPlu As cPluRec, ByVal bAlwaysPrompt As Boolean, ByVal objThisEcr As cECRRec) As Boolean
+        Return Compulsory(objThisEcr, cECRRec.eFlags3.CompulsoryPagerNo, objCurrentPlu, bAlwaysPrompt) AndAlso Not HasLine(cTransItem.eLineTypes.ePagerNumber)
+    End Function
+
+    Public Function CompulsoryMobileNo(ByVal objClerkSecurity As cClerkSecurityRec, ByVal objCurrentPlu As cPluRec, ByVal bAlwaysPrompt As Boolean, ByVal objThisEcr As cECRRec) As Boolean
+        Return Compulsory(objThisEcr, cECRRec.eFlags3.CompulsoryMobileNo, objCurrentPlu, bAlwaysPrompt) AndAlso Not HasLine(cTransItem.eLineTypes.eMobileNumber)
+    End Function
+
+    Public Function CompulsoryTables(ByVal objClerkSecurity As cClerkSecurityRec, ByVal objCurrentPlu As cPluRec, ByVal objThisEcr As cECRRec) As Boolean
+        Return objThisEcr IsNot Nothing AndAlso objThisEcr.CompulsoryTables = cTerminalConfig.eCompulsoryTables.eCompulsory
+    End Function
+
+    Private Shared Function Compulsory(ByVal objThisEcr As cECRRec, ByVal eFlag As cECRRec.eFlags3, ByVal objCurrentPlu As cPluRec, ByVal bAlwaysPrompt As Boolean) As Boolean
+        Return objThisEcr IsNot Nothing AndAlso objThisEcr.GetFlag3(eFlag) AndAlso (objCurrentPlu Is Nothing OrElse bAlwaysPrompt)
+    End Function
 #End Region
 
 #Region "The track's lines and file"
