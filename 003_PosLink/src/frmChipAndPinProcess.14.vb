@@ -2438,7 +2438,7 @@ Partial Public Class frmChipAndPinProcess
                                 objPaymentResult = m_objGuestPay.RefundPayment(szTID, CType(dAmount, Double), m_szCurrencyCode, objRefundReference.TransactionId)
                                 If Not objPaymentResult.m_bError Then
                                     '<--- Don't Care About Result Just The Event
-                                    Dim objDetailsResult As cGuestPayRequests.TransactionDetailsResult = m_objGuestPay.GetTransactionDetails(objPaymentResult.m_objGuestPayPaymentResult.TransactionId)
+                                    Dim objDetailsResult As cGuestPayRequests.GetTransactionDetailsResult = m_objGuestPay.GetTransactionDetails(objPaymentResult.m_objGuestPayPaymentResult.TransactionId)
                                 Else
                                     ' On a failed call, ErrorText is left empty and the message
                                     ' appears only on the label.
@@ -2474,7 +2474,7 @@ Partial Public Class frmChipAndPinProcess
                             cLog.Log(m_szAppPath, m_eLogID, "Out SendPayment")
                             If Not objPaymentResult.m_bError Then
                                 '<--- Don't Care About Result Just The Event
-                                Dim objDetailsResult As cGuestPayRequests.TransactionDetailsResult = m_objGuestPay.GetTransactionDetails(objPaymentResult.m_objGuestPayPaymentResult.TransactionId)
+                                Dim objDetailsResult As cGuestPayRequests.GetTransactionDetailsResult = m_objGuestPay.GetTransactionDetails(objPaymentResult.m_objGuestPayPaymentResult.TransactionId)
                             Else
                                 ' On a failed payment, ErrorText is left empty and the message
                                 ' appears only on the label.
