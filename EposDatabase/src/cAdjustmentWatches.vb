@@ -10,6 +10,8 @@ Public Class cAdjustmentWatches
 
     Public Sub New()
         MyBase.New("AdjustmentWatches")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramAdjustments, .Description = "Adjustment Requirements", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "AdjustMentNo"
     End Sub
 
     ' The requirement lines of an adjustment in line order; Nothing when it has none.

@@ -21,6 +21,8 @@ Public Class cAdjustments
 
     Public Sub New()
         MyBase.New("Adjustments")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramAdjustments, .Description = "Adjustments", .SetupForm = "frmAdjustments", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "AdjustMentNo"
     End Sub
 
     Public Function FindCache(ByVal lAdjustMentNo As Long) As cAdjustmentsItem

@@ -4,6 +4,8 @@ Public Class cDRSValues
 
     Public Sub New()
         MyBase.New("DRSValues")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramDRSValues, .Description = "DRS Values", .SetupForm = "frmDRSValues", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>The rate of the charge at lOffset, 0 when there is none.</summary>

@@ -64,6 +64,8 @@ Public Class cPLUAllergens
 
     Public Sub New()
         MyBase.New("PLUAllergens")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Allergens", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Plu"
     End Sub
 
     ''' <summary>Adds a row to its PLU's allergens when the allergen is present.</summary>

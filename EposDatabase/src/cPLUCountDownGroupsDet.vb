@@ -6,6 +6,8 @@ Public Class cPLUCountDownGroupsDet
 
     Public Sub New()
         MyBase.New("PLUCountDownGroupsDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPLUCountDownGroups, .Description = "PLU Count Down Group PLUs", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub Cache()

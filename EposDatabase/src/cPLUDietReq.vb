@@ -33,6 +33,8 @@ Public Class cPLUDietReq
 
     Public Sub New()
         MyBase.New("PLUDietReq")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Dietary Requirements", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PluNo"
     End Sub
 
     ''' <summary>Adds a row's requirement to its PLU's.</summary>

@@ -4,6 +4,8 @@ Public Class cPLUDietarySuitability
 
     Public Sub New()
         MyBase.New("PLUDietarySuitability")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Dietary Suitability", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Plu"
     End Sub
 
     Public Class cPLUDietarySuitabilityRec

@@ -31,6 +31,8 @@ Public Class cPLUVariants
 
     Public Sub New()
         MyBase.New("PLUVariants")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Variants", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PLUNo"
     End Sub
 
     ''' <summary>Adds a row's variant to its PLU's, in the order they were entered.</summary>

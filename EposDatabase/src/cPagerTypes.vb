@@ -4,6 +4,8 @@ Public Class cPagerTypes
 
     Public Sub New()
         MyBase.New("PagerTypes")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPagerTypes, .Description = "Pager Types", .SetupForm = "frmPagerTypes", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PagerTypeOffset"
     End Sub
 
     ''' <summary>A pager system: a row of PagerTypes.</summary>

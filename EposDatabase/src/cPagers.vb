@@ -4,6 +4,8 @@ Public Class cPagers
 
     Public Sub New()
         MyBase.New("Pagers")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPagers, .Description = "Pagers", .SetupForm = "frmPagers", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PagerOffset"
     End Sub
 
     ''' <summary>A pager: a row of Pagers.</summary>

@@ -4,6 +4,8 @@ Public Class cPaymentKeybDet
 
     Public Sub New()
         MyBase.New("PaymentKeybDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPaymentsKeyboard, .Description = "Payment Keys", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "KeyboardNo"
     End Sub
 
 End Class

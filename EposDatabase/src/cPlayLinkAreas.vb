@@ -61,6 +61,8 @@ Public Class cPlayLinkAreas
 
     Public Sub New()
         MyBase.New("PlayLinkAreas")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPlayLinkAreas, .Description = "PlayLink Areas", .SetupForm = "frmPlayLinkAreas", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub Cache()

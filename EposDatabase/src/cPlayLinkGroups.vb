@@ -4,6 +4,8 @@ Public Class cPlayLinkGroups
 
     Public Sub New()
         MyBase.New("PlayLinkGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPlayLinkGroups, .Description = "PlayLink Groups", .SetupForm = "frmPlayLinkGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>A PlayLink group of PLUs: the capacity each unit sold takes and the deposit it asks.</summary>

@@ -6,6 +6,8 @@ Public Class cPlu
 
     Public Sub New()
         MyBase.New("Plus")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLUs", .SetupForm = "frmPlus", .HasOffsets = True, .CanSend = True, .CanAddTo = True})
+        m_szOffsetField = "PLUNo"
     End Sub
 
     ''' <summary>Reads the PLUs again into the cache.</summary>

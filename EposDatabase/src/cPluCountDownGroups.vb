@@ -4,6 +4,8 @@ Public Class cPluCountDownGroups
 
     Public Sub New()
         MyBase.New("PLUCountDownGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPLUCountDownGroups, .Description = "PLU Count Down Groups", .SetupForm = "frmPLUCountDownGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

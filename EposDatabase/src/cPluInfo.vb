@@ -6,6 +6,8 @@ Public Class cPluInfo
 
     Public Sub New()
         MyBase.New("PluInfo")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Info", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PluNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -6,6 +6,8 @@ Public Class cPluPrices
 
     Public Sub New()
         MyBase.New("PluPrices")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Prices", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PLUNo"
     End Sub
 
     Private Shared Function Key(ByVal lPluNo As Long, ByVal iPriceLevel As Integer) As String

@@ -79,6 +79,15 @@ Public Class cPluRec
         End Get
     End Property
 
+    Public Sub New()
+    End Sub
+
+    ''' <summary>A PLU the till does not hold, sold under a text (a web order's line).</summary>
+    Public Sub New(ByVal lPluNo As Long, ByVal szDescription As String)
+        m_lPluNo = lPluNo
+        Description = If(szDescription, String.Empty)
+    End Sub
+
     Public Sub InitFromDatabase(ByVal rst As cRecordset)
         m_lPluNo = rst.LongValue("PluNo")
         Description = rst.StringValue("Description")

@@ -6,6 +6,9 @@ Public Class cPluStock
 
     Public Sub New()
         MyBase.New("PluStock")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.PLU, .Description = "PLU Stock", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramStock, .Description = "PLU Stock", .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PluNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -18,6 +18,7 @@ Public Class cPluStockBuffer
 
     Public Sub New()
         MyBase.New("PluStockBuffer")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramStockBuffers, .Description = "Stock Buffers", .SetupForm = "frmStockBuffers", .CanSend = True})
     End Sub
 
     ''' <summary>Drops the cached buffers: the next lookup reads them again.</summary>

@@ -4,6 +4,8 @@ Public Class cPresetItemsDetail
 
     Public Sub New()
         MyBase.New("PresetItemsDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPresetItems, .Description = "Preset Item Lines", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PresetType"
     End Sub
 
     ''' <summary>A line of a preset list: its text and up to two values.</summary>

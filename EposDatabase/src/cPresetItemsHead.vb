@@ -17,6 +17,8 @@ Public Class cPresetItemsHead
 
     Public Sub New()
         MyBase.New("PresetItemsHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPresetItems, .Description = "Preset Items", .SetupForm = "frmPresetItems", .HasOffsets = True, .CanSend = True, .CanAddTo = True})
+        m_szOffsetField = "PresetType"
     End Sub
 
     ''' <summary>Sets up the lines list of the preset screen: the text and the two values, each a column.</summary>

@@ -6,6 +6,8 @@ Public Class cPricelevels
 
     Public Sub New()
         MyBase.New("PriceLevels")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Pricelevels, .Description = "Price Levels", .SetupForm = "frmPriceLevels", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PriceLevelNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -6,6 +6,8 @@ Public Class cPrimaryGroups
 
     Public Sub New()
         MyBase.New("PrimaryGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPrimaryGroups, .Description = "Primary Groups", .SetupForm = "frmPrimaryGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PrimaryGroupNo"
     End Sub
 
     Public Overrides Sub Cache()

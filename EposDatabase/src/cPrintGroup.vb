@@ -6,6 +6,8 @@ Public Class cPrintGroup
 
     Public Sub New()
         MyBase.New("PrintingGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPrintingGroups, .Description = "Printing Groups", .SetupForm = "frmPrintingGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PrintGroupNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -4,6 +4,8 @@ Public Class cPrinterTextDetail
 
     Public Sub New()
         MyBase.New("PrinterTextDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPrinterText, .Description = "Printer Text Lines", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "TextType"
     End Sub
 
     ''' <summary>A line of a printer text: its text, how it prints and its place.</summary>

@@ -4,6 +4,8 @@ Public Class cPrinterTextHead
 
     Public Sub New()
         MyBase.New("PrinterTextHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPrinterText, .Description = "Printer Text", .SetupForm = "frmPrinterText", .HasOffsets = True, .CanSend = True, .CanAddTo = True})
+        m_szOffsetField = "TextType"
     End Sub
 
     ''' <summary>Lists the alignments a line can have.</summary>

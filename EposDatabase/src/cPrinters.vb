@@ -13,6 +13,8 @@ Public Class cPrinters
 
     Public Sub New()
         MyBase.New("Printers")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Printers, .Description = "Printers", .SetupForm = "frmPrinterNetwork", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PrinterNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -4,6 +4,8 @@ Public Class cProgramKeybDet
 
     Public Sub New()
         MyBase.New("ProgramKeybDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramProgramKeyboard, .Description = "Program Keys", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "KeyboardNo"
     End Sub
 
 End Class

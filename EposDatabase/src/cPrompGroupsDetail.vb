@@ -4,6 +4,8 @@ Public Class cPrompGroupsDetail
 
     Public Sub New()
         MyBase.New("PromptGroupsDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPromptGroups, .Description = "Prompt Group Buttons", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "PromptGroupNo"
     End Sub
 
     ''' <summary>A button of a prompt group: a row of PromptGroupsDetail.</summary>

@@ -21,6 +21,8 @@ Public Class cPrompGroupsHead
 
     Public Sub New()
         MyBase.New("PromptGroupsHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPromptGroups, .Description = "Prompt Groups", .SetupForm = "frmPromptGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PromptGroupNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -4,6 +4,8 @@ Public Class cRearImagesDetail
 
     Public Sub New()
         MyBase.New("RearImagesDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramRearImages, .Description = "Rear Image Lines", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     Public Class cRearImagesDetailRec

@@ -4,6 +4,8 @@ Public Class cRearImagesHead
 
     Public Sub New()
         MyBase.New("RearImagesHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramRearImages, .Description = "Rear Images", .SetupForm = "frmRearImages", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>When a rear image set is shown on the customer screen.</summary>

@@ -4,6 +4,8 @@ Public Class cReceiptDesignHead
 
     Public Sub New()
         MyBase.New("ReceiptDesignHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramReceiptDesign, .Description = "Receipt Design", .SetupForm = "frmReceiptDesign", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "TemplateNo"
     End Sub
 
     ''' <summary>Opens a template's row; True when it exists.</summary>

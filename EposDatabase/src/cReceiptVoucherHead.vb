@@ -7,6 +7,8 @@ Public Class cReceiptVoucherHead
 
     Public Sub New()
         MyBase.New("ReceiptVoucherHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramVoucherDesign, .Description = "Voucher Design", .SetupForm = "frmVoucherDesign", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "VoucherNo"
     End Sub
 
     Public Overrides Sub RemoveCacheRec(ByVal objKey As Object)

@@ -4,6 +4,8 @@ Public Class cReportsKeybDet
 
     Public Sub New()
         MyBase.New("ReportsKeybDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramReportsKeyboard, .Description = "Report Keys", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "KeyboardNo"
     End Sub
 
 End Class

@@ -4,6 +4,8 @@ Public Class cRoomShiftNumbers
 
     Public Sub New()
         MyBase.New("RoomShiftNumbers")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramRoomSiteIds, .Description = "Room Shift Numbers", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "SiteId"
     End Sub
 
     ''' <summary>The number of the site's shift that dtTime falls in, 0 when none.</summary>

@@ -13,6 +13,8 @@ Public Class cRoomSiteChargeCodes
 
     Public Sub New()
         MyBase.New("RoomSiteChargeCodes")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramRoomSiteIds, .Description = "Room Site Charge Codes", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "SiteId"
     End Sub
 
     ''' <summary>The site's codes of a kind (every kind with eGeneral), in the order they were entered.</summary>

@@ -6,6 +6,8 @@ Public Class cRoomSiteIdsDetail
 
     Public Sub New()
         MyBase.New("RoomSiteIdDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramRoomSiteIds, .Description = "Room Site ID Details", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "SiteId"
     End Sub
 
     Public Overrides Sub Cache()

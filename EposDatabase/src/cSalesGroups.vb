@@ -6,6 +6,8 @@ Public Class cSalesGroups
 
     Public Sub New()
         MyBase.New("SalesGroups")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramSalesGroups, .Description = "Sales Groups", .SetupForm = "frmSalesGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "SalesGroupNo"
     End Sub
 
     Public Overrides Sub Cache()

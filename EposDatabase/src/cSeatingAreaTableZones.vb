@@ -22,6 +22,8 @@ Public Class cSeatingAreaTableZones
 
     Public Sub New()
         MyBase.New("SeatingAreaTableZones")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramSeatingAreas, .Description = "Seating Area Table Zones", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "AreaNo"
     End Sub
 
     Public Overrides Sub Cache()

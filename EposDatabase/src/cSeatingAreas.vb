@@ -6,6 +6,8 @@ Public Class cSeatingAreas
 
     Public Sub New()
         MyBase.New("SeatingAreas")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramSeatingAreas, .Description = "Seating Areas", .SetupForm = "frmSeatingAreas", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "AreaNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -6,6 +6,9 @@ Public Class cSeatingAreasPrinterAssignment
 
     Public Sub New()
         MyBase.New("SeatingAreasPrinterAssignment")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.OP_EDIT_REDIRECT, .Description = "Seating Area Printer Redirect", .SetupForm = "frmSeatingAreasPrinterAssignment", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Status_SeatingAreaRedirect, .Description = "Seating Area Printer Redirect", .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "AreaNo"
     End Sub
 
     Public Overrides Sub Cache()

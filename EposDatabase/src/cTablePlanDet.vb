@@ -6,6 +6,11 @@ Public Class cTablePlanDet
 
     Public Sub New()
         MyBase.New("TablePlanDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.OP_TABLE_PLAN, .Description = "Table Plan Tables", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Tablelevels, .Description = "Table Plan Tables", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramTablePlanDetails, .Description = "Table Plan Tables", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Status_TableLayout, .Description = "Table Plan Tables", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "LevelNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -6,6 +6,11 @@ Public Class cTablePlanHead
 
     Public Sub New()
         MyBase.New("TablePlanHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.OP_TABLE_PLAN, .Description = "Table Plan", .SetupForm = "frmTablePlanSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Tablelevels, .Description = "Table Plan", .HasOffsets = True, .CanSend = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramTablePlanDetails, .Description = "Table Plan", .HasOffsets = True, .CanSend = True})
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.Status_TableLayout, .Description = "Table Plan", .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "LevelNo"
     End Sub
 
     Public Overrides Sub Cache()

@@ -100,6 +100,7 @@ Public Class cTaxGroupLinks
 
     Public Sub New()
         MyBase.New("TaxGroupLinks")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramTaxGroupLinks, .Description = "Tax Group Links", .SetupForm = "frmTaxGroupLinks", .CanSend = True})
     End Sub
 
     ''' <summary>Drops the cached links: the next lookup reads them again.</summary>

@@ -4,6 +4,8 @@ Public Class cTaxGroupsDetail
 
     Public Sub New()
         MyBase.New("TaxGroupsDetail")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramTaxGroups, .Description = "Tax Group Rates", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "TaxGroupNo"
     End Sub
 
     ''' <summary>

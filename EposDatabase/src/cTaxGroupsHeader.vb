@@ -18,6 +18,8 @@ Public Class cTaxGroupsHeader
 
     Public Sub New()
         MyBase.New("TaxGroupsHeader")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramTaxGroups, .Description = "Tax Groups", .SetupForm = "frmTaxGroups", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "TaxGroupNo"
     End Sub
 
     Public Overrides Sub Cache()

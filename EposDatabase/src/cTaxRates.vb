@@ -6,6 +6,8 @@ Public Class cTaxRates
 
     Public Sub New()
         MyBase.New("TaxRates")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramTaxRates, .Description = "Tax Rates", .SetupForm = "frmTaxRates", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "TaxNo"
     End Sub
 
     ''' <summary>Reads the tax rates again into the cache.</summary>

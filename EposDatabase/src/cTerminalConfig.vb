@@ -17,6 +17,7 @@ Public Class cTerminalConfig
 
     Public Sub New()
         MyBase.New("TerminalConfig")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.optConfiguration, .Description = "Terminal Configuration", .SetupForm = "frmConfig", .CanSend = True})
     End Sub
 
     ''' <summary>Fills objEcrRec (made when Nothing) from the current row, the terminal's row when none is open; objEcrRec stays Nothing when there is no row.</summary>

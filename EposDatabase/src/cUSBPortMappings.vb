@@ -6,6 +6,8 @@ Public Class cUSBPortMappings
 
     Public Sub New()
         MyBase.New("USBPortMappings")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramUSBPortMappings, .Description = "USB Port Mappings", .SetupForm = "frmUSBPortMappings", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "PortNo"
     End Sub
 
     Public Overrides Sub Cache()

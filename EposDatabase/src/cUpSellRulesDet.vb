@@ -4,6 +4,8 @@ Public Class cUpSellRulesDet
 
     Public Sub New()
         MyBase.New("UpSellRulesDet")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramUpSelling, .Description = "Up Selling Rules", .LinkedItem = True, .HasOffsets = True, .CanSend = True})
+        m_szOffsetField = "RuleNo"
     End Sub
 
     ''' <summary>

@@ -4,6 +4,8 @@ Public Class cUpSellRulesHead
 
     Public Sub New()
         MyBase.New("UpSellRulesHead")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramUpSelling, .Description = "Up Selling", .SetupForm = "frmUpSelling", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "RuleNo"
     End Sub
 
     ''' <summary>Opens a rule's row; True when it exists.</summary>

@@ -4,6 +4,8 @@ Public Class cWIFIAccessPoints
 
     Public Sub New()
         MyBase.New("WIFIAccessPoints")
+        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramWIFIAccessPoints, .Description = "WIFI Access Points", .SetupForm = "frmWIFIAccessPoints", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True})
+        m_szOffsetField = "Offset"
     End Sub
 
     ''' <summary>Deletes the current row (an access point); False when there is none.</summary>
