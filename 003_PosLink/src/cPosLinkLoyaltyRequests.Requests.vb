@@ -220,9 +220,15 @@ Partial Public Class cPosLinkLoyaltyRequests
 #End Region
 
 #Region "Customers and employees"
-    Public Function AddEditCustomer(ByVal eCustomerType As eCustomerSearchType, ByVal objCustomer As Loyalty.CustomerSearchRec, ByVal lClerkID As Long, ByVal dtBusDate As Date,
+    ''' <summary>Adds or updates the till's customer at the loyalty service, as the service's customer record.</summary>
+    Public Function AddEditCustomer(ByVal eCustomerType As eCustomerSearchType, ByVal objCustomer As cCustomerInfo, ByVal lClerkID As Long, ByVal dtBusDate As Date,
                                     ByVal bCheckEmailAddress As Boolean, ByVal eUpdateMode As eUpdateMode) As Loyalty.AddCustomerResult
-        Return CallService(Function(s) s.PosLinkUpdateCustomerDetails(m_szKey, objCustomer, eCustomerType, lClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year,
+        Dim objRec As New Loyalty.CustomerSearchRec With {
+            .m_lCustomerNo = objCustomer.m_lCustomerNo, .m_szTitle = objCustomer.m_szTitle, .m_szForename = objCustomer.m_szFirstName, .m_szSurname = objCustomer.m_szLastName,
+            .m_szCompanyName = objCustomer.m_szCompanyName, .m_szBuildingName = objCustomer.BuildingName, .m_szAddress1 = objCustomer.m_szAddress1, .m_szAddress2 = objCustomer.m_szAddress2,
+            .m_szAddress3 = objCustomer.m_szAddress3, .m_szAddress4 = objCustomer.m_szAddress4, .m_szPostCode = objCustomer.m_szPostCode, .m_szTelephoneNo = objCustomer.m_szPhone,
+            .m_szMobileNo = objCustomer.m_szMobile, .m_szFax = objCustomer.m_szFax, .m_szEmail = objCustomer.m_szEmail, .m_szCardNo = objCustomer.CardNo, .m_dtDateOfBirth = objCustomer.m_dtDOB}
+        Return CallService(Function(s) s.PosLinkUpdateCustomerDetails(m_szKey, objRec, eCustomerType, lClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year,
                                                                       bCheckEmailAddress, eUpdateMode), 118)
     End Function
 
