@@ -2,7 +2,19 @@ Public Class FlagsControl
     Inherits UserControl
     Public Event OnFlagChange(ByVal sender As Object, ByVal e As EventArgs)
 
+    Private m_lFlag As Long
+    Private Const ROW_HEIGHT As Integer = 24
+
     Public Property Flag As Long
+        Get
+            Return m_lFlag
+        End Get
+        Set(ByVal value As Long)
+            m_lFlag = value
+            Me.Invalidate()
+        End Set
+    End Property
+
     Public Property SingleColMode As Boolean
     Private m_objDescriptions As New Dictionary(Of Integer, String)
 
@@ -33,5 +45,38 @@ Public Class FlagsControl
     Public Sub ClearFlagDescriptions()
         m_objDescriptions.Clear()
         Me.Invalidate()
+    End Sub
+
+    ''' <summary>The described bits in bit order: each a check box with its text, in one column or two.</summary>
+    Private Function DescribedBits() As List(Of Integer)
+        Return m_objDescriptions.Keys.OrderBy(Function(i) i).ToList()
+    End Function
+
+    Private Function BoxRect(ByVal iIndex As Integer) As Rectangle
+        Dim iCols As Integer = If(SingleColMode, 1, 2)
+        Dim iWidth As Integer = Me.ClientSize.Width \ iCols
+        Return New Rectangle((iIndex Mod iCols) * iWidth, (iIndex \ iCols) * ROW_HEIGHT, iWidth, ROW_HEIGHT)
+    End Function
+
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        MyBase.OnPaint(e)
+        Dim arrBits As List(Of Integer) = DescribedBits()
+        For iIndex As Integer = 0 To arrBits.Count - 1
+            Dim objRect As Rectangle = BoxRect(iIndex)
+            ControlPaint.DrawCheckBox(e.Graphics, objRect.X + 2, objRect.Y + 4, 16, 16, If(FlagValue(arrBits(iIndex)), ButtonState.Checked, ButtonState.Normal))
+            TextRenderer.DrawText(e.Graphics, m_objDescriptions(arrBits(iIndex)), Me.Font, New Rectangle(objRect.X + 22, objRect.Y, objRect.Width - 22, objRect.Height), Me.ForeColor, TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis)
+        Next
+    End Sub
+
+    ''' <summary>A click on a flag's box or text turns that flag over.</summary>
+    Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
+        MyBase.OnMouseClick(e)
+        Dim arrBits As List(Of Integer) = DescribedBits()
+        For iIndex As Integer = 0 To arrBits.Count - 1
+            If BoxRect(iIndex).Contains(e.Location) Then
+                SetFlagValue(arrBits(iIndex), Not FlagValue(arrBits(iIndex)))
+                Exit For
+            End If
+        Next
     End Sub
 End Class

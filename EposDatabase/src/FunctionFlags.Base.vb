@@ -131,7 +131,7 @@ Namespace FunctionFlags
             objFlags.ClearFlagDescriptions()
             For Each objValue As Object In [Enum].GetValues(objEnum)
                 Dim lBit As Long = CLng(objValue)
-                If lBit > 0 Then objFlags.SetFlagText(CInt(Math.Log(lBit, 2)), cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
+                If lBit > 0 Then objFlags.SetFlagText(CInt(Math.Log(lBit, 2)) + 1, cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
             Next
         End Sub
 

@@ -355,7 +355,7 @@ Partial Public Class cECRRec
         If objEnum Is Nothing OrElse objFlags Is Nothing Then Return
         objFlags.ClearFlagDescriptions()
         For Each objValue As Object In [Enum].GetValues(objEnum)
-            objFlags.SetFlagText(CInt(objValue) And 63, cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
+            objFlags.SetFlagText((CInt(objValue) And 63) + 1, cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
         Next
     End Sub
 

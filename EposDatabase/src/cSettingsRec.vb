@@ -178,7 +178,7 @@ Public MustInherit Class cSettingsRec
                     objFlags.ClearFlagDescriptions()
                     For Each objValue As Object In [Enum].GetValues(m_objFlagsEnum)
                         Dim lBit As Long = CLng(objValue)
-                        If lBit > 0 Then objFlags.SetFlagText(CInt(Math.Log(lBit, 2)), cUsrTxt.Txt([Enum].GetName(m_objFlagsEnum, objValue)))
+                        If lBit > 0 Then objFlags.SetFlagText(CInt(Math.Log(lBit, 2)) + 1, cUsrTxt.Txt([Enum].GetName(m_objFlagsEnum, objValue)))
                     Next
                     objFlags.Flag = m_lFlags
                 End If

@@ -1,5 +1,0 @@
-Public Class cReturnVal
-
-    Public m_bOK As Boolean
-
-End Class
