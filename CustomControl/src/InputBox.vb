@@ -1,3 +1,8 @@
+''' <summary>
+''' A text entry: its title on the left, the box, and with WantButton a button that opens its
+''' popup. It takes what its PopupType allows; Enter raises OnEnterKeyPressed, getting the focus
+''' OnFocus, and a value taken in its popup OnPopUpOK.
+''' </summary>
 Public Class InputBox
     Inherits UserControl
     Public Enum MaskOptions
@@ -193,13 +198,13 @@ Public Class InputBox
     Public Property DateTimeValue As Date
     Public Property DecimalPlaces As Integer
     Public Property IsDateOfBirth As Boolean
-    Public Property ISPassword As Boolean
+    ''' <summary>Typing is refused; a press opens the box's popup or asks the screen for a value.</summary>
     Public Property ISReadonly As Boolean
     Public Property ItemData As Object
     Public Property LabelFontColour As Color
     Public Property LookFeel As enumLookAndFeel
+    ''' <summary>The most characters the box takes (0: no limit).</summary>
     Public Property MaxLength As Integer
-    Public Property MultiLine As Boolean
     Public Property PopupButtonColour As Color
     Public Property PopupColour1 As Color
     Public Property PopupColour2 As Color
@@ -209,10 +214,334 @@ Public Class InputBox
     Public Property PopupForeColour As Color
     Public Property PopupTheme As fsButton.Themes
     Public Property PopUpTitle As String
+    ''' <summary>What the box takes (numbers, text in capitals, a date, a time, a folder, a pick from a list) and the popup it opens.</summary>
     Public Property PopupType As MaskOptions
     Public Property SwipeCardFilterEnabled As Boolean
+
+    Private WithEvents m_txtEntry As TextBox
+    Private WithEvents m_btnPopup As fsButton
+    Private m_szTitle As String = String.Empty
+    Private m_bWantButton As Boolean
+
+    Public Sub New()
+        m_txtEntry = New TextBox With {.BorderStyle = BorderStyle.FixedSingle}
+        m_btnPopup = New fsButton With {.Text = "...", .Visible = False}
+        Me.Controls.AddRange(New Control() {m_txtEntry, m_btnPopup})
+        LayoutParts()
+    End Sub
+
+    ''' <summary>The box's text.</summary>
+    Public Overrides Property Text As String
+        Get
+            If m_txtEntry Is Nothing Then Return MyBase.Text
+            Return m_txtEntry.Text
+        End Get
+        Set(ByVal szValue As String)
+            If m_txtEntry Is Nothing Then MyBase.Text = szValue Else m_txtEntry.Text = If(szValue, String.Empty)
+        End Set
+    End Property
+
+    ''' <summary>The text box the on-screen keyboard types into (none when the box is read only).</summary>
+    Friend ReadOnly Property EntryBox As TextBox
+        Get
+            Return If(ISReadonly, Nothing, m_txtEntry)
+        End Get
+    End Property
+
+    ''' <summary>Shown left of the box, in LabelFontColour.</summary>
     Public Property Title As String
+        Get
+            Return m_szTitle
+        End Get
+        Set(ByVal szValue As String)
+            m_szTitle = If(szValue, String.Empty)
+            LayoutParts()
+        End Set
+    End Property
+
+    ''' <summary>A button right of the box that opens its popup.</summary>
     Public Property WantButton As Boolean
+        Get
+            Return m_bWantButton
+        End Get
+        Set(ByVal bValue As Boolean)
+            m_bWantButton = bValue
+            LayoutParts()
+        End Set
+    End Property
+
+    Public Property ISPassword As Boolean
+        Get
+            Return m_txtEntry.UseSystemPasswordChar
+        End Get
+        Set(ByVal bValue As Boolean)
+            m_txtEntry.UseSystemPasswordChar = bValue
+        End Set
+    End Property
+
+    Public Property MultiLine As Boolean
+        Get
+            Return m_txtEntry.Multiline
+        End Get
+        Set(ByVal bValue As Boolean)
+            m_txtEntry.Multiline = bValue
+            m_txtEntry.ScrollBars = If(bValue, ScrollBars.Vertical, ScrollBars.None)
+            LayoutParts()
+        End Set
+    End Property
+
+    ''' <summary>The title on the left, the box, and the popup button on the right.</summary>
+    Private Sub LayoutParts()
+        If m_txtEntry Is Nothing Then Exit Sub
+        Dim iLeft As Integer = If(m_szTitle.Length > 0, TextRenderer.MeasureText(m_szTitle, Me.Font).Width + 6, 0)
+        Dim iButton As Integer = If(m_bWantButton, Math.Min(Me.ClientSize.Height, 40), 0)
+        m_btnPopup.Visible = m_bWantButton
+        m_btnPopup.SetBounds(Me.ClientSize.Width - iButton, 0, iButton, Me.ClientSize.Height)
+        m_txtEntry.Font = Me.Font
+        m_txtEntry.SetBounds(iLeft, 0, Math.Max(1, Me.ClientSize.Width - iLeft - iButton), If(m_txtEntry.Multiline, Me.ClientSize.Height, m_txtEntry.PreferredHeight))
+        Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
+        LayoutParts()
+    End Sub
+
+    Protected Overrides Sub OnFontChanged(ByVal e As EventArgs)
+        MyBase.OnFontChanged(e)
+        LayoutParts()
+    End Sub
+
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        MyBase.OnPaint(e)
+        Using objBrush As New SolidBrush(If(LabelFontColour.IsEmpty, Me.ForeColor, LabelFontColour))
+            cBaseDraw.DrawString(e.Graphics, m_szTitle, Me.Font, objBrush, 0, 2)
+        End Using
+    End Sub
+
+    Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
+        MyBase.OnGotFocus(e)
+        m_txtEntry.Focus()
+    End Sub
+
+#Region "Typing"
+    Private Enum eKind
+        eText
+        eNumber
+        eDate
+        eDateTime
+        eTime
+        eFolder
+        eList
+    End Enum
+
+    Private ReadOnly Property Kind As eKind
+        Get
+            Select Case PopupType
+                Case MaskOptions.Numbers_Only, MaskOptions.strDec, MaskOptions.PopupNumeric, MaskOptions.eNum_Only, MaskOptions.NUMERIC, MaskOptions.NumericOnly,
+                     MaskOptions.POPUP_NumberCurrency, MaskOptions.ptINTEGER, MaskOptions.NumberPad, MaskOptions.msCurrency, MaskOptions.Numbers, MaskOptions.Price,
+                     MaskOptions.Amount_None, MaskOptions.Integer, MaskOptions.NumericWholeOnly, MaskOptions.cInteger, MaskOptions.Numeric_0_to_9,
+                     MaskOptions.decimal_maskonly, MaskOptions.PositiveInteger, MaskOptions.NumericInput, MaskOptions.Numeric0, MaskOptions.NumericKeyboard,
+                     MaskOptions.eNumber, MaskOptions.NumericPopup, MaskOptions.eInteger, MaskOptions.Number, MaskOptions.NUMERIC_ONLY, MaskOptions.IntegerData,
+                     MaskOptions.poNumbers, MaskOptions.ShortNumber, MaskOptions.NumericKeyPad, MaskOptions.ipAddress, MaskOptions.NumbersOnly
+                    Return eKind.eNumber
+                Case MaskOptions.Date_Mask, MaskOptions.eDateOnly, MaskOptions.enumCalendar, MaskOptions.DateEntry, MaskOptions.DateMask, MaskOptions.Date
+                    Return eKind.eDate
+                Case MaskOptions.eFullDateTime, MaskOptions.DateTimePopup, MaskOptions.DateTime
+                    Return eKind.eDateTime
+                Case MaskOptions.TimeMask, MaskOptions.eTime
+                    Return eKind.eTime
+                Case MaskOptions.eFolder
+                    Return eKind.eFolder
+                Case MaskOptions.eMasked_List
+                    Return eKind.eList
+            End Select
+            Return eKind.eText
+        End Get
+    End Property
+
+    ''' <summary>The masks whose names ask for a popup when the box is pressed.</summary>
+    Private ReadOnly Property PopupOnPress As Boolean
+        Get
+            Select Case PopupType
+                Case MaskOptions.PopupAlphaAllCaps, MaskOptions.PopupNumeric, MaskOptions.POPUP_NumberCurrency, MaskOptions.POPUP_Standard, MaskOptions.NumberPad,
+                     MaskOptions.NumericPopup, MaskOptions.TextPopup, MaskOptions.PopupAutoLocalised, MaskOptions.poText, MaskOptions.poNumbers,
+                     MaskOptions.DisplayKeyboardAllPurpose, MaskOptions.NumericKeyPad, MaskOptions.KeyPad, MaskOptions.PopupCalculator
+                    Return True
+            End Select
+            Return ISReadonly OrElse Kind = eKind.eDate OrElse Kind = eKind.eDateTime OrElse Kind = eKind.eTime OrElse Kind = eKind.eList
+        End Get
+    End Property
+
+    Private ReadOnly Property UpperCase As Boolean
+        Get
+            Return PopupType = MaskOptions.UpperCase OrElse PopupType = MaskOptions.PopupAlphaAllCaps OrElse PopupType = MaskOptions.AlphaNumericCaps
+        End Get
+    End Property
+
+    ''' <summary>Whether the box takes a typed character: none when read only or picked, digits (and a point where decimals are kept) for numbers.</summary>
+    Private Function TakesChar(ByVal chKey As Char) As Boolean
+        If ISReadonly OrElse Kind = eKind.eDate OrElse Kind = eKind.eDateTime OrElse Kind = eKind.eTime OrElse Kind = eKind.eList Then Return False
+        If Char.IsControl(chKey) Then Return True
+        If MaxLength > 0 AndAlso m_txtEntry.TextLength - m_txtEntry.SelectionLength >= MaxLength Then Return False
+        If Kind = eKind.eNumber AndAlso Not Char.IsDigit(chKey) Then
+            If PopupType = MaskOptions.ipAddress Then Return chKey = "."c
+            Return DecimalPlaces > 0 AndAlso chKey.ToString() = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator AndAlso
+                   Not m_txtEntry.Text.Contains(chKey)
+        End If
+        Return True
+    End Function
+
+    Private Sub m_txtEntry_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles m_txtEntry.KeyPress
+        If Not TakesChar(e.KeyChar) Then
+            e.Handled = True
+        ElseIf UpperCase Then
+            e.KeyChar = Char.ToUpper(e.KeyChar)
+        End If
+        If Not e.Handled Then OnKeyPress(e)
+    End Sub
+
+    Private Sub m_txtEntry_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles m_txtEntry.KeyDown
+        If (e.KeyCode = Keys.Delete OrElse e.KeyCode = Keys.Back) AndAlso Not TakesChar(ChrW(8)) Then e.SuppressKeyPress = True
+    End Sub
+
+    ''' <summary>Enter in a one-line box is OnEnterKeyPressed, before the form sees it.</summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If keyData = Keys.Enter AndAlso Not MultiLine Then
+            RaiseEvent OnEnterKeyPressed(Me, EventArgs.Empty)
+            Return True
+        End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
+    Private Sub m_txtEntry_Enter(ByVal sender As Object, ByVal e As EventArgs) Handles m_txtEntry.Enter
+        RaiseEvent OnFocus(Me, e)
+    End Sub
+
+    Private Sub m_txtEntry_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_txtEntry.TextChanged
+        OnTextChanged(e)
+    End Sub
+#End Region
+
+#Region "Popups"
+    Private Sub m_txtEntry_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_txtEntry.Click
+        If PopupOnPress Then OpenPopup()
+    End Sub
+
+    Private Sub m_btnPopup_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_btnPopup.Click
+        OpenPopup()
+    End Sub
+
+    Private Shared Function Colour(ByVal objColour As Color, ByVal objDefault As Color) As Color
+        Return If(objColour.IsEmpty, objDefault, objColour)
+    End Function
+
+    ''' <summary>
+    ''' The box's popup: the screen's own enquiry when it handles OnEnquiry (or the box picks from
+    ''' a list), a folder dialog, a calendar, a number pad, or the popup keyboard. A value taken
+    ''' is put in the box and reported by OnPopUpOK (OnFolderSelected for a folder), which may
+    ''' cancel it.
+    ''' </summary>
+    Private Sub OpenPopup()
+        If Not BeepDisabled Then Sounds.KeyClick()
+        If OnEnquiryEvent IsNot Nothing OrElse Kind = eKind.eList Then
+            RaiseEvent OnEnquiry(Me, EventArgs.Empty)
+            Exit Sub
+        End If
+        Dim szTitle As String = If(String.IsNullOrEmpty(PopUpTitle), m_szTitle, PopUpTitle)
+        Dim objBack As Color = Colour(PopupColour1, SystemColors.Control)
+        Dim objButton As Color = Colour(PopupButtonColour, SystemColors.ControlLight)
+        Dim objText As Color = Colour(PopupForeColour, SystemColors.ControlText)
+        Dim szOldText As String = Me.Text
+        Dim dtOldValue As Date = DateTimeValue
+        Select Case Kind
+            Case eKind.eFolder
+                Using objDialog As New FolderBrowserDialog With {.SelectedPath = Me.Text, .Description = szTitle}
+                    If objDialog.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+                    Me.Text = objDialog.SelectedPath
+                    RaiseEvent OnFolderSelected(Me, New cInputEventArgs With {.Folder = objDialog.SelectedPath, .DataString = objDialog.SelectedPath})
+                End Using
+                Exit Sub
+            Case eKind.eDate, eKind.eDateTime, eKind.eTime
+                Dim dtValue As Date = If(DateTimeValue.Year > 1900, DateTimeValue, Date.Now)
+                If Not ShowDatePopup(szTitle, dtValue, Kind <> eKind.eTime, Kind <> eKind.eDate, objBack, objButton, objText) Then Exit Sub
+                DateTimeValue = dtValue
+                Me.Text = Trim(If(Kind <> eKind.eTime, dtValue.ToShortDateString(), String.Empty) & " " & If(Kind <> eKind.eDate, dtValue.ToString("HH:mm"), String.Empty))
+            Case eKind.eNumber
+                Dim szValue As String = ShowKeypadPopup(Me, szTitle, Me.Text, If(PopupType = MaskOptions.ipAddress, 2, If(DecimalPlaces > 0, 1, 0)), objBack, objButton, objText, PopupTheme, BeepDisabled, MaxLength)
+                If szValue Is Nothing Then Exit Sub
+                Me.Text = szValue
+            Case Else
+                Using objForm As New frmPopupKeyboard(Nothing, objBack, Colour(PopupColour2, objBack), objButton, objText, PopupTheme, UpperCase, MaxLength, True, szTitle,
+                                                      Colour(ButtonTextColour, objText))
+                    objForm.Text = Me.Text
+                    If objForm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+                    Me.Text = If(UpperCase, objForm.Text.ToUpper(), objForm.Text)
+                End Using
+        End Select
+        Dim objArgs As New cInputEventArgs With {.DataString = Me.Text}
+        RaiseEvent OnPopUpOK(Me, objArgs)
+        If objArgs.Cancel Then
+            Me.Text = szOldText
+            DateTimeValue = dtOldValue
+        End If
+    End Sub
+
+    ''' <summary>A calendar for the date and an hour and minute for the time; True with dtValue set when OK is pressed.</summary>
+    Private Function ShowDatePopup(ByVal szTitle As String, ByRef dtValue As Date, ByVal bDate As Boolean, ByVal bTime As Boolean,
+                                   ByVal objBack As Color, ByVal objButton As Color, ByVal objText As Color) As Boolean
+        Using objForm As New Form With {.Text = szTitle, .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterParent,
+                                        .ControlBox = False, .ShowInTaskbar = False, .BackColor = objBack, .ForeColor = objText},
+              objCalendar As New MonthCalendar With {.MaxSelectionCount = 1, .Location = New Point(10, 10), .Visible = bDate},
+              objTime As New DateTimePicker With {.Format = DateTimePickerFormat.Custom, .CustomFormat = "HH:mm", .ShowUpDown = True, .Width = 120, .Visible = bTime}
+            objCalendar.SetDate(dtValue)
+            objTime.Value = dtValue
+            objTime.Location = New Point(10, If(bDate, objCalendar.Bottom + 10, 10))
+            Dim iTop As Integer = If(bTime, objTime.Bottom, objCalendar.Bottom) + 10
+            Dim objOK As New fsButton With {.Text = "OK", .DialogResult = DialogResult.OK, .BackColor = objButton, .ButtonTheme = PopupTheme, .Bounds = New Rectangle(10, iTop, 100, 40)}
+            Dim objCancel As New fsButton With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .BackColor = objButton, .ButtonTheme = PopupTheme, .Bounds = New Rectangle(120, iTop, 100, 40)}
+            objForm.Controls.AddRange(New Control() {objCalendar, objTime, objOK, objCancel})
+            objForm.AcceptButton = objOK
+            objForm.CancelButton = objCancel
+            objForm.ClientSize = New Size(Math.Max(230, objCalendar.Right + 10), objOK.Bottom + 10)
+            If objForm.ShowDialog(Me) <> DialogResult.OK Then Return False
+            Dim dtDate As Date = If(bDate, objCalendar.SelectionStart, dtValue)
+            dtValue = New Date(dtDate.Year, dtDate.Month, dtDate.Day, If(bTime, objTime.Value.Hour, 0), If(bTime, objTime.Value.Minute, 0), 0)
+            Return True
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A number pad in a popup, starting from szValue (iMode 0 whole numbers, 1 with a decimal
+    ''' point, 2 an IP address; at most iMaxLength characters when above 0); the value keyed when
+    ''' Enter is pressed, or Nothing when cancelled.
+    ''' </summary>
+    Friend Shared Function ShowKeypadPopup(ByVal objOwner As Control, ByVal szTitle As String, ByVal szValue As String, ByVal iMode As Integer,
+                                           ByVal objBack As Color, ByVal objButton As Color, ByVal objText As Color, ByVal eTheme As fsButton.Themes,
+                                           ByVal bBeepDisabled As Boolean, Optional ByVal iMaxLength As Integer = 0) As String
+        Using objForm As New Form With {.Text = szTitle, .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterParent,
+                                        .ControlBox = False, .ShowInTaskbar = False, .BackColor = objBack, .ForeColor = objText, .ClientSize = New Size(300, 400)},
+              objDisplay As New Label With {.Bounds = New Rectangle(10, 10, 280, 40), .BorderStyle = BorderStyle.FixedSingle, .BackColor = Color.White,
+                                            .ForeColor = Color.Black, .TextAlign = ContentAlignment.MiddleRight, .Font = cFonts.GetFont(cFonts.DefaultFontName, 16, FontStyle.Bold)},
+              objPad As New Keypad With {.Bounds = New Rectangle(10, 60, 280, 280)}
+            Dim objFont As Font = cFonts.GetFont(cFonts.DefaultFontName, 14, FontStyle.Bold)
+            Select Case iMode
+                Case 1 : objPad.InitStandardLayoutWithFreeDecimal(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
+                Case 2 : objPad.InitIPLayout(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
+                Case Else : objPad.InitStandardLayoutWithBkSpace(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
+            End Select
+            objPad.Value = If(szValue, String.Empty)
+            objPad.MaxEntryLength = iMaxLength
+            AddHandler objPad.OnButtonEnter, Sub(sender As Object, e As Keypad.KeypadEventArgs) objForm.DialogResult = DialogResult.OK
+            Dim objCancel As New fsButton With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .BackColor = objButton, .ButtonTheme = eTheme, .Bounds = New Rectangle(190, 350, 100, 40)}
+            objForm.Controls.AddRange(New Control() {objDisplay, objPad, objCancel})
+            objForm.CancelButton = objCancel
+            If objForm.ShowDialog(objOwner) <> DialogResult.OK Then Return Nothing
+            Return objPad.Value
+        End Using
+    End Function
+#End Region
+
     ''' <summary>The text read as a whole number (0 when it is not a number).</summary>
     Public ReadOnly Property LongValue As Long
         Get

@@ -215,7 +215,7 @@ Public Class OnScreenKeyboard
         If Not BeepDisabled Then Sounds.KeyClick()
         Dim objArgs As New OnButtonEventArgs With {.ButtonKey = objKey}
         RaiseEvent OnButton(Me, objArgs)
-        Dim objBox As TextBoxBase = TryCast(FocusControl, TextBoxBase)
+        Dim objBox As TextBoxBase = If(TypeOf FocusControl Is InputBox, CType(FocusControl, InputBox).EntryBox, TryCast(FocusControl, TextBoxBase))
         Select Case objKey.m_eKeyType
             Case eKeyTypes.eCapsLock
                 CapsLock = Not CapsLock
