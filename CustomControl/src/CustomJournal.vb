@@ -661,6 +661,15 @@ Public Class CustomJournal
                 Dim objHeader As New Rectangle(0, 0, iWidth, HeaderSize)
                 Using objBrush As New SolidBrush(HeaderBackColour), objHeaderText As New SolidBrush(HeaderTextColour)
                     g.FillRectangle(objBrush, objHeader)
+                    If ShowTransactionSelector Then
+                        ' The keys that move to the bill before and after, at either end of the header.
+                        Dim objKeyFont As Font = cFonts.GetFont(Me.Font.Name, Me.Font.Size, FontStyle.Bold)
+                        objFormat.Alignment = StringAlignment.Center
+                        g.DrawString("<", objKeyFont, objHeaderText, New Rectangle(0, 0, HeaderSize, HeaderSize), objFormat)
+                        g.DrawString(">", objKeyFont, objHeaderText, New Rectangle(iWidth - HeaderSize, 0, HeaderSize, HeaderSize), objFormat)
+                        objFormat.Alignment = StringAlignment.Near
+                        objHeader = New Rectangle(HeaderSize, 0, Math.Max(1, iWidth - 2 * HeaderSize), HeaderSize)
+                    End If
                     Dim objFont As Font = cFonts.GetFont(If(HeaderFontName, Me.Font.Name), If(HeaderFontSize > 0, HeaderFontSize, Me.Font.Size), HeaderFontStyle)
                     Dim szLeft As String = String.Join(" ", {If(Training, TrainingTransactionText, String.Empty), ModeText, TransactionName, SeatingArea}.Where(Function(s) Not String.IsNullOrEmpty(s)))
                     If szLeft.Length = 0 AndAlso m_arrItems.Count = 0 Then szLeft = NoTransactionText
@@ -770,6 +779,10 @@ Public Class CustomJournal
 
     Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
         MyBase.OnMouseClick(e)
+        If ShowTransactionSelector AndAlso e.Y < HeaderSize AndAlso (e.X < HeaderSize OrElse e.X >= Me.ClientSize.Width - HeaderSize) Then
+            If EnableRaisingEvents Then RaiseEvent OnTransactionChange(Me, New cTransactionChangeEventArgs With {.NextItem = e.X >= HeaderSize})
+            Exit Sub
+        End If
         For Each objPair As KeyValuePair(Of Object, Rectangle) In FooterKeyRects()
             If objPair.Value.Contains(e.Location) Then
                 Dim objKey As cUserKey = TryCast(objPair.Key, cUserKey)

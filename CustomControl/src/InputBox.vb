@@ -393,11 +393,7 @@ Public Class InputBox
     End Function
 
     Private Sub m_txtEntry_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles m_txtEntry.KeyPress
-        If Not TakesChar(e.KeyChar) Then
-            e.Handled = True
-        ElseIf UpperCase Then
-            e.KeyChar = Char.ToUpper(e.KeyChar)
-        End If
+        e.Handled = Not TakesChar(e.KeyChar)
         If Not e.Handled Then OnKeyPress(e)
     End Sub
 
@@ -418,7 +414,14 @@ Public Class InputBox
         RaiseEvent OnFocus(Me, e)
     End Sub
 
+    ''' <summary>A box in capitals keeps its text in capitals however it was typed or set.</summary>
     Private Sub m_txtEntry_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_txtEntry.TextChanged
+        If UpperCase AndAlso m_txtEntry.Text <> m_txtEntry.Text.ToUpper() Then
+            Dim iPos As Integer = m_txtEntry.SelectionStart
+            m_txtEntry.Text = m_txtEntry.Text.ToUpper()
+            m_txtEntry.SelectionStart = iPos
+            Exit Sub
+        End If
         OnTextChanged(e)
     End Sub
 #End Region
@@ -476,7 +479,7 @@ Public Class InputBox
                                                       Colour(ButtonTextColour, objText))
                     objForm.Text = Me.Text
                     If objForm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
-                    Me.Text = If(UpperCase, objForm.Text.ToUpper(), objForm.Text)
+                    Me.Text = objForm.Text
                 End Using
         End Select
         Dim objArgs As New cInputEventArgs With {.DataString = Me.Text}
@@ -487,26 +490,41 @@ Public Class InputBox
         End If
     End Sub
 
-    ''' <summary>A calendar for the date and an hour and minute for the time; True with dtValue set when OK is pressed.</summary>
+    ''' <summary>
+    ''' Day, month and year (years back to 1900 for a date of birth) and hour and minute, each
+    ''' stepped up and down; True with dtValue set when OK is pressed (a day past the month's end
+    ''' is its last day).
+    ''' </summary>
     Private Function ShowDatePopup(ByVal szTitle As String, ByRef dtValue As Date, ByVal bDate As Boolean, ByVal bTime As Boolean,
                                    ByVal objBack As Color, ByVal objButton As Color, ByVal objText As Color) As Boolean
         Using objForm As New Form With {.Text = szTitle, .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterParent,
-                                        .ControlBox = False, .ShowInTaskbar = False, .BackColor = objBack, .ForeColor = objText},
-              objCalendar As New MonthCalendar With {.MaxSelectionCount = 1, .Location = New Point(10, 10), .Visible = bDate},
-              objTime As New DateTimePicker With {.Format = DateTimePickerFormat.Custom, .CustomFormat = "HH:mm", .ShowUpDown = True, .Width = 120, .Visible = bTime}
-            objCalendar.SetDate(dtValue)
-            objTime.Value = dtValue
-            objTime.Location = New Point(10, If(bDate, objCalendar.Bottom + 10, 10))
-            Dim iTop As Integer = If(bTime, objTime.Bottom, objCalendar.Bottom) + 10
-            Dim objOK As New fsButton With {.Text = "OK", .DialogResult = DialogResult.OK, .BackColor = objButton, .ButtonTheme = PopupTheme, .Bounds = New Rectangle(10, iTop, 100, 40)}
-            Dim objCancel As New fsButton With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .BackColor = objButton, .ButtonTheme = PopupTheme, .Bounds = New Rectangle(120, iTop, 100, 40)}
-            objForm.Controls.AddRange(New Control() {objCalendar, objTime, objOK, objCancel})
+                                        .ControlBox = False, .ShowInTaskbar = False, .BackColor = objBack, .ForeColor = objText}
+            Dim arrParts As New List(Of UpDownEx)
+            Dim arrRanges As New List(Of Long())
+            If bDate Then arrRanges.AddRange({New Long() {1, 31, dtValue.Day}, New Long() {1, 12, dtValue.Month},
+                                              New Long() {If(IsDateOfBirth, 1900, Date.Today.Year - 10), Date.Today.Year + If(IsDateOfBirth, 0, 10), dtValue.Year}})
+            If bTime Then arrRanges.AddRange({New Long() {0, 23, dtValue.Hour}, New Long() {0, 59, dtValue.Minute}})
+            For Each arrRange As Long() In arrRanges
+                Dim objPart As New UpDownEx With {.Bounds = New Rectangle(10 + arrParts.Count * 130, 10, 120, 90), .Font = cFonts.GetFont(cFonts.DefaultFontName, 16, FontStyle.Bold),
+                                                 .ButtonColour = objButton, .BeepDisabled = BeepDisabled}
+                objPart.InitRange(arrRange(0), arrRange(1), Math.Max(arrRange(0), Math.Min(arrRange(1), arrRange(2))))
+                arrParts.Add(objPart)
+            Next
+            Dim objOK As New fsButton With {.Text = "OK", .DialogResult = DialogResult.OK, .BackColor = objButton, .ButtonTheme = PopupTheme, .Bounds = New Rectangle(10, 110, 100, 40)}
+            Dim objCancel As New fsButton With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .BackColor = objButton, .ButtonTheme = PopupTheme, .Bounds = New Rectangle(120, 110, 100, 40)}
+            objForm.Controls.AddRange(arrParts.ToArray())
+            objForm.Controls.AddRange(New Control() {objOK, objCancel})
             objForm.AcceptButton = objOK
             objForm.CancelButton = objCancel
-            objForm.ClientSize = New Size(Math.Max(230, objCalendar.Right + 10), objOK.Bottom + 10)
+            objForm.ClientSize = New Size(Math.Max(230, 10 + arrParts.Count * 130), 160)
             If objForm.ShowDialog(Me) <> DialogResult.OK Then Return False
-            Dim dtDate As Date = If(bDate, objCalendar.SelectionStart, dtValue)
-            dtValue = New Date(dtDate.Year, dtDate.Month, dtDate.Day, If(bTime, objTime.Value.Hour, 0), If(bTime, objTime.Value.Minute, 0), 0)
+            Dim arrValues As List(Of Integer) = arrParts.Select(Function(o) CInt(o.Value)).ToList()
+            If bDate Then
+                dtValue = New Date(arrValues(2), arrValues(1), Math.Min(arrValues(0), Date.DaysInMonth(arrValues(2), arrValues(1))),
+                                   If(bTime, arrValues(3), 0), If(bTime, arrValues(4), 0), 0)
+            Else
+                dtValue = Date.Today.AddHours(arrValues(0)).AddMinutes(arrValues(1))
+            End If
             Return True
         End Using
     End Function

@@ -216,7 +216,7 @@ Public Class ReportView
     ''' <summary>Draws every line of the report, top to bottom, into the page kept for painting and scrolling.</summary>
     Private Sub DrawPage()
         CleanMemory()
-        Dim iWidth As Integer = Math.Max(1, Me.ClientSize.Width)
+        Dim iWidth As Integer = Math.Max(1, Me.ClientSize.Width - KeysWidth)
         Dim arrHeights As New List(Of Integer)
         Using g As Graphics = Me.CreateGraphics()
             For Each objLine As ReportViewLine In m_arrLines
@@ -259,13 +259,73 @@ Public Class ReportView
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         MyBase.OnPaint(e)
-        If m_arrLines.Count = 0 Then Exit Sub
-        If m_bPageDirty OrElse m_objPage Is Nothing Then DrawPage()
-        e.Graphics.DrawImageUnscaled(m_objPage, 0, Me.AutoScrollPosition.Y)
+        If m_arrLines.Count > 0 Then
+            If m_bPageDirty OrElse m_objPage Is Nothing Then DrawPage()
+            e.Graphics.DrawImageUnscaled(m_objPage, 0, Me.AutoScrollPosition.Y)
+        End If
+        DrawKeys(e.Graphics)
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
         MyBase.OnResize(e)
         m_bPageDirty = True
+    End Sub
+
+    ''' <summary>The width of the column of page keys on the right (none without ShowScrollKeys).</summary>
+    Private ReadOnly Property KeysWidth As Integer
+        Get
+            Return If(ShowScrollKeys, Math.Min(60, Me.ClientSize.Width \ 6), 0)
+        End Get
+    End Property
+
+    ''' <summary>The page up key over the page down key, on the right.</summary>
+    Private Function KeyRect(ByVal bUp As Boolean) As Rectangle
+        Dim iHeight As Integer = Me.ClientSize.Height \ 2
+        Return New Rectangle(Me.ClientSize.Width - KeysWidth + 2, If(bUp, 0, iHeight) + 2, Math.Max(1, KeysWidth - 4), Math.Max(1, iHeight - 4))
+    End Function
+
+    Private Sub DrawKeys(ByVal g As Graphics)
+        If KeysWidth = 0 Then Exit Sub
+        g.FillRectangle(SystemBrushes.Control, Me.ClientSize.Width - KeysWidth, 0, KeysWidth, Me.ClientSize.Height)
+        g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+        For Each bUp As Boolean In {True, False}
+            Dim objRect As Rectangle = KeyRect(bUp)
+            FillRoundedRectangle(SystemBrushes.ControlLight, 6, objRect, g)
+            Dim iSize As Integer = Math.Max(2, objRect.Width \ 4)
+            Dim iX As Integer = objRect.Left + objRect.Width \ 2
+            Dim iY As Integer = objRect.Top + objRect.Height \ 2
+            g.FillPolygon(SystemBrushes.ControlText, If(bUp, {New Point(iX - iSize, iY + iSize \ 2), New Point(iX + iSize, iY + iSize \ 2), New Point(iX, iY - iSize \ 2)},
+                                                           {New Point(iX - iSize, iY - iSize \ 2), New Point(iX + iSize, iY - iSize \ 2), New Point(iX, iY + iSize \ 2)}))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A page key: with PageKeysTriggerEvents the screen is told (OnPageUpPressed,
+    ''' OnPageDownPressed), else the report moves a page and OnScroll is raised.
+    ''' </summary>
+    Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
+        MyBase.OnMouseClick(e)
+        If KeysWidth = 0 OrElse e.X < Me.ClientSize.Width - KeysWidth Then Exit Sub
+        Dim bUp As Boolean = e.Y < Me.ClientSize.Height \ 2
+        If Not BeepDisabled Then Sounds.KeyClick()
+        If PageKeysTriggerEvents Then
+            If bUp Then RaiseEvent OnPageUpPressed(Me, EventArgs.Empty) Else RaiseEvent OnPageDownPressed(Me, EventArgs.Empty)
+            Exit Sub
+        End If
+        Dim iTop As Integer = -Me.AutoScrollPosition.Y + If(bUp, -1, 1) * Math.Max(1, Me.ClientSize.Height - 20)
+        Me.AutoScrollPosition = New Point(0, Math.Max(0, iTop))
+        Invalidate()
+        RaiseEvent OnScroll(Me, EventArgs.Empty)
+    End Sub
+
+    Private Sub ReportView_Scroll(ByVal sender As Object, ByVal e As ScrollEventArgs) Handles MyBase.Scroll
+        Invalidate()
+        RaiseEvent OnScroll(Me, EventArgs.Empty)
+    End Sub
+
+    Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
+        MyBase.OnMouseWheel(e)
+        Invalidate()
+        RaiseEvent OnScroll(Me, EventArgs.Empty)
     End Sub
 End Class

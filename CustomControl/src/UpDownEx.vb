@@ -73,7 +73,7 @@ Public Class UpDownEx
     Protected Overrides Sub DrawControl(ByVal g As Graphics)
         g.Clear(If(BackgroundColour.IsEmpty, SystemColors.Window, BackgroundColour))
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-        Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center},
+        Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center, .FormatFlags = StringFormatFlags.NoWrap},
               objText As New SolidBrush(Me.ForeColor), objButton As New SolidBrush(If(ButtonColour.IsEmpty, SystemColors.Control, ButtonColour)),
               objArrow As New SolidBrush(If(ButtonTextColour.IsEmpty, SystemColors.ControlText, ButtonTextColour))
             g.DrawString(m_lValue.ToString(), Me.Font, objText, New Rectangle(0, 0, ButtonRect(True).Left, Me.ClientSize.Height), objFormat)
