@@ -1,3 +1,4 @@
+''' <summary>A progress bar: filled as far as Value goes between Min and Max, with the percentage done in it.</summary>
 Public Class MyProgBar
     Inherits UserControl
     Public Enum eBarLength
@@ -92,5 +93,36 @@ Public Class MyProgBar
     Public Sub ResetBar(ByVal bRedraw As Boolean)
         Value = Min
         If bRedraw Then Me.Invalidate()
+    End Sub
+
+    Public Sub New()
+        Me.DoubleBuffered = True
+    End Sub
+
+    ''' <summary>The bar filled from the left as far as Value goes between Min and Max, with its border and the percentage done.</summary>
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        MyBase.OnPaint(e)
+        Dim objRect As New Rectangle(0, 0, Math.Max(1, Me.ClientSize.Width - 1), Math.Max(1, Me.ClientSize.Height - 1))
+        Dim dDone As Double = If(Max > Min, Math.Max(0, Math.Min(1, (Value - Min) / (Max - Min))), 0)
+        Using objBack As New SolidBrush(If(BarBackColor.IsEmpty, SystemColors.Control, BarBackColor))
+            e.Graphics.FillRectangle(objBack, objRect)
+        End Using
+        Dim iFilled As Integer = CInt(objRect.Width * dDone)
+        If iFilled > 0 Then
+            Using objBar As New Drawing2D.LinearGradientBrush(objRect, If(BarColorA.IsEmpty, SystemColors.Highlight, BarColorA), If(BarColorB.IsEmpty, SystemColors.Highlight, BarColorB),
+                                                              Drawing2D.LinearGradientMode.Vertical)
+                e.Graphics.FillRectangle(objBar, New Rectangle(0, 0, iFilled, objRect.Height))
+            End Using
+        End If
+        If Border Then
+            Using objPen As New Pen(If(BorderColor.IsEmpty, Color.Black, BorderColor), Math.Max(1, CInt(BorderWidth)))
+                e.Graphics.DrawRectangle(objPen, objRect)
+            End Using
+        End If
+        Dim szText As String = If(TextShow = eTextShow.Percentage, String.Format(If(String.IsNullOrEmpty(TextFormat), "{0}%", TextFormat), CInt(dDone * 100)), TextValue)
+        Using objText As New SolidBrush(Me.ForeColor), objFormat As New StringFormat With {.Alignment = If(TypeOf TextAlignment Is StringAlignment, CType(TextAlignment, StringAlignment), StringAlignment.Center),
+                                                                                         .LineAlignment = If(TypeOf TextAlignmentVert Is StringAlignment, CType(TextAlignmentVert, StringAlignment), StringAlignment.Center)}
+            cBaseDraw.DrawString(e.Graphics, szText, If(ShapeTextFont, Me.Font), objText, objRect, objFormat)
+        End Using
     End Sub
 End Class

@@ -739,7 +739,7 @@ Public Class RoundedListview
             Dim szText As String = CStr(If(objItem.Item(objCol.m_iCol, objCol.m_iLine), String.Empty))
             Using objText As New SolidBrush(objItem.RowColour(objCol.m_iLine, objFore)), objPen As New Pen(objFore)
                 objFormat.Alignment = objCol.m_eAlign
-                If m_iToggleCol > 0 AndAlso objCol.m_iCol = m_iToggleCol Then
+                If m_iToggleCol > 0 AndAlso objCol.m_iCol = m_iToggleCol AndAlso objItem IsNot m_objFooterItem Then
                     If WantGraphicToggle Then
                         Dim iSize As Integer = Math.Max(4, Math.Min(objRect.Height, objRect.Width) - 6)
                         Dim objBox As New Rectangle(objRect.Left + 3, objRect.Top + (objRect.Height - iSize) \ 2, iSize, iSize)

@@ -158,7 +158,6 @@ Public Class fsButton
     Public Event OnButtonClick(ByVal sender As Object, ByVal e As EventArgs)
 
     Public Property BeepDisabled As Boolean
-    Public Property ButtonImage As Bitmap
     Public Property ButtonTheme As Themes
     Public Property DisableClick As Boolean
     Public Property ImagePosition As Theme.ImagePosition
@@ -167,6 +166,24 @@ Public Class fsButton
     Public Property StickyKey As Boolean
     Public Property TextPosition As Theme.TextAlignment
     Public Property ThemeColor As Color
+
+    ''' <summary>The picture shown on the button.</summary>
+    Public Property ButtonImage As Bitmap
+        Get
+            Return TryCast(MyBase.Image, Bitmap)
+        End Get
+        Set(ByVal objValue As Bitmap)
+            MyBase.Image = objValue
+        End Set
+    End Property
+
+    ''' <summary>A press raises Click and then OnButtonClick; with DisableClick the button takes no press.</summary>
+    Protected Overrides Sub OnClick(ByVal e As EventArgs)
+        If DisableClick Then Exit Sub
+        If Not BeepDisabled Then Sounds.KeyClick()
+        MyBase.OnClick(e)
+        RaiseEvent OnButtonClick(Me, e)
+    End Sub
 
     ''' <summary>Shows the cancel picture on the button, left of its text (the art is the blank placeholder).</summary>
     Public Sub SetCancelImage()
