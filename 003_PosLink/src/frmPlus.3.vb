@@ -683,84 +683,24 @@ Partial Public Class frmPlus
             recPrice = CType(m_arrPricesCache.Item(m_iCurrentPriceLevel), cPluPricesRec)
         End If
 
-        If recPrice IsNot Nothing Then
-            Me.txtModPrice1.Text = Format(recPrice.Price(ePluModifiers.Modifier1), "#0.00")
-            Me.txtModPrice2.Text = Format(recPrice.Price(ePluModifiers.Modifier2), "#0.00")
-            Me.txtModPrice3.Text = Format(recPrice.Price(ePluModifiers.Modifier3), "#0.00")
-            Me.txtModPrice4.Text = Format(recPrice.Price(ePluModifiers.Modifier4), "#0.00")
-            Me.txtModPrice5.Text = Format(recPrice.Price(ePluModifiers.Modifier5), "#0.00")
-            Me.txtModPrice6.Text = Format(recPrice.Price(ePluModifiers.Modifier6), "#0.00")
-            Me.txtModPrice7.Text = Format(recPrice.Price(ePluModifiers.Modifier7), "#0.00")
-            Me.txtModPrice8.Text = Format(recPrice.Price(ePluModifiers.Modifier8), "#0.00")
-            Me.txtModPrice9.Text = Format(recPrice.Price(ePluModifiers.Modifier9), "#0.00")
-            Me.txtModPrice10.Text = Format(recPrice.Price(ePluModifiers.Modifier10), "#0.00")
-            Me.txtModPrice11.Text = Format(recPrice.Price(ePluModifiers.Modifier11), "#0.00")
-            Me.txtModPrice12.Text = Format(recPrice.Price(ePluModifiers.Modifier12), "#0.00")
-            Me.txtModPrice13.Text = Format(recPrice.Price(ePluModifiers.Modifier13), "#0.00")
-            Me.txtModPrice14.Text = Format(recPrice.Price(ePluModifiers.Modifier14), "#0.00")
-            Me.txtModPrice15.Text = Format(recPrice.Price(ePluModifiers.Modifier15), "#0.00")
-            Me.txtModPrice16.Text = Format(recPrice.Price(ePluModifiers.Modifier16), "#0.00")
-            Me.txtModPrice17.Text = Format(recPrice.Price(ePluModifiers.Modifier17), "#0.00")
-            Me.txtModPrice18.Text = Format(recPrice.Price(ePluModifiers.Modifier18), "#0.00")
-
-            Me.txtCondPrice01.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier1), "#0.00")
-            Me.txtCondPrice02.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier2), "#0.00")
-            Me.txtCondPrice03.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier3), "#0.00")
-            Me.txtCondPrice04.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier4), "#0.00")
-            Me.txtCondPrice05.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier5), "#0.00")
-            Me.txtCondPrice06.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier6), "#0.00")
-            Me.txtCondPrice07.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier7), "#0.00")
-            Me.txtCondPrice08.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier8), "#0.00")
-            Me.txtCondPrice09.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier9), "#0.00")
-            Me.txtCondPrice10.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier10), "#0.00")
-            Me.txtCondPrice11.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier11), "#0.00")
-            Me.txtCondPrice12.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier12), "#0.00")
-            Me.txtCondPrice13.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier13), "#0.00")
-            Me.txtCondPrice14.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier14), "#0.00")
-            Me.txtCondPrice15.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier15), "#0.00")
-            Me.txtCondPrice16.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier16), "#0.00")
-            Me.txtCondPrice17.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier17), "#0.00")
-            Me.txtCondPrice18.Text = Format(recPrice.CondimentPrice(ePluModifiers.Modifier18), "#0.00")
-        Else
-            Me.txtModPrice1.Text = String.Empty
-            Me.txtModPrice2.Text = String.Empty
-            Me.txtModPrice3.Text = String.Empty
-            Me.txtModPrice4.Text = String.Empty
-            Me.txtModPrice5.Text = String.Empty
-            Me.txtModPrice6.Text = String.Empty
-            Me.txtModPrice7.Text = String.Empty
-            Me.txtModPrice8.Text = String.Empty
-            Me.txtModPrice9.Text = String.Empty
-            Me.txtModPrice10.Text = String.Empty
-            Me.txtModPrice11.Text = String.Empty
-            Me.txtModPrice12.Text = String.Empty
-            Me.txtModPrice13.Text = String.Empty
-            Me.txtModPrice14.Text = String.Empty
-            Me.txtModPrice15.Text = String.Empty
-            Me.txtModPrice16.Text = String.Empty
-            Me.txtModPrice17.Text = String.Empty
-            Me.txtModPrice18.Text = String.Empty
-
-            Me.txtCondPrice01.Text = String.Empty
-            Me.txtCondPrice02.Text = String.Empty
-            Me.txtCondPrice03.Text = String.Empty
-            Me.txtCondPrice04.Text = String.Empty
-            Me.txtCondPrice05.Text = String.Empty
-            Me.txtCondPrice06.Text = String.Empty
-            Me.txtCondPrice07.Text = String.Empty
-            Me.txtCondPrice08.Text = String.Empty
-            Me.txtCondPrice09.Text = String.Empty
-            Me.txtCondPrice10.Text = String.Empty
-            Me.txtCondPrice11.Text = String.Empty
-            Me.txtCondPrice12.Text = String.Empty
-            Me.txtCondPrice13.Text = String.Empty
-            Me.txtCondPrice14.Text = String.Empty
-            Me.txtCondPrice15.Text = String.Empty
-            Me.txtCondPrice16.Text = String.Empty
-            Me.txtCondPrice17.Text = String.Empty
-            Me.txtCondPrice18.Text = String.Empty
-        End If
+        Dim arrMod() As CustomControl.InputBox = ModifierPriceFields(), arrCond() As CustomControl.InputBox = CondimentPriceFields()
+        For iMod As Integer = 0 To arrMod.Length - 1
+            Dim eMod As ePluModifiers = CType(iMod + 1, ePluModifiers)
+            arrMod(iMod).Text = If(recPrice Is Nothing, String.Empty, Format(recPrice.Price(eMod), "#0.00"))
+            arrCond(iMod).Text = If(recPrice Is Nothing, String.Empty, Format(recPrice.CondimentPrice(eMod), "#0.00"))
+        Next
     End Sub
+
+    ''' <summary>The price fields of modifiers 1 to 18, and of their condiment prices.</summary>
+    Private Function ModifierPriceFields() As CustomControl.InputBox()
+        Return {txtModPrice1, txtModPrice2, txtModPrice3, txtModPrice4, txtModPrice5, txtModPrice6, txtModPrice7, txtModPrice8, txtModPrice9,
+                txtModPrice10, txtModPrice11, txtModPrice12, txtModPrice13, txtModPrice14, txtModPrice15, txtModPrice16, txtModPrice17, txtModPrice18}
+    End Function
+
+    Private Function CondimentPriceFields() As CustomControl.InputBox()
+        Return {txtCondPrice01, txtCondPrice02, txtCondPrice03, txtCondPrice04, txtCondPrice05, txtCondPrice06, txtCondPrice07, txtCondPrice08, txtCondPrice09,
+                txtCondPrice10, txtCondPrice11, txtCondPrice12, txtCondPrice13, txtCondPrice14, txtCondPrice15, txtCondPrice16, txtCondPrice17, txtCondPrice18}
+    End Function
 
     ''' <summary>
     ''' Copies the price fields into the cache entry of the level shown (m_iCurrentPriceLevel),
@@ -778,43 +718,11 @@ Partial Public Class frmPlus
                 m_arrPricesCache.Add(m_iCurrentPriceLevel, recPrice)
             End If
 
-            recPrice.SetPrice(ePluModifiers.Modifier1, Me.txtModPrice1.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier2, Me.txtModPrice2.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier3, Me.txtModPrice3.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier4, Me.txtModPrice4.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier5, Me.txtModPrice5.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier6, Me.txtModPrice6.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier7, Me.txtModPrice7.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier8, Me.txtModPrice8.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier9, Me.txtModPrice9.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier10, Me.txtModPrice10.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier11, Me.txtModPrice11.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier12, Me.txtModPrice12.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier13, Me.txtModPrice13.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier14, Me.txtModPrice14.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier15, Me.txtModPrice15.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier16, Me.txtModPrice16.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier17, Me.txtModPrice17.DoubleValue)
-            recPrice.SetPrice(ePluModifiers.Modifier18, Me.txtModPrice18.DoubleValue)
-
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier1, Me.txtCondPrice01.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier2, Me.txtCondPrice02.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier3, Me.txtCondPrice03.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier4, Me.txtCondPrice04.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier5, Me.txtCondPrice05.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier6, Me.txtCondPrice06.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier7, Me.txtCondPrice07.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier8, Me.txtCondPrice08.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier9, Me.txtCondPrice09.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier10, Me.txtCondPrice10.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier11, Me.txtCondPrice11.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier12, Me.txtCondPrice12.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier13, Me.txtCondPrice13.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier14, Me.txtCondPrice14.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier15, Me.txtCondPrice15.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier16, Me.txtCondPrice16.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier17, Me.txtCondPrice17.DoubleValue)
-            recPrice.SetCondimentPrice(ePluModifiers.Modifier18, Me.txtCondPrice18.DoubleValue)
+            Dim arrMod() As CustomControl.InputBox = ModifierPriceFields(), arrCond() As CustomControl.InputBox = CondimentPriceFields()
+            For iMod As Integer = 0 To arrMod.Length - 1
+                recPrice.SetPrice(CType(iMod + 1, ePluModifiers), arrMod(iMod).DoubleValue)
+                recPrice.SetCondimentPrice(CType(iMod + 1, ePluModifiers), arrCond(iMod).DoubleValue)
+            Next
         End If
     End Sub
 
