@@ -466,10 +466,13 @@ Public Class InputBox
                 End Using
                 Exit Sub
             Case eKind.eDate, eKind.eDateTime, eKind.eTime
-                Dim dtValue As Date = If(DateTimeValue.Year > 1900, DateTimeValue, Date.Now)
+                ' The till writes its dates day first (dd/MM/yyyy); a box holding only text starts from it.
+                Dim arrFormats() As String = {"dd/MM/yyyy HH:mm", "dd/MM/yyyy", "dd/MM/yy", "HH:mm"}
+                Dim dtValue As Date = DateTimeValue
+                If dtValue.Year <= 1900 AndAlso Not Date.TryParseExact(Me.Text, arrFormats, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtValue) Then dtValue = Date.Now
                 If Not ShowDatePopup(szTitle, dtValue, Kind <> eKind.eTime, Kind <> eKind.eDate, objBack, objButton, objText) Then Exit Sub
                 DateTimeValue = dtValue
-                Me.Text = Trim(If(Kind <> eKind.eTime, dtValue.ToShortDateString(), String.Empty) & " " & If(Kind <> eKind.eDate, dtValue.ToString("HH:mm"), String.Empty))
+                Me.Text = dtValue.ToString(If(Kind = eKind.eDate, arrFormats(1), If(Kind = eKind.eTime, arrFormats(3), arrFormats(0))), Globalization.CultureInfo.InvariantCulture)
             Case eKind.eNumber
                 Dim szValue As String = ShowKeypadPopup(Me, szTitle, Me.Text, If(PopupType = MaskOptions.ipAddress, 2, If(DecimalPlaces > 0, 1, 0)), objBack, objButton, objText, PopupTheme, BeepDisabled, MaxLength)
                 If szValue Is Nothing Then Exit Sub
