@@ -104,14 +104,20 @@ Public Module modColorFunctions
     ''' <summary>Fills a rectangle whose corners are rounded with the given radius.</summary>
     Public Sub FillRoundedRectangle(ByVal objBrush As Brush, ByVal iRadius As Integer, ByVal objRect As Rectangle, ByVal objGraphics As Graphics)
         If objRect.Width <= 0 OrElse objRect.Height <= 0 Then Exit Sub
-        Dim iDiameter As Integer = Math.Max(1, Math.Min(iRadius * 2, Math.Min(objRect.Width, objRect.Height)))
-        Using objPath As New Drawing2D.GraphicsPath()
-            objPath.AddArc(objRect.Left, objRect.Top, iDiameter, iDiameter, 180, 90)
-            objPath.AddArc(objRect.Right - iDiameter, objRect.Top, iDiameter, iDiameter, 270, 90)
-            objPath.AddArc(objRect.Right - iDiameter, objRect.Bottom - iDiameter, iDiameter, iDiameter, 0, 90)
-            objPath.AddArc(objRect.Left, objRect.Bottom - iDiameter, iDiameter, iDiameter, 90, 90)
-            objPath.CloseFigure()
+        Using objPath As Drawing2D.GraphicsPath = RoundedRectanglePath(iRadius, objRect)
             objGraphics.FillPath(objBrush, objPath)
         End Using
     End Sub
+
+    ''' <summary>The outline of a rectangle whose corners are rounded with the given radius.</summary>
+    Friend Function RoundedRectanglePath(ByVal iRadius As Integer, ByVal objRect As Rectangle) As Drawing2D.GraphicsPath
+        Dim iDiameter As Integer = Math.Max(1, Math.Min(iRadius * 2, Math.Min(objRect.Width, objRect.Height)))
+        Dim objPath As New Drawing2D.GraphicsPath()
+        objPath.AddArc(objRect.Left, objRect.Top, iDiameter, iDiameter, 180, 90)
+        objPath.AddArc(objRect.Right - iDiameter, objRect.Top, iDiameter, iDiameter, 270, 90)
+        objPath.AddArc(objRect.Right - iDiameter, objRect.Bottom - iDiameter, iDiameter, iDiameter, 0, 90)
+        objPath.AddArc(objRect.Left, objRect.Bottom - iDiameter, iDiameter, iDiameter, 90, 90)
+        objPath.CloseFigure()
+        Return objPath
+    End Function
 End Module
