@@ -399,6 +399,11 @@ Public Class cRecordset
     End Function
 
     ''' <summary>Open with values for the "@p0", "@p1" ... of szSql.</summary>
+    Public Function Open(ByVal szSql As String, ByVal bReadOnly As Boolean, ByVal ParamArray arrValues() As Object) As Boolean
+        Return Query(szSql, bReadOnly, arrValues)
+    End Function
+
+    ''' <summary>Open with values for the "@p0", "@p1" ... of szSql.</summary>
     Protected Function Query(ByVal szSql As String, ByVal bReadOnly As Boolean, ByVal ParamArray arrValues() As Object) As Boolean
         Close()
         SetError(String.Empty)

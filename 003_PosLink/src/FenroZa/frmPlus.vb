@@ -427,11 +427,143 @@ Partial Public Class frmPlus
 
     End Function
 
-    Private Sub frmCID_OnDeletePressed(ByVal sender As Object, ByVal e As System.EventArgs)
+    ''' <summary>
+    ''' Writes what LoadRecord shows: the PLU's row, its prices at every level shown, its stock
+    ''' countdown, notes and image, barcodes, variants, and its diet, allergen, basket and tax links.
+    ''' </summary>
+    Public Overrides Function SaveRecord() As Boolean
+        If m_rstPlu.Open("SELECT * FROM Plus WHERE PLUNo=@p0", False, m_lCurrentOffset) AndAlso m_rstPlu.EOF = False Then
+            m_rstPlu.Edit()
+        Else
+            m_rstPlu.AddNew()
+            m_rstPlu.SetFields("PLUNo", m_lCurrentOffset)
+        End If
+
+        m_rstPlu.SetFields("Description", txtDescription.Text)
+        m_rstPlu.SetFields("SecondaryReceiptDesc", txtSecondaryDescription.Text)
+        m_rstPlu.SetFields("AltKPDescription", txtKPDescription.Text)
+        m_rstPlu.SetFields("AltReceiptDescription", txtReceiptDescription.Text)
+        m_rstPlu.SetFields("PluDisabled", chkDisabled.Checked)
+        m_rstPlu.SetFields("AgeLimit", txtAgeLimit.IntValue)
+        m_rstPlu.SetFields("RoomChargeCode", comRoomChargeCode.SelectedItemData)
+        m_rstPlu.SetFields("MaxQtyPerSale", txtMaxQtyPerSale.LongValue)
+        m_rstPlu.SetFields("EmployeePoints", txtEmployeePointsValue.LongValue)
+        m_rstPlu.SetFields("MinMultiPly", txtMinMultiPly.IntValue)
+        m_rstPlu.SetFields("MaxMultiPly", txtMaxMultiPly.IntValue)
+        m_rstPlu.SetFields("BonusPoints", txtBonusPoints.IntValue)
+        m_rstPlu.SetFields("NonLoopCondimentAfterXItems", txtNonLoopCondimentAfterXItems.IntValue)
+        m_rstPlu.SetFields("ReportQtyFactor", txtReportQtyFactor.LongValue)
+        m_rstPlu.SetFields("CoversFactor", txtCoversQtyFactor.DoubleValue)
+        m_rstPlu.SetFields("Modifier1Prefix", txtModifier1Prefix.Text)
+        m_rstPlu.SetFields("Modifier1Suffix", txtModifier1Suffix.Text)
+        m_rstPlu.SetFields("SalesGroupNo", comSalesGroup.SelectedItemData)
+        m_rstPlu.SetFields("PrintGroupNo", comPrintGroup.SelectedItemData)
+        m_rstPlu.SetFields("KeybGroup", comKeyboardGroup.SelectedItemData)
+        m_rstPlu.SetFields("PromptGroup", comPromptGroup.SelectedItemData)
+        m_rstPlu.SetFields("QSRItemType", comQSRItemType.SelectedItemData)
+        m_rstPlu.SetFields("IsMealDeal", chkIsMealDeal.Checked)
+        m_rstPlu.SetFields("ShelfLife", txtShelfLife.IntValue)
+        m_rstPlu.SetFields("TaxCode", comTaxCode.SelectedItemData)
+        m_rstPlu.SetFields("DRSValue", comDRSValue.SelectedItemData)
+        m_rstPlu.SetFields("PlayLinkGroup", comPlayLinkGroup.SelectedItemData)
+        Dim arrTriggers() As ComboBoxEx = {comTriggerList01, comTriggerList02, comTriggerList03, comTriggerList04, comTriggerList05,
+                                           comTriggerList06, comTriggerList07, comTriggerList08, comTriggerList09, comTriggerList10}
+        For iList As Integer = 1 To arrTriggers.Length
+            m_rstPlu.SetFields("TriggerList" & iList.ToString("00"), arrTriggers(iList - 1).SelectedItemData)
+        Next
+        m_rstPlu.SetFields("ChargeTime", txtChargeTime.LongValue)
+        m_rstPlu.SetFields("CookingTimeMins", txtCookingTimeMins.DoubleValue)
+        m_rstPlu.SetFields("CreditPluType", comCreditPluType.SelectedItemData)
+        m_rstPlu.SetFields("KPFlag", KPFlags.Flag)
+        m_rstPlu.SetFields("KVFlag", KVFlags.Flag)
+        m_rstPlu.SetFields("Flag1", Flags1.Flag)
+        m_rstPlu.SetFields("Flag2", Flags2.Flag)
+        ' The PLU's own flags; the control shows the sales group's while those are used.
+        m_rstPlu.SetFields("PrinterFlags", m_lOrigPrinterControlFlag)
+        m_rstPlu.SetFields("TicketsToPrint", txtTicketsToPrint.IntValue)
+        m_rstPlu.SetFields("UsePrinterControlFlags", comPrinterControlFlagsFrom.SelectedItemData)
+        m_rstPlu.SetFields("PriorityPrinter", comPriorityKPPrinter.SelectedItemData)
+        m_rstPlu.SetFields("KVPriorityPrinter", comPriorityKVPrinter.SelectedItemData)
+        m_rstPlu.SetFields("MinOpenValue", txtMinOpenValue.DoubleValue)
+        m_rstPlu.SetFields("MaxOpenValue", txtMaxOpenValue.DoubleValue)
+        m_rstPlu.SetFields("PluOptionsList", comPluOptionsList.SelectedItemData)
+        Dim bSaved As Boolean = m_rstPlu.Update()
+        m_rstPlu.Close()
+        m_rstPlu.RemoveCacheRec(m_lCurrentOffset)
+
+        ' The level on show is not in the cache until SavePrices copies it there.
+        SavePrices()
+        For Each recPrice As cPluPricesRec In m_arrPricesCache.Values
+            recPrice.m_lPluNo = m_lCurrentOffset
+            If recPrice.Changed Then recPrice.WriteChanges(True)
+        Next
+
+        ' The countdown is kept on the PLU's group when it has one, as LoadRecord reads it.
+        Dim lGroupNumber As Long = cPLUCountDownGroupsDet.FindGroupForPLU(m_lCurrentOffset)
+        Dim eType As cPluStockRec.eNumCountDownType = If(lGroupNumber > 0, cPluStockRec.eNumCountDownType.Group, cPluStockRec.eNumCountDownType.Plu)
+        Dim objStockRec As cPluStockRec = m_rstPluStock.FindCache(eType, If(lGroupNumber > 0, lGroupNumber, m_lCurrentOffset))
+        If objStockRec IsNot Nothing OrElse chkCountDownEnabled.Checked OrElse txtPluCountDownLevel.DoubleValue <> 0 OrElse chkDisableWhenZero.Checked Then
+            If objStockRec Is Nothing Then objStockRec = New cPluStockRec
+            objStockRec.m_eType = eType
+            objStockRec.m_lOffset = If(lGroupNumber > 0, lGroupNumber, m_lCurrentOffset)
+            objStockRec.PluCountDownQty = txtPluCountDownLevel.DoubleValue
+            objStockRec.m_bEnablePluCountdown = chkCountDownEnabled.Checked
+            objStockRec.m_bPhohibitSaleBelowZero = chkDisableWhenZero.Checked
+            m_rstPluStock.UpdateRec(objStockRec)
+        End If
+
+        If m_rstPluInfo.Open("SELECT * FROM PluInfo WHERE PluNo=@p0", False, m_lCurrentOffset) AndAlso m_rstPluInfo.EOF = False Then
+            m_rstPluInfo.Edit()
+        Else
+            m_rstPluInfo.AddNew()
+            m_rstPluInfo.SetFields("PluNo", m_lCurrentOffset)
+        End If
+        m_rstPluInfo.SetFields("PluNotes", txtNotes.Text)
+        m_rstPluInfo.SetFields("PluImage", comImage.SelectedItemData)
+        m_rstPluInfo.Update()
+        m_rstPluInfo.Close()
+        m_rstPluInfo.RemoveCacheRec(m_lCurrentOffset)
+
+        ' The barcode list stands for all of the PLU's barcodes.
+        m_rstBarCodes.Open("DELETE FROM Barcodes WHERE PLUNo=@p0", False, m_lCurrentOffset)
+        For Each objItem As ListBoxExItem In ListBoxExBarcodes.Items
+            m_rstBarCodes.AddNew()
+            m_rstBarCodes.SetFields("PLUNo", m_lCurrentOffset)
+            m_rstBarCodes.SetFields("BarCode", cUtilities.ObjectToString(objItem.Item(1, 1)))
+            m_rstBarCodes.Update()
+        Next
+        m_rstBarCodes.Close()
+        m_rstBarCodes.Cache()
+
+        m_objVariantsList.SaveListView()
+        SaveDietSuitability()
+        SaveAllergens()
+        SaveDietReq()
+        SaveBasketStatus()
+        SaveTaxGroupLinks()
+
+        Return bSaved
+    End Function
+
+    ''' <summary>Deletes the PLU's row with the prices, notes, barcodes and variants kept under its number.</summary>
+    Public Overrides Function DeleteRecord() As Boolean
+        DeleteRecord = m_rstPlu.Open("DELETE FROM Plus WHERE PLUNo=@p0", False, m_lCurrentOffset)
+        m_rstPluPrices.Open("DELETE FROM PluPrices WHERE PLUNo=@p0", False, m_lCurrentOffset)
+        m_rstPluInfo.Open("DELETE FROM PluInfo WHERE PluNo=@p0", False, m_lCurrentOffset)
+        m_rstBarCodes.Open("DELETE FROM Barcodes WHERE PLUNo=@p0", False, m_lCurrentOffset)
+        m_rstVariants.Open("DELETE FROM PLUVariants WHERE PLUNo=@p0", False, m_lCurrentOffset)
+
+        m_rstPlu.RemoveCacheRec(m_lCurrentOffset)
+        m_rstPluPrices.RemoveCacheRec(m_lCurrentOffset)
+        m_rstPluInfo.RemoveCacheRec(m_lCurrentOffset)
+        m_rstBarCodes.Cache()
+    End Function
+
+    Private Sub frmCID_OnDeletePressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.OnDeletePressed
         DeleteRecord()
     End Sub
 
-    Private Sub frmCID_OnOKPressed(ByVal sender As Object, ByVal e As frmProgramBase.ProgramOKEventArgs)
+    Private Sub frmCID_OnOKPressed(ByVal sender As Object, ByVal e As frmProgramBase.ProgramOKEventArgs) Handles Me.OnOKPressed
         SaveRecord()
     End Sub
 
