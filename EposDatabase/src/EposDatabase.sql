@@ -54,7 +54,7 @@ CREATE TABLE Adjustments (
 
 CREATE TABLE AdjustmentWatches (
     ID INTEGER PRIMARY KEY AUTOINCREMENT,
-    AdjustMentGroupNumber INTEGER,
+    AdjustMentGroupNo INTEGER,
     AdjustMentNo INTEGER,
     ChargeExtraOver DOUBLE,
     Description TEXT,

@@ -29,7 +29,7 @@ Public Class cAdjustmentWatchesItem
         m_lAdjustMentNo = objRs.LongValue("AdjustMentNo")
         m_lLineNum = objRs.LongValue("LineNum")
         m_Description = objRs.StringValue("Description")
-        m_AdjustMentGroupNumber = objRs.LongValue("AdjustMentGroupNumber")
+        m_AdjustMentGroupNumber = objRs.LongValue("AdjustMentGroupNo")
         m_RequireMentMethod = CType(objRs.IntValue("RequireMentMethod"), eNumReqMethod)
         m_RequireMentValue = objRs.DoubleValue("RequireMentValue")
         m_RequireMentMinValue = objRs.DoubleValue("RequireMentMinValue")

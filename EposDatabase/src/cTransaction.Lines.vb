@@ -15,6 +15,7 @@ Partial Public Class cTransaction
             objItem.EcrSoldItem = objEcr.EcrNo
             objItem.EcrLocationSoldAt = objEcr.EcrLocation
             LastTerminalUsed = objEcr.EcrNo
+            m_objLastEcr = objEcr
         End If
         Return objItem
     End Function

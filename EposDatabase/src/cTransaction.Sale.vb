@@ -69,7 +69,23 @@ Partial Public Class cTransaction
     Public Property SuspendedSale As Boolean
     Public Property RecalledTransaction As Boolean
     Public Property HasJustSplit As Boolean
-    Public Property TransactionChanged As Boolean
+    ' A change to the sale's lines works its taxes out again (with the options a bill print uses), so
+    ' every reader of its taxes and totals gets them; a stored sale keeps the taxes it was stored with.
+    <Newtonsoft.Json.JsonIgnore> Public Property TransactionChanged As Boolean
+        Get
+            Return m_bTransactionChanged
+        End Get
+        Set(ByVal value As Boolean)
+            m_bTransactionChanged = value
+            If value Then CalcTaxes(Nothing, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.SmartPriceAdjustment_AdjustPrice), If(m_objLastEcr Is Nothing, 0, m_objLastEcr.DefaultSeatArea),
+                                    cGlobalOptions.GetOption.m_eTaxCalcSystem, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.General_CalcExtraVatOnOffer), False,
+                                    cGlobalOptions.GetOption.m_iDefaultTaxRate, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.Dolphin_ShiftMasterNumberIsZero),
+                                    m_objLastEcr, String.Empty, LastActiveClerk, Nothing, Nothing, Nothing, Nothing, "TransactionChanged")
+        End Set
+    End Property
+    <Newtonsoft.Json.JsonProperty("TransactionChanged")> Private m_bTransactionChanged As Boolean
+    ' The terminal the last line was sold on (its default seating area taxes the lines that name none).
+    Private m_objLastEcr As cECRRec
     Public Property RefreshJournalOnNextKey As Boolean
     Public Property TransactionSaleType As cTransItem.eLineSaleType
     Public Property TransactionSource As eNumTransactionSource
