@@ -7,13 +7,15 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build PosLink.slnx -nologo -v q
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# WinForms tests need a display: without one, the runner runs under Xvfb.
+xvfb=""; [ -n "${DISPLAY:-}" ] || xvfb="xvfb-run -a"
 status=0
 found=0
 log=$(mktemp)
 for dll in $(find . -path '*/tests/*/bin/Debug/*.Tests.dll' -not -path '*/obj/*' | sort); do
   found=1
   echo "== $dll"
-  mono "$runner" "$dll" -noshadow | tee -a "$log" || status=1
+  $xvfb mono "$runner" "$dll" -noshadow | tee -a "$log" || status=1
 done
 [ "$found" = 1 ] || { echo "no test assembly found"; exit 1; }
 # One closing line for all assemblies: "N passed, N failed".

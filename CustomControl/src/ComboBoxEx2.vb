@@ -13,6 +13,18 @@ Public Class ComboBoxEx2
     Public Property MaxDropItems As Integer
     Public Property SingleClickSelection As Boolean
 
+    ''' <summary>An index set while the list holds no items (as the screens' designers set 0 before
+    ''' the list is filled) is accepted and selects nothing.</summary>
+    Public Overrides Property SelectedIndex As Integer
+        Get
+            Return MyBase.SelectedIndex
+        End Get
+        Set(ByVal value As Integer)
+            If Me.Items.Count = 0 Then value = -1
+            MyBase.SelectedIndex = value
+        End Set
+    End Property
+
     Public Sub SafeInvalidate()
         cBufferedControl.InvalidateSafely(Me)
     End Sub
