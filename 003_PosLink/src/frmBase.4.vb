@@ -415,6 +415,15 @@ Partial Public Class frmBase
             objTerminalSave.SaveEcrRec(gblOptions.cThisECR)
         End If
 
+        StartAfterLicence()
+    End Sub
+
+    ''' <summary>
+    ''' The till's start once its licence is in force: the engine with the form's controls, the
+    ''' tables checked, the engine's background work, then the splash closes and the sales screen
+    ''' shows. Answers the engine, or Nothing when the tables check fails and the till closes.
+    ''' </summary>
+    Public Function StartAfterLicence() As cEposEngine
         ' The engine, given the form's controls.
         UpdateSplashText(cUsrTxt.Txt("Starting"), False)
         m_ProcessKeys = New cEposEngine(Me, NumericKeyboard, MainKeyboard, FunctionBar, CustomJournal1, TablePlan1, ReportViewer1, MenuPad, StatusBar1, StatusBar2, TablePlanKey1, QuickServiceKeyboard, pnlProg, TerminalLock1,
@@ -423,7 +432,7 @@ Partial Public Class frmBase
         If m_objSplash IsNot Nothing Then m_objSplash.InitProgressBar(gblOptions.arrDataBaseTypes.Count + 4)
         If Not m_ProcessKeys.CheckAllTables(True, m_objSplash) Then
             ExitApp(True, eExitType.eUnknown, False)
-            Return
+            Return Nothing
         End If
 
         If m_objArgs IsNot Nothing Then
@@ -475,7 +484,8 @@ Partial Public Class frmBase
         Catch ex As Exception
             cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "LoadThread Sales Screen Ex: " & ex.Message, cLog.SeverityLevel.Severe)
         End Try
-    End Sub
+        Return m_ProcessKeys
+    End Function
 
     ''' <summary>
     ''' Counts the seconds without a touch (ResetActivity starts again from 0) while the till runs:

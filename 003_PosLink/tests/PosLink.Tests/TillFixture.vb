@@ -1,0 +1,124 @@
+Imports System.Reflection
+Imports System.Runtime.ExceptionServices
+
+' One till in the process (gblOptions is shared): its tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The till started once for the tests, behind its licence, on a new database in a temporary
+''' folder: what Sub Main and frmBase_Load set for the app path and the options, LoadThread's steps
+''' before the licence check (folders, terminal record, table classes, options), then the form's own
+''' StartAfterLicence (engine, tables, services, sales screen). A test class uses it by joining
+''' the "Till" collection and taking it in its constructor.
+''' </summary>
+Public Class TillFixture
+    Implements IDisposable
+
+    ''' <summary>The till's folder (database, logs, exports), ending with a separator.</summary>
+    Public ReadOnly AppPath As String
+    Public ReadOnly Property Form As frmBase
+    Public ReadOnly Engine As cEposEngine
+
+    Public Sub New()
+        AppPath = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(AppPath)
+        UnhandledExceptionManager.KillAppOnException = False
+        UnhandledExceptionManager.AddHandler(False)
+
+        gblOptions.InstanceGUID = Guid.NewGuid.ToString()
+        gblOptions.szAppPath = AppPath
+        gblOptions.szPosUpdatesDomain = cCheckForUpdates.PosUpdatesDomain(AppPath)
+        gblOptions.objInternetCommsStatus = New cCommsCheck(False)
+        gblOptions.objLoyaltyCommsStatus = New cCommsCheck(True)
+        cUtilities.CreateFolder(AppPath & "LogFiles")
+        gblOptions.szVersionString = cUtilities.FileVersionString(GetType(frmBase).Assembly)
+        cRecordset.SetAppPath(AppPath)
+        gblOptions.ScreenRect = Screen.PrimaryScreen.WorkingArea
+        cEposEngine.InitScaleDLLChecksum()
+        cRecordset.LoadConfig()
+
+        cEposEngine.CreateFolders(AppPath)
+        gblOptions.cThisECR = New cECRRec
+        Dim objTerminal As New cTerminalConfig
+        If objTerminal.Find(String.Empty, True) Then objTerminal.LoadEcrRec(AppPath, gblOptions.cThisECR)
+        objTerminal.Close()
+        gblOptions.arrDataBaseTypes = New ArrayList(GetType(cRecordset).Assembly.GetTypes().Where(
+            Function(t) t.IsSubclassOf(GetType(cRecordset)) AndAlso Not t.IsAbstract AndAlso t.GetConstructor(Type.EmptyTypes) IsNot Nothing).ToArray())
+        Dim objOptions As New cGlobalOptions
+        objOptions.Cache()
+        objOptions.Close()
+        cEposEngine.ResetTrackLocks()
+        ' The licence object as LoadThread makes it before its check, never read: it holds no licence.
+        gblOptions.objLicenceInfo = New cLicenceInfo(AppPath, AppPath & "Licence.Lic", cLicenceInfo.eProduct.ePosLinkComms)
+
+        ' The form runs on its own thread; the start after the licence runs on this one, as on LoadThread.
+        Dim objShown As New ManualResetEvent(False)
+        Dim objUi As New Thread(Sub()
+                                    _Form = New TillForm With {.WindowState = FormWindowState.Maximized}
+                                    AddHandler _Form.Shown, Sub() objShown.Set()
+                                    Application.Run(_Form)
+                                End Sub)
+        objUi.SetApartmentState(ApartmentState.STA)
+        objUi.IsBackground = True
+        objUi.Start()
+        objShown.WaitOne()
+        Engine = Form.StartAfterLicence()
+    End Sub
+
+    ''' <summary>A control of the form by its name (MainKeyboard, NumericKeyboard, MenuPad, CustomJournal1 ...).</summary>
+    Public Function Ctl(ByVal szName As String) As Control
+        Return Form.Controls.Find(szName, True).FirstOrDefault()
+    End Function
+
+    ''' <summary>
+    ''' Runs the action on the form's thread and waits up to iTimeOutMs for it; False when it is still
+    ''' running then (a dialog it opened is open). What it throws is thrown here.
+    ''' </summary>
+    Public Function OnUi(ByVal objAction As Action, Optional ByVal iTimeOutMs As Integer = 20000) As Boolean
+        Dim objError As Exception = Nothing
+        Dim objRun As IAsyncResult = Form.BeginInvoke(Sub()
+                                                          Try
+                                                              objAction()
+                                                          Catch ex As TargetInvocationException
+                                                              objError = ex.InnerException
+                                                          Catch ex As Exception
+                                                              objError = ex
+                                                          End Try
+                                                      End Sub)
+        Dim bDone As Boolean = objRun.AsyncWaitHandle.WaitOne(iTimeOutMs)
+        If objError IsNot Nothing Then ExceptionDispatchInfo.Capture(objError).Throw()
+        Return bDone
+    End Function
+
+    ''' <summary>
+    ''' Presses a key of a keyboard (a KeyboardControl.cButton) or keypad (a Keypadkey) as a press
+    ''' reaches it: the control's own press, whose event goes to its form's handler (Keyboard_OnButtonUp,
+    ''' MenuPad_OnButton ...); on the form's thread, as OnUi.
+    ''' </summary>
+    Public Function Press(ByVal objControl As Control, ByVal objKey As Object, Optional ByVal iTimeOutMs As Integer = 20000) As Boolean
+        Dim objPress As MethodInfo = objControl.GetType().GetMethod("PressKey", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim arrArgs As Object() = If(objPress.GetParameters().Length = 3, {objKey, objKey.Col, objKey.Row}, {objKey})
+        Return OnUi(Sub() objPress.Invoke(objControl, arrArgs), iTimeOutMs)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Form.ExitApp(True, frmBase.eExitType.eUser, False)
+        cRecordset.CloseDatabase(True, AppPath)
+        Try
+            Directory.Delete(AppPath, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+
+    ''' <summary>frmBase without its Load event: frmBase_Load's start (splash, LoadThread with the licence) is the fixture's.</summary>
+    Private Class TillForm
+        Inherits frmBase
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        End Sub
+    End Class
+End Class
+
+<CollectionDefinition("Till")>
+Public Class TillCollection
+    Implements ICollectionFixture(Of TillFixture)
+End Class
