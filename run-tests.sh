@@ -1,14 +1,14 @@
 #!/usr/bin/env bash
 # Builds every project in the solution, then runs every test assembly (projects named *.Tests,
-# under a folder named tests) with the xunit console runner under Mono, on an Xvfb display where
-# xvfb-run is installed (the WinForms tests need one). Exits non-zero when a build or a test fails.
+# under a folder named tests) with the xunit console runner under Mono. Exits non-zero when a
+# build or a test fails.
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build PosLink.slnx -nologo -v q
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-xvfb=()
-command -v xvfb-run >/dev/null 2>&1 && xvfb=(xvfb-run -a -s "-screen 0 1280x1024x24")
+# WinForms tests need a display: without one, the runner runs under Xvfb (a screen the till's layout fits).
+xvfb=(); [ -n "${DISPLAY:-}" ] || xvfb=(xvfb-run -a -s "-screen 0 1280x1024x24")
 status=0
 found=0
 log=$(mktemp)
