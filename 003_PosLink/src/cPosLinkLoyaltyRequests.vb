@@ -22,6 +22,7 @@ Public Class cPosLinkLoyaltyRequests
         Me.Password = szPassword
         Me.VersionString = szVersionString
         Me.Proxy = objProxy
+        MakeKey()
     End Sub
 
     ''' <summary>The customer a loyalty card belongs to, with balances and today's spend.</summary>

@@ -39,10 +39,10 @@ Public Class cWebOrdersAPI
         KeepAliveService = objProxy Is Nothing OrElse Not objProxy.m_bDisableKeepAliveOnWebServices
     End Sub
 
-    ''' <summary>The credentials and address this client was made with; another value needs a new client.</summary>
+    ''' <summary>The credentials this client was made with, company:location:terminal:user:password as the engine builds them; another value needs a new client.</summary>
     Public ReadOnly Property CredString As String
         Get
-            Return CompanyCode & "|" & LocationCode & "|" & UserName & "|" & Password & "|" & cGlobalOptions.GetOption.WebOrdersServiceURL
+            Return CompanyCode & ":" & LocationCode & ":" & TerminalNo & ":" & UserName & ":" & Password
         End Get
     End Property
 

@@ -90,14 +90,15 @@ Public Class cWebSocket
     End Function
 
     ''' <summary>
-    ''' The socket address of a handler beside a web service: http(s)://host/dir/service.asmx with
-    ''' "Handler" gives ws(s)://host/dir/Handler.ashx, with szQuery (if any) after it.
+    ''' The socket address of a handler beside a web service, the service's URL taken as its folder
+    ''' as SetupService takes it: http(s)://host/dir with "Handler" gives ws(s)://host/dir/Handler.ashx,
+    ''' with szQuery (if any) after it.
     ''' </summary>
     Public Shared Function ConnectionStringFromURL(ByVal szServiceURL As String, ByVal szHandler As String, ByVal szQuery As String) As String
         Dim objUri As Uri = Nothing
         If Not Uri.TryCreate(EposDatabase.cUtilities.StringtoString(szServiceURL), UriKind.Absolute, objUri) Then Return String.Empty
         Dim szPath As String = objUri.AbsolutePath
-        szPath = szPath.Substring(0, szPath.LastIndexOf("/"c) + 1)
+        If Not szPath.EndsWith("/") Then szPath &= "/"
         Dim szURL As String = If(objUri.Scheme = Uri.UriSchemeHttps, "wss", "ws") & "://" & objUri.Authority & szPath & szHandler & ".ashx"
         If Not String.IsNullOrEmpty(szQuery) Then szURL &= "?" & szQuery
         Return szURL

@@ -2,20 +2,20 @@ Namespace WebOrdersReference
 
     Public Class cAddPaymentResult
 
-        Public m_objError As cWebServiceError
+        Public m_objError As New cWebServiceError
     End Class
 
     Public Class cGetWebOrdersResult
 
         Public m_arrRecs As cWebOrderRec()
-        Public m_objError As cWebServiceError
+        Public m_objError As New cWebServiceError
     End Class
 
     Public Class cPollWebOrdersResult
 
         Public m_arrRecs As cWebOrderRec()
         Public m_iWebOrdersInProgress As Integer
-        Public m_objError As cWebServiceError
+        Public m_objError As New cWebServiceError
     End Class
 
     Public Class cServiceTestResult
@@ -24,7 +24,7 @@ Namespace WebOrdersReference
         Public m_bWebServiceCredentialsValid As Boolean
         Public m_eCompanyError As Global.SoapApis.EposDataImport.eNumErrorStatus
         Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
-        Public m_objError As cWebServiceError
+        Public m_objError As New cWebServiceError
         Public m_szCompanyError As String
         Public m_szLocationError As String
         Public m_szVersion As String
@@ -33,13 +33,13 @@ Namespace WebOrdersReference
     Public Class cUpdateAtStoreStatusResult
 
         Public m_eAcceptStatus As eNumAcceptStatus
-        Public m_objError As cWebServiceError
+        Public m_objError As New cWebServiceError
     End Class
 
     Public Class cUpdateTotalsResult
 
         Public m_eNumAcceptStatus As eNumAcceptStatus
-        Public m_objError As cWebServiceError
+        Public m_objError As New cWebServiceError
     End Class
 
     Public Class cWebOrderAdjustmentRec
