@@ -1,0 +1,86 @@
+''' <summary>Job 12, outside services: the till's web-orders poller against a head office on 127.0.0.1.</summary>
+<Collection("Till")>
+Public Class OutsideServicesTests
+    Private ReadOnly m_objTill As TillFixture
+
+    Public Sub New(ByVal objTill As TillFixture)
+        m_objTill = objTill
+    End Sub
+
+    ''' <summary>
+    ''' With the web orders URL set, the engine's poller asks for new orders, keeps the order it is
+    ''' given and tells the service it has it; the status answer carries no error object.
+    ''' </summary>
+    <Fact>
+    Public Sub PolledWebOrderIsKeptAndMarkedPickedOnTill()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim objTcp As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        objTcp.Start()
+        Dim szURL As String = "http://127.0.0.1:" & CType(objTcp.LocalEndpoint, System.Net.IPEndPoint).Port & "/weborders/"
+        objTcp.Stop()
+        Dim objServer As New System.Net.HttpListener
+        objServer.Prefixes.Add(szURL)
+        objServer.Start()
+        Dim objThread As New Thread(
+            Sub()
+                While objServer.IsListening
+                    Try
+                        Dim c As System.Net.HttpListenerContext = objServer.GetContext()
+                        Dim szAction As String = (c.Request.Headers("SOAPAction") & "").Trim(""""c)
+                        szAction = szAction.Substring(szAction.LastIndexOf("/"c) + 1)
+                        Dim szBody As String = New StreamReader(c.Request.InputStream).ReadToEnd()
+                        arrCalls.Enqueue(c.Request.Url.AbsolutePath & " " & szAction & " " & szBody)
+                        Dim szAnswer As String = """token-12"""
+                        If szAction = "PollWebOrders" Then
+                            szAnswer = "<m_arrRecs><cWebOrderRec><m_lOrderNo>501</m_lOrderNo><m_lCustomerID>77</m_lCustomerID><m_eNumOrderStatus>New_Order</m_eNumOrderStatus>" &
+                                       "<m_eNumOrderType>eCollect</m_eNumOrderType><m_dtDeliveryDate>2030-01-01T12:00:00</m_dtDeliveryDate></cWebOrderRec></m_arrRecs>"
+                        ElseIf szAction = "UpdateWebOrdersStatus" Then
+                            szAnswer = "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>"
+                        End If
+                        If szAction.Length > 0 Then
+                            szAnswer = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""http://webordersapi.example/""><" &
+                                       szAction & "Result>" & szAnswer & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
+                        End If
+                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
+                        c.Response.ContentType = If(szAction.Length > 0, "text/xml; charset=utf-8", "application/json")
+                        c.Response.StatusCode = If(c.Request.HttpMethod = "POST", 200, 404)
+                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
+                        c.Response.Close()
+                    Catch ex As Exception
+                    End Try
+                End While
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.WebServiceUserName = "till" : objOptions.WebServicePassword = "pw"
+            objOptions.WebOrdersAPIWebServiceTimeout = 10
+            ' Poll terminal 0: the master polls, and this till is made the master for the test.
+            objOptions.WebOrdersPollTerminal = 0
+            gblOptions.cThisECR.IsMaster = True
+            objOptions.WebOrdersPollType = cOptionsRec.eWebOrdersType.eCollection
+            objOptions.WebOrdersServiceURL = szURL
+
+            Dim dtUntil As Date = Now.AddSeconds(60)
+            Dim iStatus As Integer = -1
+            Do While Now < dtUntil AndAlso iStatus <> SoapApis.WebOrdersReference.eOrderStatus.Picked_On_Till
+                Thread.Sleep(500)
+                Dim objHead As New cRecordset
+                If objHead.Open("Select OrderStatus From WebOrdersHeader Where OrderNo=501 And Customer=77", True) AndAlso Not objHead.EOF Then iStatus = objHead.IntValue("OrderStatus")
+                objHead.Close()
+            Loop
+
+            Assert.Equal(SoapApis.WebOrdersReference.eOrderStatus.Picked_On_Till, CType(iStatus, SoapApis.WebOrdersReference.eOrderStatus))
+            Assert.Contains(arrCalls, Function(s) s.StartsWith("/weborders/WebOrdersAPI.asmx PollWebOrders ") AndAlso s.Contains("<sLocation>L1</sLocation>") AndAlso
+                                          s.Contains("<iTerminalNo>" & gblOptions.cThisECR.EcrNo & "</iTerminalNo>") AndAlso s.Contains("<szToken>token-12</szToken>"))
+            Assert.Contains(arrCalls, Function(s) s.Contains(" SetOrdersPolled ") AndAlso s.Contains("<szIDNos>501</szIDNos>"))
+            Assert.Contains(arrCalls, Function(s) s.Contains(" UpdateWebOrdersStatus ") AndAlso s.Contains("<lOrderNo>501</lOrderNo>") AndAlso s.Contains(">Picked_On_Till<"))
+        Finally
+            objOptions.WebOrdersPollType = cOptionsRec.eWebOrdersType.eNone
+            gblOptions.cThisECR.IsMaster = False
+            objOptions.WebOrdersServiceURL = String.Empty
+            objServer.Close()
+        End Try
+    End Sub
+End Class
