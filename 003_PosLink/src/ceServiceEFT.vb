@@ -268,6 +268,8 @@ Public Class ceServiceEFT
     Private m_objPrompt As EftPromptArgs
     Private m_objPrint As EftPrintArgs
     Private m_eWaiting As eWaiting
+    ''' <summary>How long a read waits for the terminal before the link counts as lost.</summary>
+    Private Const READ_TIMEOUT_SECONDS As Integer = 30
 
     ''' <summary>What the terminal waits on the clerk for, so ActionButton knows what a key means.</summary>
     Private Enum eWaiting
@@ -293,6 +295,7 @@ Public Class ceServiceEFT
                 m_objTcp = New Net.Sockets.TcpClient(szAddress, iPort)
                 objStream = m_objTcp.GetStream
             End If
+            objStream.ReadTimeout = READ_TIMEOUT_SECONDS * 1000
             m_objReader = New IO.StreamReader(objStream)
             m_objWriter = New IO.StreamWriter(objStream) With {.AutoFlush = True, .NewLine = vbLf}
         Catch ex As Exception
@@ -304,7 +307,8 @@ Public Class ceServiceEFT
         Return objResult
     End Function
 
-    Private Sub Close()
+    ''' <summary>Closes the link to the terminal (the form's CloseThreads does when the transaction ends).</summary>
+    Public Sub Close()
         If m_objTcp IsNot Nothing Then m_objTcp.Close()
         If m_objPort IsNot Nothing Then m_objPort.Close()
         m_objTcp = Nothing
@@ -319,7 +323,7 @@ Public Class ceServiceEFT
         End Try
     End Sub
 
-    ''' <summary>The terminal's next message as its fields, or Nothing when the link is gone.</summary>
+    ''' <summary>The terminal's next message as its fields, or Nothing when the link is gone or the terminal answered nothing in time.</summary>
     Private Function ReadMessage() As String()
         Try
             Dim szLine As String = m_objReader.ReadLine()

@@ -2,9 +2,10 @@
 ''' Assigns the fingers of one clerk on the biometric reader.
 ''' </summary>
 ''' <remarks>
-''' One row a finger. Add New reads the selected finger on the reader and saves its template under
-''' BioTemplates as clerk-finger-Template.bin; Delete marks the selected finger's template to be
-''' removed. OK hands the changes to the caller through GetItems, which sends them on.
+''' One row a finger. Add New puts the reader in enrolment mode, reads the selected finger and saves
+''' its template under BioTemplates as clerk-finger-Template.dat (.bin on a V1 reader); Delete marks
+''' the selected finger's template to be removed. OK hands the changes to the caller through
+''' GetItems, which sends them on and opens the reader for sign-on again.
 ''' </remarks>
 Partial Public Class frmAllocateBioMetricDevice
     Private m_lClerk As Long
@@ -47,8 +48,12 @@ Partial Public Class frmAllocateBioMetricDevice
         Return m_hashItems
     End Function
 
+    ''' <summary>
+    ''' The finger's template file, named as LoadTemplates reads it: a V2 reader's template is
+    ''' encrypted XML (.dat), a V1 reader's the template's own bytes (.bin).
+    ''' </summary>
     Private Function TemplateFile(ByVal lFinger As Long) As String
-        Return gblOptions.szAppPath & "BioTemplates\" & m_lClerk & "-" & lFinger & "-Template.bin"
+        Return gblOptions.szAppPath & "BioTemplates\" & m_lClerk & "-" & lFinger & "-Template" & If(cBioMetric.Version = cBioMetric.eBioVersion.eV1, ".bin", ".dat")
     End Function
 
     Private Function StatusText(ByVal lFinger As Long) As String
@@ -86,7 +91,9 @@ Partial Public Class frmAllocateBioMetricDevice
     End Sub
 
     ''' <summary>
-    ''' Starts reading the selected finger; the timer waits for the reader's template.
+    ''' Starts reading the selected finger; the timer waits for the reader's template. The first
+    ''' reading opens the reader in enrolment mode (so the reopen after the form opens it for
+    ''' sign-on again); a later one starts the enrolment afresh.
     ''' </summary>
     Private Sub frmAllocateBioMetricDevice_OnAddNewPressed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.OnAddNewPressed
         If m_tmrEnrol.Enabled Then Exit Sub
@@ -95,7 +102,12 @@ Partial Public Class frmAllocateBioMetricDevice
             Title = EposDatabase.cUsrTxt.Txt("Select A Finger")
             Exit Sub
         End If
-        Dim objResult As cBioMetric.cBioMetricResult = cBioMetric.StartReadEnrolment(gblOptions.szAppPath)
+        Dim objResult As cBioMetric.cBioMetricResult
+        If cBioMetric.OpenMode = cBioMetric.eOpenMode.eOpenEnrollment Then
+            objResult = cBioMetric.StartReadEnrolment(gblOptions.szAppPath)
+        Else
+            objResult = cBioMetric.Open(cBioMetric.eOpenMode.eOpenEnrollment, gblOptions.szAppPath, cBioMetric.Version)
+        End If
         If objResult.m_bOK Then
             m_lEnrolFinger = lFinger
             m_dtEnrolStarted = Date.Now

@@ -457,6 +457,8 @@ Partial Public Class frmBase
             m_ProcessKeys.StartBatteryMonitor(m_objLowThreadPriority)
             m_ProcessKeys.StartWIFIMonitor(m_objLowThreadPriority)
         End If
+        ' The fingerprint reader, when this till has one set up (the splash shows how it opened).
+        m_ProcessKeys.OpenBioMetrics(True, SplashLabel())
         m_ProcessKeys.LoadComplete()
         SendOffLineTransactions()
 

@@ -268,7 +268,7 @@ Partial Public Class frmChipAndPinProcess
     ''' <summary>
     ''' Ends the form's links to the terminal: the Ocius, WorldPay and Sagem connections and their
     ''' watchers, the PayScence and EFTConnect listeners, the Verifone Point polling, the Adyen
-    ''' notifications and the serial port. Safe to call more than once.
+    ''' notifications, the eService link and the serial port. Safe to call more than once.
     ''' </summary>
     Private Sub CloseThreads()
         cLog.Log(m_szAppPath, m_eLogID, "In CloseThreads")
@@ -283,6 +283,7 @@ Partial Public Class frmChipAndPinProcess
         If m_objVerifonePoint IsNot Nothing Then m_objVerifonePoint.Polling = False
         If m_objVerifonePointSecond IsNot Nothing Then m_objVerifonePointSecond.Polling = False
         CloseAdyen()
+        If m_objeServiceTransaction IsNot Nothing Then m_objeServiceTransaction.Close()
         CloseSerialPort()
     End Sub
 

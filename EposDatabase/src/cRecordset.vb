@@ -475,7 +475,10 @@ Public Class cRecordset
         End Get
     End Property
 
-    ''' <summary>A column of the current row (with any value set since AddNew/Edit); setting it is SetFields.</summary>
+    ''' <summary>
+    ''' A column of the current row (with any value set since AddNew/Edit); setting it is SetFields.
+    ''' With no current row (none found, or past the last) it is Nothing, which reads as 0 or empty.
+    ''' </summary>
     Public Property Fields(ByVal szField As String) As Object
         Get
             Dim objValue As Object = Nothing
@@ -484,10 +487,11 @@ Public Class cRecordset
             End If
             If m_bAdding Then Return DBNull.Value
             Dim iCol As Integer = ColumnIndex(szField, False)
-            If iCol < 0 OrElse m_iRow >= m_arrRows.Count Then
-                If iCol < 0 Then SetError("No column " & szField)
+            If iCol < 0 Then
+                SetError("No column " & szField)
                 Return DBNull.Value
             End If
+            If m_iRow >= m_arrRows.Count Then Return Nothing
             Dim arrRow() As Object = m_arrRows(m_iRow)
             If iCol >= arrRow.Length OrElse arrRow(iCol) Is Nothing Then Return DBNull.Value
             Return arrRow(iCol)

@@ -10,7 +10,8 @@ Public Class NewBioMetricV2Tests
         Dim objBio As New cNewBioMetricV2
         CloseAtEnd(AddressOf objBio.Close)
         AddHandler objBio.UpdateStatus, Sub(sender, e) lstMessages.Add(e.Message)
-        Assert.True(objBio.InitReader(m_szAppPath, 1, cNewBioMetricV2.eOpenMode.eOpenEnrollment, False).m_bOK)
+        ' Beeps on, as the till opens the reader unless its terminal turns them off.
+        Assert.True(objBio.InitReader(m_szAppPath, 1, cNewBioMetricV2.eOpenMode.eOpenEnrollment, True).m_bOK)
         Assert.True(objBio.StartCapture().m_bOK)
         Return objBio
     End Function
