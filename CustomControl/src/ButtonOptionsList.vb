@@ -441,7 +441,7 @@ Public Class ButtonOptionsList
                           objText As New SolidBrush(If(TypeOf objSection.TextColor Is Color, CType(objSection.TextColor, Color), Color.Black))
                         g.FillRectangle(objBrush, objPair.Value)
                         If objSection Is m_objMarkedSection Then g.DrawRectangle(New Pen(HilightForeColour, 3), objPair.Value)
-                        g.DrawString(CStr(If(objSection.GroupTitle, String.Empty)), cFonts.GetFont(DefaultFontName, DefaultFontSize, If(objSection.m_bFontBold, FontStyle.Bold, FontStyle.Regular)),
+                        g.DrawString(CStr(If(objSection.GroupTitle, String.Empty)), cFonts.SharedFont(DefaultFontName, DefaultFontSize, If(objSection.m_bFontBold, FontStyle.Bold, FontStyle.Regular)),
                                      objText, objPair.Value, objFormat)
                     End Using
                     Continue For
@@ -461,7 +461,7 @@ Public Class ButtonOptionsList
                         DrawImageScale(objButton.ButtonImage, New Rectangle(objTextRect.Left, objTextRect.Top, objTextRect.Height, objTextRect.Height), g)
                         objTextRect = New Rectangle(objTextRect.Left + objTextRect.Height, objTextRect.Top, Math.Max(1, objTextRect.Width - objTextRect.Height), objTextRect.Height)
                     End If
-                    Dim objFont As Font = cFonts.GetFont(If(String.IsNullOrEmpty(objButton.m_szFontName), DefaultFontName, objButton.m_szFontName),
+                    Dim objFont As Font = cFonts.SharedFont(If(String.IsNullOrEmpty(objButton.m_szFontName), DefaultFontName, objButton.m_szFontName),
                                                          If(objButton.m_iFontSize > 0, objButton.m_iFontSize, DefaultFontSize), If(objButton.m_bFontBold, FontStyle.Bold, FontStyle.Regular))
                     g.DrawString(CStr(If(objButton.KeyText, String.Empty)), objFont, objText, objTextRect, objFormat)
                 End Using

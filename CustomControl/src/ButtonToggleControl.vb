@@ -69,7 +69,7 @@ Public Class ButtonToggleControl
     Protected Overrides Sub DrawControl(ByVal g As Graphics)
         g.Clear(If(Me.BackColor.A = 0, If(Me.Parent Is Nothing, SystemColors.Control, Me.Parent.BackColor), Me.BackColor))
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-        Dim objFont As Font = If(String.IsNullOrEmpty(FontName), Me.Font, cFonts.GetFont(FontName, If(FontSize > 0, FontSize, Me.Font.Size), FontStyle))
+        Dim objFont As Font = If(String.IsNullOrEmpty(FontName), Me.Font, cFonts.SharedFont(FontName, If(FontSize > 0, FontSize, Me.Font.Size), FontStyle))
         Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}, objText As New SolidBrush(Me.ForeColor)
             For iIndex As Integer = 0 To m_arrButtons.Count - 1
                 Dim objItem As cButtonToggleItem = m_arrButtons(iIndex)

@@ -544,7 +544,7 @@ Public Class CustomJournal
 
     ''' <summary>The size of one character of the journal's font at fSize (-1: the journal's size) and style.</summary>
     Public Function GetCharHeightSize(ByVal fSize As Single, ByVal eStyle As FontStyle) As SizeF
-        Dim objFont As Font = cFonts.GetFont(Me.Font.Name, If(fSize > 0, fSize, Me.Font.Size), eStyle)
+        Dim objFont As Font = cFonts.SharedFont(Me.Font.Name, If(fSize > 0, fSize, Me.Font.Size), eStyle)
         Using objGraphics As Graphics = Me.CreateGraphics()
             Return objGraphics.MeasureString("X", objFont)
         End Using
@@ -663,14 +663,14 @@ Public Class CustomJournal
                     g.FillRectangle(objBrush, objHeader)
                     If ShowTransactionSelector Then
                         ' The keys that move to the bill before and after, at either end of the header.
-                        Dim objKeyFont As Font = cFonts.GetFont(Me.Font.Name, Me.Font.Size, FontStyle.Bold)
+                        Dim objKeyFont As Font = cFonts.SharedFont(Me.Font.Name, Me.Font.Size, FontStyle.Bold)
                         objFormat.Alignment = StringAlignment.Center
                         g.DrawString("<", objKeyFont, objHeaderText, New Rectangle(0, 0, HeaderSize, HeaderSize), objFormat)
                         g.DrawString(">", objKeyFont, objHeaderText, New Rectangle(iWidth - HeaderSize, 0, HeaderSize, HeaderSize), objFormat)
                         objFormat.Alignment = StringAlignment.Near
                         objHeader = New Rectangle(HeaderSize, 0, Math.Max(1, iWidth - 2 * HeaderSize), HeaderSize)
                     End If
-                    Dim objFont As Font = cFonts.GetFont(If(HeaderFontName, Me.Font.Name), If(HeaderFontSize > 0, HeaderFontSize, Me.Font.Size), HeaderFontStyle)
+                    Dim objFont As Font = cFonts.SharedFont(If(HeaderFontName, Me.Font.Name), If(HeaderFontSize > 0, HeaderFontSize, Me.Font.Size), HeaderFontStyle)
                     Dim szLeft As String = String.Join(" ", {If(Training, TrainingTransactionText, String.Empty), ModeText, TransactionName, SeatingArea}.Where(Function(s) Not String.IsNullOrEmpty(s)))
                     If szLeft.Length = 0 AndAlso m_arrItems.Count = 0 Then szLeft = NoTransactionText
                     Dim szRight As String = String.Join(" ", {TableText, TabText, If(m_lBillNo > 0, BillText & " " & m_lBillNo, String.Empty), CoversText}.Where(Function(s) Not String.IsNullOrEmpty(s)))
@@ -698,7 +698,7 @@ Public Class CustomJournal
                 End If
                 Dim objFore As Color = ToColour(objItem.FontColour, JournalTextColour)
                 If objItem.SentToKPKV Then objFore = ToColour(SentToKPColour, objFore)
-                Dim objFont As Font = cFonts.GetFont(If(String.IsNullOrEmpty(objItem.FontName), Me.Font.Name, objItem.FontName),
+                Dim objFont As Font = cFonts.SharedFont(If(String.IsNullOrEmpty(objItem.FontName), Me.Font.Name, objItem.FontName),
                                                      If(objItem.FontSize > 0, objItem.FontSize, Me.Font.Size),
                                                      If(objItem.ErrorCorrected, FontStyle.Strikeout, If(objItem.ItemHeld, FontStyle.Italic, FontStyle.Regular)))
                 Using objBrush As New SolidBrush(objFore)
@@ -718,7 +718,7 @@ Public Class CustomJournal
             Next
             ' Footer: the message, the sub total (as change or short when so set) and the other currency's.
             Dim iTop As Integer = objArea.Bottom
-            Dim objBold As Font = cFonts.GetFont(Me.Font.Name, If(SubTotalFontSize > 0, SubTotalFontSize, Me.Font.Size), FontStyle.Bold)
+            Dim objBold As Font = cFonts.SharedFont(Me.Font.Name, If(SubTotalFontSize > 0, SubTotalFontSize, Me.Font.Size), FontStyle.Bold)
             If m_szMessage.Length > 0 Then
                 If m_bFlashOn Then
                     objFormat.Alignment = StringAlignment.Center

@@ -26,7 +26,7 @@ Public Class DigiView
         MyBase.OnPaint(e)
         Dim szText As String = If(Me.Text, String.Empty)
         Dim sWidth As Single = CSng(Me.ClientSize.Width / m_iDigits)
-        Dim objFont As Font = cFonts.GetFont("Courier New", Math.Max(6, Math.Min(Me.ClientSize.Height * 0.6F, sWidth * 1.2F)), FontStyle.Bold)
+        Dim objFont As Font = cFonts.SharedFont("Courier New", Math.Max(6, Math.Min(Me.ClientSize.Height * 0.6F, sWidth * 1.2F)), FontStyle.Bold)
         e.Graphics.Clear(Color.Black)
         Using objOff As New SolidBrush(Color.FromArgb(24, 48, 24)), objOn As New SolidBrush(Color.Lime),
               objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}

@@ -1295,7 +1295,7 @@ Public Class KeyboardControl
         Dim szName As String = If(objKey.FontName Is Nothing, DefaultFontName, CStr(objKey.FontName))
         Dim sSize As Single = If(objKey.FontSize Is Nothing, DefaultFontSize, CSng(objKey.FontSize))
         Dim eStyle As FontStyle = If(objKey.FontStyle Is Nothing, DefaultFontStyle, CType(CInt(objKey.FontStyle), FontStyle))
-        Return cFonts.GetFont(szName, If(sSize > 0, sSize, Me.Font.Size), eStyle)
+        Return cFonts.SharedFont(szName, If(sSize > 0, sSize, Me.Font.Size), eStyle)
     End Function
 
     Private Shared Function ToColour(ByVal objValue As Object, ByVal objDefault As Color) As Color
@@ -1349,7 +1349,7 @@ Public Class KeyboardControl
         Using objBrush As New SolidBrush(HeaderBackColour), objText As New SolidBrush(HeaderTextColour),
               objFormat As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
             g.FillRectangle(objBrush, objHeader)
-            Dim objFont As Font = cFonts.GetFont(HeaderFontName, If(HeaderFontSize > 0, HeaderFontSize, Me.Font.Size), HeaderFontStyle)
+            Dim objFont As Font = cFonts.SharedFont(HeaderFontName, If(HeaderFontSize > 0, HeaderFontSize, Me.Font.Size), HeaderFontStyle)
             Dim iLeft As Integer = 2
             Dim objImage As Image = TryCast(HeaderBitMapImage, Image)
             If objImage IsNot Nothing Then
@@ -1422,7 +1422,7 @@ Public Class KeyboardControl
                     objFormat.Alignment = StringAlignment.Center
             End Select
             g.DrawString(objKey.KeyText, KeyFont(objKey), objText, objTextRect, objFormat)
-            Dim objSmall As Font = cFonts.GetFont(Me.Font.Name, Math.Max(6, Me.Font.Size - 1), FontStyle.Bold)
+            Dim objSmall As Font = cFonts.SharedFont(Me.Font.Name, Math.Max(6, Me.Font.Size - 1), FontStyle.Bold)
             If objStock IsNot Nothing Then
                 objFormat.Alignment = StringAlignment.Near : objFormat.LineAlignment = StringAlignment.Near
                 g.DrawString(objStock.m_dQty.ToString("0.##"), objSmall, objText, objRect, objFormat)
@@ -1438,7 +1438,7 @@ Public Class KeyboardControl
             Dim objBadge As New Rectangle(objRect.Right - iSize - 1, objRect.Top + 1, iSize, iSize)
             g.FillEllipse(Brushes.Red, objBadge)
             Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
-                g.DrawString(CStr(objKey.m_iNotificationQty), cFonts.GetFont(Me.Font.Name, Math.Max(6, iSize / 2.5F), FontStyle.Bold), Brushes.White, objBadge, objFormat)
+                g.DrawString(CStr(objKey.m_iNotificationQty), cFonts.SharedFont(Me.Font.Name, Math.Max(6, iSize / 2.5F), FontStyle.Bold), Brushes.White, objBadge, objFormat)
             End Using
         End If
     End Sub

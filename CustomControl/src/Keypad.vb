@@ -491,8 +491,8 @@ Public Class Keypad
     Protected Overrides Sub DrawControl(ByVal g As Graphics)
         g.Clear(If(Me.BackColor.A = 0, SystemColors.Control, Me.BackColor))
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
-        Dim objFont As Font = cFonts.GetFont(If(FontName, Me.Font.Name), If(FontSize > 0, FontSize, Me.Font.Size), FontStyle)
-        Dim objSmall As Font = cFonts.GetFont(objFont.Name, Math.Max(6, objFont.Size * 0.6F), FontStyle.Regular)
+        Dim objFont As Font = cFonts.SharedFont(If(FontName, Me.Font.Name), If(FontSize > 0, FontSize, Me.Font.Size), FontStyle)
+        Dim objSmall As Font = cFonts.SharedFont(objFont.Name, Math.Max(6, objFont.Size * 0.6F), FontStyle.Regular)
         Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
             For Each objKey As Keypadkey In m_objKeys.Values
                 If Not objKey.Visible Then Continue For

@@ -228,7 +228,7 @@ Public Class ReceiptDesign
                 Dim szText As String = If(objItem.Text Is Nothing, String.Empty, CStr(objItem.Text))
                 If szText.Length = 0 AndAlso objItem.FieldType IsNot Nothing Then szText = [Enum].GetName(GetType(eFieldType), CInt(objItem.FieldType))
                 Dim eStyle As FontStyle = If(objItem.FontStyle Is Nothing, FontStyle.Regular, CType(CInt(objItem.FontStyle), FontStyle))
-                g.DrawString(szText, cFonts.GetFont(Me.Font.Name, Me.Font.Size, eStyle), If(objItem Is m_objSelected, SystemBrushes.HighlightText, Brushes.Black), objRect, objFormat)
+                g.DrawString(szText, cFonts.SharedFont(Me.Font.Name, Me.Font.Size, eStyle), If(objItem Is m_objSelected, SystemBrushes.HighlightText, Brushes.Black), objRect, objFormat)
             Next
         End Using
     End Sub

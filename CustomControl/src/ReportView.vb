@@ -33,7 +33,7 @@ Public Class ReportView
 
     ''' <summary>The width the text takes in the report font (fFontSize -1 = the control's font size).</summary>
     Public Function GetCharWidth(ByVal szText As String, Optional ByVal fFontSize As Single = -1, Optional ByVal objFontStyle As FontStyle = FontStyle.Regular) As Single
-        Dim objFont As Font = cFonts.GetFont(Me.Font.Name, If(fFontSize <= 0, Me.Font.Size, fFontSize), objFontStyle)
+        Dim objFont As Font = cFonts.SharedFont(Me.Font.Name, If(fFontSize <= 0, Me.Font.Size, fFontSize), objFontStyle)
         Using objGraphics As Graphics = Me.CreateGraphics()
             Return objGraphics.MeasureString(If(szText, String.Empty), objFont).Width
         End Using
@@ -209,7 +209,7 @@ Public Class ReportView
 
     Private Function LineFont(ByVal objLine As ReportViewLine, ByVal objCol As ReportViewCol) As Font
         Dim objBase As Font = If(objCol IsNot Nothing AndAlso objCol.Font IsNot Nothing, objCol.Font, Me.Font)
-        Return cFonts.GetFont(If(objLine.FontName.Length > 0, objLine.FontName, objBase.Name), If(objLine.FontSize > 0, objLine.FontSize, objBase.Size),
+        Return cFonts.SharedFont(If(objLine.FontName.Length > 0, objLine.FontName, objBase.Name), If(objLine.FontSize > 0, objLine.FontSize, objBase.Size),
                               objLine.FontStyle Or If(objCol IsNot Nothing AndAlso objCol.FontBold, FontStyle.Bold, FontStyle.Regular))
     End Function
 

@@ -9,7 +9,7 @@ Public Class ReportViewCol
         Me.Left = sLeft
         Me.Width = sWidth
         Me.StringAlignment = eAlign
-        Me.Font = cFonts.GetFont(szFontName, fFontSize, FontStyle.Regular)
+        Me.Font = cFonts.SharedFont(szFontName, fFontSize, FontStyle.Regular)
     End Sub
 
     Public Property Left As Single
@@ -23,7 +23,7 @@ Public Class ReportViewCol
         End Get
         Set(ByVal value As Boolean)
             Dim eStyle As FontStyle = If(value, Font.Style Or FontStyle.Bold, Font.Style And Not FontStyle.Bold)
-            Font = cFonts.GetFont(Font.Name, Font.Size, eStyle)
+            Font = cFonts.SharedFont(Font.Name, Font.Size, eStyle)
         End Set
     End Property
 End Class

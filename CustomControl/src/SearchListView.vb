@@ -11,7 +11,7 @@ Public Class SearchListView
         End Get
         Set(ByVal value As String)
             m_szFontName = value
-            Me.Font = cFonts.GetFont(m_szFontName, m_fFontSize, m_eFontStyle)
+            Me.Font = cFonts.SharedFont(m_szFontName, m_fFontSize, m_eFontStyle)
         End Set
     End Property
 
@@ -21,7 +21,7 @@ Public Class SearchListView
         End Get
         Set(ByVal value As Single)
             m_fFontSize = value
-            Me.Font = cFonts.GetFont(m_szFontName, m_fFontSize, m_eFontStyle)
+            Me.Font = cFonts.SharedFont(m_szFontName, m_fFontSize, m_eFontStyle)
         End Set
     End Property
 
@@ -31,7 +31,7 @@ Public Class SearchListView
         End Get
         Set(ByVal value As FontStyle)
             m_eFontStyle = value
-            Me.Font = cFonts.GetFont(m_szFontName, m_fFontSize, m_eFontStyle)
+            Me.Font = cFonts.SharedFont(m_szFontName, m_fFontSize, m_eFontStyle)
         End Set
     End Property
 

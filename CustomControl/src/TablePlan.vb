@@ -464,7 +464,7 @@ Public Class TablePlan
             Next
         End If
         Dim objScale As SizeF = PlanScale()
-        Dim objFont As Font = cFonts.GetFont(If(TableFontName, Me.Font.Name), If(TableFontSize > 0, TableFontSize, Me.Font.Size), TableFontStyle)
+        Dim objFont As Font = cFonts.SharedFont(If(TableFontName, Me.Font.Name), If(TableFontSize > 0, TableFontSize, Me.Font.Size), TableFontStyle)
         Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
             For Each objTable As TablePlanDetRec In m_arrTables
                 If objTable.m_lLevelNo <> m_iCurrentLevel OrElse objTable.m_bIsSeat Then Continue For

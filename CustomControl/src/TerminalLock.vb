@@ -65,7 +65,7 @@ Public Class TerminalLock
         Me.BackColor = objBackColour1
         m_lblValue.BackColor = objBackColour2
         m_lblTitle.ForeColor = objTextColour
-        m_lblTitle.Font = cFonts.GetFont(szFontName, If(PromptFontSize > 0, PromptFontSize, sFontSize), FontStyle.Bold)
+        m_lblTitle.Font = cFonts.SharedFont(szFontName, If(PromptFontSize > 0, PromptFontSize, sFontSize), FontStyle.Bold)
         m_lblValue.BorderStyle = If(bBevel, BorderStyle.Fixed3D, BorderStyle.FixedSingle)
         m_objKeypad.InitStandardLayoutWithBkSpace(m_lblValue, objButtonColour, objButtonTextColour, False, eTheme, szFontName, sFontSize, eFontStyle, False)
         m_objKeypad.Password = Password

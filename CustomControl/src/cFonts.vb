@@ -15,8 +15,17 @@ Public Class cFonts
         End Get
     End Property
 
-    ''' <summary>One shared Font per face, size and style, so that screens do not create a font each paint.</summary>
+    ''' <summary>
+    ''' A font of the face, size and style that is the caller's own: the till's screens dispose the
+    ''' fonts they are given (a popup its prompt font, a key layout its measuring font), so each gets a
+    ''' copy of the shared one.
+    ''' </summary>
     Public Shared Function GetFont(ByVal szName As String, ByVal fSize As Single, ByVal eStyle As FontStyle) As Font
+        Return CType(SharedFont(szName, fSize, eStyle).Clone(), Font)
+    End Function
+
+    ''' <summary>One shared Font per face, size and style, so that the controls do not create a font each paint; never disposed.</summary>
+    Friend Shared Function SharedFont(ByVal szName As String, ByVal fSize As Single, ByVal eStyle As FontStyle) As Font
         If String.IsNullOrEmpty(szName) Then szName = DefaultFontName
         If fSize <= 0 Then fSize = DefaultFontSize
         Dim szKey As String = szName & "|" & fSize.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & CInt(eStyle)
@@ -37,7 +46,7 @@ Public Class cFonts
     ''' <summary>Gives the control and every control on it the default face, keeping each one's size and style.</summary>
     Public Shared Sub SetAllDefaultFont(ByVal objControl As Control)
         If objControl Is Nothing Then Exit Sub
-        objControl.Font = GetFont(DefaultFontName, objControl.Font.Size, objControl.Font.Style)
+        objControl.Font = SharedFont(DefaultFontName, objControl.Font.Size, objControl.Font.Style)
         For Each objChild As Control In objControl.Controls
             SetAllDefaultFont(objChild)
         Next

@@ -37,7 +37,7 @@ Public Class frmPopupKeyboard
         Me.ClientSize = New Size(820, 440)
         Me.BackColor = objBackColour1
         Me.ForeColor = objTextColour
-        Me.Font = cFonts.GetFont(cFonts.DefaultFontName, 12, FontStyle.Bold)
+        Me.Font = cFonts.SharedFont(cFonts.DefaultFontName, 12, FontStyle.Bold)
 
         m_lblTitle.SetBounds(10, 8, 800, 28)
         m_lblTitle.BackColor = objBackColour2

@@ -51,7 +51,7 @@ Public Class frmRearScreen
     ''' <summary>Shows the journal's lines in its colours and font, at iFontSize (0: the journal's size).</summary>
     Public Sub InitJournalFonts(ByVal objJournal As CustomJournal, ByVal iFontSize As Integer)
         If objJournal Is Nothing Then Exit Sub
-        m_objJournalFont = cFonts.GetFont(objJournal.Font.Name, If(iFontSize > 0, iFontSize, objJournal.Font.Size), objJournal.Font.Style)
+        m_objJournalFont = cFonts.SharedFont(objJournal.Font.Name, If(iFontSize > 0, iFontSize, objJournal.Font.Size), objJournal.Font.Style)
         Me.BackColor = objJournal.BackGroundColour
         m_objTextColour = objJournal.JournalTextColour
         SafeInvalidate()
@@ -170,11 +170,11 @@ Public Class frmRearScreen
         Using objBrush As New SolidBrush(m_objTextColour)
             If Not m_bClerkOn AndAlso m_arrLines.Count = 0 Then
                 Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
-                    g.DrawString("Closed", cFonts.GetFont(objFont.Name, objFont.Size * 3, FontStyle.Bold), objBrush, New RectangleF(0, 0, iWidth, Me.ClientSize.Height), objFormat)
+                    g.DrawString("Closed", cFonts.SharedFont(objFont.Name, objFont.Size * 3, FontStyle.Bold), objBrush, New RectangleF(0, 0, iWidth, Me.ClientSize.Height), objFormat)
                 End Using
             End If
             Dim iLineHeight As Integer = CInt(objFont.GetHeight(g)) + 4
-            Dim objBig As Font = cFonts.GetFont(objFont.Name, objFont.Size * 2, FontStyle.Bold)
+            Dim objBig As Font = cFonts.SharedFont(objFont.Name, objFont.Size * 2, FontStyle.Bold)
             Dim iBottom As Integer = Me.ClientSize.Height - 2 * CInt(objBig.GetHeight(g)) - 8
             Dim iShown As Integer = Math.Max(0, iBottom \ iLineHeight)
             Dim iFirst As Integer = Math.Max(0, m_arrLines.Count - iShown)
@@ -182,12 +182,12 @@ Public Class frmRearScreen
                 DrawLine(g, m_arrLines(iLine), objFont, objBrush, New RectangleF(4, (iLine - iFirst) * iLineHeight, iWidth - 8, iLineHeight))
             Next
             Dim iBigHeight As Integer = CInt(objBig.GetHeight(g)) + 4
-            DrawLine(g, m_szLine1, cFonts.GetFont(objFont.Name, objFont.Size * 1.5F, FontStyle.Regular), objBrush, New RectangleF(4, iBottom, iWidth - 8, iBigHeight))
-            DrawLine(g, m_szLine2, If(m_bLine2Total, objBig, cFonts.GetFont(objFont.Name, objFont.Size * 1.5F, FontStyle.Regular)), objBrush,
+            DrawLine(g, m_szLine1, cFonts.SharedFont(objFont.Name, objFont.Size * 1.5F, FontStyle.Regular), objBrush, New RectangleF(4, iBottom, iWidth - 8, iBigHeight))
+            DrawLine(g, m_szLine2, If(m_bLine2Total, objBig, cFonts.SharedFont(objFont.Name, objFont.Size * 1.5F, FontStyle.Regular)), objBrush,
                      New RectangleF(4, iBottom + iBigHeight, iWidth - 8, iBigHeight))
             If iUpSellWidth > 0 Then
-                Dim objTitle As Font = cFonts.GetFont(objFont.Name, If(m_iTitleFontSize > 0, m_iTitleFontSize, objFont.Size * 1.5F), FontStyle.Bold)
-                Dim objItem As Font = cFonts.GetFont(objFont.Name, If(m_iItemFontSize > 0, m_iItemFontSize, objFont.Size), FontStyle.Regular)
+                Dim objTitle As Font = cFonts.SharedFont(objFont.Name, If(m_iTitleFontSize > 0, m_iTitleFontSize, objFont.Size * 1.5F), FontStyle.Bold)
+                Dim objItem As Font = cFonts.SharedFont(objFont.Name, If(m_iItemFontSize > 0, m_iItemFontSize, objFont.Size), FontStyle.Regular)
                 g.FillRectangle(Brushes.WhiteSmoke, iWidth, 0, iUpSellWidth, Me.ClientSize.Height)
                 g.DrawString(m_szUpSellTitle, objTitle, objBrush, New RectangleF(iWidth + 4, 4, iUpSellWidth - 8, objTitle.GetHeight(g) * 2))
                 Dim iCount As Integer = If(m_iMaxToShow > 0, Math.Min(m_iMaxToShow, m_arrUpSell.Count), m_arrUpSell.Count)
