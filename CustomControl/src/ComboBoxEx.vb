@@ -7,6 +7,32 @@ Public Class ComboBoxEx
         m_objColWidths(iCol) = iWidth
     End Sub
 
+    ''' <summary>
+    ''' Draws an item of the list, and the selected item in the box: a ComboBoxExItem in the columns
+    ''' AddCol set (each column's text in its width, left to right), any other item or a list with
+    ''' no columns as its text.
+    ''' </summary>
+    Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
+        e.DrawBackground()
+        If e.Index >= 0 AndAlso e.Index < Me.Items.Count Then
+            Dim objItem As ComboBoxExItem = TryCast(Me.Items(e.Index), ComboBoxExItem)
+            Using objBrush As New SolidBrush(e.ForeColor),
+                  objFormat As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.NoWrap}
+                If objItem Is Nothing OrElse m_objColWidths.Count = 0 Then
+                    e.Graphics.DrawString(Me.GetItemText(Me.Items(e.Index)), e.Font, objBrush, e.Bounds, objFormat)
+                Else
+                    Dim iLeft As Integer = e.Bounds.Left
+                    For Each iCol As Integer In m_objColWidths.Keys.OrderBy(Function(i) i)
+                        e.Graphics.DrawString(Convert.ToString(objItem.Item(iCol)), e.Font, objBrush, New Rectangle(iLeft, e.Bounds.Top, m_objColWidths(iCol), e.Bounds.Height), objFormat)
+                        iLeft += m_objColWidths(iCol)
+                    Next
+                End If
+            End Using
+        End If
+        e.DrawFocusRectangle()
+        MyBase.OnDrawItem(e)
+    End Sub
+
     ''' <summary>The ItemData of the selected item; setting it selects the item that carries it.</summary>
     Public Property SelectedItemData As Object
         Get

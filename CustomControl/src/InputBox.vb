@@ -193,7 +193,9 @@ Public Class InputBox
 
     Public Property BeepDisabled As Boolean
     Public Property ButtonTextColour As Color
+    ''' <summary>The Clear key of the box's number pad takes the last character off instead of all of them.</summary>
     Public Property ClearIsBackSpace As Boolean
+    ''' <summary>The box takes only letters and digits, what a Dallas key's number is made of: a reader's other characters are kept out.</summary>
     Public Property DallasFilterEnabled As Boolean
     Public Property DateTimeValue As Date
     Public Property DecimalPlaces As Integer
@@ -216,12 +218,14 @@ Public Class InputBox
     Public Property PopUpTitle As String
     ''' <summary>What the box takes (numbers, text in capitals, a date, a time, a folder, a pick from a list) and the popup it opens.</summary>
     Public Property PopupType As MaskOptions
+    ''' <summary>A card swiped into the box (from a track's start sentinel, "%" or ";", to the Enter that ends the swipe) is kept out of it.</summary>
     Public Property SwipeCardFilterEnabled As Boolean
 
     Private WithEvents m_txtEntry As TextBox
     Private WithEvents m_btnPopup As fsButton
     Private m_szTitle As String = String.Empty
     Private m_bWantButton As Boolean
+    Private m_bInSwipe As Boolean
 
     Public Sub New()
         m_txtEntry = New TextBox With {.BorderStyle = BorderStyle.FixedSingle}
@@ -383,6 +387,7 @@ Public Class InputBox
     Private Function TakesChar(ByVal chKey As Char) As Boolean
         If ISReadonly OrElse Kind = eKind.eDate OrElse Kind = eKind.eDateTime OrElse Kind = eKind.eTime OrElse Kind = eKind.eList Then Return False
         If Char.IsControl(chKey) Then Return True
+        If DallasFilterEnabled AndAlso Not Char.IsLetterOrDigit(chKey) Then Return False
         If MaxLength > 0 AndAlso m_txtEntry.TextLength - m_txtEntry.SelectionLength >= MaxLength Then Return False
         If Kind = eKind.eNumber AndAlso Not Char.IsDigit(chKey) Then
             If PopupType = MaskOptions.ipAddress Then Return chKey = "."c
@@ -393,6 +398,11 @@ Public Class InputBox
     End Function
 
     Private Sub m_txtEntry_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles m_txtEntry.KeyPress
+        If SwipeCardFilterEnabled AndAlso (m_bInSwipe OrElse e.KeyChar = "%"c OrElse e.KeyChar = ";"c) Then
+            m_bInSwipe = True
+            e.Handled = True
+            Exit Sub
+        End If
         e.Handled = Not TakesChar(e.KeyChar)
         If Not e.Handled Then OnKeyPress(e)
     End Sub
@@ -403,6 +413,10 @@ Public Class InputBox
 
     ''' <summary>Enter in a one-line box is OnEnterKeyPressed, before the form sees it.</summary>
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If keyData = Keys.Enter AndAlso m_bInSwipe Then
+            m_bInSwipe = False
+            Return True
+        End If
         If keyData = Keys.Enter AndAlso Not MultiLine Then
             RaiseEvent OnEnterKeyPressed(Me, EventArgs.Empty)
             Return True
@@ -474,7 +488,7 @@ Public Class InputBox
                 DateTimeValue = dtValue
                 Me.Text = dtValue.ToString(If(Kind = eKind.eDate, arrFormats(1), If(Kind = eKind.eTime, arrFormats(3), arrFormats(0))), Globalization.CultureInfo.InvariantCulture)
             Case eKind.eNumber
-                Dim szValue As String = ShowKeypadPopup(Me, szTitle, Me.Text, If(PopupType = MaskOptions.ipAddress, 2, If(DecimalPlaces > 0, 1, 0)), objBack, objButton, objText, PopupTheme, BeepDisabled, MaxLength)
+                Dim szValue As String = ShowKeypadPopup(Me, szTitle, Me.Text, If(PopupType = MaskOptions.ipAddress, 2, If(DecimalPlaces > 0, 1, 0)), objBack, objButton, objText, PopupTheme, BeepDisabled, MaxLength, ClearIsBackSpace)
                 If szValue Is Nothing Then Exit Sub
                 Me.Text = szValue
             Case Else
@@ -508,7 +522,7 @@ Public Class InputBox
                                               New Long() {If(IsDateOfBirth, 1900, Date.Today.Year - 10), Date.Today.Year + If(IsDateOfBirth, 0, 10), dtValue.Year}})
             If bTime Then arrRanges.AddRange({New Long() {0, 23, dtValue.Hour}, New Long() {0, 59, dtValue.Minute}})
             For Each arrRange As Long() In arrRanges
-                Dim objPart As New UpDownEx With {.Bounds = New Rectangle(10 + arrParts.Count * 130, 10, 120, 90), .Font = cFonts.GetFont(cFonts.DefaultFontName, 16, FontStyle.Bold),
+                Dim objPart As New UpDownEx With {.Bounds = New Rectangle(10 + arrParts.Count * 130, 10, 120, 90), .Font = cFonts.SharedFont(cFonts.DefaultFontName, 16, FontStyle.Bold),
                                                  .ButtonColour = objButton, .BeepDisabled = BeepDisabled}
                 objPart.InitRange(arrRange(0), arrRange(1), Math.Max(arrRange(0), Math.Min(arrRange(1), arrRange(2))))
                 arrParts.Add(objPart)
@@ -534,18 +548,20 @@ Public Class InputBox
 
     ''' <summary>
     ''' A number pad in a popup, starting from szValue (iMode 0 whole numbers, 1 with a decimal
-    ''' point, 2 an IP address; at most iMaxLength characters when above 0); the value keyed when
-    ''' Enter is pressed, or Nothing when cancelled.
+    ''' point, 2 an IP address; at most iMaxLength characters when above 0; with bClearIsBackSpace its
+    ''' Clear key takes off the last character); the value keyed when Enter is pressed, or Nothing
+    ''' when cancelled.
     ''' </summary>
     Friend Shared Function ShowKeypadPopup(ByVal objOwner As Control, ByVal szTitle As String, ByVal szValue As String, ByVal iMode As Integer,
                                            ByVal objBack As Color, ByVal objButton As Color, ByVal objText As Color, ByVal eTheme As fsButton.Themes,
-                                           ByVal bBeepDisabled As Boolean, Optional ByVal iMaxLength As Integer = 0) As String
+                                           ByVal bBeepDisabled As Boolean, Optional ByVal iMaxLength As Integer = 0,
+                                           Optional ByVal bClearIsBackSpace As Boolean = False) As String
         Using objForm As New Form With {.Text = szTitle, .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterParent,
                                         .ControlBox = False, .ShowInTaskbar = False, .BackColor = objBack, .ForeColor = objText, .ClientSize = New Size(300, 400)},
               objDisplay As New Label With {.Bounds = New Rectangle(10, 10, 280, 40), .BorderStyle = BorderStyle.FixedSingle, .BackColor = Color.White,
-                                            .ForeColor = Color.Black, .TextAlign = ContentAlignment.MiddleRight, .Font = cFonts.GetFont(cFonts.DefaultFontName, 16, FontStyle.Bold)},
+                                            .ForeColor = Color.Black, .TextAlign = ContentAlignment.MiddleRight, .Font = cFonts.SharedFont(cFonts.DefaultFontName, 16, FontStyle.Bold)},
               objPad As New Keypad With {.Bounds = New Rectangle(10, 60, 280, 280)}
-            Dim objFont As Font = cFonts.GetFont(cFonts.DefaultFontName, 14, FontStyle.Bold)
+            Dim objFont As Font = cFonts.SharedFont(cFonts.DefaultFontName, 14, FontStyle.Bold)
             Select Case iMode
                 Case 1 : objPad.InitStandardLayoutWithFreeDecimal(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
                 Case 2 : objPad.InitIPLayout(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
@@ -554,6 +570,12 @@ Public Class InputBox
             objPad.Value = If(szValue, String.Empty)
             objPad.MaxEntryLength = iMaxLength
             AddHandler objPad.OnButtonEnter, Sub(sender As Object, e As Keypad.KeypadEventArgs) objForm.DialogResult = DialogResult.OK
+            AddHandler objPad.OnButton, Sub(sender As Object, e As Keypad.KeypadEventArgs)
+                                            If bClearIsBackSpace AndAlso e.KeyType = Keypad.Keypadkey.enumButtonType.Delete Then
+                                                e.Cancel = True
+                                                objPad.HandleChar(ChrW(8))
+                                            End If
+                                        End Sub
             Dim objCancel As New fsButton With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .BackColor = objButton, .ButtonTheme = eTheme, .Bounds = New Rectangle(190, 350, 100, 40)}
             objForm.Controls.AddRange(New Control() {objDisplay, objPad, objCancel})
             objForm.CancelButton = objCancel

@@ -49,6 +49,56 @@ Public Class ListBoxEx
         objCol.m_iWidth = iWidth
         objCol.m_eAlign = eAlign
         m_arrCols.Add(objCol)
+        Me.Invalidate()
+    End Sub
+
+    ''' <summary>The lines an item takes: the highest line a column is on (one when no column is set).</summary>
+    Private ReadOnly Property LinesPerItem As Integer
+        Get
+            Dim iLines As Integer = 1
+            For Each objCol As cColumn In m_arrCols
+                iLines = Math.Max(iLines, objCol.m_iLine)
+            Next
+            Return iLines
+        End Get
+    End Property
+
+    ''' <summary>An item is a line of the list's font for each of its lines, with LinePadding added.</summary>
+    Protected Overrides Sub OnMeasureItem(ByVal e As MeasureItemEventArgs)
+        MyBase.OnMeasureItem(e)
+        e.ItemHeight = Math.Min(255, LinesPerItem * Me.Font.Height + Math.Max(0, LinePadding))
+    End Sub
+
+    ''' <summary>
+    ''' Draws an item: each column's cell in its width on its line (the item's text when no column
+    ''' is set); a selected item in ThemeColour (the system's highlight when none) with HilightForeColour.
+    ''' </summary>
+    Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
+        MyBase.OnDrawItem(e)
+        If e.Index < 0 OrElse e.Index >= Me.Items.Count Then Exit Sub
+        Dim bSelected As Boolean = (e.State And DrawItemState.Selected) = DrawItemState.Selected
+        Dim objBack As Color = If(bSelected, If(ThemeColour.IsEmpty, SystemColors.Highlight, ThemeColour), Me.BackColor)
+        Dim objFore As Color = If(bSelected, If(HilightForeColour.IsEmpty, SystemColors.HighlightText, HilightForeColour), Me.ForeColor)
+        Using objBrush As New SolidBrush(objBack), objText As New SolidBrush(objFore),
+              objFormat As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter, .FormatFlags = StringFormatFlags.NoWrap}
+            e.Graphics.FillRectangle(objBrush, e.Bounds)
+            Dim iTop As Integer = e.Bounds.Top + Math.Max(0, LinePadding) \ 2
+            Dim objItem As ListBoxExItem = TryCast(Me.Items(e.Index), ListBoxExItem)
+            If objItem Is Nothing OrElse m_arrCols.Count = 0 Then
+                e.Graphics.DrawString(Me.GetItemText(Me.Items(e.Index)), Me.Font, objText, New Rectangle(e.Bounds.Left, iTop, e.Bounds.Width, Me.Font.Height), objFormat)
+            Else
+                Dim objLefts As New Dictionary(Of Integer, Integer)
+                For Each objCol As cColumn In m_arrCols
+                    Dim iLeft As Integer = e.Bounds.Left
+                    If objLefts.ContainsKey(objCol.m_iLine) Then iLeft = objLefts(objCol.m_iLine)
+                    objFormat.Alignment = objCol.m_eAlign
+                    e.Graphics.DrawString(Convert.ToString(objItem.Item(objCol.m_iCol, objCol.m_iLine)), Me.Font, objText,
+                                          New Rectangle(iLeft, iTop + (Math.Max(1, objCol.m_iLine) - 1) * Me.Font.Height, objCol.m_iWidth, Me.Font.Height), objFormat)
+                    objLefts(objCol.m_iLine) = iLeft + objCol.m_iWidth
+                Next
+            End If
+        End Using
+        e.DrawFocusRectangle()
     End Sub
 
     ''' <summary>The value in a cell of the item at row lRow (0 = the first item).</summary>

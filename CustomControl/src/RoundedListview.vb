@@ -162,6 +162,7 @@ Public Class RoundedListview
     Public Property DefaultFontName As String
     Public Property DefaultFontSize As Single
     Public Property DisableDoubleClick As Boolean
+    ''' <summary>A finger drawn up or down the rows scrolls them with it.</summary>
     Public Property EnableKineticScroll As Boolean
     Public Property HeaderHeight As Integer
     Public Property HilightBackColour As Color
@@ -171,6 +172,7 @@ Public Class RoundedListview
     Public Property MultiToggleMode As Boolean
     Public Property NoRecordsText As String
     Public Property OKButtonText As String
+    ''' <summary>The column (by its number) that takes the width the view leaves after the other columns of its line.</summary>
     Public Property ResizeColNo As Integer
     Public Property SearchCol As Integer
     Public Property SelectedIndex As Integer
@@ -531,7 +533,7 @@ Public Class RoundedListview
 
     Private ReadOnly Property ListFont As Font
         Get
-            Return cFonts.GetFont(If(String.IsNullOrEmpty(DefaultFontName), Me.Font.Name, DefaultFontName), If(DefaultFontSize > 0, DefaultFontSize, Me.Font.Size), FontStyle.Regular)
+            Return cFonts.SharedFont(If(String.IsNullOrEmpty(DefaultFontName), Me.Font.Name, DefaultFontName), If(DefaultFontSize > 0, DefaultFontSize, Me.Font.Size), FontStyle.Regular)
         End Get
     End Property
 
@@ -623,10 +625,20 @@ Public Class RoundedListview
         For Each objCol As cColumn In m_arrCols
             Dim iLeft As Integer = 2
             If objLefts.ContainsKey(objCol.m_iLine) Then iLeft = objLefts(objCol.m_iLine)
-            arrRects.Add(New KeyValuePair(Of cColumn, Rectangle)(objCol, New Rectangle(iLeft, iTop + (Math.Max(1, objCol.m_iLine) - 1) * iLineHeight, objCol.m_iWidth, iLineHeight)))
-            objLefts(objCol.m_iLine) = iLeft + objCol.m_iWidth
+            arrRects.Add(New KeyValuePair(Of cColumn, Rectangle)(objCol, New Rectangle(iLeft, iTop + (Math.Max(1, objCol.m_iLine) - 1) * iLineHeight, ColWidth(objCol), iLineHeight)))
+            objLefts(objCol.m_iLine) = iLeft + ColWidth(objCol)
         Next
         Return arrRects
+    End Function
+
+    ''' <summary>A column's width as drawn: the one ResizeColNo names takes what the view leaves after the other columns on its line.</summary>
+    Private Function ColWidth(ByVal objCol As cColumn) As Integer
+        If ResizeColNo < 1 OrElse objCol.m_iCol <> ResizeColNo Then Return objCol.m_iWidth
+        Dim iOthers As Integer = 0
+        For Each objOther As cColumn In m_arrCols
+            If objOther IsNot objCol AndAlso objOther.m_iLine = objCol.m_iLine Then iOthers += objOther.m_iWidth
+        Next
+        Return Math.Max(objCol.m_iWidth, ViewWidth - iOthers)
     End Function
 
     Private Shared Function IsSpinCol(ByVal objCol As cColumn) As Boolean
@@ -674,7 +686,7 @@ Public Class RoundedListview
               objLine As New Pen(OpacityMix(objBack, objFore, 30))
             If ShowHeaders Then
                 Dim objHeader As Rectangle = HeaderArea
-                Dim objBold As Font = cFonts.GetFont(objFont.Name, objFont.Size, FontStyle.Bold)
+                Dim objBold As Font = cFonts.SharedFont(objFont.Name, objFont.Size, FontStyle.Bold)
                 Using objBrush As New SolidBrush(OpacityMix(objBack, objFore, 15)), objText As New SolidBrush(objFore)
                     g.FillRectangle(objBrush, objHeader)
                     For Each objPair As KeyValuePair(Of cColumn, Rectangle) In ColRects(objHeader.Top, objHeader.Height \ LinesPerRow)
@@ -735,7 +747,7 @@ Public Class RoundedListview
         For Each objPair As KeyValuePair(Of cColumn, Rectangle) In ColRects(iTop + Math.Max(0, ItemPadding) \ 2, LineHeight)
             Dim objCol As cColumn = objPair.Key
             Dim objRect As Rectangle = objPair.Value
-            Dim objFont As Font = cFonts.GetFont(ListFont.Name, ListFont.Size, If(objItem.RowBold(objCol.m_iLine), FontStyle.Bold, FontStyle.Regular))
+            Dim objFont As Font = cFonts.SharedFont(ListFont.Name, ListFont.Size, If(objItem.RowBold(objCol.m_iLine), FontStyle.Bold, FontStyle.Regular))
             Dim szText As String = CStr(If(objItem.Item(objCol.m_iCol, objCol.m_iLine), String.Empty))
             Using objText As New SolidBrush(objItem.RowColour(objCol.m_iLine, objFore)), objPen As New Pen(objFore)
                 objFormat.Alignment = objCol.m_eAlign
@@ -794,8 +806,41 @@ Public Class RoundedListview
         Return Nothing
     End Function
 
+    Private m_iDragY As Integer = -1
+    Private m_lDragTop As Long
+    Private m_bDragged As Boolean
+
+    ''' <summary>With EnableKineticScroll a press on the rows may begin a drag that scrolls them.</summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        m_bDragged = False
+        m_iDragY = If(EnableKineticScroll AndAlso RowsArea.Contains(e.Location), e.Y, -1)
+        m_lDragTop = TopIndex
+    End Sub
+
+    ''' <summary>The rows follow the finger, a row for each row height it has moved.</summary>
+    Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+        MyBase.OnMouseMove(e)
+        If m_iDragY < 0 OrElse e.Button <> MouseButtons.Left Then Exit Sub
+        Dim iRows As Integer = (m_iDragY - e.Y) \ Math.Max(1, RowHeight)
+        If iRows = 0 AndAlso Not m_bDragged Then Exit Sub
+        m_bDragged = True
+        Dim lTop As Long = Math.Max(0, Math.Min(m_lDragTop + iRows, ShownItems().Count - VisibleRows))
+        If lTop <> TopIndex Then
+            TopIndex = lTop
+            SafeInvalidate()
+        End If
+    End Sub
+
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        MyBase.OnMouseUp(e)
+        m_iDragY = -1
+    End Sub
+
+    ''' <summary>A press on a key, heading or row (not the end of a drag that scrolled the rows).</summary>
     Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)
         MyBase.OnMouseClick(e)
+        If m_bDragged Then Exit Sub
         Me.Focus()
         Dim objRect As Rectangle
         For Each objPair As KeyValuePair(Of String, Rectangle) In KeyRects()

@@ -1,0 +1,27 @@
+Imports CustomControl
+
+Public Class ComboBoxTests
+    ' The programming screens' designers set SelectedIndex = 0 before their lists are filled.
+    <Fact>
+    Public Sub SelectedIndexOnAnEmptyListSelectsNothing()
+        Using objCombo As New ComboBoxEx2
+            objCombo.SelectedIndex = 0
+            Assert.Equal(-1, objCombo.SelectedIndex)
+            objCombo.Items.Add(New ComboBoxExItem("Cash", 14))
+            objCombo.SelectedIndex = 0
+            Assert.Equal(14, objCombo.SelectedItemData)
+        End Using
+    End Sub
+
+    ' A key's font set by name stays chosen, so that saving the key keeps its font.
+    <Fact>
+    Public Sub FontSetByNameIsSelected()
+        Using objCombo As New FontCombo.FontComboBox
+            Dim szInstalled As String = FontFamily.Families(0).Name
+            objCombo.SelectedItem = szInstalled.ToUpperInvariant()
+            Assert.Equal(szInstalled, objCombo.SelectedItem)
+            objCombo.SelectedItem = "No Such Face"
+            Assert.Equal("No Such Face", objCombo.SelectedItem)
+        End Using
+    End Sub
+End Class
