@@ -34,9 +34,10 @@ Public Class TriStateTreeViewEx
     Public Property ToggleChecks As Boolean
     Private m_objStates As New Dictionary(Of TreeNode, CheckBoxState)
 
-    ''' <summary>Adds a node under the given nodes with its check state; objData is kept in the node's Tag.</summary>
+    ''' <summary>Adds a node under the given nodes (Nothing: at the top of the tree) with its check state; objData is kept in the node's Tag.</summary>
     Public Function AddTreeNode(ByVal objNodes As TreeNodeCollection, ByVal szText As String, ByVal iImageIndex As Integer,
                                 ByVal eState As CheckBoxState, ByVal objData As Object) As TreeNode
+        If objNodes Is Nothing Then objNodes = Me.Nodes
         Dim objNode As New TreeNode(szText)
         objNode.ImageIndex = iImageIndex
         objNode.SelectedImageIndex = iImageIndex
