@@ -67,7 +67,12 @@ Public Class OutsideServicesTests
             Do While Now < dtUntil AndAlso iStatus <> SoapApis.WebOrdersReference.eOrderStatus.Picked_On_Till
                 Thread.Sleep(500)
                 Dim objHead As New cRecordset
-                If objHead.Open("Select OrderStatus From WebOrdersHeader Where OrderNo=501 And Customer=77", True) AndAlso Not objHead.EOF Then iStatus = objHead.IntValue("OrderStatus")
+                If objHead.Open("Select OrderNo, Customer, OrderStatus From WebOrdersHeader", True) Then
+                    Do While Not objHead.EOF
+                        If objHead.LongValue("OrderNo") = 501 AndAlso objHead.LongValue("Customer") = 77 Then iStatus = objHead.IntValue("OrderStatus")
+                        objHead.MoveNext()
+                    Loop
+                End If
                 objHead.Close()
             Loop
 
