@@ -141,66 +141,68 @@ Public Class KeyboardControl
             eIdleScreen
         End Enum
 
+        ' Names the callers give one key type share its value. 003 writes four types as numbers: 0 no key,
+        ' 13 exit mode (a key whose offset is the function type it runs), 15 page keys, 23 emulated keys.
         Public Enum enumKeyTypes
-            ePlu
-            PLU
-            FUNCTION_KEY
-            HOTKEYS
-            KEYBOARD
-            EMULATED
-            KEYPAD_KEY
-            KEY_GROUP_KEY
-            MEDIALOOK
-            MODIFIER
-            MACRO
-            CLERK
-            ADJUSTMENTS
-            REPORTS
-            MANAGER_SETTINGS
-            MAIN_MENU_OPTIONS
-            PROGRAMMING_OPTIONS_FUNCTION_KEY
-            GET_DATA_PROGRAMMING_OPTIONS
-            SEND_DATA_PROGRAMMING_OPTIONS
-            CONDIMENTS
-            UNASSIGNED
-            eNone
-            ktNumeric
-            eAssignPlu
-            eSellPriceKey
+            ePlu = 1
+            PLU = 1
+            FUNCTION_KEY = 27
+            HOTKEYS = 3
+            KEYBOARD = 67
+            EMULATED = 23
+            KEYPAD_KEY = 6
+            KEY_GROUP_KEY = 65
+            MEDIALOOK = 53
+            MODIFIER = 66
+            MACRO = 25
+            CLERK = 59
+            ADJUSTMENTS = 63
+            REPORTS = 54
+            MANAGER_SETTINGS = 60
+            MAIN_MENU_OPTIONS = 56
+            PROGRAMMING_OPTIONS_FUNCTION_KEY = 55
+            GET_DATA_PROGRAMMING_OPTIONS = 62
+            SEND_DATA_PROGRAMMING_OPTIONS = 61
+            CONDIMENTS = 58
+            UNASSIGNED = 0
+            eNone = 0
+            ktNumeric = 22
+            eAssignPlu = PLU
+            eSellPriceKey = 24
             eMacro
-            NextPageKey
-            eFunction
+            NextPageKey = 15
+            eFunction = 27
             eOperation
-            typAdjRewardLoyalty
-            typPageKeys
-            typAdjReward
-            ExitMode
-            None
-            AutoPluNo
+            typAdjRewardLoyalty = 85
+            typPageKeys = 15
+            typAdjReward = 63
+            ExitMode = 13
+            None = eNone
+            AutoPluNo = 34
             AutoAdjustmentNo
             MoveToKeyboardNo
             CallKeyboardNo
-            cMainMenuOption
-            cLogon
-            cFunction
-            cFunction_Default
-            cProgramMode
+            cMainMenuOption = 56
+            cLogon = 39
+            cFunction = eFunction
+            cFunction_Default = 13
+            cProgramMode = 42
             SingleFunction
             eListAdvance
             eExit
             eNext
-            EXIT_BUTTON
-            BAR_CODE
+            EXIT_BUTTON = 13
+            BAR_CODE = 48
             eLinkPageLinkKey
-            ePluKey
-            eCondiments
+            ePluKey = PLU
+            eCondiments = 51
             OtherFunction
             eMedia
             eBatchReports
             eProgramOptions
             eMainMenuOption
-            ePageKey
-            eCondimentList
+            ePageKey = 15
+            eCondimentList = 58
             eClerk
             eEngineerOptions
             eSendData
@@ -210,60 +212,60 @@ Public Class KeyboardControl
             eKeyboardGroup
             eModifiers
             eKeyboard
-            eEmulateButtonKey
-            eImages
-            eNoAction
-            eNextPage
-            eExitMode
-            eTableBooking
-            eResKeyboard
-            Engineer
-            FunctionKey
-            FunctionKeyReadOnly
-            Program
-            SendDataToPOS
-            GetDataFromPOS
-            ProgramOptions
-            Media
-            Booking
-            Adjustment
-            UseLoyaltyReward
+            eEmulateButtonKey = EMULATED
+            eImages = 69
+            eNoAction = eNone
+            eNextPage = 15
+            eExitMode = 13
+            eTableBooking = 83
+            eResKeyboard = 87
+            Engineer = 75
+            FunctionKey = eFunction
+            FunctionKeyReadOnly = 13
+            Program = eProgramOptions
+            SendDataToPOS = eSendData
+            GetDataFromPOS = eGetData
+            ProgramOptions = eEngineerOptions
+            Media = eMedia
+            Booking = 83
+            Adjustment = eAdjustments
+            UseLoyaltyReward = 85
             UseEmployeeReward
             ReservationKeyboardChange
-            KeyboardQuickService
-            BatchReports
-            KeyboardGroup
-            MessagePLU
-            PageKeys
-            CondimentListSelect
-            TablePlanViews
+            KeyboardQuickService = eQuickServiceKeyboard
+            BatchReports = eBatchReports
+            KeyboardGroup = eKeyboardGroup
+            MessagePLU = 91
+            PageKeys = 15
+            CondimentListSelect = eCondimentList
+            TablePlanViews = 94
             TableWalkInTime
-            MainMenuOptions
-            ecmdPopupMenuKey
-            KeyBoardButtonNothing
-            KeyBoardButtonPLU
-            KeyBoardPromptButton
-            KeyBoardButtonFunction
-            HashCondiments
-            Functions
-            eWideText
+            MainMenuOptions = eMainMenuOption
+            ecmdPopupMenuKey = 97
+            KeyBoardButtonNothing = eNone
+            KeyBoardButtonPLU = PLU
+            KeyBoardPromptButton = EMULATED
+            KeyBoardButtonFunction = eFunction
+            HashCondiments = 102
+            Functions = eFunction
+            eWideText = 104
             WaiterOption
             Standard
-            eClerkLogon
-            eNumeric
-            TYPE_PLU
-            TYPE_KEYBOARD
+            eClerkLogon = FunctionKeyReadOnly
+            eNumeric = 108
+            TYPE_PLU = PLU
+            TYPE_KEYBOARD = 110
             TYPE_KEYBOARD_TOP_LEFT
-            TYPE_NEXT_PAGE
-            eEmulatedKey
-            ePageDownDummyKey
-            kFunction
-            kPriceLookup
-            eCmdPushKey
-            eKeyFunction
-            eCmdNoKey
-            eCmdStockItem
-            eFunctionKey
+            TYPE_NEXT_PAGE = PageKeys
+            eEmulatedKey = EMULATED
+            ePageDownDummyKey = 114
+            kFunction = eFunction
+            kPriceLookup = PLU
+            eCmdPushKey = 117
+            eKeyFunction = eFunction
+            eCmdNoKey = eNone
+            eCmdStockItem = PLU
+            eFunctionKey = eFunction
         End Enum
 
         Public Property BottomLeftText As Object

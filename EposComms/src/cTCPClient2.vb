@@ -1,6 +1,6 @@
 Partial Public Class cTCPClient2
 
-    Public Class TrackResult
+    Public Structure TrackResult
 
         Public bHasASuspendedSale As Boolean
         Public bLocalTrack As Boolean
@@ -23,7 +23,7 @@ Partial Public Class cTCPClient2
                 Return LockedToClerk
             End Get
         End Property
-    End Class
+    End Structure
 
     Public Class cCashDecRequiredResult
 
@@ -288,27 +288,28 @@ Partial Public Class cTCPClient2
         Public m_szError As String
     End Class
 
+    ' A port the open functions opened (ePortOpen, eConnected) is the OK the print paths test; 0 is not opened.
     Public Enum eComPortStatus
-        eOk = 0
-        OK = 0
+        eOk = 9
+        OK = 9
         eBusy = 1
-        eComOpen = 2
-        eComPortOpen = 3
-        eConnected = 4
+        eComOpen = 9
+        eComPortOpen = 9
+        eConnected = 9
         eError = 5
-        eNoSuchPort = 6
-        ePortFailedToOpen = 7
-        ePortNotFound = 8
+        eNoSuchPort
+        ePortFailedToOpen = 15
+        ePortNotFound = eNoSuchPort
         ePortOpen = 9
-        ePortOpened = 10
+        ePortOpened = ePortOpen
         ePrinterNotReady = 11
-        eTerminalNotfound = 12
+        eTerminalNotfound = 13
         NotInNetwork = 13
-        NotInstalled = 14
-        OpenFailure = 15
-        PrinterNotReady = 16
-        eComPortBusy = 17
-        eComPortNotFound = 18
+        NotInstalled
+        OpenFailure
+        PrinterNotReady = ePrinterNotReady
+        eComPortBusy = eBusy
+        eComPortNotFound = eNoSuchPort
     End Enum
 
     Public Enum eNumTrackResultReturnCodes

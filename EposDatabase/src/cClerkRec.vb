@@ -107,39 +107,39 @@ Public Class cClerkRec
     End Function
 
     Public Enum eLogonType
-        AutoCashier
-        eBiometric
-        eBiometricLogon
-        eClerkNumber
+        AutoCashier = 24
+        eBiometric = 24
+        eBiometricLogon = 11
+        eClerkNumber = 3
         eClockMode
-        eClose
-        eDallas
-        eDallasKeyLogoff
-        eDallasKeyLogon
-        eDutchLogOff
-        eInternalvirtualpay
+        eClose = 24
+        eDallas = 6
+        eDallasKeyLogoff = 24
+        eDallasKeyLogon = eDallas
+        eDutchLogOff = 24
+        eInternalvirtualpay = 10
         eInternet
-        eKeyboard
-        eKiosk
-        eKioskAutoLogon
-        eLogoff
-        eLogoffWithNoDrawer
-        eLogon
-        eMagneticCard
-        eMasterSwitchUser
-        eNoLogon
-        Enter
-        eSecurityLogoff
-        eSecurityLogon
-        eSignoff
-        eSignOn
-        eSwipeCard
-        eSwitchClerk
-        eTraining
-        Logoff
-        LogOffClerk
-        SecurityLogoff
-        TableOut
+        eKeyboard = eClerkNumber
+        eKiosk = eInternet
+        eKioskAutoLogon = eInternet
+        eLogoff = 24
+        eLogoffWithNoDrawer = 24
+        eLogon = 17
+        eMagneticCard = 26
+        eMasterSwitchUser = 19
+        eNoLogon = 24
+        Enter = 24
+        eSecurityLogoff = 24
+        eSecurityLogon = eMasterSwitchUser
+        eSignoff = 24
+        eSignOn = eClerkNumber
+        eSwipeCard = 26
+        eSwitchClerk = eMasterSwitchUser
+        eTraining = eSignoff
+        Logoff = eSignoff
+        LogOffClerk = eSignoff
+        SecurityLogoff = eSignoff
+        TableOut = eSignoff
     End Enum
 
 End Class

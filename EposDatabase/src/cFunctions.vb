@@ -58,8 +58,9 @@ Public Class cFunctions
         objType.m_szDescription = EnumText(eType)
         objType.m_bProgramming = True
         objType.m_bReportsScreen = True
-        Dim szName As String = "c" & System.Text.RegularExpressions.Regex.Replace(eType.ToString(), "^e(?=[A-Z])", String.Empty)
-        Dim objClass As Type = GetType(FunctionFlags.cBaseFunctionFlags).Assembly.GetTypes().FirstOrDefault(Function(objT) objT.IsSubclassOf(GetType(FunctionFlags.cBaseFunctionFlags)) AndAlso String.Equals(objT.Name, szName, StringComparison.OrdinalIgnoreCase))
+        ' Each name the type goes by (one meaning under several names shares a value) may name its class.
+        Dim arrNames = [Enum].GetNames(GetType(FunctionKey)).Where(Function(szN) CType([Enum].Parse(GetType(FunctionKey), szN), FunctionKey) = eType).Select(Function(szN) "c" & System.Text.RegularExpressions.Regex.Replace(szN, "^e(?=[A-Z])", String.Empty)).ToList()
+        Dim objClass As Type = GetType(FunctionFlags.cBaseFunctionFlags).Assembly.GetTypes().FirstOrDefault(Function(objT) objT.IsSubclassOf(GetType(FunctionFlags.cBaseFunctionFlags)) AndAlso arrNames.Contains(objT.Name, StringComparer.OrdinalIgnoreCase))
         If objClass IsNot Nothing Then objType.m_objFlagClass = CType(Activator.CreateInstance(objClass), FunctionFlags.cBaseFunctionFlags)
         Return objType
     End Function
@@ -102,7 +103,7 @@ Public Class cFunctions
     ''' <summary>Lists every function type (ItemData its value, ItemData2 its cFunctionKeyTypes) for the function screen.</summary>
     Public Sub InitFunctionTypesListView(ByVal objList As CustomControl.RoundedListview)
         objList.ClearItems()
-        For Each eType As FunctionKey In [Enum].GetValues(GetType(FunctionKey))
+        For Each eType As FunctionKey In [Enum].GetValues(GetType(FunctionKey)).Cast(Of FunctionKey).Distinct()
             Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
             Dim objType As cFunctionKeyTypes = GetFunction(eType)
             objItem.SetItem(1, 1, objType.m_szDescription)
@@ -188,25 +189,27 @@ Public Class cFunctions
     End Enum
 
     ''' <summary>The kinds of function key (a function record's FunctionType); eNoFunction is none.</summary>
+    ' Names the callers give one function type share its value. 003 writes two as numbers, as key offsets
+    ' that name a function type: 1 clerk logon (the "Sign On Now ?" key), 13 exit mode.
     Public Enum FunctionKey
         eNoFunction
-        FK_EXTRA_CHARGE
-        OPTION_138
-        OPT_141
-        PageDown
+        FK_EXTRA_CHARGE = 90
+        OPTION_138 = 196
+        OPT_141 = 117
+        PageDown = 4
         PageUp
-        PluNote_btn
-        SetTerminalKPsEnabled
-        SetTerminalKVsEnabled
-        StoreTableorTab
+        PluNote_btn = 153
+        SetTerminalKPsEnabled = 221
+        SetTerminalKVsEnabled = 220
+        StoreTableorTab = 9
         eAccessTeamviewer
         eAddBarCode
         eAddCustomer
-        eAddGiftCard
-        eAddLoyaltyPoints
+        eAddGiftCard = 283
+        eAddLoyaltyPoints = 14
         eAddMember
-        eAdjustmentsSelect
-        eAllocateBiometricDevice
+        eAdjustmentsSelect = 222
+        eAllocateBiometricDevice = 17
         eAllocateClerkPin
         eAllocatePLUToKeyboard
         eAllocateTrackPickupCard
@@ -234,8 +237,8 @@ Public Class cFunctions
         eCheckStockBalance
         eClearAllSalesData
         eClearAllTracks
-        eClerkLogon
-        eClerkMessages
+        eClerkLogon = 1
+        eClerkMessages = 46
         eCommideaLogOut
         eCommideaReport
         eCommideaStayOffline
@@ -252,8 +255,8 @@ Public Class cFunctions
         eDepositTaken
         eDisableTimedEvents
         eDisplayItem
-        eDisplayNewOrdersCount
-        eDoNotAllowPast12am
+        eDisplayNewOrdersCount = 226
+        eDoNotAllowPast12am = 64
         eDutchBill
         eEFTInfo
         eEcrStatusView
@@ -275,8 +278,8 @@ Public Class cFunctions
         eEnterQty
         eEnterWastage
         eErrorCorrect
-        eExit
-        eExternalAPIFunction
+        eExit = 13
+        eExternalAPIFunction = 87
         eExternalAllergens
         eExternalOrder
         eExtraCharge
@@ -299,16 +302,16 @@ Public Class cFunctions
         eKVCourseAway
         eKVRedirect
         eKVTicketInfo
-        eKeyboard
-        eKioskAdmin
+        eKeyboard = 13
+        eKioskAdmin = 111
         eLaunchApplication
         eLedgerSettlement
         eLinkCheckedCustomer
         eListPlayLinkCheckins
         eLoadBusinessSheet
         eLockTerm
-        eLocksCreen
-        eLoyalty
+        eLocksCreen = eLockTerm
+        eLoyalty = 119
         eLoyaltyCustomerSearch
         eMag_Dallas_Key
         eMakeBackupAMaster
@@ -384,8 +387,8 @@ Public Class cFunctions
         eRedeemWebVoucher
         eRefund
         eRefundTransaction
-        eRemoteAssistance
-        eRemoteSupport
+        eRemoteAssistance = 196
+        eRemoteSupport = 196
         eReprintEFTReceipt
         eResBookingInfo
         eResendFourthExport
@@ -426,9 +429,9 @@ Public Class cFunctions
         eStoreTransactionCode
         eSuffixPLU
         eSuspendSale
-        eTABreakInBreakOut
-        eTALogonLogoff
-        eTableFoodWaitingTime
+        eTABreakInBreakOut = eBreakInOut
+        eTALogonLogoff = eEmployeeClocking
+        eTableFoodWaitingTime = 239
         eTableInfo
         eTablePlan
         eTablePlanLevel
@@ -436,8 +439,8 @@ Public Class cFunctions
         eTablePlanPrevLevel
         eTableReservationKeyboard
         eTaxShift
-        eTerminalLock
-        eTerminalRestrictions
+        eTerminalLock = eLockTerm
+        eTerminalRestrictions = 248
         eTimeAttendance
         eTips
         eTrackInfo
@@ -468,11 +471,11 @@ Public Class cFunctions
         eWebBrowser
         eWorldPayConfig
         eWorldPayReport
-        entCashDec
-        fPLUShift
-        fRewards
-        frkLockTerminal
-        kcExitMode
+        entCashDec = eCashDeclaration
+        fPLUShift = ePLUShift
+        fRewards = eShowRewards
+        frkLockTerminal = eLockTerm
+        kcExitMode = 13
     End Enum
 
     Public Enum ScreenType

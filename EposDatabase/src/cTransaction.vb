@@ -567,49 +567,49 @@ Public Class cTransaction
 
     Public Enum eTrackType
         eNone
-        eUnknown
-        None
-        [Nothing]
-        Unknown
-        _NoSale
-        _TableNo
-        AccountTabs
+        eUnknown = eNone
+        None = eNone
+        [Nothing] = eNone
+        Unknown = eNone
+        _NoSale = 35
+        _TableNo = 37
+        AccountTabs = 7
         AddTransaction
-        Any
-        BarT
+        Any = eNone
+        BarT = 10
         Bill
         BillNo
         Check
-        Clerk
-        ClerkTrack
-        Cover
+        Clerk = 35
+        ClerkTrack = 35
+        Cover = 16
         Covers
-        CT_CLERK
-        CT_TAB
-        CT_TABLE
-        eAdded
-        eAll
-        eBarTab
+        CT_CLERK = 35
+        CT_TAB = 36
+        CT_TABLE = 37
+        eAdded = 21
+        eAll = eNone
+        eBarTab = 23
         eBooked
         eCachedBill
         eCashier
         eCashSale
         eCheckInGuest
         eCheckTrack
-        eClerk
-        eClerkTrack
-        eCustomer
+        eClerk = 35
+        eClerkTrack = 35
+        eCustomer = 32
         eFastTrack
         eFloatTrack
         ekSale
         ekTab
         ekTable
         eKVNetwork
-        eNo
-        ENormalTrade
-        eNoTypeEntered
-        eOnTable
-        ePayZoneBilled
+        eNo = ekSale
+        ENormalTrade = 40
+        eNoTypeEntered = ekTable
+        eOnTable = ekTable
+        ePayZoneBilled = 43
         ePayZoneTransaction
         ePed
         ePos
@@ -618,66 +618,66 @@ Public Class cTransaction
         eRegularSale
         eRestaurant
         eRetail
-        eSale
-        eSaleTrack
+        eSale = ekSale
+        eSaleTrack = 53
         eStaffClerk
         eta_GlobalTable
         eta_LocalTable
         eta_NamedTab
-        eTab
-        eTabCompress
-        eTable
-        eTableAndTab
-        eTableNumber
-        eTablePlan
-        eTables
-        eTableTrack
-        eTabs
-        eTabTrack
-        etClerkTrack
-        eTrackChecks
-        eTrackClerkSale
-        eTrackOnly
+        eTab = ekTab
+        eTabCompress = 59
+        eTable = ekTable
+        eTableAndTab = 61
+        eTableNumber = ekTable
+        eTablePlan = 63
+        eTables = ekTable
+        eTableTrack = ekTable
+        eTabs = ekTab
+        eTabTrack = ekTab
+        etClerkTrack = ekSale
+        eTrackChecks = 69
+        eTrackClerkSale = ekSale
+        eTrackOnly = 71
         eTrackSaveCheck
-        eTrackTableNo
-        eTransactionHistory
+        eTrackTableNo = ekTable
+        eTransactionHistory = 74
         eTransactionHistorySeatingArea
-        eTTOpenTable
-        eTTRunningTotal
+        eTTOpenTable = ekTable
+        eTTRunningTotal = 77
         eWaiterTrack
         eWebTrack
         InternalCleckTrack
         Locator
-        NormalSale
-        not_set
-        NotUsed
+        NormalSale = ekSale
+        not_set = eNone
+        NotUsed = 84
         Pass
         Pos
         QSR
-        RestaurantTable
-        Sale
-        Sales
-        SeatingArea
+        RestaurantTable = ekTable
+        Sale = ekSale
+        Sales = ekSale
+        SeatingArea = 91
         Suspend
-        Tab
-        Table
-        TableTrack
-        Tabs
-        TabTrack
-        Till
-        TRACK_TYPE_CLERK
-        TRACK_TYPE_NONE
-        TRACK_TYPE_TAB
-        TRACK_TYPE_TABLE
-        trtClerk
-        trtCustomer
-        trtTable
-        TT_ALEX
+        Tab = ekTab
+        Table = ekTable
+        TableTrack = ekTable
+        Tabs = ekTab
+        TabTrack = ekTab
+        Till = 98
+        TRACK_TYPE_CLERK = ekSale
+        TRACK_TYPE_NONE = eNone
+        TRACK_TYPE_TAB = ekTab
+        TRACK_TYPE_TABLE = ekTable
+        trtClerk = ekSale
+        trtCustomer = 104
+        trtTable = ekTable
+        TT_ALEX = 106
         TT_LOCAL
         TT_UNPAID
-        UserTab
-        UserTrack
-        WaiterTrack
+        UserTab = ekTab
+        UserTrack = ekSale
+        WaiterTrack = 111
     End Enum
 
 End Class

@@ -13,7 +13,8 @@ Friend Module modTableControls
 
     ''' <summary>Adds each member of an enum, named in words, with its value as ItemData.</summary>
     Public Sub AddEnumItems(ByVal colItems As IList, ByVal objEnum As Type)
-        For Each objValue As Object In [Enum].GetValues(objEnum)
+        ' Names that share a value (one meaning under several names) make one item.
+        For Each objValue As Object In [Enum].GetValues(objEnum).Cast(Of Object).Distinct()
             AddComboItem(colItems, EnumText(objValue), CInt(objValue))
         Next
     End Sub
