@@ -141,66 +141,68 @@ Public Class KeyboardControl
             eIdleScreen
         End Enum
 
+        ' Names the callers give one key type share its value. 003 writes four types as numbers: 0 no key,
+        ' 13 exit mode (a key whose offset is the function type it runs), 15 page keys, 23 emulated keys.
         Public Enum enumKeyTypes
-            ePlu
-            PLU
-            FUNCTION_KEY
-            HOTKEYS
-            KEYBOARD
-            EMULATED
-            KEYPAD_KEY
-            KEY_GROUP_KEY
-            MEDIALOOK
-            MODIFIER
-            MACRO
-            CLERK
-            ADJUSTMENTS
-            REPORTS
-            MANAGER_SETTINGS
-            MAIN_MENU_OPTIONS
-            PROGRAMMING_OPTIONS_FUNCTION_KEY
-            GET_DATA_PROGRAMMING_OPTIONS
-            SEND_DATA_PROGRAMMING_OPTIONS
-            CONDIMENTS
-            UNASSIGNED
-            eNone
-            ktNumeric
-            eAssignPlu
-            eSellPriceKey
+            ePlu = 1
+            PLU = 1
+            FUNCTION_KEY = 27
+            HOTKEYS = 3
+            KEYBOARD = 67
+            EMULATED = 23
+            KEYPAD_KEY = 6
+            KEY_GROUP_KEY = 65
+            MEDIALOOK = 53
+            MODIFIER = 66
+            MACRO = 25
+            CLERK = 59
+            ADJUSTMENTS = 63
+            REPORTS = 54
+            MANAGER_SETTINGS = 60
+            MAIN_MENU_OPTIONS = 56
+            PROGRAMMING_OPTIONS_FUNCTION_KEY = 55
+            GET_DATA_PROGRAMMING_OPTIONS = 62
+            SEND_DATA_PROGRAMMING_OPTIONS = 61
+            CONDIMENTS = 58
+            UNASSIGNED = 0
+            eNone = 0
+            ktNumeric = 22
+            eAssignPlu = PLU
+            eSellPriceKey = 24
             eMacro
-            NextPageKey
-            eFunction
+            NextPageKey = 15
+            eFunction = 27
             eOperation
-            typAdjRewardLoyalty
-            typPageKeys
-            typAdjReward
-            ExitMode
-            None
-            AutoPluNo
+            typAdjRewardLoyalty = 85
+            typPageKeys = 15
+            typAdjReward = 63
+            ExitMode = 13
+            None = eNone
+            AutoPluNo = 34
             AutoAdjustmentNo
             MoveToKeyboardNo
             CallKeyboardNo
-            cMainMenuOption
-            cLogon
-            cFunction
-            cFunction_Default
-            cProgramMode
+            cMainMenuOption = 56
+            cLogon = 39
+            cFunction = eFunction
+            cFunction_Default = 13
+            cProgramMode = 42
             SingleFunction
             eListAdvance
             eExit
             eNext
-            EXIT_BUTTON
-            BAR_CODE
+            EXIT_BUTTON = 13
+            BAR_CODE = 48
             eLinkPageLinkKey
-            ePluKey
-            eCondiments
+            ePluKey = PLU
+            eCondiments = 51
             OtherFunction
             eMedia
             eBatchReports
             eProgramOptions
             eMainMenuOption
-            ePageKey
-            eCondimentList
+            ePageKey = 15
+            eCondimentList = 58
             eClerk
             eEngineerOptions
             eSendData
@@ -210,60 +212,60 @@ Public Class KeyboardControl
             eKeyboardGroup
             eModifiers
             eKeyboard
-            eEmulateButtonKey
-            eImages
-            eNoAction
-            eNextPage
-            eExitMode
-            eTableBooking
-            eResKeyboard
-            Engineer
-            FunctionKey
-            FunctionKeyReadOnly
-            Program
-            SendDataToPOS
-            GetDataFromPOS
-            ProgramOptions
-            Media
-            Booking
-            Adjustment
-            UseLoyaltyReward
+            eEmulateButtonKey = EMULATED
+            eImages = 69
+            eNoAction = eNone
+            eNextPage = 15
+            eExitMode = 13
+            eTableBooking = 83
+            eResKeyboard = 87
+            Engineer = 75
+            FunctionKey = eFunction
+            FunctionKeyReadOnly = 13
+            Program = eProgramOptions
+            SendDataToPOS = eSendData
+            GetDataFromPOS = eGetData
+            ProgramOptions = eEngineerOptions
+            Media = eMedia
+            Booking = 83
+            Adjustment = eAdjustments
+            UseLoyaltyReward = 85
             UseEmployeeReward
             ReservationKeyboardChange
-            KeyboardQuickService
-            BatchReports
-            KeyboardGroup
-            MessagePLU
-            PageKeys
-            CondimentListSelect
-            TablePlanViews
+            KeyboardQuickService = eQuickServiceKeyboard
+            BatchReports = eBatchReports
+            KeyboardGroup = eKeyboardGroup
+            MessagePLU = 91
+            PageKeys = 15
+            CondimentListSelect = eCondimentList
+            TablePlanViews = 94
             TableWalkInTime
-            MainMenuOptions
-            ecmdPopupMenuKey
-            KeyBoardButtonNothing
-            KeyBoardButtonPLU
-            KeyBoardPromptButton
-            KeyBoardButtonFunction
-            HashCondiments
-            Functions
-            eWideText
+            MainMenuOptions = eMainMenuOption
+            ecmdPopupMenuKey = 97
+            KeyBoardButtonNothing = eNone
+            KeyBoardButtonPLU = PLU
+            KeyBoardPromptButton = EMULATED
+            KeyBoardButtonFunction = eFunction
+            HashCondiments = 102
+            Functions = eFunction
+            eWideText = 104
             WaiterOption
             Standard
-            eClerkLogon
-            eNumeric
-            TYPE_PLU
-            TYPE_KEYBOARD
+            eClerkLogon = FunctionKeyReadOnly
+            eNumeric = 108
+            TYPE_PLU = PLU
+            TYPE_KEYBOARD = 110
             TYPE_KEYBOARD_TOP_LEFT
-            TYPE_NEXT_PAGE
-            eEmulatedKey
-            ePageDownDummyKey
-            kFunction
-            kPriceLookup
-            eCmdPushKey
-            eKeyFunction
-            eCmdNoKey
-            eCmdStockItem
-            eFunctionKey
+            TYPE_NEXT_PAGE = PageKeys
+            eEmulatedKey = EMULATED
+            ePageDownDummyKey = 114
+            kFunction = eFunction
+            kPriceLookup = PLU
+            eCmdPushKey = 117
+            eKeyFunction = eFunction
+            eCmdNoKey = eNone
+            eCmdStockItem = PLU
+            eFunctionKey = eFunction
         End Enum
 
         Public Property BottomLeftText As Object
@@ -1295,7 +1297,7 @@ Public Class KeyboardControl
         Dim szName As String = If(objKey.FontName Is Nothing, DefaultFontName, CStr(objKey.FontName))
         Dim sSize As Single = If(objKey.FontSize Is Nothing, DefaultFontSize, CSng(objKey.FontSize))
         Dim eStyle As FontStyle = If(objKey.FontStyle Is Nothing, DefaultFontStyle, CType(CInt(objKey.FontStyle), FontStyle))
-        Return cFonts.GetFont(szName, If(sSize > 0, sSize, Me.Font.Size), eStyle)
+        Return cFonts.SharedFont(szName, If(sSize > 0, sSize, Me.Font.Size), eStyle)
     End Function
 
     Private Shared Function ToColour(ByVal objValue As Object, ByVal objDefault As Color) As Color
@@ -1349,7 +1351,7 @@ Public Class KeyboardControl
         Using objBrush As New SolidBrush(HeaderBackColour), objText As New SolidBrush(HeaderTextColour),
               objFormat As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
             g.FillRectangle(objBrush, objHeader)
-            Dim objFont As Font = cFonts.GetFont(HeaderFontName, If(HeaderFontSize > 0, HeaderFontSize, Me.Font.Size), HeaderFontStyle)
+            Dim objFont As Font = cFonts.SharedFont(HeaderFontName, If(HeaderFontSize > 0, HeaderFontSize, Me.Font.Size), HeaderFontStyle)
             Dim iLeft As Integer = 2
             Dim objImage As Image = TryCast(HeaderBitMapImage, Image)
             If objImage IsNot Nothing Then
@@ -1422,7 +1424,7 @@ Public Class KeyboardControl
                     objFormat.Alignment = StringAlignment.Center
             End Select
             g.DrawString(objKey.KeyText, KeyFont(objKey), objText, objTextRect, objFormat)
-            Dim objSmall As Font = cFonts.GetFont(Me.Font.Name, Math.Max(6, Me.Font.Size - 1), FontStyle.Bold)
+            Dim objSmall As Font = cFonts.SharedFont(Me.Font.Name, Math.Max(6, Me.Font.Size - 1), FontStyle.Bold)
             If objStock IsNot Nothing Then
                 objFormat.Alignment = StringAlignment.Near : objFormat.LineAlignment = StringAlignment.Near
                 g.DrawString(objStock.m_dQty.ToString("0.##"), objSmall, objText, objRect, objFormat)
@@ -1438,7 +1440,7 @@ Public Class KeyboardControl
             Dim objBadge As New Rectangle(objRect.Right - iSize - 1, objRect.Top + 1, iSize, iSize)
             g.FillEllipse(Brushes.Red, objBadge)
             Using objFormat As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
-                g.DrawString(CStr(objKey.m_iNotificationQty), cFonts.GetFont(Me.Font.Name, Math.Max(6, iSize / 2.5F), FontStyle.Bold), Brushes.White, objBadge, objFormat)
+                g.DrawString(CStr(objKey.m_iNotificationQty), cFonts.SharedFont(Me.Font.Name, Math.Max(6, iSize / 2.5F), FontStyle.Bold), Brushes.White, objBadge, objFormat)
             End Using
         End If
     End Sub
