@@ -480,9 +480,14 @@ Partial Public Class frmBase
         UpdateSplashText(cUsrTxt.Txt("Complete"), True)
         CloseSplashScreen()
 
-        ' The sales screen.
+        ' The sales screen: the main menu's Sales option, so the main menu (with the numeric pad's keys)
+        ' is laid out first.
         Try
-            Me.Invoke(Sub() HandleMenuSelection(eNumMainMenuOptions.eSalesMode, gblOptions.objCurrentTransaction))
+            Me.Invoke(Sub()
+                          m_ProcessKeys.CurrentMode = eMode.eMenu
+                          m_ProcessKeys.SafeDoLayout(eMode.eNONE, gblOptions.objCurrentTransaction)
+                          HandleMenuSelection(eNumMainMenuOptions.eSalesMode, gblOptions.objCurrentTransaction)
+                      End Sub)
         Catch ex As Exception
             cLog.Log(gblOptions.szAppPath, cLog.eLogType.All, "LoadThread Sales Screen Ex: " & ex.Message, cLog.SeverityLevel.Severe)
         End Try

@@ -646,7 +646,7 @@ Public Class CustomJournal
     End Function
 
     Private Shared Function ToColour(ByVal objValue As Object, ByVal objDefault As Color) As Color
-        If TypeOf objValue Is Color Then Return CType(objValue, Color)
+        If TypeOf objValue Is Color Then Return If(CType(objValue, Color).IsEmpty, objDefault, CType(objValue, Color))
         If objValue Is Nothing OrElse Not IsNumeric(objValue) OrElse CLng(objValue) = 0 Then Return objDefault
         Return Color.FromArgb(CInt(objValue))
     End Function

@@ -56,6 +56,9 @@ Public Class KeyboardControl
         eDontShow
     End Enum
 
+    ' How much of the sales screen a keyboard leaves to the rest: everything (Full), the keyboard
+    ' alone (FullJournalOnly), or all but the function bar (DeptKeysOnly); the names the layouts,
+    ' the sizes, the designers and the condiment keyboards give those three share their values.
     Public Enum eScreenMode
         PCScreen
         Full
@@ -63,22 +66,22 @@ Public Class KeyboardControl
         DeptKeysOnly
         eNormalScreen
         eScreenMode_Standard
-        FullScreen
-        eNumericOnly
+        FullScreen = Full
+        eNumericOnly = 7
         eCondimentKeyboard
         eSubstitutionKeyboard
         NoHomeButtonNoPaging
         vgaScreen
-        eDisplayAll
-        eDisplayAllWoJournal
-        eDisplayMainKeyboardOnly
-        eDisplayAllWoKeyboardAndJournal
-        eNumeric
-        eBoth
-        eFunction
-        eNormal
-        Touchscreen
-        Standard
+        eDisplayAll = Full
+        eDisplayAllWoJournal = DeptKeysOnly
+        eDisplayMainKeyboardOnly = FullJournalOnly
+        eDisplayAllWoKeyboardAndJournal = 15
+        eNumeric = FullJournalOnly
+        eBoth = Full
+        eFunction = DeptKeysOnly
+        eNormal = Full
+        Touchscreen = DeptKeysOnly
+        Standard = Full
     End Enum
 
     Public Class cButton

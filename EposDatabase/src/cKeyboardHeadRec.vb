@@ -84,17 +84,19 @@ Public Class cKeyboardHeadRec
         QuickServiceKeyboard = eQuickService
     End Enum
 
+    ' Stored in ScreenMode and read as the keyboard's CustomControl.KeyboardControl.eScreenMode: the
+    ' keyboard screen's Normal, Full and Partial are that enum's Full, FullJournalOnly and DeptKeysOnly.
     Public Enum eScreenMode
-        DeptKeysOnly
-        eDefault
-        eFull
-        eNormal
-        ePartial
-        eScreenMode_Standard
-        Full
-        FullJournalOnly
-        Portrait
-        vgaScreen
+        DeptKeysOnly = 3
+        eDefault = 1
+        eFull = 2
+        eNormal = 1
+        ePartial = 3
+        eScreenMode_Standard = 5
+        Full = 1
+        FullJournalOnly = 2
+        Portrait = 8
+        vgaScreen = 9
     End Enum
 
 End Class

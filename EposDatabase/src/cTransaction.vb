@@ -640,8 +640,8 @@ Public Class cTransaction
         eTrackOnly = 71
         eTrackSaveCheck
         eTrackTableNo = ekTable
-        eTransactionHistory = 74
-        eTransactionHistorySeatingArea
+        eTransactionHistory = ekSale
+        eTransactionHistorySeatingArea = 75
         eTTOpenTable = ekTable
         eTTRunningTotal = 77
         eWaiterTrack
