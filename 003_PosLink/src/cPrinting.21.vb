@@ -545,8 +545,8 @@ Partial Public Class cPrinting
         eGivex
         eEFTReceipt
         eRoomsSignatureReceipt
-        eReceiptPrint = eReceipt
-        ePrintBillReceipt = eBill
+        eReceiptPrint = eNoSaleReceipt
+        ePrintBillReceipt = eReceipt
         eWastageReceipt = eWastage
         ePrintRoomsSignatureReceipt = eRoomsSignatureReceipt
         eAuditTrail = 9

@@ -1020,9 +1020,11 @@ Public Class cTransItem
         Ticket
     End Enum
 
+    ' A sold item is 1 and an adjustment 3, the numbers 003's receipt lines test (cPrinting.PrintItemLine);
+    ' the other kinds are numbered clear of those numbers.
     Public Enum eLineTypes
         eNone
-        eDeposit
+        eDeposit = 1000
         _AddLoyalty
         _PawsPointsCustomer
         _POPMedia
@@ -1049,8 +1051,8 @@ Public Class cTransItem
         e5LoyaltyCustomer
         e5LoyaltyGroupcard
         e5LoyaltyRewardProposition
-        eAdjustment
-        eAgeCheck
+        eAdjustment = 3
+        eAgeCheck = 1029
         eAgeVerification
         eAgeVerifyFail
         eAgeVerifyPass
@@ -1110,8 +1112,8 @@ Public Class cTransItem
         eGiftVoucher
         eHiddenInfo
         eInfoString
-        eItem
-        eItemTransfer
+        eItem = 1
+        eItemTransfer = 1090
         eKioskItem
         eKPKVTextMessage
         eLineType_BusDateCheck

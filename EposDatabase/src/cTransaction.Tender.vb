@@ -45,10 +45,10 @@ Partial Public Class cTransaction
         Return arrRet
     End Function
 
-    ' The receipts the sale's media ask for (at least one); bExtra when one of them prints a
-    ' second copy to sign.
+    ' The extra receipt copies the sale's media ask for (the receipt prints them as duplicates);
+    ' bExtra when one of them prints a second copy to sign.
     Public Function ReceiptsNeeded(ByRef bExtra As Boolean) As Integer
-        Dim iCopies As Integer = 1
+        Dim iCopies As Integer = 0
         Dim objMedia As New cMedia
         For Each objLine As cTransItem In Lines.Where(Function(o) o.LineType = cTransItem.eLineTypes.eMedia AndAlso Not o.ErrorCorrected)
             Dim objRec As cMediaRec = objMedia.FindCache(objLine.Offset)
