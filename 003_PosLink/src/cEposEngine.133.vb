@@ -25,7 +25,7 @@ Partial Public Class cEposEngine
     ''' against its group's free allowance, cancels existing condiment lines no longer chosen, and
     ''' adds the new ones after the main PLU.
     ''' </summary>
-    Private Sub m_objButtonOptionsListControl_OnButton(sender As Object, e As CustomControl.ButtonOptionsList.ButtonOptionEventArgs)
+    Private Sub m_objButtonOptionsListControl_OnButton(sender As Object, e As CustomControl.ButtonOptionsList.ButtonOptionEventArgs) Handles m_objButtonOptionsListControl.OnButton
         ' Only the OK key, in any letter case, applies the choices.
         If (e.OptionsButton.KeyText.ToUpper() = "OK") Then
             Dim colErrors As New ArrayList
@@ -266,7 +266,7 @@ Partial Public Class cEposEngine
         ExitCurrentMode(gblOptions.objCurrentTransaction)
     End Sub
 
-    Private Sub m_objNewMenu_OnButtonUp(sender As Object, e As CustomControl.KeyboardControl.cKeyboardEventArgs)
+    Private Sub m_objNewMenu_OnButtonUp(sender As Object, e As CustomControl.KeyboardControl.cKeyboardEventArgs) Handles m_objNewMenu.OnButtonUp
         Dim eOffset As EngineEnums.eNumMainMenuOptions
         Try
             ' Any conversion failure maps to eNONE, so the selection event is always raised.
@@ -277,13 +277,13 @@ Partial Public Class cEposEngine
         RaiseEvent OnMainMenuSelection(Me, New MainMenuSelectionEventArgs(eOffset))
     End Sub
 
-    Private Sub m_objGetStockLinkUpdates_CheckAfterProgramEdit(sender As Object, objProg As EposDatabase.cRecordset.cProgInfo)
+    Private Sub m_objGetStockLinkUpdates_CheckAfterProgramEdit(sender As Object, objProg As EposDatabase.cRecordset.cProgInfo) Handles m_objGetStockLinkUpdates.CheckAfterProgramEdit
 
         CheckAfterProgramEdit(objProg.ProgramNo, 0, False, Nothing, True, Nothing, Nothing, Nothing)
 
     End Sub
 
-    Private Sub m_objGetStockLinkUpdates_CheckForReInit(sender As Object, objRecordset As EposDatabase.cRecordset, bShow As Boolean)
+    Private Sub m_objGetStockLinkUpdates_CheckForReInit(sender As Object, objRecordset As EposDatabase.cRecordset, bShow As Boolean) Handles m_objGetStockLinkUpdates.CheckForReInit
 
         If bShow Then
             ' The current transaction and clerk are passed on only when bShow is set.
@@ -333,7 +333,7 @@ Partial Public Class cEposEngine
     End Function
 
 
-    Private Sub m_objGetStockLinkUpdates_HandlePluStock(sender As Object, ByRef objExtract As cStockNetUpdateFile)
+    Private Sub m_objGetStockLinkUpdates_HandlePluStock(sender As Object, ByRef objExtract As cStockNetUpdateFile) Handles m_objGetStockLinkUpdates.HandlePluStock
         ' Updates that arrive while not running are ignored, and the status list is left
         ' uncleared.
         If m_bRunning Then
@@ -365,7 +365,7 @@ Partial Public Class cEposEngine
         End If
     End Sub
 
-    Private Sub m_objGetStockLinkUpdates_ReadBackGroundImages(sender As Object)
+    Private Sub m_objGetStockLinkUpdates_ReadBackGroundImages(sender As Object) Handles m_objGetStockLinkUpdates.ReadBackGroundImages
 
         If m_bRunning Then
             RaiseEvent ReadBackGroundImages(Me, EventArgs.Empty)
@@ -373,7 +373,7 @@ Partial Public Class cEposEngine
 
     End Sub
 
-    Private Sub m_objGetStockLinkUpdates_SendPrinterLogo(sender As Object)
+    Private Sub m_objGetStockLinkUpdates_SendPrinterLogo(sender As Object) Handles m_objGetStockLinkUpdates.SendPrinterLogo
 
         If m_bRunning Then
             SendPrinterLogosOnThread()
@@ -382,7 +382,7 @@ Partial Public Class cEposEngine
     End Sub
 
 
-    Private Sub m_objGetStockLinkUpdates_SetHeartbeat(sender As Object)
+    Private Sub m_objGetStockLinkUpdates_SetHeartbeat(sender As Object) Handles m_objGetStockLinkUpdates.SetHeartbeat
         ' Marks the heartbeat as due now.
         m_dtNextHeartbeatDue = DateTime.Now
     End Sub

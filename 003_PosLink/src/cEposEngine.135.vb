@@ -411,7 +411,7 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' This passes every argument through unchanged to LogonLogoff.
     ''' </summary>
-    Private Sub m_objFunctionEngine_LogonLogoff(ByRef objJournal As CustomControl.CustomJournal, ByVal szText As String, ByVal eType As cClerkRec.eLogonType, ByVal bCheckCompulsions As Boolean, ByVal bFromSignOnCheck As Boolean, ByVal bShowCantConnectError As Boolean, ByVal bIgnoreRevertBacktoMenuCheck As Boolean, ByVal bIgnoreClerkRestrictions As Boolean, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean, ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByRef objCurrentClerk As cClerkRec, ByRef objTrans As cTransaction, ByVal szFromFunc As String, ByVal objThisEcr As cECRRec, ByVal bFromInactiveTimer As Boolean)
+    Private Sub m_objFunctionEngine_LogonLogoff(ByRef objJournal As CustomControl.CustomJournal, ByVal szText As String, ByVal eType As cClerkRec.eLogonType, ByVal bCheckCompulsions As Boolean, ByVal bFromSignOnCheck As Boolean, ByVal bShowCantConnectError As Boolean, ByVal bIgnoreRevertBacktoMenuCheck As Boolean, ByVal bIgnoreClerkRestrictions As Boolean, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean, ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByRef objCurrentClerk As cClerkRec, ByRef objTrans As cTransaction, ByVal szFromFunc As String, ByVal objThisEcr As cECRRec, ByVal bFromInactiveTimer As Boolean) Handles m_objFunctionEngine.LogonLogoff
         Me.LogonLogoff(objJournal, szText, eType, bCheckCompulsions, bFromSignOnCheck, _
                         bShowCantConnectError, bIgnoreRevertBacktoMenuCheck, bIgnoreClerkRestrictions, objRearForm, bUnattended, _
                         objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objTrans, szFromFunc, objThisEcr, bFromInactiveTimer)
@@ -421,7 +421,7 @@ Partial Public Class cEposEngine
     ''' Only master keyboards are handled. Offset 0 loads the home keyboard, and any other offset
     ''' loads that keyboard.
     ''' </summary>
-    Private Sub m_objFunctionEngine_LoadKeyboard(ByVal eType As cKeyboardHeadRec.eKeyBoardType, ByVal lOffset As Long, ByVal objTrans As cTransaction)
+    Private Sub m_objFunctionEngine_LoadKeyboard(ByVal eType As cKeyboardHeadRec.eKeyBoardType, ByVal lOffset As Long, ByVal objTrans As cTransaction) Handles m_objFunctionEngine.LoadKeyboard
         Select Case eType
             Case cKeyboardHeadRec.eKeyBoardType.eMaster
                 If lOffset = 0 Then
@@ -467,7 +467,7 @@ Partial Public Class cEposEngine
 
     End Sub
 
-    Private Sub m_objWebOrdersSocket_onMsg(ByVal sender As Object, ByVal e As cWebSocket.WebStocketEventArgs)
+    Private Sub m_objWebOrdersSocket_onMsg(ByVal sender As Object, ByVal e As cWebSocket.WebStocketEventArgs) Handles m_objWebOrdersSocket.onMsg
 
         If e.m_objReader IsNot Nothing Then
             Dim szLocID As String = e.m_objReader.GetString("location")

@@ -100,14 +100,14 @@ Partial Public Class cEposEngine
     End Sub
 
 
-    Private Sub m_objGetStockLinkUpdates_OnUpdateComplete(sender As Object, arrGotPrograms As Collections.Hashtable)
+    Private Sub m_objGetStockLinkUpdates_OnUpdateComplete(sender As Object, arrGotPrograms As Collections.Hashtable) Handles m_objGetStockLinkUpdates.OnUpdateComplete
 
         ' Passes this till's master flag, so HandleOrderGenieSend does nothing on non-master
         ' tills.
         HandleOrderGenieSend(arrGotPrograms, gblOptions.cThisECR.IsMaster)
     End Sub
 
-    Private Sub m_objILinkServer_OnTransactionResult(sender As Object, e As PatTransactionResult)
+    Private Sub m_objILinkServer_OnTransactionResult(sender As Object, e As PatTransactionResult) Handles m_objILinkServer.OnTransactionResult
         Dim oKeyEvent As New PosLinkKeyEventArgs
         ' The sender must be a cBillManager; DirectCast throws for any other type.
         Dim objBillManager As cBillManager = DirectCast(sender, cBillManager)
@@ -381,7 +381,7 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' Lets the link server reuse the till's subtotal logic for its own transaction, clerk and ECR.
     ''' </summary>
-    Private Sub m_objILinkServer_OnPrepareSubtotal(sender As Object, ByRef e As PatSubTotalArgs)
+    Private Sub m_objILinkServer_OnPrepareSubtotal(sender As Object, ByRef e As PatSubTotalArgs) Handles m_objILinkServer.OnPrepareSubtotal
         PrepareSubTotal(Nothing, e.AppPath, False, e.Transaction, e.CurrentClerk, Nothing, Nothing, Nothing, Nothing, e.CurrentEcr, e.objKeyEventArgs, True, False, True, True, e.LogId)
     End Sub
 

@@ -899,6 +899,17 @@ Partial Public Class cEposEngine
     End Sub
 
     ''' <summary>
+    ''' A kiosk asks for the vouchers of an order it sent (GET /VOUCHERS?orderid=..&amp;deviceid=..):
+    ''' the order as it stands comes back in the vouchers' answer.
+    ''' </summary>
+    Private Sub m_objGenericKiosk_OnGetVouchers(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnGetVouchers
+        GenericKioskOrder(e, GenericKioskQueryOrder(e), True)
+        Dim szError As String = String.Empty
+        If m_objLastKioskOrderResult IsNot Nothing Then szError = m_objLastKioskOrderResult.m_szError
+        e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(If(m_objLastKioskOrderResult Is Nothing, String.Empty, m_objLastKioskOrderResult.m_szJSON), szError)
+    End Sub
+
+    ''' <summary>
     ''' A kiosk checks that the till is up (GET /STATUS): the business date and this terminal.
     ''' </summary>
     Private Sub m_objGenericKiosk_OnStatus(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnStatus

@@ -13,7 +13,7 @@ Partial Public Class cEposEngine
     ''' Prepares the kiosk order's subtotal, adds its tenders as media lines and saves the
     ''' transaction to the track file. Failures are reported through e's result rather than thrown.
     ''' </summary>
-    Private Sub m_objAcrelecKiosk_OnAllocatePayments(ByVal sender As Object, ByRef e As cAcrelecKiosk.AcrelecAllocateOrderEventArgs)
+    Private Sub m_objAcrelecKiosk_OnAllocatePayments(ByVal sender As Object, ByRef e As cAcrelecKiosk.AcrelecAllocateOrderEventArgs) Handles m_objAcrelecKiosk.OnAllocatePayments
 
 
         Dim objPosEventArgs As New PosLinkKeyEventArgs

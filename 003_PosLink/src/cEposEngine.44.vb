@@ -365,8 +365,10 @@ Partial Public Class cEposEngine
 
     ''' <summary>
     ''' Acts on a packet from another terminal by its job: a terminal coming online or changing its
-    ''' configuration, a backup taking over as tracking master, a request to run the end of day
-    ''' and a new table wait time. Other jobs are logged.
+    ''' configuration, a backup taking over as tracking master, a request to run the end of day, a
+    ''' new table wait time, and what the other terminals' functions send: help calls, items
+    ''' disabled or enabled, stock quantities, clerk settings and log-off, exchange rates, timed
+    ''' events, kitchen redirects and stock-link updates. Other jobs are logged.
     ''' </summary>
     Public Sub HandleUDPPacket(ByRef objTrans As cTransaction, ByVal objPacket As EposComms.cUDPDataBuffer2, ByVal objEndPoint As IPEndPoint)
         If objPacket Is Nothing Then Exit Sub
@@ -387,7 +389,214 @@ Partial Public Class cEposEngine
                 If m_objTablePlanKey IsNot Nothing AndAlso m_objTablePlanKey.Visible Then
                     m_objTablePlanKey.RightText = If(FormattedTableWaitTime.Length > 0, cUsrTxt.Txt("Current Wait Time") & ": " & FormattedTableWaitTime, String.Empty)
                 End If
+            Case EposComms.cUDPSender.eIRCJobTypes.eHelpCall
+                HandleHelpCall(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.eHelpCallAnswered, EposComms.cUDPSender.eIRCJobTypes.eHelpCallCancel
+                HandleHelpCallEnd(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.ClerkLogoff
+                HandleRemoteClerkLogoff(objPacket, objEndPoint)
+            Case EposComms.cUDPSender.eIRCJobTypes.SendKioskRedirect
+                RefreshAfterFile(objPacket)
         End Select
+
+        ' The jobs below repeat on this terminal what the sending terminal has already done.
+        If gblOptions.cThisECR Is Nothing OrElse objPacket.FromEcr = gblOptions.cThisECR.EcrNo Then Exit Sub
+        Select Case objPacket.JobCode
+            Case EposComms.cUDPSender.eIRCJobTypes.DisableEnableItem, EposComms.cUDPSender.eIRCJobTypes.ePluDisabled, EposComms.cUDPSender.eIRCJobTypes.ExternalStockURL
+                ' Mode, offset and count-down type (a PLU when none is given).
+                Dim arrData() As String = objPacket.DataArray
+                EnableDisableItemProc(CType(cUtilities.StringToInt(DataField(arrData, 2)), cPluStockRec.eNumCountDownType), cUtilities.StringToLong(DataField(arrData, 1)),
+                                      CType(cUtilities.StringToInt(arrData(0)), EngineEnums.EnumPluSelectMode), False, "HandleUDPPacket")
+            Case EposComms.cUDPSender.eIRCJobTypes.SetPluStockQty, EposComms.cUDPSender.eIRCJobTypes.eSetCountDownStockQty, EposComms.cUDPSender.eIRCJobTypes.PluStockUpdate
+                HandlePluStockData(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.eSetClerkSettings, EposComms.cUDPSender.eIRCJobTypes.SetClerkPin, EposComms.cUDPSender.eIRCJobTypes.PassClerkDevice
+                HandleClerkSettings(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.eMediaExchRate
+                HandleMediaExchRate(objPacket)
+            Case EposComms.cUDPSender.eIRCJobTypes.eToggleTimedEvent
+                ' Event number, type, then the business day it was changed on.
+                Dim arrData() As String = objPacket.DataArray
+                Dim objEventTable As New cTimedEvent
+                Dim objEvent As cTimedEventRec = objEventTable.FindCache(cUtilities.StringToLong(arrData(0)))
+                If objEvent IsNot Nothing Then
+                    objEvent.DisableOnBusDay = cUtilities.MakeDate(cUtilities.StringToInt(DataField(arrData, 2)), cUtilities.StringToInt(DataField(arrData, 3)), cUtilities.StringToInt(DataField(arrData, 4)))
+                    objEventTable.Save(objEvent)
+                End If
+            Case EposComms.cUDPSender.eIRCJobTypes.eGetStockLinkUpdatesNow
+                If m_objGetStockLinkUpdates Is Nothing Then
+                    m_objGetStockLinkUpdates = New frmGetStockLinkUpdates()
+                    m_objGetStockLinkUpdates.CheckForUpdates(False, Nothing)
+                    m_objGetStockLinkUpdates.Dispose()
+                    m_objGetStockLinkUpdates = Nothing
+                End If
+        End Select
+    End Sub
+
+    ''' <summary>Field iIndex of a packet's data, empty when the packet holds fewer.</summary>
+    Private Shared Function DataField(ByVal arrData() As String, ByVal iIndex As Integer) As String
+        If arrData Is Nothing OrElse iIndex >= arrData.Length Then Return String.Empty
+        Return arrData(iIndex)
+    End Function
+
+    ''' <summary>
+    ''' Another terminal asks for help (SendUDPHelpCall): its alert is shown here until it is
+    ''' answered or cancelled. The calling terminal shows it only when it asked to be included.
+    ''' </summary>
+    Private Sub HandleHelpCall(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        Dim arrData() As String = objPacket.DataArray
+        If gblOptions.cThisECR IsNot Nothing AndAlso objPacket.FromEcr = gblOptions.cThisECR.EcrNo AndAlso Not cUtilities.StringToBool(DataField(arrData, 4)) Then Exit Sub
+        Dim objAlert As New cHelpAlert(m_ObjBaseForm, arrData(0), objPacket.FromEcr, DataField(arrData, 1), cIRCFile.FindTerminal(objPacket.FromEcr, gblOptions.cThisECR),
+                                       objPacket.IPAddress, cUtilities.StringToBool(DataField(arrData, 3)), DataField(arrData, 2), Me)
+        SyncLock m_objHandleUDPPacketLock
+            Dim arrAlerts As New List(Of cHelpAlert)
+            If m_objHelpAlerts IsNot Nothing Then arrAlerts.AddRange(m_objHelpAlerts.Where(Function(o) o.Active))
+            arrAlerts.Add(objAlert)
+            m_objHelpAlerts = arrAlerts.ToArray()
+        End SyncLock
+        objAlert.ShowAlert()
+    End Sub
+
+    ''' <summary>
+    ''' A help call was answered or cancelled (its GUID): the alerts still showing it close, and
+    ''' the terminal that called hears that it was answered.
+    ''' </summary>
+    Private Sub HandleHelpCallEnd(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        Dim szGUID As String = objPacket.DataArray(0)
+        If objPacket.JobCode = EposComms.cUDPSender.eIRCJobTypes.eHelpCallAnswered AndAlso m_objHelpCall IsNot Nothing AndAlso m_objHelpCall.SessionGUID = szGUID Then
+            m_objHelpCall.SetAck(objPacket.FromEcr, String.Empty)
+        End If
+        Dim arrAlerts() As cHelpAlert
+        SyncLock m_objHandleUDPPacketLock
+            arrAlerts = m_objHelpAlerts
+        End SyncLock
+        If arrAlerts Is Nothing Then Exit Sub
+        For Each objAlert As cHelpAlert In arrAlerts
+            If objAlert.Active AndAlso objAlert.GUID = szGUID Then objAlert.CloseAlert()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A terminal that needs a clerk's track asks this one to log that clerk off
+    ''' (RemoteLogoffClerk, the clerk's number as data); the answer tells it to carry on.
+    ''' </summary>
+    Private Sub HandleRemoteClerkLogoff(ByVal objPacket As EposComms.cUDPDataBuffer2, ByVal objEndPoint As IPEndPoint)
+        If gblOptions.objCurrentClerk IsNot Nothing AndAlso gblOptions.objCurrentClerk.ClerkID > 0 AndAlso gblOptions.objCurrentClerk.ClerkID = cUtilities.StringToLong(objPacket.DataString) Then
+            LogonLogoff(m_ObjJournal, String.Empty, cClerkRec.eLogonType.eLogoff, False, False, True, True, True, m_objRearForm, True, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast,
+                        gblOptions.objCCTVDevice, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, "HandleRemoteClerkLogoff", gblOptions.cThisECR, False)
+        End If
+        Dim objSession As New EposComms.cUDPSession(gblOptions.szAppPath, objEndPoint, gblOptions.cThisECR)
+        objSession.SendReply(EposComms.cUDPSender.eIRCJobTypes.ClerkLogoff, objPacket.DataString)
+        objSession.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A stock record set or deducted on another terminal (cUDPSender.FormatSetPLUStockData):
+    ''' a quantity set is stored and shown on the keys, and the item enabled or disabled as the
+    ''' sender decided; a sale's deduction (PluStockUpdate) is deducted here as well, without being
+    ''' sent on again.
+    ''' </summary>
+    Private Sub HandlePluStockData(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        Dim arrData() As String = objPacket.DataArray
+        Dim eType As cPluStockRec.eNumCountDownType = CType(cUtilities.StringToInt(DataField(arrData, 6)), cPluStockRec.eNumCountDownType)
+        Dim lOffset As Long = cUtilities.StringToLong(DataField(arrData, 1))
+        Dim dtDate As Date = cUtilities.MakeDate(cUtilities.StringToInt(DataField(arrData, 7)), cUtilities.StringToInt(DataField(arrData, 8)), cUtilities.StringToInt(DataField(arrData, 9)),
+                                                 cUtilities.StringToInt(DataField(arrData, 10)), cUtilities.StringToInt(DataField(arrData, 11)), cUtilities.StringToInt(DataField(arrData, 12)))
+        Dim eKeyboardChange As CustomControl.KeyboardControl.eItemChange = CType(cUtilities.StringToInt(DataField(arrData, 19)), CustomControl.KeyboardControl.eItemChange)
+
+        If objPacket.JobCode = EposComms.cUDPSender.eIRCJobTypes.PluStockUpdate Then
+            Dim bAdvancedSystem As Boolean = cUtilities.StringToBool(DataField(arrData, 14))
+            ' The advanced system takes the sender's balance as it stands; otherwise the sale's
+            ' quantity is deducted from this terminal's own count.
+            Dim dQty As Double = cUtilities.StringToDouble(DataField(arrData, If(bAdvancedSystem, 5, 2)))
+            Dim objThread As New cDeductThread(eType, lOffset, dQty, dtDate, gblOptions.szAppPath, lOffset)
+            AddHandler objThread.OnComplete, AddressOf DeductThread_OnComplete
+            objThread.StartProcess(gblOptions.cThisECR, True, False, False, dQty, "HandleUDPPacket", False, False, bAdvancedSystem, bAdvancedSystem, False, 0.0,
+                                   cPluStockQtyBalance.cEngine.cBalanceRec.eNotifyApiState.None, False, eKeyboardChange)
+            Exit Sub
+        End If
+
+        Dim objPluStockRec As New cPluStockRec
+        objPluStockRec.m_lOffset = lOffset
+        objPluStockRec.m_eType = eType
+        objPluStockRec.m_bEnablePluCountdown = cUtilities.StringToBool(DataField(arrData, 3))
+        objPluStockRec.m_bPhohibitSaleBelowZero = cUtilities.StringToBool(DataField(arrData, 4))
+        objPluStockRec.PluCountDownQty = cUtilities.StringToDouble(DataField(arrData, 5))
+        objPluStockRec.SetDate(dtDate)
+        SetKeyboardStockQtys(gblOptions.szAppPath, cLog.eLogType.PLUCountDown, objPluStockRec, True)
+        Dim objPluStock As New cPluStock
+        objPluStock.UpdateRec(objPluStockRec)
+        objPluStock.Close()
+        Select Case eKeyboardChange
+            Case CustomControl.KeyboardControl.eItemChange.Enabled
+                EnableDisableItemProc(eType, lOffset, EngineEnums.EnumPluSelectMode.EnableItem, False, "HandleUDPPacket")
+            Case CustomControl.KeyboardControl.eItemChange.Disabled
+                EnableDisableItemProc(eType, lOffset, EngineEnums.EnumPluSelectMode.DisableItem, False, "HandleUDPPacket")
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' A clerk's settings, sign-on code or device code changed on another terminal
+    ''' (FormatSetClerkSettings, FormatIRCSetClerkDeviceData): the clerk's row here takes them,
+    ''' and the clerk signed on here takes them at once. A code given away to another clerk comes
+    ''' empty with the settings -1, which leave the settings as they are.
+    ''' </summary>
+    Private Sub HandleClerkSettings(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        Dim arrData() As String = objPacket.DataArray
+        Dim lClerkID As Long = cUtilities.StringToLong(arrData(0))
+        Dim objClerk As New cClerk
+        If objClerk.FindClerk(lClerkID) Then
+            objClerk.Edit()
+            If objPacket.JobCode = EposComms.cUDPSender.eIRCJobTypes.eSetClerkSettings Then
+                objClerk.SetFields("OnlyAllowedOnEcr", cUtilities.StringToLong(DataField(arrData, 1)))
+                objClerk.SetFields("CashDrawer", cUtilities.StringToInt(DataField(arrData, 2)))
+                objClerk.SetFields("OnlyAllowedOnPosLocation", cUtilities.StringToLong(DataField(arrData, 3)))
+                objClerk.SetFields("PaymentOnlyOnECR", cUtilities.StringToLong(DataField(arrData, 4)))
+            Else
+                Dim szCode As String = DataField(arrData, 2)
+                Dim bGivenAway As Boolean = szCode.Length = 0 AndAlso cUtilities.StringToLong(DataField(arrData, 3)) = -1
+                If szCode.Length > 0 OrElse bGivenAway Then
+                    If objPacket.JobCode = EposComms.cUDPSender.eIRCJobTypes.SetClerkPin Then
+                        objClerk.SetFields("SignOnCode", cUtilities.StringToLong(szCode))
+                    ElseIf CType(cUtilities.StringToInt(DataField(arrData, 1)), cKeyboardWedge.ReaderTypes) = cKeyboardWedge.ReaderTypes.Dallas Then
+                        objClerk.SetFields("DallasCode", szCode)
+                    Else
+                        objClerk.SetFields("SwipeCardCode", szCode)
+                    End If
+                End If
+                If Not bGivenAway Then
+                    objClerk.SetFields("OnlyAllowedOnEcr", cUtilities.StringToLong(DataField(arrData, 3)))
+                    objClerk.SetFields("OnlyAllowedOnPosLocation", cUtilities.StringToLong(DataField(arrData, 4)))
+                    objClerk.SetFields("PaymentOnlyOnECR", cUtilities.StringToLong(DataField(arrData, 5)))
+                End If
+            End If
+            If objClerk.Update() AndAlso gblOptions.objCurrentClerk IsNot Nothing AndAlso gblOptions.objCurrentClerk.ClerkID = lClerkID Then
+                gblOptions.objCurrentClerk.InitFromDatabase(objClerk)
+            End If
+        End If
+        objClerk.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A currency's exchange rate changed on another terminal (SendExchRateToOtherTerminals:
+    ''' media number, day, month, year, rate): it is stored here and the journal's figures in that
+    ''' currency follow it.
+    ''' </summary>
+    Private Sub HandleMediaExchRate(ByVal objPacket As EposComms.cUDPDataBuffer2)
+        Dim arrData() As String = objPacket.DataArray
+        Dim lMediaNo As Long = cUtilities.StringToLong(arrData(0))
+        Dim objMedia As New cMedia
+        If objMedia.Open("Select * From Medias Where OtherCurrency = 1 Order By MediaNo", False) Then
+            Do While Not objMedia.EOF
+                If objMedia.LongValue("MediaNo") = lMediaNo Then
+                    If objMedia.UpdateCurrencyData(cUtilities.StringToDouble(DataField(arrData, 4)), cUtilities.MakeDate(cUtilities.StringToInt(DataField(arrData, 1)), cUtilities.StringToInt(DataField(arrData, 2)), cUtilities.StringToInt(DataField(arrData, 3)))) Then
+                        InitJournalCurrency(lMediaNo)
+                    End If
+                    Exit Do
+                End If
+                objMedia.MoveNext()
+            Loop
+        End If
+        objMedia.Close()
     End Sub
 
     ''' <summary>

@@ -38,7 +38,7 @@ Public Class frmPrinterRedirect
         mytill.Close()
         mytill = Nothing
     End Sub
-    Private Sub RoundedListview1_DoubleClick(sender As System.Object, e As System.EventArgs)
+    Private Sub RoundedListview1_DoubleClick(sender As System.Object, e As System.EventArgs) Handles RoundedListview1.DoubleClick
         If RoundedListview1.SelectedItems().Count > 0 Then
             Dim tlvitem As CustomControl.RoundedListview.RoundedListViewItem
             tlvitem = RoundedListview1.SelectedItem

@@ -120,7 +120,7 @@ Partial Public Class frmRoomSiteIDS
     End Sub
 
 
-    Private Sub txtRoomAreaID_OnEnquiry(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtRoomAreaID_OnEnquiry(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtRoomAreaID.OnEnquiry
 
         ' Built from the unsaved URL, timeout and credentials in the text boxes, so the lookup
         ' works before the site is saved.
@@ -160,7 +160,7 @@ Partial Public Class frmRoomSiteIDS
     End Sub
 
 
-    Private Sub txtRoomSiteID_OnEnquiry(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtRoomSiteID_OnEnquiry(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtRoomSiteID.OnEnquiry
 
         Dim cReqs = New cMewsRequests(gblOptions.cThisECR, gblOptions.szAppPath, txtURL.Text, txtTimeOut.IntValue, EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.FLG_MEWS_GET_SERVICES), EposDatabase.cGlobalFlags.GetOption(EposDatabase.cGlobalFlags.eFlagOptions.FLG_MEWS_LAST_ACTIVITIES), txtUserName.Text, txtPassword.Text, EposDatabase.cGlobalOptions.GetOption.LocationCode, gblOptions.szVersionString)
         Dim rReply = cReqs.GetOutLets()

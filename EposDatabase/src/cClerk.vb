@@ -77,6 +77,11 @@ Public Class cClerk
         Return Nothing
     End Function
 
+    ''' <summary>Opens the row of clerk lClerkID for editing; False when there is none.</summary>
+    Public Function FindClerk(ByVal lClerkID As Long) As Boolean
+        Return Query("SELECT * FROM " & TableName & " WHERE ClerkID=@p0", False, lClerkID) AndAlso Not EOF
+    End Function
+
     ''' <summary>The clerk with the sign-on code (0 finds none).</summary>
     Public Function FindClerkBySignOnCode(ByVal lSignOnCode As Long) As cClerkRec
         If lSignOnCode = 0 Then Return Nothing
