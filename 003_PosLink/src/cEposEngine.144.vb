@@ -919,7 +919,9 @@ Partial Public Class cEposEngine
     End Function
 
     ''' <summary>
-    ''' Seats walk-in guests: the table picked on the plan is opened with no booking prompt.
+    ''' Seats walk-in guests: the table picked on the plan is opened with no booking prompt. With
+    ''' DesignMyNight the clerk first picks the covers and a free area (frmDesignMyNightWalkIn); the
+    ''' walk-in is booked there and the table opens with that booking.
     ''' </summary>
     Private Function ReservationWalkIn_Function(ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByVal bUnattended As Boolean, ByRef objKeyEventArgs As PosLinkKeyEventArgs,
                                                 ByRef objRearDisplay As cRearDisplay, ByRef objSalesBroadcast As cSalesBroadcast, ByRef objCCTVDevice As cCCTVDevice, ByRef objCurrentClerk As cClerkRec) As KEYRETURN_STRUCT
@@ -935,8 +937,29 @@ Partial Public Class cEposEngine
             Return objReturn
         End If
 
+        Dim szReservationCheckID As String = String.Empty
+        If m_objResInterface IsNot Nothing AndAlso m_objResInterface.InterfaceType = cInterfaces.cTableResInterface.enumReservationInterface.eDesignMyNight AndAlso Not bUnattended Then
+            Dim objWalkIn As New frmDesignMyNightWalkIn(m_objResInterface, 0)
+            objWalkIn.ShowDialog(m_ObjBaseForm)
+            Dim eResult As DialogResult = objWalkIn.DialogResult
+            Dim objArea As cResTableInterface.cTableAvailInfo = objWalkIn.SelectedArea
+            Dim iCovers As Integer = objWalkIn.Covers
+            objWalkIn.Dispose()
+            If eResult <> DialogResult.OK Then
+                objReturn.bResetFunctionBarPage = False
+                Return objReturn
+            End If
+            Dim objBooking As cResTableInterface.cCreateBookingResult = m_objResInterface.CreateJoinedBooking(objArea.m_dtTime, iCovers, New ArrayList From {objArea}, String.Empty, objTable.m_lTableNo)
+            If objBooking.m_eErrorState = cResTableInterface.eNumErrorState.eError OrElse objBooking.m_objBooking Is Nothing Then
+                objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                objReturn.szText = objBooking.m_szError
+                Return objReturn
+            End If
+            szReservationCheckID = objBooking.m_objBooking.ResCheckID
+        End If
+
         If OpenTable(m_ObjJournal, objTrans, cTransaction.eTrackType._TableNo, True, objTable.m_lTableNo, False, True, False, objCurrentClerk, objKeyEventArgs, m_objRearForm, bUnattended,
-                     True, String.Empty, CStr(objTable.ResTableRef), objTable, objRearDisplay, objSalesBroadcast, objCCTVDevice) Then
+                     szReservationCheckID.Length = 0, szReservationCheckID, CStr(objTable.ResTableRef), objTable, objRearDisplay, objSalesBroadcast, objCCTVDevice) Then
             If TablePlanMode Then DoExitModeEvent(objTrans)
         End If
         Return objReturn
@@ -997,7 +1020,7 @@ Partial Public Class cEposEngine
     End Function
 
     ''' <summary>
-    ''' The guest details of a booking as a message (name, phone, visits and points).
+    ''' The guest and booking details the reservation system holds (frmResBookingInfo).
     ''' </summary>
     Private Function ShowBookingInfo(ByVal szResCheckID As String, ByVal szBookingRef As String, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
         Dim objReturn As New KEYRETURN_STRUCT
@@ -1009,12 +1032,9 @@ Partial Public Class cEposEngine
             objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
             objReturn.szText = If(objInfo Is Nothing, cUsrTxt.Txt("Booking Not Found"), objInfo.m_szError)
         ElseIf bUnattended = False Then
-            Dim szInfo As String = (objInfo.m_szTitle & " " & objInfo.m_szFirstName & " " & objInfo.m_szLastname).Trim
-            If objInfo.m_szTelephone IsNot Nothing AndAlso objInfo.m_szTelephone.Length > 0 Then szInfo &= vbNewLine & objInfo.m_szTelephone
-            If objInfo.m_szMobile IsNot Nothing AndAlso objInfo.m_szMobile.Length > 0 Then szInfo &= vbNewLine & objInfo.m_szMobile
-            If objInfo.m_dtVisitDate.Year > 1900 Then szInfo &= vbNewLine & cUsrTxt.Txt("Last Visit") & ": " & objInfo.m_dtVisitDate.ToShortDateString
-            If objInfo.m_lLoyaltyPoints > 0 Then szInfo &= vbNewLine & cUsrTxt.Txt("Points") & ": " & objInfo.m_lLoyaltyPoints
-            SafeShowMsgBox(cUsrTxt.Txt("Booking") & " " & szBookingRef, szInfo, cGlobalOptions.GetOption.DialogTimeoutSeconds, cUsrTxt.Txt("OK"))
+            Dim objForm As New frmResBookingInfo(objInfo, m_objResInterface.InterfaceType)
+            objForm.ShowDialog(m_ObjBaseForm)
+            objForm.Dispose()
         End If
         Return objReturn
     End Function

@@ -115,6 +115,7 @@ Partial Public Class cIngenicoHosp
                         End Try
                     End If
                     LogData("Started new session")
+                    RaiseEvent OnSessionStart(Me, New PacketArgs With {.ClientIP = ClientIP})
 
                     m_iThreadCount += 1
                     If m_iThreadCount > 1 Then
@@ -175,6 +176,7 @@ Partial Public Class cIngenicoHosp
                         ' CompleteTrans below still runs with whatever was received.
                         If Not IsConnected Then
                             LogData("Exit Main DoWhile Loop Not Connected")
+                            RaiseEvent OnDisconnectError(Me, New PacketArgs With {.ClientIP = ClientIP})
                             If m_bPendingTransactionOutCome Then
                                 LogData("!!! Error we never got the transaction response !!!")
                             End If

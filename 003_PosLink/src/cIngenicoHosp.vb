@@ -115,6 +115,8 @@ Partial Public Class cIngenicoHosp
                 AddHandler objSession.OnTransactionLock, AddressOf OnTransactionLock
                 AddHandler objSession.OnTransactionResult, AddressOf OnTransactionResult
                 AddHandler objSession.OnSessionEnd, AddressOf OnSessionEnd
+                AddHandler objSession.OnSessionStart, AddressOf OnSessionStart
+                AddHandler objSession.OnDisconnectError, AddressOf OnDisconnectError
                 SyncLock m_arrSessions
                     m_arrSessions.Add(objSession)
                 End SyncLock
@@ -543,6 +545,8 @@ Partial Public Class cIngenicoHosp
         Public Event OnPrint As OnPrintEventHandler
         Public Event OnTimeOut As OnTimeOutEventHandler
         Public Event OnSessionEnd As OnSessionEndEventHandler
+        Public Event OnSessionStart(ByVal sender As Object, ByVal args As PacketArgs)
+        Public Event OnDisconnectError(ByVal sender As Object, ByVal args As PacketArgs)
         Public Event OnTransactionLock As OnTransactionLockEventHandler
         Public Event Status As StatusEventHandler
 

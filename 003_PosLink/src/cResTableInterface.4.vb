@@ -698,9 +698,11 @@ Partial Public Class cResTableInterface
 
     ''' <summary>
     ''' Picks the booking table lTableNo opens with: the one it already holds (szReservationCheckID,
-    ''' found among the day's arrItems), else the one the clerk chooses from arrBookings (a single
-    ''' one when unattended), or a walk-in when there is none or the clerk asks for one. With
-    ''' bAllocate the booking is stored against the table.
+    ''' found among the day's arrItems), else a single booking for it that the clerk confirms
+    ''' (frmTableReservationConfirm; "Other" lists the day's bookings), or the one chosen from
+    ''' several (frmSelectReservation, whose More Info shows frmResBookingInfo). Unattended, a
+    ''' single booking is taken as it is. A walk-in follows when there is none or the clerk asks for
+    ''' one. With bAllocate the booking is stored against the table.
     ''' </summary>
     Private Sub SelectBookingProc(ByVal objBaseForm As frmBase, ByVal objReply As cResult, ByVal arrBookings As ArrayList, ByVal lTableNo As Long, ByVal bLoadPreOrder As Boolean,
                                   ByVal szReservationCheckID As String, ByVal szTableReservationRef As String, ByVal bAllocate As Boolean, ByVal arrItems As ArrayList, ByVal bUnattended As Boolean)
@@ -708,35 +710,55 @@ Partial Public Class cResTableInterface
         If szReservationCheckID.Length > 0 Then
             objChosen = arrItems.Cast(Of cCheckStatusInfo).FirstOrDefault(Function(o) o.ResCheckID = szReservationCheckID)
         End If
-        If objChosen Is Nothing AndAlso arrBookings.Count > 0 Then
+        Dim arrList As ArrayList = Nothing
+        If objChosen Is Nothing AndAlso arrBookings.Count = 1 Then
             If bUnattended Then
-                If arrBookings.Count = 1 Then objChosen = CType(arrBookings(0), cCheckStatusInfo)
+                objChosen = CType(arrBookings(0), cCheckStatusInfo)
             Else
-                Dim objList As New frmListSelection
-                objList.Title = cUsrTxt.Txt("Select Booking")
-                objList.ShowHeaders = True
-                objList.AddCol(1, "XXXXXX", cUsrTxt.Txt("Time"))
-                objList.AddCol(2, "XXXXXXXXXXXXXXXXXXXX", cUsrTxt.Txt("Guest Name"))
-                objList.AddCol(3, "XXXXXX", cUsrTxt.Txt("Covers"))
-                For Each objBooking As cCheckStatusInfo In arrBookings
-                    Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
-                    objItem.ItemData = objBooking
-                    objItem.SetItem(1, 1, cUtilities.FormatTime(objBooking.m_dtBookingTime, False))
-                    objItem.SetItem(2, 1, objBooking.GuestName)
-                    objItem.SetItem(3, 1, CStr(objBooking.m_iCovers))
-                    objList.AddItem(objItem)
-                Next
-                Dim objWalkIn As New CustomControl.RoundedListview.RoundedListViewItem
-                objWalkIn.SetItem(2, 1, cUsrTxt.Txt("Walk In"))
-                objList.AddItem(objWalkIn)
-                objList.ShowDialog(objBaseForm)
-                If objList.DialogResult <> DialogResult.OK Then
+                Dim objConfirm As New frmTableReservationConfirm(CType(arrBookings(0), cCheckStatusInfo))
+                objConfirm.ShowDialog(objBaseForm)
+                Dim eDialog As DialogResult = objConfirm.DialogResult
+                Dim eKey As frmTableReservationConfirm.eKeyResult = objConfirm.KeyResult
+                objConfirm.Dispose()
+                If eDialog <> DialogResult.OK Then
                     objReply.UserPressedCancel = True
                     Exit Sub
                 End If
-                objChosen = TryCast(objList.SelectedItem(), cCheckStatusInfo)
+                If eKey = frmTableReservationConfirm.eKeyResult.eConfirm Then objChosen = CType(arrBookings(0), cCheckStatusInfo) Else arrList = arrItems
             End If
+        ElseIf objChosen Is Nothing AndAlso arrBookings.Count > 1 AndAlso Not bUnattended Then
+            arrList = arrBookings
         End If
+        Do While arrList IsNot Nothing
+            Dim objList As New frmSelectReservation(lTableNo, False, m_eInterface, szTableReservationRef, False, Nothing)
+            For Each objBooking As cCheckStatusInfo In arrList
+                Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+                objItem.ItemData = objBooking
+                objItem.SetItem(1, 1, cUtilities.FormatTime(objBooking.m_dtBookingTime, False))
+                objItem.SetItem(2, 1, objBooking.GuestName & " (" & objBooking.m_iCovers & ")")
+                objList.AddItem(objItem)
+            Next
+            objList.ShowDialog(objBaseForm)
+            Dim eDialog As DialogResult = objList.DialogResult
+            Dim eMode As frmSelectReservation.eReturnMode = objList.ReturnMode
+            Dim objSelected As cCheckStatusInfo = TryCast(objList.SelectedItem(), cCheckStatusInfo)
+            objList.Dispose()
+            If eDialog <> DialogResult.OK Then
+                objReply.UserPressedCancel = True
+                Exit Sub
+            End If
+            If eMode = frmSelectReservation.eReturnMode.eInfo AndAlso objSelected IsNot Nothing Then
+                Dim objInfo As cGetBookingInfoResult = GetBookingInfo(objSelected.ResCheckID, objSelected.BookingRef)
+                If objInfo IsNot Nothing AndAlso objInfo.m_bError = False Then
+                    Dim objInfoForm As New frmResBookingInfo(objInfo, m_eInterface)
+                    objInfoForm.ShowDialog(objBaseForm)
+                    objInfoForm.Dispose()
+                End If
+            Else
+                If eMode = frmSelectReservation.eReturnMode.eGuestSelected Then objChosen = objSelected
+                arrList = Nothing
+            End If
+        Loop
         If objChosen Is Nothing Then
             PromptForWalkInProc(objBaseForm, objReply, lTableNo, szReservationCheckID, szTableReservationRef, Nothing, bUnattended)
             Exit Sub

@@ -325,6 +325,8 @@ Partial Public Class cVerifoneEngageHosp
         RemoveHandler objSession.OnPacketRecieved, AddressOf OnPacketRecieved
         RemoveHandler objSession.OnTransactionLock, AddressOf OnTransactionLock
         RemoveHandler objSession.OnPrepareSubTotal, AddressOf OnPrepareSubTotal
+        RemoveHandler objSession.OnSessionStart, AddressOf OnSessionStart
+        RemoveHandler objSession.OnDisconnectError, AddressOf OnDisconnectError
 
         SyncLock m_objSessionLock
             ' A key that is already gone is ignored, so a second end for the same session does

@@ -498,6 +498,8 @@ Partial Public Class cVerifoneEngageHosp
         Public Event OnPrepareSubTotal As OnPrepareSubTotalEventHandler
         Public Event OnSessionEnd As OnSessionEndEventHandler
         Public Event OnTransactionLock As OnTransactionLockEventHandler
+        Public Event OnSessionStart(ByVal sender As Object, ByVal args As PacketArgs)
+        Public Event OnDisconnectError(ByVal sender As Object, ByVal args As PacketArgs)
 
         Private WithEvents m_objProgressClient As cTCP
         Private m_Client As TcpClient = Nothing

@@ -42,6 +42,7 @@ Partial Public Class cVerifoneEngageHosp
       ' Port 25001 carries the status connection. If it cannot be reached, the whole payment flow
       ' is skipped, but the terminal is still sent Cancel.
       If (m_objProgressClient.Connect(25001, m_szClientIP, 5)) Then
+        RaiseEvent OnSessionStart(Me, New PacketArgs With {.m_szClientIP = m_szClientIP})
         m_objProgressClient.StartEventWatcher()
 
         Dim objTransaction As cSession.BillItemRec.BillRec = Nothing
@@ -592,6 +593,7 @@ Partial Public Class cVerifoneEngageHosp
 
       Else
         cLog.Log(m_szAppPath, m_eLogID, "Failed To Connect To Status Port Device Will Need Rebooting " + m_szClientIP)
+        RaiseEvent OnDisconnectError(Me, New PacketArgs With {.m_szClientIP = m_szClientIP})
       End If
 
       Dim objCancelResult As NpasResponse

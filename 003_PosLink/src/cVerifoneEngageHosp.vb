@@ -104,6 +104,8 @@ Partial Public Class cVerifoneEngageHosp
                         AddHandler objSession.OnTransactionResult, AddressOf OnTransactionResult
                         AddHandler objSession.OnSessionEnd, AddressOf OnSessionEnd
                         AddHandler objSession.OnTransactionLock, AddressOf OnTransactionLock
+                        AddHandler objSession.OnSessionStart, AddressOf OnSessionStart
+                        AddHandler objSession.OnDisconnectError, AddressOf OnDisconnectError
 
                         AddHandler objSession.OnPrepareSubTotal, AddressOf OnPrepareSubTotal
                         ' Earlier sessions from the same terminal IP are aborted before the new

@@ -1,6 +1,13 @@
 Public Class frmAddEditWaitingList
     Private m_objRec As EposDatabase.cWaitingList.cWaitingListRec = Nothing
 
+    ''' <summary>The party edited, or the new one added, with the values taken on OK.</summary>
+    Public ReadOnly Property WaitingListRec As EposDatabase.cWaitingList.cWaitingListRec
+        Get
+            Return m_objRec
+        End Get
+    End Property
+
     ''' <summary>
     ''' Passing Nothing opens the form in add mode; a record opens it in edit mode with the fields
     ''' filled from it.
