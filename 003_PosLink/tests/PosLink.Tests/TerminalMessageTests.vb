@@ -1,0 +1,61 @@
+''' <summary>
+''' Job 11, terminal messages: what another till sends over loopback UDP (cEposEngine.RunUDPJob,
+''' as the other till's record) reaches this till's UDP server and is acted on.
+''' </summary>
+<Collection("Till")>
+Public Class TerminalMessageTests
+    Private ReadOnly m_objTill As TillFixture
+    Private ReadOnly m_objOtherTill As New cECRRec With {.EcrNo = 2, .Description = "Other Till", .IPAddress = "127.0.0.1"}
+
+    Public Sub New(ByVal objTill As TillFixture)
+        m_objTill = objTill
+        ' The till under test as the other tills know it: at this machine's loopback address.
+        Call New cIRCFile().SaveEcrRec(New cECRRec With {.EcrNo = 1, .Description = "Till", .IPAddress = "127.0.0.1"}, True)
+    End Sub
+
+    <Fact>
+    Public Sub HelpCallFromAnotherTillIsShownUntilItIsCancelled()
+        Send(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eHelpCall, String.Join(vbLf, "G-11", "Request From Terminal 2", "Assistance Required", "0", "False", "0"))
+        Assert.True(WaitFor(Function() HelpAlertShown("Request From Terminal 2")))
+        Send(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eHelpCallCancel, "G-11" & vbLf)
+        Assert.True(WaitFor(Function() Not HelpAlertShown("Request From Terminal 2")))
+    End Sub
+
+    <Fact>
+    Public Sub StockSoldOnAnotherTillIsDeductedHereButThisTillsOwnIsNotDeductedTwice()
+        Dim objStock As New cPluStockRec With {.m_lOffset = 9101, .m_eType = cPluStockRec.eNumCountDownType.ePLu, .m_bEnablePluCountdown = True, .PluCountDownQty = 10}
+        objStock.SetDate(Date.Now)
+        Call New cPluStock().UpdateRec(objStock)
+        ' This till's own sale comes back to it first (already deducted when sold), then another till's.
+        Send(gblOptions.cThisECR, EposComms.cUDPSender.eIRCJobTypes.PluStockUpdate, StockUpdate(5))
+        Send(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.PluStockUpdate, StockUpdate(2))
+        Assert.True(WaitFor(Function() New cPluStock().GetStockRec(cPluStockRec.eNumCountDownType.ePLu, 9101).PluCountDownQty <> 10))
+        Assert.Equal(8.0, New cPluStock().GetStockRec(cPluStockRec.eNumCountDownType.ePLu, 9101).PluCountDownQty)
+    End Sub
+
+    ''' <summary>A sale's deduction of PLU 9101 as cDeductThread sends it.</summary>
+    Private Shared Function StockUpdate(ByVal dQty As Double) As String
+        Dim dtNow As Date = Date.Now
+        Return EposComms.cUDPSender.FormatSetPLUStockData(4, 9101, dQty, True, False, 0, 0, dtNow.Day, dtNow.Month, dtNow.Year, dtNow.Hour, dtNow.Minute, dtNow.Second, False)
+    End Function
+
+    ''' <summary>The job sent from objFrom to the tills it knows, one by one (no broadcast).</summary>
+    Private Shared Sub Send(ByVal objFrom As cECRRec, ByVal eJob As EposComms.cUDPSender.eIRCJobTypes, ByVal szData As String)
+        cEposEngine.RunUDPJob(gblOptions.szAppPath, eJob, szData, objFrom, True, False)
+    End Sub
+
+    Private Function HelpAlertShown(ByVal szPrompt As String) As Boolean
+        Dim bShown As Boolean
+        m_objTill.OnUi(Sub() bShown = Application.OpenForms.OfType(Of frmHelpCall)().Any(Function(f) f.Prompt = szPrompt))
+        Return bShown
+    End Function
+
+    Private Shared Function WaitFor(ByVal fnDone As Func(Of Boolean)) As Boolean
+        Dim dtStop As Date = Date.Now.AddSeconds(15)
+        Do Until fnDone()
+            If Date.Now > dtStop Then Return False
+            Thread.Sleep(200)
+        Loop
+        Return True
+    End Function
+End Class
