@@ -43,7 +43,7 @@ Public Class frmPrinterRedirect
             Dim tlvitem As CustomControl.RoundedListview.RoundedListViewItem
             tlvitem = RoundedListview1.SelectedItem
             m_iSelectedPrinterNo = CLng(tlvitem.ItemData)
-            Me.Close()
+            CloseForm(DialogResult.OK)
         End If
     End Sub
     Public Sub New()
