@@ -298,8 +298,8 @@ Partial Public Class cECRRec
         ForceButtonThemeFromECR
         fUseFloorGuard
         fUseThisEcrProgramButtonTheme
-        ieBioMetricsBeepDisable
-        NoVersionUpdatesCheck
+        ieBioMetricsBeepDisable = eDisableBioMetricBeep
+        NoVersionUpdatesCheck = 44
         OutputThemeForEachECR_UsePrimaryECRTheme
         OverrideTheme
         PerEcrButtonTheme

@@ -29,10 +29,10 @@ Public Class cEFTDevices
         eEFTConnect
         eElavon
         eeService
-        eEServiceEFT
-        EFT_PAYSENSE_HOSPITALITY
-        EFTNone
-        EFTv3
+        eEServiceEFT = eeService
+        EFT_PAYSENSE_HOSPITALITY = 16
+        EFTNone = eNone
+        EFTv3 = 18
         eGeneric_Smart_Pay
         eGlobalPay
         eGuardian
@@ -49,18 +49,18 @@ Public Class cEFTDevices
         ePAXEFT
         ePaymentSense
         ePaymentSenseConnect
-        ePayScence
-        ePaySenceConnect
-        ePaySense
-        ePayStation
+        ePayScence = ePaymentSense
+        ePaySenceConnect = ePaymentSenseConnect
+        ePaySense = ePaymentSense
+        ePayStation = 38
         ePayWareCloud
         ePayWareCloudUk
         eSagem
         eSentinel
         eSentinelHosted
         eService5
-        eServiceEFT
-        eSquare
+        eServiceEFT = eeService
+        eSquare = 46
         eStandalone
         eStratus
         eSumUp
@@ -78,13 +78,13 @@ Public Class cEFTDevices
         eWorldPayFixedPed
         eZettle
         ieChipAndPin
-        PayScense
-        RMS
+        PayScense = ePaymentSense
+        RMS = 65
         Verifone_CP
         Verifone_Engage5_Taste_Hosp
         VeriFoneCtlsPsdk
-        WorldPay
-        WorldPayPosDriver
+        WorldPay = eWorldPay
+        WorldPayPosDriver = 70
     End Enum
 
     Public Enum ePaySenseTerminalType

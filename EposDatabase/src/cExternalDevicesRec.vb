@@ -158,8 +158,8 @@ Public Class cExternalDevicesRec
         cctv
         Dallas
         eBackPrinter
-        eBioMetric
-        eBioMetrics
+        eBioMetric = 7
+        eBioMetrics = 7
         eCashDrawer
         eCashDrawer2
         eCentaCCTV
@@ -177,8 +177,8 @@ Public Class cExternalDevicesRec
         ePULLERPX
         eRearDisplay
         eRearPoleDisplay
-        eRFIDScanner
-        eScale
+        eRFIDScanner = eBioMetrics
+        eScale = 26
         eScanner
         eSerialCashDr1
         eSerialCashDr2

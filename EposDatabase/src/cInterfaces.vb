@@ -485,8 +485,8 @@ Public Class cInterfaces
         eGaltatiaCubcardInterface
         eGammaRewards
         eGenericKiosk
-        eGenericKioskType
-        eGivex
+        eGenericKioskType = eGenericKiosk
+        eGivex = 32
         eGiveXEx
         eGreeceFIIB
         eGuestPay
@@ -554,8 +554,8 @@ Public Class cInterfaces
         FiveLoyalty
         FLYPay
         GammaV2
-        GenericKioskInterface
-        givex
+        GenericKioskInterface = eGenericKiosk
+        givex = 101
         GuestVoucher
         Huggg
         HuuuggSolutions

@@ -1005,13 +1005,13 @@ Public Class cTransItem
     End Enum
 
     Public Enum eLineSaleType
-        AccountPayment
-        eLineSoldOrRefunded
+        AccountPayment = 5
+        eLineSoldOrRefunded = 1
         eLineWastage
         eNoSale
         eRefund
-        eSale
-        eVoid
+        eSale = 0
+        eVoid = 6
         Goods
         HotelAccommodation
         HotelPhoneCall
@@ -1379,19 +1379,19 @@ Public Class cTransItem
 
     Public Enum eRefundType
         eNone
-        NotSet
-        eCorrected
+        NotSet = eNone
+        eCorrected = 2
         eFullAutomaticRefund
         eItemRefund
-        eNormal
-        enumNone
-        eRefund
+        eNormal = eNone
+        enumNone = eNone
+        eRefund = 7
         eRefundBackToStock
-        eSale
-        eVoid
-        IsRefund
-        NoRefund
-        TreatAsRefundNoLinkText
+        eSale = eNone
+        eVoid = 10
+        IsRefund = eRefund
+        NoRefund = eNone
+        TreatAsRefundNoLinkText = 13
     End Enum
 
     Public Enum LineTypes

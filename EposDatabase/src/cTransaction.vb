@@ -468,11 +468,11 @@ Public Class cTransaction
     End Enum
 
     Public Enum eNumOrderType
-        Delivery
-        eInstore
+        Delivery = 4
+        eInstore = 1
         eKioskOrder
-        Kiosk
-        Normal
+        Kiosk = eKioskOrder
+        Normal = 0
     End Enum
 
     Public Enum eNumResStatus
@@ -544,19 +544,19 @@ Public Class cTransaction
     End Enum
 
     Public Enum eNumTransactionSource
-        eWebOrder
-        eWebOrders
-        WebOrders
+        eWebOrder = 1
+        eWebOrders = eWebOrder
+        WebOrders = eWebOrder
     End Enum
 
     Public Enum eNumWebOrderType
-        CollectionOrder
-        DeliveryOrder
-        eCollection
-        eDelivery
-        kiosk
-        not_set
-        PAT
+        CollectionOrder = 5
+        DeliveryOrder = 1
+        eCollection = CollectionOrder
+        eDelivery = DeliveryOrder
+        kiosk = 4
+        not_set = 0
+        PAT = 6
         QSO
     End Enum
 
