@@ -23,8 +23,9 @@ Public MustInherit Class TestDatabase
         End Get
     End Property
 
+    ' Every test works in the tests' database.
     Protected Sub New()
-        If Folder.Length = 0 Then Throw New InvalidOperationException
+        cRecordset.SetAppPath(Folder)
     End Sub
 
     ' A row written as a program screen writes one (AddNew, SetFields, Update); the table's cache is dropped.
