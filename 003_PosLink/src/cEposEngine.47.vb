@@ -910,6 +910,7 @@ Partial Public Class cEposEngine
                             ByRef objCurrentClerk As cClerkRec, ByRef objReportViewer As CustomControl.ReportView, ByVal bUnattended As Boolean)
         If szReportList Is Nothing OrElse szReportList.Length = 0 OrElse objReportViewer Is Nothing Then Exit Sub
         Dim objThisEcr As cECRRec = gblOptions.cThisECR
+        objReportViewer.ClearReport()
 
         ' The terminals to report on; Nothing in the list stands for all terminals.
         Dim arrTerminals As New List(Of cECRRec)

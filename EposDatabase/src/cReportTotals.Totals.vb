@@ -273,7 +273,8 @@ Partial Public Class cReportTotals
     End Function
 
     ' One report of a batch (its report and offsets, -1 any) on the view, at level 1 for this
-    ' terminal: a line for each row, then the total when asked. True when it has rows.
+    ' terminal: its title, a line for each row, then the total when asked, printed as a report's
+    ' subtitle, detail and footer lines. True when it has rows.
     Public Function BuildSingleReport(ByVal szAppPath As String, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objDetRec As cBatchReportsDetRec,
                                       ByVal dtBusinessDate As Date, ByVal objReportView As CustomControl.ReportView, ByVal eTimeZone As cTimeBandArray.eBandIntervals,
                                       ByVal objReportEcr As cECRRec, ByVal bAllTerminals As Boolean) As Boolean
@@ -286,18 +287,21 @@ Partial Public Class cReportTotals
             Close()
             Return False
         End If
-        objReportView.AddHeading(If(objDetRec.m_szReportDesc.Length > 0, objDetRec.m_szReportDesc, objReport.Description) & " " & dtBusinessDate.ToShortDateString, String.Empty)
+        objReportView.AddLine({If(objDetRec.m_szReportDesc.Length > 0, objDetRec.m_szReportDesc, objReport.Description) & " " & dtBusinessDate.ToShortDateString}, String.Empty, -1,
+                              FontStyle.Bold, CustomControl.ReportViewLine.enumPrinterLineTypes.ReportSubTitle)
         Dim dQty As Double = 0, dValue As Double = 0
         Do While Not EOF
             Dim szName As String = OffsetText(objReport.OffsetType(1), LongValue("ReportOffset"))
             If objReport.OffsetType(2) <> eNumMainOffsetTypes.eNotUsed AndAlso LongValue("SubReportOffset") <> 0 Then szName &= " " & OffsetText(objReport.OffsetType(2), LongValue("SubReportOffset"))
-            objReportView.AddLine({szName, If(objDetRec.m_bHideQty, String.Empty, DoubleValue("RepQuantityL1").ToString("0.###")), DoubleValue("RepValueL1").ToString("0.00")})
+            objReportView.AddLine({szName, If(objDetRec.m_bHideQty, String.Empty, DoubleValue("RepQuantityL1").ToString("0.###")), DoubleValue("RepValueL1").ToString("0.00")},
+                                  CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportDetail3Col)
             dQty += DoubleValue("RepQuantityL1")
             dValue += DoubleValue("RepValueL1")
             MoveNext()
         Loop
         Close()
-        If objDetRec.m_bShowTotal Then objReportView.AddLine({cUsrTxt.Txt("TOTAL"), If(objDetRec.m_bHideQty, String.Empty, dQty.ToString("0.###")), dValue.ToString("0.00")})
+        If objDetRec.m_bShowTotal Then objReportView.AddLine({cUsrTxt.Txt("TOTAL"), If(objDetRec.m_bHideQty, String.Empty, dQty.ToString("0.###")), dValue.ToString("0.00")},
+                                                             CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportFooter)
         cLog.Log(szAppPath, cLog.eLogType.ePosLink, "BuildSingleReport " & objReport.Description & " " & dValue)
         Return True
     End Function
