@@ -462,6 +462,8 @@ Partial Public Class frmBase
         m_ProcessKeys.StartKioskOrdersKPSendThread(m_objLowThreadPriority)
         m_ProcessKeys.StartPollZapperThread(m_objLowThreadPriority)
         m_ProcessKeys.StartPollCheckinsThread(m_objLowThreadPriority)
+        ' The table reservation interface a table's opening asks (none set up: the internal one).
+        m_ProcessKeys.InitResInterface()
         If gblOptions.cThisECR.IsHandHeld Then
             m_ProcessKeys.StartBatteryMonitor(m_objLowThreadPriority)
             m_ProcessKeys.StartWIFIMonitor(m_objLowThreadPriority)

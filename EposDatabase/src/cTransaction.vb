@@ -598,8 +598,8 @@ Public Class cTransaction
         eCheckTrack
         eClerk = 35
         eClerkTrack = 35
-        eCustomer = 32
-        eFastTrack
+        eCustomer = 35
+        eFastTrack = 33
         eFloatTrack
         ekSale
         ekTab
