@@ -13,6 +13,11 @@ Public Class ComboBoxEx2
     Public Property MaxDropItems As Integer
     Public Property SingleClickSelection As Boolean
 
+    ''' <summary>A list to pick from: it shows the item picked, never free text (such as the name a designer gives it).</summary>
+    Public Sub New()
+        Me.DropDownStyle = ComboBoxStyle.DropDownList
+    End Sub
+
     ''' <summary>An index set while the list holds no items (as the screens' designers set 0 before
     ''' the list is filled) is accepted and selects nothing.</summary>
     Public Overrides Property SelectedIndex As Integer

@@ -24,4 +24,25 @@ Public Class ComboBoxTests
             Assert.Equal("No Such Face", objCombo.SelectedItem)
         End Using
     End Sub
+
+    Private Class MeasuredList
+        Inherits ListBoxEx
+        Public Function Measure() As Integer
+            Using objBitmap As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(objBitmap)
+                Dim e As New MeasureItemEventArgs(g, 0, 1)
+                OnMeasureItem(e)
+                Return e.ItemHeight
+            End Using
+        End Function
+    End Class
+
+    ' An item is as high as its lines (the highest line a column is on) with LinePadding added.
+    <Fact>
+    Public Sub ListItemIsAsHighAsItsLinesAndPadding()
+        Using objList As New MeasuredList With {.LinePadding = 8}
+            objList.AddCol(1, 1, 50, StringAlignment.Near)
+            objList.AddCol(2, 2, 300, StringAlignment.Near)
+            Assert.Equal(2 * objList.Font.Height + 8, objList.Measure())
+        End Using
+    End Sub
 End Class
