@@ -1,0 +1,40 @@
+-- What a till's owner programs for a day, as the program screens write it (numbers are the enum values
+-- the screens store, named in the comments).
+-- The terminal: till 1, receipt printer 1, price level 1, sales keyboard 1.
+INSERT INTO TerminalConfig (EcrNo, EcrDescription, ReceiptPrinter, DefaultPriceLevel, DefaultKeyboardLevel, DefaultFunctionBarPage, DefaultPaymentScreenPage)
+  VALUES (1, 'Till 1', 1, 1, 1, 1, 1);
+-- A manager level: every Flags1 right, Flags2 MenuSignonLoadsSalesScreen and StoreSendDoesNotLogoffClerk.
+INSERT INTO ClerkSecurity (Description, SecurityLevel, KeyboardLevel, PriceLevel, Flags1, Flags2) VALUES ('Manager', 9, 1, 1, 8388607, 40960);
+INSERT INTO Clerks (ClerkID, Description, SecurityLevel, SignOnCode) VALUES (1, 'Alice', 9, 1);
+INSERT INTO PriceLevels (PriceLevelNo, Description) VALUES (1, 'Standard');
+INSERT INTO SalesGroups (SalesGroupNo, Description) VALUES (1, 'Cafe');
+-- VAT 20 % included, shown on receipts (Flags1 ShowOnReceipt).
+INSERT INTO TaxRates (TaxNo, Description, TaxRate, Flags1) VALUES (1, 'VAT', 20, 2);
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (101, 'Coffee', 1, 1), (102, 'Tea', 1, 1), (103, 'Cake', 1, 1);
+-- A price is a row per modifier (1 to 18) at a price level.
+INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (101, 2.50, 0, 1, 1), (102, 1.80, 0, 1, 1), (103, 3.20, 0, 1, 1);
+-- Cash (eNumMediaTypes.Cash 14).
+INSERT INTO Medias (MediaNo, Description, MediaType) VALUES (1, 'Cash', 14);
+-- FunctionType: eClerkLogon 1, eErrorCorrect 85, ePaymentScreen 163, ePrintReport 179, eOpenTable 147,
+-- eStoreTableorTab 233, eManualPluEntry 124, eReceiptOnOff 189.
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (1, 'Clerk Logon', 1), (4, 'Error Correct', 85),
+  (6, 'Print Report', 179), (7, 'Payment Screen', 163), (8, 'Open Table', 147), (9, 'Store', 233), (10, 'PLU Entry', 124),
+  (11, 'Receipt On/Off', 189);
+-- The receipt printer (eNumCommsType.TCPIP 3, eNumPrinterModels.EpsonTMT88IV 31); its address is the test's.
+INSERT INTO Printers (PrinterNo, Description, CommsType, ModelNo, IPAddress, TimeOut, AttachedToECR) VALUES (1, 'Receipt', 3, 31, '127.0.0.1', 5, 1);
+-- Sales keyboard 1 (eKeyBoardType.MainKeyboard 0, eScreenMode.eNormal 1) with its PLU keys (enumKeyTypes.ePlu 1).
+INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel) VALUES (1, 0, 'Sales', 1, 1);
+INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
+  (1, 1, 1, 1, 1, 1, 1, 101, 'Coffee'), (1, 1, 2, 1, 1, 1, 1, 102, 'Tea'), (1, 1, 3, 1, 1, 1, 1, 103, 'Cake');
+-- The sales function bar (eFunctionBarTypes.SalesMode 14): functions (enumKeyTypes.eFunction 27) and cash (eMedia 53).
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
+  (14, 1, 1, 1, 1, 1, 27, 1, 'Clerk Logon'), (14, 1, 2, 1, 1, 1, 27, 4, 'Error Correct'), (14, 1, 1, 2, 1, 1, 27, 7, 'Payment Screen'),
+  (14, 1, 2, 2, 1, 1, 53, 1, 'Cash'), (14, 1, 1, 3, 1, 1, 27, 8, 'Open Table'), (14, 1, 2, 3, 1, 1, 27, 9, 'Store'),
+  (14, 1, 1, 4, 1, 1, 27, 10, 'PLU Entry'), (14, 1, 2, 4, 1, 1, 27, 11, 'Receipt On/Off');
+-- The X and Z reports of this terminal (eNumViewTypes.CURRENT_only 1; eNumReports Sales 33, Plu 32, Cash 3) and
+-- their keys on reports keyboard 1 (enumKeyTypes.eBatchReports 54), with Print Report.
+INSERT INTO BatchReportsHead (ReportNo, Description, LevelNo, ZClearLevel, ViewType) VALUES (1, 'X Report', 1, 0, 1), (2, 'Z Report', 1, 1, 1);
+INSERT INTO BatchReportsDet (ReportNo, ReportSeq, ReportType, ReportOffset, ReportSubOffset, ReportSubOffset2) VALUES
+  (1, 1, 33, -1, -1, -1), (1, 2, 32, -1, -1, -1), (1, 3, 3, -1, -1, -1), (2, 1, 33, -1, -1, -1), (2, 2, 32, -1, -1, -1), (2, 3, 3, -1, -1, -1);
+INSERT INTO ReportsKeybDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
+  (1, 1, 1, 1, 1, 1, 54, 1, 'X Report'), (1, 1, 2, 1, 1, 1, 54, 2, 'Z Report'), (1, 1, 3, 1, 1, 1, 27, 6, 'Print Report');

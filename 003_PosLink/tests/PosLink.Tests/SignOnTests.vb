@@ -1,0 +1,29 @@
+''' <summary>Job 3, clerk sign-on: a clerk number keyed on the numeric pad and the Clerk Logon key; a wrong number is refused.</summary>
+<Collection("Till")>
+Public Class SignOnTests
+    Private ReadOnly m_objTill As TillFixture
+
+    Public Sub New(ByVal objTill As TillFixture)
+        m_objTill = objTill
+        Day.Seed(objTill)
+    End Sub
+
+    <Fact>
+    Public Sub ClerkSignsOnByNumberAndAWrongNumberIsRefused()
+        m_objTill.OnUi(Sub() m_objTill.Engine.LogonLogoffCommand(CType(m_objTill.Ctl("CustomJournal1"), CustomJournal), String.Empty, cClerkRec.eLogonType.eLogoff, False, False, False, True, True, True,
+                                                                 Nothing, Nothing, Nothing, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, "SignOnTests", gblOptions.cThisECR, False))
+        Day.Keypad(m_objTill, "7")
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Clerk Logon", 3000))
+        Assert.Equal("Clerk Code Does Not Exist", Day.Answer(m_objTill, "OK"))
+        Assert.True(gblOptions.objCurrentClerk Is Nothing OrElse gblOptions.objCurrentClerk.ClerkID < 1)
+
+        Day.Keypad(m_objTill, "1")
+        Assert.True(Day.Press(m_objTill, "FunctionBar", "Clerk Logon"))
+        Assert.Equal(1L, gblOptions.objCurrentClerk.ClerkID)
+        Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+        ' The sales screen after sign-on: the journal, both keyboards and the function bar.
+        For Each szControl As String In {"CustomJournal1", "MainKeyboard", "NumericKeyboard", "FunctionBar"}
+            Assert.True(m_objTill.Ctl(szControl).Visible, szControl)
+        Next
+    End Sub
+End Class
