@@ -1,7 +1,4 @@
 Imports EposDatabase
-Imports Microsoft.ApplicationInsights
-Imports Microsoft.ApplicationInsights.DataContracts
-Imports Microsoft.ApplicationInsights.Extensibility
 
 ''' <summary>
 ''' The till's Application Insights logger. InitializeAppInsights builds the telemetry client from
@@ -48,14 +45,14 @@ Public Class AppInsightLogger
     objProperties("LocationCode") = LocationCode
     objProperties("TerminalNo") = TerminalNo.ToString()
     objProperties("VersionNo") = VersionNo
-    TrackTrace(szMessage, SeverityLevel.Information, objProperties)
+    TrackTrace(szMessage, Microsoft.ApplicationInsights.DataContracts.SeverityLevel.Information, objProperties)
   End Sub
 
-  Public Sub TrackTrace(ByVal message As String, ByVal severityLevel As SeverityLevel) Implements IAppInsightsLogger.TrackTrace
+  Public Sub TrackTrace(ByVal message As String, ByVal severityLevel As Microsoft.ApplicationInsights.DataContracts.SeverityLevel) Implements IAppInsightsLogger.TrackTrace
     If m_objLogger IsNot Nothing Then m_objLogger.TrackTrace(message, severityLevel)
   End Sub
 
-  Public Sub TrackTrace(ByVal message As String, ByVal severityLevel As SeverityLevel, ByVal properties As IDictionary(Of String, String)) Implements IAppInsightsLogger.TrackTrace
+  Public Sub TrackTrace(ByVal message As String, ByVal severityLevel As Microsoft.ApplicationInsights.DataContracts.SeverityLevel, ByVal properties As IDictionary(Of String, String)) Implements IAppInsightsLogger.TrackTrace
     If m_objLogger IsNot Nothing Then m_objLogger.TrackTrace(message, severityLevel, properties)
   End Sub
 

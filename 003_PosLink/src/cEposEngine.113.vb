@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports EposDatabase
 Imports EposDatabase.cRecordset
-Imports EposDatabase.cUtilities
 Imports EposComms
 Imports CustomControl.CustomTextbox
 

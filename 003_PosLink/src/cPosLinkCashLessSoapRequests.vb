@@ -1,5 +1,4 @@
 Imports PosLink.PosLinkCashLessService
-Imports SoapApis.CashLessReference
 Imports System.Web.Services.Protocols
 Imports System.Net
 Imports System.Threading

@@ -1,5 +1,4 @@
 Imports PosLink.PosLinkLoyaltyWebService
-Imports SoapApis.PosLinkLoyaltyWebService
 Imports System.Net
 Imports System.Xml
 Imports System

@@ -5,7 +5,6 @@ Imports System.Net
 Imports System.IO
 Imports System.Xml
 Imports PosLink.PosLinkVoucherWebService
-Imports SoapApis.PosLinkVouchersReference
 
 ''' <summary>
 ''' Wraps one cPosLinkVoucherService created in the constructor. Once Dispose clears it, the

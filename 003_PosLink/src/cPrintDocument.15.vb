@@ -1,4 +1,3 @@
-Imports PosLink.cPrintDocLine.eLineType
 Imports PosLink.PrintConstants
 Imports PosLink.clsDataResource
 Imports PosLink.clsDataResource.DataResourceVariables.ePrinterPaperSize

@@ -1,5 +1,4 @@
 Option Strict On
-Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading

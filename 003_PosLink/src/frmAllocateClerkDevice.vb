@@ -1,5 +1,4 @@
 Imports EposDatabase
-Imports PosLink.cKeyboardInput
 
 Public Class frmAllocateClerkDevice
     Inherits frmPopupBase

@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports CustomControl
 Imports EposDatabase
-Imports EposDatabase.cUtilities
 
 Public Class frmEndOfSession
 

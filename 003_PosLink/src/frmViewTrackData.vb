@@ -1,6 +1,5 @@
 Imports EposDatabase
 Imports EposDatabase.cKeyboardWedge
-Imports PosLink.cKeyboardInput
 
 Public Class frmViewTrackData
 

@@ -228,8 +228,8 @@ Partial Public Class cUtilities
         Return Math.Round(dGross - dGross / (1 + dRate / 100), 2, MidpointRounding.AwayFromZero)
     End Function
 
-    ''' <summary>The value with iDP decimal places and "." or the separator given: 12.5 gives "12.50".</summary>
-    Public Shared Function FormatNumber(ByVal dValue As Double, ByVal iDP As Integer, Optional ByVal szDecimalSeparator As String = ".") As String
+    ''' <summary>The value with iDP decimal places (two when not given) and "." or the separator given: 12.5 gives "12.50".</summary>
+    Public Shared Function FormatNumber(ByVal dValue As Double, Optional ByVal iDP As Integer = 2, Optional ByVal szDecimalSeparator As String = ".") As String
         Dim szRet As String = Math.Round(dValue, iDP, MidpointRounding.AwayFromZero).ToString("F" & iDP, m_objInvariant)
         If iDP > 0 AndAlso szDecimalSeparator <> "." Then
             szRet = szRet.Replace(".", StringtoString(szDecimalSeparator))

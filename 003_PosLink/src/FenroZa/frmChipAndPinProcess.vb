@@ -3,7 +3,6 @@ Option Strict On
 
 Imports PosLink
 Imports EposDatabase
-Imports EposDatabase.cLog
 Imports CustomControl
 Imports SagePayGuardianHosp
 Imports EposComms

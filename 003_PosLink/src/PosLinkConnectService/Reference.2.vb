@@ -2,7 +2,6 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
-Imports SoapApis.PosLinkConnectReference
 
 Namespace PosLinkConnectService
     

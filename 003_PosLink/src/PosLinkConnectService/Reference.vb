@@ -1,4 +1,3 @@
-Imports SoapApis.PosLinkConnectReference
 Namespace PosLinkConnectService
 
     ''' <summary>

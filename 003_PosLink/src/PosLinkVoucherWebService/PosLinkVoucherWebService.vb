@@ -81,4 +81,29 @@ Namespace PosLinkVoucherWebService
     Partial Public Class cGetSurveysResult
     End Class
 
+    ''' <summary>
+    ''' cPosLinkVoucherRequests.TestWebService hands the reply on as the SoapApis voucher result; the
+    ''' conversion copies every element of the reply across, the two error codes by value.
+    ''' </summary>
+    Partial Public Class cServiceTestResult
+        Public Shared Widening Operator CType(ByVal objResult As cServiceTestResult) As SoapApis.PosLinkVouchersReference.cServiceTestResult
+            If objResult Is Nothing Then Return Nothing
+            Dim objRet As New SoapApis.PosLinkVouchersReference.cServiceTestResult
+            objRet.m_szVersion = objResult.m_szVersion
+            objRet.m_eCompanyError = CType(objResult.m_eCompanyError, SoapApis.PosLinkVouchersReference.eNumErrorStatus)
+            objRet.m_szCompanyError = objResult.m_szCompanyError
+            objRet.m_eLocationError = CType(objResult.m_eLocationError, SoapApis.EposDataImport.eNumErrorStatus)
+            objRet.m_szLocationError = objResult.m_szLocationError
+            objRet.m_bWebServiceCredentialsValid = objResult.m_bWebServiceCredentialsValid
+            Return objRet
+        End Operator
+    End Class
+
+    <System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
+    Public Enum eNumErrorStatus
+        NoError
+        WebServiceCallFailed
+    End Enum
+
 End Namespace

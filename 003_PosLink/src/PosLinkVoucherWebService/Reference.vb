@@ -5,7 +5,6 @@ Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
-Imports SoapApis.PosLinkVouchersReference
 
 Namespace PosLinkVoucherWebService
     
@@ -13,6 +12,100 @@ Namespace PosLinkVoucherWebService
     ''' Holds the service self-test reply. The XmlType namespace must match the service's schema
     ''' namespace, or the reply elements will not map onto this class.
     ''' </summary>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.4084.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://poslinkvoucherservice.example/")>  _
+    Public Class cServiceTestResult
+        
+        ''' <summary>
+        ''' This is Nothing when the reply omits the element, so callers must allow for a missing
+        ''' version.
+        ''' </summary>
+        Private m_szVersionField As String
+        
+        ''' <summary>
+        ''' If the reply omits this element, it stays at the enum's zero-valued default.
+        ''' </summary>
+        Private m_eCompanyErrorField As eNumErrorStatus
+        
+        ''' <summary>
+        ''' This is Nothing when the reply omits the element.
+        ''' </summary>
+        Private m_szCompanyErrorField As String
+        
+        ''' <summary>
+        ''' If the reply omits this element, it stays at the enum's zero-valued default.
+        ''' </summary>
+        Private m_eLocationErrorField As eNumErrorStatus
+        
+        Private m_szLocationErrorField As String
+        
+        ''' <summary>
+        ''' This is False when the element is missing, so an incomplete reply reads as invalid
+        ''' credentials.
+        ''' </summary>
+        Private m_bWebServiceCredentialsValidField As Boolean
+        
+        ''' <summary>
+        ''' XmlSerializer uses public property names as element names. Renaming any of these
+        ''' properties stops that element from deserializing and leaves the property at its default.
+        ''' </summary>
+        Public Property m_szVersion() As String
+            Get
+                Return Me.m_szVersionField
+            End Get
+            Set
+                Me.m_szVersionField = value
+            End Set
+        End Property
+        
+        Public Property m_eCompanyError() As eNumErrorStatus
+            Get
+                Return Me.m_eCompanyErrorField
+            End Get
+            Set
+                Me.m_eCompanyErrorField = value
+            End Set
+        End Property
+        
+        Public Property m_szCompanyError() As String
+            Get
+                Return Me.m_szCompanyErrorField
+            End Get
+            Set
+                Me.m_szCompanyErrorField = value
+            End Set
+        End Property
+        
+        Public Property m_eLocationError() As eNumErrorStatus
+            Get
+                Return Me.m_eLocationErrorField
+            End Get
+            Set
+                Me.m_eLocationErrorField = value
+            End Set
+        End Property
+        
+        Public Property m_szLocationError() As String
+            Get
+                Return Me.m_szLocationErrorField
+            End Get
+            Set
+                Me.m_szLocationErrorField = value
+            End Set
+        End Property
+        
+        Public Property m_bWebServiceCredentialsValid() As Boolean
+            Get
+                Return Me.m_bWebServiceCredentialsValidField
+            End Get
+            Set
+                Me.m_bWebServiceCredentialsValidField = value
+            End Set
+        End Property
+    End Class
     
     ''' <summary>
     ''' Each asynchronous call has one of these classes. Result is usable only after a successful,

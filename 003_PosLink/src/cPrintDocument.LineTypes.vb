@@ -1,0 +1,100 @@
+Partial Public Class cPrintDocument
+
+    ''' <summary>
+    ''' The line types the printer set-ups name without their enum (SetUpNNWidthPrinter). They
+    ''' stand here, in the class, because importing cPrintDocLine.eLineType project-wide would make
+    ''' its inherited Enum.Format hide Strings.Format everywhere else.
+    ''' </summary>
+    Private Const eDefault As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eDefault
+    Private Const eItemLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eItemLine
+    Private Const eHeaderLineText As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eHeaderLineText
+    Private Const eBlankLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eBlankLine
+    Private Const eHeaderLineClerkTillDesc As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eHeaderLineClerkTillDesc
+    Private Const eHeaderLineDateTrans As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eHeaderLineDateTrans
+    Private Const eTotalLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTotalLine
+    Private Const eMediaLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eMediaLine
+    Private Const eKPClerkAndTime As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eKPClerkAndTime
+    Private Const eKPItemLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eKPItemLine
+    Private Const eLoyaltyName As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eLoyaltyName
+    Private Const eLoyaltyPoints As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eLoyaltyPoints
+    Private Const eDescriptionLeftValueRight As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eDescriptionLeftValueRight
+    Private Const eReportOffsetHeadingLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eReportOffsetHeadingLine
+    Private Const eStdReportDetail As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eStdReportDetail
+    Private Const eReport4Cols As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eReport4Cols
+    Private Const eTableLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTableLine
+    Private Const eCoversLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eCoversLine
+    Private Const eBillNoLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eBillNoLine
+    Private Const eSeatAreaLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eSeatAreaLine
+    Private Const eTrackNameLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTrackNameLine
+    Private Const eChangeLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eChangeLine
+    Private Const eTaxItem As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTaxItem
+    Private Const eItemCountLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eItemCountLine
+    Private Const eVatNoLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eVatNoLine
+    Private Const eLoyaltyMessageLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eLoyaltyMessageLine
+    Private Const eTextJournalLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTextJournalLine
+    Private Const eOpenTracksLine1 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eOpenTracksLine1
+    Private Const eOpenTracksLine2 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eOpenTracksLine2
+    Private Const eOpenTracksLine3 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eOpenTracksLine3
+    Private Const eOpenTracksLine4 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eOpenTracksLine4
+    Private Const eClosedTablesHeaderLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eClosedTablesHeaderLine
+    Private Const eClosedTablesDetailLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eClosedTablesDetailLine
+    Private Const eSignatureLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eSignatureLine
+    Private Const eStdReportDetail4Col As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eStdReportDetail4Col
+    Private Const eTAClerkDescJobCode As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTAClerkDescJobCode
+    Private Const eReportSubHeadingLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eReportSubHeadingLine
+    Private Const eReportDescriptionThenValue As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eReportDescriptionThenValue
+    Private Const eRawDataLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eRawDataLine
+    Private Const eTextValueLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTextValueLine
+    Private Const eStdReportDetail_1Qty_2Val As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eStdReportDetail_1Qty_2Val
+    Private Const eStockCountItem As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eStockCountItem
+    Private Const eRoomSummary As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eRoomSummary
+    Private Const eTADetailsLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTADetailsLine
+    Private Const eBillTotalLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eBillTotalLine
+    Private Const eTableLineWithCovers As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTableLineWithCovers
+    Private Const eTabLineWithCovers As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTabLineWithCovers
+    Private Const eFooterLineText As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eFooterLineText
+    Private Const eMediaGuestLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eMediaGuestLine
+    Private Const eTotalToPayLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTotalToPayLine
+    Private Const eReport2TitleLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eReport2TitleLine
+    Private Const eTaxItemNew As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTaxItemNew
+    Private Const eTaxHeaderNew As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTaxHeaderNew
+    Private Const eGivexHeader As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eGivexHeader
+    Private Const ePlayLinkGuestLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.ePlayLinkGuestLine
+    Private Const eDeliveryInstructionLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eDeliveryInstructionLine
+    Private Const ePlayLinkGuestCheckinLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.ePlayLinkGuestCheckinLine
+    Private Const eVoucherLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eVoucherLine
+    Private Const eRawNoConvert As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eRawNoConvert
+    Private Const eSubTotalLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eSubTotalLine
+    Private Const eKPFooterLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eKPFooterLine
+    Private Const eKPCategoryLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eKPCategoryLine
+    Private Const eCorrectionRefundLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eCorrectionRefundLine
+    Private Const eOtherTotalLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eOtherTotalLine
+    Private Const eAddTextWrapLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eAddTextWrapLine
+    Private Const eImage As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eImage
+    Private Const eQRCode As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eQRCode
+    Private Const eFullDashesLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eFullDashesLine
+    Private Const ePartDashesLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.ePartDashesLine
+    Private Const ePrintTestLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.ePrintTestLine
+    Private Const eFixed16ThenValue As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eFixed16ThenValue
+    Private Const eGarlarexVoucher As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eGarlarexVoucher
+    Private Const eTrackNumberLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTrackNumberLine
+    Private Const eTabLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eTabLine
+    Private Const eWebOrderLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eWebOrderLine
+    Private Const eRoomNoLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eRoomNoLine
+    Private Const eRollNextLabel As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eRollNextLabel
+    Private Const ePLULabelTextLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.ePLULabelTextLine
+    Private Const ePluLabelDescPriceLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.ePluLabelDescPriceLine
+    Private Const eEFTReceiptLine1 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eEFTReceiptLine1
+    Private Const eEFTReceiptLine2 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eEFTReceiptLine2
+    Private Const eAdjustmentSavingLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eAdjustmentSavingLine
+    Private Const eServiceEFTDataLine1 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eServiceEFTDataLine1
+    Private Const eServiceEFTDataLine2 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eServiceEFTDataLine2
+    Private Const eServiceEFTDataLine3 As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eServiceEFTDataLine3
+    Private Const eReportTitle_TwoValues As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eReportTitle_TwoValues
+    Private Const eDeliveryLocationLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eDeliveryLocationLine
+    Private Const eDRSItem As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eDRSItem
+    Private Const eDuplicateReceiptLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eDuplicateReceiptLine
+    Private Const eGiftReceiptLine As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eGiftReceiptLine
+    Private Const eLoyaltyCardPoints As cPrintDocLine.eLineType = cPrintDocLine.eLineType.eLoyaltyCardPoints
+
+End Class
