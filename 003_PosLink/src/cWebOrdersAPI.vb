@@ -154,7 +154,7 @@ Public Class cWebOrdersAPI
     Private Function SaveOrder(ByVal objRec As cWebOrderRec) As Boolean
         Dim objHead As New cWebOrdersHead
         Dim bOK As Boolean
-        If objHead.Open("Select * From WebOrdersHeader Where OrderNo=" & objRec.m_lOrderNo & " And Customer=" & objRec.m_lCustomerID, False) Then
+        If objHead.Query("Select * From WebOrdersHeader Where OrderNo=@p0 And Customer=@p1", False, objRec.m_lOrderNo, objRec.m_lCustomerID) Then
             If objHead.EOF Then
                 objHead.AddNew()
                 objHead.SetFields("OrderNo", objRec.m_lOrderNo)
@@ -174,7 +174,7 @@ Public Class cWebOrdersAPI
 
         If bOK AndAlso objRec.m_arrPayments IsNot Nothing Then
             Dim objPayments As New cRecordset
-            objPayments.Execute("Delete From WebOrdersPayments Where OrderNo=" & objRec.m_lOrderNo & " And Customer=" & objRec.m_lCustomerID)
+            objPayments.Query("Delete From WebOrdersPayments Where OrderNo=@p0 And Customer=@p1", False, objRec.m_lOrderNo, objRec.m_lCustomerID)
             If objPayments.Open("Select * From WebOrdersPayments Where 1=0", False) Then
                 For Each objPayment As cWebOrderPaymentsRec In objRec.m_arrPayments
                     objPayments.AddNew()
@@ -203,7 +203,7 @@ Public Class cWebOrdersAPI
 
         Dim arrPayments As New List(Of cWebOrderPaymentsRec)
         Dim objPayments As New cRecordset
-        If objPayments.Open("Select * From WebOrdersPayments Where OrderNo=" & objRec.m_lOrderNo & " And Customer=" & objRec.m_lCustomerID, True) Then
+        If objPayments.Query("Select * From WebOrdersPayments Where OrderNo=@p0 And Customer=@p1", True, objRec.m_lOrderNo, objRec.m_lCustomerID) Then
             Do While Not objPayments.EOF
                 arrPayments.Add(New cWebOrderPaymentsRec With {.m_lMediaNo = objPayments.LongValue("MediaNo"), .m_dTakings = objPayments.DoubleValue("Takings")})
                 objPayments.MoveNext()

@@ -399,7 +399,7 @@ Public Class cRecordset
     End Function
 
     ''' <summary>Open with values for the "@p0", "@p1" ... of szSql.</summary>
-    Protected Function Query(ByVal szSql As String, ByVal bReadOnly As Boolean, ByVal ParamArray arrValues() As Object) As Boolean
+    Public Function Query(ByVal szSql As String, ByVal bReadOnly As Boolean, ByVal ParamArray arrValues() As Object) As Boolean
         Close()
         SetError(String.Empty)
         m_bReadOnly = bReadOnly
@@ -1013,17 +1013,22 @@ Public Class cRecordset
     End Function
 
     ''' <summary>
-    ''' Writes the table's rows that match szWhere (all when empty) to objStream as a dump: one SQL
-    ''' statement a line, a DELETE of those rows and then an INSERT OR REPLACE for each.
+    ''' Writes the table's rows that match szWhere (all when empty), with arrWhereValues for its "@p0", "@p1" ...,
+    ''' to objStream as a dump: one SQL statement a line, a DELETE of those rows and then an INSERT OR
+    ''' REPLACE for each. A dump line runs on its own, so its DELETE holds the values as SQL literals.
     ''' </summary>
-    Protected Function WriteDump(ByVal objStream As System.IO.Stream, ByVal szWhere As String) As Boolean
+    Protected Function WriteDump(ByVal objStream As System.IO.Stream, ByVal szWhere As String, ByVal ParamArray arrWhereValues() As Object) As Boolean
         Dim objDump As New cRecordset
-        If Not objDump.Open("SELECT * FROM " & m_szTableName & WhereClause(szWhere), True) Then
+        If Not objDump.Query("SELECT * FROM " & m_szTableName & WhereClause(szWhere), True, arrWhereValues) Then
             SetError(objDump.GetLastError.Description)
             Return False
         End If
+        Dim szDumpWhere As String = szWhere
+        For iLoop As Integer = arrWhereValues.Length - 1 To 0 Step -1
+            szDumpWhere = szDumpWhere.Replace("@p" & iLoop, SqlLiteral(arrWhereValues(iLoop)))
+        Next
         Dim objWriter As New System.IO.StreamWriter(objStream, New System.Text.UTF8Encoding(False))
-        objWriter.WriteLine("DELETE FROM " & m_szTableName & WhereClause(szWhere) & ";")
+        objWriter.WriteLine("DELETE FROM " & m_szTableName & WhereClause(szDumpWhere) & ";")
         Dim szInsert As String = "INSERT OR REPLACE INTO " & m_szTableName & " (" & String.Join(",", objDump.m_arrColumns) & ") VALUES ("
         For Each arrRow() As Object In objDump.m_arrRows
             Dim arrValues As New List(Of String)
@@ -1041,7 +1046,8 @@ Public Class cRecordset
     Public Function CreateProgramSQL(ByVal objStream As System.IO.FileStream, ByVal lOffset As Long, ByVal objProgInfo As cProgInfo) As Boolean
         Dim szWhere As String = objProgInfo.szWhereClause
         If lOffset >= 0 AndAlso m_szOffsetField.Length > 0 Then
-            szWhere = If(String.IsNullOrEmpty(szWhere), String.Empty, "(" & szWhere & ") AND ") & m_szOffsetField & "=" & lOffset
+            szWhere = If(String.IsNullOrEmpty(szWhere), String.Empty, "(" & szWhere & ") AND ") & m_szOffsetField & "=@p0"
+            Return WriteDump(objStream, szWhere, lOffset)
         End If
         Return WriteDump(objStream, szWhere)
     End Function
@@ -1373,11 +1379,13 @@ Public Class cRecordset
     ''' </summary>
     Public Function CreateStockNetProgData(ByVal szAppPath As String, ByVal objProgInfo As cProgInfo, ByVal lOffset As Long, ByVal iEcrNo As Integer) As ArrayList
         Dim szWhere As String = objProgInfo.szWhereClause
+        Dim arrWhereValues() As Object = New Object() {}
         If lOffset >= 0 AndAlso m_szOffsetField.Length > 0 Then
-            szWhere = If(String.IsNullOrEmpty(szWhere), String.Empty, "(" & szWhere & ") AND ") & m_szOffsetField & "=" & lOffset
+            szWhere = If(String.IsNullOrEmpty(szWhere), String.Empty, "(" & szWhere & ") AND ") & m_szOffsetField & "=@p0"
+            arrWhereValues = New Object() {lOffset}
         End If
         Dim objRows As New cRecordset
-        If Not objRows.Open("SELECT * FROM " & m_szTableName & WhereClause(szWhere), True) Then
+        If Not objRows.Query("SELECT * FROM " & m_szTableName & WhereClause(szWhere), True, arrWhereValues) Then
             SetError(objRows.GetLastError.Description)
             Return Nothing
         End If
