@@ -17,15 +17,21 @@ Friend Module Day
         objTerminal.Find(String.Empty, True)
         objTerminal.LoadEcrRec(objTill.AppPath, gblOptions.cThisECR)
         objTerminal.Close()
+        SalesScreen(objTill)
+    End Sub
+
+    ''' <summary>Lays the sales screen out as the main menu's Sales option does (a test before may have left another mode).</summary>
+    Friend Sub SalesScreen(ByVal objTill As TillFixture)
         objTill.OnUi(Sub()
                          objTill.Engine.CurrentMode = eMode.eSalesMode
                          objTill.Engine.SafeDoLayout(eMode.eMenu, gblOptions.objCurrentTransaction)
                      End Sub)
     End Sub
 
-    ''' <summary>Seeds the till and signs clerk 1 on by number when no clerk is on.</summary>
+    ''' <summary>Seeds the till and signs clerk 1 on by number when no clerk is on, on the sales screen.</summary>
     Friend Sub SignedOn(ByVal objTill As TillFixture)
         Seed(objTill)
+        SalesScreen(objTill)
         If gblOptions.objCurrentClerk IsNot Nothing AndAlso gblOptions.objCurrentClerk.ClerkID = 1 Then Return
         Keypad(objTill, "1")
         Press(objTill, "FunctionBar", "Clerk Logon")
@@ -35,7 +41,8 @@ Friend Module Day
     Friend Function Press(ByVal objTill As TillFixture, ByVal szControl As String, ByVal szText As String, Optional ByVal iTimeOutMs As Integer = 20000) As Boolean
         Dim objKeyboard As KeyboardControl = CType(objTill.Ctl(szControl), KeyboardControl)
         Dim objKey As KeyboardControl.cButton = Nothing
-        objTill.OnUi(Sub() objKey = objKeyboard.GetKeys(objKeyboard.CurrentPage).Values.Cast(Of KeyboardControl.cButton).First(Function(k) k.KeyText = szText))
+        objTill.OnUi(Sub() objKey = objKeyboard.GetKeys(objKeyboard.CurrentPage).Values.Cast(Of KeyboardControl.cButton).FirstOrDefault(Function(k) k.KeyText = szText))
+        Assert.True(objKey IsNot Nothing, "no key " & szText & " on " & szControl)
         Return objTill.Press(objKeyboard, objKey, iTimeOutMs)
     End Function
 
@@ -85,6 +92,20 @@ Friend Module Day
         Press(objTill, "FunctionBar", "Cash")
     End Sub
 
+    Private m_objPrinter As LoopbackPrinter
+
+    ''' <summary>The receipt printer, listening on loopback; the printer record points at it.</summary>
+    Friend Function Printer() As LoopbackPrinter
+        If m_objPrinter Is Nothing Then m_objPrinter = New LoopbackPrinter
+        Return m_objPrinter
+    End Function
+
+    ''' <summary>Runs the main menu's option eOption as its menu pad does.</summary>
+    Friend Sub Menu(ByVal objTill As TillFixture, ByVal eOption As eNumMainMenuOptions)
+        objTill.OnUi(Sub() GetType(frmBase).GetMethod("HandleMenuSelection", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance).Invoke(
+                             objTill.Form, {eOption, gblOptions.objCurrentTransaction}))
+    End Sub
+
     ''' <summary>The journal's lines as "description value" (" voided" after a corrected one), then " = " and its subtotal.</summary>
     Friend Function Journal(ByVal objTill As TillFixture) As String
         Dim objJournal As CustomJournal = CType(objTill.Ctl("CustomJournal1"), CustomJournal)
@@ -96,3 +117,58 @@ Friend Module Day
         Return szLines
     End Function
 End Module
+
+''' <summary>
+''' A receipt printer on this machine: port 9100, the raw printing port the till always connects to, at a
+''' loopback address that is free here; the receipt printer's record is pointed at it. It keeps what it is sent.
+''' </summary>
+Friend Class LoopbackPrinter
+    Private ReadOnly m_objListener As Net.Sockets.TcpListener
+    Private ReadOnly m_objReceived As New Text.StringBuilder
+
+    Public Sub New()
+        Dim objRandom As New Random
+        Do
+            Dim szAddress As String = "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)
+            Try
+                m_objListener = New Net.Sockets.TcpListener(Net.IPAddress.Parse(szAddress), 9100)
+                m_objListener.Start()
+                Exit Do
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
+        Dim objThread As New Thread(Sub()
+                                        Do
+                                            Using objClient As Net.Sockets.TcpClient = m_objListener.AcceptTcpClient()
+                                                Dim szText As String = New StreamReader(objClient.GetStream(), Text.Encoding.GetEncoding(28591)).ReadToEnd()
+                                                SyncLock m_objReceived
+                                                    m_objReceived.Append(szText)
+                                                End SyncLock
+                                            End Using
+                                        Loop
+                                    End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Dim objPrinters As New cPrinters
+        Assert.True(objPrinters.Open("SELECT * FROM Printers WHERE PrinterNo=@p0", False, 1))
+        objPrinters.Edit()
+        objPrinters.SetFields("IPAddress", CType(m_objListener.LocalEndpoint, Net.IPEndPoint).Address.ToString())
+        Assert.True(objPrinters.Update())
+        objPrinters.Close()
+        objPrinters.RemoveCacheRec(Nothing)
+    End Sub
+
+    ''' <summary>What the printer has received since the last call, once it holds szLast (or 20 seconds have passed).</summary>
+    Public Function Received(ByVal szLast As String) As String
+        Dim dtStop As Date = Date.Now.AddSeconds(20)
+        Do
+            SyncLock m_objReceived
+                Dim szText As String = m_objReceived.ToString()
+                If szText.Contains(szLast) OrElse Date.Now > dtStop Then
+                    m_objReceived.Clear()
+                    Return szText
+                End If
+            End SyncLock
+            Thread.Sleep(200)
+        Loop
+    End Function
+End Class

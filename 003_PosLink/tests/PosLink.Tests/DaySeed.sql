@@ -1,8 +1,8 @@
 -- What a till's owner programs for a day, as the program screens write it (numbers are the enum values
 -- the screens store, named in the comments).
--- The terminal: till 1, receipt printer 1, price level 1, sales keyboard 1.
-INSERT INTO TerminalConfig (EcrNo, EcrDescription, ReceiptPrinter, DefaultPriceLevel, DefaultKeyboardLevel, DefaultFunctionBarPage, DefaultPaymentScreenPage)
-  VALUES (1, 'Till 1', 1, 1, 1, 1, 1);
+-- The terminal (its number left as the tests' till has it): receipt printer 1, price level 1, sales keyboard 1.
+INSERT INTO TerminalConfig (EcrDescription, ReceiptPrinter, DefaultPriceLevel, DefaultKeyboardLevel, DefaultFunctionBarPage, DefaultPaymentScreenPage)
+  VALUES ('Till', 1, 1, 1, 1, 1);
 -- A manager level: every Flags1 right, Flags2 MenuSignonLoadsSalesScreen and StoreSendDoesNotLogoffClerk.
 INSERT INTO ClerkSecurity (Description, SecurityLevel, KeyboardLevel, PriceLevel, Flags1, Flags2) VALUES ('Manager', 9, 1, 1, 8388607, 40960);
 INSERT INTO Clerks (ClerkID, Description, SecurityLevel, SignOnCode) VALUES (1, 'Alice', 9, 1);
