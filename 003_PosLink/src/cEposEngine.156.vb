@@ -892,7 +892,7 @@ Partial Public Class cEposEngine
     ''' order comes back with the vouchers' result.
     ''' </summary>
     Private Sub m_objGenericKiosk_OnAddVouchers(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnAddVouchers
-        GenericKioskOrder(e, Nothing, False)
+        GenericKioskOrder(e, Nothing, False, True)
         Dim szError As String = String.Empty
         If m_objLastKioskOrderResult IsNot Nothing Then szError = m_objLastKioskOrderResult.m_szError
         e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(If(m_objLastKioskOrderResult Is Nothing, String.Empty, m_objLastKioskOrderResult.m_szJSON), szError)
@@ -959,11 +959,18 @@ Partial Public Class cEposEngine
 
     ''' <summary>
     ''' Runs a kiosk order through ProcessKioskOrderProc for the kiosk clerk, which writes the
-    ''' response. With no order given, the posted JSON is decoded into one.
+    ''' response. With no order given, the posted JSON is decoded into one. Vouchers (bVouchers)
+    ''' go on the order they name, which the kiosk has sent before: no order is made for them.
     ''' </summary>
-    Private Sub GenericKioskOrder(ByRef e As cGenericKiosk.KioskEventArgs, ByVal objOrder As cPepperRequests.cPosLinkOrder, ByVal bCalcOnly As Boolean)
+    Private Sub GenericKioskOrder(ByRef e As cGenericKiosk.KioskEventArgs, ByVal objOrder As cPepperRequests.cPosLinkOrder, ByVal bCalcOnly As Boolean, Optional ByVal bVouchers As Boolean = False)
         Dim objKioskClerk As cClerkRec = New cClerk().FindCache(999999998)
-        Dim objEcr As cECRRec = gblOptions.cThisECR
+        ' A copy of this terminal's record for the kiosk app (terminal 95, "App"), as the other order
+        ' callers make it: a terminal id in the order changes the copy, never this till's number.
+        Dim objEcr As cECRRec = gblOptions.cThisECR.CreateCopy()
+        objEcr.EcrNo = 95
+        objEcr.Description = "App"
+        Dim objAppConfig As cExternalAppConfiguration.cExterNalAppConfigRec = New cExternalAppConfiguration().FindCache(cExternalAppConfiguration.cExterNalAppConfigRec.eAppType.eAppKiosk)
+        If objAppConfig IsNot Nothing Then objAppConfig.UpdateEcrRec(objEcr)
         m_objLastKioskOrderResult = Nothing
         e.StatusCode = 200
 
@@ -977,6 +984,16 @@ Partial Public Class cEposEngine
         End If
 
         Dim eJob As cStockNetConnection.eJobCode = If(bCalcOnly, cStockNetConnection.eJobCode.eCalculateOrder, cStockNetConnection.eJobCode.eAddOrder)
+        If bVouchers Then
+            eJob = cStockNetConnection.eJobCode.eAddVoucher
+            Dim objKioskOrders As New cKioskOrders
+            Dim bFound As Boolean = objKioskOrders.Open("SELECT ID FROM " & objKioskOrders.TableName & " WHERE KioskOrderRef = @p0 AND KioskID = @p1", True, objOrder.OrderID, objOrder.DeviceID) AndAlso Not objKioskOrders.EOF
+            objKioskOrders.Close()
+            If Not bFound Then
+                m_objLastKioskOrderResult = New ProcessKioskOrderProcResult With {.m_bError = True, .m_szError = "Order Not Found"}
+                Exit Sub
+            End If
+        End If
         m_objLastKioskOrderResult = ProcessKioskOrderProc(e, objOrder, False, objEcr, objKioskClerk, cLog.eLogType.CustomerKiosk, gblOptions.szAppPath, eJob, bCalcOnly, cStockNetConnection.eVersion.eV2)
     End Sub
 

@@ -462,6 +462,7 @@ Partial Public Class frmBase
         m_ProcessKeys.StartKioskOrdersKPSendThread(m_objLowThreadPriority)
         m_ProcessKeys.StartPollZapperThread(m_objLowThreadPriority)
         m_ProcessKeys.StartPollCheckinsThread(m_objLowThreadPriority)
+        m_ProcessKeys.InitGenericKiosk()
         If gblOptions.cThisECR.IsHandHeld Then
             m_ProcessKeys.StartBatteryMonitor(m_objLowThreadPriority)
             m_ProcessKeys.StartWIFIMonitor(m_objLowThreadPriority)

@@ -60,6 +60,7 @@ Public Class cPluRec
 
     Public Property Description As String = String.Empty
     Public Property AltReceiptDescription As String = String.Empty
+    Public Property AltKPDescription As String = String.Empty
     Public Property Modifier1Prefix As String = String.Empty
     Public Property Modifier1Suffix As String = String.Empty
     Public Property EmployeePoints As Long
@@ -92,6 +93,7 @@ Public Class cPluRec
         m_lPluNo = rst.LongValue("PluNo")
         Description = rst.StringValue("Description")
         AltReceiptDescription = rst.StringValue("AltReceiptDescription")
+        AltKPDescription = rst.StringValue("AltKPDescription")
         m_bDisabled = rst.BoolValue("PluDisabled")
         m_iSalesGroup = rst.IntValue("SalesGroupNo")
         m_iPrinterGroup = rst.IntValue("PrintGroupNo")

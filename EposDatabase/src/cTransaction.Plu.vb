@@ -52,7 +52,7 @@ Partial Public Class cTransaction
             .PlayLinkGroup = objPluRec.PlayLinkGroup
             .CardPointsGained = objPluRec.EmployeePoints * iQty
             .ManualMessage = objPluRec.m_bManualMessage
-            .KPDescription = If(szKPMessage, String.Empty)
+            .KPDescription = If(Not String.IsNullOrEmpty(szKPMessage), szKPMessage, If(objPluRec.AltKPDescription.Length > 0, objPluRec.AltKPDescription, .Description))
             .HasCondiments = bThisMainPluHasCondiments
             .AllowErrorCorrect = bCanBeErrorCorrected
             .SoldFrom_KeyboardNo = lSoldFromKeyboardNo

@@ -36,13 +36,15 @@ Partial Public Class cUtilities
 
     ''' <summary>
     ''' A value as JSON: quoted and escaped when bString, else a number, true/false, or null for
-    ''' Nothing. Dates are written "yyyy-MM-ddTHH:mm:ss".
+    ''' Nothing. Dates are written "yyyy-MM-ddTHH:mm:ss", an enum as its number.
     ''' </summary>
     Private Shared Function JsonValue(ByVal objValue As Object, ByVal bString As Boolean) As String
         Dim szValue As String
         If objValue Is Nothing OrElse IsDBNull(objValue) Then
             If bString = False Then Return "null"
             szValue = String.Empty
+        ElseIf TypeOf objValue Is [Enum] Then
+            szValue = Convert.ToInt64(objValue, m_objInvariant).ToString(m_objInvariant)
         ElseIf TypeOf objValue Is Date Then
             szValue = CDate(objValue).ToString("yyyy-MM-ddTHH:mm:ss", m_objInvariant)
         ElseIf TypeOf objValue Is Boolean Then

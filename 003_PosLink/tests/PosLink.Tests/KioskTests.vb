@@ -1,0 +1,56 @@
+Imports Newtonsoft.Json.Linq
+
+''' <summary>
+''' The kiosks' order server (cGenericKiosk) on its interface's port: an order's price comes back as
+''' JSON, its terminal id leaving this till's number alone; vouchers need the order they name.
+''' </summary>
+<Collection("Till")>
+Public Class KioskTests
+    Private ReadOnly m_objTill As TillFixture
+
+    Public Sub New(ByVal objTill As TillFixture)
+        m_objTill = objTill
+    End Sub
+
+    <Fact>
+    Public Sub KioskOrderComesBackInJsonAndVouchersNeedTheOrderTheyName()
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim iPort As Integer = CType(objFree.LocalEndpoint, Net.IPEndPoint).Port
+        objFree.Stop()
+        Row(New cClerk, "ClerkID", 999999998, "Description", "Kiosk")
+        Row(New cPlu, "PLUNo", 9281, "Description", "Soup")
+        Row(New cInterfaces, "InterfaceType", CInt(cInterfaces.eInterfaceType.eGenericKiosk), "Combo2", iPort)
+        m_objTill.Engine.InitGenericKiosk()
+        Try
+            Dim iEcrNo As Integer = gblOptions.cThisECR.EcrNo
+            Dim objCalc As JObject = Post(iPort, "ORDER/CALC", "{""deviceid"":""K1"",""isOpen"":true,""saleprops"":{""terminalid"":" & (iEcrNo + 6) &
+                                          "},""transactionitems"":[{""linekey"":""L1"",""offset"":9281,""quantity"":2,""useposprice"":true}]}")
+            Assert.Equal(0, CInt(objCalc("Totals")("status")))
+            Assert.Equal(iEcrNo, gblOptions.cThisECR.EcrNo)
+
+            Dim objVouchers As JObject = Post(iPort, "VOUCHERS", "{""id"":""9281"",""deviceid"":""K1"",""vouchers"":[{""linekey"":""V1"",""vouchertype"":1,""vouchercode"":""A1""}]}")
+            Assert.Equal("Order Not Found", CStr(objVouchers("Result")("message")))
+        Finally
+            m_objTill.Engine.CloseGenericKiosk()
+        End Try
+    End Sub
+
+    ''' <summary>The reply to a kiosk's POST, read as JSON.</summary>
+    Private Shared Function Post(ByVal iPort As Integer, ByVal szPath As String, ByVal szBody As String) As JObject
+        Using objClient As New Net.WebClient With {.Proxy = Nothing}
+            Return JObject.Parse(objClient.UploadString("http://127.0.0.1:" & iPort & "/" & szPath, "POST", szBody))
+        End Using
+    End Function
+
+    ''' <summary>A row written as a program screen writes one; the table's cache is dropped.</summary>
+    Private Shared Sub Row(ByVal objRs As cRecordset, ParamArray arrPairs() As Object)
+        objRs.AddNew()
+        For i As Integer = 0 To arrPairs.Length - 1 Step 2
+            objRs.SetFields(CStr(arrPairs(i)), arrPairs(i + 1))
+        Next
+        Assert.True(objRs.Update())
+        objRs.Close()
+        objRs.RemoveCacheRec(Nothing)
+    End Sub
+End Class
