@@ -870,11 +870,11 @@ Partial Public Class cEposEngine
     End Sub
 
     ''' <summary>
-    ''' A kiosk asks for an order it sent (GET /ORDER?orderid=..&amp;deviceid=..); the order is
-    ''' priced again as it stands and returned.
+    ''' A kiosk asks for an order it sent (GET /ORDER?orderid=..&amp;deviceid=..); the stored order
+    ''' comes back with its totals.
     ''' </summary>
     Private Sub m_objGenericKiosk_OnOrderGet(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnOrderGet
-        GenericKioskOrder(e, GenericKioskQueryOrder(e), True)
+        GenericKioskStoredOrder(e, False)
     End Sub
 
     ''' <summary>
@@ -900,13 +900,10 @@ Partial Public Class cEposEngine
 
     ''' <summary>
     ''' A kiosk asks for the vouchers of an order it sent (GET /VOUCHERS?orderid=..&amp;deviceid=..):
-    ''' the order as it stands comes back in the vouchers' answer.
+    ''' the stored order comes back in the vouchers' answer.
     ''' </summary>
     Private Sub m_objGenericKiosk_OnGetVouchers(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnGetVouchers
-        GenericKioskOrder(e, GenericKioskQueryOrder(e), True)
-        Dim szError As String = String.Empty
-        If m_objLastKioskOrderResult IsNot Nothing Then szError = m_objLastKioskOrderResult.m_szError
-        e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(If(m_objLastKioskOrderResult Is Nothing, String.Empty, m_objLastKioskOrderResult.m_szJSON), szError)
+        GenericKioskStoredOrder(e, True)
     End Sub
 
     ''' <summary>
@@ -956,6 +953,39 @@ Partial Public Class cEposEngine
         objOrder.DeviceID = If(objDeviceID Is Nothing, "0", objDeviceID.StringValue)
         Return objOrder
     End Function
+
+    ''' <summary>
+    ''' Answers a GET call with the stored order it names, read as the order detail job reads it:
+    ''' its KioskOrders row and its transaction file under KioskOrders. The vouchers' answer
+    ''' (bVouchers) holds the order alone; the order's answer adds its totals.
+    ''' </summary>
+    Private Sub GenericKioskStoredOrder(ByRef e As cGenericKiosk.KioskEventArgs, ByVal bVouchers As Boolean)
+        Dim objOrder As cPepperRequests.cPosLinkOrder = GenericKioskQueryOrder(e)
+        Dim objKioskOrderRec As New cKioskOrders.cKioskOrdersRec
+        Dim objTrans As cTransaction = Nothing
+        Dim objTotals As New cGetTotalsResult
+        Dim szJSON As String = String.Empty
+        Dim szError As String = "Order Not Found"
+        Dim objKiosk As New cKioskOrders
+        If objKiosk.Open("Select * From " & objKiosk.TableName & " Where KioskOrderRef = @p0 AND KioskID = @p1", False, objOrder.OrderID, objOrder.DeviceID) AndAlso Not objKiosk.EOF Then
+            objKioskOrderRec.InitFromDataBase(objKiosk)
+            Dim fPath As String = gblOptions.szAppPath & "KioskOrders\" & objKioskOrderRec.m_szTrackGUID & ".bin"
+            If cUtilities.FileExists(fPath) Then objTrans = cTransaction.Deserialize(fPath, False)
+        End If
+        objKiosk.Close()
+
+        If objTrans IsNot Nothing Then
+            szError = String.Empty
+            szJSON = objTrans.CreateOrderJSON(objOrder.OrderID, "", objTrans.TransactionPos, objTrans.TransactionGUID, "", String.Empty, Nothing, objKioskOrderRec.IsOpen, False, Nothing, cStockNetConnection.enumOrderType.eKiosk, objTrans.TrackType, objTrans.Offset, objKioskOrderRec.KioskID, objKioskOrderRec.m_eStatusCode, gblOptions.szVersionString, "", Nothing)
+            objTotals = objTrans.GetTotals(False)
+        End If
+        e.StatusCode = 200
+        If bVouchers Then
+            e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(szJSON, szError)
+        Else
+            e.ResponseJson = cGenericKiosk.CreateResponseJSON(szJSON, szError, objKioskOrderRec.m_eStatusCode = cKioskOrders.cKioskOrdersRec.eStatusCode.Complete, String.Empty, objTotals.m_dTotalTakings, objTotals.m_dSaleTotal - objTotals.m_dTotalTakings, objKioskOrderRec.m_eStatusCode)
+        End If
+    End Sub
 
     ''' <summary>
     ''' Runs a kiosk order through ProcessKioskOrderProc for the kiosk clerk, which writes the

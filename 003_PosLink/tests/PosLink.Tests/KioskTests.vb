@@ -14,14 +14,7 @@ Public Class KioskTests
 
     <Fact>
     Public Sub KioskOrderComesBackInJsonAndVouchersNeedTheOrderTheyName()
-        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objFree.Start()
-        Dim iPort As Integer = CType(objFree.LocalEndpoint, Net.IPEndPoint).Port
-        objFree.Stop()
-        Row(New cClerk, "ClerkID", 999999998, "Description", "Kiosk")
-        Row(New cPlu, "PLUNo", 9281, "Description", "Soup")
-        Row(New cInterfaces, "InterfaceType", CInt(cInterfaces.eInterfaceType.eGenericKiosk), "Combo2", iPort)
-        m_objTill.Engine.InitGenericKiosk()
+        Dim iPort As Integer = StartKiosk()
         Try
             Dim iEcrNo As Integer = gblOptions.cThisECR.EcrNo
             Dim objCalc As JObject = Post(iPort, "ORDER/CALC", "{""deviceid"":""K1"",""isOpen"":true,""saleprops"":{""terminalid"":" & (iEcrNo + 6) &
@@ -35,6 +28,45 @@ Public Class KioskTests
             m_objTill.Engine.CloseGenericKiosk()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub GetAnswersTheStoredOrder()
+        Dim iPort As Integer = StartKiosk()
+        Try
+            Dim objSent As JToken = Post(iPort, "ORDER", "{""deviceid"":""K2"",""isOpen"":true,""transactionitems"":[{""linekey"":""L1"",""offset"":9281,""quantity"":1,""useposprice"":true}]}")("Order")
+            Dim szQuery As String = "?orderid=" & CStr(objSent("OrderID")) & "&deviceid=K2"
+            For Each objGot As JToken In {Fetch(iPort, "ORDER" & szQuery)("Order"), Fetch(iPort, "VOUCHERS" & szQuery)("Vouchers")}
+                Assert.Equal(CStr(objSent("TransactionGUID")), CStr(objGot("TransactionGUID")))
+                Assert.Equal(9281, CInt(objGot("Items")(0)("PluNo")))
+            Next
+            Assert.Equal("Order Not Found", CStr(Fetch(iPort, "ORDER?orderid=9282&deviceid=K2")("Result")("message")))
+        Finally
+            m_objTill.Engine.CloseGenericKiosk()
+        End Try
+    End Sub
+
+    ''' <summary>The kiosk clerk, a PLU and the kiosk interface on a free port (written once); the server started on it.</summary>
+    Private Function StartKiosk() As Integer
+        If s_iPort = 0 Then
+            Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            objFree.Start()
+            s_iPort = CType(objFree.LocalEndpoint, Net.IPEndPoint).Port
+            objFree.Stop()
+            Row(New cClerk, "ClerkID", 999999998, "Description", "Kiosk")
+            Row(New cPlu, "PLUNo", 9281, "Description", "Soup")
+            Row(New cInterfaces, "InterfaceType", CInt(cInterfaces.eInterfaceType.eGenericKiosk), "Combo2", s_iPort)
+        End If
+        m_objTill.Engine.InitGenericKiosk()
+        Return s_iPort
+    End Function
+    Private Shared s_iPort As Integer
+
+    ''' <summary>The reply to a kiosk's GET, read as JSON.</summary>
+    Private Shared Function Fetch(ByVal iPort As Integer, ByVal szPathAndQuery As String) As JObject
+        Using objClient As New Net.WebClient With {.Proxy = Nothing}
+            Return JObject.Parse(objClient.DownloadString("http://127.0.0.1:" & iPort & "/" & szPathAndQuery))
+        End Using
+    End Function
 
     ''' <summary>The reply to a kiosk's POST, read as JSON.</summary>
     Private Shared Function Post(ByVal iPort As Integer, ByVal szPath As String, ByVal szBody As String) As JObject
