@@ -1,7 +1,8 @@
 ''' <summary>
 ''' A PLU's options screen: sections, each with a title and rows of option buttons (Cols to a
 ''' row). At the till a press selects or unselects a button (only one of the buttons that share an
-''' options group) and raises OnButton; the screen's OK button finishes it. When programming, a
+''' options group); the screen's own Cancel and OK keys, a column each at the bottom right, raise
+''' OnButton (the till applies the choices on OK and leaves the screen on either). When programming, a
 ''' press marks buttons or a section for editing, and sections, rows, groups, defaults and sizes
 ''' are changed from the screen's keys.
 ''' </summary>
@@ -105,13 +106,13 @@ Public Class ButtonOptionsList
 
                 Public ReadOnly Property ButtonColour As Color
                     Get
-                        Return If(TypeOf m_ButtonColour Is Color, CType(m_ButtonColour, Color), Color.Empty)
+                        Return If(TypeOf m_ButtonColour Is Color AndAlso CType(m_ButtonColour, Color).A > 0, CType(m_ButtonColour, Color), Color.Empty)
                     End Get
                 End Property
 
                 Public ReadOnly Property TextColour As Color
                     Get
-                        Return If(TypeOf m_TextColor Is Color, CType(m_TextColor, Color), Color.Empty)
+                        Return If(TypeOf m_TextColor Is Color AndAlso CType(m_TextColor, Color).A > 0, CType(m_TextColor, Color), Color.Empty)
                     End Get
                 End Property
 
@@ -219,6 +220,9 @@ Public Class ButtonOptionsList
     Public Property TopIndex As Long
     Private m_arrSections As New ArrayList
     Private m_objMarkedSection As cButtonOptionsListSection
+    Private ReadOnly m_arrScreenKeys As cButtonOptionsListSection.cButtonOptionsRow.cButtonOptionsItem() = {
+        New cButtonOptionsListSection.cButtonOptionsRow.cButtonOptionsItem With {.KeyText = "Cancel"},
+        New cButtonOptionsListSection.cButtonOptionsRow.cButtonOptionsItem With {.KeyText = "OK"}}
 
     Public Sub New()
         Me.DoubleBuffered = True
@@ -426,6 +430,12 @@ Public Class ButtonOptionsList
                 iTop += CInt(ListItemHeight)
             Next
         Next
+        If Not ProgramMode Then
+            For iKey As Integer = 0 To m_arrScreenKeys.Length - 1
+                arrRects.Add(New KeyValuePair(Of Object, Rectangle)(m_arrScreenKeys(iKey), New Rectangle(CInt(Me.ClientSize.Width - (m_arrScreenKeys.Length - iKey) * dWidth) + ItemPadding,
+                             CInt(Me.ClientSize.Height - ListItemHeight) + ItemPadding, Math.Max(1, CInt(dWidth) - 2 * ItemPadding), Math.Max(1, CInt(ListItemHeight) - 2 * ItemPadding))))
+            Next
+        End If
         Return arrRects
     End Function
 
@@ -437,8 +447,8 @@ Public Class ButtonOptionsList
             For Each objPair As KeyValuePair(Of Object, Rectangle) In Layout()
                 Dim objSection As cButtonOptionsListSection = TryCast(objPair.Key, cButtonOptionsListSection)
                 If objSection IsNot Nothing Then
-                    Using objBrush As New SolidBrush(If(TypeOf objSection.BackColour Is Color, CType(objSection.BackColour, Color), Color.Silver)),
-                          objText As New SolidBrush(If(TypeOf objSection.TextColor Is Color, CType(objSection.TextColor, Color), Color.Black))
+                    Using objBrush As New SolidBrush(If(TypeOf objSection.BackColour Is Color AndAlso CType(objSection.BackColour, Color).A > 0, CType(objSection.BackColour, Color), Color.Silver)),
+                          objText As New SolidBrush(If(TypeOf objSection.TextColor Is Color AndAlso CType(objSection.TextColor, Color).A > 0, CType(objSection.TextColor, Color), Color.Black))
                         g.FillRectangle(objBrush, objPair.Value)
                         If objSection Is m_objMarkedSection Then g.DrawRectangle(New Pen(HilightForeColour, 3), objPair.Value)
                         g.DrawString(CStr(If(objSection.GroupTitle, String.Empty)), cFonts.SharedFont(DefaultFontName, DefaultFontSize, If(objSection.m_bFontBold, FontStyle.Bold, FontStyle.Regular)),
@@ -483,6 +493,9 @@ Public Class ButtonOptionsList
                     m_objMarkedSection = Nothing
                 End If
                 SafeInvalidate()
+            ElseIf Array.IndexOf(m_arrScreenKeys, objPair.Key) >= 0 Then
+                If Not BeepDisabled Then Sounds.KeyClick()
+                RaiseEvent OnButton(Me, New ButtonOptionEventArgs With {.OptionsButton = CType(objPair.Key, cButtonOptionsListSection.cButtonOptionsRow.cButtonOptionsItem)})
             ElseIf objSection Is Nothing Then
                 PressButton(CType(objPair.Key, cButtonOptionsListSection.cButtonOptionsRow.cButtonOptionsItem))
             End If
@@ -490,7 +503,7 @@ Public Class ButtonOptionsList
         Next
     End Sub
 
-    ''' <summary>At the till: a button is chosen or unchosen (choosing one of an options group unchooses the rest), then OnButton.</summary>
+    ''' <summary>At the till: a button is chosen or unchosen (choosing one of an options group unchooses the rest).</summary>
     Private Sub PressButton(ByVal objButton As cButtonOptionsListSection.cButtonOptionsRow.cButtonOptionsItem)
         If Not BeepDisabled Then Sounds.KeyClick()
         Dim szGuid As String = CStr(If(objButton.OptionsGroup, String.Empty))
@@ -503,7 +516,6 @@ Public Class ButtonOptionsList
         End If
         objButton.m_bSelected = Not objButton.m_bSelected
         SafeInvalidate()
-        RaiseEvent OnButton(Me, New ButtonOptionEventArgs With {.OptionsButton = objButton})
     End Sub
 #End Region
 End Class
