@@ -165,8 +165,8 @@ Public Class RoundedListview
     ''' <summary>A finger drawn up or down the rows scrolls them with it.</summary>
     Public Property EnableKineticScroll As Boolean
     Public Property HeaderHeight As Integer
-    Public Property HilightBackColour As Color
-    Public Property HilightForeColour As Color
+    Public Property HilightBackColour As Color = SystemColors.Highlight
+    Public Property HilightForeColour As Color = SystemColors.HighlightText
     Public Property ItemPadding As Integer
     Public Property MultiSelectMode As Boolean
     Public Property MultiToggleMode As Boolean

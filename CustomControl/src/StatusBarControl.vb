@@ -154,7 +154,7 @@ Public Class StatusBarControl
                 If objItem.Image IsNot Nothing AndAlso (m_bFlashOn OrElse Not objItem.FlashImage) Then
                     DrawImageScale(objItem.Image, New Rectangle(objRect.Left + 2, objRect.Top + 2, Math.Max(1, Math.Min(objRect.Width, objRect.Height) - 4), Math.Max(1, objRect.Height - 4)), g)
                 End If
-                Dim objFont As Font = cFonts.SharedFont(Me.Font.Name, If(objItem.FontSize > 0, objItem.FontSize, Me.Font.Size), Me.Font.Style)
+                Dim objFont As Font = cFonts.SharedFont(If(String.IsNullOrEmpty(objItem.FontName), Me.Font.Name, objItem.FontName), If(objItem.FontSize > 0, objItem.FontSize, Me.Font.Size), Me.Font.Style)
                 objFormat.Alignment = objItem.TextAlign
                 g.DrawString(If(String.IsNullOrEmpty(objItem.AltText), objItem.Text, objItem.AltText), objFont, objText, objRect, objFormat)
                 If Not String.IsNullOrEmpty(objItem.StateText) Then
