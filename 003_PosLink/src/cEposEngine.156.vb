@@ -870,11 +870,11 @@ Partial Public Class cEposEngine
     End Sub
 
     ''' <summary>
-    ''' A kiosk asks for an order it sent (GET /ORDER?orderid=..&amp;deviceid=..); the order is
-    ''' priced again as it stands and returned.
+    ''' A kiosk asks for an order it sent (GET /ORDER?orderid=..&amp;deviceid=..); the stored order
+    ''' comes back with its totals.
     ''' </summary>
     Private Sub m_objGenericKiosk_OnOrderGet(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnOrderGet
-        GenericKioskOrder(e, GenericKioskQueryOrder(e), True)
+        GenericKioskStoredOrder(e, False)
     End Sub
 
     ''' <summary>
@@ -892,7 +892,7 @@ Partial Public Class cEposEngine
     ''' order comes back with the vouchers' result.
     ''' </summary>
     Private Sub m_objGenericKiosk_OnAddVouchers(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnAddVouchers
-        GenericKioskOrder(e, Nothing, False)
+        GenericKioskOrder(e, Nothing, False, True)
         Dim szError As String = String.Empty
         If m_objLastKioskOrderResult IsNot Nothing Then szError = m_objLastKioskOrderResult.m_szError
         e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(If(m_objLastKioskOrderResult Is Nothing, String.Empty, m_objLastKioskOrderResult.m_szJSON), szError)
@@ -900,13 +900,10 @@ Partial Public Class cEposEngine
 
     ''' <summary>
     ''' A kiosk asks for the vouchers of an order it sent (GET /VOUCHERS?orderid=..&amp;deviceid=..):
-    ''' the order as it stands comes back in the vouchers' answer.
+    ''' the stored order comes back in the vouchers' answer.
     ''' </summary>
     Private Sub m_objGenericKiosk_OnGetVouchers(ByVal sender As Object, ByRef e As cGenericKiosk.KioskEventArgs) Handles m_objGenericKiosk.OnGetVouchers
-        GenericKioskOrder(e, GenericKioskQueryOrder(e), True)
-        Dim szError As String = String.Empty
-        If m_objLastKioskOrderResult IsNot Nothing Then szError = m_objLastKioskOrderResult.m_szError
-        e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(If(m_objLastKioskOrderResult Is Nothing, String.Empty, m_objLastKioskOrderResult.m_szJSON), szError)
+        GenericKioskStoredOrder(e, True)
     End Sub
 
     ''' <summary>
@@ -958,12 +955,52 @@ Partial Public Class cEposEngine
     End Function
 
     ''' <summary>
-    ''' Runs a kiosk order through ProcessKioskOrderProc for the kiosk clerk, which writes the
-    ''' response. With no order given, the posted JSON is decoded into one.
+    ''' Answers a GET call with the stored order it names, read as the order detail job reads it:
+    ''' its KioskOrders row and its transaction file under KioskOrders. The vouchers' answer
+    ''' (bVouchers) holds the order alone; the order's answer adds its totals.
     ''' </summary>
-    Private Sub GenericKioskOrder(ByRef e As cGenericKiosk.KioskEventArgs, ByVal objOrder As cPepperRequests.cPosLinkOrder, ByVal bCalcOnly As Boolean)
+    Private Sub GenericKioskStoredOrder(ByRef e As cGenericKiosk.KioskEventArgs, ByVal bVouchers As Boolean)
+        Dim objOrder As cPepperRequests.cPosLinkOrder = GenericKioskQueryOrder(e)
+        Dim objKioskOrderRec As New cKioskOrders.cKioskOrdersRec
+        Dim objTrans As cTransaction = Nothing
+        Dim objTotals As New cGetTotalsResult
+        Dim szJSON As String = String.Empty
+        Dim szError As String = "Order Not Found"
+        Dim objKiosk As New cKioskOrders
+        If objKiosk.Open("Select * From " & objKiosk.TableName & " Where KioskOrderRef = @p0 AND KioskID = @p1", False, objOrder.OrderID, objOrder.DeviceID) AndAlso Not objKiosk.EOF Then
+            objKioskOrderRec.InitFromDataBase(objKiosk)
+            Dim fPath As String = gblOptions.szAppPath & "KioskOrders\" & objKioskOrderRec.m_szTrackGUID & ".bin"
+            If cUtilities.FileExists(fPath) Then objTrans = cTransaction.Deserialize(fPath, False)
+        End If
+        objKiosk.Close()
+
+        If objTrans IsNot Nothing Then
+            szError = String.Empty
+            szJSON = objTrans.CreateOrderJSON(objOrder.OrderID, "", objTrans.TransactionPos, objTrans.TransactionGUID, "", String.Empty, Nothing, objKioskOrderRec.IsOpen, False, Nothing, cStockNetConnection.enumOrderType.eKiosk, objTrans.TrackType, objTrans.Offset, objKioskOrderRec.KioskID, objKioskOrderRec.m_eStatusCode, gblOptions.szVersionString, "", Nothing)
+            objTotals = objTrans.GetTotals(False)
+        End If
+        e.StatusCode = 200
+        If bVouchers Then
+            e.ResponseJson = cGenericKiosk.CreateVoucherResponseJSON(szJSON, szError)
+        Else
+            e.ResponseJson = cGenericKiosk.CreateResponseJSON(szJSON, szError, objKioskOrderRec.m_eStatusCode = cKioskOrders.cKioskOrdersRec.eStatusCode.Complete, String.Empty, objTotals.m_dTotalTakings, objTotals.m_dSaleTotal - objTotals.m_dTotalTakings, objKioskOrderRec.m_eStatusCode)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Runs a kiosk order through ProcessKioskOrderProc for the kiosk clerk, which writes the
+    ''' response. With no order given, the posted JSON is decoded into one. Vouchers (bVouchers)
+    ''' go on the order they name, which the kiosk has sent before: no order is made for them.
+    ''' </summary>
+    Private Sub GenericKioskOrder(ByRef e As cGenericKiosk.KioskEventArgs, ByVal objOrder As cPepperRequests.cPosLinkOrder, ByVal bCalcOnly As Boolean, Optional ByVal bVouchers As Boolean = False)
         Dim objKioskClerk As cClerkRec = New cClerk().FindCache(999999998)
-        Dim objEcr As cECRRec = gblOptions.cThisECR
+        ' A copy of this terminal's record for the kiosk app (terminal 95, "App"), as the other order
+        ' callers make it: a terminal id in the order changes the copy, never this till's number.
+        Dim objEcr As cECRRec = gblOptions.cThisECR.CreateCopy()
+        objEcr.EcrNo = 95
+        objEcr.Description = "App"
+        Dim objAppConfig As cExternalAppConfiguration.cExterNalAppConfigRec = New cExternalAppConfiguration().FindCache(cExternalAppConfiguration.cExterNalAppConfigRec.eAppType.eAppKiosk)
+        If objAppConfig IsNot Nothing Then objAppConfig.UpdateEcrRec(objEcr)
         m_objLastKioskOrderResult = Nothing
         e.StatusCode = 200
 
@@ -977,6 +1014,16 @@ Partial Public Class cEposEngine
         End If
 
         Dim eJob As cStockNetConnection.eJobCode = If(bCalcOnly, cStockNetConnection.eJobCode.eCalculateOrder, cStockNetConnection.eJobCode.eAddOrder)
+        If bVouchers Then
+            eJob = cStockNetConnection.eJobCode.eAddVoucher
+            Dim objKioskOrders As New cKioskOrders
+            Dim bFound As Boolean = objKioskOrders.Open("SELECT ID FROM " & objKioskOrders.TableName & " WHERE KioskOrderRef = @p0 AND KioskID = @p1", True, objOrder.OrderID, objOrder.DeviceID) AndAlso Not objKioskOrders.EOF
+            objKioskOrders.Close()
+            If Not bFound Then
+                m_objLastKioskOrderResult = New ProcessKioskOrderProcResult With {.m_bError = True, .m_szError = "Order Not Found"}
+                Exit Sub
+            End If
+        End If
         m_objLastKioskOrderResult = ProcessKioskOrderProc(e, objOrder, False, objEcr, objKioskClerk, cLog.eLogType.CustomerKiosk, gblOptions.szAppPath, eJob, bCalcOnly, cStockNetConnection.eVersion.eV2)
     End Sub
 

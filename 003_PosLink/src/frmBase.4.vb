@@ -464,6 +464,7 @@ Partial Public Class frmBase
         m_ProcessKeys.StartPollCheckinsThread(m_objLowThreadPriority)
         ' The table reservation interface a table's opening asks (none set up: the internal one).
         m_ProcessKeys.InitResInterface()
+        m_ProcessKeys.InitGenericKiosk()
         If gblOptions.cThisECR.IsHandHeld Then
             m_ProcessKeys.StartBatteryMonitor(m_objLowThreadPriority)
             m_ProcessKeys.StartWIFIMonitor(m_objLowThreadPriority)
