@@ -648,6 +648,10 @@ Partial Public Class cEposEngine
         Dim szDest As String = szFolderToBackupTo & EposDatabase.cRecordset.DatabaseName & " " & Date.Now.ToString("yyyyMMdd HHmmss") & ".db"
         Try
             EposDatabase.cUtilities.CreateFolder(szFolderToBackupTo)
+            ' The rows still in the write-ahead log go into the file first, so the copy holds them.
+            Dim objDatabase As New EposDatabase.cRecordset
+            objDatabase.ShrinkLog()
+            objDatabase.Close()
             System.IO.File.Copy(szSource, szDest, True)
         Catch ex As Exception
             objResult.iRetCode = EngineEnums.eNumRetCode.ResultError

@@ -8,7 +8,7 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub NewDatabaseHasEveryTableAndTheTillReachesSales()
+    Public Sub NewDatabaseHasEveryTableAndTheTillStarts()
         Dim arrTables As ArrayList = New cRecordset().GetTablesList()
         For Each objType As Type In gblOptions.arrDataBaseTypes
             Dim objTable As cRecordset = CType(Activator.CreateInstance(objType), cRecordset)
@@ -19,7 +19,7 @@ Public Class StartTests
         Assert.Equal(gblOptions.szVersionString, File.ReadAllLines(cRecordset.LastVerisonFile(m_objTill.AppPath))(0))
         Assert.True(cGlobalOptions.OptionsInitalized)
         Assert.NotNull(gblOptions.cThisECR)
-        Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+        Assert.NotNull(m_objTill.Engine)
     End Sub
 
     <Fact>

@@ -9,7 +9,8 @@ Imports System.Runtime.ExceptionServices
 ''' folder: what Sub Main and frmBase_Load set for the app path and the options, LoadThread's steps
 ''' before the licence check (folders, terminal record, table classes, options), then the form's own
 ''' StartAfterLicence (engine, tables, services, sales screen). A test class uses it by joining
-''' the "Till" collection and taking it in its constructor.
+''' the "Till" collection and taking it in its constructor; a test leaves the till as it found it
+''' (on the sales screen, no dialog open).
 ''' </summary>
 Public Class TillFixture
     Implements IDisposable
@@ -99,6 +100,30 @@ Public Class TillFixture
         Dim objPress As MethodInfo = objControl.GetType().GetMethod("PressKey", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim arrArgs As Object() = If(objPress.GetParameters().Length = 3, {objKey, objKey.Col, objKey.Row}, {objKey})
         Return OnUi(Sub() objPress.Invoke(objControl, arrArgs), iTimeOutMs)
+    End Function
+
+    ''' <summary>The dialog of that type that is showing, waited for up to iTimeOutMs; Nothing when none shows.</summary>
+    Public Function Dialog(Of T As Form)(Optional ByVal iTimeOutMs As Integer = 10000) As T
+        Dim dtUntil As Date = Date.Now.AddMilliseconds(iTimeOutMs)
+        Do
+            Dim objDialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+            If objDialog IsNot Nothing OrElse Date.Now > dtUntil Then Return objDialog
+            Thread.Sleep(100)
+        Loop
+    End Function
+
+    ''' <summary>
+    ''' Waits up to iTimeOutMs for the dialog to be closed and disposed, then for the form's thread to finish
+    ''' what the dialog's caller went on with (as OnUi); False when the dialog is still open.
+    ''' </summary>
+    Public Function Closed(ByVal objDialog As Form, Optional ByVal iTimeOutMs As Integer = 10000) As Boolean
+        Dim dtUntil As Date = Date.Now.AddMilliseconds(iTimeOutMs)
+        While Not objDialog.IsDisposed
+            If Date.Now > dtUntil Then Return False
+            Thread.Sleep(100)
+        End While
+        Return OnUi(Sub()
+                    End Sub, iTimeOutMs)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -1,0 +1,87 @@
+Imports CustomControl.Keypad
+Imports Mono.Data.Sqlite
+
+''' <summary>Job 10, the back office: the program backup and its restore into a new database, the database backup.</summary>
+<Collection("Till")>
+Public Class BackOfficeTests
+    Private ReadOnly m_objTill As TillFixture
+
+    Public Sub New(ByVal objTill As TillFixture)
+        m_objTill = objTill
+    End Sub
+
+    ''' <summary>Presses a function key of that type (a function numbered as its type) on the main keyboard.</summary>
+    Private Sub PressFunction(ByVal eType As cFunctions.FunctionKey)
+        Dim objFunctions As New cFunctions
+        If objFunctions.FindCache(CInt(eType)) Is Nothing Then
+            objFunctions.AddNew()
+            objFunctions.Fields("FunctionNo") = CInt(eType)
+            objFunctions.Fields("Description") = eType.ToString()
+            objFunctions.Fields("FunctionType") = CInt(eType)
+            objFunctions.Update()
+            objFunctions.Cache()
+        End If
+        objFunctions.Close()
+        m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = CInt(eType)}, 3000)
+    End Sub
+
+    ''' <summary>Answers the message box that opens with its key of that text.</summary>
+    Private Sub Answer(ByVal szKey As String)
+        Dim objBox As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+        Dim objPad As Keypad = CType(objBox.Controls.Find("KeyPadControl1", True)(0), Keypad)
+        m_objTill.Press(objPad, objPad.GetKeys().Values.Cast(Of Keypadkey)().First(Function(k) k.Text = szKey), 3000)
+        Assert.True(m_objTill.Closed(objBox))
+    End Sub
+
+    Private Sub AddPlu(ByVal lPluNo As Long)
+        Dim objPlu As New cPlu
+        objPlu.AddNew()
+        objPlu.Fields("PLUNo") = lPluNo
+        objPlu.Fields("Description") = "Back Office " & lPluNo
+        objPlu.Update()
+        objPlu.Close()
+    End Sub
+
+    ''' <summary>The rows of the database file's Plus table with that number.</summary>
+    Private Shared Function PluRows(ByVal szDatabase As String, ByVal lPluNo As Long) As Long
+        Using objConn As New SqliteConnection("Data Source=" & szDatabase), objCmd As New SqliteCommand("SELECT COUNT(*) FROM Plus WHERE PLUNo = @PluNo", objConn)
+            objConn.Open()
+            objCmd.Parameters.AddWithValue("@PluNo", lPluNo)
+            Return CLng(objCmd.ExecuteScalar())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ProgramBackupRestoresIntoANewDatabase()
+        AddPlu(2510)
+        Dim objTerminal As New cTerminalConfig
+        objTerminal.SaveEcrRec(gblOptions.cThisECR)
+        objTerminal.Close()
+        PressFunction(cFunctions.FunctionKey.eBackupProgram)
+        Answer("OK")
+        Answer("OK")
+        Dim szBackup As String = Directory.GetFiles(m_objTill.AppPath & "ProgramBackup", "*.SQL").OrderBy(Function(f) File.GetLastWriteTime(f)).Last()
+
+        Dim szDatabase As String = cRecordset.DatabaseName
+        cRecordset.CloseDatabase(False, m_objTill.AppPath)
+        cRecordset.DatabaseName = "Restored"
+        Try
+            Assert.Null(New cPlu().FindCache(2510))
+            Assert.True(m_objTill.OnUi(Sub() m_objTill.Engine.RestoreProgram(szBackup, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, New PosLinkKeyEventArgs), 60000))
+            Assert.True(File.Exists(m_objTill.AppPath & "Restored.db"))
+            Assert.NotNull(New cPlu().FindCache(2510))
+        Finally
+            cRecordset.CloseDatabase(False, m_objTill.AppPath)
+            cRecordset.DatabaseName = szDatabase
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseBackupHoldsTheLatestRows()
+        AddPlu(2511)
+        PressFunction(cFunctions.FunctionKey.eBackupSQLDatabase)
+        Answer("OK")
+        Answer("OK")
+        Assert.Equal(1L, PluRows(Directory.GetFiles(m_objTill.AppPath & "DatabaseBackup", "*.db").Single(), 2511))
+    End Sub
+End Class
