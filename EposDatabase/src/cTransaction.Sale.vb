@@ -225,11 +225,11 @@ Partial Public Class cTransaction
         End Get
     End Property
 
-    ' The bills still to be paid, by position.
+    ' The positions of the bills still to be paid (key and value alike).
     Public Function GetNonCashedOffTransPOS() As SortedList
         Dim colRet As New SortedList
         For Each objBill As cTransactionItems In m_colBills.Values
-            If Not objBill.CashedOff AndAlso objBill.m_arrLines.Count > 0 Then colRet.Add(objBill.TransPos, objBill)
+            If Not objBill.CashedOff AndAlso objBill.m_arrLines.Count > 0 Then colRet.Add(objBill.TransPos, objBill.TransPos)
         Next
         Return colRet
     End Function

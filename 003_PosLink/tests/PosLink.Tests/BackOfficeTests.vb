@@ -1,28 +1,30 @@
 Imports CustomControl.Keypad
 Imports Mono.Data.Sqlite
 
-''' <summary>Job 10, the back office: the program backup and its restore into a new database, the database backup.</summary>
+''' <summary>
+''' Job 10, the back office, by a clerk signed on (its number keyed, then the clerk logon function): the
+''' program backup and its restore into a new database, the database backup.
+''' </summary>
 <Collection("Till")>
 Public Class BackOfficeTests
+    Private Const CLERK As Long = 2503
     Private ReadOnly m_objTill As TillFixture
 
     Public Sub New(ByVal objTill As TillFixture)
         m_objTill = objTill
+        m_objTill.AddClerk(CLERK, 0)
     End Sub
 
-    ''' <summary>Presses a function key of that type (a function numbered as its type) on the main keyboard.</summary>
+    ''' <summary>The clerk logon function with szCode keyed on the numeric keyboard: signs that clerk on, or with no code the clerk off.</summary>
+    Private Sub ClerkLogon(ByVal szCode As String)
+        m_objTill.OnUi(Sub() CType(m_objTill.Ctl("NumericKeyboard"), KeyboardControl).HandleChar(szCode))
+        PressFunction(cFunctions.FunctionKey.eClerkLogon)
+    End Sub
+
+    ''' <summary>Presses a function key of that type on the main keyboard.</summary>
     Private Sub PressFunction(ByVal eType As cFunctions.FunctionKey)
-        Dim objFunctions As New cFunctions
-        If objFunctions.FindCache(CInt(eType)) Is Nothing Then
-            objFunctions.AddNew()
-            objFunctions.Fields("FunctionNo") = CInt(eType)
-            objFunctions.Fields("Description") = eType.ToString()
-            objFunctions.Fields("FunctionType") = CInt(eType)
-            objFunctions.Update()
-            objFunctions.Cache()
-        End If
-        objFunctions.Close()
-        m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = CInt(eType)}, 3000)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(eType)}
+        m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000)
     End Sub
 
     ''' <summary>Answers the message box that opens with its key of that text.</summary>
@@ -54,12 +56,14 @@ Public Class BackOfficeTests
     <Fact>
     Public Sub ProgramBackupRestoresIntoANewDatabase()
         AddPlu(2510)
+        ClerkLogon(CStr(CLERK))
         Dim objTerminal As New cTerminalConfig
         objTerminal.SaveEcrRec(gblOptions.cThisECR)
         objTerminal.Close()
         PressFunction(cFunctions.FunctionKey.eBackupProgram)
         Answer("OK")
         Answer("OK")
+        ClerkLogon(String.Empty)
         Dim szBackup As String = Directory.GetFiles(m_objTill.AppPath & "ProgramBackup", "*.SQL").OrderBy(Function(f) File.GetLastWriteTime(f)).Last()
 
         Dim szDatabase As String = cRecordset.DatabaseName
@@ -79,9 +83,11 @@ Public Class BackOfficeTests
     <Fact>
     Public Sub DatabaseBackupHoldsTheLatestRows()
         AddPlu(2511)
+        ClerkLogon(CStr(CLERK))
         PressFunction(cFunctions.FunctionKey.eBackupSQLDatabase)
         Answer("OK")
         Answer("OK")
+        ClerkLogon(String.Empty)
         Assert.Equal(1L, PluRows(Directory.GetFiles(m_objTill.AppPath & "DatabaseBackup", "*.db").Single(), 2511))
     End Sub
 End Class

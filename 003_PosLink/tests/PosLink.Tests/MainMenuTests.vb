@@ -12,27 +12,8 @@ Public Class MainMenuTests
     ''' <summary>Two clerks: the manager's level may program and exit (Flags1 bits 2 and 4), the staff's may not.</summary>
     Public Sub New(ByVal objTill As TillFixture)
         m_objTill = objTill
-        If New cClerk().FindClerkBySignOnCode(MANAGER) IsNot Nothing Then Return
-        Dim objSecurity As New cClerkSecurity
-        For Each arrRow As Long() In {New Long() {MANAGER, 2 + 8}, New Long() {STAFF, 0}}
-            objSecurity.AddNew()
-            objSecurity.Fields("SecurityLevel") = arrRow(0)
-            objSecurity.Fields("Flags1") = arrRow(1)
-            objSecurity.Update()
-        Next
-        objSecurity.Cache()
-        objSecurity.Close()
-        Dim objClerks As New cClerk
-        For Each lClerk As Long In {MANAGER, STAFF}
-            objClerks.AddNew()
-            objClerks.Fields("ClerkID") = lClerk
-            objClerks.Fields("Description") = "Clerk " & lClerk
-            objClerks.Fields("SecurityLevel") = lClerk
-            objClerks.Fields("SignOnCode") = lClerk
-            objClerks.Update()
-        Next
-        objClerks.Cache()
-        objClerks.Close()
+        m_objTill.AddClerk(MANAGER, 2 + 8)
+        m_objTill.AddClerk(STAFF, 0)
     End Sub
 
     ''' <summary>Presses the main menu options key; False while a dialog it opened waits.</summary>
@@ -41,14 +22,13 @@ Public Class MainMenuTests
         Return m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000)
     End Function
 
-    ''' <summary>Presses the keys of the dialog's keypad named by their texts, and waits for the dialog to close.</summary>
-    Private Sub Keys(ByVal objDialog As Form, ByVal ParamArray arrTexts() As String)
-        Dim objPad As Keypad = CType(objDialog.Controls.Find("KeyPadControl1", True)(0), Keypad)
+    ''' <summary>Presses the keys named by their texts on the keypad of objParent; a dialog is then waited for to close.</summary>
+    Private Sub Keys(ByVal objParent As Control, ByVal ParamArray arrTexts() As String)
+        Dim objPad As Keypad = objParent.Controls.OfType(Of Keypad)().First()
         For Each szText As String In arrTexts
-            Dim objKey As Keypadkey = objPad.GetKeys().Values.Cast(Of Keypadkey)().First(Function(k) k.Text = szText)
-            m_objTill.Press(objPad, objKey, 3000)
+            m_objTill.Press(objPad, objPad.GetKeys().Values.Cast(Of Keypadkey)().First(Function(k) k.Text = szText), 3000)
         Next
-        m_objTill.Closed(objDialog)
+        If TypeOf objParent Is Form Then m_objTill.Closed(CType(objParent, Form))
     End Sub
 
     <Fact>
@@ -68,6 +48,27 @@ Public Class MainMenuTests
         Keys(m_objTill.Dialog(Of frmClerkOverideEntry)(), "2", "5", "0", "1", "Enter")
         Assert.Equal(eMode.eProgramMode, m_objTill.Engine.CurrentMode)
         Choose(cMainMenuProgOptions.eOptions.SalesMode)
+    End Sub
+
+    <Fact>
+    Public Sub LockHoldsTheTillUntilItsCodeIsKeyed()
+        m_objTill.AddFunction(cFunctions.FunctionKey.eLockTerm, "2525")
+        Assert.True(Choose(cMainMenuProgOptions.eOptions.Lock))
+        Dim objLock As TerminalLock = CType(m_objTill.Ctl("TerminalLock1"), TerminalLock)
+        Assert.True(objLock.TerminalLocked AndAlso objLock.Visible)
+        Keys(objLock, "2", "5", "2", "5", "Enter")
+        Assert.False(objLock.TerminalLocked)
+    End Sub
+
+    <Fact>
+    Public Sub ClockOnOffTakesTheClerkAndAnswers()
+        m_objTill.AddFunction(cFunctions.FunctionKey.eEmployeeClocking)
+        Assert.False(Choose(cMainMenuProgOptions.eOptions.ClockOn))
+        Keys(m_objTill.Dialog(Of frmClerkEntry)(), "2", "5", "0", "2", "Enter")
+        ' A new till has no time attendance system to clock on with.
+        Dim objAnswer As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+        Assert.Equal("No Interface Configured", objAnswer.Prompt)
+        Keys(objAnswer, "OK")
     End Sub
 
     <Fact>

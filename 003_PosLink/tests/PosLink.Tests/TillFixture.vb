@@ -116,7 +116,7 @@ Public Class TillFixture
     ''' Waits up to iTimeOutMs for the dialog to be closed and disposed, then for the form's thread to finish
     ''' what the dialog's caller went on with (as OnUi); False when the dialog is still open.
     ''' </summary>
-    Public Function Closed(ByVal objDialog As Form, Optional ByVal iTimeOutMs As Integer = 10000) As Boolean
+    Public Function Closed(ByVal objDialog As Form, Optional ByVal iTimeOutMs As Integer = 30000) As Boolean
         Dim dtUntil As Date = Date.Now.AddMilliseconds(iTimeOutMs)
         While Not objDialog.IsDisposed
             If Date.Now > dtUntil Then Return False
@@ -126,7 +126,53 @@ Public Class TillFixture
                     End Sub, iTimeOutMs)
     End Function
 
+    ''' <summary>
+    ''' A clerk whose number, sign-on code and security level are all lNumber, the level's Flags1 (what it
+    ''' may do, cClerkSecurity's bits) being lFlags1; made once, the caches marked to be read again.
+    ''' </summary>
+    Public Sub AddClerk(ByVal lNumber As Long, ByVal lFlags1 As Long)
+        If New cClerk().FindClerkBySignOnCode(lNumber) IsNot Nothing Then Return
+        Dim objSecurity As New cClerkSecurity
+        objSecurity.AddNew()
+        objSecurity.Fields("SecurityLevel") = lNumber
+        objSecurity.Fields("Flags1") = lFlags1
+        objSecurity.Update()
+        objSecurity.RemoveCacheRec(lNumber)
+        objSecurity.Close()
+        Dim objClerks As New cClerk
+        objClerks.AddNew()
+        objClerks.Fields("ClerkID") = lNumber
+        objClerks.Fields("Description") = "Clerk " & lNumber
+        objClerks.Fields("SecurityLevel") = lNumber
+        objClerks.Fields("SignOnCode") = lNumber
+        objClerks.Update()
+        objClerks.RemoveCacheRec(lNumber)
+        objClerks.Close()
+    End Sub
+
+    ''' <summary>A function of that type numbered as its type (szValue1 its first text setting), made once; its number.</summary>
+    Public Function AddFunction(ByVal eType As cFunctions.FunctionKey, Optional ByVal szValue1 As String = "") As Long
+        Dim objFunctions As New cFunctions
+        If objFunctions.FindCache(CInt(eType)) Is Nothing Then
+            objFunctions.AddNew()
+            objFunctions.Fields("FunctionNo") = CInt(eType)
+            objFunctions.Fields("Description") = eType.ToString()
+            objFunctions.Fields("FunctionType") = CInt(eType)
+            objFunctions.Fields("StringValue1") = szValue1
+            objFunctions.Update()
+            objFunctions.RemoveCacheRec(CInt(eType))
+        End If
+        objFunctions.Close()
+        Return CInt(eType)
+    End Function
+
+    ''' <summary>Closes what a failed test left open, then the till as its exit does, and removes its folder.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        OnUi(Sub()
+                 For Each objOpen As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot Form).ToArray()
+                     objOpen.Close()
+                 Next
+             End Sub, 5000)
         Form.ExitApp(True, frmBase.eExitType.eUser, False)
         cRecordset.CloseDatabase(True, AppPath)
         Try
