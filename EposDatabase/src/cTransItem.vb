@@ -1005,13 +1005,13 @@ Public Class cTransItem
     End Enum
 
     Public Enum eLineSaleType
-        AccountPayment
-        eLineSoldOrRefunded
+        AccountPayment = 5
+        eLineSoldOrRefunded = 1
         eLineWastage
         eNoSale
         eRefund
-        eSale
-        eVoid
+        eSale = 0
+        eVoid = 6
         Goods
         HotelAccommodation
         HotelPhoneCall
@@ -1020,9 +1020,11 @@ Public Class cTransItem
         Ticket
     End Enum
 
+    ' A sold item is 1 and an adjustment 3, the numbers 003's receipt lines test (cPrinting.PrintItemLine);
+    ' the other kinds are numbered clear of those numbers.
     Public Enum eLineTypes
         eNone
-        eDeposit
+        eDeposit = 1000
         _AddLoyalty
         _PawsPointsCustomer
         _POPMedia
@@ -1049,8 +1051,8 @@ Public Class cTransItem
         e5LoyaltyCustomer
         e5LoyaltyGroupcard
         e5LoyaltyRewardProposition
-        eAdjustment
-        eAgeCheck
+        eAdjustment = 3
+        eAgeCheck = 1029
         eAgeVerification
         eAgeVerifyFail
         eAgeVerifyPass
@@ -1110,8 +1112,8 @@ Public Class cTransItem
         eGiftVoucher
         eHiddenInfo
         eInfoString
-        eItem
-        eItemTransfer
+        eItem = 1
+        eItemTransfer = 1090
         eKioskItem
         eKPKVTextMessage
         eLineType_BusDateCheck
@@ -1379,19 +1381,19 @@ Public Class cTransItem
 
     Public Enum eRefundType
         eNone
-        NotSet
-        eCorrected
+        NotSet = eNone
+        eCorrected = 2
         eFullAutomaticRefund
         eItemRefund
-        eNormal
-        enumNone
-        eRefund
+        eNormal = eNone
+        enumNone = eNone
+        eRefund = 7
         eRefundBackToStock
-        eSale
-        eVoid
-        IsRefund
-        NoRefund
-        TreatAsRefundNoLinkText
+        eSale = eNone
+        eVoid = 10
+        IsRefund = eRefund
+        NoRefund = eNone
+        TreatAsRefundNoLinkText = 13
     End Enum
 
     Public Enum LineTypes

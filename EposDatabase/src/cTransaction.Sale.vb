@@ -225,7 +225,7 @@ Partial Public Class cTransaction
         End Get
     End Property
 
-    ' The positions of the bills still to be paid (key and value alike).
+    ' The positions of the bills still to be paid (each position under its own number).
     Public Function GetNonCashedOffTransPOS() As SortedList
         Dim colRet As New SortedList
         For Each objBill As cTransactionItems In m_colBills.Values
