@@ -35,8 +35,8 @@ Public Class InputBox
         NormalText
         eDateOnly
         eTime
-        eText
-        eMasked_List
+        eText = Text
+        eMasked_List = 30
         eShowAllChars
         xAll
         AlphaNumericKeyBoard
@@ -45,8 +45,8 @@ Public Class InputBox
         AnyText
         eOptionTextAnyKey
         NotSet
-        NumbersOnly
-        PopupAutoLocalised
+        NumbersOnly = Numbers_Only
+        PopupAutoLocalised = 40
         keyboardonly
         strName
         NumberPad
@@ -82,16 +82,16 @@ Public Class InputBox
         DateEntry
         NumericKeyboard
         eNumber
-        eAlphaNumeric
-        AlphaNumericPlusDefault
+        eAlphaNumeric = AlphaNumeric
+        AlphaNumericPlusDefault = 77
         AlphaNull
         NormalKeyboard
         NumericPopup
         DateTimePopup
-        DateMask
-        KeyPad
-        eInteger
-        FreeFormat
+        DateMask = Date_Mask
+        KeyPad = 83
+        eInteger = [Integer]
+        FreeFormat = 85
         DateTime
         eFullKeyboard
         ePhoneNo
@@ -100,8 +100,8 @@ Public Class InputBox
         Number
         NORMAL
         ALPHABETIC_NOSPACE
-        NUMERIC_ONLY
-        STRING_LIST_DATA
+        NUMERIC_ONLY = NumericOnly
+        STRING_LIST_DATA = 95
         Name
         StringData
         IntegerData

@@ -100,8 +100,8 @@ Public Class KeyboardControl
             Numeric
             Quickservice
             NotSpecified
-            ReportsKeyboard
-            MainMenu
+            ReportsKeyboard = eReportsKeyboard
+            MainMenu = 12
             ProgramMode
             kbPayments
             NumericKeyBoard
@@ -112,8 +112,8 @@ Public Class KeyboardControl
             PaymentButtons
             eKeyBoardTypeText
             eNone
-            eMainMenu
-            eNumeric
+            eMainMenu = MainMenu
+            eNumeric = 24
             ePopupBtn
             eStandardBtn
             eMainKeyboard
@@ -122,10 +122,10 @@ Public Class KeyboardControl
             eGeneralKeypad
             eButtonCondiment
             KeyAction
-            eStandard
-            EposKeyboard
-            MainKeyBoard
-            FunctionKeyBoard
+            eStandard = Standard
+            EposKeyboard = 34
+            MainKeyBoard = eMainKeyboard
+            FunctionKeyBoard = 36
             eFunctionBar
             eKeyBoardButton
         End Enum

@@ -20,11 +20,11 @@ Public Class ReportViewLine
         eprinterBlankLine
         eprinterHeading
         eprinterDetailsLine
-        eText
-        eCentreNormal10Bold
+        eText = TEXT
+        eCentreNormal10Bold = 16
         eNormal8
-        Normal
-        Clerk
+        Normal = eNormal
+        Clerk = 19
         TADetail
         Blank
         ReportSubTitle

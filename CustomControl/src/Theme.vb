@@ -13,8 +13,8 @@ Public Class Theme
         Image_left
         Top
         xImageOnly
-        eImageAbove
-        ImageInPlaceOfText
+        eImageAbove = ImageAbove
+        ImageInPlaceOfText = 14
         ITP_BOTTOM
         POS_CENTER
         CentreMiddle
@@ -32,21 +32,21 @@ Public Class Theme
         Above
         BkGround
         eCaption
-        eImageLeft
-        ImageUpTextDown
-        eCentre
-        Right
-        eBackground
-        RightInside
+        eImageLeft = Image_left
+        ImageUpTextDown = 33
+        eCentre = Centre
+        Right = eRight
+        eBackground = Background
+        RightInside = 37
         ImageCenter
         NoImage
         ImageCentreTextBottom
-        FullButton
-        LeftOfText
-        RightOfText
-        CentreNoSizing
-        TopOfText
-        eTextWithImage
+        FullButton = FULL_BUTTON
+        LeftOfText = LEFT_OF_TEXT
+        RightOfText = RIGHT_OF_TEXT
+        CentreNoSizing = CENTRE_NO_SIZING
+        TopOfText = TOP_OF_TEXT
+        eTextWithImage = 46
     End Enum
 
     Public Enum States

@@ -315,18 +315,18 @@ Partial Public Class cTCPClient2
     Public Enum eNumTrackResultReturnCodes
         OK = 0
         SUCESS = 0
-        eFound = 1
+        eFound = 4
         eResultAlreadyOpenOnOtherECR = 2
         eResultCantReadFromTrackmasterFile = 3
-        eResultGoodResult = 4
-        eResultMultipleSuspendedSales = 5
-        eResultNoTrackFile = 6
+        eResultGoodResult
+        eResultMultipleSuspendedSales
+        eResultNoTrackFile
         FAIL = 7
-        kMultiEntries = 8
+        kMultiEntries = eResultMultipleSuspendedSales
         kTrackAlreadyOpenLocal = 9
-        kTrackFound = 10
-        kTrackLoginNotAllowed = 11
-        kTrackRecordNotFound = 12
+        kTrackFound = eResultGoodResult
+        kTrackLoginNotAllowed = eResultAlreadyOpenOnOtherECR
+        kTrackRecordNotFound = eResultNoTrackFile
         UNKNOWN = 13
     End Enum
 

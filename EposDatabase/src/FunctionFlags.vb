@@ -587,8 +587,8 @@ Namespace FunctionFlags
             enumAllLoyaltyTypes
             enumHolePunch
             enumLoyaltyCard
-            enumPepper
-            enumWebVouchers
+            enumPepper = 10
+            enumWebVouchers = 9
             ePepper
             eSpring
             eStockLink
@@ -908,8 +908,8 @@ Namespace FunctionFlags
 
         Public Enum enumVoucherSystem
             eNone
-            None
-            AirMiles
+            None = eNone
+            AirMiles = 2
             Atreemo
             Como
             CustomerFavouritesApp
@@ -954,8 +954,8 @@ Namespace FunctionFlags
             Huggg
             Huuggg
             Loyalty
-            PassBooks
-            PepperLink
+            PassBooks = ePassbook
+            PepperLink = 48
             PlayTechNeon
             PosLink
             RippleEffect

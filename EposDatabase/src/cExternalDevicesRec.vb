@@ -132,14 +132,14 @@ Public Class cExternalDevicesRec
         None_0
         NotUsed
         OPOS
-        PortIO
-        Printer
+        PortIO = ePortIo
+        Printer = 28
         PTCashDrawerDriver
         RS232
         SAMSUNG_REGISTER_DLL_OTHER_V1
         SAMSUNG_REGISTER_WEB_CASHDRAWER_DLL
-        SERIAL
-        SharpXSeriesDriver
+        SERIAL = eSerial
+        SharpXSeriesDriver = 34
         SpecificDriverExe
         TIMEX
         UPV5500
@@ -160,9 +160,9 @@ Public Class cExternalDevicesRec
         eBackPrinter
         eBioMetric = 7
         eBioMetrics = 7
-        eCashDrawer
-        eCashDrawer2
-        eCentaCCTV
+        eCashDrawer = CashDrawer1
+        eCashDrawer2 = CashDrawer2
+        eCentaCCTV = 10
         eCompriseKeyboard
         eCRCMK1000
         eDeviceForeign1
@@ -172,8 +172,8 @@ Public Class cExternalDevicesRec
         enmCashDrawerSecondarySerial
         enmCashDrawerSerial
         enmCashDrawerUSB
-        enmRearDisplay
-        ePinPad
+        enmRearDisplay = 23
+        ePinPad = 21
         ePULLERPX
         eRearDisplay
         eRearPoleDisplay
@@ -190,10 +190,10 @@ Public Class cExternalDevicesRec
         LoyTek
         MagSwipe
         Proximity
-        RearDisplay
-        ScalesPort
-        Scanner
-        Scanner2
+        RearDisplay = eRearDisplay
+        ScalesPort = 39
+        Scanner = eScanner
+        Scanner2 = 41
     End Enum
 
 End Class

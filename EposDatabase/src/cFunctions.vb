@@ -157,10 +157,10 @@ Public Class cFunctions
     End Enum
 
     Public Enum ePageKeys
-        eDown
-        eNextPageKey
-        ePage1
-        ePage10
+        eDown = 1
+        eNextPageKey = eDown
+        ePage1 = 24
+        ePage10 = 3
         ePage11
         ePage12
         ePage13
@@ -180,12 +180,12 @@ Public Class cFunctions
         ePage7
         ePage8
         ePage9
-        ePrevPageKey
-        eUp
-        namExit
-        NextPage
-        PreviousPage
-        PrevPage
+        ePrevPageKey = 2
+        eUp = 2
+        namExit = 25
+        NextPage = eDown
+        PreviousPage = eUp
+        PrevPage = eUp
     End Enum
 
     ''' <summary>The kinds of function key (a function record's FunctionType); eNoFunction is none.</summary>
@@ -482,8 +482,8 @@ Public Class cFunctions
         _Unknown
         BackOffice
         BatchReports
-        eBackoffice
-        eMainMenuKeyboardSetup
+        eBackoffice = BackOffice
+        eMainMenuKeyboardSetup = 4
         EposKeys
         eReportsKeyboard
         Functions

@@ -181,7 +181,7 @@ Public Class cInterfaces
             eAutoApplyBasedOnOffer
             eNeverApply
             eSubTotal
-            SubTotal
+            SubTotal = eSubTotal
         End Enum
 
         <Flags> Public Enum eNumPepperFlags
@@ -301,8 +301,8 @@ Public Class cInterfaces
 
         Public Enum enumLoyaltySystem
             eNone
-            None
-            enumAtreemo
+            None = eNone
+            enumAtreemo = 2
         End Enum
 
         Public Enum enumReservationInterface
@@ -384,8 +384,8 @@ Public Class cInterfaces
 
         Public Enum enumTimeAttendanceSystem
             eNone
-            None
-            eAPI
+            None = eNone
+            eAPI = 2
             eExternalApplication
             ePeoplesHR
             ePosLink
@@ -454,32 +454,32 @@ Public Class cInterfaces
     End Class
 
     Public Enum eInterfaceType
-        AcrelecKioskInterface
-        Atreemo
-        c5LoyaltyInterface
-        CageUp
-        ciCoupon_Rest_API
-        ciLogicGroupInterface
-        DrinksExchange
-        e5Loyalty
-        e5LoyaltyEngine
-        e5LoyaltyInterface
-        eAcrelecKiosk
+        AcrelecKioskInterface = 10
+        Atreemo = 13
+        c5LoyaltyInterface = 7
+        CageUp = 3
+        ciCoupon_Rest_API = 40
+        ciLogicGroupInterface = 5
+        DrinksExchange = 21
+        e5Loyalty = 7
+        e5LoyaltyEngine = e5Loyalty
+        e5LoyaltyInterface = e5Loyalty
+        eAcrelecKiosk = 10
         eAdyen
-        EagleEye
-        eAtreemo
-        eAtreemoInterface
-        eColloCard
+        EagleEye = 22
+        eAtreemo = 13
+        eAtreemoInterface = eAtreemo
+        eColloCard = 15
         eCommerceOneCards
         eComo
-        eComoInterface
-        eDMNBookingBooking
-        eDrinksExchane
-        eDrinksExchange
+        eComoInterface = eComo
+        eDMNBookingBooking = 81
+        eDrinksExchane = 21
+        eDrinksExchange = 21
         eEagleEye
         eEagleEyeGiftCards
-        eEagleEyeInterface
-        eElviDor
+        eEagleEyeInterface = eEagleEye
+        eElviDor = 25
         eEpos
         eFishBowl
         eGaltatiaCubcardInterface
@@ -487,120 +487,120 @@ Public Class cInterfaces
         eGenericKiosk
         eGenericKioskType = eGenericKiosk
         eGivex = 32
-        eGiveXEx
-        eGreeceFIIB
+        eGiveXEx = eGivex
+        eGreeceFIIB = 34
         eGuestPay
         eGuestVoucher
         eIBWebServer
-        eICMEmail
-        eIConnectSMS
-        eiCouponInterface
-        eInterfaceCOMO
-        eistimeserver
-        eit_EagleEye
-        eKitchenBrains
+        eICMEmail = 49
+        eIConnectSMS = 73
+        eiCouponInterface = 40
+        eInterfaceCOMO = eComo
+        eistimeserver = 87
+        eit_EagleEye = eEagleEye
+        eKitchenBrains = 44
         eLiveStoreInterface
         eLoke
-        eLoyalty5
-        emailInterface
-        eMailOption
+        eLoyalty5 = e5Loyalty
+        emailInterface = 49
+        eMailOption = 49
         eNoIPInterface
-        enumPepper
-        ePassBook
-        ePaymentSenseApi
-        ePaymentSenseCloud
-        ePaySenseCloud
-        ePepper
-        ePepperInterface
-        ePlaytechNeon
-        ePlaytechNeonInterface
-        ePosLink
-        ePOSLink_AcrelecKiosk
-        ePosLinkLiveSupport
+        enumPepper = 56
+        ePassBook = 52
+        ePaymentSenseApi = 54
+        ePaymentSenseCloud = 54
+        ePaySenseCloud = ePaymentSenseCloud
+        ePepper = 56
+        ePepperInterface = ePepper
+        ePlaytechNeon = 58
+        ePlaytechNeonInterface = ePlaytechNeon
+        ePosLink = 60
+        ePOSLink_AcrelecKiosk = eAcrelecKiosk
+        ePosLinkLiveSupport = 62
         ePosLinkV2
         ePosUpdate
-        ePROXY
-        eProxyInterface
+        ePROXY = 66
+        eProxyInterface = 66
         eResLink
         eRetailForce
-        eRezlink
-        eScotlandDG
+        eRezlink = 81
+        eScotlandDG = 70
         eSemiAtmKioskPostPayTopUpType
         eSemiAtmKioskType
         eSMSInterface
         eSodaVoucher
         eSteltronic
-        eSteltronicKiosk
-        eStockLink
-        eStockNet
-        eTAB_Payments
-        eTAB_PaymentsV2
-        eTableReservation
+        eSteltronicKiosk = eSteltronic
+        eStockLink = 77
+        eStockNet = eStockLink
+        eTAB_Payments = 138
+        eTAB_PaymentsV2 = 139
+        eTableReservation = 81
         eTechnicolour_Telecom
         eThankQ
-        eThankQInterface
-        eTimeAttendance
-        eTimeAttendanceInterface
-        eTimeServer
+        eThankQInterface = eThankQ
+        eTimeAttendance = 85
+        eTimeAttendanceInterface = eTimeAttendance
+        eTimeServer = 87
         eToggle
-        eToggleInterface
-        eTransactionXML
+        eToggleInterface = eToggle
+        eTransactionXML = 90
         eVivaInterface
-        eVivaVouchers
-        eWebSocketServer
-        eXMLSender
-        eYOYOInterface
+        eVivaVouchers = eVivaInterface
+        eWebSocketServer = 93
+        eXMLSender = eTransactionXML
+        eYOYOInterface = 95
         eZapperWebInterface
-        FiveLoyalty
-        FLYPay
-        GammaV2
+        FiveLoyalty = e5Loyalty
+        FLYPay = 98
+        GammaV2 = eGammaRewards
         GenericKioskInterface = eGenericKiosk
-        givex = 101
-        GuestVoucher
-        Huggg
-        HuuuggSolutions
-        i5Loyalty
-        iAtreemo
-        iComoVoucher
-        iCoupon
-        iCouponScheme
-        iEagleEye
-        ieRetailForce
-        iGuestVoucher
-        iiTableRes
-        INT_PLAYTECHNEON
-        iPlaytechNeon
-        iSoda
-        ite_Pepper
-        KitchenBrains
-        LiveStore
-        LokeInterface
-        LokeService
-        Loyalty
-        MenuManager
+        givex = eGivex
+        GuestVoucher = eGuestVoucher
+        Huggg = 103
+        HuuuggSolutions = Huggg
+        i5Loyalty = e5Loyalty
+        iAtreemo = eAtreemo
+        iComoVoucher = eComo
+        iCoupon = eiCouponInterface
+        iCouponScheme = eiCouponInterface
+        iEagleEye = eEagleEye
+        ieRetailForce = eRetailForce
+        iGuestVoucher = eGuestVoucher
+        iiTableRes = eTableReservation
+        INT_PLAYTECHNEON = ePlaytechNeon
+        iPlaytechNeon = ePlaytechNeon
+        iSoda = eSodaVoucher
+        ite_Pepper = ePepper
+        KitchenBrains = eKitchenBrains
+        LiveStore = eLiveStoreInterface
+        LokeInterface = eLoke
+        LokeService = eLoke
+        Loyalty = e5Loyalty
+        MenuManager = 123
         MEWS
         OrderGenie
-        PassBook
-        PaydiantQR
-        Pepper
-        PepperInterface
-        PLAYTECH_NEON
-        PlaytechNeon
-        RestApi
-        RippleEffect
-        SodaGiftVouchers
-        TableCode
-        TableCodeInterface
-        TableResInterface
-        TabPaymentsInterface
+        PassBook = ePassBook
+        PaydiantQR = 127
+        Pepper = ePepper
+        PepperInterface = ePepper
+        PLAYTECH_NEON = ePlaytechNeon
+        PlaytechNeon = ePlaytechNeon
+        RestApi = eStockLink
+        RippleEffect = 133
+        SodaGiftVouchers = eSodaVoucher
+        TableCode = 135
+        TableCodeInterface = TableCode
+        TableResInterface = eTableReservation
+        TabPaymentsInterface = 138
         TabPaymentsInterfaceV2
-        TimeAttendance
-        TimeSync
-        Toggle
-        YOYO
-        YOYOInterface
-        Zapper
-        ZapperInterface
+        TimeAttendance = eTimeAttendance
+        TimeSync = eTimeServer
+        Toggle = eToggle
+        YOYO = eYOYOInterface
+        YOYOInterface = eYOYOInterface
+        Zapper = eZapperWebInterface
+        ZapperInterface = eZapperWebInterface
     End Enum
 
 End Class

@@ -19,18 +19,18 @@ Public Class cKeyboardWedge
         _NotDefined
         eNone
         eUnknown
-        none
-        NotSet
-        Unknown
-        BarCode
+        none = eNone
+        NotSet = 4
+        Unknown = eUnknown
+        BarCode = 6
         BarCodeReader
         Biometric
         CardSwipe
         ClerkButton
         Dallas
         e_5LoyaltyQR
-        eBarCode
-        eBarCodeScanner
+        eBarCode = BarCode
+        eBarCodeScanner = 14
         eBarReaderType
         eBluetooth
         eCardReaderNFC

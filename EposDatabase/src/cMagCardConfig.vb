@@ -114,10 +114,10 @@ Public Class cMagCardConfig
     Public Enum eNumCardTypes
         eNone
         eUnKnown
-        None
-        NotSet
-        UNKNOWN
-        All
+        None = eNone
+        NotSet = 3
+        UNKNOWN = eUnKnown
+        All = 5
         BarCode
         CARDTYPE_NONE
         Clerk
@@ -136,8 +136,8 @@ Public Class cMagCardConfig
         eAtreemoLoyalty
         eAutologPlatinum
         eBallyHooLoyalty
-        eBarcode
-        eBlackhawk
+        eBarcode = BarCode
+        eBlackhawk = 25
         eBooking4Aday
         eCamelotGiftCard
         eCardAll
@@ -155,8 +155,8 @@ Public Class cMagCardConfig
         ecCASH
         eCDS
         eChubbies
-        eClerk
-        eClerkCard
+        eClerk = Clerk
+        eClerkCard = 44
         eClockingCard
         eCode
         eCollectionDelivery
@@ -292,15 +292,15 @@ Public Class cMagCardConfig
         eWebVoucher2
         eWithDrawalCard
         eYoYo
-        GiveX
-        ItemValue
+        GiveX = eGivex
+        ItemValue = 181
         MagCardNotSet
         MoneySquid
         No7LenNumberOnly
         NO_CARD_SWIPE
         NoCardNo
-        NOT_SET
-        NotKnown
+        NOT_SET = NotSet
+        NotKnown = 188
         NotNumeric
         Number
         numCard_TradingAccount_43174437_Ref

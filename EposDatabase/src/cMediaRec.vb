@@ -211,17 +211,17 @@ Public Class cMediaRec
         eAutologPlatinum
         eBlackhawk
         eBonusEarned
-        eCard
-        eCardAccount
+        eCard = Card
+        eCardAccount = 40
         eCardGivex
         eCardMedia
-        eCash
-        eCashlessAuthCode
+        eCash = Cash
+        eCashlessAuthCode = 44
         eCashMedia
         eCateringCard
         eCheckPepper
-        eCheque
-        eClosingWallet
+        eCheque = Cheque
+        eClosingWallet = 49
         eCollection
         eComo
         eComoCoupon
@@ -358,8 +358,8 @@ Public Class cMediaRec
         eTouchGift
         eValue
         eValueLink
-        eVoucher
-        eWastage
+        eVoucher = E_Voucher
+        eWastage = 187
         eWebGiftCard
         eWebOrders
         eWriteOff
@@ -371,22 +371,22 @@ Public Class cMediaRec
         GaltatiaClubcardMedia
         GammaGiftMedia
         Gift
-        GiftCard
-        GivexGiftCard2Media
+        GiftCard = eGiftCard
+        GivexGiftCard2Media = 200
         GivexGiftCardMedia
         GlassDoor
         goods_returned
         GooglePlay
         GuestVoucherMedia
-        iCouponMedia
-        iGiftCardMedia
+        iCouponMedia = eiCouponMedia
+        iGiftCardMedia = 207
         import_myBox
         iVend
         LedgerSaleMedia
-        Loke
-        LokeMedia
-        loyalty
-        LoyaltyCardCredit
+        Loke = eLoke
+        LokeMedia = 212
+        loyalty = eLoyalty
+        LoyaltyCardCredit = 214
         LoyTekGiftCardMedia
         money_box_drop
         MyCheckMedia
@@ -399,11 +399,11 @@ Public Class cMediaRec
         NFCMemberCredit
         paper_voucher
         PaydiantQRMedia
-        PayPal
-        Pepper
-        PepperCardPayment
-        PepperManualCheckIn
-        PepperManualCheckinID
+        PayPal = ePayPal
+        Pepper = ePepper
+        PepperCardPayment = 229
+        PepperManualCheckIn = ePepperManualCheckin
+        PepperManualCheckinID = 231
         PepperMedia
         PepperPayment
         PepperQRCode

@@ -251,8 +251,8 @@ Public Class cPrinters
     Public Enum eNumPrinterModels
         eNone
         eUnknown
-        Unknown
-        ANKER_K80
+        Unknown = eUnknown
+        ANKER_K80 = 3
         BIXOLONKPenang
         CBM1000
         CT_S2000
@@ -297,8 +297,8 @@ Public Class cPrinters
         IER200
         IMAGEFORMS_TP200
         IngenicoIWL250
-        Journal
-        ODP200H_II
+        Journal = eJournal
+        ODP200H_II = 49
         OrientBTPR580II
         PartnerTeqPinpadBuiltIn
         PITMAN_4610

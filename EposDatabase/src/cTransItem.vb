@@ -795,8 +795,8 @@ Public Class cTransItem
     Public Enum eAddSource
         eNone
         eUnknown
-        Unknown
-        eCode
+        Unknown = eUnknown
+        eCode = 3
         eCRM
         eEFT
         eEFTPOS
@@ -849,10 +849,10 @@ Public Class cTransItem
         eToggleGiftCard
         eVoucher
         eYoyo
-        Givex
-        HyPay
-        LoyaltyCard
-        PlayTechNeon
+        Givex = eGivex
+        HyPay = 17
+        LoyaltyCard = eLoyaltyCard
+        PlayTechNeon = 19
         Quartzeo
         Room
         StockLink
@@ -882,9 +882,9 @@ Public Class cTransItem
 
     Public Enum eCorrectionType
         eNone
-        None
-        ctCorrect
-        ctDelete
+        None = eNone
+        ctCorrect = 24
+        ctDelete = 3
         eCancelItem
         eCancelUndoMix
         eCorrected
@@ -893,8 +893,8 @@ Public Class cTransItem
         eCorrectWithRefunds
         eError
         eErrorCorrectAdjustment
-        eErrorCorrected
-        eItemCorrectedBeforeStore
+        eErrorCorrected = eCorrected
+        eItemCorrectedBeforeStore = 13
         eItemCreditedAfterStore
         eItemVoided
         eMinus
@@ -903,19 +903,19 @@ Public Class cTransItem
         eSingleItem
         eVoid
         eVoidItem
-        FullCorrect
-        FullCorrection
+        FullCorrect = 23
+        FullCorrection = 23
         Item
-        NotCorrected
-        PreviousItem
+        NotCorrected = eNone
+        PreviousItem = 26
         PriceLevel
         VoidLine
     End Enum
 
     Public Enum eCreditType
         eNone
-        none
-        CanNotCredit
+        none = eNone
+        CanNotCredit = 2
         CR_BACS
         CR_DEPOSIT_TAKEN
         CreditCash
@@ -940,8 +940,8 @@ Public Class cTransItem
         eCreditType_SettlementReceived
         eCreditType_Voucher
         eCreditUnknown
-        eDeposit
-        eDepositLedgerCredit
+        eDeposit = Deposit
+        eDepositLedgerCredit = 28
         eDepositMoneyCredit
         eDidixVouchers
         eEposPrint
@@ -977,8 +977,8 @@ Public Class cTransItem
         GiveX
         GiveXTopup
         ledger
-        LedgerSettlements
-        LoyaltyCard
+        LedgerSettlements = eLedgerSettlement
+        LoyaltyCard = 65
         LoyaltyCardTopUp
         MultiPlayTopUp
         Multiple
@@ -1086,8 +1086,8 @@ Public Class cTransItem
         eCustomer
         eDepositTakenLine
         eDiscountItem_B
-        eDRSPaidOut
-        eDRSTotal
+        eDRSPaidOut = DRSPaidOut
+        eDRSTotal = 66
         eEagleEyeRewardCard
         eEagleEyeRewardCustomer
         eEagleEyeStampCard
@@ -1205,8 +1205,8 @@ Public Class cTransItem
         LedgerTopUp
         LineComment
         LogicGroupDetails
-        Loyalty
-        LoyaltyBonusReward
+        Loyalty = eLoyalty
+        LoyaltyBonusReward = 185
         LoyaltyCardUsed
         LoyaltyLine
         LoyaltyRefund
@@ -1242,8 +1242,8 @@ Public Class cTransItem
         ResBookingRef
         Room
         RoomCharge
-        RoomSettlement
-        SecurityLine
+        RoomSettlement = eRoomSettlement
+        SecurityLine = 222
         SendToPager
         SERVICETOTAKEAWAY
         SubTotal

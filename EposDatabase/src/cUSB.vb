@@ -8,12 +8,12 @@ Public Class cUSB
             CashDrawer
             Dallas
             eByString
-            eCashDrawer
-            eEpsonReceiptPrinter
+            eCashDrawer = CashDrawer
+            eEpsonReceiptPrinter = 6
             ePrinter
             MagCard
-            Printer
-            Scanner
+            Printer = ePrinter
+            Scanner = 10
         End Enum
 
     End Class

@@ -2,13 +2,13 @@ Public Class clsCompareFileInfo
 
     Public Enum eSortOrder
         eNone
-        None
-        AgeOldestToNewest
+        None = eNone
+        AgeOldestToNewest = 2
         Ascending
         DateAsc
         DcreationTime
-        eAscending
-        eDate
+        eAscending = Ascending
+        eDate = 7
         eDateAscendingFirst
         eLastWriteAsc
         eNameAsc
