@@ -103,8 +103,8 @@ Public Class KeyboardControl
             Numeric
             Quickservice
             NotSpecified
-            ReportsKeyboard
-            MainMenu
+            ReportsKeyboard = eReportsKeyboard
+            MainMenu = 12
             ProgramMode
             kbPayments
             NumericKeyBoard
@@ -115,8 +115,8 @@ Public Class KeyboardControl
             PaymentButtons
             eKeyBoardTypeText
             eNone
-            eMainMenu
-            eNumeric
+            eMainMenu = MainMenu
+            eNumeric = 24
             ePopupBtn
             eStandardBtn
             eMainKeyboard
@@ -125,10 +125,10 @@ Public Class KeyboardControl
             eGeneralKeypad
             eButtonCondiment
             KeyAction
-            eStandard
-            EposKeyboard
-            MainKeyBoard
-            FunctionKeyBoard
+            eStandard = Standard
+            EposKeyboard = 34
+            MainKeyBoard = eMainKeyboard
+            FunctionKeyBoard = 36
             eFunctionBar
             eKeyBoardButton
         End Enum
