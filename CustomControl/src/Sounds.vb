@@ -48,14 +48,31 @@ Public Class Sounds
         End SyncLock
     End Function
 
+    Private Shared ReadOnly m_objHasSoundDevice As New Lazy(Of Boolean)(AddressOf FindSoundDevice)
+
+    ''' <summary>
+    ''' Whether this machine has a sound device to play on: Windows always has its wave output; elsewhere a
+    ''' sound card's playback device (/dev/snd/pcm...p) must be there, as the player, given none, never ends
+    ''' and keeps the pool thread it plays on.
+    ''' </summary>
+    Private Shared Function FindSoundDevice() As Boolean
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then Return True
+        Try
+            Return IO.Directory.Exists("/dev/snd") AndAlso IO.Directory.GetFiles("/dev/snd", "pcm*p").Length > 0
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
     ''' <summary>Plays the key press sound (see GetSoundStream); with no sound device it is skipped.</summary>
     Friend Shared Sub KeyClick()
+        If Not m_objHasSoundDevice.Value Then Return
         GetSoundStream()
         Try
             m_objClick.Position = 0
             m_objClickPlayer.Play()
         Catch ex As Exception
-            ' No sound device on this machine: the click is skipped.
+            ' The device would not play: the click is skipped.
         End Try
     End Sub
 
