@@ -28,13 +28,18 @@ Friend Module Day
                      End Sub)
     End Sub
 
-    ''' <summary>Seeds the till and signs clerk 1 on by number when no clerk is on, on the sales screen.</summary>
+    ''' <summary>
+    ''' Seeds the till and signs clerk 1 on by number when clerk 1 is not on, on the sales screen; a sale
+    ''' left open on the clerk (by a test before) is paid off exactly, so the test's sale is its own.
+    ''' </summary>
     Friend Sub SignedOn(ByVal objTill As TillFixture)
         Seed(objTill)
         SalesScreen(objTill)
-        If gblOptions.objCurrentClerk IsNot Nothing AndAlso gblOptions.objCurrentClerk.ClerkID = 1 Then Return
-        Keypad(objTill, "1")
-        Press(objTill, "FunctionBar", "Clerk Logon")
+        If gblOptions.objCurrentClerk Is Nothing OrElse gblOptions.objCurrentClerk.ClerkID <> 1 Then
+            Keypad(objTill, "1")
+            Press(objTill, "FunctionBar", "Clerk Logon")
+        End If
+        If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.TotalToPay() <> 0 Then PayCash(objTill, String.Empty)
     End Sub
 
     ''' <summary>Presses the key showing szText on keyboard szControl; False while a dialog it opened is open.</summary>
@@ -52,26 +57,51 @@ Friend Module Day
         Next
     End Sub
 
-    ''' <summary>The prompt of the message box or entry on show (frmMsgBox, frmClerkEntry, frmEntry ...), answered by pressing its keys szKeys.</summary>
+    ''' <summary>
+    ''' The prompt of the message box or entry on show (frmMsgBox, frmClerkEntry, frmEntry ...) whose keypad has
+    ''' the first of szKeys (a popup another test left open has other keys), answered by pressing its keys szKeys.
+    ''' </summary>
     Friend Function Answer(ByVal objTill As TillFixture, ByVal ParamArray szKeys() As String) As String
         Dim szPrompt As String = Nothing
-        Dim objPad As Keypad = Nothing
-        Dim dtStop As Date = Date.Now.AddSeconds(15)
-        Do
-            objTill.OnUi(Sub()
-                             Dim objForm As frmPopupBase = Application.OpenForms.OfType(Of frmPopupBase).LastOrDefault()
-                             If objForm Is Nothing OrElse Not objForm.Visible Then Return
-                             szPrompt = objForm.Prompt
-                             objPad = CType(objForm.Controls.Find("KeyPadControl1", True).First(), Keypad)
-                         End Sub)
-            If objPad IsNot Nothing OrElse Date.Now > dtStop Then Exit Do
-            Thread.Sleep(200)
-        Loop
+        Dim objPad As Keypad = Popup(objTill, If(szKeys.Length > 0, szKeys(0), Nothing), 15000, szPrompt)
         For Each szKey As String In szKeys
             Dim objKey As Keypad.Keypadkey = objPad.GetKeys().Values.Cast(Of Keypad.Keypadkey).First(Function(k) k.Text = szKey)
             objTill.Press(objPad, objKey, 3000)
         Next
         Return szPrompt
+    End Function
+
+    ''' <summary>Answers with its key szKey each popup that shows one (a report's warnings, one after another); how many.</summary>
+    Friend Function AnswerEach(ByVal objTill As TillFixture, ByVal szKey As String) As Integer
+        Dim iAnswered As Integer = 0
+        Do
+            Dim objPad As Keypad = Popup(objTill, szKey, If(iAnswered = 0, 15000, 2000), Nothing)
+            If objPad Is Nothing Then Return iAnswered
+            objTill.Press(objPad, objPad.GetKeys().Values.Cast(Of Keypad.Keypadkey).First(Function(k) k.Text = szKey), 3000)
+            iAnswered += 1
+        Loop
+    End Function
+
+    ''' <summary>The keypad of the latest popup on show with a key szKey (any key when Nothing), waited for up to iWaitMs; its prompt in szPrompt.</summary>
+    Private Function Popup(ByVal objTill As TillFixture, ByVal szKey As String, ByVal iWaitMs As Integer, ByRef szPrompt As String) As Keypad
+        Dim objPad As Keypad = Nothing
+        Dim szFound As String = Nothing
+        Dim dtStop As Date = Date.Now.AddMilliseconds(iWaitMs)
+        Do
+            objTill.OnUi(Sub()
+                             For Each objForm As frmPopupBase In Application.OpenForms.OfType(Of frmPopupBase).Where(Function(f) f.Visible AndAlso Not f.IsDisposed).Reverse()
+                                 Dim objFound As Keypad = objForm.Controls.Find("KeyPadControl1", True).OfType(Of Keypad).FirstOrDefault()
+                                 If objFound Is Nothing OrElse (szKey IsNot Nothing AndAlso Not objFound.GetKeys().Values.Cast(Of Keypad.Keypadkey).Any(Function(k) k.Text = szKey)) Then Continue For
+                                 szFound = objForm.Prompt
+                                 objPad = objFound
+                                 Exit For
+                             Next
+                         End Sub)
+            If objPad IsNot Nothing OrElse Date.Now > dtStop Then Exit Do
+            Thread.Sleep(200)
+        Loop
+        szPrompt = szFound
+        Return objPad
     End Function
 
     ''' <summary>Touches journal line iLine (from 0) as a click on it does: the line is selected and the engine told.</summary>

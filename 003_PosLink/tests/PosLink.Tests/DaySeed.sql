@@ -1,11 +1,15 @@
 -- What a till's owner programs for a day, as the program screens write it (numbers are the enum values
 -- the screens store, named in the comments).
--- The terminal (its number left as the tests' till has it): receipt printer 1, price level 1, sales keyboard 1.
+-- The terminal's one row, as its configuration screen saves it (edited when there, else added; its number left
+-- as the tests' till has it): receipt printer 1, price level 1, sales keyboard 1.
+UPDATE TerminalConfig SET EcrDescription = 'Till', ReceiptPrinter = 1, DefaultPriceLevel = 1, DefaultKeyboardLevel = 1,
+  DefaultFunctionBarPage = 1, DefaultPaymentScreenPage = 1;
 INSERT INTO TerminalConfig (EcrDescription, ReceiptPrinter, DefaultPriceLevel, DefaultKeyboardLevel, DefaultFunctionBarPage, DefaultPaymentScreenPage)
-  VALUES ('Till', 1, 1, 1, 1, 1);
+  SELECT 'Till', 1, 1, 1, 1, 1 WHERE NOT EXISTS (SELECT 1 FROM TerminalConfig);
 -- A manager level: every Flags1 right, Flags2 MenuSignonLoadsSalesScreen and StoreSendDoesNotLogoffClerk.
 INSERT INTO ClerkSecurity (Description, SecurityLevel, KeyboardLevel, PriceLevel, Flags1, Flags2) VALUES ('Manager', 9, 1, 1, 8388607, 40960);
-INSERT INTO Clerks (ClerkID, Description, SecurityLevel, SignOnCode) VALUES (1, 'Alice', 9, 1);
+-- Clerk 1, whose sales open the drawer their payments open (ClerkDrawerFlags.Clerk 2).
+INSERT INTO Clerks (ClerkID, Description, SecurityLevel, SignOnCode, CashDrawer) VALUES (1, 'Alice', 9, 1, 2);
 INSERT INTO PriceLevels (PriceLevelNo, Description) VALUES (1, 'Standard');
 INSERT INTO SalesGroups (SalesGroupNo, Description) VALUES (1, 'Cafe');
 -- VAT 20 % included, shown on receipts (Flags1 ShowOnReceipt).
@@ -13,8 +17,12 @@ INSERT INTO TaxRates (TaxNo, Description, TaxRate, Flags1) VALUES (1, 'VAT', 20,
 INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (101, 'Coffee', 1, 1), (102, 'Tea', 1, 1), (103, 'Cake', 1, 1);
 -- A price is a row per modifier (1 to 18) at a price level.
 INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (101, 2.50, 0, 1, 1), (102, 1.80, 0, 1, 1), (103, 3.20, 0, 1, 1);
--- Cash (eNumMediaTypes.Cash 14).
-INSERT INTO Medias (MediaNo, Description, MediaType) VALUES (1, 'Cash', 14);
+-- Cash (eNumMediaTypes.Cash 14), opening drawer 1 (DrawerFlags.eDrawer1 2).
+INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (1, 'Cash', 14, 2);
+-- Cash drawer 1 (eDeviceType.CashDrawer1 1) on serial port COM1 (eCommsMode.SERIAL 15, 9600 8N1), fired by
+-- ESC p 0 25 250; no drawer is there.
+INSERT INTO ExternalDevices (DeviceType, CommsMode, ComPort, BaudRate, DataBits, Parity, StopBits, DtrEnable, RTSEnable, CDPort, USBPort,
+  IPAddress, IPPort, CardTagAsHex, OPOSPort, StringData1) VALUES (1, 15, 1, 9600, 8, 0, 1, 0, 0, 0, 0, '', 0, 0, '', '27/112/0/25/250');
 -- FunctionType: eClerkLogon 1, eErrorCorrect 85, ePaymentScreen 163, ePrintReport 179, eOpenTable 147,
 -- eStoreTableorTab 233, eManualPluEntry 124, eReceiptOnOff 189.
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (1, 'Clerk Logon', 1), (4, 'Error Correct', 85),

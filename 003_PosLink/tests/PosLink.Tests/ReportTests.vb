@@ -37,10 +37,10 @@ Public Class ReportTests
         Loop
     End Sub
 
-    ''' <summary>Runs a report on the reports keyboard (answering its warning with szAnswer) and prints it; what the printer got.</summary>
+    ''' <summary>Runs a report on the reports keyboard (answering its warnings with szAnswer) and prints it; what the printer got.</summary>
     Private Function Report(ByVal szReport As String, Optional ByVal szAnswer As String = Nothing, Optional ByVal bPrint As Boolean = True) As String
         Day.Menu(m_objTill, eNumMainMenuOptions.eReports)
-        If Not Day.Press(m_objTill, "MainKeyboard", szReport, If(szAnswer Is Nothing, 20000, 3000)) Then Day.Answer(m_objTill, szAnswer)
+        If Not Day.Press(m_objTill, "MainKeyboard", szReport, If(szAnswer Is Nothing, 20000, 3000)) Then Day.AnswerEach(m_objTill, szAnswer)
         If Not bPrint Then Return Nothing
         Day.Press(m_objTill, "MainKeyboard", "Print Report")
         Return Day.Printer().Received("TOTAL")
