@@ -102,20 +102,16 @@ Public Class cHelpAlert
                 cEngineBase.DoAssert(ex)
             End Try
         Else
-            ' Errors from closing or disposing the form are swallowed, so the reference is still
-            ' cleared and Active set False.
+            ' Only closes the dialog: ShowAlertProc disposes it once its ShowDialog returns. A
+            ' dialog disposed in the middle of its ShowDialog, while another dialog is open over
+            ' it, never returns, and neither does any dialog under it. Errors from closing are
+            ' swallowed, so Active is still set False.
             If m_objHelpAlert IsNot Nothing Then
                 Try
                     m_objHelpAlert.CloseForm(DialogResult.OK)
                 Catch ex As Exception
 
                 End Try
-                Try
-                    m_objHelpAlert.Dispose()
-                Catch ex As Exception
-
-                End Try
-                m_objHelpAlert = Nothing
             End If
             m_bActive = False
         End If

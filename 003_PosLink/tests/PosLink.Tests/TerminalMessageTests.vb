@@ -21,6 +21,24 @@ Public Class TerminalMessageTests
         Assert.True(WaitFor(Function() Not HelpAlertShown("Request From Terminal 2")))
     End Sub
 
+    ' Two tills call for help and the first cancels while the second's alert is open over its
+    ' own: the screen open under both (a message box, answered meanwhile) gets its turn back.
+    <Fact>
+    Public Sub HelpCallsCancelledOutOfTurnGiveTheScreenUnderThemItsTurnBack()
+        Dim objAnswered As New ManualResetEvent(False)
+        m_objTill.OnUi(Sub()
+                           m_objTill.Engine.SafeShowMsgBox("Till", "Under The Alerts", 0)
+                           objAnswered.Set()
+                       End Sub, 500)
+        Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eHelpCall, String.Join(vbLf, "G-21", "Request From Terminal 2", "Assistance Required", "0", "False", "0"))
+        Receive(New cECRRec With {.EcrNo = 3}, EposComms.cUDPSender.eIRCJobTypes.eHelpCall, String.Join(vbLf, "G-22", "Request From Terminal 3", "Assistance Required", "0", "False", "0"))
+        Assert.True(WaitFor(Function() HelpAlertShown("Request From Terminal 3")))
+        m_objTill.OnUi(Sub() Application.OpenForms.OfType(Of frmMsgBox)().Single().CloseForm(DialogResult.OK))
+        Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eHelpCallCancel, "G-21" & vbLf)
+        Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eHelpCallCancel, "G-22" & vbLf)
+        Assert.True(objAnswered.WaitOne(15000))
+    End Sub
+
     <Fact>
     Public Sub StockSoldOnAnotherTillIsDeductedHereButThisTillsOwnIsNotDeductedTwice()
         Dim objStock As New cPluStockRec With {.m_lOffset = 9101, .m_eType = cPluStockRec.eNumCountDownType.ePLu, .m_bEnablePluCountdown = True, .PluCountDownQty = 10}
@@ -42,6 +60,18 @@ Public Class TerminalMessageTests
     ''' <summary>The job sent from objFrom to the tills it knows, one by one (no broadcast).</summary>
     Private Shared Sub Send(ByVal objFrom As cECRRec, ByVal eJob As EposComms.cUDPSender.eIRCJobTypes, ByVal szData As String)
         cEposEngine.RunUDPJob(gblOptions.szAppPath, eJob, szData, objFrom, True, False)
+    End Sub
+
+    ''' <summary>
+    ''' The job as this till's UDP server hands a packet from objFrom on (on its own thread), so no
+    ''' other till on this machine's port takes it.
+    ''' </summary>
+    Private Sub Receive(ByVal objFrom As cECRRec, ByVal eJob As EposComms.cUDPSender.eIRCJobTypes, ByVal szData As String)
+        Dim objPacket As New EposComms.cUDPDataBuffer2
+        objPacket.AddData(New EposComms.cUDPDataBuffer2(eJob, szData, objFrom).ToBytes())
+        Dim objServer As New Thread(Sub() m_objTill.Engine.HandleUDPPacket(gblOptions.objCurrentTransaction, objPacket, New Net.IPEndPoint(Net.IPAddress.Loopback, 11000)))
+        objServer.Start()
+        objServer.Join()
     End Sub
 
     Private Function HelpAlertShown(ByVal szPrompt As String) As Boolean
