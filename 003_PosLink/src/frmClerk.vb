@@ -212,6 +212,7 @@ Public Class frmClerk
         ' Update runs after the command has been queued. The record is then closed, so the next
         ' operation must Find it again.
         m_rstClerks.Update()
+        m_rstClerks.RemoveCacheRec(m_lCurrentOffset)
         m_rstClerks.Close()
 
         ' The security combos are reset after each save, so the next record does not inherit these

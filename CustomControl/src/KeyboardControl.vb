@@ -189,8 +189,8 @@ Public Class KeyboardControl
             cLogon = 39
             cFunction = eFunction
             cFunction_Default = 13
-            cProgramMode = 42
-            SingleFunction
+            cProgramMode = PROGRAMMING_OPTIONS_FUNCTION_KEY
+            SingleFunction = 43
             eListAdvance
             eExit
             eNext
