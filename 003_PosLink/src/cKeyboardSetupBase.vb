@@ -298,6 +298,7 @@ Public Class cKeyboardSetupBase
                     objKeyDet.DeleteALL("KeyboardNo=" + CStr(iLevel) + " AND PageNo=" + CStr(iPage))
                 End If
             Next iPage
+            objKeyDet.RemoveCacheRec(iLevel.ToString + ",-1,-1,-1")
 
         End If
         ' Runs whether or not Open succeeded, so m_KeyHead is always left closed for its next

@@ -276,7 +276,24 @@ Public Class KeyboardControl
         Public Property ButtonGroup As Object
         Public Property ButtonImage As Object
         Public Property ButtonState As Theme.States
+        ''' <summary>Set by the control's own edits; False marks the key as stored, and a stored key whose saved settings are set otherwise after that (on its edit screen) is changed too.</summary>
         Public Property Changed As Boolean
+            Get
+                Return m_bChanged OrElse (m_szStored IsNot Nothing AndAlso m_szStored <> StoredSettings())
+            End Get
+            Set(ByVal value As Boolean)
+                m_bChanged = value
+                m_szStored = If(value, Nothing, StoredSettings())
+            End Set
+        End Property
+        Private m_bChanged As Boolean
+        Private m_szStored As String
+
+        ''' <summary>The settings a keyboard's record keeps of the key, as one text.</summary>
+        Private Function StoredSettings() As String
+            Return String.Join(ChrW(31), KeyText, ButtonColour.ToArgb(), TextColour, KeyType, KeyOffset, KeysRight, KeysDown, ImagePosition, SecurityGroupsFlag, SecurityEnabled,
+                               ImageFileName, FontName, FontSize, FontStyle, ButtonGroup, UseItemDescription, TextAlignment, Modifier, PromptGroup)
+        End Function
         Public Property DatabaseID As Object
         Public Property DontDisableKeyboard As Boolean
         Public Property FontName As Object
