@@ -276,10 +276,10 @@ Public Class KeyboardControl
         Public Property ButtonGroup As Object
         Public Property ButtonImage As Object
         Public Property ButtonState As Theme.States
-        ''' <summary>Set by the control's own edits; False marks the key as stored, and a stored key whose saved settings are set otherwise after that (on its edit screen) is changed too.</summary>
+        ''' <summary>Set by the control's own edits; False marks the key as stored. A key not stored yet, or whose saved settings are set otherwise after that (on its edit screen), is changed too.</summary>
         Public Property Changed As Boolean
             Get
-                Return m_bChanged OrElse (m_szStored IsNot Nothing AndAlso m_szStored <> StoredSettings())
+                Return m_bChanged OrElse m_szStored <> StoredSettings()
             End Get
             Set(ByVal value As Boolean)
                 m_bChanged = value

@@ -1,4 +1,7 @@
-''' <summary>Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings.</summary>
+''' <summary>
+''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings; a
+''' clerk added on its screen signs on; a key set on its keyboard's edit screen does what it was set to.
+''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
     Private ReadOnly m_objTill As TillFixture
@@ -32,5 +35,104 @@ Public Class ProgrammingTests
                 End Using
             End Sub, 10000)
         Assert.True(bClosed)
+    End Sub
+
+    Private Const NONPUBLIC As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+
+    ''' <summary>A key of that type and offset pressed on the main keyboard; False while a dialog it opened is open.</summary>
+    Private Function Key(ByVal eType As KeyboardControl.cButton.enumKeyTypes, ByVal lOffset As Long) As Boolean
+        Return m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = eType, .KeyOffset = lOffset}, 3000)
+    End Function
+
+    ''' <summary>The main menu's programming option, by clerk 1 (its code keyed when asked).</summary>
+    Private Sub ProgrammingMode()
+        If Not Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.Programming) Then Day.Answer(m_objTill, "1", "Enter")
+        Assert.Equal(eMode.eProgramMode, m_objTill.Engine.CurrentMode)
+    End Sub
+
+    ''' <summary>A touch at the middle of objRect on the control (mouse down, then up).</summary>
+    Private Shared Sub Touch(ByVal objControl As Control, ByVal objRect As Rectangle)
+        Dim objArgs As New MouseEventArgs(MouseButtons.Left, 1, objRect.X + objRect.Width \ 2, objRect.Y + objRect.Height \ 2, 0)
+        objControl.GetType().GetMethod("OnMouseDown", NONPUBLIC).Invoke(objControl, {objArgs})
+        objControl.GetType().GetMethod("OnMouseUp", NONPUBLIC).Invoke(objControl, {objArgs})
+    End Sub
+
+    ''' <summary>The button szName of the form clicked; False while a dialog it opened is open.</summary>
+    Private Function Click(ByVal objForm As Form, ByVal szName As String) As Boolean
+        Dim objButton As Control = objForm.Controls.Find(szName, True)(0)
+        Return m_objTill.OnUi(Sub() objButton.GetType().GetMethod("OnClick", NONPUBLIC).Invoke(objButton, {EventArgs.Empty}), 3000)
+    End Function
+
+    ''' <summary>The row of the program list whose item data fnRow takes, chosen with the Enter key of the list's keyboard.</summary>
+    Private Sub Choose(ByVal objSelect As frmSelectProgram, ByVal fnRow As Func(Of Object, Boolean))
+        Dim objList As RoundedListview = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+        Dim objKeys As OnScreenKeyboard = CType(objSelect.Controls.Find("OnScreenKeyboard1", True)(0), OnScreenKeyboard)
+        m_objTill.OnUi(Sub()
+                           objList.SelectedIndex = objList.Items.Cast(Of RoundedListview.RoundedListViewItem).ToList().FindIndex(Function(i) fnRow(i.ItemData))
+                           Touch(objKeys, CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", NONPUBLIC).Invoke(objKeys, Nothing), List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))).
+                                 First(Function(k) k.Key.m_eKeyType = OnScreenKeyboard.eKeyTypes.eEnter).Value)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClerkAddedOnItsScreenSignsOn()
+        ProgrammingMode()
+        Assert.False(Day.Press(m_objTill, "MainKeyboard", "Select Program", 3000))
+        Dim objSelect As frmSelectProgram = m_objTill.Dialog(Of frmSelectProgram)()
+        Choose(objSelect, Function(o) CType(o, cRecordset.cProgInfo).ProgramNo = cProgramItems.enumProgramOptions.Clerks)
+        Assert.False(Click(objSelect, "btnAddNew"))
+        Day.Answer(m_objTill, "Clear", "2", "5", "9", "1", "Enter")
+        Dim objClerk As frmClerk = m_objTill.Dialog(Of frmClerk)()
+        m_objTill.OnUi(Sub()
+                           objClerk.Controls.Find("txtDescription", True)(0).Text = "Bob"
+                           Dim objLevel As ComboBoxEx = CType(objClerk.Controls.Find("comSecurity", True)(0), ComboBoxEx)
+                           objLevel.SelectedIndex = objLevel.Items.Cast(Of ComboBoxExItem).ToList().FindIndex(Function(i) CStr(i.Item(1)) = "Manager")
+                       End Sub)
+        Click(objClerk, "btnOK")
+        Assert.True(m_objTill.Closed(objClerk))
+        Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
+
+        Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        Day.SalesScreen(m_objTill)
+        Day.Keypad(m_objTill, "2591")
+        Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        Try
+            Assert.Equal("2591 Bob", gblOptions.objCurrentClerk.ClerkNumberAndName)
+        Finally
+            Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub KeyEditedOnItsScreenDoesWhatItWasSetTo()
+        ProgrammingMode()
+        Assert.False(Key(KeyboardControl.cButton.enumKeyTypes.Program, cProgramItems.enumProgramOptions.KeyboardLevels))
+        Choose(m_objTill.Dialog(Of frmSelectProgram)(), Function(o) CLng(o) = 1)
+        Dim objSetup As frmMainKeyboardSetup = m_objTill.Dialog(Of frmMainKeyboardSetup)()
+        Dim objKeyboard As KeyboardControl = CType(objSetup.Controls.Find("KeyboardControl1", True)(0), KeyboardControl)
+        ' The empty cell under Coffee's key, touched: it holds a blank key, which Edit Key opens.
+        m_objTill.OnUi(Sub()
+                           Dim objCell As Rectangle = CType(GetType(KeyboardControl).GetMethod("KeyRect", NONPUBLIC).Invoke(objKeyboard,
+                               {objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).First(Function(k) k.KeyText = "Coffee")}), Rectangle)
+                           objCell.Offset(0, objCell.Height + objCell.Height \ 4)
+                           Touch(objKeyboard, objCell)
+                       End Sub)
+        Assert.False(Click(objSetup, "btnEditKey"))
+        Dim objEdit As frmEditKey = m_objTill.Dialog(Of frmEditKey)()
+        m_objTill.OnUi(Sub()
+                           objEdit.Controls.Find("txtKeyText", True)(0).Text = "Cuppa"
+                           CType(objEdit.Controls.Find("comKeyType", True)(0), ComboBoxEx).SelectedItemData = KeyboardControl.cButton.enumKeyTypes.PLU
+                           CType(objEdit.Controls.Find("lstOffsets", True)(0), ListBoxEx).SelectedItemData = 102L
+                       End Sub)
+        Click(objEdit, "btnOK")
+        Assert.True(m_objTill.Closed(objEdit))
+        Click(objSetup, "btnOK")
+        Assert.True(m_objTill.Closed(objSetup))
+        Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
+
+        Day.SignedOn(m_objTill)
+        Day.Press(m_objTill, "MainKeyboard", "Cuppa")
+        Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, "200")
     End Sub
 End Class
