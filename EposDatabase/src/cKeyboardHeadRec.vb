@@ -48,7 +48,6 @@ Public Class cKeyboardHeadRec
         eKBBackOffice
         eKeypadKeys
         eMainMenu
-        eMaster
         eMenusButtonsKeyboard
         ePOSFunctionBar
         eQuickService
@@ -72,6 +71,7 @@ Public Class cKeyboardHeadRec
         ePageOrKeyboard = MainKeyboard
         TYPE_PLU = MainKeyboard
         eKBAdmin = MainKeyboard
+        eMaster = MainKeyboard
         eCondiment = CONDIMENTKYBD_1
         eCondimentKeyb = CONDIMENTKYBD_1
         eKeyBoardCondiment = CONDIMENTKYBD_1
