@@ -483,11 +483,12 @@ Partial Public Class frmBase
         UpdateSplashText(cUsrTxt.Txt("Complete"), True)
         CloseSplashScreen()
 
-        ' The sales screen: the main menu's Sales option, so the main menu (with the numeric pad's keys)
-        ' is laid out first.
+        ' The status bars' panes, then the sales screen: the main menu's Sales option, so the main menu
+        ' (with the numeric pad's keys) is laid out first.
         Try
             Me.Invoke(Sub()
                           m_ProcessKeys.CurrentMode = eMode.eMenu
+                          m_ProcessKeys.InitStatusBars(True, True)
                           m_ProcessKeys.SafeDoLayout(eMode.eNONE, gblOptions.objCurrentTransaction)
                           HandleMenuSelection(eNumMainMenuOptions.eSalesMode, gblOptions.objCurrentTransaction)
                       End Sub)

@@ -1,14 +1,14 @@
 ''' <summary>
 ''' A bar of panes side by side in the order they were added, each with its picture (which may
-''' flash), its text (or the alternative text while one is set) and its state text. Holding a
-''' pane down for a second raises LongPaneClick with it.
+''' flash), its text (or the alternative text while one is set), or while it has neither its state
+''' text. Holding a pane down for a second raises LongPaneClick with it.
 ''' </summary>
 Public Class StatusBarControl
     Inherits cBufferedControl
     Public Enum eStatusTypes
         ePrinterError
         eAll
-        eSignOn
+        eSignOn = eAll
         eNoComms
         eSystemTime
         eConnectionStatus
@@ -156,8 +156,9 @@ Public Class StatusBarControl
                 End If
                 Dim objFont As Font = cFonts.SharedFont(If(String.IsNullOrEmpty(objItem.FontName), Me.Font.Name, objItem.FontName), If(objItem.FontSize > 0, objItem.FontSize, Me.Font.Size), Me.Font.Style)
                 objFormat.Alignment = objItem.TextAlign
-                g.DrawString(If(String.IsNullOrEmpty(objItem.AltText), objItem.Text, objItem.AltText), objFont, objText, objRect, objFormat)
-                If Not String.IsNullOrEmpty(objItem.StateText) Then
+                Dim szText As String = If(String.IsNullOrEmpty(objItem.AltText), objItem.Text, objItem.AltText)
+                g.DrawString(szText, objFont, objText, objRect, objFormat)
+                If String.IsNullOrEmpty(szText) AndAlso Not String.IsNullOrEmpty(objItem.StateText) Then
                     objFormat.Alignment = objItem.StateAlign
                     g.DrawString(objItem.StateText, objFont, objText, objRect, objFormat)
                 End If
