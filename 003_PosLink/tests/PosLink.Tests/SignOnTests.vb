@@ -21,6 +21,8 @@ Public Class SignOnTests
         Assert.True(Day.Press(m_objTill, "FunctionBar", "Clerk Logon"))
         Assert.Equal(1L, gblOptions.objCurrentClerk.ClerkID)
         Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+        ' The top status bar's sign-on pane, laid out at the start, names the clerk.
+        Assert.Equal("Alice", CType(m_objTill.Ctl("StatusBar1"), StatusBarControl).Item(StatusBarControl.eStatusTypes.eSignOn).Text)
         ' The sales screen after sign-on: the journal, both keyboards and the function bar.
         For Each szControl As String In {"CustomJournal1", "MainKeyboard", "NumericKeyboard", "FunctionBar"}
             Assert.True(m_objTill.Ctl(szControl).Visible, szControl)

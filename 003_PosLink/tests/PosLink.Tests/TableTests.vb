@@ -1,4 +1,4 @@
-''' <summary>Job 5, tables: a table is opened by number, its items stored, then recalled and paid.</summary>
+''' <summary>Job 5, tables: a table is opened by number, its items stored, then recalled and paid; a seating area's key loads its keyboard.</summary>
 <Collection("Till")>
 Public Class TableTests
     Private ReadOnly m_objTill As TillFixture
@@ -25,6 +25,18 @@ Public Class TableTests
         Day.PayCash(m_objTill, "1000")
         Assert.EndsWith("CHANGE 5.70 = 5.70", Day.Journal(m_objTill))
         Assert.Equal(0.0, TableTotal())
+    End Sub
+
+    <Fact>
+    Public Sub SeatingAreaKeyLoadsTheAreasKeyboard()
+        gblOptions.objCurrentTransaction.SeatingArea = 1
+        Try
+            Day.Press(m_objTill, "FunctionBar", "Area Keyboard")
+            Assert.Equal(2L, CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl).KeyboardLevel)
+        Finally
+            gblOptions.objCurrentTransaction.SeatingArea = 0
+            m_objTill.OnUi(Sub() m_objTill.Engine.LoadHomekeyboard(gblOptions.objCurrentTransaction))
+        End Try
     End Sub
 
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
