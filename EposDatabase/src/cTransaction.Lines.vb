@@ -72,9 +72,12 @@ Partial Public Class cTransaction
             objItem.LinkedPluModGUID)
     End Function
 
-    ' Shows a line on the journal (under its key, with the bill's new total) and on the customer's displays.
+    ' Shows a line on the journal (under its key, with the bill's new total; the whole bill afresh where the
+    ' journal still shows the sale before) and on the customer's displays.
     Private Sub ShowLine(ByVal objItem As cTransItem, ByVal objJournal As CustomControl.CustomJournal, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay)
-        If objJournal IsNot Nothing AndAlso Not objItem.HiddenOnJournal Then
+        If objJournal IsNot Nothing AndAlso RefreshJournalOnNextKey Then
+            FillJournal(objJournal)
+        ElseIf objJournal IsNot Nothing AndAlso Not objItem.HiddenOnJournal Then
             objJournal.AddItem(JournalItem(objItem), objItem.Key, objItem.Quantity, objItem.TotalValueIgnoreComps, objItem.ErrorCorrected, True, True, False)
             objJournal.SubTotal = TotalToPay()
         End If

@@ -1,8 +1,8 @@
 Partial Public Class cTransaction
 
 #Region "Selling a PLU"
-    ' A PLU sold: a negative quantity sells it back (the line keeps its quantity, value and weight
-    ' unsigned and is marked refunded). A condiment goes under its main item, with the main's kitchen
+    ' A PLU sold: a negative quantity, or any in refund mode, sells it back (the line keeps its quantity,
+    ' value and weight unsigned and is marked refunded). A condiment goes under its main item, with the main's kitchen
     ' printers and videos; a main item goes to the PLU's. dMealDealIncrease is the part of the value
     ' that its main item's meal deal added.
     Public Function AddPlu(ByVal szAppPath As String, ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal iQty As Integer,
@@ -22,8 +22,8 @@ Partial Public Class cTransaction
                            ByVal bCardEnabled As Boolean, ByVal szPLUSuffix As String, ByVal iSoldFromKeyboardPageNo As Integer, ByVal iSeatingArea As Integer,
                            ByVal dMealDealIncrease As Decimal) As cTransItem
         If objPluRec Is Nothing Then Return Nothing
-        Dim bRefund As Boolean = iQty < 0
-        Dim iSign As Integer = If(bRefund, -1, 1)
+        Dim bRefund As Boolean = iQty < 0 OrElse RefundFlags.IsRefund
+        Dim iSign As Integer = If(iQty < 0, -1, 1)
         Dim szName As String = If(String.IsNullOrEmpty(szDescription), objPluRec.Description, szDescription)
         ' A modifier puts its text before and after the item; the PLU's own text for modifier 1 comes first.
         If iModifierNo = 1 AndAlso (objPluRec.Modifier1Prefix.Length > 0 OrElse objPluRec.Modifier1Suffix.Length > 0) Then
