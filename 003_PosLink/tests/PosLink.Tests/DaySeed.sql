@@ -17,6 +17,15 @@ INSERT INTO TaxRates (TaxNo, Description, TaxRate, Flags1) VALUES (1, 'VAT', 20,
 INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (101, 'Coffee', 1, 1), (102, 'Tea', 1, 1), (103, 'Cake', 1, 1);
 -- A price is a row per modifier (1 to 18) at a price level.
 INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (101, 2.50, 0, 1, 1), (102, 1.80, 0, 1, 1), (103, 3.20, 0, 1, 1);
+-- A latte, whose first condiment list is condiment keyboard 20 (milk), and oat milk; their prices at level 1 and at
+-- happy hour, level 2.
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, TriggerList01) VALUES (104, 'Oat Milk', 1, 1, 0), (105, 'Latte', 1, 1, 20);
+INSERT INTO PriceLevels (PriceLevelNo, Description) VALUES (2, 'Happy Hour');
+INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (104, 0.60, 0.40, 1, 1), (105, 2.80, 0, 1, 1),
+  (104, 0.50, 0.30, 2, 1), (105, 2.40, 0, 2, 1);
+-- 10 % off the sale, given by its key only (DiscountUsing adjustment 0, RewardMethod ePercentageOff 0,
+-- AutoApplyMethod Manual_ClickOnAdjKeyOnly 2).
+INSERT INTO Adjustments (AdjustmentNo, Description, DiscountUsing, RewardMethod, RewardValue, AutoApplyMethod) VALUES (1, '10% Off', 0, 0, 10, 2);
 -- Cash (eNumMediaTypes.Cash 14), opening drawer 1 (DrawerFlags.eDrawer1 2).
 INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (1, 'Cash', 14, 2);
 -- Cash drawer 1 (eDeviceType.CashDrawer1 1) on serial port COM1 (eCommsMode.SERIAL 15, 9600 8N1), fired by
@@ -28,17 +37,25 @@ INSERT INTO ExternalDevices (DeviceType, CommsMode, ComPort, BaudRate, DataBits,
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (1, 'Clerk Logon', 1), (4, 'Error Correct', 85),
   (6, 'Print Report', 179), (7, 'Payment Screen', 163), (8, 'Open Table', 147), (9, 'Store', 233), (10, 'PLU Entry', 124),
   (11, 'Receipt On/Off', 189);
+-- ePriceLevelChange 172 (DropDownValue1 the level, DropDownValue2 change method 1: this sale only), eRefund 193
+-- (DropDownValue1 eRefundMethod.eBackToStock 1).
+INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (12, 'Happy Hour', 172, 2, 1), (13, 'Refund', 193, 1, 0);
 -- The receipt printer (eNumCommsType.TCPIP 3, eNumPrinterModels.EpsonTMT88IV 31); its address is the test's.
 INSERT INTO Printers (PrinterNo, Description, CommsType, ModelNo, IPAddress, TimeOut, AttachedToECR) VALUES (1, 'Receipt', 3, 31, '127.0.0.1', 5, 1);
 -- Sales keyboard 1 (eKeyBoardType.MainKeyboard 0, eScreenMode.eNormal 1) with its PLU keys (enumKeyTypes.ePlu 1).
 INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel) VALUES (1, 0, 'Sales', 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
-  (1, 1, 1, 1, 1, 1, 1, 101, 'Coffee'), (1, 1, 2, 1, 1, 1, 1, 102, 'Tea'), (1, 1, 3, 1, 1, 1, 1, 103, 'Cake');
--- The sales function bar (eFunctionBarTypes.SalesMode 14): functions (enumKeyTypes.eFunction 27) and cash (eMedia 53).
+  (1, 1, 1, 1, 1, 1, 1, 101, 'Coffee'), (1, 1, 2, 1, 1, 1, 1, 102, 'Tea'), (1, 1, 3, 1, 1, 1, 1, 103, 'Cake'), (1, 1, 4, 1, 1, 1, 1, 105, 'Latte');
+-- Condiment keyboard 20 (eKeyBoardType.CONDIMENTKYBD_1 2), at the sale's price level (0), one milk at most.
+INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel, MinItems, MaxItems) VALUES (20, 2, 'Milk', 1, 0, 0, 1);
+INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (20, 1, 1, 1, 1, 1, 1, 104, 'Oat Milk');
+-- The sales function bar (eFunctionBarTypes.SalesMode 14): functions (enumKeyTypes.eFunction 27), cash (eMedia 53)
+-- and the discount (eAdjustments 63).
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
   (14, 1, 1, 1, 1, 1, 27, 1, 'Clerk Logon'), (14, 1, 2, 1, 1, 1, 27, 4, 'Error Correct'), (14, 1, 1, 2, 1, 1, 27, 7, 'Payment Screen'),
   (14, 1, 2, 2, 1, 1, 53, 1, 'Cash'), (14, 1, 1, 3, 1, 1, 27, 8, 'Open Table'), (14, 1, 2, 3, 1, 1, 27, 9, 'Store'),
-  (14, 1, 1, 4, 1, 1, 27, 10, 'PLU Entry'), (14, 1, 2, 4, 1, 1, 27, 11, 'Receipt On/Off');
+  (14, 1, 1, 4, 1, 1, 27, 10, 'PLU Entry'), (14, 1, 2, 4, 1, 1, 27, 11, 'Receipt On/Off'), (14, 1, 1, 5, 1, 1, 27, 12, 'Happy Hour'),
+  (14, 1, 2, 5, 1, 1, 63, 1, '10% Off'), (14, 1, 1, 6, 1, 1, 27, 13, 'Refund');
 -- The X and Z reports of this terminal (eNumViewTypes.CURRENT_only 1; eNumReports Sales 33, Plu 32, Cash 3) and
 -- their keys on reports keyboard 1 (enumKeyTypes.eBatchReports 54), with Print Report.
 INSERT INTO BatchReportsHead (ReportNo, Description, LevelNo, ZClearLevel, ViewType) VALUES (1, 'X Report', 1, 0, 1), (2, 'Z Report', 1, 1, 1);

@@ -1,4 +1,7 @@
-''' <summary>Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is refused.</summary>
+''' <summary>
+''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
+''' refused; a price level, a condiment, a discount and a refund.
+''' </summary>
 <Collection("Till")>
 Public Class SaleTests
     Private ReadOnly m_objTill As TillFixture
@@ -24,5 +27,47 @@ Public Class SaleTests
         Assert.Equal("PLU 999 Not Found", Day.Answer(m_objTill, "OK"))
         Assert.EndsWith("= 8.90", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "1000")
+    End Sub
+
+    ' Happy hour (price level 2, for this sale only) prices the latte and the oat milk chosen on its condiment
+    ' keyboard at their level 2 prices, the milk at its condiment price; the next sale starts afresh at level 1.
+    <Fact>
+    Public Sub APriceLevelPricesTheSaleAndACondimentGoesUnderItsLine()
+        Day.Press(m_objTill, "FunctionBar", "Happy Hour")
+        Day.Press(m_objTill, "MainKeyboard", "Latte")
+        Assert.Equal(eMode.eCondmentMode, m_objTill.Engine.CurrentMode)
+        Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+        Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+        Assert.Equal("Latte 2.40; Oat Milk 0.30 = 2.70", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ' 10 % off takes 0.50 off 5.00 and the VAT follows (4.50 / 6); in refund mode a tea goes in refunded: the sale
+    ' is -1.80, its VAT -0.30, and the cash is paid out.
+    <Fact>
+    Public Sub ADiscountTakesItsShareOffTheTotalAndTaxAndARefundPaysALineBack()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        objPrinter.Received(String.Empty)
+        If Not m_objTill.Engine.RecieptOn Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Day.Press(m_objTill, "FunctionBar", "10% Off")
+            Assert.Equal("Tea 1.80; Cake 3.20; 10% Off -0.50 = 4.50", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+            Assert.Matches("10% Off +-0\.50[\s\S]*VAT +0\.75[\s\S]*TOTAL\W+4\.50", objPrinter.Received("Cash"))
+
+            Day.Press(m_objTill, "FunctionBar", "Refund")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.Equal("Tea 1.80 = -1.80", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+            Assert.Matches("VAT +-0\.30[\s\S]*TOTAL\W+-1\.80[\s\S]*Cash\W+-1\.80", objPrinter.Received("Cash"))
+        Finally
+            Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        End Try
     End Sub
 End Class
