@@ -63,10 +63,10 @@ INSERT INTO BatchReportsDet (ReportNo, ReportSeq, ReportType, ReportOffset, Repo
   (1, 1, 33, -1, -1, -1), (1, 2, 32, -1, -1, -1), (1, 3, 3, -1, -1, -1), (2, 1, 33, -1, -1, -1), (2, 2, 32, -1, -1, -1), (2, 3, 3, -1, -1, -1);
 INSERT INTO ReportsKeybDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
   (1, 1, 1, 1, 1, 1, 54, 1, 'X Report'), (1, 1, 2, 1, 1, 1, 54, 2, 'Z Report'), (1, 1, 3, 1, 1, 1, 27, 6, 'Print Report');
--- Seating area 1, the bar, whose main keyboard is keyboard 2; its key Area Keyboard (eSeatingAreaDefaultKeyboard 208) on the
+-- Seating area 1, the bar, whose main keyboard is keyboard 2; its key Area Keyboard (eSeatingAreaDefaultKeyboard 208, numbered as its type) on the
 -- sales function bar loads it.
 INSERT INTO SeatingAreas (AreaNo, Description, MainKeyboardNo, PriceLevelNo) VALUES (1, 'Bar', 2, 1);
 INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel) VALUES (2, 0, 'Bar', 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (2, 1, 1, 1, 1, 1, 1, 102, 'Bar Tea');
-INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (12, 'Area Keyboard', 208);
-INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 1, 5, 1, 1, 27, 12, 'Area Keyboard');
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (208, 'Area Keyboard', 208);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 2, 6, 1, 1, 27, 208, 'Area Keyboard');

@@ -29,12 +29,13 @@ Public Class TableTests
 
     <Fact>
     Public Sub SeatingAreaKeyLoadsTheAreasKeyboard()
+        Dim iArea As Integer = gblOptions.objCurrentTransaction.SeatingArea
         gblOptions.objCurrentTransaction.SeatingArea = 1
         Try
             Day.Press(m_objTill, "FunctionBar", "Area Keyboard")
             Assert.Equal(2L, CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl).KeyboardLevel)
         Finally
-            gblOptions.objCurrentTransaction.SeatingArea = 0
+            gblOptions.objCurrentTransaction.SeatingArea = iArea
             m_objTill.OnUi(Sub() m_objTill.Engine.LoadHomekeyboard(gblOptions.objCurrentTransaction))
         End Try
     End Sub
