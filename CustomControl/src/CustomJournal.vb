@@ -797,14 +797,14 @@ Public Class CustomJournal
             End If
         Next
         Dim objItem As CJournalItem = HitLine(e.Location)
-        If objItem Is Nothing Then
-            If EnableRaisingEvents Then RaiseEvent OnJournalAreaPressed(Me, New CustomJournalEventArgs)
-            Exit Sub
+        If objItem IsNot Nothing Then
+            DoSelect(objItem, Not (MultiSelectMode AndAlso objItem.HiLighted))
+            Dim objArgs As New CustomJournalEventArgs With {.JournalItem = objItem}
+            If EnableRaisingEvents Then RaiseEvent OnJournalItemClicked(Me, objArgs)
+            If objArgs.Redraw Then Invalidate()
         End If
-        DoSelect(objItem, Not (MultiSelectMode AndAlso objItem.HiLighted))
-        Dim objArgs As New CustomJournalEventArgs With {.JournalItem = objItem}
-        If EnableRaisingEvents Then RaiseEvent OnJournalItemClicked(Me, objArgs)
-        If objArgs.Redraw Then Invalidate()
+        ' A press on the lines is a press of the area, with the item pressed (its selection already changed) or none.
+        If EnableRaisingEvents Then RaiseEvent OnJournalAreaPressed(Me, New CustomJournalEventArgs With {.JournalItem = objItem})
     End Sub
 
     Protected Overrides Sub OnMouseDoubleClick(ByVal e As MouseEventArgs)

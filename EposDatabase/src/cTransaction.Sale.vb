@@ -248,10 +248,10 @@ Partial Public Class cTransaction
         If iPrev > 0 Then TransactionPos = iPrev
     End Sub
 
-    ' The bill being worked on is paid: it is marked cashed off and the next bill becomes current.
+    ' The bill being worked on is paid: it is marked cashed off and stays current (the payment's
+    ' caller moves to the next bill where one is still open).
     Public Sub EndSubTransaction()
         Transaction.CashedOff = True
-        MoveNextTransaction()
     End Sub
 #End Region
 

@@ -104,10 +104,10 @@ Friend Module Day
         Return objPad
     End Function
 
-    ''' <summary>Touches journal line iLine (from 0) as a click on it does: the line is selected and the engine told.</summary>
-    Friend Sub TouchLine(ByVal objTill As TillFixture, ByVal iLine As Integer)
+    ''' <summary>Touches line iLine (from 0) of a journal as a click on it does (below its lines, its empty area): the line is selected and the engine told.</summary>
+    Friend Sub TouchLine(ByVal objTill As TillFixture, ByVal iLine As Integer, Optional ByVal szJournal As String = "CustomJournal1")
         Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
-        Dim objJournal As CustomJournal = CType(objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim objJournal As CustomJournal = CType(objTill.Ctl(szJournal), CustomJournal)
         objTill.OnUi(Sub()
                          Dim objArea As Rectangle = CType(GetType(CustomJournal).GetProperty("LinesArea", NONPUBLIC).GetValue(objJournal), Rectangle)
                          Dim iHeight As Integer = CInt(GetType(CustomJournal).GetProperty("LineHeight", NONPUBLIC).GetValue(objJournal))

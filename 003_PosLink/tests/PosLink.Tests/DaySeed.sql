@@ -24,10 +24,11 @@ INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (1, '
 INSERT INTO ExternalDevices (DeviceType, CommsMode, ComPort, BaudRate, DataBits, Parity, StopBits, DtrEnable, RTSEnable, CDPort, USBPort,
   IPAddress, IPPort, CardTagAsHex, OPOSPort, StringData1) VALUES (1, 15, 1, 9600, 8, 0, 1, 0, 0, 0, 0, '', 0, 0, '', '27/112/0/25/250');
 -- FunctionType: eClerkLogon 1, eErrorCorrect 85, ePaymentScreen 163, ePrintReport 179, eOpenTable 147,
--- eStoreTableorTab 233, eManualPluEntry 124, eReceiptOnOff 189.
+-- eStoreTableorTab 233, eManualPluEntry 124, eReceiptOnOff 189, eSplitBill 228 (its Split Type eSplitType.Advanced 1).
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (1, 'Clerk Logon', 1), (4, 'Error Correct', 85),
   (6, 'Print Report', 179), (7, 'Payment Screen', 163), (8, 'Open Table', 147), (9, 'Store', 233), (10, 'PLU Entry', 124),
   (11, 'Receipt On/Off', 189);
+INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (12, 'Split Bill', 228, 0, 1);
 -- The receipt printer (eNumCommsType.TCPIP 3, eNumPrinterModels.EpsonTMT88IV 31); its address is the test's.
 INSERT INTO Printers (PrinterNo, Description, CommsType, ModelNo, IPAddress, TimeOut, AttachedToECR) VALUES (1, 'Receipt', 3, 31, '127.0.0.1', 5, 1);
 -- Sales keyboard 1 (eKeyBoardType.MainKeyboard 0, eScreenMode.eNormal 1) with its PLU keys (enumKeyTypes.ePlu 1).
@@ -38,7 +39,8 @@ INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
   (14, 1, 1, 1, 1, 1, 27, 1, 'Clerk Logon'), (14, 1, 2, 1, 1, 1, 27, 4, 'Error Correct'), (14, 1, 1, 2, 1, 1, 27, 7, 'Payment Screen'),
   (14, 1, 2, 2, 1, 1, 53, 1, 'Cash'), (14, 1, 1, 3, 1, 1, 27, 8, 'Open Table'), (14, 1, 2, 3, 1, 1, 27, 9, 'Store'),
-  (14, 1, 1, 4, 1, 1, 27, 10, 'PLU Entry'), (14, 1, 2, 4, 1, 1, 27, 11, 'Receipt On/Off');
+  (14, 1, 1, 4, 1, 1, 27, 10, 'PLU Entry'), (14, 1, 2, 4, 1, 1, 27, 11, 'Receipt On/Off'),
+  (14, 1, 1, 5, 1, 1, 27, 12, 'Split Bill');
 -- The X and Z reports of this terminal (eNumViewTypes.CURRENT_only 1; eNumReports Sales 33, Plu 32, Cash 3) and
 -- their keys on reports keyboard 1 (enumKeyTypes.eBatchReports 54), with Print Report.
 INSERT INTO BatchReportsHead (ReportNo, Description, LevelNo, ZClearLevel, ViewType) VALUES (1, 'X Report', 1, 0, 1), (2, 'Z Report', 1, 1, 1);

@@ -27,6 +27,46 @@ Public Class TableTests
         Assert.Equal(0.0, TableTotal())
     End Sub
 
+    <Fact>
+    Public Sub SplitBillIsPaidABillAtATime()
+        Day.Keypad(m_objTill, "6")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Split Bill", 3000))
+        Day.Answer(m_objTill, "2", "Enter")
+        ' The table's lines stay on their bill (Journal1) beside a new bill (Journal0): Tea goes over to it, which is paid first.
+        JournalKey("Journal1", "Select All")
+        Day.TouchLine(m_objTill, 0, "Journal1")
+        Day.TouchLine(m_objTill, 9, "Journal0")
+        JournalKey("Journal0", "Finalise")
+        Assert.StartsWith("Tea 1.80", Day.Journal(m_objTill))
+        Day.Keypad(m_objTill, "200")
+        Day.Press(m_objTill, "FunctionBar", "Cash")
+        Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
+        Assert.EndsWith("SUBTOTAL 2.50 = 2.50", Day.Journal(m_objTill))
+        Day.Keypad(m_objTill, "300")
+        Day.Press(m_objTill, "FunctionBar", "Cash")
+        Assert.EndsWith("CHANGE 0.50 = 0.50", Day.Journal(m_objTill))
+        Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+    End Sub
+
+    ''' <summary>Presses a key under a journal (a split bill's Finalise, Select All ...), once it shows, as a click on it does.</summary>
+    Private Sub JournalKey(ByVal szJournal As String, ByVal szKey As String)
+        Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
+        Dim objJournal As CustomJournal = Nothing
+        For iTry As Integer = 1 To 50
+            objJournal = CType(m_objTill.Ctl(szJournal), CustomJournal)
+            If objJournal IsNot Nothing Then Exit For
+            Thread.Sleep(200)
+        Next
+        m_objTill.OnUi(Sub()
+                           Dim objRect As Rectangle = CType(GetType(CustomJournal).GetMethod("FooterKeyRects", NONPUBLIC).Invoke(objJournal, Nothing), IEnumerable).Cast(Of KeyValuePair(Of Object, Rectangle)) _
+                               .First(Function(p) Not TypeOf p.Key Is String AndAlso CStr(p.Key.m_szText) = szKey).Value
+                           GetType(CustomJournal).GetMethod("OnMouseClick", NONPUBLIC).Invoke(objJournal, {New MouseEventArgs(MouseButtons.Left, 1, objRect.Left + 2, objRect.Top + 2, 0)})
+                       End Sub)
+    End Sub
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
