@@ -1,4 +1,4 @@
-''' <summary>Job 5, tables: a table is opened by number, its items stored, then recalled and paid.</summary>
+''' <summary>Job 5, tables: a table is opened by number, its items stored, then recalled and paid; a seating area's key loads its keyboard.</summary>
 <Collection("Till")>
 Public Class TableTests
     Private ReadOnly m_objTill As TillFixture
@@ -28,6 +28,18 @@ Public Class TableTests
     End Sub
 
     <Fact>
+    Public Sub SeatingAreaKeyLoadsTheAreasKeyboard()
+        gblOptions.objCurrentTransaction.SeatingArea = 1
+        Try
+            Day.Press(m_objTill, "FunctionBar", "Area Keyboard")
+            Assert.Equal(2L, CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl).KeyboardLevel)
+        Finally
+            gblOptions.objCurrentTransaction.SeatingArea = 0
+            m_objTill.OnUi(Sub() m_objTill.Engine.LoadHomekeyboard(gblOptions.objCurrentTransaction))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SplitBillIsPaidABillAtATime()
         Day.Keypad(m_objTill, "6")
         Day.Press(m_objTill, "FunctionBar", "Open Table")
@@ -35,11 +47,13 @@ Public Class TableTests
         Day.Press(m_objTill, "MainKeyboard", "Tea")
         Assert.False(Day.Press(m_objTill, "FunctionBar", "Split Bill", 3000))
         Day.Answer(m_objTill, "2", "Enter")
-        ' The table's lines stay on their bill (Journal1) beside a new bill (Journal0): Tea goes over to it, which is paid first.
-        JournalKey("Journal1", "Select All")
-        Day.TouchLine(m_objTill, 0, "Journal1")
-        Day.TouchLine(m_objTill, 9, "Journal0")
-        JournalKey("Journal0", "Finalise")
+        ' The table's lines stay on their bill beside a new, empty one: Tea goes over to it (all chosen, Coffee taken off), which is paid first.
+        Dim szFull As String = If(CType(WaitFor("Journal1"), CustomJournal).ItemCount > 0, "Journal1", "Journal0")
+        Dim szNew As String = If(szFull = "Journal1", "Journal0", "Journal1")
+        JournalKey(szFull, "Select All")
+        Day.TouchLine(m_objTill, 0, szFull)
+        Day.TouchLine(m_objTill, 9, szNew)
+        JournalKey(szNew, "Finalise")
         Assert.StartsWith("Tea 1.80", Day.Journal(m_objTill))
         Day.Keypad(m_objTill, "200")
         Day.Press(m_objTill, "FunctionBar", "Cash")
@@ -51,15 +65,19 @@ Public Class TableTests
         Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
     End Sub
 
-    ''' <summary>Presses a key under a journal (a split bill's Finalise, Select All ...), once it shows, as a click on it does.</summary>
-    Private Sub JournalKey(ByVal szJournal As String, ByVal szKey As String)
-        Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
-        Dim objJournal As CustomJournal = Nothing
+    ''' <summary>A control of the till once it shows (up to 10 seconds).</summary>
+    Private Function WaitFor(ByVal szName As String) As Control
         For iTry As Integer = 1 To 50
-            objJournal = CType(m_objTill.Ctl(szJournal), CustomJournal)
-            If objJournal IsNot Nothing Then Exit For
+            If m_objTill.Ctl(szName) IsNot Nothing Then Exit For
             Thread.Sleep(200)
         Next
+        Return m_objTill.Ctl(szName)
+    End Function
+
+    ''' <summary>Presses a key under a journal (a split bill's Finalise, Select All ...) as a click on it does.</summary>
+    Private Sub JournalKey(ByVal szJournal As String, ByVal szKey As String)
+        Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl(szJournal), CustomJournal)
         m_objTill.OnUi(Sub()
                            Dim objRect As Rectangle = CType(GetType(CustomJournal).GetMethod("FooterKeyRects", NONPUBLIC).Invoke(objJournal, Nothing), IEnumerable).Cast(Of KeyValuePair(Of Object, Rectangle)) _
                                .First(Function(p) Not TypeOf p.Key Is String AndAlso CStr(p.Key.m_szText) = szKey).Value
