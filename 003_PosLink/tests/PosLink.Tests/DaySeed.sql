@@ -40,7 +40,7 @@ INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (1, 'Clerk 
 -- ePriceLevelChange 172 (DropDownValue1 the level, DropDownValue2 change method 1: this sale only), eRefund 193
 -- (DropDownValue1 eRefundMethod.eBackToStock 1).
 INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (12, 'Happy Hour', 172, 2, 1), (13, 'Refund', 193, 1, 0);
-INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (20, 'Split Bill', 228, 0, 1);
+INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (228, 'Split Bill', 228, 0, 1);
 -- The receipt printer (eNumCommsType.TCPIP 3, eNumPrinterModels.EpsonTMT88IV 31); its address is the test's.
 INSERT INTO Printers (PrinterNo, Description, CommsType, ModelNo, IPAddress, TimeOut, AttachedToECR) VALUES (1, 'Receipt', 3, 31, '127.0.0.1', 5, 1);
 -- Sales keyboard 1 (eKeyBoardType.MainKeyboard 0, eScreenMode.eNormal 1) with its PLU keys (enumKeyTypes.ePlu 1).
@@ -57,7 +57,7 @@ INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysD
   (14, 1, 2, 2, 1, 1, 53, 1, 'Cash'), (14, 1, 1, 3, 1, 1, 27, 8, 'Open Table'), (14, 1, 2, 3, 1, 1, 27, 9, 'Store'),
   (14, 1, 1, 4, 1, 1, 27, 10, 'PLU Entry'), (14, 1, 2, 4, 1, 1, 27, 11, 'Receipt On/Off'), (14, 1, 1, 5, 1, 1, 27, 12, 'Happy Hour'),
   (14, 1, 2, 5, 1, 1, 63, 1, '10% Off'), (14, 1, 1, 6, 1, 1, 27, 13, 'Refund'),
-  (14, 1, 2, 6, 1, 1, 27, 20, 'Split Bill');
+  (14, 1, 1, 7, 1, 1, 27, 228, 'Split Bill');
 -- The X and Z reports of this terminal (eNumViewTypes.CURRENT_only 1; eNumReports Sales 33, Plu 32, Cash 3) and
 -- their keys on reports keyboard 1 (enumKeyTypes.eBatchReports 54), with Print Report.
 INSERT INTO BatchReportsHead (ReportNo, Description, LevelNo, ZClearLevel, ViewType) VALUES (1, 'X Report', 1, 0, 1), (2, 'Z Report', 1, 1, 1);
