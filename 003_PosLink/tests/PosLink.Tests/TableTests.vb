@@ -40,6 +40,52 @@ Public Class TableTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SplitBillIsPaidABillAtATime()
+        Day.Keypad(m_objTill, "6")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Split Bill", 3000))
+        Day.Answer(m_objTill, "2", "Enter")
+        ' The table's lines stay on their bill beside a new, empty one: Tea goes over to it (all chosen, Coffee taken off), which is paid first.
+        Dim szFull As String = If(CType(WaitFor("Journal1"), CustomJournal).ItemCount > 0, "Journal1", "Journal0")
+        Dim szNew As String = If(szFull = "Journal1", "Journal0", "Journal1")
+        JournalKey(szFull, "Select All")
+        Day.TouchLine(m_objTill, 0, szFull)
+        Day.TouchLine(m_objTill, 9, szNew)
+        JournalKey(szNew, "Finalise")
+        Assert.StartsWith("Tea 1.80", Day.Journal(m_objTill))
+        Day.Keypad(m_objTill, "200")
+        Day.Press(m_objTill, "FunctionBar", "Cash")
+        Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
+        Assert.EndsWith("SUBTOTAL 2.50 = 2.50", Day.Journal(m_objTill))
+        Day.Keypad(m_objTill, "300")
+        Day.Press(m_objTill, "FunctionBar", "Cash")
+        Assert.EndsWith("CHANGE 0.50 = 0.50", Day.Journal(m_objTill))
+        Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+    End Sub
+
+    ''' <summary>A control of the till once it shows (up to 10 seconds).</summary>
+    Private Function WaitFor(ByVal szName As String) As Control
+        For iTry As Integer = 1 To 50
+            If m_objTill.Ctl(szName) IsNot Nothing Then Exit For
+            Thread.Sleep(200)
+        Next
+        Return m_objTill.Ctl(szName)
+    End Function
+
+    ''' <summary>Presses a key under a journal (a split bill's Finalise, Select All ...) as a click on it does.</summary>
+    Private Sub JournalKey(ByVal szJournal As String, ByVal szKey As String)
+        Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl(szJournal), CustomJournal)
+        m_objTill.OnUi(Sub()
+                           Dim objRect As Rectangle = CType(GetType(CustomJournal).GetMethod("FooterKeyRects", NONPUBLIC).Invoke(objJournal, Nothing), IEnumerable).Cast(Of KeyValuePair(Of Object, Rectangle)) _
+                               .First(Function(p) Not TypeOf p.Key Is String AndAlso CStr(p.Key.m_szText) = szKey).Value
+                           GetType(CustomJournal).GetMethod("OnMouseClick", NONPUBLIC).Invoke(objJournal, {New MouseEventArgs(MouseButtons.Left, 1, objRect.Left + 2, objRect.Top + 2, 0)})
+                       End Sub)
+    End Sub
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
