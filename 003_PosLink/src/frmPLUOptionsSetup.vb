@@ -431,7 +431,7 @@ Public Class frmPLUOptionsSetup
                     While m_objCondimentOptionsDet.EOF = False
                         Dim lRowNo As Long = m_objCondimentOptionsDet.LongValue("RowNo")
                         Dim lButtonNo As Long = m_objCondimentOptionsDet.LongValue("ButtonNo")
-                        If lButtonNo < ButtonOptionsList1.Cols Then
+                        If lButtonNo <= ButtonOptionsList1.Cols Then
                             Dim objOptionsRow As CustomControl.ButtonOptionsList.cButtonOptionsListSection.cButtonOptionsRow
                             If arrSortedIndex.ContainsKey(lRowNo) = True Then
                                 objOptionsRow = arrSortedIndex.Item(lRowNo)
