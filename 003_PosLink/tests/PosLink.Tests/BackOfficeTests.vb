@@ -3,7 +3,7 @@ Imports Mono.Data.Sqlite
 
 ''' <summary>
 ''' Job 10, the back office, by a clerk signed on (its number keyed, then the clerk logon function): the
-''' program backup and its restore into a new database, the database backup.
+''' program backup and its restore into a new database, the database backup; a sale in the sales file for head office.
 ''' </summary>
 <Collection("Till")>
 Public Class BackOfficeTests
@@ -89,5 +89,28 @@ Public Class BackOfficeTests
         Answer("OK")
         ClerkLogon(String.Empty)
         Assert.Equal(1L, PluRows(Directory.GetFiles(m_objTill.AppPath & "DatabaseBackup", "*.db").Single(), 2511))
+    End Sub
+
+    <Fact>
+    Public Sub SaleIsInTheSalesFileForHeadOffice()
+        Day.SignedOn(m_objTill)
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.PayCash(m_objTill, "180")
+        ' The sale's PLU row (report, terminal, PLU, modifier, price level, quantity, value ...) in a file the background
+        ' sales task writes to SalesDataToSend, which the sales posting sends to head office.
+        Dim szRow As String = String.Join(ChrW(31), CInt(cReportTotals.eNumReports.Plu), gblOptions.cThisECR.EcrNo, 102) & ChrW(31)
+        Dim dtStop As Date = Date.Now.AddSeconds(60)
+        Try
+            Do Until Directory.Exists(m_objTill.AppPath & "SalesDataToSend") AndAlso
+                Directory.GetFiles(m_objTill.AppPath & "SalesDataToSend", "*.txt").Any(Function(f) File.ReadAllLines(f).Any(Function(l) l.StartsWith(szRow) AndAlso l.Split(ChrW(31))(6) = "1.8"))
+                Assert.True(Date.Now < dtStop, "no sales file holds " & szRow.Replace(ChrW(31), "|"))
+                Thread.Sleep(500)
+            Loop
+        Finally
+            ' Clerk 1 off, then the back office's clerk on and off, as this class's other tests leave the till.
+            Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+            ClerkLogon(CStr(CLERK))
+            ClerkLogon(String.Empty)
+        End Try
     End Sub
 End Class

@@ -90,6 +90,10 @@ Public Class ProgrammingTests
                        End Sub)
         Click(objClerk, "btnOK")
         Assert.True(m_objTill.Closed(objClerk))
+        ' Saved from the program list, the list of clerks shows again: it is closed.
+        objSelect = m_objTill.Dialog(Of frmSelectProgram)()
+        m_objTill.OnUi(Sub() objSelect.Close())
+        Assert.True(m_objTill.Closed(objSelect))
         Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
 
         Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
