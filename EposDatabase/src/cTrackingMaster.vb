@@ -41,11 +41,11 @@ Public Class cTrackingMaster
         If bInLocationOnly Then szSql &= " AND Location = @p4"
         If iSuspended <> -1 Then szSql &= " AND SaleSuspend = @p6"
         If lLockedToClerk <> -1 Then szSql &= " AND LockedToClerk = @p5"
-        If lPickupClerk <> -1 Then szSql &= " AND ClerkForNextPickup = @p7"
+        If lPickupClerk > 0 Then szSql &= " AND ClerkForNextPickup IN (0, @p7)"
         Return Query(szSql & " ORDER BY TimeCreated", Not bReadWrite, CInt(eType), lOffset, bTraining, lBillNo, lLocation, lLockedToClerk, iSuspended, lPickupClerk)
     End Function
 
-    ' The tracks of a kind and number waiting for a clerk to pick them up (suspended sales when asked).
+    ' The tracks of a kind and number that a clerk may pick up: held for no clerk or for lClerk (any, lClerk 0); suspended sales when asked.
     Public Function FindTrackWithClerkPickup(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long,
                                              ByVal lBillNo As Long, ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean, ByVal bSaleSuspended As Boolean,
                                              ByVal bTraining As Boolean, ByVal bInLocationOnly As Boolean, ByVal bAllowMixing As Boolean, ByVal lClerk As Long) As cFindTrackResult

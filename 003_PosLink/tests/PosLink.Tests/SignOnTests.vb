@@ -26,4 +26,16 @@ Public Class SignOnTests
             Assert.True(m_objTill.Ctl(szControl).Visible, szControl)
         Next
     End Sub
+
+    <Fact>
+    Public Sub TheSaleLeftAtSignOffComesBackAtSignOn()
+        Day.SignedOn(m_objTill)
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        Day.Menu(m_objTill, eNumMainMenuOptions.eSalesMode)
+        Day.Keypad(m_objTill, "1")
+        Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        Assert.StartsWith("Tea 1.80; Stored By Alice", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, "200")
+    End Sub
 End Class
