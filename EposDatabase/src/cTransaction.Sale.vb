@@ -432,10 +432,10 @@ Partial Public Class cTransaction
         Return Lines.Where(Function(o) Not o.HiddenOnJournal AndAlso (bCorrectedToo OrElse Not o.ErrorCorrected)).Count
     End Function
 
-    ' Lines of every bill.
+    ' Items of every bill (the lines sold, not the markers and messages kept beside them).
     Public ReadOnly Property AllTransItemsCount As Long
         Get
-            Return AllLines.Count
+            Return AllLines.Count(Function(o) o.LineType = cTransItem.eLineTypes.eItem)
         End Get
     End Property
 

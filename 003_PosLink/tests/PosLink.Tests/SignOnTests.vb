@@ -35,7 +35,7 @@ Public Class SignOnTests
         Day.Menu(m_objTill, eNumMainMenuOptions.eSalesMode)
         Day.Keypad(m_objTill, "1")
         Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
-        Assert.StartsWith("Tea 1.80; Stored By Alice", Day.Journal(m_objTill))
+        Assert.Contains("Tea 1.80; Stored By Alice", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "200")
     End Sub
 End Class

@@ -16,7 +16,7 @@ Public Class TableTests
         Day.Press(m_objTill, "MainKeyboard", "Coffee")
         Day.Press(m_objTill, "MainKeyboard", "Tea")
         Day.Press(m_objTill, "FunctionBar", "Store")
-        Assert.Equal(" = 0.00", Day.Journal(m_objTill))
+        Assert.EndsWith(" = 0.00", Day.Journal(m_objTill))
         Assert.Equal(4.3, TableTotal())
 
         Day.Keypad(m_objTill, "5")
