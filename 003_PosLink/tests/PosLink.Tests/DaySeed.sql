@@ -72,3 +72,15 @@ INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, Pri
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (2, 1, 1, 1, 1, 1, 1, 102, 'Bar Tea');
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (208, 'Area Keyboard', 208);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 2, 6, 1, 1, 27, 208, 'Area Keyboard');
+-- A gift voucher media, a plain tender (eNumMediaTypes.Cheque 19: a media of no outside system is taken as Cash, Cheque or
+-- API media), and the receipt vouchers as the voucher design screen saves them:
+-- voucher 1 pays 5.00 on it (VoucherType eVoucherPayment 2, its media as LinkedAdjustment; ExpireType ToDate 0),
+-- voucher 2 the same but expired. Its key Redeem Voucher (eRedeemReceiptVoucher 191, numbered as its type) at (2,7).
+INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (2, 'Gift Voucher', 19, 0);
+INSERT INTO ReceiptVoucherHead (VoucherNo, Description, ExpireDate, Expiredays, Enabled, LinkedAdjustment, SubTotalMin, RunFromDate, RunToDate,
+  BasketGroup, IssueQtyPerBasketUsed, MaxVouchersPerLocation, IssueMaxSpend, IssueOnTransactionCount, VoucherMethod, ExpireType, VoucherType,
+  OffsetValue, IssueType, TimesAllowed, TimesAllowedRule, VoucherCode, BarCodeType) VALUES
+  (1, 'Voucher 5.00', '2099-12-31 00:00:00', 0, 1, 2, 0, '2020-01-01 00:00:00', '2099-12-31 00:00:00', 0, 0, 0, 0, 0, 0, 0, 2, 5, 0, 0, 0, '', 0),
+  (2, 'Old Voucher', '2020-12-31 00:00:00', 0, 1, 2, 0, '2020-01-01 00:00:00', '2020-12-31 00:00:00', 0, 0, 0, 0, 0, 0, 0, 2, 5, 0, 0, 0, '', 0);
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (191, 'Redeem Voucher', 191);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 2, 7, 1, 1, 27, 191, 'Redeem Voucher');
