@@ -306,8 +306,11 @@ Public Class CustomJournal
         End If
     End Sub
 
+    ''' <summary>Empties the lines; the total shown is a subtotal again (not the change or short of the sale before).</summary>
     Public Sub ClearItems()
         m_arrItems.Clear()
+        SubTotalAsChange = False
+        SubTotalIsShortMedia = False
         m_objLastSelected = Nothing
         m_iTopIndex = 0
         SafeInvalidate(False)

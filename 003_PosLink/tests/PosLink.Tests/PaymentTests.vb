@@ -18,6 +18,10 @@ Public Class PaymentTests
         Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Cash 20.00; CHANGE 15.70 = 15.70", Day.Journal(m_objTill))
         ' Drawer 1's serial port is opened to fire it; no drawer (nor port) is there.
         Assert.Contains("cCashDrawer2.OpenDrawerSerial Failed To Open COM1", File.ReadAllText(szPortLog).Substring(iLogLength))
+        ' The next sale's first line takes the change off the journal: its total is a subtotal again.
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.False(CType(m_objTill.Ctl("CustomJournal1"), CustomJournal).SubTotalAsChange)
+        Day.PayCash(m_objTill, "200")
     End Sub
 
     <Fact>
