@@ -91,25 +91,29 @@ Public Class BackOfficeTests
         Assert.Equal(1L, PluRows(Directory.GetFiles(m_objTill.AppPath & "DatabaseBackup", "*.db").Single(), 2511))
     End Sub
 
+    ''' <summary>A key of that type and offset pressed on the main keyboard.</summary>
+    Private Sub PressKey(ByVal eType As KeyboardControl.cButton.enumKeyTypes, ByVal lOffset As Long)
+        m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = eType, .KeyOffset = lOffset}, 3000)
+    End Sub
+
     <Fact>
     Public Sub SaleIsInTheSalesFileForHeadOffice()
-        Day.SignedOn(m_objTill)
-        Day.Press(m_objTill, "MainKeyboard", "Tea")
-        Day.PayCash(m_objTill, "180")
-        ' The sale's PLU row (report, terminal, PLU, modifier, price level, quantity, value ...) in a file the background
-        ' sales task writes to SalesDataToSend, which the sales posting sends to head office.
-        Dim szRow As String = String.Join(ChrW(31), CInt(cReportTotals.eNumReports.Plu), gblOptions.cThisECR.EcrNo, 102) & ChrW(31)
-        Dim dtStop As Date = Date.Now.AddSeconds(60)
+        Day.Seed(m_objTill)
+        ClerkLogon(CStr(CLERK))
         Try
+            PressKey(KeyboardControl.cButton.enumKeyTypes.PLU, 102)
+            m_objTill.OnUi(Sub() CType(m_objTill.Ctl("NumericKeyboard"), KeyboardControl).HandleChar("180"))
+            PressKey(KeyboardControl.cButton.enumKeyTypes.Media, 1)
+            ' The sale's PLU row (report, terminal, PLU, modifier, price level, quantity, value ...) in a file the background
+            ' sales task writes to SalesDataToSend, which the sales posting sends to head office.
+            Dim szRow As String = String.Join(ChrW(31), CInt(cReportTotals.eNumReports.Plu), gblOptions.cThisECR.EcrNo, 102) & ChrW(31)
+            Dim dtStop As Date = Date.Now.AddSeconds(60)
             Do Until Directory.Exists(m_objTill.AppPath & "SalesDataToSend") AndAlso
                 Directory.GetFiles(m_objTill.AppPath & "SalesDataToSend", "*.txt").Any(Function(f) File.ReadAllLines(f).Any(Function(l) l.StartsWith(szRow) AndAlso l.Split(ChrW(31))(6) = "1.8"))
                 Assert.True(Date.Now < dtStop, "no sales file holds " & szRow.Replace(ChrW(31), "|"))
                 Thread.Sleep(500)
             Loop
         Finally
-            ' Clerk 1 off, then the back office's clerk on and off, as this class's other tests leave the till.
-            Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
-            ClerkLogon(CStr(CLERK))
             ClerkLogon(String.Empty)
         End Try
     End Sub
