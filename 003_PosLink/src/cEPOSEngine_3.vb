@@ -155,6 +155,9 @@ Partial Public Class cEposEngine
         m_objButtonOptionsListControl = objButtonOptionsListControl
         ' Created after the controls are stored, and it is handed this engine.
         m_objFunctionEngine = New cFunctionEngine(objBase, szAppPath, Me)
+        ' A document printed on a thread that fails goes to the printer errors watcher, which asks the user.
+        m_objPrinterErrors = New cPrinterErrors
+        m_objPrinterErrors.StartWatcher(objBase, Threading.ThreadPriority.BelowNormal, szAppPath)
 
         ' The new menu grid is optional. When it is supplied it shows no title bar and uses a 4
         ' pixel key gap.

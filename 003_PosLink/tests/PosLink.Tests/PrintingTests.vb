@@ -1,4 +1,7 @@
-''' <summary>Job 7, printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port.</summary>
+''' <summary>
+''' Job 7, printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
+''' does not answer is reported, and the sale is stored all the same.
+''' </summary>
 <Collection("Till")>
 Public Class PrintingTests
     Private ReadOnly m_objTill As TillFixture
@@ -26,4 +29,49 @@ Public Class PrintingTests
             Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
         End Try
     End Sub
+
+    <Fact>
+    Public Sub APrinterThatDoesNotAnswerIsReportedAndTheSaleIsStoredAndTheTillGoesOn()
+        ' A loopback address where nothing listens on the printing port: the printer's connection is refused.
+        Dim szDead As String
+        Do
+            szDead = "127.25." & New Random().Next(1, 255) & ".1"
+            Dim objProbe As New Net.Sockets.TcpListener(Net.IPAddress.Parse(szDead), 9100)
+            Try
+                objProbe.Start()
+                objProbe.Stop()
+                Exit Do
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
+        Dim szAddress As String = PrinterAddress(szDead)
+        If Not m_objTill.Engine.RecieptOn Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Dim iStored As Integer = Directory.GetFiles(m_objTill.AppPath & "TodaysTransactions").Length
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.PayCash(m_objTill, "180")
+            Assert.Equal(iStored + 1, Directory.GetFiles(m_objTill.AppPath & "TodaysTransactions").Length)
+            ' The printer is reported (Cancel drops the receipt) and the next sale rings.
+            Assert.Equal("Failed To Connect To: " & szDead, Day.Answer(m_objTill, "Cancel"))
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Assert.Equal("Cake 3.20 = 3.20", Day.Journal(m_objTill))
+        Finally
+            PrinterAddress(szAddress)
+            Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        End Try
+        Day.PayCash(m_objTill, "320")
+    End Sub
+
+    ''' <summary>Points the receipt printer's record at szAddress; the address it had.</summary>
+    Private Shared Function PrinterAddress(ByVal szAddress As String) As String
+        Dim objPrinters As New cPrinters
+        Assert.True(objPrinters.Open("SELECT * FROM Printers WHERE PrinterNo=@p0", False, 1))
+        Dim szWas As String = objPrinters.StringValue("IPAddress")
+        objPrinters.Edit()
+        objPrinters.SetFields("IPAddress", szAddress)
+        Assert.True(objPrinters.Update())
+        objPrinters.Close()
+        objPrinters.RemoveCacheRec(Nothing)
+        Return szWas
+    End Function
 End Class
