@@ -84,3 +84,7 @@ INSERT INTO ReceiptVoucherHead (VoucherNo, Description, ExpireDate, Expiredays, 
   (2, 'Old Voucher', '2020-12-31 00:00:00', 0, 1, 2, 0, '2020-01-01 00:00:00', '2020-12-31 00:00:00', 0, 0, 0, 0, 0, 0, 0, 2, 5, 0, 0, 0, '', 0);
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (191, 'Redeem Voucher', 191);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 2, 7, 1, 1, 27, 191, 'Redeem Voucher');
+-- Every key as the keyboard setup screens save one (KeyColour and TextColour as ARGB, its font): steel blue, white text, Arial 10.
+UPDATE KeyboardDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
+UPDATE FunctionBarDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
+UPDATE ReportsKeybDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
