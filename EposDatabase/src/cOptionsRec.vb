@@ -206,10 +206,13 @@ Public Class cOptionsRec
         End If
     End Function
 
-    ''' <summary>A column's value as the type of the option, Nothing when the column is empty.</summary>
+    ''' <summary>
+    ''' A column's value as the type of the option, Nothing when the column is empty; a colour of 0 (a
+    ''' colour column's default, where the row was added without it) is empty too, not a transparent colour.
+    ''' </summary>
     Private Shared Function FromColumn(ByVal objValue As Object, ByVal objType As Type) As Object
         If objValue Is Nothing OrElse IsDBNull(objValue) Then Return Nothing
-        If objType Is GetType(Color) Then Return Color.FromArgb(CInt(objValue))
+        If objType Is GetType(Color) Then Return If(CInt(objValue) = 0, Nothing, CObj(Color.FromArgb(CInt(objValue))))
         If objType.IsEnum Then Return [Enum].ToObject(objType, CLng(objValue))
         If objType Is GetType(Boolean) Then Return CLng(objValue) <> 0
         Return Convert.ChangeType(objValue, objType, Globalization.CultureInfo.InvariantCulture)

@@ -28,6 +28,29 @@ Public Class TableTests
     End Sub
 
     <Fact>
+    Public Sub OpenTableWithNoNumberAsksForIt()
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Dim szSale As String = Day.Journal(m_objTill)
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Open Table", 3000))
+        Dim objEntry As frmTableEntry = m_objTill.Dialog(Of frmTableEntry)()
+        Dim objCancel As Control = objEntry.Controls.Find("btnExit", True)(0)
+        m_objTill.OnUi(Sub() objCancel.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objCancel, {EventArgs.Empty}))
+        Assert.True(m_objTill.Closed(objEntry))
+        Assert.Equal(szSale, Day.Journal(m_objTill))
+        Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+        Day.PayCash(m_objTill, String.Empty)
+
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Open Table", 3000))
+        objEntry = m_objTill.Dialog(Of frmTableEntry)()
+        Day.Answer(m_objTill, "5", "Enter")
+        Assert.True(m_objTill.Closed(objEntry))
+        Assert.Equal(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+        Assert.Equal(5L, gblOptions.objCurrentTransaction.Offset)
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    <Fact>
     Public Sub SeatingAreaKeyLoadsTheAreasKeyboard()
         Dim iArea As Integer = gblOptions.objCurrentTransaction.SeatingArea
         gblOptions.objCurrentTransaction.SeatingArea = 1
