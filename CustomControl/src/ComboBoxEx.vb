@@ -70,9 +70,15 @@ Public Class ComboBoxEx
             If objItem Is Nothing Then Continue For
             Dim objValue As Object = If(bData2, objItem.ItemData2, objItem.ItemData)
             If objValue Is Nothing AndAlso objData Is Nothing Then Return iLoop
-            If objValue IsNot Nothing AndAlso objData IsNot Nothing AndAlso objValue.ToString() = objData.ToString() Then Return iLoop
+            If objValue IsNot Nothing AndAlso objData IsNot Nothing AndAlso DataText(objValue) = DataText(objData) Then Return iLoop
         Next
         Return -1
+    End Function
+
+    ''' <summary>An item value as it is compared: an enum value as its number, so it meets the number read back from a table.</summary>
+    Private Shared Function DataText(ByVal objData As Object) As String
+        If TypeOf objData Is [Enum] Then Return Convert.ToInt64(objData).ToString()
+        Return objData.ToString()
     End Function
 
     Public Sub SelectFirstItem()

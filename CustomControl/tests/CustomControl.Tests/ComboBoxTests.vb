@@ -13,6 +13,21 @@ Public Class ComboBoxTests
         End Using
     End Sub
 
+    ' A list of enum values meets the number read back from a table, and a list of numbers meets an enum value.
+    <Fact>
+    Public Sub EnumValueAndItsNumberSelectTheSameItem()
+        Using objCombo As New ComboBoxEx2
+            objCombo.Items.Add(New ComboBoxExItem("Monday", DayOfWeek.Monday))
+            objCombo.Items.Add(New ComboBoxExItem("Tuesday", DayOfWeek.Tuesday))
+            objCombo.SelectedItemData = 2L
+            Assert.Equal(DayOfWeek.Tuesday, objCombo.SelectedItemData)
+            objCombo.Items.Clear()
+            objCombo.Items.Add(New ComboBoxExItem("One", 1))
+            objCombo.SelectedItemData = DayOfWeek.Monday
+            Assert.Equal(0, objCombo.SelectedIndex)
+        End Using
+    End Sub
+
     ' A key's font set by name stays chosen, so that saving the key keeps its font.
     <Fact>
     Public Sub FontSetByNameIsSelected()
