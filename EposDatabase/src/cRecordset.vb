@@ -682,6 +682,7 @@ Public Class cRecordset
                     Next
                 End If
             End SyncLock
+            TableWritten(szTable)
             m_colPending = Nothing
             m_bAdding = False
             Return True
@@ -748,8 +749,27 @@ Public Class cRecordset
 
     ''' <summary>Deletes the table's rows that match szWhere (all when empty).</summary>
     Public Function DeleteALL(Optional ByVal szWhere As String = "") As Boolean
-        Return Execute("DELETE FROM " & WriteTable & WhereClause(szWhere))
+        Dim bOK As Boolean = Execute("DELETE FROM " & WriteTable & WhereClause(szWhere))
+        TableWritten(WriteTable)
+        Return bOK
     End Function
+
+    Private Shared ReadOnly m_colTableWrites As New Dictionary(Of String, Long)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>How many times rows of the table have been written (Update, DeleteALL): a table cache reads its rows again when this moves on.</summary>
+    Public Shared Function TableWrites(ByVal szTable As String) As Long
+        Dim lWrites As Long
+        SyncLock m_colTableWrites
+            m_colTableWrites.TryGetValue(szTable, lWrites)
+        End SyncLock
+        Return lWrites
+    End Function
+
+    Private Shared Sub TableWritten(ByVal szTable As String)
+        SyncLock m_colTableWrites
+            m_colTableWrites(szTable) = TableWrites(szTable) + 1
+        End SyncLock
+    End Sub
 
     ''' <summary>Runs SQL that returns no rows; False, with the error kept (and logged when bLogError), when it fails.</summary>
     Public Function Execute(ByVal szSql As String, Optional ByVal bLogError As Boolean = False) As Boolean

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' The rows of one table held in memory as records, by key: read in full on first use and read again
-''' after Clear (a table's RemoveCacheRec) marks them changed. A table class keeps one, shared by all
-''' its recordsets. Numeric keys are kept as Long, so a key passed as text finds the same record.
+''' after Clear (a table's RemoveCacheRec) marks them changed, or after a recordset has written rows of the
+''' table (a programming screen's save), so a row saved is served as it was saved. A table class keeps one,
+''' shared by all its recordsets. Numeric keys are kept as Long, so a key passed as text finds the same record.
 ''' </summary>
 Public Class cTableCache(Of TRec As New)
 
@@ -10,6 +11,8 @@ Public Class cTableCache(Of TRec As New)
     Private ReadOnly m_fnRead As Action(Of TRec, cRecordset)
     Private ReadOnly m_bTextKey As Boolean
     Private m_colRecs As SortedList
+    Private m_szTable As String = String.Empty
+    Private m_lTableWrites As Long
 
     ''' <param name="fnTable">A new recordset of the table.</param>
     ''' <param name="fnKey">The key of a record read.</param>
@@ -31,6 +34,8 @@ Public Class cTableCache(Of TRec As New)
     Public Function Load() As SortedList
         Dim colRecs As New SortedList
         Dim objRs As cRecordset = m_fnTable()
+        m_szTable = objRs.TableName
+        m_lTableWrites = cRecordset.TableWrites(m_szTable)
         If objRs.Find(String.Empty, True) Then
             Do While Not objRs.EOF
                 Dim objRec As New TRec
@@ -48,7 +53,7 @@ Public Class cTableCache(Of TRec As New)
     Public ReadOnly Property Items() As SortedList
         Get
             Dim colRecs As SortedList = m_colRecs
-            If colRecs Is Nothing Then colRecs = Load()
+            If colRecs Is Nothing OrElse cRecordset.TableWrites(m_szTable) <> m_lTableWrites Then colRecs = Load()
             Return colRecs
         End Get
     End Property

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings; a
-''' clerk added on its screen signs on; a key set on its keyboard's edit screen does what it was set to.
+''' clerk added on its screen signs on; a key set on its keyboard's edit screen does what it was set to; a media saved on its
+''' screen pays at once.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -35,6 +36,34 @@ Public Class ProgrammingTests
                 End Using
             End Sub, 10000)
         Assert.True(bClosed)
+    End Sub
+
+    <Fact>
+    Public Sub MediaSavedOnItsScreenPaysAtOnce()
+        ' The medias are cached (as the first payment leaves them) before media 3 is saved.
+        Assert.Null(New cMedia().FindCache(3))
+        Try
+            Assert.True(m_objTill.OnUi(
+                Sub()
+                    Using objScreen As New frmMedias
+                        objScreen.LoadRecord(3, String.Empty)
+                        objScreen.Controls.Find("txtDescription", True).First().Text = "Cheque"
+                        CType(objScreen.Controls.Find("comMediaType", True).First(), ComboBoxEx).SelectedItemData = cMediaRec.eNumMediaTypes.Cheque
+                        objScreen.CloseDialog()
+                    End Using
+                End Sub, 10000))
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.MEDIALOOK, .KeyOffset = 3})
+            Assert.Equal("Coffee 2.50; SUBTOTAL 2.50; Cheque 2.50 = 0.00", Day.Journal(m_objTill))
+        Finally
+            m_objTill.OnUi(Sub()
+                               Using objScreen As New frmMedias
+                                   objScreen.LoadRecord(3, String.Empty)
+                                   objScreen.DeleteRecord()
+                               End Using
+                           End Sub)
+        End Try
     End Sub
 
     Private Const NONPUBLIC As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
