@@ -5,13 +5,13 @@ Imports EposComms
 Partial Public Class cPrintDocument
 
     ''' <summary>
-    ''' How Print sends a document when a caller names it instead of a number of tries:
-    ''' DoNotPrint sends nothing, PrintOnThread_NoQuery prints on a thread and leaves a failure
-    ''' unreported.
+    ''' How Print sends a document when a caller names it instead of a number of tries (the two
+    ''' values are below any count): PrintOnThread_NoQuery prints on a thread and leaves a failure
+    ''' unreported; DoNotPrint does not print on a thread, the document is sent at once, once.
     ''' </summary>
     Public Enum eHowToPrint
         PrintOnThread_NoQuery = -1
-        DoNotPrint = 0
+        DoNotPrint = -2
     End Enum
 
 #Region "Properties"
@@ -72,7 +72,8 @@ Partial Public Class cPrintDocument
 
 #Region "Print"
     ''' <summary>
-    ''' Sends the document to printer PrinterNo, trying iTrys times (or as an eHowToPrint says).
+    ''' Sends the document to printer PrinterNo, trying iTrys times, at least once (or as an
+    ''' eHowToPrint says).
     ''' When it fails and bAllowBackup is set, the printer's backup (the receipt printer or its
     ''' own backup printer) takes it, PrinterNo and RedirectMethodUsed then naming it. szError
     ''' gets LastError.
@@ -80,7 +81,6 @@ Partial Public Class cPrintDocument
     Public Function Print(ByVal szAppPath As String, ByVal objThisEcr As cECRRec, Optional ByVal bAllowBackup As Boolean = True,
                           Optional ByRef szError As String = "", Optional ByVal iTrys As Integer = 1) As Boolean
         If iTrys = eHowToPrint.PrintOnThread_NoQuery Then Return StartPrintThread(szAppPath, objThisEcr, False)
-        If iTrys = eHowToPrint.DoNotPrint Then Return False
 
         Dim objPrinterRec As cPrintersRec = New cPrinters().FindCache(CInt(m_lPrinterNo))
         If objPrinterRec Is Nothing Then
@@ -90,7 +90,7 @@ Partial Public Class cPrintDocument
         End If
 
         Dim bPrinted As Boolean = False
-        For iTry As Integer = 1 To iTrys
+        For iTry As Integer = 1 To Math.Max(iTrys, 1)
             bPrinted = Print(szAppPath, objThisEcr, objPrinterRec, bAllowBackup)
             If bPrinted Then Exit For
         Next

@@ -175,8 +175,11 @@ Partial Public Class cPrinting
                     If DeviceEnabled(objThisEcr, cKPKVOptions.ePrinterRecType.KP, iKPNo) Then
                         If objTransItem.WantKPSend(iKPNo) Then
                             ' Marked sent as soon as an enabled KP wants the item, even when no
-                            ' document can be created for that KP.
+                            ' document can be created for that KP; what the KP then holds is
+                            ' recorded, so the next ticket leaves the line out until it changes (a
+                            ' local copy, sent before the KPs' own send, is not recorded).
                             objTransItem.SentToKPKV = True
+                            If enumLocalOptions <> eKPLocalSendOptions.eSendToKPSLocal Then objTransItem.SetLastSentKPQty(iKPNo, If(objTransItem.ErrorCorrected, -objTransItem.KPSendQty, objTransItem.KPSendQty))
                             objPrinter = Nothing
                             If Not colPrinterDocRec.Contains(iKPNo.ToString) Then
                                 bOK = True

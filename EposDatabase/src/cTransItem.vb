@@ -316,9 +316,11 @@ Public Class cTransItem
         End Get
     End Property
 
+    ' A kitchen printer wants the line while it does not hold it as it stands (SetLastSentKPQty
+    ' records what a send gave it).
     Public Property WantKPSend(ByVal iSlot As Integer) As Boolean
         Get
-            Return m_arrWantKPSend(iSlot)
+            Return m_arrWantKPSend(iSlot) AndAlso m_arrLastSentKPQty(iSlot) <> SentQty
         End Get
         Set(ByVal value As Boolean)
             m_arrWantKPSend(iSlot) = value
