@@ -1095,10 +1095,6 @@ Public Class cRecordset
         End Try
         objResult.arrClasses = New ArrayList
         Dim objTable As New System.Text.RegularExpressions.Regex("^\s*(?:DELETE\s+FROM|INSERT(?:\s+OR\s+\w+)?\s+INTO|UPDATE)\s+(\w+)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-        If objProgress IsNot Nothing Then
-            objProgress.Minimum = 0
-            objProgress.Maximum = Math.Max(arrLines.Length, 1)
-        End If
         Dim objTrans As System.Data.Common.DbTransaction = Nothing
         If bOneTransaction Then
             SyncLock m_objDbLock
@@ -1119,7 +1115,7 @@ Public Class cRecordset
                 objResult.szLastErr = m_objLastError.Description
                 If bLogErrors Then cLog.Log(AppPath, cLog.eLogType.GlobalError, "Terminal " & objThisEcr.EcrNo & " " & szFile & ": " & m_objLastError.Description & " " & szLine)
             End If
-            If objProgress IsNot Nothing Then objProgress.Value = Math.Min(iLine + 1, objProgress.Maximum)
+            ShowProgress(objProgress, iLine + 1, arrLines.Length)
         Next
         If objTrans IsNot Nothing Then
             SyncLock m_objDbLock
@@ -1128,6 +1124,18 @@ Public Class cRecordset
         End If
         Return objResult
     End Function
+
+    ''' <summary>Shows iValue of iMaximum on the bar, on the thread that owns it (a restore reads its dump on another).</summary>
+    Private Shared Sub ShowProgress(ByVal objProgress As ProgressBar, ByVal iValue As Integer, ByVal iMaximum As Integer)
+        If objProgress Is Nothing Then Return
+        If objProgress.InvokeRequired Then
+            objProgress.BeginInvoke(New Action(Of ProgressBar, Integer, Integer)(AddressOf ShowProgress), objProgress, iValue, iMaximum)
+        Else
+            objProgress.Minimum = 0
+            objProgress.Maximum = Math.Max(iMaximum, 1)
+            objProgress.Value = Math.Min(iValue, objProgress.Maximum)
+        End If
+    End Sub
 
     ''' <summary>Creates a table a dump writes to, or adds the columns it lacks, through the type in arrTypes whose table it is.</summary>
     Private Shared Sub PrepareTable(ByVal szTable As String, ByVal arrTypes As ArrayList)

@@ -131,7 +131,14 @@ Partial Public Class cUtilities
         If DirectoryExists(szFolder) = False Then Return arrRet
         If String.IsNullOrEmpty(szPattern) Then szPattern = "*.*"
         Try
-            Dim arrInfo As New List(Of FileInfo)(New DirectoryInfo(szFolder).GetFiles(szPattern))
+            ' The pattern's name part matches names whatever their case, as on Windows ("*.sql" finds "Daily.SQL").
+            Dim iName As Integer = szPattern.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1
+            Dim szName As String = szPattern.Substring(iName).ToLowerInvariant()
+            If szName = "*.*" Then szName = "*"
+            Dim arrInfo As New List(Of FileInfo)
+            For Each objInfo As FileInfo In New DirectoryInfo(szFolder).GetFiles(szPattern.Substring(0, iName) & "*")
+                If objInfo.Name.ToLowerInvariant() Like szName Then arrInfo.Add(objInfo)
+            Next
             Select Case eOrder
                 Case clsCompareFileInfo.eSortOrder.AgeOldestToNewest, clsCompareFileInfo.eSortOrder.DateAsc, clsCompareFileInfo.eSortOrder.eDate,
                      clsCompareFileInfo.eSortOrder.eDateAscendingFirst, clsCompareFileInfo.eSortOrder.eLastWriteAsc,

@@ -55,7 +55,9 @@ Public Class BackOfficeTests
 
     <Fact>
     Public Sub ProgramBackupRestoresIntoANewDatabase()
+        Day.Seed(m_objTill)
         AddPlu(2510)
+        m_objTill.AddFunction(cFunctions.FunctionKey.eRestoreProgram)
         ClerkLogon(CStr(CLERK))
         Dim objTerminal As New cTerminalConfig
         objTerminal.SaveEcrRec(gblOptions.cThisECR)
@@ -63,20 +65,35 @@ Public Class BackOfficeTests
         PressFunction(cFunctions.FunctionKey.eBackupProgram)
         Answer("OK")
         Answer("OK")
-        ClerkLogon(String.Empty)
-        Dim szBackup As String = Directory.GetFiles(m_objTill.AppPath & "ProgramBackup", "*.SQL").OrderBy(Function(f) File.GetLastWriteTime(f)).Last()
+        Dim szBackup As String = Path.GetFileName(Directory.GetFiles(m_objTill.AppPath & "ProgramBackup", "*.SQL").OrderBy(Function(f) File.GetLastWriteTime(f)).Last())
 
         Dim szDatabase As String = cRecordset.DatabaseName
         cRecordset.CloseDatabase(False, m_objTill.AppPath)
         cRecordset.DatabaseName = "Restored"
         Try
             Assert.Null(New cPlu().FindCache(2510))
-            Assert.True(m_objTill.OnUi(Sub() m_objTill.Engine.RestoreProgram(szBackup, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, New PosLinkKeyEventArgs), 60000))
+            ' The restore screen lists the backups; the one just made is chosen with the list's OK (Enter).
+            PressFunction(cFunctions.FunctionKey.eRestoreProgram)
+            Dim objRestore As frmRestoreProgram = m_objTill.Dialog(Of frmRestoreProgram)()
+            Dim objList As RoundedListview = CType(objRestore.Controls.Find("lstFiles", True)(0), RoundedListview)
+            Dim objItem As RoundedListview.RoundedListViewItem = Nothing
+            m_objTill.OnUi(Sub()
+                               objItem = objList.GetItems().Cast(Of RoundedListview.RoundedListViewItem).FirstOrDefault(Function(i) Path.GetFileName(CStr(i.ItemData)) = szBackup)
+                               If objItem Is Nothing Then Return
+                               objList.SelectItemFromItem(objItem)
+                               GetType(RoundedListview).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objList, {New KeyEventArgs(Keys.Enter)})
+                           End Sub)
+            Assert.True(objItem IsNot Nothing, szBackup & " is not listed")
+            Assert.True(m_objTill.Closed(objRestore, 120000))
             Assert.True(File.Exists(m_objTill.AppPath & "Restored.db"))
             Assert.NotNull(New cPlu().FindCache(2510))
+            Assert.NotNull(New cClerk().FindClerkBySignOnCode(CLERK))
+            ' The condiment keyboard that Latte's trigger list opens.
+            Assert.NotNull(New cKeyboardHead().FindCache(cKeyboardHeadRec.eKeyBoardType.CONDIMENTKYBD_1, 20))
         Finally
             cRecordset.CloseDatabase(False, m_objTill.AppPath)
             cRecordset.DatabaseName = szDatabase
+            ClerkLogon(String.Empty)
         End Try
     End Sub
 
