@@ -518,7 +518,7 @@ Partial Public Class cEposEngine
     ''' reported as a new install. The terminal configuration screen is shown when asked for, or
     ''' for a new install, and a cancel there is reported.
     ''' </summary>
-    Private Function InitConfiguration(ByVal bShowConfigScreen As Boolean, ByVal bReadTerminal As Boolean, ByRef objCurrentClerk As cClerkRec, ByVal bNewInstall As Boolean) As cInitConfigurationResult
+    Friend Function InitConfiguration(ByVal bShowConfigScreen As Boolean, ByVal bReadTerminal As Boolean, ByRef objCurrentClerk As cClerkRec, ByVal bNewInstall As Boolean) As cInitConfigurationResult
         Dim objResult As New cInitConfigurationResult
         objResult.m_bResult = True
         objResult.m_bNewInstall = bNewInstall

@@ -451,7 +451,7 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' After the clerk confirms, clears the sales totals the reports are built from.
     ''' </summary>
-    Private Function ClearAllSalesData_Function(ByVal objRec As EposDatabase.cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal objThisEcr As EposDatabase.cECRRec) As KEYRETURN_STRUCT
+    Friend Function ClearAllSalesData_Function(ByVal objRec As EposDatabase.cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal objThisEcr As EposDatabase.cECRRec) As KEYRETURN_STRUCT
         Dim RetStruct As New KEYRETURN_STRUCT
         RetStruct.szJournalText = String.Empty
         RetStruct.szText = String.Empty
@@ -476,7 +476,7 @@ Partial Public Class cEposEngine
     ''' After the clerk confirms, clears every open track (tables, tabs and clerk bills) on the
     ''' tracking master.
     ''' </summary>
-    Private Function ClearAllTracks(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByRef objCurrentClerk As EposDatabase.cClerkRec,
+    Friend Function ClearAllTracks(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByRef objCurrentClerk As EposDatabase.cClerkRec,
                                     ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean,
                                     ByRef objRearDisplay As EposDatabase.cRearDisplay, ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, ByRef objCCTVDevice As EposDatabase.cCCTVDevice,
                                     ByVal objThisEcr As EposDatabase.cECRRec) As KEYRETURN_STRUCT

@@ -376,10 +376,10 @@ Partial Public Class cEposEngine
     End Function
 
     ''' <summary>
-    ''' Removes all items from objTrans and closes it as a void. arrItemsToRemove is replaced with
-    ''' the list of items the void removed.
+    ''' Removes all items from objTrans and closes it as a void; objTrans comes back as the clerk's
+    ''' next sale. arrItemsToRemove is replaced with the list of items the void removed.
     ''' </summary>
-    Private Function VoidTransProc(ByVal objTrans As EposDatabase.cTransaction, _
+    Private Function VoidTransProc(ByRef objTrans As EposDatabase.cTransaction, _
                                    ByVal bPrintVoidTransactionReceipt As Boolean, _
                                    ByVal bUpdateKvStatus As Boolean, _
                                    ByVal bUnattended As Boolean, _

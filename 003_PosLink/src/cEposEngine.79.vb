@@ -1359,7 +1359,8 @@ Partial Public Class cEposEngine
     End Sub
 
     ''' <summary>
-    ''' Keeps the printed receipt as the last receipt and, on a till that is not the tracking
+    ''' Keeps the printed receipt in Receipts\Current (the receipt history, named by transaction,
+    ''' position and clerk) and as the last receipt and, on a till that is not the tracking
     ''' master, queues it in SendReceiptToMaster for SendReceiptsToMaster to pass on.
     ''' </summary>
     Private Sub SaveReceipt(ByVal szAppPath As String, ByVal objThisECR As cECRRec, ByVal objPrintResult As cPrinting.cPrintResult, ByVal objTransaction As cTransaction,
@@ -1367,7 +1368,7 @@ Partial Public Class cEposEngine
         Dim objDoc As cPrintDocument = objPrintResult.PrintDocument
         If objDoc Is Nothing Then Exit Sub
 
-        objDoc.UpdateLastReceipt(szAppPath)
+        objDoc.SaveToFile(szAppPath, objCurrentClerk.ClerkID, lTransactionNo, iTransPos, True)
 
         If objThisECR IsNot Nothing AndAlso objThisECR.IsMaster = False Then
             Dim szError As String = String.Empty

@@ -442,6 +442,20 @@ Partial Public Class frmBase
             If m_objArgs.Selected(cCommandLineArgs.eCommandArg.eRebuildMaster) Then
                 m_ProcessKeys.InitMasterTracks(True)
             End If
+            If m_objArgs.Selected(cCommandLineArgs.eCommandArg.eDropSales) Then
+                m_ProcessKeys.ClearAllSalesData_Function(Nothing, Nothing, gblOptions.objCurrentClerk, gblOptions.cThisECR)
+            End If
+            If m_objArgs.Selected(cCommandLineArgs.eCommandArg.eClearAllTracks) Then
+                m_ProcessKeys.ClearAllTracks(Nothing, Nothing, gblOptions.objCurrentClerk, Nothing, Nothing, False, Nothing, Nothing, Nothing, gblOptions.cThisECR)
+            End If
+            ' The terminal configuration screen, on the form's thread; what it saves is read back.
+            If m_objArgs.Selected(cCommandLineArgs.eCommandArg.eShowConfig) Then
+                Me.Invoke(Sub() m_ProcessKeys.InitConfiguration(True, False, gblOptions.objCurrentClerk, False))
+                m_ProcessKeys.InitConfiguration(False, True, gblOptions.objCurrentClerk, False)
+            End If
+            If m_objArgs.Selected(cCommandLineArgs.eCommandArg.eExecSql) Then
+                Call New cSqlScripts(m_objArgs.Data(cCommandLineArgs.eCommandArg.eExecSql)).CheckRun()
+            End If
         End If
 
         ' The engine's background work.

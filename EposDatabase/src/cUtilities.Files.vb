@@ -151,10 +151,10 @@ Partial Public Class cUtilities
         Return arrRet
     End Function
 
-    ''' <summary>As GetFiles, as an array of full paths; Nothing when the folder is missing.</summary>
+    ''' <summary>As GetFiles, as an array of full paths in name order; Nothing when the folder is missing.</summary>
     Public Shared Function GetFilesEx(ByVal szFolder As String, ByVal szPattern As String) As String()
         If DirectoryExists(szFolder) = False Then Return Nothing
-        Return CType(GetFiles(szFolder, szPattern).ToArray(GetType(String)), String())
+        Return CType(GetFiles(szFolder, szPattern, clsCompareFileInfo.eSortOrder.eNameAsc).ToArray(GetType(String)), String())
     End Function
 
     ''' <summary>Full paths of the folder's sub-folders; an empty list when it is missing.</summary>

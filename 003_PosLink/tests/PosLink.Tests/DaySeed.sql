@@ -84,6 +84,10 @@ INSERT INTO ReceiptVoucherHead (VoucherNo, Description, ExpireDate, Expiredays, 
   (2, 'Old Voucher', '2020-12-31 00:00:00', 0, 1, 2, 0, '2020-01-01 00:00:00', '2020-12-31 00:00:00', 0, 0, 0, 0, 0, 0, 0, 2, 5, 0, 0, 0, '', 0);
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (191, 'Redeem Voucher', 191);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 2, 7, 1, 1, 27, 191, 'Redeem Voucher');
+-- Receipt History (eReceiptHistory 188) and Void Tran (eVoidTran 275), numbered as their types, at (1,8) and (2,8).
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (188, 'Receipt History', 188), (275, 'Void Tran', 275);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
+  (14, 1, 1, 8, 1, 1, 27, 188, 'Receipt History'), (14, 1, 2, 8, 1, 1, 27, 275, 'Void Tran');
 -- Every key as the keyboard setup screens save one (KeyColour and TextColour as ARGB, its font): steel blue, white text, Arial 10.
 UPDATE KeyboardDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE FunctionBarDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;

@@ -62,6 +62,41 @@ Public Class PrintingTests
         Day.PayCash(m_objTill, "320")
     End Sub
 
+    ' Two paid sales with receipts on: the receipt history shows the last one first and its Print reprints the receipt on show;
+    ' a page down shows the sale before, and Print reprints that one.
+    <Fact>
+    Public Sub ReceiptHistoryShowsTheLastSalesAndReprintsTheOneChosen()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        If Not m_objTill.Engine.RecieptOn Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.PayCash(m_objTill, String.Empty)
+            objPrinter.Received("Cash")
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.PayCash(m_objTill, String.Empty)
+            objPrinter.Received("Cash")
+        Finally
+            Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        End Try
+
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Receipt History", 3000))
+        Dim objHistory As frmViewReceipts = m_objTill.Dialog(Of frmViewReceipts)()
+        Dim objPrint As Button = CType(objHistory.Controls.Find("btnPrint", True)(0), Button)
+        m_objTill.OnUi(Sub() objPrint.PerformClick())
+        Assert.Matches("Cake[\s\S]*Tea[\s\S]*TOTAL\W+5\.00", objPrinter.Received("Cash"))
+
+        Dim objView As ReportView = CType(objHistory.Controls.Find("ReportView1", True)(0), ReportView)
+        m_objTill.OnUi(Sub() GetType(ReportView).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                           objView, {New MouseEventArgs(MouseButtons.Left, 1, objView.ClientSize.Width - 5, objView.ClientSize.Height - 5, 0)}))
+        m_objTill.OnUi(Sub() objPrint.PerformClick())
+        Dim szReprint As String = objPrinter.Received("Cash")
+        Assert.Matches("Coffee[\s\S]*TOTAL\W+2\.50", szReprint)
+        Assert.DoesNotContain("Cake", szReprint)
+        m_objTill.OnUi(Sub() CType(objHistory.Controls.Find("btnOK", True)(0), Button).PerformClick())
+        Assert.True(m_objTill.Closed(objHistory))
+    End Sub
+
     ''' <summary>Points the receipt printer's record at szAddress; the address it had.</summary>
     Private Shared Function PrinterAddress(ByVal szAddress As String) As String
         Dim objPrinters As New cPrinters

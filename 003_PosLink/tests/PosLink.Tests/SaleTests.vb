@@ -29,6 +29,25 @@ Public Class SaleTests
         Day.PayCash(m_objTill, "1000")
     End Sub
 
+    ' Void Tran, confirmed, voids the sale's lines and ends it: a second Void Tran finds nothing to void and the next
+    ' sale starts afresh.
+    <Fact>
+    Public Sub AVoidedSaleEndsAndTheNextSaleStartsAfresh()
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Void Tran", 3000))
+        Dim objAsk As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+        Assert.Equal("Clear Transaction ?", Day.Answer(m_objTill, "OK"))
+        Assert.True(m_objTill.Closed(objAsk))
+        Assert.Equal("Coffee 0.00 voided; Cake 0.00 voided = 0.00", Day.Journal(m_objTill))
+
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Void Tran", 3000))
+        Assert.Equal("No Items In Transaction", Day.Answer(m_objTill, "OK"))
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ' Happy hour (price level 2, for this sale only) prices the latte and the oat milk chosen on its condiment
     ' keyboard at their level 2 prices, the milk at its condiment price; the next sale starts afresh at level 1.
     <Fact>
