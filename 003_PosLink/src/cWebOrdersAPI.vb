@@ -162,7 +162,7 @@ Public Class cWebOrdersAPI
             Else
                 objHead.Edit()
             End If
-            objHead.SetFields("OrderStatus", CInt(eOrderStatus.New_Order))
+            objHead.SetFields("OrderStatus", CInt(objRec.m_eNumOrderStatus))
             objHead.SetFields("OrderType", CInt(objRec.m_eNumOrderType))
             objHead.SetFields("AcceptStatus", CInt(objRec.m_eAcceptStatus))
             objHead.SetFields("CanceledStatus", CInt(objRec.m_eCanceledStatus))

@@ -30,10 +30,11 @@ Public Class KeyboardControl
         eProgramMode
     End Enum
 
+    ' The kinds the engine passes over from a PluStock row (cPluStockRec.eNumCountDownType), at the same values.
     Public Enum eNumCountDownType
-        eCDGROUP
-        ePLU
-        eADJUSTMENT
+        eCDGROUP = 1
+        ePLU = 0
+        eADJUSTMENT = 2
     End Enum
 
     Public Enum ePageScrollPos
@@ -85,9 +86,12 @@ Public Class KeyboardControl
     End Enum
 
     Public Class cButton
+        ' What the reservation keyboards' Exit key (an exit mode key, type 13) does: the function its offset names, the
+        ' reservation keyboard again (eTableReservationKeyboard 245) from a nested one, and from the top one Exit (13), as the
+        ' employee rewards keyboard's Exit.
         Public Enum eExtendedKeyboardOption
-            EXIT_TABLE_KEYBOARD
-            EXIT_SCREEN
+            EXIT_TABLE_KEYBOARD = 245
+            EXIT_SCREEN = 13
         End Enum
 
         Public Enum eKeyBoardType
@@ -888,12 +892,12 @@ Public Class KeyboardControl
     End Sub
 
     ''' <summary>
-    ''' Shows keyboard lLevel (-1 or 0: the one shown) at page iPage (below 1: the first); with
+    ''' Shows keyboard lLevel (-1: the one shown; 0, as the messages keyboard, is a level too) at page iPage (below 1: the first); with
     ''' bProgramMode a press selects keys for programming instead of using them.
     ''' </summary>
     Public Sub DrawKeyboard(Optional ByVal bProgramMode As Boolean = False, Optional ByVal lLevel As Long = -1, Optional ByVal iPage As Integer = 1)
         m_bProgramMode = bProgramMode
-        If lLevel > 0 Then m_lKeyboardLevel = lLevel
+        If lLevel >= 0 Then m_lKeyboardLevel = lLevel
         m_iCurrentPage = If(iPage < 1, 1, iPage)
         If Not bProgramMode AndAlso Pages > 0 AndAlso m_iCurrentPage > Pages Then m_iCurrentPage = 1
         m_bSuspendUpdate = False

@@ -735,7 +735,7 @@ Public Class RoundedListview
         End Using
     End Sub
 
-    ''' <summary>Draws one row: each column's text, the toggle column's text or box, and a spin column's - and + keys.</summary>
+    ''' <summary>Draws one row (a highlighted one in the highlight colours, over its row colour): each column's text, the toggle column's text or box, and a spin column's - and + keys.</summary>
     Private Sub DrawRow(ByVal g As Graphics, ByVal objItem As RoundedListViewItem, ByVal iTop As Integer, ByVal bHilight As Boolean,
                         ByVal objFore As Color, ByVal objFormat As StringFormat)
         If bHilight Then
@@ -749,7 +749,7 @@ Public Class RoundedListview
             Dim objRect As Rectangle = objPair.Value
             Dim objFont As Font = cFonts.SharedFont(ListFont.Name, ListFont.Size, If(objItem.RowBold(objCol.m_iLine), FontStyle.Bold, FontStyle.Regular))
             Dim szText As String = CStr(If(objItem.Item(objCol.m_iCol, objCol.m_iLine), String.Empty))
-            Using objText As New SolidBrush(objItem.RowColour(objCol.m_iLine, objFore)), objPen As New Pen(objFore)
+            Using objText As New SolidBrush(If(bHilight, objFore, objItem.RowColour(objCol.m_iLine, objFore))), objPen As New Pen(objFore)
                 objFormat.Alignment = objCol.m_eAlign
                 If m_iToggleCol > 0 AndAlso objCol.m_iCol = m_iToggleCol AndAlso objItem IsNot m_objFooterItem Then
                     If WantGraphicToggle Then

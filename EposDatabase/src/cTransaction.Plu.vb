@@ -38,6 +38,7 @@ Partial Public Class cTransaction
             .Offset = objPluRec.m_lPluNo
             .ItemPrice = Math.Abs(dPluPrice) + If(iQty = 0, 0, CDbl(dMealDealIncrease) / iQty * iSign)
             .Refunded = bRefund
+            .LineSalesType = If(WastageFlags.IsWastage, cTransItem.eLineSaleType.eLineWastage, cTransItem.eLineSaleType.eLineSoldOrRefunded)
             .PluWeight = Math.Abs(dPluWeight)
             .ReceiptDescription = objPluRec.AltReceiptDescription
             .SalesGroup = objPluRec.m_iSalesGroup

@@ -252,102 +252,102 @@ Partial Public Class cEposEngine : Inherits cEngineBase
                         iNewPage = 1
                     End If
                 Case cFunctions.ePageKeys.ePage2
-                    iNewPage = 1
-                    If objFromKeyboard.HasGotPage(iNewPage) Then
-                        lLevel = objFromKeyboard.KeyboardLevel
-                    End If
-                Case cFunctions.ePageKeys.ePage3
                     iNewPage = 2
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage4
+                Case cFunctions.ePageKeys.ePage3
                     iNewPage = 3
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage5
+                Case cFunctions.ePageKeys.ePage4
                     iNewPage = 4
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage6
+                Case cFunctions.ePageKeys.ePage5
                     iNewPage = 5
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage7
+                Case cFunctions.ePageKeys.ePage6
                     iNewPage = 6
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage8
+                Case cFunctions.ePageKeys.ePage7
                     iNewPage = 7
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage9
+                Case cFunctions.ePageKeys.ePage8
                     iNewPage = 8
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage10
+                Case cFunctions.ePageKeys.ePage9
                     iNewPage = 9
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage11
+                Case cFunctions.ePageKeys.ePage10
                     iNewPage = 10
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage12
+                Case cFunctions.ePageKeys.ePage11
                     iNewPage = 11
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage13
+                Case cFunctions.ePageKeys.ePage12
                     iNewPage = 12
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage14
+                Case cFunctions.ePageKeys.ePage13
                     iNewPage = 13
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage15
+                Case cFunctions.ePageKeys.ePage14
                     iNewPage = 14
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage16
+                Case cFunctions.ePageKeys.ePage15
                     iNewPage = 15
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage17
+                Case cFunctions.ePageKeys.ePage16
                     iNewPage = 16
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage18
+                Case cFunctions.ePageKeys.ePage17
                     iNewPage = 17
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage19
+                Case cFunctions.ePageKeys.ePage18
                     iNewPage = 18
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage20
+                Case cFunctions.ePageKeys.ePage19
                     iNewPage = 19
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If
-                Case cFunctions.ePageKeys.ePage21
+                Case cFunctions.ePageKeys.ePage20
                     iNewPage = 20
+                    If objFromKeyboard.HasGotPage(iNewPage) Then
+                        lLevel = objFromKeyboard.KeyboardLevel
+                    End If
+                Case cFunctions.ePageKeys.ePage21
+                    iNewPage = 21
                     If objFromKeyboard.HasGotPage(iNewPage) Then
                         lLevel = objFromKeyboard.KeyboardLevel
                     End If

@@ -88,4 +88,85 @@ Public Class OutsideServicesTests
             objServer.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' An order moved on from Sent To Kitchen to Ready For Collection on the web orders screen stays so in the till's copy
+    ''' when the screen fetches the orders again (its timer), as the service now gives it.
+    ''' </summary>
+    <Fact>
+    Public Sub WebOrderMovedToReadyKeepsItsStatusWhenTheScreenRefreshes()
+        Day.SignedOn(m_objTill)
+        Dim szStatus As String = "eSentToKP"
+        Dim iFetchedReady As Integer = 0
+        Dim objTcp As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        objTcp.Start()
+        Dim szURL As String = "http://127.0.0.1:" & CType(objTcp.LocalEndpoint, System.Net.IPEndPoint).Port & "/weborders/"
+        objTcp.Stop()
+        Dim objServer As New System.Net.HttpListener
+        objServer.Prefixes.Add(szURL)
+        objServer.Start()
+        Dim objThread As New Thread(
+            Sub()
+                While objServer.IsListening
+                    Try
+                        Dim c As System.Net.HttpListenerContext = objServer.GetContext()
+                        Dim szAction As String = (c.Request.Headers("SOAPAction") & "").Trim(""""c)
+                        szAction = szAction.Substring(szAction.LastIndexOf("/"c) + 1)
+                        Dim szBody As String = New StreamReader(c.Request.InputStream).ReadToEnd()
+                        Dim szAnswer As String = """token-41"""
+                        If szAction = "GetWebOrders" Then
+                            szAnswer = "<m_arrRecs><cWebOrderRec><m_lOrderNo>601</m_lOrderNo><m_lCustomerID>88</m_lCustomerID><m_szName>Bob</m_szName><m_eNumOrderStatus>" &
+                                       szStatus & "</m_eNumOrderStatus><m_eNumOrderType>ePickUp</m_eNumOrderType></cWebOrderRec></m_arrRecs>"
+                            If szStatus = "eReadyForCollection" Then Interlocked.Increment(iFetchedReady)
+                        ElseIf szAction = "UpdateWebOrdersStatus" Then
+                            szStatus = Text.RegularExpressions.Regex.Match(szBody, "<eNewOrderStatus>(\w+)<").Groups(1).Value
+                            szAnswer = "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>"
+                        End If
+                        If szAction.Length > 0 Then
+                            szAnswer = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""http://webordersapi.example/""><" &
+                                       szAction & "Result>" & szAnswer & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
+                        End If
+                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
+                        c.Response.ContentType = If(szAction.Length > 0, "text/xml; charset=utf-8", "application/json")
+                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
+                        c.Response.Close()
+                    Catch ex As Exception
+                    End Try
+                End While
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.WebServiceUserName = "till" : objOptions.WebServicePassword = "pw"
+            objOptions.WebOrdersAPIWebServiceTimeout = 10
+            objOptions.WebOrdersPollType = cOptionsRec.eWebOrdersType.eCollection
+            objOptions.WebOrdersServiceURL = szURL
+            Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eShowWebOrders)}
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey)
+            Dim objScreen As Control = m_objTill.Ctl("frmWebOrders")
+            Dim objList As RoundedListview = CType(objScreen.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub() objList.SelectItemFromItem(CType(objList.Items(0), RoundedListview.RoundedListViewItem)))
+            m_objTill.OnUi(Sub() CType(objScreen.Controls.Find("btnStatus", True)(0), Button).PerformClick())
+
+            ' The screen's timer fetches the orders every 5 seconds; the fetch is kept on the form's thread.
+            Dim dtUntil As Date = Now.AddSeconds(30)
+            Do While iFetchedReady = 0 AndAlso Now < dtUntil
+                Thread.Sleep(200)
+            Loop
+            m_objTill.OnUi(Sub()
+                           End Sub)
+            Assert.Equal("eReadyForCollection", szStatus)
+            Assert.True(iFetchedReady > 0)
+            Dim objHead As New cRecordset
+            Assert.True(objHead.Open("Select OrderStatus From WebOrdersHeader Where OrderNo=601 And Customer=88", True))
+            Assert.Equal(SoapApis.WebOrdersReference.eOrderStatus.eReadyForCollection, CType(objHead.IntValue("OrderStatus"), SoapApis.WebOrdersReference.eOrderStatus))
+            objHead.Close()
+            m_objTill.Press(objList, "CANCEL")
+        Finally
+            objOptions.WebOrdersPollType = cOptionsRec.eWebOrdersType.eNone
+            objOptions.WebOrdersServiceURL = String.Empty
+            objServer.Close()
+        End Try
+    End Sub
 End Class

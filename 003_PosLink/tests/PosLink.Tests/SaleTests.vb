@@ -70,4 +70,21 @@ Public Class SaleTests
             Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
         End Try
     End Sub
+
+    ' Set Stock Qty's row for the muffin, 2 left, counting down and not sold below zero: two ring and count it to 0, the key
+    ' goes disabled and the third is refused.
+    <Fact>
+    Public Sub APluStockCountdownCountsItsSalesDownAndRefusesTheOneBelowZero()
+        Assert.True(New cPluStock().UpdateDatabase(New cPluStockRec With {.m_lOffset = 141, .m_eType = cPluStockRec.eNumCountDownType.ePLu,
+                                                                         .m_bEnablePluCountdown = True, .m_bPhohibitSaleBelowZero = True, .PluCountDownQty = 2}))
+        Day.Press(m_objTill, "MainKeyboard", "Muffin")
+        Day.Press(m_objTill, "MainKeyboard", "Muffin")
+        Assert.Equal(0.0, New cPluStock().GetStockRec(cPluStockRec.eNumCountDownType.ePLu, 141).PluCountDownQty)
+        Dim objKeyboard As KeyboardControl = CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)
+        Assert.True(objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).First(Function(k) k.KeyText = "Muffin").KeyDisabled)
+        Assert.False(Day.Press(m_objTill, "MainKeyboard", "Muffin", 3000))
+        Assert.Equal("141 - Muffin" & vbNewLine & "Disabled", Day.Answer(m_objTill, "OK"))
+        Assert.Equal("Muffin 2.00; Muffin 2.00 = 4.00", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
 End Class
