@@ -84,7 +84,16 @@ INSERT INTO ReceiptVoucherHead (VoucherNo, Description, ExpireDate, Expiredays, 
   (2, 'Old Voucher', '2020-12-31 00:00:00', 0, 1, 2, 0, '2020-01-01 00:00:00', '2020-12-31 00:00:00', 0, 0, 0, 0, 0, 0, 0, 2, 5, 0, 0, 0, '', 0);
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (191, 'Redeem Voucher', 191);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 2, 7, 1, 1, 27, 191, 'Redeem Voucher');
+-- Receipt History (eReceiptHistory 188) and Void Tran (eVoidTran 275), numbered as their types, at (1,8) and (2,8).
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (188, 'Receipt History', 188), (275, 'Void Tran', 275);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
+  (14, 1, 1, 8, 1, 1, 27, 188, 'Receipt History'), (14, 1, 2, 8, 1, 1, 27, 275, 'Void Tran');
 -- Every key as the keyboard setup screens save one (KeyColour and TextColour as ARGB, its font): steel blue, white text, Arial 10.
 UPDATE KeyboardDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE FunctionBarDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE ReportsKeybDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
+-- A muffin at 2.00 on sales keyboard 1 (row 4), whose stock the tests count down.
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (141, 'Muffin', 1, 1);
+INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (141, 2.00, 0, 1, 1);
+INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
+  VALUES (1, 1, 1, 4, 1, 1, 1, 141, 'Muffin', -12156236, -1, 'Arial', 10);
