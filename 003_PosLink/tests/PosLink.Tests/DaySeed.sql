@@ -97,3 +97,10 @@ INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (141, 'Muffi
 INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (141, 2.00, 0, 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
   VALUES (1, 1, 1, 4, 1, 1, 1, 141, 'Muffin', -12156236, -1, 'Arial', 10);
+-- A card media (eNumMediaTypes.EFTMedia 77) taken on the eService card terminal: EFTDevices EFTSystem eeService 14 over
+-- eCommsType.eTCPIP 1 at 127.0.0.1 (its port the test's), EFTPrinting eUsePosPrinter 3 (its receipts on the till's
+-- printer), EftMode eEftModeCreditSale 0; its key Card at (1,9).
+INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (9, 'Card', 77, 0);
+INSERT INTO EFTDevices (EFTNo, Description, EFTSystem, CommsType, IPAddress, PortNo, EFTPrinting, EftMode, LogoffType) VALUES (1, 'eService', 14, 1, '127.0.0.1', 0, 3, 0, 0);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
+  VALUES (14, 1, 1, 9, 1, 1, 53, 9, 'Card', -12156236, -1, 'Arial', 10);

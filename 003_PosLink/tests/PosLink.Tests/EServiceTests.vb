@@ -37,4 +37,57 @@ Public Class EServiceTests
         End Using
         objListener.Stop()
     End Sub
+
+    ' An approved card sale: the terminal's receipt reaches the receipt printer, the terminal is told PRINTED before it
+    ' ends the sale, and the sale is stored with the terminal's auth code.
+    <Fact>
+    Public Sub ApprovedSalesReceiptIsPrintedAndTheSaleStoredWithItsAuthCode()
+        ' A clerk with no rights beyond selling, signed on and then off (the tests after these find such a clerk last).
+        Day.Seed(m_objTill)
+        Day.SalesScreen(m_objTill)
+        m_objTill.AddClerk(2504, 0)
+        Day.Keypad(m_objTill, "2504")
+        Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        Day.SalesScreen(m_objTill)
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim objListener As New TcpListener(IPAddress.Loopback, 0)
+        objListener.Start()
+        Dim objDevices As New cEFTDevices
+        Assert.True(objDevices.Open("SELECT * FROM EFTDevices WHERE EFTNo=@p0", False, 1))
+        objDevices.Edit()
+        objDevices.SetFields("PortNo", CType(objListener.LocalEndpoint, IPEndPoint).Port)
+        Assert.True(objDevices.Update())
+        objDevices.Close()
+        Dim szAsked As String = Nothing
+        Dim szAfterPrint As String = Nothing
+        Dim objTerminal As New Thread(Sub()
+                                          Using objClient As TcpClient = objListener.AcceptTcpClient()
+                                              Dim objReader As New StreamReader(objClient.GetStream())
+                                              Dim objWriter As New StreamWriter(objClient.GetStream()) With {.AutoFlush = True, .NewLine = vbLf}
+                                              szAsked = objReader.ReadLine()
+                                              Dim szSale As String = "TransactionType=eSale~AuthCode=AB1234~TransactionAmount=2.50~CardNo=************1234~CardScheme=VISA"
+                                              objWriter.WriteLine("PRINT|CUSTOMER|" & szSale)
+                                              szAfterPrint = objReader.ReadLine()
+                                              objWriter.WriteLine("END|" & szSale)
+                                          End Using
+                                      End Sub) With {.IsBackground = True}
+        objTerminal.Start()
+        Dim arrStored() As String = Directory.GetFiles(m_objTill.AppPath & "TodaysTransactions")
+
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.True(Day.Press(m_objTill, "FunctionBar", "Card", 30000))
+        Finally
+            Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        End Try
+
+        Assert.Equal("SALE|250", szAsked)
+        Assert.Contains("Authorisation code: ()AB1234", objPrinter.Received("AB1234"))
+        Assert.Equal("PRINTED", szAfterPrint)
+        Dim arrNew() As String = Directory.GetFiles(m_objTill.AppPath & "TodaysTransactions").Except(arrStored).ToArray()
+        Assert.Single(arrNew)
+        Assert.Contains("""AuthCode"":""AB1234""", File.ReadAllText(arrNew(0)))
+        objListener.Stop()
+    End Sub
 End Class
