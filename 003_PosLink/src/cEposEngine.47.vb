@@ -725,7 +725,7 @@ Partial Public Class cEposEngine
 
 
 							' Do The Whole Report In One Go, (Reports X, A & B With Clocks Themselves...)
-							BuildReport(objTrans, objBatchReportsHeadRec, szReportList, arrReportTerminals, bIncClocks, EposDatabase.cGlobalOptions.GetOption.m_eReportTimeZone, objBatchReportsHeadRec.m_bNoTerminalSelection, objCurrentClerk, objReportViewer, bUnattended)
+							BuildReport(objTrans, objBatchReportsHeadRec, szReportList, arrReportTerminals, bIncClocks, EposDatabase.cGlobalOptions.GetOption.m_eReportTimeZone, objBatchReportsHeadRec.m_bNoTerminalSelection, objCurrentClerk, objReportViewer, bUnattended, ThisKeyReturn)
 
 
 						Else
@@ -746,7 +746,7 @@ Partial Public Class cEposEngine
 							szReportList = szReportList & Chr(3)
 
 							' Do The Whole Report In One Go, (Reports X, A & B With Clocks Themselves...)
-							BuildReport(objTrans, objBatchReportsHeadRec, szReportList, arrReportTerminals, bIncClocks, EposDatabase.cGlobalOptions.GetOption.m_eReportTimeZone, objBatchReportsHeadRec.m_bNoTerminalSelection, objCurrentClerk, objReportViewer, bUnattended)
+							BuildReport(objTrans, objBatchReportsHeadRec, szReportList, arrReportTerminals, bIncClocks, EposDatabase.cGlobalOptions.GetOption.m_eReportTimeZone, objBatchReportsHeadRec.m_bNoTerminalSelection, objCurrentClerk, objReportViewer, bUnattended, ThisKeyReturn)
 
 						End If
 						objBatchReportsDet.Close()
@@ -900,14 +900,17 @@ Partial Public Class cEposEngine
     ''' Runs a batch report built by RunBatchReport: szReportList holds one record per report,
     ''' each ended by Chr(3), of nine fields each ended by Chr(2) (report no, sequence, Z clear,
     ''' level, report type, offset, sub offset, offset 2, reset all). Each report goes on the view
-    ''' through cReportTotals.BuildSingleReport for each chosen terminal, or for all terminals when
-    ''' none is chosen and the batch selects none, else for this terminal. A Z clear then zeroes
-    ''' what was reported, and reset all zeroes every report of those terminals. The dummy record
-    ''' (report type 0) only carries the clear flags.
+    ''' with its line's own settings (title, hide qty, show total, show percent, hide section) at the
+    ''' batch's level, through cReportTotals.BuildSingleReport for each chosen terminal, or for all
+    ''' terminals when none is chosen and the batch selects none, else for this terminal. A Z clear
+    ''' then zeroes that level of what was reported, and reset all that level of every report of
+    ''' those terminals but the open tracks. The dummy record (report type 0) only carries the clear flags. The report
+    ''' is then printed (its copies) or mailed as the batch's view asks; a failure comes back in
+    ''' objKeyReturn.
     ''' </summary>
     Private Sub BuildReport(ByRef objTrans As cTransaction, ByVal objBatchReportsHeadRec As EposDatabase.cBatchReportsHeadRec, ByVal szReportList As String, ByVal arrReportTerminals As ArrayList,
                             ByVal bIncClocks As Boolean, ByVal eTimeZone As cReportTotals.cTimeBandArray.eBandIntervals, ByVal bNoTerminalSelection As Boolean,
-                            ByRef objCurrentClerk As cClerkRec, ByRef objReportViewer As CustomControl.ReportView, ByVal bUnattended As Boolean)
+                            ByRef objCurrentClerk As cClerkRec, ByRef objReportViewer As CustomControl.ReportView, ByVal bUnattended As Boolean, ByRef objKeyReturn As KEYRETURN_STRUCT)
         If szReportList Is Nothing OrElse szReportList.Length = 0 OrElse objReportViewer Is Nothing Then Exit Sub
         Dim objThisEcr As cECRRec = gblOptions.cThisECR
         objReportViewer.ClearReport()
@@ -933,29 +936,49 @@ Partial Public Class cEposEngine
             Dim arrFields() As String = szRecord.Split(Chr(2))
             If arrFields.Length < 9 Then Continue For
             Dim bZClear As Boolean = cUtilities.StringToBool(arrFields(2))
+            Dim iLevel As Integer = Math.Max(cUtilities.StringToInt(arrFields(3)), 1)
             Dim eReportType As cReportTotals.eNumReports = CType(cUtilities.StringToInt(arrFields(4)), cReportTotals.eNumReports)
             Dim bResetAll As Boolean = cUtilities.StringToBool(arrFields(8))
+            ' The line as the report setup saved it; its offsets are the ones chosen for this run.
             Dim objDetRec As New cBatchReportsDetRec
+            Dim objDet As New cBatchReportsDet
+            If objDet.Open("SELECT * FROM BatchReportsDet WHERE ReportNo = @p0 AND ReportSeq = @p1", True, cUtilities.StringToLong(arrFields(0)), cUtilities.StringToLong(arrFields(1))) AndAlso Not objDet.EOF Then
+                objDetRec.InitFromDatabase(objDet)
+            End If
+            objDet.Close()
             objDetRec.m_eReportType = eReportType
             objDetRec.m_lReportOffset = cUtilities.StringToLong(arrFields(5))
             objDetRec.m_lReportSubOffset = cUtilities.StringToLong(arrFields(6))
             objDetRec.m_lReportSubOffset2 = cUtilities.StringToLong(arrFields(7))
-            objDetRec.m_bShowTotal = True
 
             For Each objReportEcr As cECRRec In arrTerminals
                 Dim iTerminal As Integer = 0
                 If objReportEcr IsNot Nothing Then iTerminal = objReportEcr.EcrNo
                 If CInt(eReportType) > 0 Then
-                    objTotals.BuildSingleReport(gblOptions.szAppPath, objCurrentClerk, objThisEcr, objDetRec, objThisEcr.BusinessDate, objReportViewer, eTimeZone, objReportEcr, bAllTerminals)
-                    If bZClear Then objTotals.ZeroSales(iTerminal, eReportType, objDetRec.m_lReportOffset, objDetRec.m_lReportSubOffset, objDetRec.m_lReportSubOffset2)
+                    objTotals.BuildSingleReport(gblOptions.szAppPath, objCurrentClerk, objThisEcr, objDetRec, objThisEcr.BusinessDate, objReportViewer, eTimeZone, objReportEcr, bAllTerminals, iLevel)
+                    If bZClear Then objTotals.ZeroSales(iTerminal, eReportType, objDetRec.m_lReportOffset, objDetRec.m_lReportSubOffset, objDetRec.m_lReportSubOffset2, iLevel)
                 End If
                 If bZClear AndAlso bResetAll Then
+                    ' The open tracks are no period's totals: they stay.
                     For Each eType As cReportTotals.eNumReports In [Enum].GetValues(GetType(cReportTotals.eNumReports))
-                        objTotals.ZeroSales(iTerminal, eType, -1, -1, -1)
+                        If eType <> cReportTotals.eNumReports.TrackReport Then objTotals.ZeroSales(iTerminal, eType, -1, -1, -1, iLevel)
                     Next
                 End If
             Next
         Next
-        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "BuildReport Batch: " & objBatchReportsHeadRec.m_lReportNo & " Terminals: " & CStr(arrTerminals.Count) & " Unattended: " & CStr(bUnattended))
+
+        Dim objResult As New KEYRETURN_STRUCT
+        Select Case objBatchReportsHeadRec.m_eViewType
+            Case cBatchReportsHead.eNumViewTypes.ePrint, cBatchReportsHead.eNumViewTypes.PRINT_ONLY, cBatchReportsHead.eNumViewTypes.POS_VIEW
+                objResult = PrintReport(False, objBatchReportsHeadRec.PrintReportCopies, objReportViewer, objCurrentClerk)
+            Case cBatchReportsHead.eNumViewTypes.eEMailed
+                objResult = EmailReport(objBatchReportsHeadRec.EMailReportTo, objCurrentClerk, objReportViewer, False)
+        End Select
+        If objResult.iRetCode = EngineEnums.eNumRetCode.ResultError Then
+            objKeyReturn.iRetCode = objResult.iRetCode
+            objKeyReturn.szText = objResult.szText
+        End If
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGeneral, "BuildReport Batch: " & objBatchReportsHeadRec.m_lReportNo & " Terminals: " & CStr(arrTerminals.Count) & " Unattended: " & CStr(bUnattended) &
+                 " View: " & objBatchReportsHeadRec.m_eViewType.ToString & " " & objResult.szText)
     End Sub
 End Class

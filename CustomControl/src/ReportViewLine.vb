@@ -1,5 +1,7 @@
 Public Class ReportViewLine
+    ' None, a line of text, is what a line is unless marked a dashes line.
     Public Enum enumLineTypes
+        None
         DashesLine
         DashLine
     End Enum

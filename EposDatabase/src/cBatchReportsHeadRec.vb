@@ -15,6 +15,7 @@ Public Class cBatchReportsHeadRec
     Public Property DontAllowIfOpenWastageEntrys As Boolean
     Public Property ZResetAllReports As Boolean
     Public Property EMailReportTo As String = String.Empty
+    Public Property PrintReportCopies As Integer
 
     Public Sub InitFromDatabase(ByVal objRs As cRecordset)
         m_lReportNo = objRs.LongValue("ReportNo")
@@ -32,6 +33,7 @@ Public Class cBatchReportsHeadRec
         DontAllowIfOpenWastageEntrys = objRs.BoolValue("DontAllowIfOpenWastageEntrys")
         ZResetAllReports = objRs.BoolValue("ZResetAllReports")
         EMailReportTo = objRs.StringValue("EMailReportTo")
+        PrintReportCopies = objRs.IntValue("PrintReportCopies")
     End Sub
 
 End Class

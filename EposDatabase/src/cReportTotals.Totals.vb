@@ -52,9 +52,10 @@ Partial Public Class cReportTotals
         Return bOK
     End Function
 
-    ' The rows stay, every level at nothing.
-    Public Function ZeroSales(ByVal iTerminal As Integer, ByVal eType As eNumReports, ByVal lOffset As Long, ByVal lSub As Long, ByVal lSub2 As Long) As Boolean
-        Dim szSet As String = String.Join(", ", Enumerable.Range(1, 4).Select(Function(i) "RepQuantityL" & i & " = 0, RepStockQuantityL" & i & " = 0, RepValueL" & i & " = 0, RepWeightL" & i & " = 0"))
+    ' The rows stay, a level (0 every level) at nothing: a Z clears the level it reports.
+    Public Function ZeroSales(ByVal iTerminal As Integer, ByVal eType As eNumReports, ByVal lOffset As Long, ByVal lSub As Long, ByVal lSub2 As Long,
+                              Optional ByVal iLevel As Integer = 0) As Boolean
+        Dim szSet As String = String.Join(", ", Enumerable.Range(If(iLevel > 0, iLevel, 1), If(iLevel > 0, 1, 4)).Select(Function(i) "RepQuantityL" & i & " = 0, RepStockQuantityL" & i & " = 0, RepValueL" & i & " = 0, RepWeightL" & i & " = 0"))
         Dim bOK As Boolean = Query("UPDATE ReportTotals SET " & szSet & " WHERE " & Where(iTerminal, eType, lOffset, lSub, lSub2), False, iTerminal, CInt(eType), lOffset, lSub, lSub2)
         Close()
         Return bOK
@@ -227,6 +228,8 @@ Partial Public Class cReportTotals
                 Return {eNumMainOffsetTypes.FUNCTIONCOUNTS}
             Case eNumReports.eEnterFloatClerk
                 Return {eNumMainOffsetTypes.CLERK, eNumMainOffsetTypes.FUNCTIONCOUNTS}
+            Case eNumReports.VatTotals
+                Return {eNumMainOffsetTypes.TAXRATES}
         End Select
         Return New eNumMainOffsetTypes() {}
     End Function
@@ -267,17 +270,20 @@ Partial Public Class cReportTotals
             Case eNumMainOffsetTypes.CLERK : szText = New cClerk().FindCache(lOffset)?.Description
             Case eNumMainOffsetTypes.ADJUSTMENTS : szText = New cAdjustments().FindCache(lOffset)?.Description(False)
             Case eNumMainOffsetTypes.MODIFIER : szText = New cModifiers().FindCache(CInt(lOffset))?.Description
+            Case eNumMainOffsetTypes.MAJORGROUP : szText = New cMajorGroups().GetDescription(lOffset)
+            Case eNumMainOffsetTypes.TAXRATES : szText = New cTaxRates().FindCache(lOffset)?.Description
             Case eNumMainOffsetTypes.FUNCTIONCOUNTS : szText = EnumText(CType(lOffset, eFunctionCounts))
         End Select
         Return If(String.IsNullOrEmpty(szText), CStr(lOffset), szText)
     End Function
 
-    ' One report of a batch (its report and offsets, -1 any) on the view, at level 1 for this
-    ' terminal: its title, a line for each row, then the total when asked, printed as a report's
-    ' subtitle, detail and footer lines. True when it has rows.
+    ' One report of a batch (its report and offsets, -1 any) on the view, at a level (1 to 4) for this
+    ' terminal: its title, a line for each row (with its share of the value when asked), then the total
+    ' when asked, printed as a report's subtitle, detail and footer lines; a hidden section shows
+    ' nothing. True when it has rows.
     Public Function BuildSingleReport(ByVal szAppPath As String, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objDetRec As cBatchReportsDetRec,
                                       ByVal dtBusinessDate As Date, ByVal objReportView As CustomControl.ReportView, ByVal eTimeZone As cTimeBandArray.eBandIntervals,
-                                      ByVal objReportEcr As cECRRec, ByVal bAllTerminals As Boolean) As Boolean
+                                      ByVal objReportEcr As cECRRec, ByVal bAllTerminals As Boolean, Optional ByVal iLevel As Integer = 1) As Boolean
         Dim objReport As cReports = GetReport(objDetRec.m_eReportType)
         If objReport Is Nothing Then Return False
         Dim iTerminal As Integer = If(bAllTerminals OrElse objReportEcr Is Nothing, -1, objReportEcr.EcrNo)
@@ -287,22 +293,34 @@ Partial Public Class cReportTotals
             Close()
             Return False
         End If
-        objReportView.AddLine({If(objDetRec.m_szReportDesc.Length > 0, objDetRec.m_szReportDesc, objReport.Description) & " " & dtBusinessDate.ToShortDateString}, String.Empty, -1,
-                              FontStyle.Bold, CustomControl.ReportViewLine.enumPrinterLineTypes.ReportSubTitle)
+        Dim arrRows As New List(Of Object())
         Dim dQty As Double = 0, dValue As Double = 0
         Do While Not EOF
             Dim szName As String = OffsetText(objReport.OffsetType(1), LongValue("ReportOffset"))
             If objReport.OffsetType(2) <> eNumMainOffsetTypes.eNotUsed AndAlso LongValue("SubReportOffset") <> 0 Then szName &= " " & OffsetText(objReport.OffsetType(2), LongValue("SubReportOffset"))
-            objReportView.AddLine({szName, If(objDetRec.m_bHideQty, String.Empty, DoubleValue("RepQuantityL1").ToString("0.###")), DoubleValue("RepValueL1").ToString("0.00")},
-                                  CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportDetail3Col)
-            dQty += DoubleValue("RepQuantityL1")
-            dValue += DoubleValue("RepValueL1")
+            ' A track is named by its kind and number; one paid off leaves its row at nothing: the open ones are listed.
+            If objReport.ReportNo = eNumReports.TrackReport Then szName = cTransaction.TrackTypeDescription(CType(LongValue("SubReportOffset"), cTransaction.eTrackType), LongValue("ReportOffset"))
+            If objReport.ReportNo <> eNumReports.TrackReport OrElse DoubleValue("RepQuantityL" & iLevel) <> 0 Then arrRows.Add({szName, DoubleValue("RepQuantityL" & iLevel), DoubleValue("RepValueL" & iLevel)})
+            dQty += DoubleValue("RepQuantityL" & iLevel)
+            dValue += DoubleValue("RepValueL" & iLevel)
             MoveNext()
         Loop
         Close()
+        If objDetRec.m_bHideSection Then Return True
+        objReportView.AddLine({If(objDetRec.m_szReportDesc.Length > 0, objDetRec.m_szReportDesc, objReport.Description) & " " & dtBusinessDate.ToShortDateString}, String.Empty, -1,
+                              FontStyle.Bold, CustomControl.ReportViewLine.enumPrinterLineTypes.ReportSubTitle)
+        For Each arrRow As Object() In arrRows
+            Dim szQty As String = If(objDetRec.m_bHideQty, String.Empty, CDbl(arrRow(1)).ToString("0.###"))
+            If objDetRec.m_bShowPercent Then
+                objReportView.AddLine({CStr(arrRow(0)), szQty, CDbl(arrRow(2)).ToString("0.00"), If(dValue = 0, 0, CDbl(arrRow(2)) / dValue * 100).ToString("0.0") & "%"},
+                                      CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportDetailQty_2Val)
+            Else
+                objReportView.AddLine({CStr(arrRow(0)), szQty, CDbl(arrRow(2)).ToString("0.00")}, CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportDetail3Col)
+            End If
+        Next
         If objDetRec.m_bShowTotal Then objReportView.AddLine({cUsrTxt.Txt("TOTAL"), If(objDetRec.m_bHideQty, String.Empty, dQty.ToString("0.###")), dValue.ToString("0.00")},
                                                              CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportFooter)
-        cLog.Log(szAppPath, cLog.eLogType.ePosLink, "BuildSingleReport " & objReport.Description & " " & dValue)
+        cLog.Log(szAppPath, cLog.eLogType.ePosLink, "BuildSingleReport " & objReport.Description & " level " & iLevel & " " & dValue)
         Return True
     End Function
 #End Region

@@ -167,6 +167,8 @@ Partial Public Class cReportTotals
         eTips
         eTransCounts
         eVoidTrans
+        ' The paid ins (beside ePaidOuts) of the PAID_IN_OUT report.
+        ePaidIns
     End Enum
 
     ' What a report's offset holds; the e_NumOffset_ names are the same kinds under the set-up screens' names.
@@ -271,6 +273,8 @@ Partial Public Class cReportTotals
         Weighing
         ' The items sold for an interval, by interval, PLU and modifier (cTransaction.RecordIntervalDrinksTotals).
         IntervalDrinks
+        ' The tax the sales carried, by tax rate (cTransaction.SalesRows); cPosLinkDBEvent.RPT_VAT_TOTALS.
+        VatTotals
     End Enum
 
     Public Enum eNumStockNetCommands

@@ -9,7 +9,8 @@ Partial Public Class cTransaction
 #Region "Sales to the report totals"
     ' The report rows the sale's lines make: an item its PLU (with modifier and price level), sales
     ' group and major group; an adjustment its discount or surcharge; a media (less change) its
-    ' media; a paid in or out its reason. A refunded line counts against them; a corrected one not at all.
+    ' media; a paid in or out its kind (and reason); the sale's tax its rate; an open track what is left
+    ' to pay. A refunded line counts against them; a corrected one not at all.
     Private Function SalesRows(ByVal iTerminal As Integer) As Dictionary(Of String, cReportTotals.cReportTotalsDatabaseRec)
         Dim colRows As New Dictionary(Of String, cReportTotals.cReportTotalsDatabaseRec)
         If TrainingTrack OrElse IsEngineerOrWastage Then Return colRows
@@ -30,9 +31,17 @@ Partial Public Class cTransaction
                 Case cTransItem.eLineTypes.eChange
                     AddRow(colRows, iTerminal, cReportTotals.eNumReports.Cash, objLine.Offset, 0, 0, 0, -objLine.TotalValue, 0, 0)
                 Case cTransItem.eLineTypes.ePaidIn, cTransItem.eLineTypes.ePaidOut
-                    AddRow(colRows, iTerminal, cReportTotals.eNumReports.PAID_IN_OUT, objLine.ReasonCode, 0, 0, 1, objLine.TotalValue, 0, 0)
+                    AddRow(colRows, iTerminal, cReportTotals.eNumReports.PAID_IN_OUT, If(objLine.LineType = cTransItem.eLineTypes.ePaidIn, cReportTotals.eFunctionCounts.ePaidIns,
+                           cReportTotals.eFunctionCounts.ePaidOuts), objLine.ReasonCode, 0, 1, objLine.TotalValue, 0, 0)
             End Select
         Next
+        For Each objTax As cTaxRatesRec In TaxTotals(AllLines()).Values
+            AddRow(colRows, iTerminal, cReportTotals.eNumReports.VatTotals, objTax.m_lTaxNo, 0, 0, 1, objTax.m_dTotalAddOnTax + objTax.m_dTotalNonAddOnTax, 0, 0)
+        Next
+        ' An open track (a table, tab or clerk's sale stored and not paid off): its number and kind, and what is left to pay.
+        If TrackKind(TrackType) <> eTrackType.eNone AndAlso Offset > 0 AndAlso TotalToPay(True) <> 0 Then
+            AddRow(colRows, iTerminal, cReportTotals.eNumReports.TrackReport, Offset, CLng(TrackKind(TrackType)), 0, 1, TotalToPay(True), 0, 0)
+        End If
         Return colRows
     End Function
 

@@ -88,3 +88,18 @@ INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysD
 UPDATE KeyboardDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE FunctionBarDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE ReportsKeybDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
+-- Each report line shows its total (ShowTotal). Report 3, X Level 2, reads level 2; its sales line is titled Drinks with its
+-- quantities hidden (HideQty), then the PLUs and the paid ins and outs (eNumReports PAID_IN_OUT 28). The X report prints 2 copies,
+-- and Print X (ePrintReport 179, DropDownValue1 its copies, DropDownValue2 the batch report) prints it; both keys on reports keyboard 1.
+UPDATE BatchReportsDet SET ShowTotal = 1;
+UPDATE BatchReportsHead SET PrintReportCopies = 2 WHERE ReportNo = 1;
+INSERT INTO BatchReportsHead (ReportNo, Description, LevelNo, ZClearLevel, ViewType, PrintReportCopies) VALUES (3, 'X Level 2', 2, 0, 1, 1);
+INSERT INTO BatchReportsDet (ReportNo, ReportSeq, ReportType, ReportOffset, ReportSubOffset, ReportSubOffset2, ReportDesc, HideQty, ShowTotal) VALUES
+  (3, 1, 33, -1, -1, -1, 'Drinks', 1, 1), (3, 2, 32, -1, -1, -1, '', 0, 1), (3, 3, 28, -1, -1, -1, '', 0, 1);
+INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (14, 'Print X', 179, 1, 1);
+INSERT INTO ReportsKeybDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize) VALUES
+  (1, 1, 1, 2, 1, 1, 54, 3, 'X Level 2', -12156236, -1, 'Arial', 10), (1, 1, 2, 2, 1, 1, 27, 14, 'Print X', -12156236, -1, 'Arial', 10);
+-- Paid In (ePaidIn 159) and Paid Out (ePaidOut 160), numbered as their types, on the sales function bar.
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (159, 'Paid In', 159), (160, 'Paid Out', 160);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize) VALUES
+  (14, 1, 1, 8, 1, 1, 27, 159, 'Paid In', -12156236, -1, 'Arial', 10), (14, 1, 2, 8, 1, 1, 27, 160, 'Paid Out', -12156236, -1, 'Arial', 10);
