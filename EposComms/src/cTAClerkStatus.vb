@@ -15,16 +15,16 @@ Public Class cTAClerkStatus
         Public m_dtUpdated As Date
 
         Public Enum eStatus
-            eClkOn
-            eClockedOff
-            eClockedOn
-            eUnknown
+            eUnknown = 0
+            eClockedOff = 1
+            eClockedOn = 2
+            eClkOn = 2
         End Enum
 
         ''' <summary>True while the clerk is clocked on.</summary>
         Public ReadOnly Property CheckLogon() As Boolean
             Get
-                Return m_eStatus = eStatus.eClockedOn OrElse m_eStatus = eStatus.eClkOn
+                Return m_eStatus = eStatus.eClockedOn
             End Get
         End Property
     End Class

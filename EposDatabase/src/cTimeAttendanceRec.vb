@@ -20,11 +20,11 @@ Public Class cTimeAttendanceRec
     Private ReadOnly m_arrBreaks As New List(Of KeyValuePair(Of Date, Date))
 
     Public Enum eLogonLogOffType
-        eClockedOff
-        eClockedOn
-        eError
-        eLogOff
-        eLogon
+        eClockedOff = 0
+        eClockedOn = 1
+        eError = 2
+        eLogOff = 0
+        eLogon = 1
     End Enum
 
     ''' <summary>Adds a break: when it began (break in) and when it ended (break out).</summary>

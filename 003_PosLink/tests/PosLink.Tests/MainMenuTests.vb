@@ -60,16 +60,146 @@ Public Class MainMenuTests
         Assert.False(objLock.TerminalLocked)
     End Sub
 
+    ''' <summary>
+    ''' Clock On/Off for a clerk keyed in: with no time attendance interface the till answers "No Interface Configured" and the
+    ''' clerk is not counted as clocked on; with the web server system (a service on 127.0.0.1) the clerk confirms the clock on, and
+    ''' then the clock off, and each prints its slip with the clerk's state, the job and the times.
+    ''' </summary>
     <Fact>
-    Public Sub ClockOnOffTakesTheClerkAndAnswers()
+    Public Sub ClockOnThenOffPrintsTheSlips()
+        Day.Seed(m_objTill)
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
         m_objTill.AddFunction(cFunctions.FunctionKey.eEmployeeClocking)
-        Assert.False(Choose(cMainMenuProgOptions.eOptions.ClockOn))
-        Keys(m_objTill.Dialog(Of frmClerkEntry)(), "2", "5", "0", "2", "Enter")
-        ' A new till has no time attendance system to clock on with.
-        Dim objAnswer As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
-        Assert.Equal("No Interface Configured", objAnswer.Prompt)
-        Keys(objAnswer, "OK")
+        Assert.Equal("No Interface Configured", ClockOnOff(1))
+        Assert.False(EposComms.cTAClerkStatus.GetClerkStatus(1).CheckLogon)
+
+        Dim objServer As Net.HttpListener = TimeAttendanceService()
+        Try
+            WebTimeAttendance(objServer.Prefixes.First())
+            Assert.StartsWith("Clock On As Alice" & vbNewLine & "Job Barista", ClockOnOff(1, "OK"))
+            Dim szSlip As String = objPrinter.Received("Time On")
+            Assert.Contains("Alice Clocked On", szSlip)
+            Assert.Contains("Job: Barista", szSlip)
+            Assert.Contains("Time On: 01/02/2030 09:15", szSlip)
+            Assert.True(EposComms.cTAClerkStatus.GetClerkStatus(1).CheckLogon)
+
+            Assert.Equal("Did You Take A Break During Your Shift ?", ClockOnOff(1, "No"))
+            Dim objSummary As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Contains("Clock On Time 01/02/2030 09:15", objSummary.Prompt)
+            Keys(objSummary, "OK")
+            szSlip = objPrinter.Received("Time Off")
+            Assert.Contains("Alice Clocked Off", szSlip)
+            Assert.Contains("Time  On: 01/02/2030 09:15", szSlip)
+            Assert.False(EposComms.cTAClerkStatus.GetClerkStatus(1).CheckLogon)
+        Finally
+            WebTimeAttendance(String.Empty)
+            objServer.Close()
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' A time attendance service that does not answer is a failure: a clerk whose job has a rate is offered the offline clock
+    ''' on, and cancelling it shows the error; the clerk is not counted as clocked on.
+    ''' </summary>
+    <Fact>
+    Public Sub ClockOnWithTheServiceDownShowsTheFailure()
+        m_objTill.AddFunction(cFunctions.FunctionKey.eEmployeeClocking)
+        Dim objClerks As New cClerk
+        Assert.True(objClerks.Open("SELECT * FROM Clerks WHERE ClerkID=@p0", False, STAFF))
+        objClerks.SetFields("TAJobCodes", "01")
+        objClerks.SetFields("JobRate01", 9.5)
+        Assert.True(objClerks.Update())
+        objClerks.RemoveCacheRec(STAFF)
+        objClerks.Close()
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim iPort As Integer = CType(objFree.LocalEndpoint, Net.IPEndPoint).Port
+        objFree.Stop()
+        Try
+            WebTimeAttendance("http://127.0.0.1:" & iPort & "/ta/")
+            Assert.StartsWith("Failed To Communicate With WebServer", ClockOnOff(STAFF, "Cancel"))
+            Dim objError As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.NotEmpty(objError.Prompt)
+            Keys(objError, "OK")
+            Assert.False(EposComms.cTAClerkStatus.GetClerkStatus(STAFF).CheckLogon)
+        Finally
+            WebTimeAttendance(String.Empty)
+        End Try
+    End Sub
+
+    ''' <summary>Clock On/Off from the main menu for the clerk numbered lClerk; the prompt of the message box that follows, answered with szKey.</summary>
+    Private Function ClockOnOff(ByVal lClerk As Long, Optional ByVal szKey As String = "OK") As String
+        Assert.False(Choose(cMainMenuProgOptions.eOptions.ClockOn))
+        Dim arrKeys As New List(Of String)
+        For Each chDigit As Char In CStr(lClerk)
+            arrKeys.Add(chDigit)
+        Next
+        arrKeys.Add("Enter")
+        Keys(m_objTill.Dialog(Of frmClerkEntry)(), arrKeys.ToArray())
+        Dim objAnswer As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+        Dim szPrompt As String = objAnswer.Prompt
+        Keys(objAnswer, szKey)
+        Return szPrompt
+    End Function
+
+    ''' <summary>
+    ''' The web server time attendance system at szURL, slips printed (company and location codes set); with an empty szURL
+    ''' no system, as a new till has.
+    ''' </summary>
+    Private Sub WebTimeAttendance(ByVal szURL As String)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        objOptions.CompanyCode = If(szURL.Length > 0, "C36", String.Empty)
+        objOptions.TALocationCode = objOptions.CompanyCode
+        objOptions.SalesPostingServiceURL = szURL
+        objOptions.EposDataImportTimeout = If(szURL.Length > 0, 10, 0)
+        Dim objRs As New cRecordset
+        If objRs.Open("SELECT * FROM Interfaces WHERE InterfaceType=@p0", False, CInt(cInterfaces.eInterfaceType.eTimeAttendance)) AndAlso Not objRs.EOF Then
+            objRs.Edit()
+        Else
+            objRs.AddNew()
+            objRs.SetFields("InterfaceType", CInt(cInterfaces.eInterfaceType.eTimeAttendance))
+        End If
+        objRs.SetFields("Combo1", If(szURL.Length > 0, CInt(cInterfaces.cTimeAttendanceInterface.enumTimeAttendanceSystem.eWebserver), 0))
+        objRs.SetFields("Flags1", CInt(cInterfaces.cTimeAttendanceInterface.eTAFlags.ePromptForBillPrint))
+        Assert.True(objRs.Update())
+        objRs.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A time attendance web service on 127.0.0.1 (TaLogOnLogOffV2): it keeps whether the clerk is on, offers job 1 Barista, and
+    ''' answers a status, a clock on or a clock off with the clerk's state, clocked on at 09:15 on 1 February 2030.
+    ''' </summary>
+    Private Function TimeAttendanceService() As Net.HttpListener
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim objServer As New Net.HttpListener
+        objServer.Prefixes.Add("http://127.0.0.1:" & CType(objFree.LocalEndpoint, Net.IPEndPoint).Port & "/ta/")
+        objFree.Stop()
+        objServer.Start()
+        Dim bOn As Boolean = False
+        Dim objThread As New Thread(
+            Sub()
+                While objServer.IsListening
+                    Try
+                        Dim c As Net.HttpListenerContext = objServer.GetContext()
+                        Dim szMode As String = System.Text.RegularExpressions.Regex.Match(New StreamReader(c.Request.InputStream).ReadToEnd(), "<eMode>(\w+)</eMode>").Groups(1).Value
+                        If szMode <> "eStatus" Then bOn = (szMode = "eClockOn")
+                        Dim szAnswer As String = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><TaLogOnLogOffV2Response xmlns=""http://eposdataimport.example/"">" &
+                            "<TaLogOnLogOffV2Result><m_eCurrentType>" & If(bOn, "eLogon", "eLogOff") & "</m_eCurrentType><m_dtTimeOn>2030-02-01T09:15:00</m_dtTimeOn>" &
+                            "<m_dtTimeOff>2030-02-01T17:30:00</m_dtTimeOff><m_arrJobCodes><cReasonCodesRec><m_lCodeNo>1</m_lCodeNo><m_szDescription>Barista</m_szDescription>" &
+                            "</cReasonCodesRec></m_arrJobCodes><m_lClerkID>1</m_lClerkID><m_lJobCode>1</m_lJobCode><m_szJobDescription>Barista</m_szJobDescription>" &
+                            "</TaLogOnLogOffV2Result></TaLogOnLogOffV2Response></soap:Body></soap:Envelope>"
+                        Dim arrBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(szAnswer)
+                        c.Response.ContentType = "text/xml; charset=utf-8"
+                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
+                        c.Response.Close()
+                    Catch ex As Exception
+                    End Try
+                End While
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Return objServer
+    End Function
 
     <Fact>
     Public Sub ExitAsksBeforeLeaving()

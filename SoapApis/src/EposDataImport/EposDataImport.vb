@@ -615,15 +615,15 @@ Namespace EposDataImport
         eNone = 0
         Break_In = 1
         Break_Out = 2
-        eBreakIn = 3
-        eBreakOut = 4
+        eBreakIn = 1
+        eBreakOut = 2
     End Enum
 
     Public Enum eLogonLogOffType
-        eError
-        eLogOff
-        eLogon
-        [Error]
+        eError = 0
+        eLogOff = 1
+        eLogon = 2
+        [Error] = 0
     End Enum
 
     Public Enum eNumCompanyResult
