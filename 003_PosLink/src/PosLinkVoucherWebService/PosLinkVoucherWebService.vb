@@ -92,7 +92,7 @@ Namespace PosLinkVoucherWebService
             objRet.m_szVersion = objResult.m_szVersion
             objRet.m_eCompanyError = CType(objResult.m_eCompanyError, SoapApis.PosLinkVouchersReference.eNumErrorStatus)
             objRet.m_szCompanyError = objResult.m_szCompanyError
-            objRet.m_eLocationError = CType(objResult.m_eLocationError, SoapApis.EposDataImport.eNumErrorStatus)
+            objRet.m_eLocationError = CType(objResult.m_eLocationError, SoapApis.PosLinkVouchersReference.eNumErrorStatus)
             objRet.m_szLocationError = objResult.m_szLocationError
             objRet.m_bWebServiceCredentialsValid = objResult.m_bWebServiceCredentialsValid
             Return objRet

@@ -45,7 +45,7 @@ Namespace GiftCardReference
         Public m_bWebServiceCredentialsValid As Boolean
         Public m_eCompanyError As eNumErrorStatus
         Public m_eErrorCode As eGiftCardErrorCodes
-        Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
+        Public m_eLocationError As eNumErrorStatus
         Public m_szCompanyError As String
         Public m_szLocationError As String
         Public m_szVersion As String

@@ -71,7 +71,7 @@ Namespace LedgerReference
         Public m_bTillIsAuthed As Boolean
         Public m_bWebServiceCredentialsValid As Boolean
         Public m_eCompanyError As eNumErrorStatus
-        Public m_eLocationError As Global.SoapApis.EposDataImport.eNumErrorStatus
+        Public m_eLocationError As eNumErrorStatus
         Public m_szCompanyError As String
         Public m_szLocationError As String
         Public m_szVersion As String
