@@ -980,6 +980,9 @@ Partial Public Class cPrintDocument
     If bError = True AndAlso objRec Is Nothing Then
       EposDatabase.cUtilities.DeleteFile(szFile)
     End If
+    ' A document read back runs no constructor, so the shared printer layouts it prints with are
+    ' set up here as New sets them up.
+    If objRec IsNot Nothing Then objRec.InitPrinterConfigs()
 
     Return objRec
 

@@ -24,5 +24,19 @@ Partial Public Class frmChangeLoyaltyCardRange
         Else
             Me.DELETEButtonVisible = True
         End If
+
+        ' A new range starts empty, so the numbers keyed are the whole of it.
+        If Not m_bNewRecord Then
+            txtCardFrom.Text = CStr(m_objCurrentRec.m_lCardFrom)
+            txtCardTo.Text = CStr(m_objCurrentRec.m_lCardTo)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Writes the range into the record passed to the constructor.
+    ''' </summary>
+    Private Sub frmChangeLoyaltyCardRange_OnOKPressed(ByVal sender As Object, ByVal e As PosLink.frmProgramBase.ProgramOKEventArgs) Handles Me.OnOKPressed
+        m_objCurrentRec.m_lCardFrom = EposDatabase.cUtilities.StringToLong(txtCardFrom.Text)
+        m_objCurrentRec.m_lCardTo = EposDatabase.cUtilities.StringToLong(txtCardTo.Text)
     End Sub
 End Class

@@ -19,5 +19,10 @@ Partial Public Class frmComoPayment
         m_szObjectRef = szObjectRef
         m_objCustomer = objCustomer
         m_iTextFormat = iTextFormat
+
+        ' The customer paying, when the sale has one, with the balance the card was read with.
+        If m_objCustomer IsNot Nothing Then
+            TopRightText = m_objCustomer.Description & " " & EposDatabase.cUsrTxt.Txt("Balance") & " " & m_objCustomer.CardBalance.ToString("0.00")
+        End If
     End Sub
 End Class

@@ -9,5 +9,26 @@ Partial Public Class frmEditStockValue
         InitializeComponent()
 
         m_objRec = objRec
+
+        ' Each count is labelled with its unit, as the count sheet shows it.
+        Dim objUnits As New EposDatabase.cStockTakingUnits
+        If Not String.IsNullOrEmpty(m_objRec.m_szDescription) Then Title = m_objRec.m_szDescription
+        lblSKCount.Text = objUnits.FormatUnit(m_objRec.SKSize, m_objRec.SKUnitName, EposDatabase.cUsrTxt.Txt("Stock Units")) & ":"
+        lblRUCount.Text = objUnits.FormatUnit(m_objRec.RUSize, m_objRec.RUUnitName, EposDatabase.cUsrTxt.Txt("Retail Units")) & ":"
+        txtSKCount.Text = m_objRec.SKCountQty.ToString("0.00")
+        txtRUCount.Text = m_objRec.RUCountQty.ToString("0.00")
+    End Sub
+
+    Private Sub frmEditStockValue_OnCancelPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.OnCancelPressed
+        CloseForm(Windows.Forms.DialogResult.Cancel)
+    End Sub
+
+    ''' <summary>
+    ''' Both counts go into the record; Cancel leaves it as it was.
+    ''' </summary>
+    Private Sub frmEditStockValue_OnOKPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.OnOKPressed
+        m_objRec.SKCountQty = txtSKCount.DoubleValue
+        m_objRec.RUCountQty = txtRUCount.DoubleValue
+        CloseForm(Windows.Forms.DialogResult.OK)
     End Sub
 End Class

@@ -34,9 +34,9 @@ Public Class cIRCFile
         m_objCache.Clear()
     End Sub
 
-    ''' <summary>Makes current the row of the terminal; False when there is none.</summary>
+    ''' <summary>Makes current the row of the terminal, or (lEcrNo -1, as the terminal lists ask) every terminal's by number; False when there is none.</summary>
     Public Overloads Function Find(ByVal lEcrNo As Long, ByVal bReadOnly As Boolean) As Boolean
-        Return Query("SELECT * FROM IRC WHERE EcrNo = @p0", bReadOnly, lEcrNo) AndAlso Not EOF
+        Return Query("SELECT * FROM IRC WHERE EcrNo = @p0 OR @p0 = -1 ORDER BY EcrNo", bReadOnly, lEcrNo) AndAlso Not EOF
     End Function
 
     ''' <summary>Removes the terminal's rows from the IRC file: how many there were (-1 when the delete failed).</summary>

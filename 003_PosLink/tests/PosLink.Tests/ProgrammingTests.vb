@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings; a
-''' clerk added on its screen signs on; a key set on its keyboard's edit screen does what it was set to.
+''' clerk added on its screen signs on; a key set on its keyboard's edit screen does what it was set to; a time
+''' restriction added on a media's screen refuses the media outside its time.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -138,5 +139,53 @@ Public Class ProgrammingTests
         Day.Press(m_objTill, "MainKeyboard", "Cuppa")
         Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "200")
+    End Sub
+
+    <Fact>
+    Public Sub TimeRestrictionAddedOnTheMediasScreenRefusesCashOutsideIt()
+        ' Today only, from two hours on to three: now is outside it.
+        Dim dtFrom As Date = Date.Now.AddHours(2)
+        RestrictCash(dtFrom, dtFrom.AddHours(1), Date.Now.DayOfWeek)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Day.Keypad(m_objTill, "300")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Cash", 3000))
+            Assert.Equal("No Allowed Due To Time Restriction", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Coffee 2.50; SUBTOTAL 2.50 = 2.50", Day.Journal(m_objTill))
+        Finally
+            Assert.True(New cTimeRestrictions().DeleteRestriction(cTimeRestrictionsRec.eNumRestrictionTypes.Media, 1))
+        End Try
+        ' The amount keyed is still there: with the restriction gone, cash takes it.
+        Day.Press(m_objTill, "FunctionBar", "Cash")
+        Assert.EndsWith("Cash 3.00; CHANGE 0.50 = 0.50", Day.Journal(m_objTill))
+    End Sub
+
+    ''' <summary>
+    ''' Media 1 (cash) on its screen (frmMedias) with a time restriction added by its Add button (the times and the day
+    ''' set on the restriction's screen, then its OK), then OK as its OK key does.
+    ''' </summary>
+    Private Sub RestrictCash(ByVal dtFrom As Date, ByVal dtTo As Date, ByVal eDay As DayOfWeek)
+        Dim objMedias As frmMedias = Nothing
+        m_objTill.OnUi(Sub()
+                           objMedias = New frmMedias
+                           objMedias.LoadRecord(1, String.Empty)
+                       End Sub)
+        Assert.False(Click(objMedias, "btnAddNewRestriction"))
+        Dim objRestriction As frmChangeTimeRestriction = m_objTill.Dialog(Of frmChangeTimeRestriction)()
+        m_objTill.OnUi(Sub()
+                           CType(objRestriction.Controls.Find("txtStartTime", True)(0), InputBox).DateTimeValue = dtFrom
+                           CType(objRestriction.Controls.Find("txtEndTime", True)(0), InputBox).DateTimeValue = dtTo
+                           CType(objRestriction.Controls.Find("chk" & eDay.ToString(), True)(0), CheckBox).Checked = True
+                       End Sub)
+        Click(objRestriction, "btnOK")
+        Assert.True(m_objTill.Closed(objRestriction))
+        Dim bClosed As Boolean = m_objTill.OnUi(
+            Sub()
+                Assert.Equal(1, CType(objMedias.Controls.Find("lstRestrictions", True)(0), ListView).Items.Count)
+                objMedias.CloseDialog()
+                objMedias.Dispose()
+            End Sub, 10000)
+        Assert.True(bClosed)
     End Sub
 End Class
