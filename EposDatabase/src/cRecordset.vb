@@ -682,6 +682,7 @@ Public Class cRecordset
                     Next
                 End If
             End SyncLock
+            TableWritten(szTable)
             m_colPending = Nothing
             m_bAdding = False
             Return True
@@ -748,8 +749,27 @@ Public Class cRecordset
 
     ''' <summary>Deletes the table's rows that match szWhere (all when empty).</summary>
     Public Function DeleteALL(Optional ByVal szWhere As String = "") As Boolean
-        Return Execute("DELETE FROM " & WriteTable & WhereClause(szWhere))
+        Dim bOK As Boolean = Execute("DELETE FROM " & WriteTable & WhereClause(szWhere))
+        TableWritten(WriteTable)
+        Return bOK
     End Function
+
+    Private Shared ReadOnly m_colTableWrites As New Dictionary(Of String, Long)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>How many times rows of the table have been written (Update, DeleteALL): a table cache reads its rows again when this moves on.</summary>
+    Public Shared Function TableWrites(ByVal szTable As String) As Long
+        Dim lWrites As Long
+        SyncLock m_colTableWrites
+            m_colTableWrites.TryGetValue(szTable, lWrites)
+        End SyncLock
+        Return lWrites
+    End Function
+
+    Private Shared Sub TableWritten(ByVal szTable As String)
+        SyncLock m_colTableWrites
+            m_colTableWrites(szTable) = TableWrites(szTable) + 1
+        End SyncLock
+    End Sub
 
     ''' <summary>Runs SQL that returns no rows; False, with the error kept (and logged when bLogError), when it fails.</summary>
     Public Function Execute(ByVal szSql As String, Optional ByVal bLogError As Boolean = False) As Boolean
@@ -1075,10 +1095,6 @@ Public Class cRecordset
         End Try
         objResult.arrClasses = New ArrayList
         Dim objTable As New System.Text.RegularExpressions.Regex("^\s*(?:DELETE\s+FROM|INSERT(?:\s+OR\s+\w+)?\s+INTO|UPDATE)\s+(\w+)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-        If objProgress IsNot Nothing Then
-            objProgress.Minimum = 0
-            objProgress.Maximum = Math.Max(arrLines.Length, 1)
-        End If
         Dim objTrans As System.Data.Common.DbTransaction = Nothing
         If bOneTransaction Then
             SyncLock m_objDbLock
@@ -1099,7 +1115,7 @@ Public Class cRecordset
                 objResult.szLastErr = m_objLastError.Description
                 If bLogErrors Then cLog.Log(AppPath, cLog.eLogType.GlobalError, "Terminal " & objThisEcr.EcrNo & " " & szFile & ": " & m_objLastError.Description & " " & szLine)
             End If
-            If objProgress IsNot Nothing Then objProgress.Value = Math.Min(iLine + 1, objProgress.Maximum)
+            ShowProgress(objProgress, iLine + 1, arrLines.Length)
         Next
         If objTrans IsNot Nothing Then
             SyncLock m_objDbLock
@@ -1108,6 +1124,18 @@ Public Class cRecordset
         End If
         Return objResult
     End Function
+
+    ''' <summary>Shows iValue of iMaximum on the bar, on the thread that owns it (a restore reads its dump on another).</summary>
+    Private Shared Sub ShowProgress(ByVal objProgress As ProgressBar, ByVal iValue As Integer, ByVal iMaximum As Integer)
+        If objProgress Is Nothing Then Return
+        If objProgress.InvokeRequired Then
+            objProgress.BeginInvoke(New Action(Of ProgressBar, Integer, Integer)(AddressOf ShowProgress), objProgress, iValue, iMaximum)
+        Else
+            objProgress.Minimum = 0
+            objProgress.Maximum = Math.Max(iMaximum, 1)
+            objProgress.Value = Math.Min(iValue, objProgress.Maximum)
+        End If
+    End Sub
 
     ''' <summary>Creates a table a dump writes to, or adds the columns it lacks, through the type in arrTypes whose table it is.</summary>
     Private Shared Sub PrepareTable(ByVal szTable As String, ByVal arrTypes As ArrayList)
