@@ -9,16 +9,18 @@ Public Class CustomJournal
         eCheckPrint
     End Enum
 
+    ' A line's kind at the number of the transaction line it shows (cTransItem.eLineTypes), as 003 passes the one for the
+    ' other: a sold item's line is 1 under its three names, the Pepper customer's 1138; the journal's own kinds lie clear of those.
     Public Enum eLineTypes
-        eitemLine
-        eTotalLine
-        ePlu
-        MOP
+        eitemLine = 1
+        eTotalLine = 2
+        ePlu = eitemLine
+        MOP = 4
         ALTTOTAL
-        ltPepperCustomer
-        ltLoyaltyCard
+        ltPepperCustomer = 1138
+        ltLoyaltyCard = 6
         ltNewPrice
-        eitem
+        eitem = eitemLine
     End Enum
 
     Public Enum eTransType

@@ -196,8 +196,9 @@ Public Class KeyboardControl
             cProgramMode = PROGRAMMING_OPTIONS_FUNCTION_KEY
             SingleFunction = 43
             eListAdvance
-            eExit
-            eNext
+            ' The Exit key of the messages keyboard the engine builds: a keyboard key, to the keyboard its offset names.
+            eExit = KEYBOARD
+            eNext = 46
             EXIT_BUTTON = 13
             BAR_CODE = 48
             eLinkPageLinkKey

@@ -36,9 +36,9 @@ Public Class cClerkSecurity
         Return m_objCache.Find(lSecurityLevel)
     End Function
 
-    ''' <summary>The security level of the clerk on the terminal, Nothing without a clerk.</summary>
+    ''' <summary>The security level of the clerk on the terminal, Nothing without a clerk (none, or signed off: no clerk number).</summary>
     Public Function GetClerkSecurity(ByVal objClerk As cClerkRec, ByVal objEcr As cECRRec) As cClerkSecurityRec
-        If objClerk Is Nothing Then Return Nothing
+        If objClerk Is Nothing OrElse objClerk.ClerkID < 1 Then Return Nothing
         Return FindCache(objClerk.SecurityLevel(objEcr))
     End Function
 

@@ -51,7 +51,7 @@ Partial Public Class cTransaction
         Return objItem
     End Function
 
-    ' The journal's kind of line for a sale line.
+    ' The journal's kind of line for a sale line; a line of a kind the journal does not name keeps its own number.
     Private Shared Function JournalLineType(ByVal objItem As cTransItem) As CustomControl.CustomJournal.eLineTypes
         Select Case objItem.LineType
             Case cTransItem.eLineTypes.eItem : Return CustomControl.CustomJournal.eLineTypes.eitemLine
@@ -60,7 +60,7 @@ Partial Public Class cTransaction
             Case cTransItem.eLineTypes.eLoyaltyCustomer, cTransItem.eLineTypes.e5LoyaltyCustomer, cTransItem.eLineTypes.eAtreemoCustomer,
                  cTransItem.eLineTypes.eComoCustomer, cTransItem.eLineTypes.eThankQCustomer, cTransItem.eLineTypes.ePlaytechNeonCustomer
                 Return CustomControl.CustomJournal.eLineTypes.ltLoyaltyCard
-            Case Else : Return CustomControl.CustomJournal.eLineTypes.eitem
+            Case Else : Return CType(objItem.LineType, CustomControl.CustomJournal.eLineTypes)
         End Select
     End Function
 

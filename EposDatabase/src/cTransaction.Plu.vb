@@ -36,7 +36,6 @@ Partial Public Class cTransaction
         Dim objGroup As cSalesGroupRec = New cSalesGroups().FindCache(objPluRec.m_iSalesGroup)
         With objItem
             .Offset = objPluRec.m_lPluNo
-            .ItemPrice = Math.Abs(dPluPrice) + If(iQty = 0, 0, CDbl(dMealDealIncrease) / iQty * iSign)
             .Refunded = bRefund
             .LineSalesType = If(WastageFlags.IsWastage, cTransItem.eLineSaleType.eLineWastage, cTransItem.eLineSaleType.eLineSoldOrRefunded)
             .PluWeight = Math.Abs(dPluWeight)

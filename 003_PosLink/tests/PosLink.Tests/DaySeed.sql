@@ -93,3 +93,5 @@ INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (141, 'Muffi
 INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (141, 2.00, 0, 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
   VALUES (1, 1, 1, 4, 1, 1, 1, 141, 'Muffin', -12156236, -1, 'Arial', 10);
+-- A message PLU (Flag2 eFlag2.MessagePLU 128), listed on the messages keyboard that a message PLU key opens.
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, Flag2) VALUES (150, 'Table Ready', 1, 1, 128);

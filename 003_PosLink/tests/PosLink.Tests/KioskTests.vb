@@ -14,12 +14,17 @@ Public Class KioskTests
 
     <Fact>
     Public Sub KioskOrderComesBackInJsonAndVouchersNeedTheOrderTheyName()
+        Day.Seed(m_objTill)
         Dim iPort As Integer = StartKiosk()
         Try
             Dim iEcrNo As Integer = gblOptions.cThisECR.EcrNo
             Dim objCalc As JObject = Post(iPort, "ORDER/CALC", "{""deviceid"":""K1"",""isOpen"":true,""saleprops"":{""terminalid"":" & (iEcrNo + 6) &
-                                          "},""transactionitems"":[{""linekey"":""L1"",""offset"":9281,""quantity"":2,""useposprice"":true}]}")
+                                          "},""transactionitems"":[{""linekey"":""L1"",""offset"":101,""quantity"":2,""useposprice"":true}]}")
             Assert.Equal(0, CInt(objCalc("Totals")("status")))
+            ' 2 x Coffee at its price, 2.50 each.
+            Assert.Equal(2.5, CDbl(objCalc("Order")("Items")(0)("Price")))
+            Assert.Equal(5.0, CDbl(objCalc("Order")("Items")(0)("Value")))
+            Assert.Equal(5.0, CDbl(objCalc("Order")("SaleTotal")))
             Assert.Equal(iEcrNo, gblOptions.cThisECR.EcrNo)
 
             Dim objVouchers As JObject = Post(iPort, "VOUCHERS", "{""id"":""9281"",""deviceid"":""K1"",""vouchers"":[{""linekey"":""V1"",""vouchertype"":1,""vouchercode"":""A1""}]}")

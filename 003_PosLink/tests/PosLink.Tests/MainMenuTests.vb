@@ -50,6 +50,23 @@ Public Class MainMenuTests
         Choose(cMainMenuProgOptions.eOptions.SalesMode)
     End Sub
 
+    ' Signed off, the clerk (ClerkID -1) keeps no rights: Program Mode asks for a clerk, the staff's is refused, the manager's enters.
+    <Fact>
+    Public Sub AfterSignOffProgrammingAsksForAClerk()
+        Day.SignedOn(m_objTill)
+        ' The sale kept at sign-off holds a tea, so the next sign-on (Day.SignedOn) pays it off.
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        Assert.Equal(-1L, gblOptions.objCurrentClerk.ClerkID)
+        Assert.False(Choose(cMainMenuProgOptions.eOptions.Programming))
+        Keys(m_objTill.Dialog(Of frmClerkOverideEntry)(), "2", "5", "0", "2", "Enter")
+        Assert.NotEqual(eMode.eProgramMode, m_objTill.Engine.CurrentMode)
+        Assert.False(Choose(cMainMenuProgOptions.eOptions.Programming))
+        Keys(m_objTill.Dialog(Of frmClerkOverideEntry)(), "2", "5", "0", "1", "Enter")
+        Assert.Equal(eMode.eProgramMode, m_objTill.Engine.CurrentMode)
+        Choose(cMainMenuProgOptions.eOptions.SalesMode)
+    End Sub
+
     <Fact>
     Public Sub LockHoldsTheTillUntilItsCodeIsKeyed()
         m_objTill.AddFunction(cFunctions.FunctionKey.eLockTerm, "2525")

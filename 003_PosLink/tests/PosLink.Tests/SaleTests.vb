@@ -71,6 +71,39 @@ Public Class SaleTests
         End Try
     End Sub
 
+    ' A message PLU key (its offset the keyboard to go back to, sales keyboard 1) lists the message PLUs; its Exit goes back.
+    <Fact>
+    Public Sub TheMessagesKeyboardsExitGoesBackToTheSalesKeyboard()
+        Dim objKeyboard As KeyboardControl = CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)
+        m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.MessagePLU, .KeyOffset = 1})
+        Assert.Equal("Table Ready; Exit", KeyTexts(objKeyboard))
+        Day.Press(m_objTill, "MainKeyboard", "Exit")
+        Assert.Equal(1L, objKeyboard.KeyboardLevel)
+        Assert.Contains("Tea", KeyTexts(objKeyboard))
+    End Sub
+
+    Private Function KeyTexts(ByVal objKeyboard As KeyboardControl) As String
+        Dim szTexts As String = Nothing
+        m_objTill.OnUi(Sub() szTexts = String.Join("; ", objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).Select(Function(k) k.KeyText)))
+        Return szTexts
+    End Function
+
+    ' Refund mode is refused while a Pepper customer is on the sale: the engine asks the sale for it by its journal line's kind.
+    <Fact>
+    Public Sub RefundIsRefusedWhileAPepperCustomerIsOnTheSale()
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
+        Dim objCustomer As cTransItem = Nothing
+        m_objTill.OnUi(Sub() objCustomer = objTrans.AddPepperCustomer(objJournal, String.Empty, cMediaRec.eNumMediaTypes.ePepper, "U1", "Pat", 0, 0, String.Empty,
+                                                                       gblOptions.cThisECR, gblOptions.objCurrentClerk, Nothing, Nothing, Nothing, Nothing, 0, Nothing, "P1"))
+        Try
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Refund", 3000))
+            Assert.Equal("Cannot Refund When Pepper Customer On Transaction", Day.Answer(m_objTill, "OK"))
+        Finally
+            m_objTill.OnUi(Sub() objTrans.RemoveItem(objJournal, objCustomer, False, Nothing))
+        End Try
+    End Sub
+
     ' Set Stock Qty's row for the muffin, 2 left, counting down and not sold below zero: two ring and count it to 0, the key
     ' goes disabled and the third is refused.
     <Fact>

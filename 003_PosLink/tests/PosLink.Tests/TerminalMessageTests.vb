@@ -52,6 +52,30 @@ Public Class TerminalMessageTests
         Assert.Equal(8.0, New cPluStock().GetStockRec(cPluStockRec.eNumCountDownType.ePLu, 9101).PluCountDownQty)
     End Sub
 
+    ' Another till disables Latte (PLU 105): its key here is drawn disabled and refused; the enable job gives it back.
+    <Fact>
+    Public Sub AnItemDisabledFromAnotherTillIsRefusedHereUntilItIsEnabledAgain()
+        Day.SignedOn(m_objTill)
+        Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.DisableEnableItem, ItemJob(EnumPluSelectMode.DisableItem))
+        Assert.True(LatteDisabled())
+        Assert.False(Day.Press(m_objTill, "MainKeyboard", "Latte", 3000))
+        Assert.Equal("105 - Latte" & vbNewLine & "Disabled", Day.Answer(m_objTill, "OK"))
+        Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.DisableEnableItem, ItemJob(EnumPluSelectMode.EnableItem))
+        Assert.False(LatteDisabled())
+    End Sub
+
+    ''' <summary>The job's data for PLU 105: the mode, the offset, the countdown kind (a PLU).</summary>
+    Private Shared Function ItemJob(ByVal eMode As EnumPluSelectMode) As String
+        Return String.Join(vbLf, CInt(eMode), 105, CInt(cPluStockRec.eNumCountDownType.ePLu))
+    End Function
+
+    Private Function LatteDisabled() As Boolean
+        Dim objKeyboard As KeyboardControl = CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)
+        Dim bDisabled As Boolean
+        m_objTill.OnUi(Sub() bDisabled = objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).First(Function(k) k.KeyText = "Latte").KeyDisabled)
+        Return bDisabled
+    End Function
+
     ''' <summary>A sale's deduction of PLU 9101 as cDeductThread sends it.</summary>
     Private Shared Function StockUpdate(ByVal dQty As Double) As String
         Dim dtNow As Date = Date.Now
