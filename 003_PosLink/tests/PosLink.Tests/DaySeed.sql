@@ -84,6 +84,10 @@ INSERT INTO ReceiptVoucherHead (VoucherNo, Description, ExpireDate, Expiredays, 
   (2, 'Old Voucher', '2020-12-31 00:00:00', 0, 1, 2, 0, '2020-01-01 00:00:00', '2020-12-31 00:00:00', 0, 0, 0, 0, 0, 0, 0, 2, 5, 0, 0, 0, '', 0);
 INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (191, 'Redeem Voucher', 191);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (14, 1, 2, 7, 1, 1, 27, 191, 'Redeem Voucher');
+-- Receipt History (eReceiptHistory 188) and Void Tran (eVoidTran 275), numbered as their types, at (1,8) and (2,8).
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (188, 'Receipt History', 188), (275, 'Void Tran', 275);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
+  (14, 1, 1, 8, 1, 1, 27, 188, 'Receipt History'), (14, 1, 2, 8, 1, 1, 27, 275, 'Void Tran');
 -- Every key as the keyboard setup screens save one (KeyColour and TextColour as ARGB, its font): steel blue, white text, Arial 10.
 UPDATE KeyboardDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE FunctionBarDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
@@ -95,3 +99,5 @@ INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown
   VALUES (1, 1, 1, 4, 1, 1, 1, 141, 'Muffin', -12156236, -1, 'Arial', 10);
 -- A message PLU (Flag2 eFlag2.MessagePLU 128), listed on the messages keyboard that a message PLU key opens.
 INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, Flag2) VALUES (150, 'Table Ready', 1, 1, 128);
+-- Job 1, Barista (a reason code of eReasonCodes.eJobCode 5), the job the clerks clock on to.
+INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description) VALUES (5, 1, 'Barista');
