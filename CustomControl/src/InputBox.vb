@@ -6,10 +6,10 @@
 Public Class InputBox
     Inherits UserControl
     Public Enum MaskOptions
-        Numbers_Only
         Alphanumeric_Only
-        Date_Mask
+        Numbers_Only
         AlphaNumeric
+        Date_Mask
         strInput
         strDec
         PopupAlphaAllCaps
@@ -344,10 +344,10 @@ Public Class InputBox
             Select Case PopupType
                 Case MaskOptions.Numbers_Only, MaskOptions.strDec, MaskOptions.PopupNumeric, MaskOptions.eNum_Only, MaskOptions.NUMERIC, MaskOptions.NumericOnly,
                      MaskOptions.POPUP_NumberCurrency, MaskOptions.ptINTEGER, MaskOptions.NumberPad, MaskOptions.msCurrency, MaskOptions.Numbers, MaskOptions.Price,
-                     MaskOptions.Amount_None, MaskOptions.Integer, MaskOptions.NumericWholeOnly, MaskOptions.cInteger, MaskOptions.Numeric_0_to_9,
+                     MaskOptions.Amount_None, MaskOptions.Integer, MaskOptions.NumericWholeOnly, MaskOptions.cInteger,
                      MaskOptions.decimal_maskonly, MaskOptions.PositiveInteger, MaskOptions.NumericInput, MaskOptions.Numeric0, MaskOptions.NumericKeyboard,
                      MaskOptions.eNumber, MaskOptions.NumericPopup, MaskOptions.eInteger, MaskOptions.Number, MaskOptions.NUMERIC_ONLY, MaskOptions.IntegerData,
-                     MaskOptions.poNumbers, MaskOptions.ShortNumber, MaskOptions.NumericKeyPad, MaskOptions.ipAddress, MaskOptions.NumbersOnly
+                     MaskOptions.poNumbers, MaskOptions.ShortNumber, MaskOptions.NumericKeyPad, MaskOptions.NumbersOnly
                     Return eKind.eNumber
                 Case MaskOptions.Date_Mask, MaskOptions.eDateOnly, MaskOptions.enumCalendar, MaskOptions.DateEntry, MaskOptions.DateMask, MaskOptions.Date
                     Return eKind.eDate
@@ -390,7 +390,6 @@ Public Class InputBox
         If DallasFilterEnabled AndAlso Not Char.IsLetterOrDigit(chKey) Then Return False
         If MaxLength > 0 AndAlso m_txtEntry.TextLength - m_txtEntry.SelectionLength >= MaxLength Then Return False
         If Kind = eKind.eNumber AndAlso Not Char.IsDigit(chKey) Then
-            If PopupType = MaskOptions.ipAddress Then Return chKey = "."c
             Return DecimalPlaces > 0 AndAlso chKey.ToString() = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator AndAlso
                    Not m_txtEntry.Text.Contains(chKey)
         End If
@@ -488,7 +487,7 @@ Public Class InputBox
                 DateTimeValue = dtValue
                 Me.Text = dtValue.ToString(If(Kind = eKind.eDate, arrFormats(1), If(Kind = eKind.eTime, arrFormats(3), arrFormats(0))), Globalization.CultureInfo.InvariantCulture)
             Case eKind.eNumber
-                Dim szValue As String = ShowKeypadPopup(Me, szTitle, Me.Text, If(PopupType = MaskOptions.ipAddress, 2, If(DecimalPlaces > 0, 1, 0)), objBack, objButton, objText, PopupTheme, BeepDisabled, MaxLength, ClearIsBackSpace)
+                Dim szValue As String = ShowKeypadPopup(Me, szTitle, Me.Text, If(DecimalPlaces > 0, 1, 0), objBack, objButton, objText, PopupTheme, BeepDisabled, MaxLength, ClearIsBackSpace)
                 If szValue Is Nothing Then Exit Sub
                 Me.Text = szValue
             Case Else
@@ -548,7 +547,7 @@ Public Class InputBox
 
     ''' <summary>
     ''' A number pad in a popup, starting from szValue (iMode 0 whole numbers, 1 with a decimal
-    ''' point, 2 an IP address; at most iMaxLength characters when above 0; with bClearIsBackSpace its
+    ''' point; at most iMaxLength characters when above 0; with bClearIsBackSpace its
     ''' Clear key takes off the last character); the value keyed when Enter is pressed, or Nothing
     ''' when cancelled.
     ''' </summary>
@@ -564,7 +563,6 @@ Public Class InputBox
             Dim objFont As Font = cFonts.SharedFont(cFonts.DefaultFontName, 14, FontStyle.Bold)
             Select Case iMode
                 Case 1 : objPad.InitStandardLayoutWithFreeDecimal(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
-                Case 2 : objPad.InitIPLayout(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
                 Case Else : objPad.InitStandardLayoutWithBkSpace(objDisplay, objButton, objText, bBeepDisabled, eTheme, objFont.Name, objFont.Size, objFont.Style, False)
             End Select
             objPad.Value = If(szValue, String.Empty)

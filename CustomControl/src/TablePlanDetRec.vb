@@ -25,8 +25,8 @@ Public Class TablePlanDetRec
 
     Public Property Caption As String = String.Empty
     Public Property CustomerName As String = String.Empty
-    Public Property DeliveryCode As Object
-    Public Property DeliveryLocation As Object
+    Public Property DeliveryCode As String = String.Empty
+    Public Property DeliveryLocation As String = String.Empty
     Public Property InTransferMode As Boolean
     Public m_bAutoSizeTable As Boolean
     Public m_bIsSeat As Boolean

@@ -2023,9 +2023,9 @@ CREATE TABLE TablePlanDet (
 );
 
 CREATE TABLE TablePlanHead (
-    BackImage TEXT,
     Description TEXT,
     IgnoreTableReservations BIT,
+    ImageFileName TEXT,
     LevelNo INTEGER,
     ScreenHeight INTEGER,
     ScreenWidth INTEGER,

@@ -15,17 +15,11 @@ Partial Public Class cGlobalSettings
     Public Function GetInterFace(ByVal eType As eGlobalSettingsType) As Object
         Dim objRec As cBaseGlobalSettingsRec = Nothing
         Select Case eType
-            Case eGlobalSettingsType.Currency, eGlobalSettingsType.CURRENCY_GLOBALSETTINGS, eGlobalSettingsType.Currency_Settings, eGlobalSettingsType.CurrencySettings,
-                 eGlobalSettingsType.CurrencyType, eGlobalSettingsType.eCurrencies, eGlobalSettingsType.eCurrency, eGlobalSettingsType.eCurrencyGlobalSettings,
-                 eGlobalSettingsType.eCurrencyInterface, eGlobalSettingsType.eCurrencySettings, eGlobalSettingsType.eDefaultCurrency, eGlobalSettingsType.eExchangeSettings,
-                 eGlobalSettingsType.eGlobalSettingsType_CurrencySettings, eGlobalSettingsType.eGlobalType_Currency, eGlobalSettingsType.EGST_CURRENCY,
-                 eGlobalSettingsType.eJournalCurency, eGlobalSettingsType.eLocaleSettings, eGlobalSettingsType.gsCurrenciesSetting, eGlobalSettingsType.gstCurrencySettings,
-                 eGlobalSettingsType.IFRS, eGlobalSettingsType.SET_CURRENCY, eGlobalSettingsType.TYPE_CURRENCY, eGlobalSettingsType.TypeCurrency
+            Case eGlobalSettingsType.Currency
                 objRec = New cCurrencySettings(eGlobalSettingsType.Currency)
-            Case eGlobalSettingsType.eRearDisplay, eGlobalSettingsType.eRearDisplaySettings, eGlobalSettingsType.enumRearDisplaySettings,
-                 eGlobalSettingsType.RearDisplaySettings, eGlobalSettingsType.eRearScreenWidth
+            Case eGlobalSettingsType.eRearDisplay
                 objRec = New cRearDisplaySettings(eGlobalSettingsType.eRearDisplay)
-            Case eGlobalSettingsType.eCashDrawer, eGlobalSettingsType.eCashDrawerSettings
+            Case eGlobalSettingsType.eCashDrawer
                 objRec = New cCashDrawerSettings(eGlobalSettingsType.eCashDrawer)
             Case eGlobalSettingsType.eScreenSaver
                 objRec = New cScreenSaverSettings(eGlobalSettingsType.eScreenSaver)

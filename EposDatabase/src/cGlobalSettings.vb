@@ -27,41 +27,42 @@ Public Class cGlobalSettings
         Inherits cBaseGlobalSettingsRec
     End Class
 
+    ''' <summary>A kind of global settings: its row's SettingsType (from 1, as the program list adds them). The names one kind goes by share its value.</summary>
     Public Enum eGlobalSettingsType
-        Currency
-        CURRENCY_GLOBALSETTINGS
-        Currency_Settings
-        CurrencySettings
-        CurrencyType
-        eAuditRoll
-        eCashDrawer
-        eCashDrawerSettings
-        eCurrencies
-        eCurrency
-        eCurrencyGlobalSettings
-        eCurrencyInterface
-        eCurrencySettings
-        eDefaultCurrency
-        eExchangeSettings
-        eGlobalSettingsType_CurrencySettings
-        eGlobalType_Currency
-        EGST_CURRENCY
-        eJournalCurency
-        eLocaleSettings
-        enumRearDisplaySettings
+        Currency = 1
         eRearDisplay
-        eRearDisplaySettings
-        eRearScreenWidth
+        eCashDrawer
         eScreenSaver
+        eAuditRoll
         eTouchScreen
         eWebFilters
-        gsCurrenciesSetting
-        gstCurrencySettings
-        IFRS
-        RearDisplaySettings
-        SET_CURRENCY
-        TYPE_CURRENCY
-        TypeCurrency
+        CURRENCY_GLOBALSETTINGS = Currency
+        Currency_Settings = Currency
+        CurrencySettings = Currency
+        CurrencyType = Currency
+        eCurrencies = Currency
+        eCurrency = Currency
+        eCurrencyGlobalSettings = Currency
+        eCurrencyInterface = Currency
+        eCurrencySettings = Currency
+        eDefaultCurrency = Currency
+        eExchangeSettings = Currency
+        eGlobalSettingsType_CurrencySettings = Currency
+        eGlobalType_Currency = Currency
+        EGST_CURRENCY = Currency
+        eJournalCurency = Currency
+        eLocaleSettings = Currency
+        gsCurrenciesSetting = Currency
+        gstCurrencySettings = Currency
+        IFRS = Currency
+        SET_CURRENCY = Currency
+        TYPE_CURRENCY = Currency
+        TypeCurrency = Currency
+        eRearDisplaySettings = eRearDisplay
+        enumRearDisplaySettings = eRearDisplay
+        RearDisplaySettings = eRearDisplay
+        eRearScreenWidth = eRearDisplay
+        eCashDrawerSettings = eCashDrawer
     End Enum
 
 End Class

@@ -31,7 +31,7 @@ Public Class cTablePlanHead
         objRec.Description = StringValue("Description")
         objRec.m_ScreenHeight = IntValue("ScreenHeight")
         objRec.m_ScreenWidth = IntValue("ScreenWidth")
-        objRec.BackImage = StringValue("BackImage")
+        objRec.BackImage = StringValue("ImageFileName")
         objRec.m_bIgnoreTableReservations = BoolValue("IgnoreTableReservations")
     End Sub
 

@@ -20,9 +20,9 @@ Public Class cTerminalConfig
         AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.optConfiguration, .Description = "Terminal Configuration", .SetupForm = "frmConfig", .CanSend = True})
     End Sub
 
-    ''' <summary>Fills objEcrRec (made when Nothing) from the current row, the terminal's row when none is open; objEcrRec stays Nothing when there is no row.</summary>
+    ''' <summary>Fills objEcrRec (made when Nothing) from the current row (or the row being added), the terminal's row when none is open; objEcrRec stays Nothing when there is no row.</summary>
     Public Sub LoadEcrRec(ByVal szAppPath As String, ByRef objEcrRec As cECRRec)
-        If EOF AndAlso Not Find(String.Empty, True) Then Return
+        If EOF AndAlso Not DataHasChanged() AndAlso Not Find(String.Empty, True) Then Return
         If objEcrRec Is Nothing Then objEcrRec = New cECRRec
         With objEcrRec
             .EcrNo = IntValue("EcrNo")
