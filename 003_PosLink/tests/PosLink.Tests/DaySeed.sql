@@ -6,6 +6,8 @@ UPDATE TerminalConfig SET EcrDescription = 'Till', ReceiptPrinter = 1, DefaultPr
   DefaultFunctionBarPage = 1, DefaultPaymentScreenPage = 1;
 INSERT INTO TerminalConfig (EcrDescription, ReceiptPrinter, DefaultPriceLevel, DefaultKeyboardLevel, DefaultFunctionBarPage, DefaultPaymentScreenPage)
   SELECT 'Till', 1, 1, 1, 1, 1 WHERE NOT EXISTS (SELECT 1 FROM TerminalConfig);
+-- Its business day, which the configuration screen writes with the row (today, where the row has none).
+UPDATE TerminalConfig SET BusinessDay = date('now', 'localtime') WHERE BusinessDay IS NULL;
 -- A manager level: every Flags1 right, Flags2 MenuSignonLoadsSalesScreen and StoreSendDoesNotLogoffClerk.
 INSERT INTO ClerkSecurity (Description, SecurityLevel, KeyboardLevel, PriceLevel, Flags1, Flags2) VALUES ('Manager', 9, 1, 1, 8388607, 40960);
 -- Clerk 1, whose sales open the drawer their payments open (ClerkDrawerFlags.Clerk 2).

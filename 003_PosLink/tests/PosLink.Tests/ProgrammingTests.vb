@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings; a
 ''' clerk added on its screen signs on; a key set on its keyboard's edit screen does what it was set to; a media saved on its
-''' screen pays at once.
+''' screen pays at once; terminal configuration and a table plan saved on their screens are their rows; a tax rate saved on
+''' its screen is what the next sale uses.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -167,5 +168,88 @@ Public Class ProgrammingTests
         Day.Press(m_objTill, "MainKeyboard", "Cuppa")
         Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "200")
+    End Sub
+
+    <Fact>
+    Public Sub TerminalConfigurationSavedOnItsScreenIsItsRow()
+        ProgrammingMode()
+        Try
+            Key(KeyboardControl.cButton.enumKeyTypes.Program, cProgramItems.enumProgramOptions.optConfiguration)
+            Dim objConfig As frmConfig = m_objTill.Dialog(Of frmConfig)()
+            m_objTill.OnUi(Sub()
+                               objConfig.Controls.Find("txtDescription", True)(0).Text = "Front Till"
+                               CType(objConfig.Controls.Find("comTillModel", True)(0), ComboBoxEx).SelectedItemData = cECRRec.eTillModels.Aurora
+                           End Sub)
+            Click(objConfig, "btnOK")
+            Assert.True(m_objTill.Closed(objConfig))
+            Dim objRow As New cTerminalConfig
+            Assert.True(objRow.Find(String.Empty, True))
+            Assert.Equal("Front Till", objRow.StringValue("EcrDescription"))
+            Assert.Equal(CInt(cECRRec.eTillModels.Aurora), objRow.IntValue("TillModel"))
+            objRow.Close()
+        Finally
+            Assert.True(New cRecordset().Execute("UPDATE TerminalConfig SET EcrDescription = 'Till', TillModel = 0"))
+            Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TablePlanSavedOnItsScreenIsItsLevelAndTables()
+        ProgrammingMode()
+        Try
+            Assert.False(Key(KeyboardControl.cButton.enumKeyTypes.Program, cProgramItems.enumProgramOptions.OP_TABLE_PLAN))
+            Assert.False(Click(m_objTill.Dialog(Of frmSelectProgram)(), "btnAddNew"))
+            Day.Answer(m_objTill, "Clear", "9", "Enter")
+            Dim objSetup As frmTablePlanSetup = m_objTill.Dialog(Of frmTablePlanSetup)()
+            Dim objKeys As KeyboardControl = CType(objSetup.Controls.Find("KeyboardControl1", True)(0), KeyboardControl)
+            Dim objAdd As KeyboardControl.cButton = Nothing
+            m_objTill.OnUi(Sub()
+                               objSetup.Controls.Find("txtDescription", True)(0).Text = "Garden"
+                               objAdd = objKeys.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).First(Function(k) k.KeyText = "Add New Table")
+                           End Sub)
+            ' Table 90 keyed on the table picker's keypad (it offers a number first).
+            Assert.False(m_objTill.Press(objKeys, objAdd, 3000))
+            Dim objPad As Keypad = CType(m_objTill.Dialog(Of frmPickTableForPlan)().Controls.Find("KeyPadControl1", True)(0), Keypad)
+            For Each szKey As String In {"Clear", "9", "0", "Enter"}
+                m_objTill.Press(objPad, objPad.GetKeys().Values.Cast(Of Keypad.Keypadkey).First(Function(k) k.Text = szKey), 3000)
+            Next
+            Click(objSetup, "btnOK")
+            Assert.True(m_objTill.Closed(objSetup))
+            Assert.Equal("Garden", New cTablePlanHead().FindCache(9).Description)
+            Assert.Equal(1L, New cTablePlanDet().GetRecordCount("LevelNo = 9 AND TableNo = 90"))
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM TablePlanHead WHERE LevelNo = 9; DELETE FROM TablePlanDet WHERE LevelNo = 9"))
+            For Each objList As frmSelectProgram In Application.OpenForms.OfType(Of frmSelectProgram)().ToArray()
+                m_objTill.OnUi(Sub() objList.Close())
+            Next
+            Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TaxRateSavedOnItsScreenIsWhatTheNextSaleUses()
+        ' The rates are cached (as a sale before leaves them) before VAT is saved at 10 %.
+        Assert.Equal(20.0, New cTaxRates().FindCache(1).TaxRate)
+        Try
+            SaveTaxRate("10")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.Equal(0.23, Math.Round(gblOptions.objCurrentTransaction.TaxTotal(True).TotalTax, 2))
+            Day.Press(m_objTill, "FunctionBar", "Cash")
+        Finally
+            SaveTaxRate("20")
+        End Try
+    End Sub
+
+    ''' <summary>Tax rate 1 on its screen (frmTaxRates) at the rate given, then OK as its OK key does.</summary>
+    Private Sub SaveTaxRate(ByVal szRate As String)
+        Assert.True(m_objTill.OnUi(
+            Sub()
+                Using objScreen As New frmTaxRates
+                    objScreen.LoadRecord(1, String.Empty)
+                    objScreen.Controls.Find("txtRate", True).First().Text = szRate
+                    objScreen.CloseDialog()
+                End Using
+            End Sub, 10000))
     End Sub
 End Class
