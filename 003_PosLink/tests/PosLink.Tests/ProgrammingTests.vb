@@ -209,10 +209,12 @@ Public Class ProgrammingTests
                            End Sub)
             ' Table 90 keyed on the table picker's keypad (it offers a number first).
             Assert.False(m_objTill.Press(objKeys, objAdd, 3000))
-            Dim objPad As Keypad = CType(m_objTill.Dialog(Of frmPickTableForPlan)().Controls.Find("KeyPadControl1", True)(0), Keypad)
+            Dim objPick As frmPickTableForPlan = m_objTill.Dialog(Of frmPickTableForPlan)()
+            Dim objPad As Keypad = CType(objPick.Controls.Find("KeyPadControl1", True)(0), Keypad)
             For Each szKey As String In {"Clear", "9", "0", "Enter"}
                 m_objTill.Press(objPad, objPad.GetKeys().Values.Cast(Of Keypad.Keypadkey).First(Function(k) k.Text = szKey), 3000)
             Next
+            Assert.True(m_objTill.Closed(objPick))
             Click(objSetup, "btnOK")
             Assert.True(m_objTill.Closed(objSetup))
             Assert.Equal("Garden", New cTablePlanHead().FindCache(9).Description)
