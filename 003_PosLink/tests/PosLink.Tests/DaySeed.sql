@@ -6,6 +6,8 @@ UPDATE TerminalConfig SET EcrDescription = 'Till', ReceiptPrinter = 1, DefaultPr
   DefaultFunctionBarPage = 1, DefaultPaymentScreenPage = 1;
 INSERT INTO TerminalConfig (EcrDescription, ReceiptPrinter, DefaultPriceLevel, DefaultKeyboardLevel, DefaultFunctionBarPage, DefaultPaymentScreenPage)
   SELECT 'Till', 1, 1, 1, 1, 1 WHERE NOT EXISTS (SELECT 1 FROM TerminalConfig);
+-- Its business day, which the configuration screen writes with the row (today, where the row has none).
+UPDATE TerminalConfig SET BusinessDay = date('now', 'localtime') WHERE BusinessDay IS NULL;
 -- A manager level: every Flags1 right, Flags2 MenuSignonLoadsSalesScreen and StoreSendDoesNotLogoffClerk.
 INSERT INTO ClerkSecurity (Description, SecurityLevel, KeyboardLevel, PriceLevel, Flags1, Flags2) VALUES ('Manager', 9, 1, 1, 8388607, 40960);
 -- Clerk 1, whose sales open the drawer their payments open (ClerkDrawerFlags.Clerk 2).
@@ -112,5 +114,7 @@ INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (141, 'Muffi
 INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (141, 2.00, 0, 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
   VALUES (1, 1, 1, 4, 1, 1, 1, 141, 'Muffin', -12156236, -1, 'Arial', 10);
+-- A message PLU (Flag2 eFlag2.MessagePLU 128), listed on the messages keyboard that a message PLU key opens.
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, Flag2) VALUES (150, 'Table Ready', 1, 1, 128);
 -- Job 1, Barista (a reason code of eReasonCodes.eJobCode 5), the job the clerks clock on to.
 INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description) VALUES (5, 1, 'Barista');
