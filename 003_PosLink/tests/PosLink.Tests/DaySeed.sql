@@ -6,6 +6,8 @@ UPDATE TerminalConfig SET EcrDescription = 'Till', ReceiptPrinter = 1, DefaultPr
   DefaultFunctionBarPage = 1, DefaultPaymentScreenPage = 1;
 INSERT INTO TerminalConfig (EcrDescription, ReceiptPrinter, DefaultPriceLevel, DefaultKeyboardLevel, DefaultFunctionBarPage, DefaultPaymentScreenPage)
   SELECT 'Till', 1, 1, 1, 1, 1 WHERE NOT EXISTS (SELECT 1 FROM TerminalConfig);
+-- Its business day, which the configuration screen writes with the row (today, where the row has none).
+UPDATE TerminalConfig SET BusinessDay = date('now', 'localtime') WHERE BusinessDay IS NULL;
 -- A manager level: every Flags1 right, Flags2 MenuSignonLoadsSalesScreen and StoreSendDoesNotLogoffClerk.
 INSERT INTO ClerkSecurity (Description, SecurityLevel, KeyboardLevel, PriceLevel, Flags1, Flags2) VALUES ('Manager', 9, 1, 1, 8388607, 40960);
 -- Clerk 1, whose sales open the drawer their payments open (ClerkDrawerFlags.Clerk 2).
@@ -92,15 +94,34 @@ INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysD
 UPDATE KeyboardDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE FunctionBarDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE ReportsKeybDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
+-- Each report line shows its total (ShowTotal). Report 3, X Level 2, reads level 2; its sales line is titled Drinks with its
+-- quantities hidden (HideQty), then the PLUs and the paid ins and outs (eNumReports PAID_IN_OUT 28). The X report prints 2 copies,
+-- and Print X (ePrintReport 179, DropDownValue1 its copies, DropDownValue2 the batch report) prints it; both keys on reports keyboard 1.
+UPDATE BatchReportsDet SET ShowTotal = 1;
+UPDATE BatchReportsHead SET PrintReportCopies = 2 WHERE ReportNo = 1;
+INSERT INTO BatchReportsHead (ReportNo, Description, LevelNo, ZClearLevel, ViewType, PrintReportCopies) VALUES (3, 'X Level 2', 2, 0, 1, 1);
+INSERT INTO BatchReportsDet (ReportNo, ReportSeq, ReportType, ReportOffset, ReportSubOffset, ReportSubOffset2, ReportDesc, HideQty, ShowTotal) VALUES
+  (3, 1, 33, -1, -1, -1, 'Drinks', 1, 1), (3, 2, 32, -1, -1, -1, '', 0, 1), (3, 3, 28, -1, -1, -1, '', 0, 1);
+INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (14, 'Print X', 179, 1, 1);
+INSERT INTO ReportsKeybDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize) VALUES
+  (1, 1, 1, 2, 1, 1, 54, 3, 'X Level 2', -12156236, -1, 'Arial', 10), (1, 1, 2, 2, 1, 1, 27, 14, 'Print X', -12156236, -1, 'Arial', 10);
+-- Paid In (ePaidIn 159) and Paid Out (ePaidOut 160), numbered as their types, on the sales function bar (row 9).
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (159, 'Paid In', 159), (160, 'Paid Out', 160);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize) VALUES
+  (14, 1, 1, 9, 1, 1, 27, 159, 'Paid In', -12156236, -1, 'Arial', 10), (14, 1, 2, 9, 1, 1, 27, 160, 'Paid Out', -12156236, -1, 'Arial', 10);
 -- A muffin at 2.00 on sales keyboard 1 (row 4), whose stock the tests count down.
 INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (141, 'Muffin', 1, 1);
 INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (141, 2.00, 0, 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
   VALUES (1, 1, 1, 4, 1, 1, 1, 141, 'Muffin', -12156236, -1, 'Arial', 10);
+-- A message PLU (Flag2 eFlag2.MessagePLU 128), listed on the messages keyboard that a message PLU key opens.
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, Flag2) VALUES (150, 'Table Ready', 1, 1, 128);
+-- Job 1, Barista (a reason code of eReasonCodes.eJobCode 5), the job the clerks clock on to.
+INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description) VALUES (5, 1, 'Barista');
 -- A card media (eNumMediaTypes.EFTMedia 77) taken on the eService card terminal: EFTDevices EFTSystem eeService 14 over
 -- eCommsType.eTCPIP 1 at 127.0.0.1 (its port the test's), EFTPrinting eUsePosPrinter 3 (its receipts on the till's
--- printer), EftMode eEftModeCreditSale 0; its key Card at (1,9).
+-- printer), EftMode eEftModeCreditSale 0; its key Card at (1,10).
 INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (9, 'Card', 77, 0);
 INSERT INTO EFTDevices (EFTNo, Description, EFTSystem, CommsType, IPAddress, PortNo, EFTPrinting, EftMode, LogoffType) VALUES (1, 'eService', 14, 1, '127.0.0.1', 0, 3, 0, 0);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
-  VALUES (14, 1, 1, 9, 1, 1, 53, 9, 'Card', -12156236, -1, 'Arial', 10);
+  VALUES (14, 1, 1, 10, 1, 1, 53, 9, 'Card', -12156236, -1, 'Arial', 10);
