@@ -118,7 +118,8 @@ Public Class OutsideServicesTests
                             szAnswer = "<m_arrRecs><cWebOrderRec><m_lOrderNo>601</m_lOrderNo><m_lCustomerID>88</m_lCustomerID><m_szName>Bob</m_szName><m_eNumOrderStatus>" &
                                        szStatus & "</m_eNumOrderStatus><m_eNumOrderType>ePickUp</m_eNumOrderType></cWebOrderRec></m_arrRecs>"
                             If szStatus = "eReadyForCollection" Then Interlocked.Increment(iFetchedReady)
-                        ElseIf szAction = "UpdateWebOrdersStatus" Then
+                        ElseIf szAction = "UpdateWebOrdersStatus" AndAlso szBody.Contains("<lOrderNo>601<") Then
+                            ' Order 601's alone: a poll the test before left running may still mark its own order picked.
                             szStatus = Text.RegularExpressions.Regex.Match(szBody, "<eNewOrderStatus>(\w+)<").Groups(1).Value
                             szAnswer = "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>"
                         End If
