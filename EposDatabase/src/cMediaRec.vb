@@ -223,8 +223,8 @@ Public Class cMediaRec
         eCheque = Cheque
         eClosingWallet = 49
         eCollection
-        eComo
-        eComoCoupon
+        eComo = ComoLoyaltyMedia
+        eComoCoupon = 52
         eComoRedemption
         eCoupon
         eCredit

@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a voucher the till holds pays its value.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a voucher the till holds pays its value; Como pays the amount it is asked.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -48,6 +48,77 @@ Public Class PaymentTests
         Day.PayCash(m_objTill, "100")
         Assert.EndsWith("Cash 1.00; CHANGE 0.30 = 0.30", Day.Journal(m_objTill))
     End Sub
+
+    <Fact>
+    Public Sub AComoPaymentAsksTheAmountAndPaysWhatComoAuthorises()
+        Dim objServer As Net.HttpListener = ComoService()
+        ComoInterface(objServer.Prefixes.First())
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
+            ' The amount asked starts at what is due; 2.00 of it is keyed, then the customer's verification code.
+            Dim objAmount As frmComoPayment = m_objTill.Dialog(Of frmComoPayment)()
+            Assert.Equal("5.70", objAmount.Controls.Find("lblDisplay", True).First().Text)
+            Day.Answer(m_objTill, "Clear", "2", "0", "0", "Enter")
+            Dim objCode As frmComoVerificationEntry = m_objTill.Dialog(Of frmComoVerificationEntry)()
+            Day.Answer(m_objTill, "4", "5", "6", "Enter")
+            Assert.True(m_objTill.Closed(objCode))
+            Assert.Equal("Coffee 2.50; Cake 3.20; SUBTOTAL 5.70; Como 2.00 = 3.70", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            ComoInterface(String.Empty)
+            objServer.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>The Como interface's URL (empty: none) and API key, as its settings screen saves them.</summary>
+    Private Shared Sub ComoInterface(ByVal szURL As String)
+        Dim objRs As New cRecordset
+        If objRs.Open("SELECT * FROM Interfaces WHERE InterfaceType=@p0", False, CInt(cInterfaces.eInterfaceType.eComo)) AndAlso Not objRs.EOF Then
+            objRs.Edit()
+        Else
+            objRs.AddNew()
+            objRs.SetFields("InterfaceType", CInt(cInterfaces.eInterfaceType.eComo))
+        End If
+        objRs.SetFields("StringVal1", szURL)
+        objRs.SetFields("StringVal2", "key39")
+        objRs.SetFields("Combo1", 10)
+        Assert.True(objRs.Update())
+        objRs.Close()
+    End Sub
+
+    ''' <summary>Como on 127.0.0.1: a payment with a verification code is authorised for the amount asked; anything else is answered ok.</summary>
+    Private Shared Function ComoService() As Net.HttpListener
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim objServer As New Net.HttpListener
+        objServer.Prefixes.Add("http://127.0.0.1:" & CType(objFree.LocalEndpoint, Net.IPEndPoint).Port & "/como/")
+        objFree.Stop()
+        objServer.Start()
+        Dim objThread As New Thread(
+            Sub()
+                While objServer.IsListening
+                    Try
+                        Dim c As Net.HttpListenerContext = objServer.GetContext()
+                        Dim szBody As String = New StreamReader(c.Request.InputStream).ReadToEnd()
+                        Dim szAnswer As String = "{""status"": ""ok""}"
+                        If c.Request.Url.AbsolutePath.EndsWith("/payment") AndAlso szBody.Contains("""verificationCode""") Then
+                            szAnswer = "{""status"": ""ok"", ""confirmation"": ""C1"", ""payments"": [{""paymentMethod"": ""meansOfPayment"", ""amount"": -" &
+                                Text.RegularExpressions.Regex.Match(szBody, """amount"":\s*(\d+)").Groups(1).Value & "}]}"
+                        End If
+                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
+                        c.Response.ContentType = "application/json"
+                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
+                        c.Response.Close()
+                    Catch ex As Exception
+                    End Try
+                End While
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Return objServer
+    End Function
 
     ''' <summary>Sets the date a receipt voucher runs to, as its design screen saves it.</summary>
     Private Shared Sub ExpireVoucher(ByVal lVoucherNo As Long, ByVal dtExpires As Date)
