@@ -94,11 +94,28 @@ INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysD
 UPDATE KeyboardDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE FunctionBarDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
 UPDATE ReportsKeybDet SET KeyColour = -12156236, TextColour = -1, FontFamily = 'Arial', FontSize = 10;
+-- Each report line shows its total (ShowTotal). Report 3, X Level 2, reads level 2; its sales line is titled Drinks with its
+-- quantities hidden (HideQty), then the PLUs and the paid ins and outs (eNumReports PAID_IN_OUT 28). The X report prints 2 copies,
+-- and Print X (ePrintReport 179, DropDownValue1 its copies, DropDownValue2 the batch report) prints it; both keys on reports keyboard 1.
+UPDATE BatchReportsDet SET ShowTotal = 1;
+UPDATE BatchReportsHead SET PrintReportCopies = 2 WHERE ReportNo = 1;
+INSERT INTO BatchReportsHead (ReportNo, Description, LevelNo, ZClearLevel, ViewType, PrintReportCopies) VALUES (3, 'X Level 2', 2, 0, 1, 1);
+INSERT INTO BatchReportsDet (ReportNo, ReportSeq, ReportType, ReportOffset, ReportSubOffset, ReportSubOffset2, ReportDesc, HideQty, ShowTotal) VALUES
+  (3, 1, 33, -1, -1, -1, 'Drinks', 1, 1), (3, 2, 32, -1, -1, -1, '', 0, 1), (3, 3, 28, -1, -1, -1, '', 0, 1);
+INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (14, 'Print X', 179, 1, 1);
+INSERT INTO ReportsKeybDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize) VALUES
+  (1, 1, 1, 2, 1, 1, 54, 3, 'X Level 2', -12156236, -1, 'Arial', 10), (1, 1, 2, 2, 1, 1, 27, 14, 'Print X', -12156236, -1, 'Arial', 10);
+-- Paid In (ePaidIn 159) and Paid Out (ePaidOut 160), numbered as their types, on the sales function bar (row 9).
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (159, 'Paid In', 159), (160, 'Paid Out', 160);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize) VALUES
+  (14, 1, 1, 9, 1, 1, 27, 159, 'Paid In', -12156236, -1, 'Arial', 10), (14, 1, 2, 9, 1, 1, 27, 160, 'Paid Out', -12156236, -1, 'Arial', 10);
 -- A muffin at 2.00 on sales keyboard 1 (row 4), whose stock the tests count down.
 INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (141, 'Muffin', 1, 1);
 INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (141, 2.00, 0, 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
   VALUES (1, 1, 1, 4, 1, 1, 1, 141, 'Muffin', -12156236, -1, 'Arial', 10);
+-- A message PLU (Flag2 eFlag2.MessagePLU 128), listed on the messages keyboard that a message PLU key opens.
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, Flag2) VALUES (150, 'Table Ready', 1, 1, 128);
 -- Job 1, Barista (a reason code of eReasonCodes.eJobCode 5), the job the clerks clock on to.
 INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description) VALUES (5, 1, 'Barista');
 -- A Como loyalty media (eNumMediaTypes.ComoLoyaltyMedia 20) and its key on the sales function bar (eMedia 53) at (1,9).
