@@ -118,7 +118,7 @@ INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown
 INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, Flag2) VALUES (150, 'Table Ready', 1, 1, 128);
 -- Job 1, Barista (a reason code of eReasonCodes.eJobCode 5), the job the clerks clock on to.
 INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description) VALUES (5, 1, 'Barista');
--- A Como loyalty media (eNumMediaTypes.ComoLoyaltyMedia 20) and its key on the sales function bar (eMedia 53) at (1,9).
+-- A Como loyalty media (eNumMediaTypes.ComoLoyaltyMedia 20) and its key on the sales function bar (eMedia 53) at (1,10).
 INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (5, 'Como', 20, 0);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
-  VALUES (14, 1, 1, 9, 1, 1, 53, 5, 'Como', -12156236, -1, 'Arial', 10);
+  VALUES (14, 1, 1, 10, 1, 1, 53, 5, 'Como', -12156236, -1, 'Arial', 10);
