@@ -118,10 +118,14 @@ INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown
 INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, Flag2) VALUES (150, 'Table Ready', 1, 1, 128);
 -- Job 1, Barista (a reason code of eReasonCodes.eJobCode 5), the job the clerks clock on to.
 INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description) VALUES (5, 1, 'Barista');
+-- A Como loyalty media (eNumMediaTypes.ComoLoyaltyMedia 20) and its key on the sales function bar (eMedia 53) at (1,10).
+INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (5, 'Como', 20, 0);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
+  VALUES (14, 1, 1, 10, 1, 1, 53, 5, 'Como', -12156236, -1, 'Arial', 10);
 -- A card media (eNumMediaTypes.EFTMedia 77) taken on the eService card terminal: EFTDevices EFTSystem eeService 14 over
 -- eCommsType.eTCPIP 1 at 127.0.0.1 (its port the test's), EFTPrinting eUsePosPrinter 3 (its receipts on the till's
--- printer), EftMode eEftModeCreditSale 0; its key Card at (1,10).
+-- printer), EftMode eEftModeCreditSale 0; its key Card at (2,10).
 INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (9, 'Card', 77, 0);
 INSERT INTO EFTDevices (EFTNo, Description, EFTSystem, CommsType, IPAddress, PortNo, EFTPrinting, EftMode, LogoffType) VALUES (1, 'eService', 14, 1, '127.0.0.1', 0, 3, 0, 0);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
-  VALUES (14, 1, 1, 10, 1, 1, 53, 9, 'Card', -12156236, -1, 'Arial', 10);
+  VALUES (14, 1, 2, 10, 1, 1, 53, 9, 'Card', -12156236, -1, 'Arial', 10);
