@@ -12,7 +12,8 @@ Imports System.Reflection
 ''' </summary>
 Partial Public Class cTCPClient2
 
-    Private Const FIELD_SEPARATOR As Char = ChrW(30)
+    ' The separators, framing and encoding are Public for the other end of the wire (a service's stand-in).
+    Public Const FIELD_SEPARATOR As Char = ChrW(30)
     Private Const PAIR_SEPARATOR As Char = ChrW(31)
     Private Const ITEM_SEPARATOR As Char = ChrW(29)
     Private Const CONNECT_SECONDS As Integer = 5
@@ -137,14 +138,14 @@ Partial Public Class cTCPClient2
         End Try
     End Function
 
-    Private Shared Sub WriteFrame(ByVal objStream As Stream, ByVal arrBytes() As Byte)
+    Public Shared Sub WriteFrame(ByVal objStream As Stream, ByVal arrBytes() As Byte)
         Dim arrLength() As Byte = BitConverter.GetBytes(IPAddress.HostToNetworkOrder(arrBytes.Length))
         objStream.Write(arrLength, 0, 4)
         objStream.Write(arrBytes, 0, arrBytes.Length)
         objStream.Flush()
     End Sub
 
-    Private Shared Function ReadFrame(ByVal objStream As Stream) As Byte()
+    Public Shared Function ReadFrame(ByVal objStream As Stream) As Byte()
         Dim iLength As Integer = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ReadBytes(objStream, 4), 0))
         Return ReadBytes(objStream, iLength)
     End Function
@@ -170,7 +171,7 @@ Partial Public Class cTCPClient2
         Return arrReply(iIndex)
     End Function
 
-    Private Shared Function Encode(ByVal objValue As Object) As String
+    Public Shared Function Encode(ByVal objValue As Object) As String
         If objValue Is Nothing Then Return String.Empty
         If TypeOf objValue Is String Then Return CStr(objValue)
         If TypeOf objValue Is Boolean Then Return If(CBool(objValue), "1", "0")

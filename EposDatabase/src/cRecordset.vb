@@ -169,10 +169,14 @@ Public Class cRecordset
         End SyncLock
     End Function
 
-    ''' <summary>An open connection to the SQLite file szFile (a path written with "\" works on Unix too: SQLite opens it itself).</summary>
+    ''' <summary>
+    ''' An open connection to the SQLite file szFile (a path written with "\" works on Unix too: SQLite opens it itself),
+    ''' in WAL mode: the provider's open otherwise sets the journal mode to Delete, which waits for every other
+    ''' program's connection to the file (the till's comms service beside it) to close.
+    ''' </summary>
     Protected Shared Function OpenFile(ByVal szFile As String) As Mono.Data.Sqlite.SqliteConnection
         If System.IO.Path.DirectorySeparatorChar = "/"c Then szFile = szFile.Replace("\"c, "/"c)
-        Dim objConn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & szFile & ";Version=3;Default Timeout=30")
+        Dim objConn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & szFile & ";Version=3;Default Timeout=30;Journal Mode=WAL")
         objConn.Open()
         Return objConn
     End Function

@@ -108,10 +108,11 @@ Public Class cTrackMasterRec
         Return szCode = PassCode OrElse String.Equals(szCode, PassPhrase, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    ' A real, live track a customer can pay: not training, not an engineer's, and its sale read.
+    ' A real, live track a customer can pay: not training, not an engineer's, and its track file named
+    ' (a track read from a TrackingMaster row or another till's line of text carries no sale).
     Public ReadOnly Property ValidOpenTrack As Boolean
         Get
-            Return Not m_bTraining AndAlso Not m_bEngineer AndAlso m_ObjTransaction IsNot Nothing
+            Return Not m_bTraining AndAlso Not m_bEngineer AndAlso Not String.IsNullOrEmpty(m_szFileName)
         End Get
     End Property
 
