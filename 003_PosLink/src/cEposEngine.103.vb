@@ -95,8 +95,8 @@ Partial Public Class cEposEngine
                         While Not objIRCFile.EOF
 
                             ' The list is only created when at least one terminal is found. If it
-                            ' is still Nothing at the check below, the function returns an error
-                            ' without resetting the function bar page.
+                            ' is still Nothing at the check below, the function returns the error
+                            ' No Terminals Found without resetting the function bar page.
                             If objColECRListItems Is Nothing Then objColECRListItems = New ArrayList
 
                             'Check if this terminal has been added at all
@@ -382,6 +382,7 @@ Partial Public Class cEposEngine
                     Else
                         udtReturn.bResetFunctionBarPage = False
                         udtReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                        udtReturn.szText = cUsrTxt.Txt("No Terminals Found")
                     End If
                 Else
                     udtReturn.bResetFunctionBarPage = False

@@ -182,9 +182,9 @@ Partial Public Class cECRRec
         End Get
     End Property
 
-    ''' <summary>The business date at the time of day now.</summary>
+    ''' <summary>The business date at the business day's own time: the start of the day the options set (BusDayStartHour, BusDayStartMin).</summary>
     Public Function CurrentBusinessDateTime() As Date
-        Return BusinessDate.Date.Add(Date.Now.TimeOfDay)
+        Return cUtilities.MakeDate(BusinessDate.Day, BusinessDate.Month, BusinessDate.Year, cGlobalOptions.GetOption.BusDayStartHour, cGlobalOptions.GetOption.BusDayStartMin)
     End Function
 
     ''' <summary>For this session only: the quick-service keyboards (0 keeps the configured one).</summary>

@@ -20,12 +20,14 @@ Public Class cTerminalConfig
         AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.optConfiguration, .Description = "Terminal Configuration", .SetupForm = "frmConfig", .CanSend = True})
     End Sub
 
-    ''' <summary>Fills objEcrRec (made when Nothing) from the current row (or the row being added), the terminal's row when none is open; objEcrRec stays Nothing when there is no row.</summary>
+    ''' <summary>Fills objEcrRec (made when Nothing) from the current row (or the row being added), the terminal's row when none is open, its address from its IRC row; objEcrRec stays Nothing when there is no row.</summary>
     Public Sub LoadEcrRec(ByVal szAppPath As String, ByRef objEcrRec As cECRRec)
         If EOF AndAlso Not DataHasChanged() AndAlso Not Find(String.Empty, True) Then Return
         If objEcrRec Is Nothing Then objEcrRec = New cECRRec
         With objEcrRec
             .EcrNo = IntValue("EcrNo")
+            Dim objIRCRec As cECRRec = New cIRCFile().FindCache(.EcrNo)
+            If objIRCRec IsNot Nothing Then .IPAddress = objIRCRec.IPAddress
             .Description = StringValue("EcrDescription")
             .IsMaster = BoolValue("IsMaster")
             .EcrLocation = IntValue("Location")

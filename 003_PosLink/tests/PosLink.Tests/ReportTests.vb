@@ -1,4 +1,4 @@
-''' <summary>Job 8, reports: the X report's totals are the day's sales; the Z report's too, and the totals it reported are then zero at its level; a report's level and lines' settings, Print X, the paid ins and outs.</summary>
+''' <summary>Job 8, reports: the X report's totals are the day's sales; the Z report's too, and the totals it reported are then zero at its level; a report's level and lines' settings, Print X, the paid ins and outs; End of Day's business date deadline and its terminals.</summary>
 <Collection("Till")>
 Public Class ReportTests
     Private ReadOnly m_objTill As TillFixture
@@ -98,6 +98,49 @@ Public Class ReportTests
         Assert.Matches("PAID IN OUT (.|\n)*Paid Outs +\d+ +-\d+\.\d\d(.|\n)*Paid Ins +\d+ +\d+\.\d\d", Report("X Level 2"))
         Day.SignedOn(m_objTill)
     End Sub
+
+    ''' <summary>End of Day waits 13 hours from the business day's own time (its start, 11:00 here), not from the time now.</summary>
+    <Fact>
+    Public Sub EndOfDayWaitsForTheBusinessDaysOwnTime()
+        Dim dtBusinessDate As Date = gblOptions.cThisECR.BusinessDate
+        Dim iStartHour As Integer = cGlobalOptions.GetOption.BusDayStartHour
+        Try
+            gblOptions.cThisECR.BusinessDate = Date.Today
+            cGlobalOptions.GetOption.BusDayStartHour = 11
+            Assert.Equal("Cannot Run End Of Day Until After " & cUtilities.FormatDateTime(Date.Today.AddDays(1)), EndOfDay())
+        Finally
+            gblOptions.cThisECR.BusinessDate = dtBusinessDate
+            cGlobalOptions.GetOption.BusDayStartHour = iStartHour
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' End of Day after the business day's time, with no terminal in the terminal file (IRC) to run it on: refused, saying
+    ''' so. ManualEOD.txt, a manual end of day in progress, keeps the till's own check from closing yesterday meanwhile.
+    ''' </summary>
+    <Fact>
+    Public Sub EndOfDayWithNoTerminalSaysSo()
+        Dim dtBusinessDate As Date = gblOptions.cThisECR.BusinessDate
+        File.WriteAllText(m_objTill.AppPath & "ManualEOD.txt", String.Empty)
+        Try
+            Dim objIRC As New cIRCFile
+            Assert.True(objIRC.Execute("DELETE FROM IRC", True))
+            objIRC.RemoveCacheRec(Nothing)
+            gblOptions.cThisECR.BusinessDate = Date.Today.AddDays(-2)
+            Assert.Equal("Run The End Of Day For " & cUtilities.FormatDateString(Date.Today.AddDays(-2), False, "/"), EndOfDay())
+            Assert.Equal("No Terminals Found", Day.Answer(m_objTill, "OK"))
+        Finally
+            gblOptions.cThisECR.BusinessDate = dtBusinessDate
+            File.Delete(m_objTill.AppPath & "ManualEOD.txt")
+        End Try
+    End Sub
+
+    ''' <summary>Presses the End of Day function; the prompt of the message it shows, answered OK.</summary>
+    Private Function EndOfDay() As String
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eEndOfDay)}
+        Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+        Return Day.Answer(m_objTill, "OK")
+    End Function
 
     ''' <summary>Waits until the till's posting thread (every 10 seconds) has recorded the paid sales in the day's totals.</summary>
     Private Sub Posted()
