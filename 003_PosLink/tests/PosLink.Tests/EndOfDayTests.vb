@@ -1,0 +1,88 @@
+''' <summary>
+''' End of day through its key on a site whose day is closed by hand (ManualEOD.txt), with the site's comms
+''' service (stubs/CommsService) beside the till on a loopback address that the terminal file gives this till.
+''' </summary>
+<Collection("Till")>
+Public Class EndOfDayTests
+    Private ReadOnly m_objTill As TillFixture
+
+    Public Sub New(ByVal objTill As TillFixture)
+        m_objTill = objTill
+        Day.SignedOn(objTill)
+    End Sub
+
+    <Fact>
+    Public Sub EndOfDayKeyClosesYesterday()
+        Dim dtYesterday As Date = Date.Today.AddDays(-1)
+        Assert.Equal("EOD Complete For " & dtYesterday.ToString("dd/MM/yy"), CloseDay(0))
+        Assert.Equal(Date.Today, gblOptions.cThisECR.BusinessDate.Date)
+        Assert.NotEmpty(Directory.GetFiles(m_objTill.AppPath & "SalesDataToSend", dtYesterday.ToString("yyyyMMdd") & "*"))
+    End Sub
+
+    <Fact>
+    Public Sub TableLeftOpenBlocksEndOfDay()
+        Day.Keypad(m_objTill, "7")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Assert.Equal("1 Open Tracks End Of Session Cannot Continue", CloseDay(FunctionFlags.cStockNetEOD.Flags.eDontAllowIfOpenTracks))
+        Assert.Equal(Date.Today.AddDays(-1), gblOptions.cThisECR.BusinessDate.Date)
+        Day.Keypad(m_objTill, "7")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Puts the business day back to yesterday and presses End of Day (its Z report 2, the flags given), with this till
+    ''' in the terminal file at the service's address; answers OK to run it and to what it says, which is returned.
+    ''' </summary>
+    Private Function CloseDay(ByVal eFlags As FunctionFlags.cStockNetEOD.Flags) As String
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eEndOfDay)
+        Dim objFunctions As New cFunctions
+        objFunctions.Open("SELECT * FROM Functions WHERE FunctionNo=@p0", False, lFunction)
+        objFunctions.Edit()
+        objFunctions.SetFields("Flag1", CLng(eFlags))
+        objFunctions.SetFields("DropDownValue2", 2)
+        Assert.True(objFunctions.Update())
+        objFunctions.Close()
+        objFunctions.RemoveCacheRec(Nothing)
+
+        Dim objService As Net.Sockets.TcpListener = Nothing
+        Dim objRandom As New Random
+        Do While objService Is Nothing
+            Try
+                objService = CommsService.CommsService.Start(m_objTill.AppPath, "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255), CommsService.CommsService.SERVICE_PORT)
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
+        Dim objIRC As New cIRCFile
+        objIRC.Find(gblOptions.cThisECR.EcrNo, False)
+        objIRC.AddNew()
+        objIRC.SetFields("EcrNo", gblOptions.cThisECR.EcrNo)
+        objIRC.SetFields("Description", "Till")
+        objIRC.SetFields("IpAddress", CType(objService.LocalEndpoint, Net.IPEndPoint).Address.ToString())
+        objIRC.SetFields("EcrOnLine", True)
+        objIRC.SetFields("Location", 0)
+        objIRC.SetFields("VLanNo", gblOptions.cThisECR.VLan)
+        Assert.True(objIRC.Update())
+        objIRC.Close()
+        objIRC.RemoveCacheRec(Nothing)
+        File.WriteAllText(m_objTill.AppPath & "ManualEOD.txt", String.Empty)
+        Dim objTerminal As New cTerminalConfig
+        objTerminal.Find(String.Empty, False)
+        objTerminal.Edit()
+        objTerminal.SetFields("BusinessDay", Date.Today.AddDays(-1))
+        Assert.True(objTerminal.Update())
+        objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
+        objTerminal.Close()
+        Try
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction}, 3000)
+            Day.Answer(m_objTill, "OK")
+            Return Day.Answer(m_objTill, "OK")
+        Finally
+            objService.Stop()
+            objIRC.RemoveTerminal(gblOptions.cThisECR.EcrNo)
+            File.Delete(m_objTill.AppPath & "ManualEOD.txt")
+        End Try
+    End Function
+End Class
