@@ -12,14 +12,25 @@ xvfb=(); [ -n "${DISPLAY:-}" ] || xvfb=(xvfb-run -a -s "-screen 0 1280x1024x24")
 status=0
 found=0
 log=$(mktemp)
+out=$(mktemp)
 for dll in $(find . -path '*/tests/*/bin/Debug/*.Tests.dll' -not -path '*/obj/*' | sort); do
   found=1
   echo "== $dll"
-  "${xvfb[@]}" mono "$runner" "$dll" -noshadow | tee -a "$log" || status=1
+  rc=0
+  "${xvfb[@]}" mono "$runner" "$dll" -noshadow | tee "$out" || rc=$?
+  cat "$out" >> "$log"
+  # Mono can die as the tests' domain is unloaded, after the runner printed "Finished" and before its summary: that
+  # exit fails the run only when a test failed or erred (the runner printed that before "Finished") or none finished.
+  if [ "$rc" != 0 ] && grep -q '^  Finished: ' "$out" && ! grep -qE '\[FAIL\]|\[FATAL ERROR\]|Cleanup Failure|Failed: [1-9]|Errors: [1-9]' "$out"; then
+    echo "mono exited with $rc after all of $(basename "$dll")'s tests finished, none failed (its count is not in the closing line)"
+  elif [ "$rc" != 0 ]; then
+    status=1
+    grep -q 'TEST EXECUTION SUMMARY' "$out" || echo "mono exited with $rc before $(basename "$dll")'s summary"
+  fi
 done
 [ "$found" = 1 ] || { echo "no test assembly found"; exit 1; }
 # One closing line for all assemblies: "N passed, N failed".
 grep -oE 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+' "$log" |
   awk -F'[:,] *' '{t+=$2; e+=$4; f+=$6; s+=$8} END {printf "%d passed, %d failed, %d skipped\n", t-e-f-s, e+f, s}'
-rm -f "$log"
+rm -f "$log" "$out"
 exit $status

@@ -39,6 +39,10 @@ Friend Module Day
             Keypad(objTill, "1")
             Press(objTill, "FunctionBar", "Clerk Logon")
         End If
+        ' A clerk signed off with no sale gets back a sale holding only its Stored By line, which a zero balance can't pay:
+        ' a tea goes on it, to be paid off with it.
+        If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.AllTransItemsCount = 0 AndAlso
+            Not Journal(objTill).StartsWith(" = ") Then Press(objTill, "MainKeyboard", "Tea")
         If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.TotalToPay() <> 0 Then PayCash(objTill, String.Empty)
     End Sub
 

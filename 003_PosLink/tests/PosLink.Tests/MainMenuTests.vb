@@ -223,7 +223,7 @@ Public Class MainMenuTests
         Assert.False(Choose(cMainMenuProgOptions.eOptions.Exit))
         Keys(m_objTill.Dialog(Of frmClerkOverideEntry)(), "2", "5", "0", "1", "Enter")
         Keys(m_objTill.Dialog(Of frmMsgBox)(), "No")
-        Assert.Empty(Application.OpenForms.OfType(Of frmMsgBox)())
+        m_objTill.OnUi(Sub() Assert.Empty(Application.OpenForms.OfType(Of frmMsgBox)()))
         Assert.False(m_objTill.Form.IsDisposed)
         Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
     End Sub

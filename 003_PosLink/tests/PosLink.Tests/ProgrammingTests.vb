@@ -270,9 +270,11 @@ Public Class ProgrammingTests
             Assert.Equal(1L, New cTablePlanDet().GetRecordCount("LevelNo = 9 AND TableNo = 90"))
         Finally
             Assert.True(New cRecordset().Execute("DELETE FROM TablePlanHead WHERE LevelNo = 9; DELETE FROM TablePlanDet WHERE LevelNo = 9"))
-            For Each objList As frmSelectProgram In Application.OpenForms.OfType(Of frmSelectProgram)().ToArray()
-                m_objTill.OnUi(Sub() objList.Close())
-            Next
+            m_objTill.OnUi(Sub()
+                               For Each objList As frmSelectProgram In Application.OpenForms.OfType(Of frmSelectProgram)().ToArray()
+                                   objList.Close()
+                               Next
+                           End Sub)
             Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
         End Try
     End Sub

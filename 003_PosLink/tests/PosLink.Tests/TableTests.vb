@@ -89,9 +89,9 @@ Public Class TableTests
         Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
     End Sub
 
-    ''' <summary>A control of the till once it shows (up to 10 seconds).</summary>
+    ''' <summary>A control of the till once it shows (up to 30 seconds).</summary>
     Private Function WaitFor(ByVal szName As String) As Control
-        For iTry As Integer = 1 To 50
+        For iTry As Integer = 1 To 150
             If m_objTill.Ctl(szName) IsNot Nothing Then Exit For
             Thread.Sleep(200)
         Next

@@ -19,6 +19,7 @@ Public Class TillFixture
     Public ReadOnly AppPath As String
     Public ReadOnly Property Form As frmBase
     Public ReadOnly Engine As cEposEngine
+    Private ReadOnly m_objUi As Thread
 
     Public Sub New()
         AppPath = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
@@ -54,21 +55,24 @@ Public Class TillFixture
 
         ' The form runs on its own thread; the start after the licence runs on this one, as on LoadThread.
         Dim objShown As New ManualResetEvent(False)
-        Dim objUi As New Thread(Sub()
-                                    _Form = New TillForm With {.WindowState = FormWindowState.Maximized}
-                                    AddHandler _Form.Shown, Sub() objShown.Set()
-                                    Application.Run(_Form)
-                                End Sub)
-        objUi.SetApartmentState(ApartmentState.STA)
-        objUi.IsBackground = True
-        objUi.Start()
+        m_objUi = New Thread(Sub()
+                                 _Form = New TillForm With {.WindowState = FormWindowState.Maximized}
+                                 AddHandler _Form.Shown, Sub() objShown.Set()
+                                 Application.Run(_Form)
+                             End Sub)
+        m_objUi.SetApartmentState(ApartmentState.STA)
+        m_objUi.IsBackground = True
+        m_objUi.Start()
         objShown.WaitOne()
         Engine = Form.StartAfterLicence()
     End Sub
 
-    ''' <summary>A control of the form by its name (MainKeyboard, NumericKeyboard, MenuPad, CustomJournal1 ...).</summary>
+    ''' <summary>A control of the form by its name (MainKeyboard, NumericKeyboard, MenuPad, CustomJournal1 ...), looked for on the form's thread.</summary>
     Public Function Ctl(ByVal szName As String) As Control
-        Return Form.Controls.Find(szName, True).FirstOrDefault()
+        If Not Form.InvokeRequired Then Return Form.Controls.Find(szName, True).FirstOrDefault()
+        Dim objFound As Control = Nothing
+        OnUi(Sub() objFound = Ctl(szName))
+        Return objFound
     End Function
 
     ''' <summary>
@@ -106,7 +110,9 @@ Public Class TillFixture
     Public Function Dialog(Of T As Form)(Optional ByVal iTimeOutMs As Integer = 10000) As T
         Dim dtUntil As Date = Date.Now.AddMilliseconds(iTimeOutMs)
         Do
-            Dim objDialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+            Dim objDialog As T = Nothing
+            ' The open forms are read on the form's thread, where forms open and close.
+            OnUi(Sub() objDialog = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible), iTimeOutMs)
             If objDialog IsNot Nothing OrElse Date.Now > dtUntil Then Return objDialog
             Thread.Sleep(100)
         Loop
@@ -166,7 +172,7 @@ Public Class TillFixture
         Return CInt(eType)
     End Function
 
-    ''' <summary>Closes what a failed test left open, then the till as its exit does, and removes its folder.</summary>
+    ''' <summary>Closes what a failed test left open, then the till as its exit does, waits for the form's thread to end, and removes its folder.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         OnUi(Sub()
                  For Each objOpen As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot Form).ToArray()
@@ -174,6 +180,8 @@ Public Class TillFixture
                  Next
              End Sub, 5000)
         Form.ExitApp(True, frmBase.eExitType.eUser, False)
+        ' The form's thread ends once the form is closed: what it still draws is done before the test domain is unloaded.
+        m_objUi.Join(30000)
         cRecordset.CloseDatabase(True, AppPath)
         Try
             Directory.Delete(AppPath, True)
