@@ -218,22 +218,23 @@ Partial Public Class cTCPClient2
     ''' <summary>Sets the record's fields and properties from Name=Value pairs; others stay.</summary>
     Private Shared Function DecodeRecord(Of T)(ByVal szText As String, ByVal objRecord As T) As T
         If String.IsNullOrEmpty(szText) Then Return objRecord
+        Dim objBoxed As Object = objRecord
         For Each szPair As String In szText.Split(PAIR_SEPARATOR)
             Dim iEquals As Integer = szPair.IndexOf("="c)
             If iEquals <= 0 Then Continue For
             Dim szName As String = szPair.Substring(0, iEquals)
-            For Each objMember As MemberInfo In objRecord.GetType().GetMember(szName, BindingFlags.Public Or BindingFlags.Instance)
+            For Each objMember As MemberInfo In objBoxed.GetType().GetMember(szName, BindingFlags.Public Or BindingFlags.Instance)
                 Dim objType As Type = MemberType(objMember)
                 If objType Is Nothing OrElse Not IsSimple(objType) Then Continue For
                 Dim objValue As Object = Decode(szPair.Substring(iEquals + 1), objType)
                 If TypeOf objMember Is FieldInfo Then
-                    CType(objMember, FieldInfo).SetValue(objRecord, objValue)
+                    CType(objMember, FieldInfo).SetValue(objBoxed, objValue)
                 ElseIf CType(objMember, PropertyInfo).CanWrite Then
-                    CType(objMember, PropertyInfo).SetValue(objRecord, objValue, Nothing)
+                    CType(objMember, PropertyInfo).SetValue(objBoxed, objValue, Nothing)
                 End If
             Next
         Next
-        Return objRecord
+        Return CType(objBoxed, T)
     End Function
 
     Private Shared Function DecodeRecords(Of T As New)(ByVal szText As String) As T()

@@ -8,8 +8,9 @@ Partial Public Class cTCPClient2
 
 #Region "Tracks"
 
+    ''' <summary>Opens a track on the master, which is told this terminal (the last value) as the one that has it open.</summary>
     Public Function OpenTrack(ByVal iLocation As Integer, ByVal objClerk As cClerkRec, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long, ByVal lBillNo As Long, ByVal bAutoAssignBillNo As Boolean, ByVal bGetSuspendedSale As Boolean, ByVal bTraining As Boolean, ByVal bFloatInLocationOnly As Boolean, ByVal bCreate As Boolean, ByVal szSeatKey As String, ByVal szTrackDesc As String, ByVal lClerkLockedToTrack As Long, ByVal bIgnoreClerkNextPickup As Boolean, ByVal objPreviousTransaction As cTransaction, ByVal lMaxBillNo As Long) As TrackResult
-        Return ReadTrack(DoJob("OpenTrack", iLocation, objClerk, eType, lOffset, lBillNo, bAutoAssignBillNo, bGetSuspendedSale, bTraining, bFloatInLocationOnly, bCreate, szSeatKey, szTrackDesc, lClerkLockedToTrack, bIgnoreClerkNextPickup, objPreviousTransaction))
+        Return ReadTrack(DoJob("OpenTrack", iLocation, objClerk, eType, lOffset, lBillNo, bAutoAssignBillNo, bGetSuspendedSale, bTraining, bFloatInLocationOnly, bCreate, szSeatKey, szTrackDesc, lClerkLockedToTrack, bIgnoreClerkNextPickup, objPreviousTransaction, m_objThisEcr))
     End Function
 
     Public Function GetTrackForUpdate(ByVal szTrackGUID As String, ByVal objClerk As cClerkRec) As TrackResult
@@ -34,7 +35,7 @@ Partial Public Class cTCPClient2
             Return objResult
         End If
         objResult.eReturn = CType(cUtilities.StringToInt(Value(arrReply, 1)), eNumTrackResultReturnCodes)
-        DecodeRecord(Value(arrReply, 2), objResult)
+        objResult = DecodeRecord(Value(arrReply, 2), objResult)
         objResult.objTrans = ReadTransaction(Value(arrReply, 3), objResult.szError)
         Return objResult
     End Function

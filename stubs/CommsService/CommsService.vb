@@ -1,7 +1,8 @@
 ' Stand-in for the site's terminal comms service: the program that runs beside each till and listens on
 ' TCP 16000 for the jobs other terminals (and the till itself) send through EposComms.cTCPClient2. It is
 ' not that service rebuilt: it answers only the jobs the till's own code sends for end of day, end of
-' session, open tracks, time and attendance and programs, from the till's database beside it and from
+' session, cash declarations, open tracks, a table's open and store on the master, time and attendance
+' and programs, from the till's database beside it (its TrackingMaster rows and track files) and from
 ' what it has been told since it started; any other job gets the format's error answer.
 
 ''' <summary>
@@ -91,6 +92,14 @@ Public Module CommsService
                 Return RecordEndOfSession(CInt(arrJob(5)), CInt(arrJob(4)), CInt(arrJob(6)))
             Case "GetReportFile"
                 Return OpenTracksReport(CInt(arrJob(1)))
+            Case "CashDecRequired"
+                Dim dCashExpected As Double = 0
+                Dim dCashDeclared As Double = 0
+                Return Done(cTCPClient2.Encode(New cReportTotals().CashDecRequired(dCashExpected, dCashDeclared)))
+            Case "OpenTrack"
+                Return OpenTrack(arrJob)
+            Case "StoreTrack"
+                Return StoreTrack(CLng(arrJob(1)), CInt(arrJob(3)), arrJob(6) = "1", arrJob(9))
             Case "TaStatus"
                 SyncLock m_objLock
                     Return Done(cTCPClient2.Encode(ClerkStatus(CLng(arrJob(1)), Val(arrJob(2)))))
@@ -173,6 +182,133 @@ Public Module CommsService
         End If
         objTracks.Close()
         Return Done(cTCPClient2.Encode(Text.Encoding.UTF8.GetBytes(Newtonsoft.Json.JsonConvert.SerializeObject(objSummary))))
+    End Function
+
+    ''' <summary>
+    ''' A terminal (the last value) opens a track on this master, as the till opens one of its own: a live
+    ''' row of its kind and number (the bill given, -1 any) that no other terminal has open and that is
+    ''' locked to no other clerk is marked open on the terminal and its sale answered; with none, a new
+    ''' sale is made when asked. The answer: its code, the result's fields and the sale's track file.
+    ''' </summary>
+    Private Function OpenTrack(ByVal arrJob() As String) As String()
+        Dim iEcrNo As Integer = CInt(arrJob(16))
+        Dim iLocation As Integer = CInt(arrJob(1))
+        Dim lClerkID As Long = CLng(arrJob(2))
+        Dim eType As cTransaction.eTrackType = CType(CInt(arrJob(3)), cTransaction.eTrackType)
+        Dim lOffset As Long = CLng(arrJob(4))
+        Dim lBillNo As Long = CLng(arrJob(5))
+        Dim bTraining As Boolean = arrJob(8) = "1"
+        Dim objResult As New cTCPClient2.TrackResult
+        objResult.TrackDescription = cTransaction.TrackTypeDescription(eType, lOffset)
+        Dim szFile As String = String.Empty
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, iLocation, eType, lOffset, lBillNo, False, arrJob(7) = "1", bTraining, arrJob(9) = "1", False)
+            If objFind.m_bError Then
+                objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.kTrackLoginNotAllowed
+                objResult.szError = objFind.m_szError
+            ElseIf objFind.m_bFound Then
+                Dim objRec As New cTrackMasterRec
+                objRec.InitFromDatabase(objTracks)
+                objResult.LockedToClerk = objTracks.TrackLockedToClerk(lClerkID, 0)
+                If objTracks.TrackInUse(iEcrNo) > 0 Then objResult.LockedOnEcr = objRec.m_iOnEcr
+                If objResult.LockedOnEcr > 0 OrElse objResult.LockedToClerk > 0 Then
+                    objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.kTrackAlreadyOpenLocal
+                ElseIf Not File.Exists(objRec.GetTrackPath(m_szAppPath)) Then
+                    objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.kTrackLoginNotAllowed
+                    objResult.szError = "File: " & objRec.GetTrackPath(m_szAppPath) & " Not Found"
+                Else
+                    objTracks.Edit()
+                    objTracks.SetFields("OnEcr", iEcrNo)
+                    If objTracks.Update() Then szFile = objRec.GetTrackPath(m_szAppPath)
+                    objResult.szError = objTracks.GetLastError.Description
+                    objResult.szFileName = objRec.m_szFileName
+                End If
+            ElseIf arrJob(10) = "1" Then
+                Dim objTrans As New cTransaction(eType, lOffset, lClerkID, iEcrNo, bTraining, iLocation, False, 0)
+                objTrans.LockedToClerk = CLng(arrJob(13))
+                If lBillNo > 0 Then objTrans.BillNo = lBillNo
+                Dim objMaster As cECRRec = New cIRCFile().FindMasterTerminal(iLocation)
+                If objMaster IsNot Nothing Then objTrans.CreatedOnMasterTerminal = objMaster.EcrNo
+                objTracks.AddNew()
+                objTracks.SetFields("TrackFileName", objTrans.TransactionGUID)
+                objTracks.SetFields("TrackType", eType)
+                objTracks.SetFields("Offset", lOffset)
+                objTracks.SetFields("BillNo", Math.Max(lBillNo, 0))
+                objTracks.SetFields("OnEcr", iEcrNo)
+                objTracks.SetFields("Location", iLocation)
+                objTracks.SetFields("TimeCreated", objTrans.TimeCreated)
+                objTracks.SetFields("TimeLastStored", Date.Now)
+                objTracks.SetFields("ClerkLastUsed", lClerkID)
+                objTracks.SetFields("LockedToClerk", objTrans.LockedToClerk)
+                objTracks.SetFields("Training", bTraining)
+                objTracks.SetFields("TrackDesc", arrJob(12))
+                If objTrans.Serialize(objTrans.TrackFileName(m_szAppPath), objResult.szError) > 0 AndAlso objTracks.Update() Then szFile = objTrans.TrackFileName(m_szAppPath)
+                If objResult.szError.Length = 0 Then objResult.szError = objTracks.GetLastError.Description
+                objResult.szFileName = objTrans.TransactionGUID
+                objResult.bNewTransCreated = True
+            Else
+                objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.kTrackRecordNotFound
+                objResult.szError = objResult.TrackDescription & " Does Not Exist"
+            End If
+            objTracks.Close()
+        End SyncLock
+        If objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.OK Then
+            If szFile.Length = 0 Then
+                objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.kTrackLoginNotAllowed
+            Else
+                objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.kTrackFound
+                Console.WriteLine(objResult.TrackDescription & " open on terminal " & iEcrNo)
+                Return Done(CStr(CInt(objResult.eReturn)), cTCPClient2.Encode(objResult), cTCPClient2.Encode(File.ReadAllBytes(szFile)))
+            End If
+        End If
+        Console.WriteLine(objResult.TrackDescription & ": " & objResult.szError)
+        Return Done(CStr(CInt(objResult.eReturn)), cTCPClient2.Encode(objResult))
+    End Function
+
+    ''' <summary>
+    ''' A terminal stores a track (its track file, szBase64) on this master, as the till stores one of its
+    ''' own: the file is kept and its row (a new one when it has none) holds the sale's kind and number
+    ''' (a released bill's number as a fast track), bill, totals and clerks, open on no terminal.
+    ''' </summary>
+    Private Function StoreTrack(ByVal lClerkID As Long, ByVal iLocation As Integer, ByVal bBillRelease As Boolean, ByVal szBase64 As String) As String()
+        Dim szTemp As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".Bin")
+        File.WriteAllBytes(szTemp, Convert.FromBase64String(szBase64))
+        Dim szError As String = String.Empty
+        Dim objTrans As cTransaction = cTransaction.Deserialize(szTemp, True, szError)
+        If objTrans Is Nothing Then Return Failed("Cannot Read Track " & szError)
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, objTrans.TransactionGUID, False, False)
+            If objFind.m_bFound Then
+                objTracks.Edit()
+            Else
+                objTracks.AddNew()
+                objTracks.SetFields("TrackFileName", objTrans.TransactionGUID)
+                objTracks.SetFields("TimeCreated", objTrans.TimeCreated)
+            End If
+            objTracks.SetFields("TrackType", If(bBillRelease, cTransaction.eTrackType.eFastTrack, objTrans.TrackType))
+            objTracks.SetFields("Offset", If(bBillRelease, objTrans.BillNo, objTrans.Offset))
+            objTracks.SetFields("BillNo", objTrans.BillNo)
+            objTracks.SetFields("OnEcr", 0)
+            objTracks.SetFields("Location", iLocation)
+            objTracks.SetFields("TimeLastStored", Date.Now)
+            objTracks.SetFields("ClerkLastUsed", lClerkID)
+            objTracks.SetFields("LockedToClerk", objTrans.LockedToClerk)
+            objTracks.SetFields("ClerkForNextPickup", objTrans.ClerkForNextPickup)
+            objTracks.SetFields("Covers", objTrans.Covers(True))
+            objTracks.SetFields("SubTotal", objTrans.TotalToPay(True))
+            objTracks.SetFields("ItemCount", objTrans.PluCount(True, True))
+            objTracks.SetFields("SaleSuspend", objTrans.SuspendedSale)
+            objTracks.SetFields("Training", objTrans.TrainingTrack)
+            objTracks.SetFields("TrackDesc", objTrans.TrackName)
+            Dim bStored As Boolean = Not objFind.m_bError AndAlso objTrans.Serialize(objTrans.TrackFileName(m_szAppPath), szError) > 0 AndAlso objTracks.Update()
+            szError &= objFind.m_szError & objTracks.GetLastError.Description
+            objTracks.Close()
+            If Not bStored Then Return Failed("Cannot Store " & objTrans.TrackDescription & " " & szError)
+        End SyncLock
+        Console.WriteLine(objTrans.TrackDescription & " stored, " & objTrans.PluCount(True, True) & " items")
+        Return Done(CStr(CInt(cTCPClient2.cStoreTrackResult.eNumErrorCodes.eErrorNone)))
     End Function
 
 #End Region

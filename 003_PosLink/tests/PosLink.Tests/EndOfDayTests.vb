@@ -32,6 +32,33 @@ Public Class EndOfDayTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    <Fact>
+    Public Sub TableOpensAndStoresThroughTheMastersService()
+        ' The master (terminal 99) is the service beside this till, on its database; table tracking floats through it.
+        Dim objService As Net.Sockets.TcpListener = StartService(99, True)
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
+        cTracking.m_objMasterTerminal = Nothing
+        Dim objTracks As New cTrackingMaster
+        Try
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Store")
+            ' The master's row (a till's own store marks its row LocalTrack), its sale stored with it.
+            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1 AND LocalTrack=0", True, 8, CInt(cTransaction.eTrackType.ekTable))
+            Assert.Equal(1, objTracks.LongValue("ItemCount"))
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
+            Day.Press(m_objTill, "FunctionBar", "Store")
+        Finally
+            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, False)
+            cTracking.m_objMasterTerminal = Nothing
+            StopService(objService, 99)
+            If Not objTracks.EOF Then objTracks.DeleteTrack(objTracks.StringValue("TrackFileName"), True)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Puts the business day back to yesterday and presses End of Day (its Z report 2, the flags given), with this till
     ''' in the terminal file at the service's address; answers OK to run it and to what it says, which is returned.
@@ -47,26 +74,7 @@ Public Class EndOfDayTests
         objFunctions.Close()
         objFunctions.RemoveCacheRec(Nothing)
 
-        Dim objService As Net.Sockets.TcpListener = Nothing
-        Dim objRandom As New Random
-        Do While objService Is Nothing
-            Try
-                objService = CommsService.CommsService.Start(m_objTill.AppPath, "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255), CommsService.CommsService.SERVICE_PORT)
-            Catch ex As Net.Sockets.SocketException
-            End Try
-        Loop
-        Dim objIRC As New cIRCFile
-        objIRC.Find(gblOptions.cThisECR.EcrNo, False)
-        objIRC.AddNew()
-        objIRC.SetFields("EcrNo", gblOptions.cThisECR.EcrNo)
-        objIRC.SetFields("Description", "Till")
-        objIRC.SetFields("IpAddress", CType(objService.LocalEndpoint, Net.IPEndPoint).Address.ToString())
-        objIRC.SetFields("EcrOnLine", True)
-        objIRC.SetFields("Location", 0)
-        objIRC.SetFields("VLanNo", gblOptions.cThisECR.VLan)
-        Assert.True(objIRC.Update())
-        objIRC.Close()
-        objIRC.RemoveCacheRec(Nothing)
+        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
         File.WriteAllText(m_objTill.AppPath & "ManualEOD.txt", String.Empty)
         Dim objTerminal As New cTerminalConfig
         objTerminal.Find(String.Empty, False)
@@ -80,9 +88,40 @@ Public Class EndOfDayTests
             Day.Answer(m_objTill, "OK")
             Return Day.Answer(m_objTill, "OK")
         Finally
-            objService.Stop()
-            objIRC.RemoveTerminal(gblOptions.cThisECR.EcrNo)
+            StopService(objService, gblOptions.cThisECR.EcrNo)
             File.Delete(m_objTill.AppPath & "ManualEOD.txt")
         End Try
     End Function
+
+    ''' <summary>The comms service on a loopback address, and terminal iEcrNo (the master when asked) in the terminal file there.</summary>
+    Private Function StartService(ByVal iEcrNo As Integer, ByVal bMaster As Boolean) As Net.Sockets.TcpListener
+        Dim objService As Net.Sockets.TcpListener = Nothing
+        Dim objRandom As New Random
+        Do While objService Is Nothing
+            Try
+                objService = CommsService.CommsService.Start(m_objTill.AppPath, "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255), CommsService.CommsService.SERVICE_PORT)
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
+        Dim objIRC As New cIRCFile
+        objIRC.Find(iEcrNo, False)
+        objIRC.AddNew()
+        objIRC.SetFields("EcrNo", iEcrNo)
+        objIRC.SetFields("Description", "Till")
+        objIRC.SetFields("IpAddress", CType(objService.LocalEndpoint, Net.IPEndPoint).Address.ToString())
+        objIRC.SetFields("EcrOnLine", True)
+        objIRC.SetFields("IsMaster", bMaster)
+        objIRC.SetFields("Location", 0)
+        objIRC.SetFields("VLanNo", gblOptions.cThisECR.VLan)
+        Assert.True(objIRC.Update())
+        objIRC.Close()
+        objIRC.RemoveCacheRec(Nothing)
+        Return objService
+    End Function
+
+    Private Sub StopService(ByVal objService As Net.Sockets.TcpListener, ByVal iEcrNo As Integer)
+        objService.Stop()
+        Dim objIRC As New cIRCFile
+        objIRC.RemoveTerminal(iEcrNo)
+    End Sub
 End Class
