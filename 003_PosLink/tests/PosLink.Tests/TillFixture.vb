@@ -19,7 +19,6 @@ Public Class TillFixture
     Public ReadOnly AppPath As String
     Public ReadOnly Property Form As frmBase
     Public ReadOnly Engine As cEposEngine
-    Private ReadOnly m_objUi As Thread
 
     Public Sub New()
         AppPath = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
@@ -55,14 +54,14 @@ Public Class TillFixture
 
         ' The form runs on its own thread; the start after the licence runs on this one, as on LoadThread.
         Dim objShown As New ManualResetEvent(False)
-        m_objUi = New Thread(Sub()
-                                 _Form = New TillForm With {.WindowState = FormWindowState.Maximized}
-                                 AddHandler _Form.Shown, Sub() objShown.Set()
-                                 Application.Run(_Form)
-                             End Sub)
-        m_objUi.SetApartmentState(ApartmentState.STA)
-        m_objUi.IsBackground = True
-        m_objUi.Start()
+        Dim objUi As New Thread(Sub()
+                                    _Form = New TillForm With {.WindowState = FormWindowState.Maximized}
+                                    AddHandler _Form.Shown, Sub() objShown.Set()
+                                    Application.Run(_Form)
+                                End Sub)
+        objUi.SetApartmentState(ApartmentState.STA)
+        objUi.IsBackground = True
+        objUi.Start()
         objShown.WaitOne()
         Engine = Form.StartAfterLicence()
     End Sub
@@ -172,7 +171,7 @@ Public Class TillFixture
         Return CInt(eType)
     End Function
 
-    ''' <summary>Closes what a failed test left open, then the till as its exit does, waits for the form's thread to end, and removes its folder.</summary>
+    ''' <summary>Closes what a failed test left open, then the till as its exit does, and removes its folder.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         OnUi(Sub()
                  For Each objOpen As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot Form).ToArray()
@@ -180,8 +179,6 @@ Public Class TillFixture
                  Next
              End Sub, 5000)
         Form.ExitApp(True, frmBase.eExitType.eUser, False)
-        ' The form's thread ends once the form is closed: what it still draws is done before the test domain is unloaded.
-        m_objUi.Join(30000)
         cRecordset.CloseDatabase(True, AppPath)
         Try
             Directory.Delete(AppPath, True)
