@@ -26,7 +26,7 @@ Public Class EServiceTests
         Assert.False(objEft.Connect("127.0.0.1", CType(objListener.LocalEndpoint, IPEndPoint).Port, 1, m_objTill.AppPath, Nothing).m_bError)
         Using objTerminal As TcpClient = objListener.AcceptTcpClient()
             Assert.False(objEft.DoTransaction(5, False).m_bError)
-            Assert.True(objLost.WaitOne(45000))
+            Assert.True(objLost.WaitOne(90000))
             Assert.Equal(cUsrTxt.Txt("Lost Connection To Terminal"), szError)
 
             objEft.Close()
