@@ -35,7 +35,10 @@ Public Class EndOfDayTests
     <Fact>
     Public Sub TableOpensAndStoresThroughTheMastersService()
         ' The master (terminal 99) is the service beside this till, on its database; table tracking floats through it.
+        ' The master is on line: this till is not in local mode (a track the tests before kept locally left it so).
         Dim objService As Net.Sockets.TcpListener = StartService(99, True)
+        Dim bLocalMode As Boolean = cTransaction.LocalMode
+        cTransaction.LocalMode = False
         gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
         cTracking.m_objMasterTerminal = Nothing
         Dim objTracks As New cTrackingMaster
@@ -53,6 +56,7 @@ Public Class EndOfDayTests
             Day.Press(m_objTill, "FunctionBar", "Store")
         Finally
             gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, False)
+            cTransaction.LocalMode = bLocalMode
             cTracking.m_objMasterTerminal = Nothing
             StopService(objService, 99)
             If Not objTracks.EOF Then objTracks.DeleteTrack(objTracks.StringValue("TrackFileName"), True)
