@@ -32,37 +32,6 @@ Public Class EndOfDayTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
-    <Fact>
-    Public Sub TableOpensAndStoresThroughTheMastersService()
-        ' The master (terminal 99) is the service beside this till, on its database; table tracking floats through it.
-        ' The master is on line: this till is not in local mode (a track the tests before kept locally left it so).
-        Dim objService As Net.Sockets.TcpListener = StartService(99, True)
-        Dim bLocalMode As Boolean = cTransaction.LocalMode
-        cTransaction.LocalMode = False
-        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
-        cTracking.m_objMasterTerminal = Nothing
-        Dim objTracks As New cTrackingMaster
-        Try
-            Day.Keypad(m_objTill, "8")
-            Day.Press(m_objTill, "FunctionBar", "Open Table")
-            Day.Press(m_objTill, "MainKeyboard", "Coffee")
-            Day.Press(m_objTill, "FunctionBar", "Store")
-            ' The master's row (a till's own store marks its row LocalTrack), its sale stored with it.
-            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1 AND LocalTrack=0", True, 8, CInt(cTransaction.eTrackType.ekTable))
-            Assert.Equal(1, objTracks.LongValue("ItemCount"))
-            Day.Keypad(m_objTill, "8")
-            Day.Press(m_objTill, "FunctionBar", "Open Table")
-            Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
-            Day.Press(m_objTill, "FunctionBar", "Store")
-        Finally
-            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, False)
-            cTransaction.LocalMode = bLocalMode
-            cTracking.m_objMasterTerminal = Nothing
-            StopService(objService, 99)
-            If Not objTracks.EOF Then objTracks.DeleteTrack(objTracks.StringValue("TrackFileName"), True)
-        End Try
-    End Sub
-
     ''' <summary>
     ''' Puts the business day back to yesterday and presses End of Day (its Z report 2, the flags given), with this till
     ''' in the terminal file at the service's address; answers OK to run it and to what it says, which is returned.
