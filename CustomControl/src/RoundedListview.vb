@@ -231,6 +231,7 @@ Public Class RoundedListview
         End Get
     End Property
 
+    ''' <summary>Adds a column; one with the number and line of a column already there takes its place.</summary>
     Public Sub AddCol(ByVal iCol As Integer, ByVal iLine As Integer, ByVal szSizeText As String, ByVal eAlign As StringAlignment, ByVal szHeader As String,
                       Optional ByVal eDataType As enumDataType = enumDataType.eString, Optional ByVal eType As eColType = eColType.eNormal)
         Dim objCol As New cColumn
@@ -242,6 +243,13 @@ Public Class RoundedListview
         objCol.m_eDataType = eDataType
         objCol.m_eColType = eType
         objCol.m_iWidth = TextRenderer.MeasureText(szSizeText, Me.Font).Width
+        For iLoop As Integer = 0 To m_arrCols.Count - 1
+            Dim objOld As cColumn = CType(m_arrCols(iLoop), cColumn)
+            If objOld.m_iCol = iCol AndAlso objOld.m_iLine = iLine Then
+                m_arrCols(iLoop) = objCol
+                Exit Sub
+            End If
+        Next
         m_arrCols.Add(objCol)
     End Sub
 

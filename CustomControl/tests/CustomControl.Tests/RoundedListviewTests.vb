@@ -68,4 +68,18 @@ Public Class RoundedListviewTests
             Assert.False(bClicked)
         End Using
     End Sub
+
+    ' A column added with the number and line of one already there takes its place (a screen's own columns over its defaults).
+    <Fact>
+    Public Sub ColumnAddedAgainTakesThePlaceOfTheOld()
+        Using objList As ClickableList = NewList(1)
+            objList.AddCol(1, 1, 100, StringAlignment.Near, "No")
+            objList.AddCol(2, 1, 100, StringAlignment.Near, "Name")
+            objList.AddCol(3, 1, 100, StringAlignment.Near, "Total")
+            Dim iCol As Integer = -1
+            AddHandler objList.ItemClicked, Sub(sender As Object, e As RoundedListview.RoundedListviewEventArgs) iCol = e.ColSelected
+            objList.Click(New Point(250, 10))
+            Assert.Equal(2, iCol)
+        End Using
+    End Sub
 End Class
