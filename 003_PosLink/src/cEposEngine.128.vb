@@ -536,6 +536,7 @@ Partial Public Class cEposEngine
         End If
         If bShowConfigScreen OrElse objResult.m_bNewInstall Then
             Dim objConfig As New frmConfig
+            objConfig.LoadRecord(0, String.Empty)
             objConfig.ShowDialog(m_ObjBaseForm)
             objResult.m_bCancelPressed = (objConfig.DialogResult <> DialogResult.OK)
             objConfig.Dispose()

@@ -991,7 +991,7 @@ Partial Public Class cEposEngine
     ''' guest details.
     ''' </summary>
     Private Function TableBooking_KeyAction(ByVal objKey As KeyboardControl.cButton, ByVal bUnattended As Boolean) As KEYRETURN_STRUCT
-        Dim arrParts() As String = CStr(objKey.ItemData).Split(","c)
+        Dim arrParts() As String = CStr(If(objKey.ItemData, String.Empty)).Split(","c)
         If m_objResInterface Is Nothing OrElse arrParts.Length < 2 Then
             Dim objReturn As New KEYRETURN_STRUCT
             objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError

@@ -34,4 +34,45 @@ Public Class StartTests
         Assert.False(objUnsigned.m_bFileCorrupt)
         Assert.False(objUnsigned.m_bOK)
     End Sub
+
+    ''' <summary>
+    ''' The -CONFIG switch, as StartAfterLicence runs it (InitConfiguration on the form's thread): the screen shows this
+    ''' terminal's number, description and printer, and a save with a new description (and the till model a save asks for)
+    ''' keeps the rest of the row.
+    ''' </summary>
+    <Fact>
+    Public Sub ConfigSwitchShowsThisTerminalAndKeepsItsRow()
+        Day.Seed(m_objTill)
+        ' The save rewrites the terminal's row and its IRC row: both tables are kept as they were, to be given back.
+        Assert.True(New cRecordset().Execute("CREATE TABLE TerminalConfigBefore AS SELECT * FROM TerminalConfig; CREATE TABLE IRCBefore AS SELECT * FROM IRC"))
+        Dim objBefore As New cTerminalConfig
+        Assert.True(objBefore.Find(String.Empty, True))
+        Try
+            Dim objInit As Reflection.MethodInfo = GetType(cEposEngine).GetMethod("InitConfiguration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            m_objTill.OnUi(Sub() objInit.Invoke(m_objTill.Engine, {True, False, gblOptions.objCurrentClerk, False}), 1000)
+            Dim objConfig As frmConfig = m_objTill.Dialog(Of frmConfig)()
+            Assert.Equal(objBefore.StringValue("EcrNo"), objConfig.Controls.Find("txtEcrNo", True)(0).Text)
+            Assert.Equal("Till", objConfig.Controls.Find("txtDescription", True)(0).Text)
+            Assert.Equal(1L, CLng(CType(objConfig.Controls.Find("comReceiptPrinter", True)(0), ComboBoxEx).SelectedItemData))
+            m_objTill.OnUi(Sub()
+                               objConfig.Controls.Find("txtDescription", True)(0).Text = "Bar Till"
+                               CType(objConfig.Controls.Find("comTillModel", True)(0), ComboBoxEx).SelectedItemData = cECRRec.eTillModels.Aurora
+                               objConfig.CloseDialog()
+                           End Sub)
+            Assert.True(m_objTill.Closed(objConfig))
+            Dim objRow As New cTerminalConfig
+            Assert.True(objRow.Find(String.Empty, True))
+            Assert.Equal("Bar Till", objRow.StringValue("EcrDescription"))
+            For Each szField As String In {"EcrNo", "ReceiptPrinter", "DefaultPriceLevel", "DefaultKeyboardLevel", "DefaultFunctionBarPage"}
+                Assert.Equal(objBefore.LongValue(szField), objRow.LongValue(szField))
+            Next
+            Assert.Equal(objBefore.DateValue("BusinessDay"), objRow.DateValue("BusinessDay"))
+            objRow.Close()
+        Finally
+            objBefore.Close()
+            Assert.True(New cRecordset().Execute("DELETE FROM TerminalConfig; INSERT INTO TerminalConfig SELECT * FROM TerminalConfigBefore; DROP TABLE TerminalConfigBefore; " &
+                                                 "DELETE FROM IRC; INSERT INTO IRC SELECT * FROM IRCBefore; DROP TABLE IRCBefore"))
+            Call New cIRCFile().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
 End Class
