@@ -231,8 +231,8 @@ Public Class cMediaRec
         eCreditCard
         eCreditNote
         eDebitCreditCard
-        eDeposit
-        eDirectPayment
+        eDeposit = DepositMedia
+        eDirectPayment = 60
         eEagleEye
         eEFT
         eEFTPOS

@@ -178,10 +178,10 @@ Partial Public Class cTransaction
         AddLine(NewLine(cTransItem.eLineTypes.ltCharges, szDescription, iQty * dValue, objCurrentClerk, objThisEcr, iQty), objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
 
-    ' A charge a hotel room system posted into the sale.
+    ' A record of a charge posted to a hotel room: kept on the sale, not in its total (the room media paid it).
     Public Sub AddRoomPostedItem(ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal iQty As Integer, ByVal lReasonCode As Long,
                                  ByVal szDescription As String, ByVal dValue As Double, ByVal lSecurityClerkOverride As Long)
-        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.RoomCharge, szDescription, dValue, objCurrentClerk, objThisEcr, iQty)
+        Dim objItem As cTransItem = NewLine(cTransItem.eLineTypes.RoomCharge, szDescription, dValue, objCurrentClerk, objThisEcr, iQty, False)
         objItem.ReasonCode = lReasonCode
         AddLine(objItem, Nothing, String.Empty, Nothing, Nothing, lSecurityClerkOverride)
     End Sub

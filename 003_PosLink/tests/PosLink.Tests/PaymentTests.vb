@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a voucher the till holds pays its value; Como pays the amount it is asked.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a voucher the till holds pays its value; Como pays the amount it is asked; a room charge and a ledger deposit pay through their services.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -72,6 +72,200 @@ Public Class PaymentTests
             objServer.Stop()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ARoomChargePostsTheSaleToTheGuestAndSettlesIt()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = SoapService("http://poslinkroomservice.example/", arrCalls, szURL,
+            "GetRoomInfo", "<m_arrBookings><cRoomBookingInfo><m_dBalance>0</m_dBalance><m_lBookingRef>501</m_lBookingRef><m_lRoomNo>12</m_lRoomNo>" &
+            "<m_szGuestName>Ann Lee</m_szGuestName></cRoomBookingInfo></m_arrBookings><m_eErrorCode>ensNoError</m_eErrorCode>",
+            "AddRoomChargeBulk", "<m_eErrorCode>eOk</m_eErrorCode>")
+        Dim arrOld() As Object = WebServices(szURL)
+        ' Room media 21 (eNumMediaTypes.RoomMedia); rooms site 1 (a reason code of eReasonCodes.RoomSiteIDS, its site ID 1)
+        ' on the rooms service (enumRoomsSystem.eRoomsByRef).
+        AddRow("Medias", "MediaNo", 21, "Description", "Room", "MediaType", CInt(cMediaRec.eNumMediaTypes.RoomMedia), "OpensDrawerNo", 0)
+        AddRow("ReasonCodes", "ReasonType", CInt(cReasonCodes.eReasonCodes.RoomSiteIDS), "ReasonNo", 1, "Description", "Hotel", "ItemData", "1")
+        AddRow("RoomSiteIdDetail", "SiteId", 1, "Interface", CInt(cRoomSiteIdsDetail.enumRoomsSystem.eRoomsByRef))
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(PressMedia(21))
+            Day.Answer(m_objTill, "1", "2", "Enter")
+            Assert.StartsWith("Ann Lee", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Room 4.30 = 0.00", JournalWhenPaid())
+            Assert.Matches("(?m)^AddRoomChargeBulk .*<lRoomNo>12</lRoomNo><lBookingRef>501</lBookingRef>", String.Join(vbLf, arrCalls))
+            ' The sale is kept (the newest of today's sales) with its items posted to room 12.
+            Dim szStored As String = String.Empty
+            For Each szFile As String In Directory.GetFiles(Path.Combine(m_objTill.AppPath, "TodaysTransactions"), "*.Bin")
+                If szStored.Length = 0 OrElse File.GetLastWriteTime(szFile) > File.GetLastWriteTime(szStored) Then szStored = szFile
+            Next
+            Dim arrItems As New List(Of String)
+            For Each objLine As cTransItem In cTransaction.Deserialize(szStored).ClonedItemsArray
+                If objLine.PostedToRoom.Length > 0 Then arrItems.Add(objLine.Description & " " & objLine.PostedToRoom)
+            Next
+            Assert.Equal({"Coffee 12", "Tea 12"}, arrItems)
+        Finally
+            WebServices(arrOld)
+            objServer.Stop()
+            DeleteRows("Medias", "MediaNo = 21")
+            DeleteRows("ReasonCodes", "ReasonType = " & CInt(cReasonCodes.eReasonCodes.RoomSiteIDS))
+            DeleteRows("RoomSiteIdDetail", "SiteId = 1")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ADepositPaysTheSaleGoesToTheLedgerAndIsOfferedBackOnItsRefund()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = SoapService("http://poslinkledgerdepositservice.example/", arrCalls, szURL,
+            "GetLedgerDepositList", "<m_arrRecords><cLedgerDepositListRec><m_bEnabledOnPOS>true</m_bEnabledOnPOS><m_dTotalCredits>50</m_dTotalCredits>" &
+            "<m_dTotalDebits>0</m_dTotalDebits><m_lCustomerNo>789</m_lCustomerNo><m_lRef>1234</m_lRef><m_szDescription>Party</m_szDescription><m_szEmail></m_szEmail>" &
+            "<m_szForename>Ann</m_szForename><m_szSurname>Lee</m_szSurname><m_szTitle></m_szTitle></cLedgerDepositListRec></m_arrRecords><m_eErrorCode>eNone</m_eErrorCode>",
+            "AddNewLedgerDeposit", "<m_eErrorCode>eNone</m_eErrorCode><m_iBalType>1</m_iBalType><m_lDetID>56</m_lDetID><m_lRef>1234</m_lRef>")
+        Dim arrOld() As Object = WebServices(szURL)
+        Dim szLedgerFiles As String = Path.Combine(m_objTill.AppPath, "LoyaltyDataToSend")
+        ' Terminal 1 (a terminal numbered 0 sends no ledger files) and deposit media 22 (eNumMediaTypes.DepositMedia).
+        Dim iEcrNo As Integer = gblOptions.cThisECR.EcrNo
+        gblOptions.cThisECR.EcrNo = 1
+        AddRow("Medias", "MediaNo", 22, "Description", "Deposit", "MediaType", CInt(cMediaRec.eNumMediaTypes.DepositMedia), "OpensDrawerNo", 0)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(PressMedia(22))
+            Dim objDeposits As frmStockNetSelectLedgerDeposit = m_objTill.Dialog(Of frmStockNetSelectLedgerDeposit)()
+            Dim objList As RoundedListview = CType(objDeposits.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub() objList.SelectItemFromItem(CType(objList.GetItems()(0), RoundedListview.RoundedListViewItem)))
+            m_objTill.OnUi(Sub() CType(objDeposits.Controls.Find("btnOK", True)(0), Button).PerformClick())
+            Assert.StartsWith("Use Deposit Of 4.30", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Deposit 4.30 = 0.00", JournalWhenPaid())
+            ' The sale went to the ledger with its deposit (ledger ref 1234, detail 56, balance type 1, customer 789) and its items.
+            Dim szDeposit As String = File.ReadAllText(Assert.Single(Directory.GetFiles(szLedgerFiles, "*.DEP")))
+            Assert.Contains("H" & ChrW(31) & "1234" & ChrW(31) & "56" & ChrW(31) & "1" & ChrW(31) & "789" & ChrW(31), szDeposit)
+            Assert.Contains("D" & ChrW(31) & CInt(cTransItem.eLineTypes.PLU) & ChrW(31) & "101" & ChrW(31) & "1" & ChrW(31) & "2.5" & ChrW(31), szDeposit)
+
+            ' Its refund by transaction holds the sale's media as the refund screen gives them (the type from the media record):
+            ' the deposit is offered back.
+            Day.Press(m_objTill, "FunctionBar", "Refund")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            With gblOptions.objCurrentTransaction.RefundFlags
+                .AddMedia(22, "Deposit", 0, String.Empty, 4.3, 4.3, 0, cTransItem.eLineTypes.eMedia, String.Empty, "1234", String.Empty, New cMedia().FindCache(22).MediaType)
+                .m_bRefundnByTransaction = True
+            End With
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(PressMedia(22))
+            Assert.StartsWith("Use Deposit Of -4.30", Day.Answer(m_objTill, "OK"))
+            Assert.EndsWith("Deposit -4.30 = 0.00", JournalWhenPaid())
+            Assert.Matches("(?m)^AddNewLedgerDeposit .*<m_lRef>1234</m_lRef>.*<bRefund>true</bRefund>", String.Join(vbLf, arrCalls))
+        Finally
+            WebServices(arrOld)
+            objServer.Stop()
+            gblOptions.cThisECR.EcrNo = iEcrNo
+            DeleteRows("Medias", "MediaNo = 22")
+            For Each szFile As String In Directory.GetFiles(szLedgerFiles, "*.DEP")
+                File.Delete(szFile)
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>The journal once the sale on it is paid (what a media key went on to do is done), or after 20 seconds.</summary>
+    Private Function JournalWhenPaid() As String
+        Dim dtUntil As Date = Date.Now.AddSeconds(20)
+        Dim szJournal As String = Day.Journal(m_objTill)
+        Do While Not szJournal.EndsWith(" = 0.00") AndAlso Date.Now < dtUntil
+            Thread.Sleep(200)
+            szJournal = Day.Journal(m_objTill)
+        Loop
+        Return szJournal
+    End Function
+
+    ''' <summary>Presses media key lMediaNo on the function bar; False while a dialog it opened is open.</summary>
+    Private Function PressMedia(ByVal lMediaNo As Long) As Boolean
+        Return m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = lMediaNo}, 3000)
+    End Function
+
+    ''' <summary>Adds a row (column, value, column, value ...) to szTable, as its program screen saves one; the caches read it again.</summary>
+    Private Shared Sub AddRow(ByVal szTable As String, ByVal ParamArray arrFields() As Object)
+        Dim objRs As New cRecordset
+        Assert.True(objRs.Open("SELECT * FROM " & szTable & " WHERE 0 = 1", False))
+        objRs.AddNew()
+        For iField As Integer = 0 To arrFields.Length - 1 Step 2
+            objRs.SetFields(CStr(arrFields(iField)), arrFields(iField + 1))
+        Next
+        Assert.True(objRs.Update())
+        objRs.Close()
+        RemoveCaches()
+    End Sub
+
+    Private Shared Sub DeleteRows(ByVal szTable As String, ByVal szWhere As String)
+        Assert.True(New cRecordset().Execute("DELETE FROM " & szTable & " WHERE " & szWhere))
+        RemoveCaches()
+    End Sub
+
+    Private Shared Sub RemoveCaches()
+        Call New cMedia().RemoveCacheRec(Nothing)
+        Call New cReasonCodes().RemoveCacheRec(Nothing)
+        Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Points the company's web services (URL, company and location code, time-out) at arrSettings (a URL alone: this
+    ''' test's, for company C12 at L1); the settings they had.
+    ''' </summary>
+    Private Shared Function WebServices(ByVal ParamArray arrSettings() As Object) As Object()
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrOld() As Object = {objOptions.LoyaltyWebServiceURL, objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceTimeout}
+        If arrSettings.Length = 1 Then arrSettings = {arrSettings(0), "C12", "L1", 10}
+        objOptions.LoyaltyWebServiceURL = CStr(arrSettings(0))
+        objOptions.CompanyCode = CStr(arrSettings(1))
+        objOptions.LocationCode = CStr(arrSettings(2))
+        objOptions.LoyaltyWebServiceTimeout = CInt(arrSettings(3))
+        Return arrOld
+    End Function
+
+    ''' <summary>
+    ''' A SOAP service on 127.0.0.1 (its URL in szURL) in szNamespace: each action of arrAnswers (the action, then its
+    ''' result's XML) answers so; any other is refused. Each request goes to arrCalls as its action and body.
+    ''' </summary>
+    Private Shared Function SoapService(ByVal szNamespace As String, ByVal arrCalls As Concurrent.ConcurrentQueue(Of String), ByRef szURL As String,
+                                        ByVal ParamArray arrAnswers() As String) As Net.HttpListener
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim objServer As New Net.HttpListener
+        szURL = "http://127.0.0.1:" & CType(objFree.LocalEndpoint, Net.IPEndPoint).Port & "/ws"
+        objServer.Prefixes.Add(szURL & "/")
+        objFree.Stop()
+        objServer.Start()
+        Dim objThread As New Thread(
+            Sub()
+                While objServer.IsListening
+                    Try
+                        Dim c As Net.HttpListenerContext = objServer.GetContext()
+                        Dim szAction As String = (c.Request.Headers("SOAPAction") & "").Trim(""""c)
+                        szAction = szAction.Substring(szAction.LastIndexOf("/"c) + 1)
+                        arrCalls.Enqueue(szAction & " " & New StreamReader(c.Request.InputStream).ReadToEnd())
+                        Dim iAnswer As Integer = Array.IndexOf(arrAnswers, szAction)
+                        Dim szAnswer As String = String.Empty
+                        c.Response.StatusCode = 500
+                        If iAnswer >= 0 AndAlso iAnswer Mod 2 = 0 Then
+                            szAnswer = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""" & szNamespace & """><" &
+                                       szAction & "Result>" & arrAnswers(iAnswer + 1) & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
+                            c.Response.StatusCode = 200
+                        End If
+                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
+                        c.Response.ContentType = "text/xml; charset=utf-8"
+                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
+                        c.Response.Close()
+                    Catch ex As Exception
+                    End Try
+                End While
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Return objServer
+    End Function
 
     ''' <summary>The Como interface's URL (empty: none) and API key, as its settings screen saves them.</summary>
     Private Shared Sub ComoInterface(ByVal szURL As String)
