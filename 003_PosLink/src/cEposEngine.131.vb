@@ -726,10 +726,17 @@ Partial Public Class cEposEngine
     End Sub
 
     ''' <summary>
-    ''' A table picked on the plan is shown on the table plan key.
+    ''' A table picked on the plan is shown on the table plan key; after Move Table it is where the marked table's bill
+    ''' goes, and the plan is shown again.
     ''' </summary>
     Private Sub m_objTablePlan_TableSelected(ByVal sender As Object, ByVal e As CustomControl.TablePlan.TablePlanEventArgs) Handles m_objTablePlan.TableSelected
         If m_ObjBaseForm IsNot Nothing Then m_ObjBaseForm.ResetActivity()
+        If MoveFromTable IsNot Nothing AndAlso e.Table IsNot Nothing AndAlso e.Table IsNot MoveFromTable Then
+            Dim objBill As CustomControl.cTablePlanStatusInfo = GetTableSelection(MoveFromTable)
+            If objBill IsNot Nothing Then Call New cTracking().MoveTrack(MoveFromTable, objBill.FileName, e.Table, gblOptions.objCurrentClerk, m_ObjBaseForm, gblOptions.cThisECR, False, gblOptions.szAppPath)
+            MoveFromTable = Nothing
+            InitTableStatus(False, True, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, False)
+        End If
         OnTablePlanTableSelected(e.Table, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, False)
     End Sub
 

@@ -99,10 +99,11 @@ Partial Public Class cEposEngine
         End Select
 
 
-        InitTableStatus(False, True, objCurrentClerk, objTrans, bUnattended)
-
-
+        ' The plan's tables first: loading them anew drops the statuses they had.
         SafeInitPlan(Nothing)
+
+
+        InitTableStatus(False, True, objCurrentClerk, objTrans, bUnattended)
 
         ' Clear any earlier selection first. Only table-number transactions reselect their table,
         ' which is taken from Offset.

@@ -216,9 +216,11 @@ Partial Public Class cTCPClient2
     End Function
 
     ''' <summary>Sets the record's fields and properties from Name=Value pairs; others stay.</summary>
-    Private Shared Function DecodeRecord(Of T)(ByVal szText As String, ByVal objRecord As T) As T
+    Public Shared Function DecodeRecord(Of T)(ByVal szText As String, ByVal objRecord As T) As T
         If String.IsNullOrEmpty(szText) Then Return objRecord
         Dim objBoxed As Object = objRecord
+        ' A structure's one box is held as a ValueType: VB passes a boxed structure held in an Object as a copy.
+        Dim objStruct As ValueType = TryCast(objBoxed, ValueType)
         For Each szPair As String In szText.Split(PAIR_SEPARATOR)
             Dim iEquals As Integer = szPair.IndexOf("="c)
             If iEquals <= 0 Then Continue For
@@ -227,14 +229,16 @@ Partial Public Class cTCPClient2
                 Dim objType As Type = MemberType(objMember)
                 If objType Is Nothing OrElse Not IsSimple(objType) Then Continue For
                 Dim objValue As Object = Decode(szPair.Substring(iEquals + 1), objType)
-                If TypeOf objMember Is FieldInfo Then
+                If TypeOf objMember Is FieldInfo AndAlso objStruct IsNot Nothing Then
+                    CType(objMember, FieldInfo).SetValue(objStruct, objValue)
+                ElseIf TypeOf objMember Is FieldInfo Then
                     CType(objMember, FieldInfo).SetValue(objBoxed, objValue)
                 ElseIf CType(objMember, PropertyInfo).CanWrite Then
                     CType(objMember, PropertyInfo).SetValue(objBoxed, objValue, Nothing)
                 End If
             Next
         Next
-        Return CType(objBoxed, T)
+        Return CType(If(objStruct, objBoxed), T)
     End Function
 
     Private Shared Function DecodeRecords(Of T As New)(ByVal szText As String) As T()

@@ -15,7 +15,7 @@ Public Class cTrackingMaster
                             Not bReadWrite, szFileName))
     End Function
 
-    ' The tracks of a kind and number (a bill number of -1 is any bill), live; of training or not
+    ' The tracks of a kind and number (a number or bill number of -1 is any), live; of training or not
     ' unless training and live tracks may mix; in the location only when tracks do not float.
     Public Overloads Function FindTrack(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long,
                                         Optional ByVal lBillNo As Long = -1, Optional ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean = False,
@@ -35,7 +35,8 @@ Public Class cTrackingMaster
     Private Function FindTracks(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long, ByVal lBillNo As Long,
                                 ByVal iSuspended As Integer, ByVal bTraining As Boolean, ByVal bInLocationOnly As Boolean, ByVal bAllowMixing As Boolean,
                                 ByVal lLockedToClerk As Long, Optional ByVal lPickupClerk As Long = -1) As Boolean
-        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE TrackType = @p0 AND Offset = @p1 AND IsBackup = 0"
+        Dim szSql As String = "SELECT * FROM TrackingMaster WHERE TrackType = @p0 AND IsBackup = 0"
+        If lOffset <> -1 Then szSql &= " AND Offset = @p1"
         If Not bAllowMixing Then szSql &= " AND Training = @p2"
         If lBillNo <> -1 Then szSql &= " AND BillNo = @p3"
         If bInLocationOnly Then szSql &= " AND Location = @p4"

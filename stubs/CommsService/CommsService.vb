@@ -1,9 +1,10 @@
 ' Stand-in for the site's terminal comms service: the program that runs beside each till and listens on
 ' TCP 16000 for the jobs other terminals (and the till itself) send through EposComms.cTCPClient2. It is
 ' not that service rebuilt: it answers only the jobs the till's own code sends for end of day, end of
-' session, cash declarations, open tracks, a table's open and store on the master, time and attendance
-' and programs, from the till's database beside it (its TrackingMaster rows and track files) and from
-' what it has been told since it started; any other job gets the format's error answer.
+' session, cash declarations, open tracks, a table's open and store on the master, the table and tab keys'
+' jobs on the master's tracks, time and attendance and programs, from the till's database beside it (its
+' TrackingMaster rows and track files) and from what it has been told since it started; any other job gets
+' the format's error answer.
 
 ''' <summary>
 ''' The comms service of one till folder: CommsService.exe TillFolder [Address [Port]] (every address and
@@ -114,6 +115,26 @@ Public Module CommsService
                 Return LoadProgram(arrJob(1), arrJob(2))
             Case "GetProgram"
                 Return DumpProgram(CInt(arrJob(2)))
+            Case "GetTracksList"
+                Return TracksList(CLng(arrJob(1)), CType(CInt(arrJob(2)), cTransaction.eTrackType), CLng(arrJob(6)), arrJob(3) = "1", arrJob(4) = "1", arrJob(5) = "1", False)
+            Case "GetTracksListForLocation"
+                Return TracksList(CLng(arrJob(1)), CType(CInt(arrJob(2)), cTransaction.eTrackType), CLng(arrJob(3)), False, CLng(arrJob(4)) <> 0, arrJob(5) = "1", True)
+            Case "GetTransaction"
+                Return TrackFile(arrJob(1))
+            Case "MoveTrack"
+                Return MoveTrack(arrJob(1), CLng(arrJob(2)), CLng(arrJob(3)))
+            Case "SetTrackOwner"
+                Return SetTrackOwner(cTCPClient2.DecodeRecord(arrJob(1), New cTrackMasterRec).m_szFileName, CLng(arrJob(2)))
+            Case "EditClerkLock"
+                Return EditClerkLock(arrJob(1), CLng(arrJob(2)))
+            Case "ClearAllTracks"
+                Return ClearAllTracks()
+            Case "ResetAllTrackLocks"
+                Return ResetTrackLocks(String.Empty, arrJob(1) = "1")
+            Case "ResetTrackLocksForTrack"
+                Return ResetTrackLocks(arrJob(2), arrJob(4) = "1")
+            Case "MakeTrackNextTableOrTab"
+                Return MakeTrackNextTableOrTab(CLng(arrJob(1)), CInt(arrJob(2)), CType(CInt(arrJob(6)), cTransaction.eTrackType), arrJob(7))
             Case Else
                 Return Failed("Job " & arrJob(0) & " Not Supported")
         End Select
@@ -449,6 +470,222 @@ Public Module CommsService
         File.Delete(szFile)
         If Not bFound Then Return Failed("No Program " & iProgramNo)
         Return Done(cTCPClient2.Encode(arrBytes))
+    End Function
+
+#End Region
+
+#Region "Tracks on the master"
+
+    ''' <summary>
+    ''' The master's tracks of a kind (the table plan's and the track lists' open tables and tabs), as the till lists
+    ''' its own (GetLocalTracksList): of the location, number (below 1 any) and training, suspended sales only when
+    ''' asked, each with its sale's figures and no engineer's track; each marked sent from the master, not local to
+    ''' the till that asks. bInfo: training and live mixed, as the till's track info reads them.
+    ''' </summary>
+    Private Function TracksList(ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long, ByVal bSuspended As Boolean,
+                                ByVal bTraining As Boolean, ByVal bInLocationOnly As Boolean, ByVal bInfo As Boolean) As String()
+        Dim arrTracks As New List(Of cTrackMasterRec)
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(False, lLocation, eType, If(lOffset < 1, -1, lOffset), -1, False, bSuspended, bTraining, bInLocationOnly, bInfo)
+            If objFind.m_bError Then Return Failed(objFind.m_szError)
+            Do While Not objTracks.EOF
+                Dim objRec As New cTrackMasterRec
+                objRec.InitFromDatabase(objTracks)
+                Dim objTrans As cTransaction = cTransaction.Deserialize(objRec.GetTrackPath(m_szAppPath))
+                If objTrans IsNot Nothing Then objRec.InitFromTrans(objTrans, 0)
+                objRec.m_bSentFromMaster = True
+                objRec.m_bLocal = False
+                If Not objRec.IsEngineerTrack Then arrTracks.Add(objRec)
+                objTracks.MoveNext()
+            Loop
+            objTracks.Close()
+        End SyncLock
+        Return Done(cTCPClient2.Encode(arrTracks))
+    End Function
+
+    ''' <summary>A track's file (its sale as the master holds it).</summary>
+    Private Function TrackFile(ByVal szFileName As String) As String()
+        Dim szFile As String = New cTrackMasterRec With {.m_szFileName = szFileName}.GetTrackPath(m_szAppPath)
+        If Not File.Exists(szFile) Then Return Failed("File: " & szFile & " Not Found")
+        Return Done(cTCPClient2.Encode(File.ReadAllBytes(szFile)))
+    End Function
+
+    ''' <summary>
+    ''' A table moved on the table plan, as the till moves one it holds: a track open on no terminal and locked to no
+    ''' other clerk takes the new number, unless a track of its kind, bill and location has that number. The answer:
+    ''' its code, the result (what was sent to the kitchen) and the sale.
+    ''' </summary>
+    Private Function MoveTrack(ByVal szFileName As String, ByVal lNewOffset As Long, ByVal lClerkID As Long) As String()
+        Dim objResult As New cTCPClient2.TrackResult
+        objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.FAIL
+        objResult.szFileName = szFileName
+        objResult.szError = String.Empty
+        Dim szFile As String = New cTrackMasterRec With {.m_szFileName = szFileName}.GetTrackPath(m_szAppPath)
+        Dim objTrans As cTransaction = Nothing
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, szFileName, False, False)
+            If objFind.m_bError Then
+                objResult.szError = objFind.m_szError
+            ElseIf Not objFind.m_bFound Then
+                objResult.szError = "Track Not Found"
+            ElseIf objTracks.TrackInUse(0, lClerkID) > 0 OrElse objTracks.TrackLockedToClerk(lClerkID, 0) > 0 Then
+                objResult.szError = "Track Is Locked"
+            Else
+                objTrans = cTransaction.Deserialize(szFile)
+                Dim objDest As New cTrackingMaster
+                If objTrans Is Nothing Then
+                    objResult.szError = "Cannot De-Serialize Remote Track"
+                ElseIf objDest.FindTrack(True, objTracks.LongValue("Location"), objTrans.TrackType, lNewOffset, objTracks.LongValue("BillNo"), False, False, objTrans.TrainingTrack, True, False, -1).m_bFound OrElse objDest.GetLastError.Description.Length > 0 Then
+                    objResult.szError = "Destination Table Has Items"
+                Else
+                    objTrans.Offset = lNewOffset
+                    objTracks.Edit()
+                    objTracks.SetFields("Offset", lNewOffset)
+                    If objTrans.Serialize(szFile, objResult.szError) > 0 AndAlso objTracks.Update() Then
+                        objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.SUCESS
+                        objResult.szSentToKPs = objTrans.SentToKPs
+                        objResult.szSentToKVs = objTrans.SentToKVs
+                        objResult.TrackDescription = objTrans.TrackDescription
+                    ElseIf objResult.szError.Length = 0 Then
+                        objResult.szError = "Cannot Update TrackMaster Database " & objTracks.GetLastError.Description
+                    End If
+                End If
+                objDest.Close()
+            End If
+            objTracks.Close()
+        End SyncLock
+        If objResult.eReturn <> cTCPClient2.eNumTrackResultReturnCodes.SUCESS Then
+            Console.WriteLine("Move " & szFileName & ": " & objResult.szError)
+            Return Done(CStr(CInt(objResult.eReturn)), cTCPClient2.Encode(objResult))
+        End If
+        Console.WriteLine(objResult.TrackDescription & " moved")
+        Return Done(CStr(CInt(objResult.eReturn)), cTCPClient2.Encode(objResult), cTCPClient2.Encode(File.ReadAllBytes(szFile)))
+    End Function
+
+    ''' <summary>Change Track Owner on a track the master holds: its sale and its row take the new owner.</summary>
+    Private Function SetTrackOwner(ByVal szFileName As String, ByVal lNewOwner As Long) As String()
+        SyncLock m_objLock
+            Dim szFile As String = New cTrackMasterRec With {.m_szFileName = szFileName}.GetTrackPath(m_szAppPath)
+            Dim szError As String = String.Empty
+            Dim objTrans As cTransaction = cTransaction.Deserialize(szFile, False, szError)
+            If objTrans Is Nothing Then Return Failed("Failed To Find Track File " & szError)
+            objTrans.FirstClerkSoldItem = lNewOwner
+            If objTrans.Serialize(szFile, szError) = 0 Then Return Failed(szError)
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, szFileName, False, False)
+            If Not objFind.m_bFound Then Return Failed("Failed To Find Track " & objFind.m_szError)
+            objTracks.Edit()
+            objTracks.SetFields("FirstClerkSoldItem", lNewOwner)
+            Dim bOK As Boolean = objTracks.Update()
+            objTracks.Close()
+            If Not bOK Then Return Failed("Failed To Update Track " & objTracks.GetLastError.Description)
+        End SyncLock
+        Console.WriteLine("Track " & szFileName & " owned by clerk " & lNewOwner)
+        Return Done()
+    End Function
+
+    ''' <summary>A track's clerk lock (0 none), in its row and in its sale, as the till sets one it holds.</summary>
+    Private Function EditClerkLock(ByVal szFileName As String, ByVal lClerkToLock As Long) As String()
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, szFileName, False, False)
+            If Not objFind.m_bFound Then Return Failed("Track " & szFileName & " Not Found " & objFind.m_szError)
+            Dim bOK As Boolean = SetClerkLock(objTracks, lClerkToLock)
+            objTracks.Close()
+            If Not bOK Then Return Failed("Cannot Lock Track " & szFileName & " " & objTracks.GetLastError.Description)
+        End SyncLock
+        Console.WriteLine("Track " & szFileName & " locked to clerk " & lClerkToLock)
+        Return Done()
+    End Function
+
+    ''' <summary>The current row's clerk lock, then its sale's (a file that can't be read keeps the row's change).</summary>
+    Private Function SetClerkLock(ByVal objTracks As cTrackingMaster, ByVal lClerkToLock As Long) As Boolean
+        objTracks.Edit()
+        objTracks.SetFields("LockedToClerk", lClerkToLock)
+        If Not objTracks.Update() Then Return False
+        Dim szFile As String = New cTrackMasterRec With {.m_szFileName = objTracks.StringValue("TrackFileName")}.GetTrackPath(m_szAppPath)
+        Dim objTrans As cTransaction = cTransaction.Deserialize(szFile)
+        If objTrans Is Nothing Then Return True
+        objTrans.LockedToClerk = lClerkToLock
+        Return objTrans.Serialize(szFile) > 0
+    End Function
+
+    ''' <summary>Clear All Tracks: every track the master holds (live or backup), its file and its row, goes.</summary>
+    Private Function ClearAllTracks() As String()
+        Dim arrTracks As New List(Of cTrackMasterRec)
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            If objTracks.FindAllTracks(False, False, True) Then
+                Do While Not objTracks.EOF
+                    Dim objRec As New cTrackMasterRec
+                    objRec.InitFromDatabase(objTracks)
+                    arrTracks.Add(objRec)
+                    objTracks.MoveNext()
+                Loop
+            End If
+            objTracks.Close()
+            For Each objRec As cTrackMasterRec In arrTracks
+                objRec.DeleteTrack(m_szAppPath, Nothing)
+            Next
+        End SyncLock
+        Console.WriteLine(arrTracks.Count & " tracks cleared")
+        Return Done()
+    End Function
+
+    ''' <summary>
+    ''' The tracks' terminal locks go (the one track named, else every one), their clerk locks too when asked: the
+    ''' track is open on no terminal, as the till frees a track it holds.
+    ''' </summary>
+    Private Function ResetTrackLocks(ByVal szFileName As String, ByVal bClerkLocks As Boolean) As String()
+        Dim iCount As Integer = 0
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim bFound As Boolean
+            If szFileName.Length > 0 Then
+                Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, szFileName, False, False)
+                If Not objFind.m_bFound Then Return Failed("Track " & szFileName & " Not Found " & objFind.m_szError)
+                bFound = True
+            Else
+                bFound = objTracks.FindAllTracks(False, False, False)
+            End If
+            Do While bFound AndAlso Not objTracks.EOF
+                objTracks.Edit()
+                objTracks.SetFields("OnEcr", 0)
+                If Not objTracks.Update() OrElse (bClerkLocks AndAlso objTracks.LongValue("LockedToClerk") <> 0 AndAlso Not SetClerkLock(objTracks, 0)) Then
+                    Return Failed("Cannot Reset Track Locks " & objTracks.GetLastError.Description)
+                End If
+                iCount += 1
+                objTracks.MoveNext()
+            Loop
+            objTracks.Close()
+        End SyncLock
+        Console.WriteLine(iCount & " track locks reset")
+        Return Done()
+    End Function
+
+    ''' <summary>
+    ''' Store To Next Table Or Tab with the master: the sale (szBase64) takes the master's next free number of the
+    ''' new kind and is stored there as StoreTrack stores one. The answer: its code and the number.
+    ''' </summary>
+    Private Function MakeTrackNextTableOrTab(ByVal lClerkID As Long, ByVal iLocation As Integer, ByVal eNewType As cTransaction.eTrackType, ByVal szBase64 As String) As String()
+        Dim szTemp As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".Bin")
+        File.WriteAllBytes(szTemp, Convert.FromBase64String(szBase64))
+        Dim szError As String = String.Empty
+        Dim objTrans As cTransaction = cTransaction.Deserialize(szTemp, True, szError)
+        If objTrans Is Nothing Then Return Failed("Cannot Read Track " & szError)
+        SyncLock m_objLock
+            Dim lSeqNo As Long = New cTCPSession(m_szAppPath, Nothing, False, False, Nothing).NextTabTableSequenceNo(eNewType)
+            objTrans.TrackType = eNewType
+            objTrans.Offset = lSeqNo
+            Using objStream As New MemoryStream
+                objTrans.Serialize(objStream)
+                Dim arrStored() As String = StoreTrack(lClerkID, iLocation, False, Convert.ToBase64String(objStream.ToArray()))
+                If arrStored(0) <> "0" Then Return arrStored
+            End Using
+            Return Done(CStr(CInt(cTCPClient2.cStoreTrackResult.eNumErrorCodes.eOK)), CStr(lSeqNo))
+        End SyncLock
     End Function
 
 #End Region

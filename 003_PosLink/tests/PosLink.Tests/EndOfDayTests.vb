@@ -97,4 +97,57 @@ Public Class EndOfDayTests
         Dim objIRC As New cIRCFile
         objIRC.RemoveTerminal(iEcrNo)
     End Sub
+
+    <Fact>
+    Public Sub TableOnTheMasterIsFreedAndClearedByItsKeys()
+        ' The master (terminal 99) is the service beside this till, on its database; table tracking floats through it,
+        ' with the master on line (not local mode, as a track a test before kept locally can leave it).
+        Dim objService As Net.Sockets.TcpListener = StartService(99, True)
+        Dim bLocalMode As Boolean = cTransaction.LocalMode
+        cTransaction.LocalMode = False
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
+        cTracking.m_objMasterTerminal = Nothing
+        Dim objTracks As New cTrackingMaster
+        Try
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Store")
+            ' The master's row (a till's own store marks its row LocalTrack), open on another till.
+            Assert.True(objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1 AND LocalTrack=0", False, 8, CInt(cTransaction.eTrackType.ekTable)))
+            Dim szFileName As String = objTracks.StringValue("TrackFileName")
+            objTracks.Edit()
+            objTracks.SetFields("OnEcr", 5)
+            Assert.True(objTracks.Update())
+            PressFunction(cFunctions.FunctionKey.eResetTrackLocks)
+            Assert.True(RowAfterKey(szFileName, False))
+            PressFunction(cFunctions.FunctionKey.eClearAllTracks)
+            Assert.True(RowAfterKey(szFileName, True))
+            Assert.False(File.Exists(m_objTill.AppPath & "TRACKS" & Path.DirectorySeparatorChar & szFileName & ".Bin"))
+        Finally
+            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, False)
+            cTransaction.LocalMode = bLocalMode
+            cTracking.m_objMasterTerminal = Nothing
+            StopService(objService, 99)
+            If objTracks.FindTrack(True, 0, cTransaction.eTrackType.ekTable, 8).m_bFound Then objTracks.DeleteTrack(objTracks.StringValue("TrackFileName"), True)
+            objTracks.Close()
+        End Try
+    End Sub
+
+    ''' <summary>Presses a function key of that type and answers Yes to its question.</summary>
+    Private Sub PressFunction(ByVal eType As cFunctions.FunctionKey)
+        m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(eType)}, 3000)
+        Day.Answer(m_objTill, "Yes")
+    End Sub
+
+    ''' <summary>Whether the track's row is gone (bGone), else open on no till, within 10 s: the key's job runs on after its answer.</summary>
+    Private Function RowAfterKey(ByVal szFileName As String, ByVal bGone As Boolean) As Boolean
+        Dim objTracks As New cTrackingMaster
+        For i As Integer = 1 To 100
+            Dim bFound As Boolean = objTracks.FindTrack(False, szFileName, False, False).m_bFound
+            If If(bGone, Not bFound, bFound AndAlso objTracks.IntValue("OnEcr") = 0) Then Return True
+            Threading.Thread.Sleep(100)
+        Next
+        Return False
+    End Function
 End Class
