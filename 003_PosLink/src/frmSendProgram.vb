@@ -125,7 +125,7 @@ Public Class frmSendProgram
             bSendAll = True
         End If
 
-        Dim szFolder As String = gblOptions.szAppPath + "ProgSQL\"
+        Dim szFolder As String = gblOptions.szAppPath + "ProgSql\"
         cUtilities.CreateFolder(szFolder)
         ' A new GUID on every run, so each send writes its own SQL file and two sends never share
         ' one.

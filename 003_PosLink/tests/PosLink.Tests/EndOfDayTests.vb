@@ -33,6 +33,64 @@ Public Class EndOfDayTests
     End Sub
 
     ''' <summary>
+    ''' Coffee's price changed here and the PLU program sent to till 2 (Send Data To POS, the till picked, OK) reaches
+    ''' till 2's database: its own folder, with its own comms service beside it, started as the README starts it.
+    ''' </summary>
+    <Fact>
+    Public Sub ProgramSentReachesAnotherTill()
+        Dim szTill2 As String = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(szTill2)
+        Dim objRandom As New Random
+        Dim szAddress As String = "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)
+        Dim objInfo As New ProcessStartInfo("mono", """" & GetType(CommsService.CommsService).Assembly.Location & """ """ & szTill2 & """ " & szAddress)
+        objInfo.UseShellExecute = False
+        objInfo.RedirectStandardOutput = True
+        Dim objService As Process = Process.Start(objInfo)
+        Dim dOldPrice As Double = CoffeePrice(2.95)
+        Try
+            Assert.StartsWith("Comms service for", objService.StandardOutput.ReadLine())
+            Assert.True(New cIRCFile().SaveEcrRec(New cECRRec With {.EcrNo = 2, .Description = "Till 2", .IPAddress = szAddress}, True))
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.SendDataToPOS, .KeyOffset = cProgramItems.enumProgramOptions.PLU}, 3000)
+            Dim objSend As frmSendProgram = m_objTill.Dialog(Of frmSendProgram)()
+            Dim objList As RoundedListview = CType(objSend.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub()
+                               For Each objItem As RoundedListview.RoundedListViewItem In objList.GetItems()
+                                   objItem.ToggleState = CInt(objItem.ItemData) = 2
+                               Next
+                               GetType(RoundedListview).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objList, {New KeyEventArgs(Keys.Enter)})
+                           End Sub)
+            Assert.True(m_objTill.Closed(objSend))
+            Using objConn As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(szTill2, "PosLink.db") & ";Journal Mode=WAL"),
+                  objCmd As New Mono.Data.Sqlite.SqliteCommand("SELECT Price FROM PluPrices WHERE PLUNo = @PluNo AND PriceLevel = @Level AND ModifierNo = @Modifier", objConn)
+                objConn.Open()
+                objCmd.Parameters.AddWithValue("@PluNo", 101)
+                objCmd.Parameters.AddWithValue("@Level", 1)
+                objCmd.Parameters.AddWithValue("@Modifier", 1)
+                Assert.Equal(2.95, CDbl(objCmd.ExecuteScalar()))
+            End Using
+        Finally
+            CoffeePrice(dOldPrice)
+            Call New cIRCFile().RemoveTerminal(2)
+            objService.Kill()
+            objService.WaitForExit()
+            Directory.Delete(szTill2, True)
+        End Try
+    End Sub
+
+    ''' <summary>Sets Coffee's (PLU 101) price at level 1; the price it had.</summary>
+    Private Function CoffeePrice(ByVal dPrice As Double) As Double
+        Dim objPrices As New cPluPrices
+        Assert.True(objPrices.Open("SELECT * FROM PluPrices WHERE PLUNo=@p0 AND PriceLevel=@p1 AND ModifierNo=@p2", False, 101, 1, 1))
+        Dim dOld As Double = objPrices.DoubleValue("Price")
+        objPrices.Edit()
+        objPrices.SetFields("Price", dPrice)
+        Assert.True(objPrices.Update())
+        objPrices.Close()
+        objPrices.RemoveCacheRec(Nothing)
+        Return dOld
+    End Function
+
+    ''' <summary>
     ''' Puts the business day back to yesterday and presses End of Day (its Z report 2, the flags given), with this till
     ''' in the terminal file at the service's address; answers OK to run it and to what it says, which is returned.
     ''' </summary>
