@@ -15,16 +15,16 @@ Partial Public Class cTracking
 
 #Region "Master terminal"
     ''' <summary>
-    ''' The master terminal is the one the IRC network marks as master; this terminal when it is
-    ''' the master itself or none is marked.
+    ''' The master terminal (filled into objMasterTerminal) is the one the IRC network marks as
+    ''' master; this terminal when it is the master itself or none is marked.
     ''' </summary>
-    Private Shared Sub InitMasterTerminal(ByVal objThisEcr As cECRRec)
+    Private Shared Sub InitMasterTerminal(ByVal objThisEcr As cECRRec, ByVal objMasterTerminal As cECRRec)
         If objThisEcr Is Nothing Then Exit Sub
         Dim objMaster As cECRRec = New cIRCFile().FindMasterTerminal(objThisEcr.EcrLocation)
         If objMaster IsNot Nothing Then
-            m_objMasterTerminal.InitFromEcrRec(objMaster)
+            objMasterTerminal.InitFromEcrRec(objMaster)
         ElseIf objThisEcr.IsMaster Then
-            m_objMasterTerminal.InitFromEcrRec(objThisEcr)
+            objMasterTerminal.InitFromEcrRec(objThisEcr)
         End If
     End Sub
 

@@ -11,13 +11,17 @@ Partial Public Class cTracking
 
     Public Shared ReadOnly Property MasterTerminal() As EposDatabase.cECRRec
         Get
-            ' The first read builds the record from this terminal's ECR record. Later reads return
-            ' the same instance without re-initialising it.
-            If m_objMasterTerminal Is Nothing Then
-                m_objMasterTerminal = New EposDatabase.cECRRec
-                InitMasterTerminal(gblOptions.cThisECR)
+            ' The first read builds the record from this terminal's ECR record and shares it once it
+            ' is filled (another thread reading it meanwhile, as the posting thread does, would take an
+            ' empty record for no master). Later reads return the same instance without
+            ' re-initialising it.
+            Dim objMaster As EposDatabase.cECRRec = m_objMasterTerminal
+            If objMaster Is Nothing Then
+                objMaster = New EposDatabase.cECRRec
+                InitMasterTerminal(gblOptions.cThisECR, objMaster)
+                m_objMasterTerminal = objMaster
             End If
-            Return m_objMasterTerminal
+            Return objMaster
         End Get
     End Property
 

@@ -49,9 +49,10 @@ Partial Public Class cTCPClient2
         Return ReadTransaction(Value(arrReply, 1), szError)
     End Function
 
+    ''' <summary>The track for its bill to print; the master is told this terminal (the last value), which the lock marks as the one that has it open.</summary>
     Public Function GetTrackForBillPrint(ByVal szFileName As String, ByVal bLock As Boolean) As cGetTrackForBillPrintResult
         Dim objResult As New cGetTrackForBillPrintResult
-        Dim arrReply() As String = DoJob("GetTrackForBillPrint", szFileName, bLock)
+        Dim arrReply() As String = DoJob("GetTrackForBillPrint", szFileName, bLock, m_objThisEcr)
         If Done(arrReply) Then objResult.m_objTrans = ReadTransaction(Value(arrReply, 1), objResult.m_szError)
         objResult.m_bError = objResult.m_objTrans Is Nothing
         If objResult.m_bError AndAlso String.IsNullOrEmpty(objResult.m_szError) Then objResult.m_szError = m_szLastError

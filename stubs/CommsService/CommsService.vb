@@ -1,9 +1,10 @@
 ' Stand-in for the site's terminal comms service: the program that runs beside each till and listens on
 ' TCP 16000 for the jobs other terminals (and the till itself) send through EposComms.cTCPClient2. It is
 ' not that service rebuilt: it answers only the jobs the till's own code sends for end of day, end of
-' session, cash declarations, open tracks, a table's open and store on the master, time and attendance
-' and programs, from the till's database beside it (its TrackingMaster rows and track files) and from
-' what it has been told since it started; any other job gets the format's error answer.
+' session, cash declarations, open tracks, a table's open, store, pay off, bill and bill number on the
+' master, time and attendance and programs, from the till's database beside it (its TrackingMaster rows
+' and track files) and from what it has been told since it started; any other job gets the format's
+' error answer.
 
 ''' <summary>
 ''' The comms service of one till folder: CommsService.exe TillFolder [Address [Port]] (every address and
@@ -100,6 +101,14 @@ Public Module CommsService
                 Return OpenTrack(arrJob)
             Case "StoreTrack"
                 Return StoreTrack(CLng(arrJob(1)), CInt(arrJob(3)), arrJob(6) = "1", arrJob(9))
+            Case "RemoveTrackFromMaster"
+                Return RemoveTrackFromMaster(arrJob(1), CType(CInt(arrJob(7)), cTransaction.eTrackType), CLng(arrJob(8)))
+            Case "SubTrackFinalized"
+                Return SubTrackFinalized(arrJob(1), CInt(arrJob(8)), Val(arrJob(3)))
+            Case "GetTrackForBillPrint"
+                Return GetTrackForBillPrint(arrJob(1), arrJob(2) = "1", CInt(arrJob(3)))
+            Case "NextOrderNo"
+                Return NextOrderNo(CType(CInt(arrJob(1)), cControl.ControlTypes), CLng(arrJob(2)))
             Case "TaStatus"
                 SyncLock m_objLock
                     Return Done(cTCPClient2.Encode(ClerkStatus(CLng(arrJob(1)), Val(arrJob(2)))))
@@ -309,6 +318,77 @@ Public Module CommsService
         End SyncLock
         Console.WriteLine(objTrans.TrackDescription & " stored, " & objTrans.PluCount(True, True) & " items")
         Return Done(CStr(CInt(cTCPClient2.cStoreTrackResult.eNumErrorCodes.eErrorNone)))
+    End Function
+
+    ''' <summary>
+    ''' A terminal paid off (or dropped) a track this master holds: as the till removes a track it holds
+    ''' itself, the track's row and file go (the job names the track by its file, kind and number).
+    ''' </summary>
+    Private Function RemoveTrackFromMaster(ByVal szTrackGUID As String, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long) As String()
+        Dim objTrans As New cTransaction(eType, lOffset, 0, 0, False, 0, False, 0)
+        objTrans.SetTransactionGUID(szTrackGUID)
+        Dim objResult As cTrackingMaster.cDeleteTrackResult
+        SyncLock m_objLock
+            objResult = New cTrackingMaster().DeleteTrack(objTrans, m_szAppPath, cTrackingMaster.eNumTrackingType.ePosLinkTrack, "RemoveTrackFromMaster")
+        End SyncLock
+        If Not objResult.m_bOK Then Return Failed("Cannot Remove " & objTrans.TrackDescription & " " & objResult.m_szError)
+        Console.WriteLine(objTrans.TrackDescription & " removed")
+        Return Done()
+    End Function
+
+    ''' <summary>
+    ''' A terminal paid one bill (iTransPos) of a split track that this master holds: the track stays
+    ''' open with its other bills and its row stays as it is, as a till keeps a split track it holds itself.
+    ''' </summary>
+    Private Function SubTrackFinalized(ByVal szTrackGUID As String, ByVal iTransPos As Integer, ByVal dSaleTotal As Double) As String()
+        Dim objTracks As New cTrackingMaster
+        Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(False, szTrackGUID, False, False)
+        Dim szDesc As String = szTrackGUID
+        If objFind.m_bFound Then szDesc = cTransaction.TrackTypeDescription(CType(objTracks.IntValue("TrackType"), cTransaction.eTrackType), objTracks.LongValue("Offset"))
+        objTracks.Close()
+        If Not objFind.m_bFound Then Return Failed(("Track " & szTrackGUID & " Not Found " & objFind.m_szError).Trim())
+        Console.WriteLine(szDesc & " bill " & iTransPos & " paid, " & dSaleTotal.ToString("0.00"))
+        Return Done(CStr(CInt(cTCPClient2.cStoreTrackResult.eNumErrorCodes.eErrorNone)))
+    End Function
+
+    ''' <summary>
+    ''' A terminal (the last value) prints the bill of a track this master holds, as a till does for one
+    ''' it holds itself: the bill's print time is kept in the sale's file and in its row, which is marked
+    ''' open on the terminal when the track is locked. The answer: the sale's track file.
+    ''' </summary>
+    Private Function GetTrackForBillPrint(ByVal szTrackGUID As String, ByVal bLock As Boolean, ByVal iEcrNo As Integer) As String()
+        Dim szError As String = String.Empty
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, szTrackGUID, False, False)
+            Dim objRec As New cTrackMasterRec
+            Dim objTrans As cTransaction = Nothing
+            If objFind.m_bFound Then
+                objRec.InitFromDatabase(objTracks)
+                objTrans = cTransaction.Deserialize(objRec.GetTrackPath(m_szAppPath), False, szError)
+            End If
+            If objTrans IsNot Nothing Then
+                objTrans.BillPrintTime = Date.Now
+                If objTrans.Serialize(objRec.GetTrackPath(m_szAppPath), szError) > 0 Then
+                    objTracks.Edit()
+                    If bLock Then objTracks.SetFields("OnEcr", iEcrNo)
+                    objTracks.SetFields("TimeBillPrinted", Date.Now)
+                    If Not objTracks.Update() Then szError = objTracks.GetLastError.Description
+                End If
+            End If
+            objTracks.Close()
+            If Not objFind.m_bFound Then Return Failed(("Track " & szTrackGUID & " Not Found " & objFind.m_szError).Trim())
+            If objTrans Is Nothing OrElse szError.Length > 0 Then Return Failed("Cannot Read Track " & szTrackGUID & " " & szError)
+            Console.WriteLine(objTrans.TrackDescription & " bill printed on terminal " & iEcrNo)
+            Return Done(cTCPClient2.Encode(File.ReadAllBytes(objRec.GetTrackPath(m_szAppPath))))
+        End SyncLock
+    End Function
+
+    ''' <summary>The master's next number of a counter (a bill's number), as a till with no master numbers its own.</summary>
+    Private Function NextOrderNo(ByVal eType As cControl.ControlTypes, ByVal lMaxNo As Long) As String()
+        Dim lNo As Long = New cTCPSession(m_szAppPath, Nothing, False, False, Nothing).NextOrderNo(eType, False, lMaxNo)
+        Console.WriteLine("Next " & eType.ToString & " " & lNo)
+        Return Done(CStr(lNo))
     End Function
 
 #End Region

@@ -20,6 +20,67 @@ Public Class EndOfDayTests
     End Sub
 
     <Fact>
+    Public Sub TableOpensStoresAndIsPaidOffThroughTheMastersService()
+        ' The master (terminal 99) is the service beside this till, on its database; table tracking floats through it.
+        ' Every shared setting the test changes is given back in the Finally.
+        Dim objService As Net.Sockets.TcpListener = StartService(99, True)
+        Dim bLocalMode As Boolean = cTransaction.LocalMode
+        Dim bFloat As Boolean = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.kFTSTableEnable)
+        cTransaction.LocalMode = False
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
+        cTracking.m_objMasterTerminal = Nothing
+        Dim objTracks As New cTrackingMaster
+        Try
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Store")
+            ' The master's row (a till's own store marks its row LocalTrack), its sale stored with it.
+            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1 AND LocalTrack=0", True, 8, CInt(cTransaction.eTrackType.ekTable))
+            Assert.Equal(1L, objTracks.LongValue("ItemCount"))
+            Dim szTrack As String = objTracks.StringValue("TrackFileName")
+            objTracks.Close()
+
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
+            Dim iStored As Integer = Directory.GetFiles(m_objTill.AppPath & "TodaysTransactions").Length
+            Day.PayCash(m_objTill, String.Empty)
+            ' Paid off on the master: its row and file gone, the sale stored, a new sale on screen; table 8 opens empty.
+            Assert.False(objTracks.FindTrack(False, szTrack, True, False).m_bFound)
+            objTracks.Close()
+            Assert.False(File.Exists(m_objTill.AppPath & "TRACKS\" & szTrack & ".Bin"))
+            Assert.Equal(iStored + 1, Directory.GetFiles(m_objTill.AppPath & "TodaysTransactions").Length)
+            Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Assert.Equal(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+            Assert.Equal(0L, gblOptions.objCurrentTransaction.PluCount(True, True))
+        Finally
+            ' The table on screen (the empty table 8, or where a failure left one) is stored on the master.
+            If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.TrackType = cTransaction.eTrackType.ekTable Then Day.Press(m_objTill, "FunctionBar", "Store")
+            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, bFloat)
+            cTransaction.LocalMode = bLocalMode
+            ' The master leaves the terminal file before the till looks for it again.
+            StopService(objService, 99)
+            cTracking.m_objMasterTerminal = Nothing
+            ' Table 8's tracks (the empty one stored last, or what a failure left) go.
+            objTracks.Close()
+            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1", True, 8, CInt(cTransaction.eTrackType.ekTable))
+            Dim arrTracks As New List(Of String)
+            Do While Not objTracks.EOF
+                arrTracks.Add(objTracks.StringValue("TrackFileName"))
+                objTracks.MoveNext()
+            Loop
+            objTracks.Close()
+            For Each szFile As String In arrTracks
+                File.Delete(m_objTill.AppPath & "TRACKS\" & szFile & ".Bin")
+                objTracks.DeleteTrack(szFile, True)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TableLeftOpenBlocksEndOfDay()
         Day.Keypad(m_objTill, "7")
         Day.Press(m_objTill, "FunctionBar", "Open Table")
