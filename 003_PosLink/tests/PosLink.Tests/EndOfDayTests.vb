@@ -117,15 +117,25 @@ Public Class EndOfDayTests
         Assert.True(objTerminal.Update())
         objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
         objTerminal.Close()
+        ' The key is pressed on a thread of its own, which ends with the End of Day function: the work it goes on with
+        ' after its answers is done before the service stops and the next test presses keys (a key pressed meanwhile
+        ' went to End of Day and was lost).
+        Dim objPress As New Thread(AddressOf PressFunctionKey)
         Try
-            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction}, 3000)
+            objPress.Start(New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction})
             Day.Answer(m_objTill, "OK")
             Return Day.Answer(m_objTill, "OK")
         Finally
+            objPress.Join(60000)
             StopService(objService, gblOptions.cThisECR.EcrNo)
             File.Delete(m_objTill.AppPath & "ManualEOD.txt")
         End Try
     End Function
+
+    ''' <summary>Presses a function key on the sales keyboard and waits (up to a minute) until its function has ended.</summary>
+    Private Sub PressFunctionKey(ByVal objKey As Object)
+        m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 60000)
+    End Sub
 
     ''' <summary>The comms service on a loopback address, and terminal iEcrNo (the master when asked) in the terminal file there.</summary>
     Private Function StartService(ByVal iEcrNo As Integer, ByVal bMaster As Boolean) As Net.Sockets.TcpListener
