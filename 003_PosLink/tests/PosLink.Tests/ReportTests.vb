@@ -107,7 +107,7 @@ Public Class ReportTests
         Try
             gblOptions.cThisECR.BusinessDate = Date.Today
             cGlobalOptions.GetOption.BusDayStartHour = 11
-            Assert.Equal("Cannot Run End Of Day Until After " & cUtilities.FormatDateTime(Date.Today.AddDays(1)), EndOfDay())
+            Assert.Equal("Cannot Run End Of Day Until After " & cUtilities.FormatDateTime(Date.Today.AddDays(1)), EndOfDay(1)(0))
         Finally
             gblOptions.cThisECR.BusinessDate = dtBusinessDate
             cGlobalOptions.GetOption.BusDayStartHour = iStartHour
@@ -127,19 +127,32 @@ Public Class ReportTests
             Assert.True(objIRC.Execute("DELETE FROM IRC", True))
             objIRC.RemoveCacheRec(Nothing)
             gblOptions.cThisECR.BusinessDate = Date.Today.AddDays(-2)
-            Assert.Equal("Run The End Of Day For " & cUtilities.FormatDateString(Date.Today.AddDays(-2), False, "/"), EndOfDay())
-            Assert.Equal("No Terminals Found", Day.Answer(m_objTill, "OK"))
+            Dim arrPrompts() As String = EndOfDay(2)
+            Assert.Equal("Run The End Of Day For " & cUtilities.FormatDateString(Date.Today.AddDays(-2), False, "/"), arrPrompts(0))
+            Assert.Equal("No Terminals Found", arrPrompts(1))
         Finally
             gblOptions.cThisECR.BusinessDate = dtBusinessDate
             File.Delete(m_objTill.AppPath & "ManualEOD.txt")
         End Try
     End Sub
 
-    ''' <summary>Presses the End of Day function; the prompt of the message it shows, answered OK.</summary>
-    Private Function EndOfDay() As String
+    ''' <summary>
+    ''' Presses the End of Day function on a thread of its own and answers OK to the iMessages messages it shows; their
+    ''' prompts, once the function has ended (a key the next test pressed while it went on went to End of Day).
+    ''' </summary>
+    Private Function EndOfDay(ByVal iMessages As Integer) As String()
         Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eEndOfDay)}
-        Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
-        Return Day.Answer(m_objTill, "OK")
+        Dim objPress As New Thread(Sub() m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 60000))
+        Dim arrPrompts(iMessages - 1) As String
+        objPress.Start()
+        Try
+            For iMessage As Integer = 0 To iMessages - 1
+                arrPrompts(iMessage) = Day.Answer(m_objTill, "OK")
+            Next
+        Finally
+            objPress.Join(60000)
+        End Try
+        Return arrPrompts
     End Function
 
     ''' <summary>Waits until the till's posting thread (every 10 seconds) has recorded the paid sales in the day's totals.</summary>
