@@ -100,7 +100,7 @@ Public Module CommsService
             Case "OpenTrack"
                 Return OpenTrack(arrJob)
             Case "StoreTrack"
-                Return StoreTrack(CLng(arrJob(1)), CInt(arrJob(3)), arrJob(6) = "1", arrJob(9))
+                Return StoreTrack(CLng(arrJob(1)), CInt(arrJob(3)), arrJob(6) = "1", SentTrack(arrJob(9)))
             Case "RemoveTrackFromMaster"
                 Return RemoveTrackFromMaster(arrJob(1), CType(CInt(arrJob(7)), cTransaction.eTrackType), CLng(arrJob(8)))
             Case "SubTrackFinalized"
@@ -295,17 +295,23 @@ Public Module CommsService
         Return Done(CStr(CInt(objResult.eReturn)), cTCPClient2.Encode(objResult))
     End Function
 
-    ''' <summary>
-    ''' A terminal stores a track (its track file, szBase64) on this master, as the till stores one of its
-    ''' own: the file is kept and its row (a new one when it has none) holds the sale's kind and number
-    ''' (a released bill's number as a fast track), bill, totals and clerks, open on no terminal.
-    ''' </summary>
-    Private Function StoreTrack(ByVal lClerkID As Long, ByVal iLocation As Integer, ByVal bBillRelease As Boolean, ByVal szBase64 As String) As String()
+    ''' <summary>The sale a terminal sent (its track file, szBase64).</summary>
+    Private Function SentTrack(ByVal szBase64 As String) As cTransaction
         Dim szTemp As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".Bin")
         File.WriteAllBytes(szTemp, Convert.FromBase64String(szBase64))
         Dim szError As String = String.Empty
         Dim objTrans As cTransaction = cTransaction.Deserialize(szTemp, True, szError)
-        If objTrans Is Nothing Then Return Failed("Cannot Read Track " & szError)
+        If objTrans Is Nothing Then Throw New InvalidDataException("Cannot Read Track " & szError)
+        Return objTrans
+    End Function
+
+    ''' <summary>
+    ''' A terminal stores a track (its sale, objTrans) on this master, as the till stores one of its
+    ''' own: the file is kept and its row (a new one when it has none) holds the sale's kind and number
+    ''' (a released bill's number as a fast track), bill, totals and clerks, open on no terminal.
+    ''' </summary>
+    Private Function StoreTrack(ByVal lClerkID As Long, ByVal iLocation As Integer, ByVal bBillRelease As Boolean, ByVal objTrans As cTransaction) As String()
+        Dim szError As String = String.Empty
         SyncLock m_objLock
             Dim objTracks As New cTrackingMaster
             Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, objTrans.TransactionGUID, False, False)
@@ -749,20 +755,13 @@ Public Module CommsService
     ''' new kind and is stored there as StoreTrack stores one. The answer: its code and the number.
     ''' </summary>
     Private Function MakeTrackNextTableOrTab(ByVal lClerkID As Long, ByVal iLocation As Integer, ByVal eNewType As cTransaction.eTrackType, ByVal szBase64 As String) As String()
-        Dim szTemp As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".Bin")
-        File.WriteAllBytes(szTemp, Convert.FromBase64String(szBase64))
-        Dim szError As String = String.Empty
-        Dim objTrans As cTransaction = cTransaction.Deserialize(szTemp, True, szError)
-        If objTrans Is Nothing Then Return Failed("Cannot Read Track " & szError)
+        Dim objTrans As cTransaction = SentTrack(szBase64)
         SyncLock m_objLock
             Dim lSeqNo As Long = New cTCPSession(m_szAppPath, Nothing, False, False, Nothing).NextTabTableSequenceNo(eNewType)
             objTrans.TrackType = eNewType
             objTrans.Offset = lSeqNo
-            Using objStream As New MemoryStream
-                objTrans.Serialize(objStream)
-                Dim arrStored() As String = StoreTrack(lClerkID, iLocation, False, Convert.ToBase64String(objStream.ToArray()))
-                If arrStored(0) <> "0" Then Return arrStored
-            End Using
+            Dim arrStored() As String = StoreTrack(lClerkID, iLocation, False, objTrans)
+            If arrStored(0) <> "0" Then Return arrStored
             Return Done(CStr(CInt(cTCPClient2.cStoreTrackResult.eNumErrorCodes.eOK)), CStr(lSeqNo))
         End SyncLock
     End Function

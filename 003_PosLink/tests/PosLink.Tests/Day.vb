@@ -150,6 +150,47 @@ Friend Module Day
                                      " = " & objJournal.SubTotal.ToString("0.00"))
         Return szLines
     End Function
+
+    ''' <summary>
+    ''' An HTTP service on 127.0.0.1, on a free port under /szPath/ (its URL in szURL): each request is answered by fnAnswer
+    ''' from the request and its body, as XML unless fnAnswer sets the content type or status.
+    ''' </summary>
+    Friend Function LoopbackService(ByVal szPath As String, ByVal fnAnswer As Func(Of Net.HttpListenerContext, String, String), Optional ByRef szURL As String = Nothing) As Net.HttpListener
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        szURL = "http://127.0.0.1:" & CType(objFree.LocalEndpoint, Net.IPEndPoint).Port & "/" & szPath & "/"
+        objFree.Stop()
+        Dim objServer As New Net.HttpListener
+        objServer.Prefixes.Add(szURL)
+        objServer.Start()
+        Dim objThread As New Thread(
+            Sub()
+                While objServer.IsListening
+                    Try
+                        Dim c As Net.HttpListenerContext = objServer.GetContext()
+                        c.Response.ContentType = "text/xml; charset=utf-8"
+                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(fnAnswer(c, New StreamReader(c.Request.InputStream).ReadToEnd()))
+                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
+                        c.Response.Close()
+                    Catch ex As Exception
+                    End Try
+                End While
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Return objServer
+    End Function
+
+    ''' <summary>The SOAP action a request asks for (the last part of its SOAPAction header; empty when it has none).</summary>
+    Friend Function SoapAction(ByVal objRequest As Net.HttpListenerRequest) As String
+        Dim szAction As String = (objRequest.Headers("SOAPAction") & "").Trim(""""c)
+        Return szAction.Substring(szAction.LastIndexOf("/"c) + 1)
+    End Function
+
+    ''' <summary>The SOAP answer to szAction in szNamespace, its result holding szResult.</summary>
+    Friend Function SoapResponse(ByVal szAction As String, ByVal szNamespace As String, ByVal szResult As String) As String
+        Return "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""" & szNamespace & """><" &
+               szAction & "Result>" & szResult & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
+    End Function
 End Module
 
 ''' <summary>

@@ -5,6 +5,10 @@
 <Collection("Till")>
 Public Class EndOfDayTests
     Private ReadOnly m_objTill As TillFixture
+    ' The master's service, and the settings StartMaster gives back.
+    Private m_objMaster As Net.Sockets.TcpListener
+    Private m_bLocalMode As Boolean
+    Private m_bFloat As Boolean
 
     Public Sub New(ByVal objTill As TillFixture)
         m_objTill = objTill
@@ -21,14 +25,7 @@ Public Class EndOfDayTests
 
     <Fact>
     Public Sub TableOpensStoresAndIsPaidOffThroughTheMastersService()
-        ' The master (terminal 99) is the service beside this till, on its database; table tracking floats through it.
-        ' Every shared setting the test changes is given back in the Finally.
-        Dim objService As Net.Sockets.TcpListener = StartService(99, True)
-        Dim bLocalMode As Boolean = cTransaction.LocalMode
-        Dim bFloat As Boolean = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.kFTSTableEnable)
-        cTransaction.LocalMode = False
-        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
-        cTracking.m_objMasterTerminal = Nothing
+        StartMaster()
         Dim objTracks As New cTrackingMaster
         Try
             Day.Keypad(m_objTill, "8")
@@ -57,26 +54,8 @@ Public Class EndOfDayTests
             Assert.Equal(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
             Assert.Equal(0L, gblOptions.objCurrentTransaction.PluCount(True, True))
         Finally
-            ' The table on screen (the empty table 8, or where a failure left one) is stored on the master.
-            If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.TrackType = cTransaction.eTrackType.ekTable Then Day.Press(m_objTill, "FunctionBar", "Store")
-            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, bFloat)
-            cTransaction.LocalMode = bLocalMode
-            ' The master leaves the terminal file before the till looks for it again.
-            StopService(objService, 99)
-            cTracking.m_objMasterTerminal = Nothing
-            ' Table 8's tracks (the empty one stored last, or what a failure left) go.
             objTracks.Close()
-            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1", True, 8, CInt(cTransaction.eTrackType.ekTable))
-            Dim arrTracks As New List(Of String)
-            Do While Not objTracks.EOF
-                arrTracks.Add(objTracks.StringValue("TrackFileName"))
-                objTracks.MoveNext()
-            Loop
-            objTracks.Close()
-            For Each szFile As String In arrTracks
-                File.Delete(m_objTill.AppPath & "TRACKS\" & szFile & ".Bin")
-                objTracks.DeleteTrack(szFile, True)
-            Next
+            StopMaster()
         End Try
     End Sub
 
@@ -221,6 +200,43 @@ Public Class EndOfDayTests
         Return objService
     End Function
 
+    ''' <summary>
+    ''' The master (terminal 99) as the service beside this till, on its database; table tracking floats through it, with
+    ''' the master on line (not local mode, as a track a test before kept locally can leave it). StopMaster gives back
+    ''' every shared setting this changes.
+    ''' </summary>
+    Private Sub StartMaster()
+        m_objMaster = StartService(99, True)
+        m_bLocalMode = cTransaction.LocalMode
+        m_bFloat = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.kFTSTableEnable)
+        cTransaction.LocalMode = False
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
+        cTracking.m_objMasterTerminal = Nothing
+    End Sub
+
+    ''' <summary>The table on screen is stored, the settings StartMaster changed go back, the master stops, and table 8's tracks go.</summary>
+    Private Sub StopMaster()
+        ' The table on screen (an empty table 8, or where a failure left one) is stored on the master.
+        If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.TrackType = cTransaction.eTrackType.ekTable Then Day.Press(m_objTill, "FunctionBar", "Store")
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, m_bFloat)
+        cTransaction.LocalMode = m_bLocalMode
+        ' The master leaves the terminal file before the till looks for it again.
+        StopService(m_objMaster, 99)
+        cTracking.m_objMasterTerminal = Nothing
+        Dim objTracks As New cTrackingMaster
+        objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1", True, 8, CInt(cTransaction.eTrackType.ekTable))
+        Dim arrTracks As New List(Of String)
+        Do While Not objTracks.EOF
+            arrTracks.Add(objTracks.StringValue("TrackFileName"))
+            objTracks.MoveNext()
+        Loop
+        objTracks.Close()
+        For Each szFile As String In arrTracks
+            File.Delete(m_objTill.AppPath & "TRACKS\" & szFile & ".Bin")
+            objTracks.DeleteTrack(szFile, True)
+        Next
+    End Sub
+
     Private Sub StopService(ByVal objService As Net.Sockets.TcpListener, ByVal iEcrNo As Integer)
         objService.Stop()
         Dim objIRC As New cIRCFile
@@ -229,13 +245,7 @@ Public Class EndOfDayTests
 
     <Fact>
     Public Sub TableOnTheMasterIsFreedAndClearedByItsKeys()
-        ' The master (terminal 99) is the service beside this till, on its database; table tracking floats through it,
-        ' with the master on line (not local mode, as a track a test before kept locally can leave it).
-        Dim objService As Net.Sockets.TcpListener = StartService(99, True)
-        Dim bLocalMode As Boolean = cTransaction.LocalMode
-        cTransaction.LocalMode = False
-        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
-        cTracking.m_objMasterTerminal = Nothing
+        StartMaster()
         Dim objTracks As New cTrackingMaster
         Try
             Day.Keypad(m_objTill, "8")
@@ -254,12 +264,8 @@ Public Class EndOfDayTests
             Assert.True(RowAfterKey(szFileName, True))
             Assert.False(File.Exists(m_objTill.AppPath & "TRACKS" & Path.DirectorySeparatorChar & szFileName & ".Bin"))
         Finally
-            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, False)
-            cTransaction.LocalMode = bLocalMode
-            cTracking.m_objMasterTerminal = Nothing
-            StopService(objService, 99)
-            If objTracks.FindTrack(True, 0, cTransaction.eTrackType.ekTable, 8).m_bFound Then objTracks.DeleteTrack(objTracks.StringValue("TrackFileName"), True)
             objTracks.Close()
+            StopMaster()
         End Try
     End Sub
 

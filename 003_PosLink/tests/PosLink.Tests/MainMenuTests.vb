@@ -187,35 +187,16 @@ Public Class MainMenuTests
     ''' answers a status, a clock on or a clock off with the clerk's state, clocked on at 09:15 on 1 February 2030.
     ''' </summary>
     Private Function TimeAttendanceService() As Net.HttpListener
-        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objFree.Start()
-        Dim objServer As New Net.HttpListener
-        objServer.Prefixes.Add("http://127.0.0.1:" & CType(objFree.LocalEndpoint, Net.IPEndPoint).Port & "/ta/")
-        objFree.Stop()
-        objServer.Start()
         Dim bOn As Boolean = False
-        Dim objThread As New Thread(
-            Sub()
-                While objServer.IsListening
-                    Try
-                        Dim c As Net.HttpListenerContext = objServer.GetContext()
-                        Dim szMode As String = System.Text.RegularExpressions.Regex.Match(New StreamReader(c.Request.InputStream).ReadToEnd(), "<eMode>(\w+)</eMode>").Groups(1).Value
-                        If szMode <> "eStatus" Then bOn = (szMode = "eClockOn")
-                        Dim szAnswer As String = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><TaLogOnLogOffV2Response xmlns=""http://eposdataimport.example/"">" &
-                            "<TaLogOnLogOffV2Result><m_eCurrentType>" & If(bOn, "eLogon", "eLogOff") & "</m_eCurrentType><m_dtTimeOn>2030-02-01T09:15:00</m_dtTimeOn>" &
-                            "<m_dtTimeOff>2030-02-01T17:30:00</m_dtTimeOff><m_arrJobCodes><cReasonCodesRec><m_lCodeNo>1</m_lCodeNo><m_szDescription>Barista</m_szDescription>" &
-                            "</cReasonCodesRec></m_arrJobCodes><m_lClerkID>1</m_lClerkID><m_lJobCode>1</m_lJobCode><m_szJobDescription>Barista</m_szJobDescription>" &
-                            "</TaLogOnLogOffV2Result></TaLogOnLogOffV2Response></soap:Body></soap:Envelope>"
-                        Dim arrBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(szAnswer)
-                        c.Response.ContentType = "text/xml; charset=utf-8"
-                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
-                        c.Response.Close()
-                    Catch ex As Exception
-                    End Try
-                End While
-            End Sub) With {.IsBackground = True}
-        objThread.Start()
-        Return objServer
+        Return Day.LoopbackService("ta",
+            Function(c, szBody)
+                Dim szMode As String = System.Text.RegularExpressions.Regex.Match(szBody, "<eMode>(\w+)</eMode>").Groups(1).Value
+                If szMode <> "eStatus" Then bOn = (szMode = "eClockOn")
+                Return Day.SoapResponse("TaLogOnLogOffV2", "http://eposdataimport.example/",
+                    "<m_eCurrentType>" & If(bOn, "eLogon", "eLogOff") & "</m_eCurrentType><m_dtTimeOn>2030-02-01T09:15:00</m_dtTimeOn>" &
+                    "<m_dtTimeOff>2030-02-01T17:30:00</m_dtTimeOff><m_arrJobCodes><cReasonCodesRec><m_lCodeNo>1</m_lCodeNo><m_szDescription>Barista</m_szDescription>" &
+                    "</cReasonCodesRec></m_arrJobCodes><m_lClerkID>1</m_lClerkID><m_lJobCode>1</m_lJobCode><m_szJobDescription>Barista</m_szJobDescription>")
+            End Function)
     End Function
 
     <Fact>

@@ -14,43 +14,23 @@ Public Class OutsideServicesTests
     <Fact>
     Public Sub PolledWebOrderIsKeptAndMarkedPickedOnTill()
         Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
-        Dim objTcp As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objTcp.Start()
-        Dim szURL As String = "http://127.0.0.1:" & CType(objTcp.LocalEndpoint, System.Net.IPEndPoint).Port & "/weborders/"
-        objTcp.Stop()
-        Dim objServer As New System.Net.HttpListener
-        objServer.Prefixes.Add(szURL)
-        objServer.Start()
-        Dim objThread As New Thread(
-            Sub()
-                While objServer.IsListening
-                    Try
-                        Dim c As System.Net.HttpListenerContext = objServer.GetContext()
-                        Dim szAction As String = (c.Request.Headers("SOAPAction") & "").Trim(""""c)
-                        szAction = szAction.Substring(szAction.LastIndexOf("/"c) + 1)
-                        Dim szBody As String = New StreamReader(c.Request.InputStream).ReadToEnd()
-                        arrCalls.Enqueue(c.Request.Url.AbsolutePath & " " & szAction & " " & szBody)
-                        Dim szAnswer As String = """token-12"""
-                        If szAction = "PollWebOrders" Then
-                            szAnswer = "<m_arrRecs><cWebOrderRec><m_lOrderNo>501</m_lOrderNo><m_lCustomerID>77</m_lCustomerID><m_eNumOrderStatus>New_Order</m_eNumOrderStatus>" &
-                                       "<m_eNumOrderType>eCollect</m_eNumOrderType><m_dtDeliveryDate>2030-01-01T12:00:00</m_dtDeliveryDate></cWebOrderRec></m_arrRecs>"
-                        ElseIf szAction = "UpdateWebOrdersStatus" Then
-                            szAnswer = "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>"
-                        End If
-                        If szAction.Length > 0 Then
-                            szAnswer = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""http://webordersapi.example/""><" &
-                                       szAction & "Result>" & szAnswer & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
-                        End If
-                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
-                        c.Response.ContentType = If(szAction.Length > 0, "text/xml; charset=utf-8", "application/json")
-                        c.Response.StatusCode = If(c.Request.HttpMethod = "POST", 200, 404)
-                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
-                        c.Response.Close()
-                    Catch ex As Exception
-                    End Try
-                End While
-            End Sub) With {.IsBackground = True}
-        objThread.Start()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("weborders",
+            Function(c, szBody)
+                Dim szAction As String = Day.SoapAction(c.Request)
+                arrCalls.Enqueue(c.Request.Url.AbsolutePath & " " & szAction & " " & szBody)
+                c.Response.StatusCode = If(c.Request.HttpMethod = "POST", 200, 404)
+                If szAction = "PollWebOrders" Then
+                    Return Day.SoapResponse(szAction, "http://webordersapi.example/", "<m_arrRecs><cWebOrderRec><m_lOrderNo>501</m_lOrderNo><m_lCustomerID>77</m_lCustomerID><m_eNumOrderStatus>New_Order</m_eNumOrderStatus>" &
+                               "<m_eNumOrderType>eCollect</m_eNumOrderType><m_dtDeliveryDate>2030-01-01T12:00:00</m_dtDeliveryDate></cWebOrderRec></m_arrRecs>")
+                ElseIf szAction = "UpdateWebOrdersStatus" Then
+                    Return Day.SoapResponse(szAction, "http://webordersapi.example/", "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>")
+                ElseIf szAction.Length > 0 Then
+                    Return Day.SoapResponse(szAction, "http://webordersapi.example/", """token-12""")
+                End If
+                c.Response.ContentType = "application/json"
+                Return """token-12"""
+            End Function, szURL)
 
         Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
         Try
@@ -98,44 +78,24 @@ Public Class OutsideServicesTests
         Day.SignedOn(m_objTill)
         Dim szStatus As String = "eSentToKP"
         Dim iFetchedReady As Integer = 0
-        Dim objTcp As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        objTcp.Start()
-        Dim szURL As String = "http://127.0.0.1:" & CType(objTcp.LocalEndpoint, System.Net.IPEndPoint).Port & "/weborders/"
-        objTcp.Stop()
-        Dim objServer As New System.Net.HttpListener
-        objServer.Prefixes.Add(szURL)
-        objServer.Start()
-        Dim objThread As New Thread(
-            Sub()
-                While objServer.IsListening
-                    Try
-                        Dim c As System.Net.HttpListenerContext = objServer.GetContext()
-                        Dim szAction As String = (c.Request.Headers("SOAPAction") & "").Trim(""""c)
-                        szAction = szAction.Substring(szAction.LastIndexOf("/"c) + 1)
-                        Dim szBody As String = New StreamReader(c.Request.InputStream).ReadToEnd()
-                        Dim szAnswer As String = """token-41"""
-                        If szAction = "GetWebOrders" Then
-                            szAnswer = "<m_arrRecs><cWebOrderRec><m_lOrderNo>601</m_lOrderNo><m_lCustomerID>88</m_lCustomerID><m_szName>Bob</m_szName><m_eNumOrderStatus>" &
-                                       szStatus & "</m_eNumOrderStatus><m_eNumOrderType>ePickUp</m_eNumOrderType></cWebOrderRec></m_arrRecs>"
-                            If szStatus = "eReadyForCollection" Then Interlocked.Increment(iFetchedReady)
-                        ElseIf szAction = "UpdateWebOrdersStatus" AndAlso szBody.Contains("<lOrderNo>601<") Then
-                            ' Order 601's alone: a poll the test before left running may still mark its own order picked.
-                            szStatus = Text.RegularExpressions.Regex.Match(szBody, "<eNewOrderStatus>(\w+)<").Groups(1).Value
-                            szAnswer = "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>"
-                        End If
-                        If szAction.Length > 0 Then
-                            szAnswer = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""http://webordersapi.example/""><" &
-                                       szAction & "Result>" & szAnswer & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
-                        End If
-                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
-                        c.Response.ContentType = If(szAction.Length > 0, "text/xml; charset=utf-8", "application/json")
-                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
-                        c.Response.Close()
-                    Catch ex As Exception
-                    End Try
-                End While
-            End Sub) With {.IsBackground = True}
-        objThread.Start()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("weborders",
+            Function(c, szBody)
+                Dim szAction As String = Day.SoapAction(c.Request)
+                Dim szAnswer As String = """token-41"""
+                If szAction = "GetWebOrders" Then
+                    szAnswer = "<m_arrRecs><cWebOrderRec><m_lOrderNo>601</m_lOrderNo><m_lCustomerID>88</m_lCustomerID><m_szName>Bob</m_szName><m_eNumOrderStatus>" &
+                               szStatus & "</m_eNumOrderStatus><m_eNumOrderType>ePickUp</m_eNumOrderType></cWebOrderRec></m_arrRecs>"
+                    If szStatus = "eReadyForCollection" Then Interlocked.Increment(iFetchedReady)
+                ElseIf szAction = "UpdateWebOrdersStatus" AndAlso szBody.Contains("<lOrderNo>601<") Then
+                    ' Order 601's alone: a poll the test before left running may still mark its own order picked.
+                    szStatus = Text.RegularExpressions.Regex.Match(szBody, "<eNewOrderStatus>(\w+)<").Groups(1).Value
+                    szAnswer = "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>"
+                End If
+                If szAction.Length > 0 Then Return Day.SoapResponse(szAction, "http://webordersapi.example/", szAnswer)
+                c.Response.ContentType = "application/json"
+                Return szAnswer
+            End Function, szURL)
 
         Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
         Try

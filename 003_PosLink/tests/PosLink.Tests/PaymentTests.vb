@@ -232,39 +232,17 @@ Public Class PaymentTests
     ''' </summary>
     Private Shared Function SoapService(ByVal szNamespace As String, ByVal arrCalls As Concurrent.ConcurrentQueue(Of String), ByRef szURL As String,
                                         ByVal ParamArray arrAnswers() As String) As Net.HttpListener
-        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objFree.Start()
-        Dim objServer As New Net.HttpListener
-        szURL = "http://127.0.0.1:" & CType(objFree.LocalEndpoint, Net.IPEndPoint).Port & "/ws"
-        objServer.Prefixes.Add(szURL & "/")
-        objFree.Stop()
-        objServer.Start()
-        Dim objThread As New Thread(
-            Sub()
-                While objServer.IsListening
-                    Try
-                        Dim c As Net.HttpListenerContext = objServer.GetContext()
-                        Dim szAction As String = (c.Request.Headers("SOAPAction") & "").Trim(""""c)
-                        szAction = szAction.Substring(szAction.LastIndexOf("/"c) + 1)
-                        arrCalls.Enqueue(szAction & " " & New StreamReader(c.Request.InputStream).ReadToEnd())
-                        Dim iAnswer As Integer = Array.IndexOf(arrAnswers, szAction)
-                        Dim szAnswer As String = String.Empty
-                        c.Response.StatusCode = 500
-                        If iAnswer >= 0 AndAlso iAnswer Mod 2 = 0 Then
-                            szAnswer = "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""" & szNamespace & """><" &
-                                       szAction & "Result>" & arrAnswers(iAnswer + 1) & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
-                            c.Response.StatusCode = 200
-                        End If
-                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
-                        c.Response.ContentType = "text/xml; charset=utf-8"
-                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
-                        c.Response.Close()
-                    Catch ex As Exception
-                    End Try
-                End While
-            End Sub) With {.IsBackground = True}
-        objThread.Start()
-        Return objServer
+        Return Day.LoopbackService("ws",
+            Function(c, szBody)
+                Dim szAction As String = Day.SoapAction(c.Request)
+                arrCalls.Enqueue(szAction & " " & szBody)
+                Dim iAnswer As Integer = Array.IndexOf(arrAnswers, szAction)
+                If iAnswer < 0 OrElse iAnswer Mod 2 <> 0 Then
+                    c.Response.StatusCode = 500
+                    Return String.Empty
+                End If
+                Return Day.SoapResponse(szAction, szNamespace, arrAnswers(iAnswer + 1))
+            End Function, szURL)
     End Function
 
     ''' <summary>The Como interface's URL (empty: none) and API key, as its settings screen saves them.</summary>
@@ -285,33 +263,15 @@ Public Class PaymentTests
 
     ''' <summary>Como on 127.0.0.1: a payment with a verification code is authorised for the amount asked; anything else is answered ok.</summary>
     Private Shared Function ComoService() As Net.HttpListener
-        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        objFree.Start()
-        Dim objServer As New Net.HttpListener
-        objServer.Prefixes.Add("http://127.0.0.1:" & CType(objFree.LocalEndpoint, Net.IPEndPoint).Port & "/como/")
-        objFree.Stop()
-        objServer.Start()
-        Dim objThread As New Thread(
-            Sub()
-                While objServer.IsListening
-                    Try
-                        Dim c As Net.HttpListenerContext = objServer.GetContext()
-                        Dim szBody As String = New StreamReader(c.Request.InputStream).ReadToEnd()
-                        Dim szAnswer As String = "{""status"": ""ok""}"
-                        If c.Request.Url.AbsolutePath.EndsWith("/payment") AndAlso szBody.Contains("""verificationCode""") Then
-                            szAnswer = "{""status"": ""ok"", ""confirmation"": ""C1"", ""payments"": [{""paymentMethod"": ""meansOfPayment"", ""amount"": -" &
-                                Text.RegularExpressions.Regex.Match(szBody, """amount"":\s*(\d+)").Groups(1).Value & "}]}"
-                        End If
-                        Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(szAnswer)
-                        c.Response.ContentType = "application/json"
-                        c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
-                        c.Response.Close()
-                    Catch ex As Exception
-                    End Try
-                End While
-            End Sub) With {.IsBackground = True}
-        objThread.Start()
-        Return objServer
+        Return Day.LoopbackService("como",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.Url.AbsolutePath.EndsWith("/payment") AndAlso szBody.Contains("""verificationCode""") Then
+                    Return "{""status"": ""ok"", ""confirmation"": ""C1"", ""payments"": [{""paymentMethod"": ""meansOfPayment"", ""amount"": -" &
+                        Text.RegularExpressions.Regex.Match(szBody, """amount"":\s*(\d+)").Groups(1).Value & "}]}"
+                End If
+                Return "{""status"": ""ok""}"
+            End Function)
     End Function
 
     ''' <summary>Sets the date a receipt voucher runs to, as its design screen saves it.</summary>
