@@ -11,8 +11,6 @@ Public Class cKeyboardHead
         AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramPaymentsKeyboard, .Description = "Payment Keyboards", .SetupForm = "frmPaymentsKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.kbPayments)})
         AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramReportsKeyboard, .Description = "Report Keyboards", .SetupForm = "frmReportKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.eMenusButtonsKeyboard)})
         AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.eProgramProgramKeyboard, .Description = "Program Keyboards", .SetupForm = "frmProgramKeyboardSetup", .HasOffsets = True, .CanSend = True, .CanDelete = True, .CanAddTo = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.Mbrs)})
-        ' The PLUs' condiment keyboards (trigger lists) go with the main keyboards, as their keys do.
-        AddProgInfo(New cProgInfo With {.ProgramNo = cProgramItems.enumProgramOptions.KeyboardLevels, .Description = "Condiment Keyboards", .LinkedItem = True, .HasOffsets = True, .CanSend = True, .szWhereClause = "KeyboardType=" & CInt(cKeyboardHeadRec.eKeyBoardType.CONDIMENTKYBD_1)})
         m_szOffsetField = "KeyboardNo"
     End Sub
 

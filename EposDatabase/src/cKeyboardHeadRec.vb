@@ -43,7 +43,6 @@ Public Class cKeyboardHeadRec
     Public Enum eKeyBoardType
         MainKeyboard
         [Default]
-        CONDIMENTKYBD_1
         eAjustmentsLoyaltyRewards
         eKBBackOffice
         eKeypadKeys
@@ -72,6 +71,7 @@ Public Class cKeyboardHeadRec
         TYPE_PLU = MainKeyboard
         eKBAdmin = MainKeyboard
         eMaster = MainKeyboard
+        CONDIMENTKYBD_1 = MainKeyboard
         eCondiment = CONDIMENTKYBD_1
         eCondimentKeyb = CONDIMENTKYBD_1
         eKeyBoardCondiment = CONDIMENTKYBD_1

@@ -49,8 +49,9 @@ INSERT INTO Printers (PrinterNo, Description, CommsType, ModelNo, IPAddress, Tim
 INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel) VALUES (1, 0, 'Sales', 1, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES
   (1, 1, 1, 1, 1, 1, 1, 101, 'Coffee'), (1, 1, 2, 1, 1, 1, 1, 102, 'Tea'), (1, 1, 3, 1, 1, 1, 1, 103, 'Cake'), (1, 1, 4, 1, 1, 1, 1, 105, 'Latte');
--- Condiment keyboard 20 (eKeyBoardType.CONDIMENTKYBD_1 2), at the sale's price level (0), one milk at most.
-INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel, MinItems, MaxItems) VALUES (20, 2, 'Milk', 1, 0, 0, 1);
+-- Condiment keyboard 20, a keyboard as the keyboard setup screen saves one (eKeyBoardType.MainKeyboard 0), at the sale's
+-- price level (0), one milk at most.
+INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel, MinItems, MaxItems) VALUES (20, 0, 'Milk', 1, 0, 0, 1);
 INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText) VALUES (20, 1, 1, 1, 1, 1, 1, 104, 'Oat Milk');
 -- The sales function bar (eFunctionBarTypes.SalesMode 14): functions (enumKeyTypes.eFunction 27), cash (eMedia 53)
 -- and the discount (eAdjustments 63).

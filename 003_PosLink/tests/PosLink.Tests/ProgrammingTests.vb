@@ -1,9 +1,9 @@
 ''' <summary>
-''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings; a
-''' clerk added on its screen signs on; a key set on its keyboard's edit screen does what it was set to; a media saved on its
-''' screen pays at once; a time restriction added on a media's screen refuses the media outside its time; terminal
-''' configuration and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next
-''' sale uses.
+''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings, and
+''' one saved unchanged keeps its condiment list; a clerk added on its screen signs on; a key set on its keyboard's edit
+''' screen does what it was set to; a media saved on its screen pays at once; a time restriction added on a media's screen
+''' refuses the media outside its time; terminal configuration and a table plan saved on their screens are their rows; a
+''' tax rate saved on its screen is what the next sale uses.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -38,6 +38,27 @@ Public Class ProgrammingTests
                 End Using
             End Sub, 10000)
         Assert.True(bClosed)
+    End Sub
+
+    ' Latte's condiment list, keyboard 20 (a keyboard as the keyboard setup screen saves one), is what its PLU screen
+    ' shows; saved unchanged, Latte keeps it and rings with its condiment prompt.
+    <Fact>
+    Public Sub PluSavedUnchangedKeepsItsCondimentList()
+        Dim lList As Long = 0
+        Assert.True(m_objTill.OnUi(
+            Sub()
+                Using objScreen As New frmPlus
+                    objScreen.LoadRecord(105, String.Empty)
+                    lList = CLng(CType(objScreen.Controls.Find("comTriggerList01", True).First(), ComboBoxEx).SelectedItemData)
+                    objScreen.CloseDialog()
+                End Using
+            End Sub, 10000))
+        Assert.Equal(20L, lList)
+        Day.Press(m_objTill, "MainKeyboard", "Latte")
+        Assert.Equal(eMode.eCondmentMode, m_objTill.Engine.CurrentMode)
+        Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+        Assert.Equal("Latte 2.80; Oat Milk 0.40 = 3.20", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
     End Sub
 
     <Fact>
