@@ -100,11 +100,20 @@ Public Class cPlu
         Next
     End Sub
 
-    ''' <summary>Names the bits of a PLU flags column (PrinterFlags: the printer control flags) on a flags control.</summary>
+    ''' <summary>
+    ''' Names the bits of a PLU flags column on a flags control: PrinterFlags the printer control flags, KPFlag the
+    ''' kitchen printers (each box the printer that the default mapping puts in its slot, as the print groups' screen).
+    ''' </summary>
     Public Sub InitFlagDescriptions(ByVal szField As String, ByVal objFlags As CustomControl.FlagsControl)
         Select Case szField.ToUpperInvariant()
             Case "PRINTERFLAGS"
                 SetFlagTexts(objFlags, cPrinterControlFlags.Descriptions)
+            Case "KPFLAG"
+                Dim objPrinters As New cPrinters
+                objFlags.ClearFlagDescriptions()
+                For iCount As Integer = 1 To cKPKVOptions.MaxKP
+                    objFlags.SetFlagText(iCount, objPrinters.GetKPMappingDesc(cKPKVOptions.DefaultMapping(cKPKVOptions.ePrinterRecType.KP, iCount)))
+                Next
         End Select
     End Sub
 
