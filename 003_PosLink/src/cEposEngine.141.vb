@@ -618,9 +618,10 @@ Partial Public Class cEposEngine
 
 
     ''' <summary>
-    ''' The media key: takes the tender through ProcessMediaFunction for this engine (its last
-    ''' media method, its base form, from the keyboard) and returns the outcome as a key return.
-    ''' Without a media record the media number is looked up; a value of 0 pays the balance.
+    ''' The media key: runs the tender checks, then takes the tender through ProcessMediaFunction for
+    ''' this engine (its last media method, its base form, from the keyboard) and returns the outcome
+    ''' as a key return. Without a media record the media number is looked up; a value of 0 pays the
+    ''' balance.
     ''' </summary>
     Private Function MEDIA_KeyAction(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As EposDatabase.cTransaction, ByVal lMediaNo As Long, ByVal bFromPaymentScreen As Boolean,
                                      ByRef objFromKeyboard As CustomControl.KeyboardControl, Optional ByVal szSwipeCardNo As String = "",
@@ -646,8 +647,16 @@ Partial Public Class cEposEngine
         End If
         If objThisEcr Is Nothing Then objThisEcr = gblOptions.cThisECR
 
+        ' The tender checks of the Preset Tender path (prompt groups, deposit, ledger, seating area, nothing
+        ' sold; then over and partial tender), then the media's minimum and maximum.
+        Dim iMediaQty As Integer = 1
+        objReturn = CheckMediaFlags1(objJournal, dMediaValue, objTrans, objMediaRec, bUnattended, objThisEcr, szSwipeCardNo, False, objCurrentClerk, objRearDisplay, objSalesBroadcast, objCCTVDevice, objRearForm, objKeyEventArgs)
+        If objReturn.iRetCode = EngineEnums.eNumRetCode.ResultOK Then objReturn = CheckMediaFlagsA(objMediaRec, bForceAsPrePay, dMediaValue, objTrans, iMediaQty)
+        If objReturn.iRetCode = EngineEnums.eNumRetCode.ResultOK Then objReturn = CheckMediaFlags(objTrans, dMediaValue, objMediaRec, objKeyEventArgs, objClerkSecurity, objCurrentClerk, bUnattended)
+        If objReturn.iRetCode <> EngineEnums.eNumRetCode.ResultOK Then Return objReturn
+
         Dim objResult As cProcessMediaResult = ProcessMediaFunction(objJournal, gblOptions.szAppPath, objThisEcr, objMediaRec, dMediaValue, bFromPaymentScreen, szSwipeCardNo, eReaderType, -1, bForceAsPrePay,
-                                                                    objTrans, objClerkSecurity, bManualValueEntry, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod,
+                                                                    objTrans, objClerkSecurity, bManualValueEntry, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, iMediaQty, m_eLastMediaMethod,
                                                                     m_ObjBaseForm, False, objThisEcr.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice,
                                                                     False, False, EposDatabase.cTransItem.eAddSource.eKeyboard, eVoucherSystem, szVoucherCode)
         objResult.CopyIn(objReturn)

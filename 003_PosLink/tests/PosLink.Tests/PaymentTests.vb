@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a voucher the till holds pays its value; Como pays the amount it is asked; a room charge and a ledger deposit pay through their services.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked; a room charge and a ledger deposit pay through their services.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -171,6 +171,37 @@ Public Class PaymentTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AMediaKeyRunsTheTenderChecks()
+        ' Media 23 refuses over-tendering and takes 3.00 at most; media 24 asks prompt group 1, 'Card signed?', whose Stop cancels.
+        AddRow("Medias", "MediaNo", 23, "Description", "Exact Only", "MediaType", CInt(cMediaRec.eNumMediaTypes.Cheque), "OpensDrawerNo", 0, "InhibitOverTendering", True, "MaxTenderValue", 3)
+        AddRow("Medias", "MediaNo", 24, "Description", "Signed", "MediaType", CInt(cMediaRec.eNumMediaTypes.Cheque), "OpensDrawerNo", 0, "PromptGroup", 1)
+        AddRow("MediaPromptGroupsHead", "PromptGroupNo", 1, "Description", "Signed", "DialogPrompt", "Card signed?")
+        AddRow("MediaPromptGroupsDetail", "PromptGroupNo", 1, "LineNum", 1, "ButtonType", CInt(cMediaPrompGroupsDetail.ePromptType.Cancel), "ButtonText", "Stop")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Day.Keypad(m_objTill, "500")
+            Assert.False(PressMedia(23))
+            Assert.Equal("Over Tendering Not Allowed", Day.Answer(m_objTill, "OK"))
+            Day.Keypad(m_objTill, "400")
+            Assert.False(PressMedia(23))
+            Assert.Equal("Maximum Value Of 3.00 For Media Exact Only", Day.Answer(m_objTill, "OK"))
+            Day.Keypad(m_objTill, "200")
+            Assert.True(PressMedia(23))
+            Assert.False(PressMedia(24))
+            Assert.Equal("Card signed?", Day.Answer(m_objTill, "Stop"))
+            Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Exact Only 2.00 = 2.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, "500")
+            Assert.EndsWith("Cash 5.00; CHANGE 2.70 = 2.70", Day.Journal(m_objTill))
+        Finally
+            DeleteRows("Medias", "MediaNo IN (23, 24)")
+            DeleteRows("MediaPromptGroupsHead", "PromptGroupNo = 1")
+            DeleteRows("MediaPromptGroupsDetail", "PromptGroupNo = 1")
+        End Try
+    End Sub
+
     ''' <summary>The journal once the sale on it is paid (what a media key went on to do is done), or after 20 seconds.</summary>
     Private Function JournalWhenPaid() As String
         Dim dtUntil As Date = Date.Now.AddSeconds(20)
@@ -209,6 +240,7 @@ Public Class PaymentTests
         Call New cMedia().RemoveCacheRec(Nothing)
         Call New cReasonCodes().RemoveCacheRec(Nothing)
         Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
+        Call New cMediaPrompGroupsHead().RemoveCacheRec(Nothing)
     End Sub
 
     ''' <summary>
