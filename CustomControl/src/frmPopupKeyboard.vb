@@ -78,9 +78,11 @@ Public Class frmPopupKeyboard
         End Get
         Set(ByVal szValue As String)
             m_lblMessages.Text = If(szValue, String.Empty)
-            m_lblMessages.Visible = m_lblMessages.Text.Length > 0
-            m_lstMessages.Visible = m_lblMessages.Visible
-            m_objKeyboard.Width = If(m_lstMessages.Visible, 540, 800)
+            ' A control's Visible reads False until the form is shown, so the text decides.
+            Dim bShow As Boolean = m_lblMessages.Text.Length > 0
+            m_lblMessages.Visible = bShow
+            m_lstMessages.Visible = bShow
+            m_objKeyboard.Width = If(bShow, 540, 800)
         End Set
     End Property
 

@@ -123,7 +123,10 @@ Namespace FunctionFlags
             ShowSlot(eSlot.eStringValue2, objLabel, objInput)
         End Sub
 
-        ''' <summary>Names the kind's flags (its Flags enum) in the flags control, which shows only when there are some.</summary>
+        ''' <summary>
+        ''' Names the kind's flags (its Flags enum: bit masks, or bit numbers where the enum is not marked
+        ''' Flags) in the flags control, which shows only when there are some.
+        ''' </summary>
         Public Sub InitFlags1(ByVal objFlags As CustomControl.FlagsControl)
             Dim objEnum As Type = Me.GetType().GetNestedType("Flags")
             objFlags.Visible = objEnum IsNot Nothing
@@ -131,7 +134,11 @@ Namespace FunctionFlags
             objFlags.ClearFlagDescriptions()
             For Each objValue As Object In [Enum].GetValues(objEnum)
                 Dim lBit As Long = CLng(objValue)
-                If lBit > 0 Then objFlags.SetFlagText(CInt(Math.Log(lBit, 2)) + 1, cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
+                If lBit > 0 AndAlso Not objEnum.IsDefined(GetType(FlagsAttribute), False) Then
+                    objFlags.SetFlagText(CInt(lBit), cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
+                ElseIf lBit > 0 Then
+                    objFlags.SetFlagText(CInt(Math.Log(lBit, 2)) + 1, cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
+                End If
             Next
         End Sub
 

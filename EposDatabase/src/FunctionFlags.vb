@@ -458,10 +458,30 @@ Namespace FunctionFlags
         Public m_iKPMessageNo As Integer
         Public m_iOverridePrinterEnablement As Integer
 
-        ' 003 names no member of this enum: it holds only the zero value.
-        <Flags> Public Enum Flags
-            None = 1
+        ''' <summary>The kitchen printers the message prints on, by number: printer i is flag bit i.</summary>
+        Public Enum Flags
+            KP1 = 1
+            KP2 = 2
+            KP3 = 3
+            KP4 = 4
+            KP5 = 5
+            KP6 = 6
+            KP7 = 7
+            KP8 = 8
+            KP9 = 9
+            KP10 = 10
+            KP11 = 11
+            KP12 = 12
+            KP13 = 13
+            KP14 = 14
+            KP15 = 15
+            KP16 = 16
         End Enum
+
+        ''' <summary>Whether the message prints on kitchen printer ePrinter (flag bit ePrinter, 1 the lowest).</summary>
+        Public Overloads Function GetFlag(ByVal ePrinter As Flags) As Boolean
+            Return MyBase.GetFlag(1L << (ePrinter - 1))
+        End Function
 
     End Class
 
