@@ -744,6 +744,7 @@ Partial Public Class frmPlus
         Dim rstPlayLinkAreas As New cPlayLinkAreas
         Dim rstPrinters As New cPrinters
         Dim rstModifiers As New cModifiers
+        Dim rstOptionsLists As New cCondimentOptionsHeader
 
         rstPriceLevels.InitCombo(comPriceLevel, "")
         rstSalesGroups.InitCombo(comSalesGroup, "")
@@ -752,6 +753,7 @@ Partial Public Class frmPlus
         rstTaxRates.InitCombo(comTaxCode, "<<NONE>>")
         rstPlayLinkAreas.InitCombo(comPlayLinkGroup, "<<NONE>>")
         rstPrinters.InitCombo(comPriorityKPPrinter, "<<NONE>>")
+        rstOptionsLists.InitCombo(comPluOptionsList, "<<NONE>>")
             rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList01, "<<NONE>>")
             rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList02, "<<NONE>>")
             rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList03, "<<NONE>>")

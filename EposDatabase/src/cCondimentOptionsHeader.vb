@@ -23,6 +23,20 @@ Public Class cCondimentOptionsHeader
         m_szOffsetField = "Offset"
     End Sub
 
+    ''' <summary>Lists the option lists (ItemData their number), after szNoneText (ItemData 0) when it is given.</summary>
+    Public Sub InitCombo(ByVal objCombo As CustomControl.ComboBoxEx, ByVal szNoneText As String)
+        StartCombo(objCombo.Items, szNoneText)
+        Dim objRs As New cCondimentOptionsHeader
+        objRs.OrderBy = "Offset"
+        If objRs.Find(String.Empty, True) Then
+            Do While Not objRs.EOF
+                AddComboItem(objCombo.Items, objRs.StringValue("Description"), objRs.LongValue("Offset"))
+                objRs.MoveNext()
+            Loop
+        End If
+        objRs.Close()
+    End Sub
+
     ''' <summary>The sections of option list lOffset, in section order, each with its buttons by row and button number.</summary>
     Private Shared Function ReadSections(ByVal szAppPath As String, ByVal lOffset As Long, ByVal iCols As Integer) As List(Of CustomControl.ButtonOptionsList.cButtonOptionsListSection)
         Dim arrSections As New List(Of CustomControl.ButtonOptionsList.cButtonOptionsListSection)

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' The rows of one table held in memory grouped under a key: one head record a key, to which each row of that key
 ''' is added (a PLU's allergens, its variants, its prices at a level). Read in full on first use and read again after
-''' Clear. A table class keeps one, shared by all its recordsets.
+''' Clear, or after a recordset has written rows of the table (a programming screen's save). A table class keeps one,
+''' shared by all its recordsets.
 ''' </summary>
 Public Class cGroupedTableCache(Of TKey, THead As New)
 
@@ -10,6 +11,8 @@ Public Class cGroupedTableCache(Of TKey, THead As New)
     Private ReadOnly m_fnKey As Func(Of cRecordset, TKey)
     Private ReadOnly m_fnAdd As Action(Of THead, cRecordset)
     Private m_colHeads As Dictionary(Of TKey, THead)
+    Private m_szTable As String = String.Empty
+    Private m_lTableWrites As Long
 
     ''' <param name="fnTable">A new recordset of the table.</param>
     ''' <param name="fnKey">The key of the current row.</param>
@@ -24,6 +27,8 @@ Public Class cGroupedTableCache(Of TKey, THead As New)
     Public Sub Load()
         Dim colHeads As New Dictionary(Of TKey, THead)
         Dim objRs As cRecordset = m_fnTable()
+        m_szTable = objRs.TableName
+        m_lTableWrites = cRecordset.TableWrites(m_szTable)
         If objRs.Find(String.Empty, True) Then
             Do While Not objRs.EOF
                 Dim objKey As TKey = m_fnKey(objRs)
@@ -46,7 +51,7 @@ Public Class cGroupedTableCache(Of TKey, THead As New)
     Public Function Find(ByVal objKey As TKey) As THead
         Dim objHead As THead = Nothing
         SyncLock m_objLock
-            If m_colHeads Is Nothing Then Load()
+            If m_colHeads Is Nothing OrElse cRecordset.TableWrites(m_szTable) <> m_lTableWrites Then Load()
             m_colHeads.TryGetValue(objKey, objHead)
         End SyncLock
         Return objHead
