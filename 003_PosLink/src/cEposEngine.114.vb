@@ -127,6 +127,14 @@ Partial Public Class cEposEngine
             cLog.Log(gblOptions.szAppPath, cLog.eLogType.Interfaces, "Record Sales Data Start For: " & cUtilities.FormatDateString(dtCurrentBusDate, False, "/"))
             Dim objSalesHistory As New cSalesHistory
 
+            ' The sales files still waiting in ReportTotals are posted before the totals are read. The posting thread
+            ' (RecordSalesData) posts only while no key is being handled, so it is let run, and woken, for the wait.
+            Dim bInactiveTimerEnabled As Boolean = InactiveTimerEnabled
+            InactiveTimerEnabled = True
+            m_bBreakWait1 = True
+            WaitForPendingSalesWrite(DATADUMPCHECK_SECONDS * 2)
+            InactiveTimerEnabled = bInactiveTimerEnabled
+
             Dim objTotals As New cReportTotals
             ' Totals are read before RecordSales and before the GT reset, so LogEOD gets the
             ' figures of the day being closed.

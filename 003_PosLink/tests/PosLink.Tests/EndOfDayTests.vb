@@ -18,9 +18,15 @@ Public Class EndOfDayTests
     <Fact>
     Public Sub EndOfDayKeyClosesYesterday()
         Dim dtYesterday As Date = Date.Today.AddDays(-1)
+        ' A cake sold just before is in the day closed (its sales history), and once every sales file is posted not in today's.
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Day.PayCash(m_objTill, String.Empty)
         Assert.Equal("EOD Complete For " & dtYesterday.ToString("dd/MM/yy"), CloseDay(0))
         Assert.Equal(Date.Today, gblOptions.cThisECR.BusinessDate.Date)
         Assert.NotEmpty(Directory.GetFiles(m_objTill.AppPath & "SalesDataToSend", dtYesterday.ToString("yyyyMMdd") & "*"))
+        Assert.Matches("(?m)^" & CInt(cReportTotals.eNumReports.Plu) & "\x1F\d+\x1F103\x1F", File.ReadAllText(m_objTill.AppPath & "SalesHistory\" & dtYesterday.ToString("yyyyMMdd") & ".txt"))
+        Assert.Equal(0, cEposEngine.WaitForPendingSalesWrite(30))
+        Assert.Equal(0D, New cReportTotals().GetSalesTotal(-1, cReportTotals.eNumReports.Plu, 103, -1, -1, 1))
     End Sub
 
     <Fact>
