@@ -745,6 +745,7 @@ Partial Public Class frmPlus
         Dim rstPrinters As New cPrinters
         Dim rstModifiers As New cModifiers
         Dim rstOptionsLists As New cCondimentOptionsHeader
+        Dim rstKeyboardGroups As New cKeyboardGroups
 
         rstPriceLevels.InitCombo(comPriceLevel, "")
         rstSalesGroups.InitCombo(comSalesGroup, "")
@@ -754,6 +755,7 @@ Partial Public Class frmPlus
         rstPlayLinkAreas.InitCombo(comPlayLinkGroup, "<<NONE>>")
         rstPrinters.InitCombo(comPriorityKPPrinter, "<<NONE>>")
         rstOptionsLists.InitCombo(comPluOptionsList, "<<NONE>>")
+        rstKeyboardGroups.InitCombo(comKeyboardGroup, "<<NONE>>")
             rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList01, "<<NONE>>")
             rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList02, "<<NONE>>")
             rstTrig.InitCombo(cKeyboardHeadRec.eKeyBoardType.MainKeyboard, Me.comTriggerList03, "<<NONE>>")

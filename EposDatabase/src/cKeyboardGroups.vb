@@ -18,6 +18,14 @@ Public Class cKeyboardGroups
         Return m_objCache.Find(lGroupNo)
     End Function
 
+    ''' <summary>Lists the groups (ItemData their number), after szNoneText (ItemData 0) when it is given.</summary>
+    Public Sub InitCombo(ByVal objCombo As CustomControl.ComboBoxEx, ByVal szNoneText As String)
+        StartCombo(objCombo.Items, szNoneText)
+        For Each objRec As cKeyboardGroupsRec In m_objCache.Items.Values
+            AddComboItem(objCombo.Items, objRec.Description, objRec.m_lGroupNo)
+        Next
+    End Sub
+
     ''' <summary>Lists the groups (number, description) in a ListView or ListBoxEx.</summary>
     Public Sub InitListView(ByVal objList As Object)
         StartList(objList)

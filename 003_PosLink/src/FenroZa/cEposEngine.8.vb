@@ -570,19 +570,92 @@ Partial Public Class cEposEngine
     End Function
 
     ''' <summary>
-    ''' Shows a keyboard group on the main keyboard. A group's keys are kept as keyboard 50000 plus
-    ''' the group number, and group 0 (no group) is the keyboard that lists the groups.
+    ''' Shows a keyboard group on the main keyboard as keyboard 50000 plus the group number: a key for
+    ''' each PLU of the group (those whose KeybGroup is the group number), in PLU order, in the group's
+    ''' colours, theme and font, left to right and top to bottom, a page at a time. Group 0 (no group)
+    ''' is keyboard 50000 as the keyboard setup holds it.
     ''' </summary>
     Private Function InitGroupsKeyboard(ByVal objKeyboardGroupsRec As cKeyboardGroupsRec, ByVal bForceRefresh As Boolean, ByRef objTrans As cTransaction) As Boolean
         If m_objMainKeyboard Is Nothing Then Return False
 
-        Dim lGroupNo As Long = 0
-        If objKeyboardGroupsRec IsNot Nothing Then lGroupNo = objKeyboardGroupsRec.m_lGroupNo
+        If objKeyboardGroupsRec Is Nothing Then
+            Dim bResult As Boolean = InitKeyboard(50000, bForceRefresh, True, False, objTrans, 1)
+            m_objMainKeyboard.KeyboardGroupsKeyboard = True
+            Return bResult
+        End If
 
-        Dim bResult As Boolean = InitKeyboard(50000 + lGroupNo, bForceRefresh, True, False, objTrans, 1)
+        Dim lKeyboardNo As Long = 50000 + objKeyboardGroupsRec.m_lGroupNo
+        If bForceRefresh = False AndAlso m_objMainKeyboard.KeyboardGroupsKeyboard AndAlso m_objMainKeyboard.KeyboardLevel = lKeyboardNo Then Return True
+
+        m_objMainKeyboard.SuspendUpdate = True
+        AddKeyboardHistoryRec(m_objMainKeyboard.KeyboardLevel, m_objMainKeyboard.CurrentPage)
+        m_objMainKeyboard.ResetBeforeInit(CustomControl.KeyboardControl.cButton.eKeyBoardType.MainKeyboard)
+        m_objMainKeyboard.ClearPaneText()
+        m_objMainKeyboard.KeyboardTheme = objKeyboardGroupsRec.m_eKeybTheme
+        m_objMainKeyboard.Title = cUsrTxt.ProgTxt(objKeyboardGroupsRec.Description)
         m_objMainKeyboard.KeyboardGroupsKeyboard = True
-        If objKeyboardGroupsRec IsNot Nothing Then m_objMainKeyboard.Title = cUsrTxt.ProgTxt(objKeyboardGroupsRec.Description)
-        Return bResult
+
+        Dim arrKeys As New ArrayList
+        Dim objPlu As New cPlu
+        If objPlu.Open("SELECT * FROM PLUS WHERE KeybGroup=@p0 AND PluDisabled=0 ORDER BY PLUNo", True, objKeyboardGroupsRec.m_lGroupNo) Then
+            Do While Not objPlu.EOF
+                Dim objPluRec As New cPluRec
+                objPluRec.InitFromDatabase(objPlu)
+                Dim objNewKey As New cKeyboardDetRec
+                objNewKey.m_KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.ePlu
+                objNewKey.m_KeyOffset = objPluRec.m_lPluNo
+                objNewKey.KeyText = objPluRec.Description
+                arrKeys.Add(objNewKey)
+                objPlu.MoveNext()
+            Loop
+        End If
+        objPlu.Close()
+
+        ' Past one page, the last cell of each page and the cell after the last PLU take a key to the
+        ' next page (from the last page, the first).
+        Dim iCells As Integer = m_objMainKeyboard.KeysAccross * m_objMainKeyboard.KeysDown
+        If arrKeys.Count > iCells Then
+            Dim iPos As Integer = iCells - 1
+            Do While iPos < arrKeys.Count
+                arrKeys.Insert(iPos, GroupsPageKey())
+                iPos += iCells
+            Loop
+            arrKeys.Add(GroupsPageKey())
+        End If
+
+        Dim iCol As Integer = 1
+        Dim iRow As Integer = 1
+        Dim iPage As Integer = 1
+        For Each objNewKey As cKeyboardDetRec In arrKeys
+            objNewKey.m_KeyColour = objKeyboardGroupsRec.m_ButtonColour.ToArgb
+            objNewKey.m_TextColour = objKeyboardGroupsRec.m_ButtonTextColour.ToArgb
+            m_objMainKeyboard.Init(gblOptions.szAppPath, lKeyboardNo, iPage, iCol, iRow, objNewKey.m_TextColour, objNewKey.m_KeyColour, objNewKey.m_KeyType, cUsrTxt.ProgTxt(objNewKey.KeyText),
+                                   objNewKey.m_KeyOffset, 1, 1, False, String.Empty, objNewKey.m_BtnImagePos, objNewKey.m_szImageFileName, objKeyboardGroupsRec.m_szKeybFontName,
+                                   objKeyboardGroupsRec.m_sKeybFontSize, objKeyboardGroupsRec.m_eKeybFontStyle, False, 0, Nothing, CustomControl.KeyboardControl.cButton.eKeyBoardType.MainKeyboard)
+            iCol += 1
+            If iCol > m_objMainKeyboard.KeysAccross Then
+                iCol = 1
+                iRow += 1
+            End If
+            If iRow > m_objMainKeyboard.KeysDown Then
+                iRow = 1
+                iPage += 1
+            End If
+        Next
+
+        m_objMainKeyboard.DrawKeyboard(False, lKeyboardNo, 1)
+        m_objMainKeyboard.SuspendUpdate = False
+        Return m_objMainKeyboard.Pages > 0
+    End Function
+
+    ''' <summary>A key of a keyboard group's keyboard to its next page: a page key with the right arrow.</summary>
+    Private Function GroupsPageKey() As cKeyboardDetRec
+        Dim objKey As New cKeyboardDetRec
+        objKey.m_KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.PageKeys
+        objKey.m_KeyOffset = cFunctions.ePageKeys.eDown
+        objKey.m_szImageFileName = "RightArrow.bmp"
+        objKey.m_BtnImagePos = CustomControl.Theme.ImagePosition.BkGround
+        Return objKey
     End Function
 
     ''' <summary>
