@@ -478,19 +478,16 @@ Public Class cFunctions
         kcExitMode = 13
     End Enum
 
+    ''' <summary>The keyboard setup screens; the forms' names and the setup's names for one screen share its value.</summary>
     Public Enum ScreenType
         _Unknown
         BackOffice
         BatchReports
-        eBackoffice = BackOffice
-        eMainMenuKeyboardSetup = 4
         EposKeys
-        eReportsKeyboard
         Functions
         Keyboards
         MainMenuOptions
         ManagerScreens
-        Program
         QuickServiceKeyboard
         SalesGroups
         ScreenTypeKeybGroup
@@ -498,6 +495,10 @@ Public Class cFunctions
         stGeneralKeyb
         SystemLastScreen
         SystemSettings
+        eBackoffice = BackOffice
+        eReportsKeyboard = BatchReports
+        eMainMenuKeyboardSetup = MainMenuOptions
+        Program = SystemLastScreen
     End Enum
 
 End Class
