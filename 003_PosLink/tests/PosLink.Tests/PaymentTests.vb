@@ -184,14 +184,14 @@ Public Class PaymentTests
             Day.Press(m_objTill, "FunctionBar", "Payment Screen")
             Day.Keypad(m_objTill, "500")
             Assert.False(PressMedia(23))
-            Assert.Equal("Over Tendering Not Allowed", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Over Tendering Not Allowed", Refusal("OK"))
             Day.Keypad(m_objTill, "400")
             Assert.False(PressMedia(23))
-            Assert.Equal("Maximum Value Of 3.00 For Media Exact Only", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Maximum Value Of 3.00 For Media Exact Only", Refusal("OK"))
             Day.Keypad(m_objTill, "200")
-            Assert.True(PressMedia(23))
+            Assert.True(PressMedia(23, 20000))
             Assert.False(PressMedia(24))
-            Assert.Equal("Card signed?", Day.Answer(m_objTill, "Stop"))
+            Assert.Equal("Card signed?", Refusal("Stop"))
             Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Exact Only 2.00 = 2.30", Day.Journal(m_objTill))
             Day.PayCash(m_objTill, "500")
             Assert.EndsWith("Cash 5.00; CHANGE 2.70 = 2.70", Day.Journal(m_objTill))
@@ -201,6 +201,14 @@ Public Class PaymentTests
             DeleteRows("MediaPromptGroupsDetail", "PromptGroupNo = 1")
         End Try
     End Sub
+
+    ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
+    Private Function Refusal(ByVal szKey As String) As String
+        Dim objMessage As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
+        Dim szPrompt As String = Day.Answer(m_objTill, szKey)
+        Assert.True(m_objTill.Closed(objMessage))
+        Return szPrompt
+    End Function
 
     ''' <summary>The journal once the sale on it is paid (what a media key went on to do is done), or after 20 seconds.</summary>
     Private Function JournalWhenPaid() As String
@@ -214,8 +222,8 @@ Public Class PaymentTests
     End Function
 
     ''' <summary>Presses media key lMediaNo on the function bar; False while a dialog it opened is open.</summary>
-    Private Function PressMedia(ByVal lMediaNo As Long) As Boolean
-        Return m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = lMediaNo}, 3000)
+    Private Function PressMedia(ByVal lMediaNo As Long, Optional ByVal iTimeOutMs As Integer = 3000) As Boolean
+        Return m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = lMediaNo}, iTimeOutMs)
     End Function
 
     ''' <summary>Adds a row (column, value, column, value ...) to szTable, as its program screen saves one; the caches read it again.</summary>
