@@ -626,7 +626,7 @@ objFunctionFlags.GetFlag(FunctionFlags.cMobileNumber.Flags.ebitAutoCompleteOrder
                 ' The new name is copied onto the on-screen table status so the plan shows it at
                 ' once. This only runs after a successful rename.
                 If KeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
-                    If objTableStatusRecFromDatabase Is Nothing = False Then
+                    If objTableStatusRecFromDatabase Is Nothing = False AndAlso objTrackResult.objTrans Is Nothing = False Then
                         Dim objTableStatusRecOnScreen As CustomControl.cTablePlanStatusInfo = objTableRec.GetInfo(objTableStatusRecFromDatabase.FileName)
                         If objTableStatusRecOnScreen Is Nothing = False Then
                             objTableStatusRecOnScreen.m_szTrackDesc = objTrackResult.objTrans.TrackName

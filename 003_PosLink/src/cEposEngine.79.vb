@@ -1371,10 +1371,22 @@ Partial Public Class cEposEngine
         objDoc.SaveToFile(szAppPath, objCurrentClerk.ClerkID, lTransactionNo, iTransPos, True)
 
         If objThisECR IsNot Nothing AndAlso objThisECR.IsMaster = False Then
-            Dim szError As String = String.Empty
+            ' The queued copy carries the sale and bill that SendReceiptsToMaster reads back from it for the master, in the
+            ' document's own file format (Save, which its Load reads).
+            objDoc.ClerkIDPrinted = objCurrentClerk.ClerkID
+            objDoc.BusinessDate = objThisECR.BusinessDate
+            objDoc.TransactionNo = lTransactionNo
+            objDoc.TransactionPos = iTransPos
+            objDoc.TransactionType = objTransaction.TrackType
+            objDoc.TransactionOffset = objTransaction.Offset
+            objDoc.SaleTotal = objGetTotalsResult.m_dSaleTotal
+            objDoc.TrackName = objTransaction.TrackName
+            objDoc.TransactionGUID = objTransaction.TransactionGUID
+            objDoc.MainMedia = objGetTotalsResult.m_lMainMedia
+            objDoc.DiscountTotal = objGetTotalsResult.m_dTotalDiscountsExServiceCharge
             Dim szFile As String = szAppPath & "SendReceiptToMaster\" & objTransaction.TransactionGUID & "_" & lTransactionNo & "_" & iTransPos & ".RCT"
-            If cPrintDocument.Serialize(szFile, objDoc, szError) = False Then
-                cLog.Log(szAppPath, cLog.eLogType.eError, "SaveReceipt " & szFile & " Error: " & szError)
+            If objDoc.Save(szFile) = False Then
+                cLog.Log(szAppPath, cLog.eLogType.eError, "SaveReceipt " & szFile & " Not Saved")
             End If
         End If
     End Sub

@@ -33,16 +33,21 @@ Partial Public Class frmTableEntry
         RoundedListview1.AddCol(1, 1, "XXXXXXXX", StringAlignment.Near, cUsrTxt.Txt(If(m_bIsTabSwitch, "Open Tabs", "Open Tables")))
         RoundedListview1.ShowHeaders = True
         RoundedListview1.BeepDisabled = bBeepDisabled
-        Dim objTracks As New cTrackingMaster
-        If objTracks.Open("SELECT DISTINCT Offset FROM TrackingMaster WHERE TrackType=@p0 AND IsBackup=0 ORDER BY Offset", True, CInt(eType)) Then
-            Do While Not objTracks.EOF
-                Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
-                objItem.SetItem(1, 1, objTracks.LongValue("Offset"))
-                RoundedListview1.AddItem(objItem)
-                objTracks.MoveNext()
-            Loop
+        ' The open tracks as the track lists read them (the master's with this till's own), each number once, in order.
+        Dim objTracking As New cTracking
+        Dim objResult As cTracking.GetTracksListResult = objTracking.GetTracksList(eType, False, True, True, cLog.eLogType.eSys, gblOptions.objCurrentClerk, gblOptions.cThisECR, m_objTrans, False, gblOptions.szAppPath, -1L)
+        objTracking.Disconnect()
+        Dim objOffsets As New SortedList
+        If objResult.m_arrTracks IsNot Nothing Then
+            For Each objTrack As cTrackMasterRec In objResult.m_arrTracks
+                If Not objOffsets.ContainsKey(objTrack.m_Offset) Then objOffsets.Add(objTrack.m_Offset, objTrack)
+            Next
         End If
-        objTracks.Close()
+        For Each lOffset As Long In objOffsets.Keys
+            Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
+            objItem.SetItem(1, 1, lOffset)
+            RoundedListview1.AddItem(objItem)
+        Next
     End Sub
 
     ''' <summary>

@@ -15,7 +15,7 @@ Partial Public Class cTCPClient2
     ' The separators, framing and encoding are Public for the other end of the wire (a service's stand-in).
     Public Const FIELD_SEPARATOR As Char = ChrW(30)
     Private Const PAIR_SEPARATOR As Char = ChrW(31)
-    Private Const ITEM_SEPARATOR As Char = ChrW(29)
+    Public Const ITEM_SEPARATOR As Char = ChrW(29)
     Private Const CONNECT_SECONDS As Integer = 5
     Private Const JOB_SERVER_PORT As Integer = 16000
 

@@ -265,9 +265,10 @@ Partial Public Class cTCPClient2
         Return cUtilities.StringToLong(Value(arrReply, 1))
     End Function
 
+    ''' <summary>A receipt (its print document in objStream) kept on the master, which is told this terminal (the last value) as the one it came from.</summary>
     Public Function SaveReceipt(ByVal objStream As Stream, ByVal lClerkID As Long, ByVal dtBusinessDate As Date, ByVal lTransactionNo As Long, ByVal lTransactionPos As Long, ByVal eTransactionType As Integer, ByVal lTransactionOffset As Long, ByVal dSaleTotal As Double, ByVal szTrackName As String, ByVal szTransactionGUID As String, ByVal lMainMedia As Long, ByVal dDiscountTotal As Double) As cSaveReceiptResult
         Dim objResult As New cSaveReceiptResult
-        objResult.m_bSent = Done(DoJob("SaveReceipt", lClerkID, dtBusinessDate, lTransactionNo, lTransactionPos, eTransactionType, lTransactionOffset, dSaleTotal, szTrackName, szTransactionGUID, lMainMedia, dDiscountTotal, objStream))
+        objResult.m_bSent = Done(DoJob("SaveReceipt", lClerkID, dtBusinessDate, lTransactionNo, lTransactionPos, eTransactionType, lTransactionOffset, dSaleTotal, szTrackName, szTransactionGUID, lMainMedia, dDiscountTotal, objStream, m_objThisEcr))
         Return objResult
     End Function
 

@@ -315,7 +315,7 @@ Partial Public Class cTCPClient2
     Public Enum eNumTrackResultReturnCodes
         OK = 0
         SUCESS = 0
-        eFound = 4
+        eFound = OK
         eResultAlreadyOpenOnOtherECR = 2
         eResultCantReadFromTrackmasterFile = 3
         eResultGoodResult

@@ -32,8 +32,8 @@ Partial Public Class cTransaction
     End Sub
 
 #Region "What the sale keeps"
-    ' Whether the till works on its own, away from the master terminal.
-    Public Shared Property LocalMode As Boolean
+    ' Whether the sale is kept on this till alone (stored locally), away from the master terminal.
+    Public Property LocalMode As Boolean
 
     Public Property TransactionGUID As String = String.Empty
     Public Property TransNo As Long
@@ -248,10 +248,10 @@ Partial Public Class cTransaction
         If iPrev > 0 Then TransactionPos = iPrev
     End Sub
 
-    ' The bill being worked on is paid: it is marked cashed off and stays current (the payment's
-    ' caller moves to the next bill where one is still open).
+    ' The bill being worked on is paid: its sale's close time is now (what the partner completions after it send); the
+    ' bill still counts among the open bills until EndTransaction cashes it off, as the payment's caller asks between the two.
     Public Sub EndSubTransaction()
-        Transaction.CashedOff = True
+        DateCashedOffSale = Date.Now
     End Sub
 #End Region
 

@@ -188,7 +188,7 @@ Partial Public Class cTransaction
         DateCashedOffSale = Date.Now
         If objClerk IsNot Nothing Then LastStoredClerk = objClerk.ClerkID
         If bSplitTrans AndAlso OpenTransactionCount > 1 Then
-            EndSubTransaction()
+            Transaction.CashedOff = True
         Else
             Transaction.CashedOff = True
             SaleCashedOff = True

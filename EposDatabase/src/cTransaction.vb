@@ -573,8 +573,8 @@ Public Class cTransaction
         Unknown = eNone
         _NoSale = 35
         _TableNo = 37
-        AccountTabs = 7
-        AddTransaction
+        AccountTabs = ekTab
+        AddTransaction = 8
         Any = eNone
         BarT = 10
         Bill
@@ -599,9 +599,9 @@ Public Class cTransaction
         eClerk = 35
         eClerkTrack = 35
         eCustomer = 35
-        eFastTrack = 33
-        eFloatTrack
-        ekSale
+        eFastTrack = ekTab
+        eFloatTrack = ekTab
+        ekSale = 35
         ekTab
         ekTable
         eKVNetwork
@@ -619,8 +619,8 @@ Public Class cTransaction
         eRestaurant
         eRetail
         eSale = ekSale
-        eSaleTrack = 53
-        eStaffClerk
+        eSaleTrack = ekSale
+        eStaffClerk = 54
         eta_GlobalTable
         eta_LocalTable
         eta_NamedTab
@@ -644,8 +644,8 @@ Public Class cTransaction
         eTransactionHistorySeatingArea = 75
         eTTOpenTable = ekTable
         eTTRunningTotal = 77
-        eWaiterTrack
-        eWebTrack
+        eWaiterTrack = ekTable
+        eWebTrack = 79
         InternalCleckTrack
         Locator
         NormalSale = ekSale
@@ -662,7 +662,7 @@ Public Class cTransaction
         Tab = ekTab
         Table = ekTable
         TableTrack = ekTable
-        Tabs = ekTab
+        Tabs = ekTable
         TabTrack = ekTab
         Till = 98
         TRACK_TYPE_CLERK = ekSale

@@ -2,9 +2,9 @@
 ' TCP 16000 for the jobs other terminals (and the till itself) send through EposComms.cTCPClient2. It is
 ' not that service rebuilt: it answers only the jobs the till's own code sends for end of day, end of
 ' session, cash declarations, open tracks, a table's open, store, pay off, bill and bill number on the
-' master, the table and tab keys' jobs on the master's tracks, time and attendance and programs, from the
-' till's database beside it (its TrackingMaster rows and track files) and from what it has been told since
-' it started; any other job gets the format's error answer.
+' master, the table and tab keys' jobs on the master's tracks, receipts, codes, reservations, time and attendance
+' and programs, from the till's database beside it (its TrackingMaster rows and track files) and from what
+' it has been told since it started; any other job gets the format's error answer.
 
 ''' <summary>
 ''' The comms service of one till folder: CommsService.exe TillFolder [Address [Port]] (every address and
@@ -18,6 +18,8 @@ Public Module CommsService
     Private ReadOnly m_objLock As New Object
     ''' <summary>The clockings it was told of, oldest first (a clerk's last one is the clerk's state).</summary>
     Private ReadOnly m_arrClockings As New List(Of cTimeAttendanceRec)
+    ''' <summary>The random codes handed out of each kind since it started (or since the kind's reset).</summary>
+    Private ReadOnly m_colRandomCodes As New Dictionary(Of String, List(Of Integer))
     Private m_szAppPath As String = String.Empty
 
     Public Sub Main(ByVal arrArgs() As String)
@@ -143,6 +145,32 @@ Public Module CommsService
                 Return ResetTrackLocks(arrJob(2), arrJob(4) = "1")
             Case "MakeTrackNextTableOrTab"
                 Return MakeTrackNextTableOrTab(CLng(arrJob(1)), CInt(arrJob(2)), CType(CInt(arrJob(6)), cTransaction.eTrackType), arrJob(7))
+            Case "GetTrackForUpdate"
+                Return GetTrackForUpdate(arrJob(1))
+            Case "StoreTrackAfterUpdate"
+                Return StoreTrackAfterUpdate(CLng(arrJob(2)), SentTrack(arrJob(4)))
+            Case "UpdateTrackInfo"
+                Return StoreTrack(CLng(arrJob(1)), CInt(arrJob(2)), False, SentTrack(arrJob(7)), If(arrJob(6) = "1", 0, -1))
+            Case "GetTrackListFromTrackCard"
+                Return TracksFromTrackCard(arrJob(1), arrJob(2) = "1", arrJob(3) = "1")
+            Case "AnySuspendedTracks"
+                Return AnySuspendedTracks(CLng(arrJob(1)), CLng(arrJob(2)), arrJob(3), arrJob(4) = "1", arrJob(5) = "1")
+            Case "EditTrackMasterField"
+                Return EditTrackMasterField(arrJob(1), arrJob(2), arrJob(3))
+            Case "SaveReceipt"
+                Return SaveReceipt(arrJob)
+            Case "GetRandomCodes"
+                Return RandomCodes(CInt(arrJob(1)), CInt(arrJob(2)), CInt(arrJob(3)), arrJob(4))
+            Case "ResetRandomCodes"
+                SyncLock m_objLock
+                    m_colRandomCodes.Remove(arrJob(1))
+                End SyncLock
+                Console.WriteLine("Random codes " & arrJob(1) & " reset")
+                Return Done()
+            Case "GetReservationList"
+                Return ReservationList(CLng(arrJob(1)), CType(CInt(arrJob(2)), cReservationRec.eStatus))
+            Case "UpdateReservationByID"
+                Return UpdateReservation(cTCPClient2.DecodeRecord(arrJob(1), New cReservationRec), arrJob(2) = "1")
             Case Else
                 Return Failed("Job " & arrJob(0) & " Not Supported")
         End Select
@@ -308,9 +336,11 @@ Public Module CommsService
     ''' <summary>
     ''' A terminal stores a track (its sale, objTrans) on this master, as the till stores one of its
     ''' own: the file is kept and its row (a new one when it has none) holds the sale's kind and number
-    ''' (a released bill's number as a fast track), bill, totals and clerks, open on no terminal.
+    ''' (a released bill's number as a fast track), bill, totals, bill print time and clerks, open on the
+    ''' terminal iOnEcr (0 none; -1 leaves it as it is: a track's info updated, its lock kept).
     ''' </summary>
-    Private Function StoreTrack(ByVal lClerkID As Long, ByVal iLocation As Integer, ByVal bBillRelease As Boolean, ByVal objTrans As cTransaction) As String()
+    Private Function StoreTrack(ByVal lClerkID As Long, ByVal iLocation As Integer, ByVal bBillRelease As Boolean, ByVal objTrans As cTransaction,
+                                Optional ByVal iOnEcr As Integer = 0) As String()
         Dim szError As String = String.Empty
         SyncLock m_objLock
             Dim objTracks As New cTrackingMaster
@@ -325,12 +355,13 @@ Public Module CommsService
             objTracks.SetFields("TrackType", If(bBillRelease, cTransaction.eTrackType.eFastTrack, objTrans.TrackType))
             objTracks.SetFields("Offset", If(bBillRelease, objTrans.BillNo, objTrans.Offset))
             objTracks.SetFields("BillNo", objTrans.BillNo)
-            objTracks.SetFields("OnEcr", 0)
+            If iOnEcr > -1 Then objTracks.SetFields("OnEcr", iOnEcr)
             objTracks.SetFields("Location", iLocation)
             objTracks.SetFields("TimeLastStored", Date.Now)
             objTracks.SetFields("ClerkLastUsed", lClerkID)
             objTracks.SetFields("LockedToClerk", objTrans.LockedToClerk)
             objTracks.SetFields("ClerkForNextPickup", objTrans.ClerkForNextPickup)
+            objTracks.SetFields("TimeBillPrinted", objTrans.BillPrintTime)
             objTracks.SetFields("Covers", objTrans.Covers(True))
             objTracks.SetFields("SubTotal", objTrans.TotalToPay(True))
             objTracks.SetFields("ItemCount", objTrans.PluCount(True, True))
@@ -363,17 +394,23 @@ Public Module CommsService
     End Function
 
     ''' <summary>
-    ''' A terminal paid one bill (iTransPos) of a split track that this master holds: the track stays
-    ''' open with its other bills and its row stays as it is, as a till keeps a split track it holds itself.
+    ''' A terminal paid one bill (iTransPos) of a split track that this master holds: the track stays open with its
+    ''' other bills, as a till keeps a split track it holds itself, and its row's total to pay loses the bill paid.
     ''' </summary>
     Private Function SubTrackFinalized(ByVal szTrackGUID As String, ByVal iTransPos As Integer, ByVal dSaleTotal As Double) As String()
-        Dim objTracks As New cTrackingMaster
-        Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(False, szTrackGUID, False, False)
-        Dim szDesc As String = szTrackGUID
-        If objFind.m_bFound Then szDesc = cTransaction.TrackTypeDescription(CType(objTracks.IntValue("TrackType"), cTransaction.eTrackType), objTracks.LongValue("Offset"))
-        objTracks.Close()
-        If Not objFind.m_bFound Then Return Failed(("Track " & szTrackGUID & " Not Found " & objFind.m_szError).Trim())
-        Console.WriteLine(szDesc & " bill " & iTransPos & " paid, " & dSaleTotal.ToString("0.00"))
+        Dim dLeft As Double
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, szTrackGUID, False, False)
+            If Not objFind.m_bFound Then Return Failed(("Track " & szTrackGUID & " Not Found " & objFind.m_szError).Trim())
+            dLeft = Math.Round(objTracks.DoubleValue("SubTotal") - dSaleTotal, 2)
+            objTracks.Edit()
+            objTracks.SetFields("SubTotal", dLeft)
+            Dim bOK As Boolean = objTracks.Update()
+            objTracks.Close()
+            If Not bOK Then Return Failed("Cannot Update Track " & szTrackGUID & " " & objTracks.GetLastError.Description)
+        End SyncLock
+        Console.WriteLine("Track " & szTrackGUID & " bill " & iTransPos & " paid, " & dSaleTotal.ToString("0.00") & ", " & dLeft.ToString("0.00") & " left")
         Return Done(CStr(CInt(cTCPClient2.cStoreTrackResult.eNumErrorCodes.eErrorNone)))
     End Function
 
@@ -410,11 +447,225 @@ Public Module CommsService
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' A track this master holds, fetched to be changed where it is (a table's name set on the plan), as the till
+    ''' fetches one it holds: a track a payment device holds is refused (FAIL), one whose file can't be read answers
+    ''' UNKNOWN. The answer: its code, the result's fields and the sale.
+    ''' </summary>
+    Private Function GetTrackForUpdate(ByVal szTrackGUID As String) As String()
+        Dim objResult As New cTCPClient2.TrackResult
+        objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.OK
+        objResult.szFileName = szTrackGUID
+        objResult.szError = String.Empty
+        Dim szFile As String = New cTrackMasterRec With {.m_szFileName = szTrackGUID}.GetTrackPath(m_szAppPath)
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(False, szTrackGUID, False, False)
+            If objFind.m_bFound Then
+                objResult.lItemsOnTrack = objTracks.LongValue("ItemCount")
+                objResult.EFTLockedOnECR = objTracks.IntValue("EFTLockedByECR")
+            End If
+            objTracks.Close()
+            If Not objFind.m_bFound Then
+                objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.FAIL
+                objResult.szError = ("Track " & szTrackGUID & " Not Found " & objFind.m_szError).Trim()
+            ElseIf objResult.EFTLockedOnECR > 0 Then
+                objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.FAIL
+                objResult.szError = "Track Is EFT Locked On Terminal " & objResult.EFTLockedOnECR
+            ElseIf cTransaction.Deserialize(szFile, False, objResult.szError) Is Nothing Then
+                objResult.eReturn = cTCPClient2.eNumTrackResultReturnCodes.UNKNOWN
+            End If
+        End SyncLock
+        If objResult.eReturn <> cTCPClient2.eNumTrackResultReturnCodes.OK Then
+            Console.WriteLine("Track " & szTrackGUID & " for update: " & objResult.szError)
+            Return Done(CStr(CInt(objResult.eReturn)), cTCPClient2.Encode(objResult))
+        End If
+        Return Done(CStr(CInt(objResult.eReturn)), cTCPClient2.Encode(objResult), cTCPClient2.Encode(File.ReadAllBytes(szFile)))
+    End Function
+
+    ''' <summary>A track fetched for update is stored back where the master holds it, as StoreTrack stores one; one it does not hold is refused.</summary>
+    Private Function StoreTrackAfterUpdate(ByVal lClerkID As Long, ByVal objTrans As cTransaction) As String()
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(False, objTrans.TransactionGUID, False, False)
+            objTracks.Close()
+            If Not objFind.m_bFound Then Return Failed(("Track " & objTrans.TransactionGUID & " Not Found " & objFind.m_szError).Trim())
+            Return StoreTrack(lClerkID, objTrans.Location, False, objTrans)
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' The master's live tracks (of training and engineer as asked) whose sale holds an uncorrected line of the track
+    ''' card (a generic discount line whose other description is the card number), as the till finds those it holds.
+    ''' </summary>
+    Private Function TracksFromTrackCard(ByVal szCardNo As String, ByVal bTraining As Boolean, ByVal bEngineer As Boolean) As String()
+        Dim arrTracks As New List(Of cTrackMasterRec)
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            If objTracks.FindAllTracks(False, False, False) Then
+                Do While Not objTracks.EOF
+                    Dim objRec As New cTrackMasterRec
+                    objRec.InitFromDatabase(objTracks)
+                    Dim objTrans As cTransaction = Nothing
+                    If objRec.m_bEngineer = bEngineer AndAlso objRec.m_bTraining = bTraining Then objTrans = cTransaction.Deserialize(objRec.GetTrackPath(m_szAppPath))
+                    If objTrans IsNot Nothing Then
+                        For Each objLine As cTransItem In objTrans.GetLineItems(cTransItem.eLineTypes.eGenericDiscountValue, 0)
+                            If Not objLine.ErrorCorrected AndAlso objLine.AltDescription = szCardNo Then arrTracks.Add(objRec)
+                        Next
+                    End If
+                    objTracks.MoveNext()
+                Loop
+            End If
+            objTracks.Close()
+        End SyncLock
+        Return Done(cTCPClient2.Encode(arrTracks))
+    End Function
+
+    ''' <summary>
+    ''' Whether the clerk has a suspended sale on this master other than the one named, as the till looks in the tracks
+    ''' it holds (of the location when training tracks are kept apart): "1" when there is one.
+    ''' </summary>
+    Private Function AnySuspendedTracks(ByVal lLocation As Long, ByVal lClerkID As Long, ByVal szCurrentTrackGUID As String, ByVal bTraining As Boolean, ByVal bKeepSeparateTrainingTracks As Boolean) As String()
+        Dim bHaveSales As Boolean = False
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            If objTracks.FindTrack(False, lLocation, cTransaction.eTrackType.eCashSale, lClerkID, -1, False, True, bTraining, bKeepSeparateTrainingTracks, True).m_bFound Then
+                bHaveSales = objTracks.StringValue("TrackFileName") <> szCurrentTrackGUID
+            End If
+            objTracks.Close()
+        End SyncLock
+        Return Done(If(bHaveSales, "1", "0"))
+    End Function
+
+    ''' <summary>
+    ''' A field of a track's row set (a payment device's lock, EFTLockedByECR, reset), as the till sets it on a track it
+    ''' holds: the lock goes into its sale too.
+    ''' </summary>
+    Private Function EditTrackMasterField(ByVal szTrackGUID As String, ByVal szField As String, ByVal szValue As String) As String()
+        SyncLock m_objLock
+            Dim objTracks As New cTrackingMaster
+            Dim objFind As cTrackingMaster.cFindTrackResult = objTracks.FindTrack(True, szTrackGUID, False, False)
+            If Not objFind.m_bFound Then Return Failed(("Track " & szTrackGUID & " Not Found " & objFind.m_szError).Trim())
+            objTracks.Edit()
+            objTracks.SetFields(szField, szValue)
+            Dim bOK As Boolean = objTracks.Update()
+            objTracks.Close()
+            If Not bOK Then Return Failed("Cannot Set " & szField & " " & objTracks.GetLastError.Description)
+            Dim szFile As String = New cTrackMasterRec With {.m_szFileName = szTrackGUID}.GetTrackPath(m_szAppPath)
+            Dim objTrans As cTransaction = cTransaction.Deserialize(szFile)
+            If szField = "EFTLockedByECR" AndAlso objTrans IsNot Nothing Then
+                objTrans.EFTLockECR = CInt(Val(szValue))
+                objTrans.Serialize(szFile)
+            End If
+        End SyncLock
+        Console.WriteLine("Track " & szTrackGUID & " " & szField & " = " & szValue)
+        Return Done()
+    End Function
+
     ''' <summary>The master's next number of a counter (a bill's number), as a till with no master numbers its own.</summary>
     Private Function NextOrderNo(ByVal eType As cControl.ControlTypes, ByVal lMaxNo As Long) As String()
         Dim lNo As Long = New cTCPSession(m_szAppPath, Nothing, False, False, Nothing).NextOrderNo(eType, False, lMaxNo)
         Console.WriteLine("Next " & eType.ToString & " " & lNo)
         Return Done(CStr(lNo))
+    End Function
+
+#End Region
+
+#Region "Receipts, codes and reservations"
+
+    ''' <summary>
+    ''' A receipt a till sent (its print document, the last value but one; the till last): kept in the folder's
+    ''' ReceiptHistory under its business date, as GetReceipt fetches one, with its ReceiptHistory row (its sale and
+    ''' bill, when, where, by whom, track and media), as a till keeps a row for each bill it is paid.
+    ''' </summary>
+    Private Function SaveReceipt(ByVal arrJob() As String) As String()
+        Dim dtSaleDate As Date = ReadDate(arrJob(2)).Date.Add(Date.Now.TimeOfDay)
+        Dim szFileName As String = arrJob(9) & "_" & arrJob(3) & "_" & arrJob(4)
+        Dim szFile As String = Path.Combine(m_szAppPath & "ReceiptHistory", cUtilities.MakeDateString(dtSaleDate), szFileName & ".txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(szFile))
+        File.WriteAllBytes(szFile, Convert.FromBase64String(arrJob(12)))
+        Dim objHistory As New cReceiptHistory
+        SyncLock m_objLock
+            objHistory.AddNew()
+            objHistory.SetFields("TransGUID", arrJob(9))
+            objHistory.SetFields("TransPos", CLng(arrJob(4)))
+            objHistory.SetFields("FileName", szFileName)
+            objHistory.SetFields("SaleDate", dtSaleDate)
+            objHistory.SetFields("TerminalNo", CInt(arrJob(13)))
+            objHistory.SetFields("ClerkNo", CLng(arrJob(1)))
+            objHistory.SetFields("TrackType", CInt(arrJob(5)))
+            objHistory.SetFields("TrackOffset", CLng(arrJob(6)))
+            objHistory.SetFields("MediaNo", CLng(arrJob(10)))
+            objHistory.SetFields("Adjusted", Val(arrJob(11)) <> 0)
+            objHistory.SetFields("PrintCount", 0)
+            Dim bOK As Boolean = objHistory.Update()
+            objHistory.Close()
+            If Not bOK Then Return Failed("Cannot Save Receipt " & szFileName & " " & objHistory.GetLastError.Description)
+        End SyncLock
+        Console.WriteLine("Receipt " & szFileName & " from terminal " & arrJob(13) & " kept, " & Val(arrJob(7)).ToString("0.00"))
+        Return Done()
+    End Function
+
+    ''' <summary>
+    ''' iCount codes of a kind from iMin to iMax that the master has not handed out since the kind's reset (each code
+    ''' once, so two tills never give the same), in the format's item list.
+    ''' </summary>
+    Private Function RandomCodes(ByVal iCount As Integer, ByVal iMin As Integer, ByVal iMax As Integer, ByVal szType As String) As String()
+        Dim arrCodes As New List(Of String)
+        Dim objRandom As New Random
+        SyncLock m_objLock
+            If Not m_colRandomCodes.ContainsKey(szType) Then m_colRandomCodes.Add(szType, New List(Of Integer))
+            Dim arrGiven As List(Of Integer) = m_colRandomCodes(szType)
+            Do While arrCodes.Count < iCount
+                If arrGiven.Count > iMax - iMin Then Return Failed("No " & szType & " Codes Left")
+                Dim iCode As Integer = objRandom.Next(iMin, iMax + 1)
+                If Not arrGiven.Contains(iCode) Then
+                    arrGiven.Add(iCode)
+                    arrCodes.Add(CStr(iCode))
+                End If
+            Loop
+        End SyncLock
+        Return Done(String.Join(cTCPClient2.ITEM_SEPARATOR, arrCodes))
+    End Function
+
+    ''' <summary>The reservations of a table in a state, as the till reads those it keeps itself.</summary>
+    Private Function ReservationList(ByVal lTableNo As Long, ByVal eStatus As cReservationRec.eStatus) As String()
+        Dim arrReservations As New List(Of cReservationRec)
+        SyncLock m_objLock
+            Dim objReservation As New cReservation
+            If objReservation.FindReservation(lTableNo, eStatus, True) Then
+                Do While Not objReservation.EOF
+                    Dim objRec As New cReservationRec
+                    objRec.InitFromDatabase(objReservation)
+                    arrReservations.Add(objRec)
+                    objReservation.MoveNext()
+                Loop
+            End If
+            objReservation.Close()
+        End SyncLock
+        Return Done(cTCPClient2.Encode(arrReservations))
+    End Function
+
+    ''' <summary>A reservation saved (by its number; a new one when none has it) or deleted, as the till saves one it keeps itself.</summary>
+    Private Function UpdateReservation(ByVal objRec As cReservationRec, ByVal bDelete As Boolean) As String()
+        Dim bOK As Boolean
+        SyncLock m_objLock
+            Dim objReservation As New cReservation
+            If bDelete Then
+                bOK = objReservation.Open("DELETE FROM Reservations WHERE ID = @p0", False, objRec.m_lDataBaseID)
+            Else
+                If objReservation.FindByID(objRec.m_lDataBaseID, False) Then objReservation.Edit() Else objReservation.AddNew()
+                objReservation.SetFields("Status", objRec.m_Status)
+                objReservation.SetFields("CustomerName", objRec.m_szCustomerName)
+                objReservation.SetFields("TableNo", objRec.m_TableNo)
+                objReservation.SetFields("Covers", objRec.m_lCovers)
+                bOK = objReservation.Update()
+            End If
+            objReservation.Close()
+            If Not bOK Then Return Failed("Cannot Save Reservation " & objReservation.GetLastError.Description)
+        End SyncLock
+        Console.WriteLine("Table " & objRec.m_TableNo & " reservation " & If(bDelete, "deleted", "saved"))
+        Return Done()
     End Function
 
 #End Region

@@ -119,6 +119,74 @@ Friend Module Day
                      End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Splits the table on screen (Coffee and Tea) into two bills with Split Bill: the table's lines stay on their bill beside a new,
+    ''' empty one, Tea goes over to it (all chosen, Coffee taken off) and is finalised, to be paid first.
+    ''' </summary>
+    Friend Sub SplitTeaOff(ByVal objTill As TillFixture)
+        Assert.False(Press(objTill, "FunctionBar", "Split Bill", 3000))
+        Answer(objTill, "2", "Enter")
+        Dim szFull As String = If(CType(WaitFor(objTill, "Journal1"), CustomJournal).ItemCount > 0, "Journal1", "Journal0")
+        Dim szNew As String = If(szFull = "Journal1", "Journal0", "Journal1")
+        JournalKey(objTill, szFull, "Select All")
+        TouchLine(objTill, 0, szFull)
+        TouchLine(objTill, 9, szNew)
+        JournalKey(objTill, szNew, "Finalise")
+        Assert.StartsWith("Tea 1.80", Journal(objTill))
+    End Sub
+
+    ''' <summary>A control of the till once it shows (up to 30 seconds).</summary>
+    Private Function WaitFor(ByVal objTill As TillFixture, ByVal szName As String) As Control
+        For iTry As Integer = 1 To 150
+            If objTill.Ctl(szName) IsNot Nothing Then Exit For
+            Thread.Sleep(200)
+        Next
+        Return objTill.Ctl(szName)
+    End Function
+
+    ''' <summary>Presses a key under a journal (a split bill's Finalise, Select All ...) as a click on it does.</summary>
+    Private Sub JournalKey(ByVal objTill As TillFixture, ByVal szJournal As String, ByVal szKey As String)
+        Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
+        Dim objJournal As CustomJournal = CType(objTill.Ctl(szJournal), CustomJournal)
+        objTill.OnUi(Sub()
+                         Dim objRect As Rectangle = CType(GetType(CustomJournal).GetMethod("FooterKeyRects", NONPUBLIC).Invoke(objJournal, Nothing), IEnumerable).Cast(Of KeyValuePair(Of Object, Rectangle)) _
+                             .First(Function(p) Not TypeOf p.Key Is String AndAlso CStr(p.Key.m_szText) = szKey).Value
+                         GetType(CustomJournal).GetMethod("OnMouseClick", NONPUBLIC).Invoke(objJournal, {New MouseEventArgs(MouseButtons.Left, 1, objRect.Left + 2, objRect.Top + 2, 0)})
+                     End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The table plan's key pressed with a plan (level 1, the one the key shows) holding table lTableNo, and the table picked on it once
+    ''' the plan shows its track, as a touch picks it; the floor plan level the key keeps on the terminal, for ClosePlan to give back.
+    ''' </summary>
+    Friend Function ShowPlan(ByVal objTill As TillFixture, ByVal lTableNo As Long) As Integer
+        Dim iLevel As Integer = gblOptions.cThisECR.DefaultFloorPlanLevel
+        Assert.True(New cRecordset().Open("INSERT INTO TablePlanHead (LevelNo, Description, ScreenHeight, ScreenWidth) VALUES (1, 'Floor', 600, 800); " &
+                                          "INSERT INTO TablePlanDet (LevelNo, TableNo, Description, xPos, yPos, Width, Height, SeatsAccross, SeatsDown) VALUES (1, @p0, 'T', 50, 50, 100, 100, 1, 1)", False, lTableNo))
+        gblOptions.cThisECR.DefaultFloorPlanLevel = 0
+        objTill.Press(objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = objTill.AddFunction(cFunctions.FunctionKey.eTablePlan)})
+        Dim objPlan As TablePlan = CType(objTill.Ctl("TablePlan1"), TablePlan)
+        For iTry As Integer = 1 To 100
+            Dim bShown As Boolean = False
+            objTill.OnUi(Sub()
+                             Dim objTable As TablePlanDetRec = objPlan.Table(1, lTableNo, 0)
+                             bShown = objTable IsNot Nothing AndAlso objTable.StatusInfo.Cast(Of cTablePlanStatusInfo).Any(Function(o) o.FileName.Length > 0)
+                             If bShown Then objPlan.SelectedTableNo(lTableNo)
+                         End Sub)
+            If bShown Then Exit For
+            Thread.Sleep(200)
+        Next
+        Assert.NotNull(objPlan.SelectedTable)
+        Return iLevel
+    End Function
+
+    ''' <summary>The plan taken away, the sales screen back, and the terminal's floor plan level given back.</summary>
+    Friend Sub ClosePlan(ByVal objTill As TillFixture, ByVal iLevel As Integer)
+        Assert.True(New cRecordset().Execute("DELETE FROM TablePlanDet WHERE LevelNo = 1; DELETE FROM TablePlanHead WHERE LevelNo = 1"))
+        gblOptions.cThisECR.DefaultFloorPlanLevel = iLevel
+        SalesScreen(objTill)
+    End Sub
+
     ''' <summary>Tenders szPence of cash on the payment screen's subtotal; the sale is paid and stored.</summary>
     Friend Sub PayCash(ByVal objTill As TillFixture, ByVal szPence As String)
         Press(objTill, "FunctionBar", "Payment Screen")

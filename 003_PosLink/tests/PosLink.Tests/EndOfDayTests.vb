@@ -7,7 +7,6 @@ Public Class EndOfDayTests
     Private ReadOnly m_objTill As TillFixture
     ' The master's service, and the settings StartMaster gives back.
     Private m_objMaster As Net.Sockets.TcpListener
-    Private m_bLocalMode As Boolean
     Private m_bFloat As Boolean
 
     Public Sub New(ByVal objTill As TillFixture)
@@ -201,30 +200,26 @@ Public Class EndOfDayTests
     End Function
 
     ''' <summary>
-    ''' The master (terminal 99) as the service beside this till, on its database; table tracking floats through it, with
-    ''' the master on line (not local mode, as a track a test before kept locally can leave it). StopMaster gives back
-    ''' every shared setting this changes.
+    ''' The master (terminal 99) as the service beside this till, on its database; table tracking floats through it.
+    ''' StopMaster gives back every shared setting this changes.
     ''' </summary>
     Private Sub StartMaster()
         m_objMaster = StartService(99, True)
-        m_bLocalMode = cTransaction.LocalMode
         m_bFloat = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.kFTSTableEnable)
-        cTransaction.LocalMode = False
         gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
         cTracking.m_objMasterTerminal = Nothing
     End Sub
 
-    ''' <summary>The table on screen is stored, the settings StartMaster changed go back, the master stops, and table 8's tracks go.</summary>
+    ''' <summary>The table on screen is stored, the settings StartMaster changed go back, the master stops, and table 8's and the master's tracks go.</summary>
     Private Sub StopMaster()
         ' The table on screen (an empty table 8, or where a failure left one) is stored on the master.
         If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.TrackType = cTransaction.eTrackType.ekTable Then Day.Press(m_objTill, "FunctionBar", "Store")
         gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, m_bFloat)
-        cTransaction.LocalMode = m_bLocalMode
         ' The master leaves the terminal file before the till looks for it again.
         StopService(m_objMaster, 99)
         cTracking.m_objMasterTerminal = Nothing
         Dim objTracks As New cTrackingMaster
-        objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1", True, 8, CInt(cTransaction.eTrackType.ekTable))
+        objTracks.Open("SELECT * FROM TrackingMaster WHERE (Offset=@p0 AND TrackType=@p1) OR LocalTrack=0", True, 8, CInt(cTransaction.eTrackType.ekTable))
         Dim arrTracks As New List(Of String)
         Do While Not objTracks.EOF
             arrTracks.Add(objTracks.StringValue("TrackFileName"))
@@ -265,6 +260,127 @@ Public Class EndOfDayTests
             Assert.False(File.Exists(m_objTill.AppPath & "TRACKS" & Path.DirectorySeparatorChar & szFileName & ".Bin"))
         Finally
             objTracks.Close()
+            StopMaster()
+        End Try
+    End Sub
+
+    ''' <summary>Print Bill on the plan, the master's table 8 picked: the bill prints and the master holds the table, open on no till, with its print time.</summary>
+    <Fact>
+    Public Sub PrintBillOnThePlanFreesTheMastersTable()
+        StartMaster()
+        Day.Printer()
+        Try
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Store")
+            Dim iLevel As Integer = Day.ShowPlan(m_objTill, 8)
+            Try
+                m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePrintBill)})
+            Finally
+                Day.ClosePlan(m_objTill, iLevel)
+            End Try
+            Dim objTracks As New cTrackingMaster
+            Assert.True(objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1 AND LocalTrack=0", True, 8, CInt(cTransaction.eTrackType.ekTable)))
+            Assert.Equal(0, objTracks.IntValue("OnEcr"))
+            Assert.Equal(Date.Today, objTracks.DateValue("TimeBillPrinted").Date)
+            objTracks.Close()
+        Finally
+            StopMaster()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Store To Next Table (table kind) on a clerk's sale the master holds (the till's sales float through it, and table mode needs
+    ''' it): the sale is stored on the master as its next table.
+    ''' </summary>
+    <Fact>
+    Public Sub StoreToNextTableStoresTheSaleOnTheMaster()
+        StartMaster()
+        Dim bSaleFloat As Boolean = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.kFTSEnable)
+        Dim bNeedMaster As Boolean = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.eNeedLocationMasterToEnterTableMode)
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSEnable, True)
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.eNeedLocationMasterToEnterTableMode, True)
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eNextTable)
+        Dim objFunctions As New cFunctions
+        objFunctions.Open("SELECT * FROM Functions WHERE FunctionNo=@p0", False, lFunction)
+        objFunctions.Edit()
+        objFunctions.SetFields("DropDownValue1", CInt(cTransaction.eTrackType.ekTable))
+        Assert.True(objFunctions.Update())
+        objFunctions.Close()
+        objFunctions.RemoveCacheRec(Nothing)
+        Try
+            ' Table 8 stored: the clerk's next sale comes from the master.
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Store")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction})
+            ' The sale is the master's next table (stored there; the till takes its own copy away, here the one row both share), not a
+            ' table of this till's own numbering, which would be kept here in local mode.
+            Assert.Equal(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+            Assert.True(gblOptions.objCurrentTransaction.Offset > 8)
+            Assert.False(gblOptions.objCurrentTransaction.LocalMode)
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            ' The clerk's sale is stored on the master at sign-off; with the master's tracks gone, sign-on gives the clerk a sale of this till's own.
+            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSEnable, bSaleFloat)
+            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.eNeedLocationMasterToEnterTableMode, bNeedMaster)
+            Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+            StopMaster()
+            Day.SignedOn(m_objTill)
+        End Try
+    End Sub
+
+    ''' <summary>Table 8, the master's, split in two and its first bill (Tea) paid: the master holds the second bill (Coffee); paying it pays the table off.</summary>
+    <Fact>
+    Public Sub SplitTablesFirstBillLeavesTheMasterHoldingTheSecond()
+        StartMaster()
+        Dim objTracks As New cTrackingMaster
+        Try
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Store")
+            Day.Keypad(m_objTill, "8")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.SplitTeaOff(m_objTill)
+            Day.Keypad(m_objTill, "200")
+            Day.Press(m_objTill, "FunctionBar", "Cash")
+            Assert.True(objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1 AND LocalTrack=0", True, 8, CInt(cTransaction.eTrackType.ekTable)))
+            Assert.Equal(2.5, objTracks.DoubleValue("SubTotal"))
+            Dim szTrack As String = objTracks.StringValue("TrackFileName")
+            objTracks.Close()
+            Day.Keypad(m_objTill, "300")
+            Day.Press(m_objTill, "FunctionBar", "Cash")
+            Assert.False(objTracks.FindTrack(False, szTrack, True, False).m_bFound)
+        Finally
+            objTracks.Close()
+            StopMaster()
+        End Try
+    End Sub
+
+    ''' <summary>A sale paid on this till: its receipt reaches the master (sent by the posting thread), which keeps it in its receipt history.</summary>
+    <Fact>
+    Public Sub PaidSalesReceiptReachesTheMaster()
+        StartMaster()
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Dim szSale As String = gblOptions.objCurrentTransaction.TransactionGUID
+            Day.PayCash(m_objTill, String.Empty)
+            Dim objHistory As New cReceiptHistory
+            For iTry As Integer = 1 To 150
+                If objHistory.Open("SELECT * FROM ReceiptHistory WHERE TransGUID=@p0 AND FileName<>@p0", True, szSale) AndAlso Not objHistory.EOF Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.False(objHistory.EOF)
+            Assert.Equal(gblOptions.cThisECR.EcrNo, objHistory.IntValue("TerminalNo"))
+            Assert.True(File.Exists(Path.Combine(m_objTill.AppPath & "ReceiptHistory", cUtilities.MakeDateString(objHistory.DateValue("SaleDate")), objHistory.StringValue("FileName") & ".txt")))
+            objHistory.Close()
+        Finally
             StopMaster()
         End Try
     End Sub

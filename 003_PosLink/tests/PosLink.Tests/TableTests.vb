@@ -69,16 +69,7 @@ Public Class TableTests
         Day.Press(m_objTill, "FunctionBar", "Open Table")
         Day.Press(m_objTill, "MainKeyboard", "Coffee")
         Day.Press(m_objTill, "MainKeyboard", "Tea")
-        Assert.False(Day.Press(m_objTill, "FunctionBar", "Split Bill", 3000))
-        Day.Answer(m_objTill, "2", "Enter")
-        ' The table's lines stay on their bill beside a new, empty one: Tea goes over to it (all chosen, Coffee taken off), which is paid first.
-        Dim szFull As String = If(CType(WaitFor("Journal1"), CustomJournal).ItemCount > 0, "Journal1", "Journal0")
-        Dim szNew As String = If(szFull = "Journal1", "Journal0", "Journal1")
-        JournalKey(szFull, "Select All")
-        Day.TouchLine(m_objTill, 0, szFull)
-        Day.TouchLine(m_objTill, 9, szNew)
-        JournalKey(szNew, "Finalise")
-        Assert.StartsWith("Tea 1.80", Day.Journal(m_objTill))
+        Day.SplitTeaOff(m_objTill)
         Day.Keypad(m_objTill, "200")
         Day.Press(m_objTill, "FunctionBar", "Cash")
         Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
@@ -89,24 +80,26 @@ Public Class TableTests
         Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
     End Sub
 
-    ''' <summary>A control of the till once it shows (up to 30 seconds).</summary>
-    Private Function WaitFor(ByVal szName As String) As Control
-        For iTry As Integer = 1 To 150
-            If m_objTill.Ctl(szName) IsNot Nothing Then Exit For
-            Thread.Sleep(200)
-        Next
-        Return m_objTill.Ctl(szName)
-    End Function
-
-    ''' <summary>Presses a key under a journal (a split bill's Finalise, Select All ...) as a click on it does.</summary>
-    Private Sub JournalKey(ByVal szJournal As String, ByVal szKey As String)
-        Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
-        Dim objJournal As CustomJournal = CType(m_objTill.Ctl(szJournal), CustomJournal)
-        m_objTill.OnUi(Sub()
-                           Dim objRect As Rectangle = CType(GetType(CustomJournal).GetMethod("FooterKeyRects", NONPUBLIC).Invoke(objJournal, Nothing), IEnumerable).Cast(Of KeyValuePair(Of Object, Rectangle)) _
-                               .First(Function(p) Not TypeOf p.Key Is String AndAlso CStr(p.Key.m_szText) = szKey).Value
-                           GetType(CustomJournal).GetMethod("OnMouseClick", NONPUBLIC).Invoke(objJournal, {New MouseEventArgs(MouseButtons.Left, 1, objRect.Left + 2, objRect.Top + 2, 0)})
-                       End Sub)
+    ''' <summary>Transaction Name (its name set on the key) on the table plan, table 7 picked: the name goes on table 7's stored track.</summary>
+    <Fact>
+    Public Sub TransactionNameOnThePlanNamesTheTable()
+        Day.Keypad(m_objTill, "7")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Dim iLevel As Integer = Day.ShowPlan(m_objTill, 7)
+        Try
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eTransactionName, "Smith")})
+            Dim objTracks As New cTrackingMaster
+            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1", True, 7, CInt(cTransaction.eTrackType.ekTable))
+            Assert.Equal("Smith", objTracks.StringValue("TrackDesc"))
+            objTracks.Close()
+        Finally
+            Day.ClosePlan(m_objTill, iLevel)
+        End Try
+        Day.Keypad(m_objTill, "7")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.PayCash(m_objTill, String.Empty)
     End Sub
 
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
