@@ -52,8 +52,10 @@ Public Class FlagsControl
         Return m_objDescriptions.Keys.OrderBy(Function(i) i).ToList()
     End Function
 
-    Private Function BoxRect(ByVal iIndex As Integer) As Rectangle
-        Dim iCols As Integer = If(SingleColMode, 1, 2)
+    ''' <summary>Box iIndex of iCount: two columns (one in SingleColMode), more where the rows would pass the bottom.</summary>
+    Private Function BoxRect(ByVal iIndex As Integer, ByVal iCount As Integer) As Rectangle
+        Dim iRows As Integer = Math.Max(1, Me.ClientSize.Height \ ROW_HEIGHT)
+        Dim iCols As Integer = Math.Max(If(SingleColMode, 1, 2), (iCount + iRows - 1) \ iRows)
         Dim iWidth As Integer = Me.ClientSize.Width \ iCols
         Return New Rectangle((iIndex Mod iCols) * iWidth, (iIndex \ iCols) * ROW_HEIGHT, iWidth, ROW_HEIGHT)
     End Function
@@ -62,7 +64,7 @@ Public Class FlagsControl
         MyBase.OnPaint(e)
         Dim arrBits As List(Of Integer) = DescribedBits()
         For iIndex As Integer = 0 To arrBits.Count - 1
-            Dim objRect As Rectangle = BoxRect(iIndex)
+            Dim objRect As Rectangle = BoxRect(iIndex, arrBits.Count)
             ControlPaint.DrawCheckBox(e.Graphics, objRect.X + 2, objRect.Y + 4, 16, 16, If(FlagValue(arrBits(iIndex)), ButtonState.Checked, ButtonState.Normal))
             TextRenderer.DrawText(e.Graphics, m_objDescriptions(arrBits(iIndex)), Me.Font, New Rectangle(objRect.X + 22, objRect.Y, objRect.Width - 22, objRect.Height), Me.ForeColor, TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis)
         Next
@@ -73,7 +75,7 @@ Public Class FlagsControl
         MyBase.OnMouseClick(e)
         Dim arrBits As List(Of Integer) = DescribedBits()
         For iIndex As Integer = 0 To arrBits.Count - 1
-            If BoxRect(iIndex).Contains(e.Location) Then
+            If BoxRect(iIndex, arrBits.Count).Contains(e.Location) Then
                 SetFlagValue(arrBits(iIndex), Not FlagValue(arrBits(iIndex)))
                 Exit For
             End If

@@ -354,8 +354,14 @@ Partial Public Class cECRRec
         End Select
         If objEnum Is Nothing OrElse objFlags Is Nothing Then Return
         objFlags.ClearFlagDescriptions()
-        For Each objValue As Object In [Enum].GetValues(objEnum)
-            objFlags.SetFlagText((CInt(objValue) And 63) + 1, cUsrTxt.Txt([Enum].GetName(objEnum, objValue)))
+        ' A setting under several names shows the first name the enum declares for it.
+        Dim arrNamed(63) As Boolean
+        For Each objField As Reflection.FieldInfo In objEnum.GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+            Dim iBit As Integer = CInt(objField.GetValue(Nothing)) And 63
+            If Not arrNamed(iBit) Then
+                objFlags.SetFlagText(iBit + 1, cUsrTxt.Txt(objField.Name))
+                arrNamed(iBit) = True
+            End If
         Next
     End Sub
 

@@ -137,209 +137,218 @@ Partial Public Class cECRRec
         AllowBarTAccess
         AllowLocatorAccess
         AllowRestAccess
-        BEEP_DISABLED
         BeepDisabled
-        BEEPERDISABLE
-        BeepOnButtonPress
-        BeepsDisabled
-        bitPinFromKB
         ClerkLogonLoadsTablePlan
-        Disable_Beep
-        DisableBackgroundBeeps
-        DISABLEBEEP
-        DisableBeeps
-        DisableButtonBeeps
-        DisableButtonKeyBeep
         DisableClerkLogonLoadsTablePlan
-        DisableEmpBeeps
-        DisableERC
-        DisableErrorBeep
-        DisableKeyBeep
-        DisableKeyClickSounds
-        DisableKeyPadClick
-        DisableRoundedButtonBeep
-        DISBALE_BEEP
-        ebDisableTouchScreenBeeps
-        eBeepDisabled
-        eBeeps
         ebitUseBevelDropShadow
-        eButtonSounds
         eClerkHasEcrBasedDefaultFloorPlan
         ECR_ENT_QTY_PLACES
-        ECRFacingDiffWayToPC
-        eDISABLE_BEEP
-        eDisableAllBeeps
-        eDisableBeep
-        eDisableBeeps
-        eDisableButtonBeep
-        eDisabledBeeps
-        eDisableIRCListBeep
-        eDisableKeyboardBeep
-        eDisableNumPad
-        eDisableOKButtonBeep
-        eEcrDisableBeep_8
         eFCFloatSystem
-        efDisableKeyBeeps
-        eFlags1_DisableBeeps
-        eFlags1_LimitDayEndRoundingToFivePence
-        eFlgNoSound
-        eFTFloatSystem
-        eFTTFloatSystem
-        eKeypadBeepDisabled
-        eKeypadBulk
         eLeaveOpColOnStore
-        eMinBeep
-        EnableAccessibility
-        enableKeyboardSounds
-        EnableKeyPress
-        EnableListSoundFX
         eNeedLocationMasterToEnterFSMode
         eNeedLocationMasterToEnterTableMode
         eNeedLocationMasterWhenGettingAnySuspendedSales
-        eNoKeypadBeep
         ER1_TRACKMASTER_ALEX
         ER1_TRACKMASTER_LOCAL
         ER1_TRACKMASTER_UNPAID
         eShowMouseCursor
-        eSilent
         eTableBillLodge
-        eTableMode
         eTablePlanAsScreenSaver
-        ExcludeKeyBeep
-        fBeepOff
         fBlindCloseMode
         fDfltScanMode
         fDrawerKickBeforeSale
-        fl1ButtonShadesOnColour
-        Flag_NoButtonSounds
-        FloorPlansInClerkSecurity
         fOneTimeCode
         fPmslaGamingMachinePermissible
-        FullKeyboard
-        Graphics
         HideClockKey
         HideExtendedMenuLockTerminal
         HideLockTerminal
         HideTimeSheet
         IsNetworkedTill
-        Item1NoBeep
         kFTSEnable
         kFTSTabEnable
         kFTSTableEnable
-        MasterTerminalForTables
         MasterTerminalForTabs
         MasterTerminalForTakeOuts
-        NO_BEEPS
-        NoBeep
-        NoKeyClickySound
-        NoKeyPress
-        NoReaderBeep
-        NoSound
-        NoSounds
         OrderEntryViaCoversScreen
-        PopupNumericKeyboard
-        PortraitMode
-        PrintReportImmediately
-        SCR_BEEP_DISABLED
         SecClerkChange
         SecTabChange
         SecTableChange
-        ShowFullQwertyKeyboard
-        USE_TOUCH_KEYBOARD
         UseMasterTerminalForFloatTracks
         UseMasterTerminalForSaleTracks
         UseMasterTerminalForTableTracks
         UserDefinedPriceLevels
         UseRestrictedTableSecurity
-        UseTouchScreen
+        ' The names the callers give the terminal's beep-off setting (a control's BeepDisabled, a keypad's bBeepDisabled).
+        BEEP_DISABLED = BeepDisabled
+        BEEPERDISABLE = BeepDisabled
+        BeepOnButtonPress = BeepDisabled
+        BeepsDisabled = BeepDisabled
+        bitPinFromKB = BeepDisabled
+        Disable_Beep = BeepDisabled
+        DisableBackgroundBeeps = BeepDisabled
+        DISABLEBEEP = BeepDisabled
+        DisableBeeps = BeepDisabled
+        DisableButtonBeeps = BeepDisabled
+        DisableButtonKeyBeep = BeepDisabled
+        DisableEmpBeeps = BeepDisabled
+        DisableERC = BeepDisabled
+        DisableErrorBeep = BeepDisabled
+        DisableKeyBeep = BeepDisabled
+        DisableKeyClickSounds = BeepDisabled
+        DisableKeyPadClick = BeepDisabled
+        DisableRoundedButtonBeep = BeepDisabled
+        DISBALE_BEEP = BeepDisabled
+        ebDisableTouchScreenBeeps = BeepDisabled
+        eBeepDisabled = BeepDisabled
+        eBeeps = BeepDisabled
+        eButtonSounds = BeepDisabled
+        ECRFacingDiffWayToPC = BeepDisabled
+        eDISABLE_BEEP = BeepDisabled
+        eDisableAllBeeps = BeepDisabled
+        eDisableBeep = BeepDisabled
+        eDisableBeeps = BeepDisabled
+        eDisableButtonBeep = BeepDisabled
+        eDisabledBeeps = BeepDisabled
+        eDisableIRCListBeep = BeepDisabled
+        eDisableKeyboardBeep = BeepDisabled
+        eDisableOKButtonBeep = BeepDisabled
+        eEcrDisableBeep_8 = BeepDisabled
+        efDisableKeyBeeps = BeepDisabled
+        eFlags1_DisableBeeps = BeepDisabled
+        eFlags1_LimitDayEndRoundingToFivePence = BeepDisabled
+        eFlgNoSound = BeepDisabled
+        eKeypadBeepDisabled = BeepDisabled
+        eKeypadBulk = BeepDisabled
+        eMinBeep = BeepDisabled
+        EnableAccessibility = BeepDisabled
+        EnableKeyPress = BeepDisabled
+        EnableListSoundFX = BeepDisabled
+        eNoKeypadBeep = BeepDisabled
+        eSilent = BeepDisabled
+        ExcludeKeyBeep = BeepDisabled
+        fBeepOff = BeepDisabled
+        fl1ButtonShadesOnColour = BeepDisabled
+        Flag_NoButtonSounds = BeepDisabled
+        Graphics = BeepDisabled
+        Item1NoBeep = BeepDisabled
+        NO_BEEPS = BeepDisabled
+        NoBeep = BeepDisabled
+        NoKeyClickySound = BeepDisabled
+        NoKeyPress = BeepDisabled
+        NoReaderBeep = BeepDisabled
+        NoSound = BeepDisabled
+        NoSounds = BeepDisabled
+        PortraitMode = BeepDisabled
+        SCR_BEEP_DISABLED = BeepDisabled
+        USE_TOUCH_KEYBOARD = BeepDisabled
+        ' The names the callers give the popup keyboard's setting (frmPopupKeyboard's bCapsLock).
+        eDisableNumPad = AllCaps
+        enableKeyboardSounds = AllCaps
+        FullKeyboard = AllCaps
+        PopupNumericKeyboard = AllCaps
+        PrintReportImmediately = AllCaps
+        ShowFullQwertyKeyboard = AllCaps
+        UseTouchScreen = AllCaps
+        ' The terminal's default floor plan before the clerk's.
+        FloorPlansInClerkSecurity = eClerkHasEcrBasedDefaultFloorPlan
+        ' The table plan on clerk logon (the change-flags option eTableMode).
+        eTableMode = ClerkLogonLoadsTablePlan
+        ' Float tracking of tables and of tabs (eTableTrack is ekTable, eTabTrack ekTab).
+        eFTFloatSystem = kFTSTableEnable
+        eFTTFloatSystem = kFTSTabEnable
+        ' Table tracks kept on the master terminal (eOnTable is eTableTrack).
+        MasterTerminalForTables = UseMasterTerminalForTableTracks
     End Enum
 
     Public Enum eFlags2
         allowdevicepwdsecurity
-        AppSpecificTheme
-        BillManagerDisplayClerks
-        BillManagerDisplayTabs
-        BillManagerDsiplayTables
-        BillMgrSeparateTranData
-        BillMgrShowTillBillsAsTables
-        BillMgrShowTillBillsAsTabs
-        bitUseEcrButtonTheme
-        ButtonThemeOverride
-        ConnectionToUpdateServerUsesSSL
-        Disable_Tendering
-        eAllowPerEcrButtonThemes_37
         eBeepOnSwipe
-        eButtonTheme
-        ecr2_UseECRButtonTheme
-        eCustomButtons
         eDisableBioMetricBeep
-        eECR_USE_DEFAULT_THEMES
-        eEftBillMgrOnlyShowBillPrinted
-        eEftBillMgrReceiptsForPoLinkOn
-        eEftBillMgrShowClerksOnStartOptions
-        eEftBillMgrShowTableOptions
-        eEftBillMgrShowTabsOnStartOptions
-        eFlags2getChkDSKLatest
-        eForceButtonTheme
-        eInstallSpecificButtonTheme
-        EntryFormTakesEcrTheme
         eProxyServerTCPTest
         eQCLockPOSOnPrinterError
         eShowComPort
         eTenderingDisabled
         eUseServerInstallLocations
-        fECRLink2ButtonTheme
-        fl2ButtonTheme
         FLAG2_BILLMANAGER_RECEIPT_ALWAYS_ON
         FLAG2_BILLMANAGER_SHOW_CLERKS_IN_ROUNDS
         FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS
         FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS
         FLAG2_ONLY_SHOW_TRACKS_IN_ROUNDS_WITH_BILL_PRINTED
-        ForceButtonThemeFromECR
         fUseFloorGuard
-        fUseThisEcrProgramButtonTheme
-        ieBioMetricsBeepDisable = eDisableBioMetricBeep
-        NoVersionUpdatesCheck = 44
-        OutputThemeForEachECR_UsePrimaryECRTheme
-        OverrideTheme
-        PerEcrButtonTheme
         ShowOffKeyOnFunctionMenu
-        ShowReceiptOffBM
-        ShowWorldPayClerks
-        ShowWorldPayTables
-        ShowWorldPayTabs
-        THEME_OVER
-        ThemeButtons
-        THEMED_BUTTON
-        USE_ECR_BUTTON_THEME
-        USE_OWN_THEME
-        USE_SPECIFIED_THEME
-        USECOMPANYTHEME
         UseECRButtonTheme
-        UseEcrTheme
-        UseECRThemeForWindows
-        UseLocalButtonTheme
-        UseOwnECRColours
-        UseSpecificLayout
-        UseTerminalTheme
-        UseThisEcrButtonTheme
-        VerifoneOnlyShowBillPrinted
-        VerifoneSendClerk
-        VerifoneSendSessionDescriptor
-        VerifoneSendTabs
-        WantECRSpecificColours
-        WantECRTheme
+        ' The names the callers give the use of this terminal's button theme (ThisEcrButtonTheme).
+        AppSpecificTheme = UseECRButtonTheme
+        bitUseEcrButtonTheme = UseECRButtonTheme
+        ButtonThemeOverride = UseECRButtonTheme
+        eAllowPerEcrButtonThemes_37 = UseECRButtonTheme
+        eButtonTheme = UseECRButtonTheme
+        ecr2_UseECRButtonTheme = UseECRButtonTheme
+        eCustomButtons = UseECRButtonTheme
+        eECR_USE_DEFAULT_THEMES = UseECRButtonTheme
+        eForceButtonTheme = UseECRButtonTheme
+        eInstallSpecificButtonTheme = UseECRButtonTheme
+        EntryFormTakesEcrTheme = UseECRButtonTheme
+        fECRLink2ButtonTheme = UseECRButtonTheme
+        fl2ButtonTheme = UseECRButtonTheme
+        ForceButtonThemeFromECR = UseECRButtonTheme
+        fUseThisEcrProgramButtonTheme = UseECRButtonTheme
+        OutputThemeForEachECR_UsePrimaryECRTheme = UseECRButtonTheme
+        OverrideTheme = UseECRButtonTheme
+        PerEcrButtonTheme = UseECRButtonTheme
+        THEME_OVER = UseECRButtonTheme
+        ThemeButtons = UseECRButtonTheme
+        THEMED_BUTTON = UseECRButtonTheme
+        USE_ECR_BUTTON_THEME = UseECRButtonTheme
+        USE_OWN_THEME = UseECRButtonTheme
+        USE_SPECIFIED_THEME = UseECRButtonTheme
+        USECOMPANYTHEME = UseECRButtonTheme
+        UseEcrTheme = UseECRButtonTheme
+        UseECRThemeForWindows = UseECRButtonTheme
+        UseLocalButtonTheme = UseECRButtonTheme
+        UseOwnECRColours = UseECRButtonTheme
+        UseSpecificLayout = UseECRButtonTheme
+        UseTerminalTheme = UseECRButtonTheme
+        UseThisEcrButtonTheme = UseECRButtonTheme
+        WantECRSpecificColours = UseECRButtonTheme
+        WantECRTheme = UseECRButtonTheme
+        ' The update check's setting (cCheckForUpdates' bIgnoreProxySettings).
+        ConnectionToUpdateServerUsesSSL = eUseServerInstallLocations
+        eFlags2getChkDSKLatest = eUseServerInstallLocations
+        NoVersionUpdatesCheck = eUseServerInstallLocations
+        ' Tendering disabled (the change-flags option eTenderingDisabled).
+        Disable_Tendering = eTenderingDisabled
+        ' The bill manager's settings under the names of each card terminal's bill manager.
+        BillManagerDisplayClerks = FLAG2_BILLMANAGER_SHOW_CLERKS_IN_ROUNDS
+        BillMgrSeparateTranData = FLAG2_BILLMANAGER_SHOW_CLERKS_IN_ROUNDS
+        eEftBillMgrShowClerksOnStartOptions = FLAG2_BILLMANAGER_SHOW_CLERKS_IN_ROUNDS
+        ShowWorldPayClerks = FLAG2_BILLMANAGER_SHOW_CLERKS_IN_ROUNDS
+        VerifoneSendClerk = FLAG2_BILLMANAGER_SHOW_CLERKS_IN_ROUNDS
+        BillManagerDsiplayTables = FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS
+        BillMgrShowTillBillsAsTables = FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS
+        eEftBillMgrShowTableOptions = FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS
+        ShowWorldPayTables = FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS
+        VerifoneSendSessionDescriptor = FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS
+        BillManagerDisplayTabs = FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS
+        BillMgrShowTillBillsAsTabs = FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS
+        eEftBillMgrShowTabsOnStartOptions = FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS
+        ShowWorldPayTabs = FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS
+        VerifoneSendTabs = FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS
+        eEftBillMgrOnlyShowBillPrinted = FLAG2_ONLY_SHOW_TRACKS_IN_ROUNDS_WITH_BILL_PRINTED
+        VerifoneOnlyShowBillPrinted = FLAG2_ONLY_SHOW_TRACKS_IN_ROUNDS_WITH_BILL_PRINTED
+        eEftBillMgrReceiptsForPoLinkOn = FLAG2_BILLMANAGER_RECEIPT_ALWAYS_ON
+        ShowReceiptOffBM = FLAG2_BILLMANAGER_RECEIPT_ALWAYS_ON
+        ' The biometric reader's beep.
+        ieBioMetricsBeepDisable = eDisableBioMetricBeep
     End Enum
 
     Public Enum eFlags3
         AlvenixPanelMode
         DisableCompulsaryAreas
         DisableCompulsaryTrackNames
-        DisableNoSale
         DoReadTristateOffset
         eClerkMustUseOwnTerminal
         eExitExplorer
-        eFlg3BillManagerReceiptAtTendering
         eNoSaleDisabled
         ePMSPaperless
         f186Count
@@ -352,6 +361,10 @@ Partial Public Class cECRRec
         CompulsoryTrackNumber
         CompulsoryPagerNo
         CompulsoryMobileNo
+        ' No Sale disabled (the change-flags option eNoSaleDisabled).
+        DisableNoSale = eNoSaleDisabled
+        ' The bill manager's receipt on the card terminal.
+        eFlg3BillManagerReceiptAtTendering = FLAG3_BILLMANAGER_RECEIPT_ON_PED
     End Enum
 
     ' 003 names no member of this enum: it holds only the zero value.

@@ -12,8 +12,8 @@ Public Class cProgramItems
         DeletePriceOffers
         eCompanyConfig
         eProgParkingImages
-        eProgramAfterTermEdit
-        eProgramCurrencyDetails
+        ' The programs keep their numbers: eProgramAfterTermEdit (11 before) is optConfiguration, below.
+        eProgramCurrencyDetails = 12
         eProgramEFTDevices
         eProgramExtDevices
         eProgramGlobalFlagDetails
@@ -131,6 +131,7 @@ Public Class cProgramItems
         eProgramClerkPrivs = security
         ePLUs = PLU
         eProgramPLUEntry = PLU
+        eProgramAfterTermEdit = optConfiguration
     End Enum
 
 End Class

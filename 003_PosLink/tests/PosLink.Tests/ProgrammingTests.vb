@@ -236,8 +236,12 @@ Public Class ProgrammingTests
             Assert.Equal("Front Till", objRow.StringValue("EcrDescription"))
             Assert.Equal(CInt(cECRRec.eTillModels.Aurora), objRow.IntValue("TillModel"))
             objRow.Close()
+            Assert.Equal(cECRRec.eTillModels.Aurora, gblOptions.cThisECR.EcrModel)
         Finally
             Assert.True(New cRecordset().Execute("UPDATE TerminalConfig SET EcrDescription = 'Till', TillModel = 0"))
+            Dim objTerminal As New cTerminalConfig
+            objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
+            objTerminal.Close()
             Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
         End Try
     End Sub
