@@ -35,7 +35,7 @@ Public Class cPrinterTextDetail
             End Get
         End Property
 
-        ''' <summary>Adds the line to its text (the screen deletes the text's lines before it writes them again).</summary>
+        ''' <summary>Adds the line to its text (the screen deletes the text's lines before it writes them again) and reads the text's cached lines again, which printing reads.</summary>
         Public Function UpdateRec() As Boolean
             Dim objRs As New cPrinterTextDetail
             objRs.AddNew()
@@ -48,6 +48,7 @@ Public Class cPrinterTextDetail
             objRs.SetFields("Justification", CInt(m_eJustification))
             Dim bOK As Boolean = objRs.Update()
             objRs.Close()
+            objRs.ReCache(m_eTextType)
             Return bOK
         End Function
 
