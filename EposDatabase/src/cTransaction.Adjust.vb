@@ -177,7 +177,7 @@ Partial Public Class cTransaction
         End Select
     End Function
 
-    ' Whether an adjustment may be given now: it is enabled, in its dates, on its kind of track, for
+    ' Whether an adjustment may be given now: it is enabled, in its dates and time windows, on its kind of track, for
     ' the covers and subtotal, and not given as often as it may be already.
     Public Function CheckAdjustmentRestrictions(ByVal objThisEcr As cECRRec, ByVal lEcrLocation As Long, ByVal objAdjustment As cAdjustmentsItem, ByVal iCovers As Integer,
                                                 ByVal bIgnoreMaxQty As Boolean) As cAdjustmentResult
@@ -189,6 +189,8 @@ Partial Public Class cTransaction
             objRet.ErrorText = cUsrTxt.Txt("Adjustment Disabled")
         ElseIf Not objAdjustment.InDate(dtDay) Then
             objRet.ErrorText = cUsrTxt.Txt("Adjustment Not Valid Today")
+        ElseIf Not New cTimeRestrictions().IsAllowed(cTimeRestrictionsRec.eNumRestrictionTypes.RCT_HAPPY_HOUR, objAdjustment.m_lAdjustMentNo) Then
+            objRet.ErrorText = cUsrTxt.Txt("Adjustment Not Valid At This Time")
         ElseIf TrackKind(objAdjustment.m_eApplysToTrack) <> eTrackType.TRACK_TYPE_NONE AndAlso TrackKind(objAdjustment.m_eApplysToTrack) <> TrackKind(TrackType) Then
             objRet.ErrorText = cUsrTxt.Txt("Adjustment Not Allowed On This Track")
         ElseIf (objAdjustment.m_lMinCovers > 0 AndAlso iSaleCovers < objAdjustment.m_lMinCovers) OrElse (objAdjustment.m_lMaxCovers > 0 AndAlso iSaleCovers > objAdjustment.m_lMaxCovers) Then
