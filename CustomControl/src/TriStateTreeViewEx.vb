@@ -95,7 +95,7 @@ Public Class TriStateTreeViewEx
     End Sub
 
     Protected Overrides Sub OnDrawNode(ByVal e As DrawTreeNodeEventArgs)
-        If (e.State And TreeNodeStates.Selected) <> 0 Then
+        If (e.State And TreeNodeStates.Selected) <> 0 AndAlso (Me.Focused OrElse Not Me.HideSelection) Then
             ' The selected node drawn by default shows no text: it is drawn here in the highlight colours.
             e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
             TextRenderer.DrawText(e.Graphics, e.Node.Text, If(e.Node.NodeFont, Me.Font), e.Bounds, SystemColors.HighlightText, TextFormatFlags.VerticalCenter)
