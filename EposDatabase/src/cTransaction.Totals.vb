@@ -1,9 +1,17 @@
 Partial Public Class cTransaction
 
     ' Lines that add to the sale's total: items, adjustments, charges and the money lines that are
-    ' not a tender; a line corrected out adds nothing.
+    ' not a tender, with the taxes added on to them; a line corrected out adds nothing.
     Private Shared Function SaleValue(ByVal arrLines As IEnumerable(Of cTransItem)) As Double
-        Return Math.Round(arrLines.Where(Function(o) o.AddToSubTotal AndAlso Not o.ErrorCorrected).Sum(Function(o) o.SaleValue), 2)
+        Dim dTotal As Double = 0
+        For Each objLine As cTransItem In arrLines
+            If Not objLine.AddToSubTotal OrElse objLine.ErrorCorrected Then Continue For
+            dTotal += objLine.SaleValue
+            For Each objTax As cTaxRatesRec In objLine.TaxList
+                dTotal += objTax.m_dTotalAddOnTax
+            Next
+        Next
+        Return Math.Round(dTotal, 2)
     End Function
 
     ' The media taken less the change given back.

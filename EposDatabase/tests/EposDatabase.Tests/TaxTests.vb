@@ -29,7 +29,7 @@ Public Class TaxTests
     End Sub
 
     ' The terminal's seating area links the PLU to a tax group of two added-on rates, the second taxed on
-    ' the first's tax too; the PLU's own (included) tax code is passed over.
+    ' the first's tax too; the PLU's own (included) tax code is passed over. The taxes added on are charged.
     <Fact>
     Public Sub AddedOnTaxOfTheSeatingAreasGroup()
         Row(New cTaxRates, "TaxNo", 2, "Description", "Duty", "TaxRate", 10)
@@ -47,6 +47,8 @@ Public Class TaxTests
         Dim objTotals As cGetTotalsResult = objTrans.GetTotals
         Assert.Equal(1.55, Math.Round(objTotals.m_dTotalAddOnTax, 2))
         Assert.Equal(0.0, objTotals.m_dTotalNonAddOnTax)
+        Assert.Equal(11.55, objTotals.m_dTotalToPay)
+        Assert.Equal(11.55D, objTrans.SaleTotal(False))
         Assert.Equal({1.0, 0.55}, objTrans.GetTaxTotals.Items.Cast(Of cTaxRatesRec).Select(Function(o) Math.Round(o.m_dTotalAddOnTax, 2)).ToArray)
     End Sub
 
