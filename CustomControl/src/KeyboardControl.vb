@@ -15,14 +15,15 @@ Public Class KeyboardControl
         Normal
     End Enum
 
+    ' A key's change as the deduct thread decides it and the engine and other tills read it: one value a meaning.
     Public Enum eItemChange
         None
         Enabled
         Disabled
-        NoChange
-        Disable
-        Enable
-        Increase
+        NoChange = None
+        Disable = Disabled
+        Enable = Enabled
+        Increase = 3
         Decrease
     End Enum
 

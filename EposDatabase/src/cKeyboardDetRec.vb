@@ -30,7 +30,7 @@ Public Class cKeyboardDetRec
     Public m_UseItemDescription As Boolean
     Public m_eTextAlignment As CustomControl.Theme.TextAlignment = CustomControl.Theme.TextAlignment.Center
     Public Property KeyText As String = String.Empty
-    ''' <summary>The key's button group (ButtonGroupNo), which count-down keys share.</summary>
+    ''' <summary>The key's button group (ButtonGroupNo), which count-down keys share; a PLU key with none counts down with its PLU's group.</summary>
     Public Property CountDownGroup As Long
     ''' <summary>What the key carries for the engine (a voucher or reward number ...), not kept in the table.</summary>
     Public Property ItemData As Object
@@ -61,6 +61,7 @@ Public Class cKeyboardDetRec
         m_iModifier = objRs.IntValue("Modifier")
         m_iPromptGroup = objRs.IntValue("PromptGroup")
         CountDownGroup = objRs.LongValue("ButtonGroupNo")
+        If CountDownGroup = 0 AndAlso m_KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.ePlu Then CountDownGroup = cPLUCountDownGroupsDet.FindGroupForPLU(m_KeyOffset)
     End Sub
 
     ' A hand-held quarter screen shows a page of the full keyboard as four sectors, two across and two

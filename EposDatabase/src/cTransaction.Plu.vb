@@ -36,6 +36,7 @@ Partial Public Class cTransaction
         Dim objGroup As cSalesGroupRec = New cSalesGroups().FindCache(objPluRec.m_iSalesGroup)
         With objItem
             .Offset = objPluRec.m_lPluNo
+            .CountDownGroup = cPLUCountDownGroupsDet.FindGroupForPLU(objPluRec.m_lPluNo)
             .Refunded = bRefund
             .LineSalesType = If(WastageFlags.IsWastage, cTransItem.eLineSaleType.eLineWastage, cTransItem.eLineSaleType.eLineSoldOrRefunded)
             .PluWeight = Math.Abs(dPluWeight)
