@@ -395,7 +395,8 @@ Partial Public Class cEposEngine
 
     ''' <summary>
     ''' Runs the macro the key names (its KeyOffset): the macro's lines, in line order, are pressed
-    ''' in turn through HandleKey as keys of their key type and offset, marked as from a macro. The
+    ''' in turn through HandleKey, marked as from a macro. A line holds the kind its screen (frmMacros)
+    ''' offered and an item of that kind's list, so it is pressed as the key that runs that item. The
     ''' keypad value goes with the first line only. The first line that fails ends the macro and
     ''' its result is returned.
     ''' </summary>
@@ -431,7 +432,22 @@ Partial Public Class cEposEngine
         Dim szValue As String = szKeypadValue
         For Each objLine As KeyValuePair(Of Integer, Long) In arrLines
             Dim objMacroKey As New CustomControl.KeyboardControl.cButton(Color.LightGray, 0, 0, 1, 1, CustomControl.KeyboardControl.cButton.eKeyBoardType.eGeneralKeypad)
-            objMacroKey.KeyType = CType(objLine.Key, CustomControl.KeyboardControl.cButton.enumKeyTypes)
+            Select Case objLine.Key
+                Case CustomControl.KeyboardControl.cButton.enumKeyTypes.eFunctionKey ' the PLUs
+                    objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.PLU
+                Case CustomControl.KeyboardControl.cButton.enumKeyTypes.ePageKey ' the functions
+                    objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.FunctionKey
+                Case CustomControl.KeyboardControl.cButton.enumExtendedKeyTypes.eAdjustment
+                    objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.Adjustment
+                Case CustomControl.KeyboardControl.cButton.enumExtendedKeyTypes.eKeyboardKey, CustomControl.KeyboardControl.cButton.enumExtendedKeyTypes.ePageOrKeyboardKey
+                    objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.Keyboard
+                Case CustomControl.KeyboardControl.cButton.enumExtendedKeyTypes.eModifier
+                    objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.Modifier
+                Case CustomControl.KeyboardControl.cButton.enumExtendedKeyTypes.eSpecialFunction ' the page keys
+                    objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.PageKeys
+                Case Else ' media and macros
+                    objMacroKey.KeyType = CType(objLine.Key, CustomControl.KeyboardControl.cButton.enumKeyTypes)
+            End Select
             objMacroKey.KeyOffset = CInt(objLine.Value)
             K = HandleKey(objJournal, objTrans, objMacroKey, True, objKeyboard, bFromKeySim, szValue, String.Empty, Nothing, bUnattended, objRearDisplay,
                           objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)

@@ -171,6 +171,42 @@ Public Class ProgrammingTests
         Day.PayCash(m_objTill, "200")
     End Sub
 
+    ' Macro 1 saved on its screen with a line of the kind that lists the PLUs (Coffee) and one of the adjustments' kind
+    ' (10% Off): its key sells Coffee and takes 10 % off it.
+    <Fact>
+    Public Sub MacroSavedOnItsScreenSellsItsPluAndAppliesItsAdjustment()
+        Try
+            Assert.True(m_objTill.OnUi(
+                Sub()
+                    Using objScreen As New frmMacros
+                        objScreen.LoadRecord(1, String.Empty)
+                        objScreen.Controls.Find("txtDescription", True).First().Text = "Coffee Offer"
+                        MacroLine(objScreen, "01", KeyboardControl.cButton.enumKeyTypes.eFunctionKey, 101)
+                        MacroLine(objScreen, "02", KeyboardControl.cButton.enumExtendedKeyTypes.eAdjustment, 1)
+                        objScreen.CloseDialog()
+                    End Using
+                End Sub, 10000))
+            Key(KeyboardControl.cButton.enumKeyTypes.MACRO, 1)
+            Assert.Equal("Coffee 2.50; 10% Off -0.25 = 2.25", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            m_objTill.OnUi(Sub()
+                               Using objScreen As New frmMacros
+                                   objScreen.LoadRecord(1, String.Empty)
+                                   objScreen.DeleteRecord()
+                               End Using
+                           End Sub)
+        End Try
+    End Sub
+
+    ''' <summary>A line of the macro screen chosen as its user does: the kind (which fills its list), then the list's item.</summary>
+    Private Shared Sub MacroLine(ByVal objScreen As frmMacros, ByVal szLine As String, ByVal iKind As Integer, ByVal lItem As Long)
+        Dim objKind As ComboBoxEx = CType(objScreen.Controls.Find("ComKeyType" & szLine, True).First(), ComboBoxEx)
+        objKind.SelectedItemData = iKind
+        GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", NONPUBLIC).Invoke(objKind, {EventArgs.Empty})
+        CType(objScreen.Controls.Find("ComKeyOffset" & szLine, True).First(), ComboBoxEx).SelectedItemData = lItem
+    End Sub
+
     <Fact>
     Public Sub TimeRestrictionAddedOnTheMediasScreenRefusesCashOutsideIt()
         ' Today only, from two hours on to three: now is outside it.
