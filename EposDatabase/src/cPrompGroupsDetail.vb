@@ -32,15 +32,16 @@ Public Class cPrompGroupsDetail
     End Class
 
     ' What a prompt group button does; the names of one kind share its value (the numbers some names end in are theirs).
+    ' A PLU button is an up-sell: the PLU its offset names is looked up and sold after the item.
     Public Enum ePromptType
         eNone = 0
         PromptUpsell_1 = 1
         UpSell = 1
         PromptUpgrade_2 = 2
-        PLU = 3
-        ePLU = 3
-        eItemPlu = 3
-        PROMPT_PLU_NO = 3
+        PLU = 1
+        ePLU = 1
+        eItemPlu = 1
+        PROMPT_PLU_NO = 1
         Modifier = 4
         eModifier = 4
         PriceLevel = 5
