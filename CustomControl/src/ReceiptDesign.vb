@@ -270,6 +270,37 @@ Public Class ReceiptDesign
         m_bDragged = False
     End Sub
 
+    ''' <summary>A field dragged from the designer's tree may be dropped here.</summary>
+    Protected Overrides Sub OnDragEnter(ByVal e As DragEventArgs)
+        MyBase.OnDragEnter(e)
+        If e.Data.GetDataPresent(DataFormats.Text) Then e.Effect = DragDropEffects.Move
+    End Sub
+
+    ''' <summary>
+    ''' A field dropped from the tree (its line type, field type, justification, width, description and example,
+    ''' each followed by Chr(2)) is placed at the cell where it is let go, in the zone that row is in (0 none),
+    ''' showing its example; it is new, so saving adds it.
+    ''' </summary>
+    Protected Overrides Sub OnDragDrop(ByVal e As DragEventArgs)
+        MyBase.OnDragDrop(e)
+        Dim arrData() As String = CStr(e.Data.GetData(DataFormats.Text)).Split(Chr(2))
+        If arrData.Length < 6 Then Exit Sub
+        Dim objPoint As Point = PointToClient(New Point(e.X, e.Y))
+        Dim objCell As SizeF = CellSize
+        Dim objItem As New ObjectClass With {.LineType = CInt(arrData(0)), .FieldType = CInt(arrData(1)), .Justification = CType(CInt(arrData(2)), StringAlignment),
+                                             .MaxWidth = CInt(Val(arrData(3))), .Text = arrData(5), .DataBaseID = 0, .DoubleHeight = False, .DoubleWidth = False,
+                                             .FontStyle = CInt(FontStyle.Regular), .Orintation = 0, .Zone = 0,
+                                             .Col = Math.Max(1, Math.Min(m_iCols, CInt(Math.Truncate(objPoint.X / objCell.Width)) + 1)),
+                                             .Row = Math.Max(1, Math.Min(m_iRows, CInt(Math.Truncate(objPoint.Y / objCell.Height)) + 1))}
+        For iZone As Integer = 0 To m_arrSepBars.Count - 1
+            If objItem.Row >= m_arrSepBars(iZone).Row AndAlso objItem.Row < m_arrSepBars(iZone).Row + m_arrSepBars(iZone).Height Then objItem.Zone = iZone + 1
+        Next
+        m_arrObjects.Add(objItem)
+        m_objSelected = objItem
+        SaveSnapshot()
+        Invalidate()
+    End Sub
+
     Protected Overrides Sub OnMouseDoubleClick(ByVal e As MouseEventArgs)
         MyBase.OnMouseDoubleClick(e)
         Dim objItem As ObjectClass = HitObject(e.Location)
