@@ -445,7 +445,7 @@ Partial Public Class cEposEngine
                     objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.Modifier
                 Case CustomControl.KeyboardControl.cButton.enumExtendedKeyTypes.eSpecialFunction ' the page keys
                     objMacroKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.PageKeys
-                Case Else ' media and macros
+                Case Else ' media, macros, and the kinds with no list
                     objMacroKey.KeyType = CType(objLine.Key, CustomControl.KeyboardControl.cButton.enumKeyTypes)
             End Select
             objMacroKey.KeyOffset = CInt(objLine.Value)
