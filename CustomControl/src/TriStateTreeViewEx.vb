@@ -76,9 +76,7 @@ Public Class TriStateTreeViewEx
 
     ''' <summary>A node without a box takes no tick.</summary>
     Protected Overrides Sub OnBeforeCheck(ByVal e As TreeViewCancelEventArgs)
-        Dim eState As CheckBoxState = CheckBoxState.NoAction
-        m_objStates.TryGetValue(e.Node, eState)
-        If Not HasCheckBox(eState) Then e.Cancel = True
+        If Not HasCheckBox(GetTreeNodeState(e.Node)) Then e.Cancel = True
         MyBase.OnBeforeCheck(e)
     End Sub
 

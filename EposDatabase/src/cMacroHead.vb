@@ -33,7 +33,7 @@ Public Class cMacroHead
         ForEachMacro(Sub(lNo, szText) AddComboItem(objCombo.Items, szText, lNo))
     End Sub
 
-    ''' <summary>Lists the kinds of key a macro line can press (ItemData the key type).</summary>
+    ''' <summary>Lists the kinds of line a macro can hold (ItemData the kind; the macro presses the key that runs an item of its list).</summary>
     Public Sub InitMacroCombo(ByVal objCombo As CustomControl.ComboBoxEx)
         StartCombo(objCombo.Items, String.Empty)
         For Each eType As CustomControl.KeyboardControl.cButton.enumKeyTypes In New CustomControl.KeyboardControl.cButton.enumKeyTypes() {

@@ -12,7 +12,7 @@ Public Class cProgramItems
         DeletePriceOffers
         eCompanyConfig
         eProgParkingImages
-        ' The programs keep their numbers: eProgramAfterTermEdit (11 before) is optConfiguration, below.
+        ' eProgramAfterTermEdit is optConfiguration (below); the programs after it keep their numbers.
         eProgramCurrencyDetails = 12
         eProgramEFTDevices
         eProgramExtDevices

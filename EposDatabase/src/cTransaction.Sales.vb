@@ -187,12 +187,8 @@ Partial Public Class cTransaction
         End If
         DateCashedOffSale = Date.Now
         If objClerk IsNot Nothing Then LastStoredClerk = objClerk.ClerkID
-        If bSplitTrans AndAlso OpenTransactionCount > 1 Then
-            Transaction.CashedOff = True
-        Else
-            Transaction.CashedOff = True
-            SaleCashedOff = True
-        End If
+        If Not bSplitTrans OrElse OpenTransactionCount < 2 Then SaleCashedOff = True
+        Transaction.CashedOff = True
         If bSendTransToStockNet OrElse bSendTransactions Then
             CreateSendTransaction(szAppPath, objThisEcr, lCurrentTransNo, False, ".TXT", String.Empty, False, True, iSessionNo, eFromSource)
         End If

@@ -95,7 +95,7 @@ Partial Public Class cTransaction
                  eTrackType.TableTrack, eTrackType.CT_TABLE, eTrackType.TRACK_TYPE_TABLE, eTrackType.trtTable, eTrackType.ekTable,
                  eTrackType.eOnTable, eTrackType.eTrackTableNo, eTrackType.RestaurantTable, eTrackType.eta_GlobalTable, eTrackType.eta_LocalTable
                 Return eTrackType.Table
-            Case eTrackType.Tab, eTrackType.Tabs, eTrackType.eTab, eTrackType.eTabs, eTrackType.eTabTrack, eTrackType.TabTrack, eTrackType.CT_TAB,
+            Case eTrackType.Tab, eTrackType.eTab, eTrackType.eTabs, eTrackType.eTabTrack, eTrackType.TabTrack, eTrackType.CT_TAB,
                  eTrackType.TRACK_TYPE_TAB, eTrackType.ekTab, eTrackType.eBarTab, eTrackType.BarT, eTrackType.eta_NamedTab, eTrackType.UserTab
                 Return eTrackType.Tab
             Case eTrackType.Clerk, eTrackType.ClerkTrack, eTrackType.eClerk, eTrackType.eClerkTrack, eTrackType.etClerkTrack, eTrackType.CT_CLERK,
