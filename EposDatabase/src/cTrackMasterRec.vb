@@ -128,6 +128,7 @@ Public Class cTrackMasterRec
         m_lBillNo = objRs.LongValue("BillNo")
         m_lCovers = objRs.LongValue("Covers")
         m_dSubTotal = objRs.DoubleValue("SubTotal")
+        PLUCount = objRs.LongValue("ItemCount")
         m_lLocation = objRs.LongValue("Location")
         m_lLockedToClerk = objRs.LongValue("LockedToClerk")
         m_lClerkLastUsed = objRs.LongValue("ClerkLastUsed")

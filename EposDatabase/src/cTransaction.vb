@@ -672,9 +672,9 @@ Public Class cTransaction
         trtClerk = ekSale
         trtCustomer = 104
         trtTable = ekTable
-        TT_ALEX = 106
-        TT_LOCAL
-        TT_UNPAID
+        TT_ALEX = eFloatTrack
+        TT_LOCAL = eTableTrack
+        TT_UNPAID = eSaleTrack
         UserTab = ekTab
         UserTrack = ekSale
         WaiterTrack = 111
