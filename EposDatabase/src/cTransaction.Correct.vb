@@ -183,12 +183,14 @@ Partial Public Class cTransaction
         DoneSubTotal = False
     End Sub
 
-    ' At payment the subtotal adjustments come off unless asked to stay or set to stay; True when any did.
+    ' The subtotal comes off (its line; the sale is no longer subtotalled), and at payment its adjustments unless asked to
+    ' stay or set to stay; True when any adjustment did.
     Public Function RemoveSubTotalLines(ByVal szAppPath As String, Optional ByVal eLogType As cLog.eLogType = Nothing, Optional ByVal objJournal As CustomControl.CustomJournal = Nothing, Optional ByVal szCurrencySymbol As String = "",
                                         Optional ByVal objMediaItem As cTransItem = Nothing, Optional ByVal objCurrentClerk As cClerkRec = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing, Optional ByVal objSalesBroadcast As cSalesBroadcast = Nothing,
                                         Optional ByVal bDontRemoveSubTotalAdjustments As Boolean = False, Optional ByVal objRearForm As CustomControl.frmRearScreen = Nothing, Optional ByVal objRearDisplay As cRearDisplay = Nothing,
                                         Optional ByVal objCCTVDevice As cCCTVDevice = Nothing) As Boolean
         RemoveSubTotalLine(objJournal)
+        DoneSubTotal = False
         If bDontRemoveSubTotalAdjustments Then Return False
         Dim objAdjustments As New cAdjustments
         Dim arrLines As List(Of cTransItem) = AdjustmentLines.Where(Function(o) o.SubTotalAppliedAdjustment).Where(Function(o)
@@ -196,7 +198,6 @@ Partial Public Class cTransaction
                                                   Return objRec Is Nothing OrElse Not objRec.DontRemoveSubTotalAdjustmentsInPayment
                                               End Function).ToList
         CorrectLines(arrLines, objJournal, szAppPath, "RemoveSubTotalLines")
-        If arrLines.Count > 0 Then DoneSubTotal = False
         Return arrLines.Count > 0
     End Function
 

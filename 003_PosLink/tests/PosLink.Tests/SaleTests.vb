@@ -48,6 +48,20 @@ Public Class SaleTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ' Cash on an empty sale is refused and the subtotal it made comes off, so Coffee sells; after Payment Screen's subtotal
+    ' Tea sells too, and the sale is paid.
+    <Fact>
+    Public Sub AfterARefusedCashOrASubtotalTheNextItemSellsAndIsPaid()
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Cash", 3000))
+        Assert.Equal("Zero Balance Transaction Not Allowed For Media" & vbNewLine & "Cash", Day.Answer(m_objTill, "OK"))
+        If Not Day.Press(m_objTill, "MainKeyboard", "Coffee", 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+        Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+        If Not Day.Press(m_objTill, "MainKeyboard", "Tea", 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+        Assert.Equal("Coffee 2.50; Tea 1.80 = 4.30", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, "1000")
+        Assert.EndsWith("Cash 10.00; CHANGE 5.70 = 5.70", Day.Journal(m_objTill))
+    End Sub
+
     ' Happy hour (price level 2, for this sale only) prices the latte and the oat milk chosen on its condiment
     ' keyboard at their level 2 prices, the milk at its condiment price; the next sale starts afresh at level 1.
     <Fact>
