@@ -150,7 +150,9 @@ Public Class cSendLedgerTransaction
                                                 objIgnoreOffsets.Add(szKey, objD)
                                             End If
 
-                                            objD.AddValues(cItem.Quantity, CDec(cItem.TotalValue), cItem.TotalTax)
+                                            ' A refunded line keeps its quantity, value and tax as sold: it goes in against them.
+                                            Dim iSign As Integer = If(cItem.Refunded, -1, 1)
+                                            objD.AddValues(iSign * cItem.Quantity, CDec(iSign * cItem.TotalValue), iSign * cItem.TotalTax)
 
                                         End If
 
@@ -277,7 +279,9 @@ Public Class cSendLedgerTransaction
                                                 objIgnoreOffsets.Add(szKey, objD)
                                             End If
 
-                                            objD.AddValues(cItem.Quantity, CDec(cItem.TotalValue), cItem.TotalTax)
+                                            ' A refunded line keeps its quantity, value and tax as sold: it goes in against them.
+                                            Dim iSign As Integer = If(cItem.Refunded, -1, 1)
+                                            objD.AddValues(iSign * cItem.Quantity, CDec(iSign * cItem.TotalValue), iSign * cItem.TotalTax)
 
                                         End If
 

@@ -271,10 +271,17 @@ Public Class cTransItem
         End Get
     End Property
 
-    ' What the line adds to the sale: a refunded line keeps its value unsigned and takes it off.
+    ' How the line goes into the sale: a refunded line keeps its quantity, value and taxes as sold
+    ' (unsigned), and the sale takes them off.
+    Friend ReadOnly Property SaleSign As Integer
+        Get
+            Return If(Refunded, -1, 1)
+        End Get
+    End Property
+
     Friend ReadOnly Property SaleValue As Double
         Get
-            Return If(Refunded, -TotalValue, TotalValue)
+            Return SaleSign * TotalValue
         End Get
     End Property
 
@@ -453,9 +460,9 @@ Public Class cTransItem
                 objRet.dDiscountTotal = Discount(False)
                 objRet.dServiceTotal = ServiceCharge
                 objRet.dAdjustedVal = AdjustedValue(False)
-                objRet.dPostVal = If(Refunded, -1, 1) * objRet.dAdjustedVal
-                objRet.dAddOnTaxTotal = Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalAddOnTax), 2)
-                objRet.dNonAddOnTaxTotal = Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalNonAddOnTax), 2)
+                objRet.dPostVal = SaleSign * objRet.dAdjustedVal
+                objRet.dAddOnTaxTotal = SaleSign * Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalAddOnTax), 2)
+                objRet.dNonAddOnTaxTotal = SaleSign * Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalNonAddOnTax), 2)
             Case eLineTypes.eMedia, eLineTypes.eChange
                 Dim objMedia As cMediaRec = New cMedia().FindCache(Offset)
                 Dim bRoomMedia As Boolean = objMedia IsNot Nothing AndAlso (objMedia.MediaType = cMediaRec.eNumMediaTypes.ChargeToRoom OrElse
@@ -691,7 +698,7 @@ Public Class cTransItem
         If iSeatingArea > 0 Then SeatingArea = iSeatingArea
     End Sub
 
-    ' The tax on the line, over its rates.
+    ' The tax on the line, over its rates (a refunded line's as sold, as its value).
     Public ReadOnly Property TotalTax As Double
         Get
             Return Math.Round(m_arrTaxes.Sum(Function(o) o.m_dTotalAddOnTax + o.m_dTotalNonAddOnTax), 2)

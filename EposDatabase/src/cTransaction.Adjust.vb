@@ -20,13 +20,14 @@ Partial Public Class cTransaction
     End Function
 
     ' An adjustment line of the value (below nothing: a discount; above: a charge), each item's share
-    ' kept on the item.
+    ' kept on the item; in refund mode the line is refunded, as the items are.
     Private Function ApplyAdjustment(ByVal lAdjustMentNo As Long, ByVal szDescription As String, ByVal dValue As Double, ByVal arrShares As ArrayList,
                                      ByVal bServiceCharge As Boolean, ByVal objClerk As cClerkRec, ByVal objEcr As cECRRec, ByVal eVoucherSystem As Integer,
                                      ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal objRearForm As CustomControl.frmRearScreen,
                                      ByVal objRearDisplay As cRearDisplay, ByVal lSecurityClerkOverride As Long) As cTransItem
         Dim objLine As cTransItem = NewLine(If(bServiceCharge, cTransItem.eLineTypes.eServiceCharge, cTransItem.eLineTypes.eAdjustment), szDescription, Math.Round(dValue, 2), objClerk, objEcr)
         objLine.Offset = lAdjustMentNo
+        objLine.Refunded = RefundFlags.IsRefund
         objLine.IsServiceCharge = bServiceCharge
         objLine.VoucherSystem = eVoucherSystem
         For Each objShare As cTransItem.cAddAdjustmentTotal In arrShares

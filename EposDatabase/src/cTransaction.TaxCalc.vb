@@ -58,7 +58,7 @@ Partial Public Class cTransaction
             objLine.TaxList.Clear()
             If objLine.ErrorCorrected Then Continue For
             Dim arrRates As List(Of cTaxRatesRec) = RatesFor(objLine, lDefaultSeatArea, iDefaultTaxRate, iShift)
-            For Each objTax As cTaxRatesRec In TaxesOf(If(objLine.Refunded, -1, 1) * objLine.AdjustedValue(bTaxOnServiceCharge), arrRates)
+            For Each objTax As cTaxRatesRec In TaxesOf(objLine.AdjustedValue(bTaxOnServiceCharge), arrRates)
                 If bRoundPerLine Then
                     objTax.m_dTotalAddOnTax = objTax.RoundTax(objTax.m_dTotalAddOnTax)
                     objTax.m_dTotalNonAddOnTax = objTax.RoundTax(objTax.m_dTotalNonAddOnTax)

@@ -1,14 +1,15 @@
 Partial Public Class cTransaction
 
     ' Lines that add to the sale's total: items, adjustments, charges and the money lines that are
-    ' not a tender, with the taxes added on to them; a line corrected out adds nothing.
+    ' not a tender, with the taxes added on to them; a line corrected out adds nothing, a refunded one
+    ' takes its value and taxes off.
     Private Shared Function SaleValue(ByVal arrLines As IEnumerable(Of cTransItem)) As Double
         Dim dTotal As Double = 0
         For Each objLine As cTransItem In arrLines
             If Not objLine.AddToSubTotal OrElse objLine.ErrorCorrected Then Continue For
             dTotal += objLine.SaleValue
             For Each objTax As cTaxRatesRec In objLine.TaxList
-                dTotal += objTax.m_dTotalAddOnTax
+                dTotal += objLine.SaleSign * objTax.m_dTotalAddOnTax
             Next
         Next
         Return Math.Round(dTotal, 2)
@@ -109,13 +110,13 @@ Partial Public Class cTransaction
             Select Case objLine.LineType
                 Case cTransItem.eLineTypes.eItem
                     If Not objLine.SoldAsCondiment Then objRet.m_lPluCount += objLine.Quantity
-                    objRet.m_dTotalToPayNoAdjustments += objLine.TotalValue
+                    objRet.m_dTotalToPayNoAdjustments += objLine.SaleValue
                 Case cTransItem.eLineTypes.eAdjustment, cTransItem.eLineTypes.eServiceCharge
-                    objRet.m_dAdjustmentTotal += objLine.TotalValue
+                    objRet.m_dAdjustmentTotal += objLine.SaleValue
                     If objLine.IsServiceCharge OrElse objLine.LineType = cTransItem.eLineTypes.eServiceCharge Then
-                        objRet.m_dTotalServiceCharge += objLine.TotalValue
+                        objRet.m_dTotalServiceCharge += objLine.SaleValue
                     Else
-                        objRet.m_dTotalDiscountsExServiceCharge += objLine.TotalValue
+                        objRet.m_dTotalDiscountsExServiceCharge += objLine.SaleValue
                     End If
                 Case cTransItem.eLineTypes.eMedia
                     objRet.m_dTotalTakings += objLine.TotalValue
@@ -142,10 +143,10 @@ Partial Public Class cTransaction
                     objRet.m_bHasLedgerSettlement = True
             End Select
             If objLine.AddToSubTotal Then objRet.m_lSubTotalItemsCount += 1
-            If objLine.LineType = cTransItem.eLineTypes.eItem Then objRet.m_dPlusTax += objLine.TotalTax
+            If objLine.LineType = cTransItem.eLineTypes.eItem Then objRet.m_dPlusTax += objLine.SaleSign * objLine.TotalTax
             For Each objTax As cTaxRatesRec In objLine.TaxList
-                objRet.m_dTotalAddOnTax += objTax.m_dTotalAddOnTax
-                objRet.m_dTotalNonAddOnTax += objTax.m_dTotalNonAddOnTax
+                objRet.m_dTotalAddOnTax += objLine.SaleSign * objTax.m_dTotalAddOnTax
+                objRet.m_dTotalNonAddOnTax += objLine.SaleSign * objTax.m_dTotalNonAddOnTax
             Next
         Next
         objRet.m_dSaleTotal = SaleValue(arrLines)
@@ -270,7 +271,7 @@ Partial Public Class cTransaction
         Next
     End Sub
 
-    ' The sale's taxes by rate: what its lines (not corrected) carry at each.
+    ' The sale's taxes by rate: what its lines (not corrected) carry at each, a refunded line's taken off.
     <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property GetTaxTotals As cCollection
         Get
             Return cTransaction.ToCollection(TaxTotals(AllLines).Values, Function(o) CStr(o.m_lTaxNo))
@@ -299,10 +300,10 @@ Partial Public Class cTransaction
                                                       .m_bAddOn = objTax.m_bAddOn, .ShowOnReceipt = objTax.ShowOnReceipt}
                     colRet.Add(objTax.m_lTaxNo, objTotal)
                 End If
-                objTotal.m_dTotalAddOnTax += objTax.m_dTotalAddOnTax
-                objTotal.m_dTotalNonAddOnTax += objTax.m_dTotalNonAddOnTax
-                objTotal.TotalNet += objTax.TotalNet
-                objTotal.TotalTaxSub += objTax.TotalTaxSub
+                objTotal.m_dTotalAddOnTax += objLine.SaleSign * objTax.m_dTotalAddOnTax
+                objTotal.m_dTotalNonAddOnTax += objLine.SaleSign * objTax.m_dTotalNonAddOnTax
+                objTotal.TotalNet += objLine.SaleSign * objTax.TotalNet
+                objTotal.TotalTaxSub += objLine.SaleSign * objTax.TotalTaxSub
             Next
         Next
         Return colRet

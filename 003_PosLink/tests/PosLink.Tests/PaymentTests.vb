@@ -142,7 +142,8 @@ Public Class PaymentTests
             Assert.StartsWith("Use Deposit Of 4.30", Day.Answer(m_objTill, "OK"))
             Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Deposit 4.30 = 0.00", JournalWhenPaid())
             ' The sale went to the ledger with its deposit (ledger ref 1234, detail 56, balance type 1, customer 789) and its items.
-            Dim szDeposit As String = File.ReadAllText(Assert.Single(Directory.GetFiles(szLedgerFiles, "*.DEP")))
+            Dim szDepositFile As String = Assert.Single(Directory.GetFiles(szLedgerFiles, "*.DEP"))
+            Dim szDeposit As String = File.ReadAllText(szDepositFile)
             Assert.Contains("H" & ChrW(31) & "1234" & ChrW(31) & "56" & ChrW(31) & "1" & ChrW(31) & "789" & ChrW(31), szDeposit)
             Assert.Contains("D" & ChrW(31) & CInt(cTransItem.eLineTypes.PLU) & ChrW(31) & "101" & ChrW(31) & "1" & ChrW(31) & "2.5" & ChrW(31), szDeposit)
 
@@ -160,6 +161,13 @@ Public Class PaymentTests
             Assert.StartsWith("Use Deposit Of -4.30", Day.Answer(m_objTill, "OK"))
             Assert.EndsWith("Deposit -4.30 = 0.00", JournalWhenPaid())
             Assert.Matches("(?m)^AddNewLedgerDeposit .*<m_lRef>1234</m_lRef>.*<bRefund>true</bRefund>", String.Join(vbLf, arrCalls))
+            ' The refund's ledger file holds its lines refunded (quantity, value and tax below nothing): they balance its deposit.
+            Dim arrFiles() As String = Directory.GetFiles(szLedgerFiles, "*.DEP")
+            Assert.Equal(2, arrFiles.Length)
+            Dim szRefund As String = File.ReadAllText(If(arrFiles(0) = szDepositFile, arrFiles(1), arrFiles(0)))
+            Assert.Contains(String.Join(ChrW(31), "D", CInt(cTransItem.eLineTypes.PLU), "101", "-1", "-2.5", "-0.42", ""), szRefund)
+            Assert.Contains(String.Join(ChrW(31), "D", CInt(cTransItem.eLineTypes.PLU), "102", "-1", "-1.8", "-0.3", ""), szRefund)
+            Assert.DoesNotMatch("(?m)^O\x1F", szRefund)
         Finally
             WebServices(arrOld)
             objServer.Stop()
@@ -169,6 +177,19 @@ Public Class PaymentTests
                 File.Delete(szFile)
             Next
         End Try
+
+        ' On the till's own terminal again, in refund mode a discount takes off the refund; the refund goes against its items'
+        ' and the cash's sales.
+        Posted()
+        Dim arrBefore() As Decimal = {SalesTotal(cReportTotals.eNumReports.Plu, 102), SalesTotal(cReportTotals.eNumReports.Cash, 1)}
+        Day.Press(m_objTill, "FunctionBar", "Refund")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Day.Press(m_objTill, "FunctionBar", "10% Off")
+        Assert.Equal("Tea 1.80; Cake 3.20; 10% Off -0.50 = -4.50", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+        Posted()
+        Assert.Equal({arrBefore(0) - 1.8D, arrBefore(1) - 4.5D}, {SalesTotal(cReportTotals.eNumReports.Plu, 102), SalesTotal(cReportTotals.eNumReports.Cash, 1)})
     End Sub
 
     <Fact>
@@ -225,6 +246,19 @@ Public Class PaymentTests
     Private Function PressMedia(ByVal lMediaNo As Long, Optional ByVal iTimeOutMs As Integer = 3000) As Boolean
         Return m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = lMediaNo}, iTimeOutMs)
     End Function
+
+    ''' <summary>What the X report (level 1) holds of a report's row.</summary>
+    Private Function SalesTotal(ByVal eReport As cReportTotals.eNumReports, ByVal lOffset As Long) As Decimal
+        Return Math.Round(New cReportTotals().GetSalesTotal(-1, eReport, lOffset, -1, -1, 1), 2)
+    End Function
+
+    ''' <summary>The sales files written so far are posted to the report totals (or 30 seconds have gone).</summary>
+    Private Sub Posted()
+        Dim dtStop As Date = Date.Now.AddSeconds(30)
+        Do While Directory.GetFiles(m_objTill.AppPath & "ReportTotals").Length > 0 AndAlso Date.Now < dtStop
+            Thread.Sleep(500)
+        Loop
+    End Sub
 
     ''' <summary>Adds a row (column, value, column, value ...) to szTable, as its program screen saves one; the caches read it again.</summary>
     Private Shared Sub AddRow(ByVal szTable As String, ByVal ParamArray arrFields() As Object)
