@@ -180,7 +180,7 @@ Public Class PaymentTests
 
         ' On the till's own terminal again, in refund mode a discount takes off the refund; the refund goes against its items'
         ' and the cash's sales.
-        Posted()
+        cEposEngine.WaitForPendingSalesWrite(30)
         Dim arrBefore() As Decimal = {SalesTotal(cReportTotals.eNumReports.Plu, 102), SalesTotal(cReportTotals.eNumReports.Cash, 1)}
         Day.Press(m_objTill, "FunctionBar", "Refund")
         Day.Press(m_objTill, "MainKeyboard", "Tea")
@@ -188,7 +188,7 @@ Public Class PaymentTests
         Day.Press(m_objTill, "FunctionBar", "10% Off")
         Assert.Equal("Tea 1.80; Cake 3.20; 10% Off -0.50 = -4.50", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, String.Empty)
-        Posted()
+        cEposEngine.WaitForPendingSalesWrite(30)
         Assert.Equal({arrBefore(0) - 1.8D, arrBefore(1) - 4.5D}, {SalesTotal(cReportTotals.eNumReports.Plu, 102), SalesTotal(cReportTotals.eNumReports.Cash, 1)})
     End Sub
 
@@ -251,14 +251,6 @@ Public Class PaymentTests
     Private Function SalesTotal(ByVal eReport As cReportTotals.eNumReports, ByVal lOffset As Long) As Decimal
         Return Math.Round(New cReportTotals().GetSalesTotal(-1, eReport, lOffset, -1, -1, 1), 2)
     End Function
-
-    ''' <summary>The sales files written so far are posted to the report totals (or 30 seconds have gone).</summary>
-    Private Sub Posted()
-        Dim dtStop As Date = Date.Now.AddSeconds(30)
-        Do While Directory.GetFiles(m_objTill.AppPath & "ReportTotals").Length > 0 AndAlso Date.Now < dtStop
-            Thread.Sleep(500)
-        Loop
-    End Sub
 
     ''' <summary>Adds a row (column, value, column, value ...) to szTable, as its program screen saves one; the caches read it again.</summary>
     Private Shared Sub AddRow(ByVal szTable As String, ByVal ParamArray arrFields() As Object)
