@@ -515,7 +515,8 @@ Partial Public Class frmBase
     ''' <summary>
     ''' Counts the seconds without a touch (ResetActivity starts again from 0) while the till runs:
     ''' the business date and the internet status are checked each second, and once the engine
-    ''' allows it the screen saver shows when the count reaches its timeout.
+    ''' allows it the screen saver shows when the count reaches its timeout, and a clerk signed on
+    ''' is signed off when it reaches the terminal's Clerk TimeOut.
     ''' </summary>
     Private Sub InactiveThreadProc()
         While m_bRunning
@@ -529,6 +530,9 @@ Partial Public Class frmBase
                         Dim iTimeOut As Integer = m_ProcessKeys.ScreenSaverTimeout
                         If iTimeOut > 0 AndAlso m_lNoActivity = iTimeOut Then
                             ShowScreenSaver()
+                        End If
+                        If gblOptions.cThisECR.ClerkTimeOut > 0 AndAlso m_lNoActivity = gblOptions.cThisECR.ClerkTimeOut AndAlso gblOptions.objCurrentClerk IsNot Nothing AndAlso gblOptions.objCurrentClerk.ClerkID > 0 Then
+                            InactiveLogoff()
                         End If
                     End If
                 Catch ex As Exception
@@ -673,6 +677,29 @@ Partial Public Class frmBase
         End If
     End Sub
 
+
+#End Region
+
+#Region " Safe Inactive Logoff"
+
+    Private Delegate Sub DelegateInactiveLogoff()
+
+    ''' <summary>
+    ''' The terminal's Clerk TimeOut has passed without a touch: the payment screen is left and the
+    ''' clerk signed off, the open sale stored under the clerk as a sign-off stores it; on the form's thread.
+    ''' </summary>
+    Private Sub InactiveLogoff()
+        If Me.InvokeRequired Then
+            Try
+                Me.Invoke(New DelegateInactiveLogoff(AddressOf InactiveLogoff))
+            Catch ex As Exception
+            End Try
+        Else
+            m_ProcessKeys.StartInactiveLogoff(gblOptions.objCurrentTransaction)
+            m_ProcessKeys.LogonLogoffCommand(CustomJournal1, String.Empty, cClerkRec.eLogonType.eSignoff, False, False, True, False, True, True, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, gblOptions.objCCTVDevice,
+                                             gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, "InactiveLogoff", gblOptions.cThisECR, True)
+        End If
+    End Sub
 
 #End Region
 

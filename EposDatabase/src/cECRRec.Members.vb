@@ -61,6 +61,7 @@ Partial Public Class cECRRec
     Public Property ClerkLogoffAfterSale As eClerkLogoffAfterSale
     Public Property ClerkLogonLoadsTablePlan As eClerkLogonLoadsTablePlan
     Public Property ScreenSaverTimeout As Integer
+    Public Property ClerkTimeOut As Integer
     Public Property HandHeldQtrScreen As Boolean
     Public Property KeyGap As Integer
     Public Property FontSize As Integer

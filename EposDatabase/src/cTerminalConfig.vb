@@ -53,6 +53,7 @@ Public Class cTerminalConfig
             .ClerkLogonLoadsTablePlan = CType(IntValue("ClerkLogonLoadsTablePlan"), cECRRec.eClerkLogonLoadsTablePlan)
             .CompulsoryTables = CType(IntValue("CompulsoryTables"), eCompulsoryTables)
             .ScreenSaverTimeout = IntValue("ScreenSaverStartTime")
+            .ClerkTimeOut = IntValue("ClerkTimeOut")
             .HandHeldQtrScreen = BoolValue("HandHeldQtrScreen")
             .KeyGap = IntValue("KeyGap")
             .FontSize = IntValue("FontSize")

@@ -40,4 +40,34 @@ Public Class SignOnTests
         Assert.Contains("Tea 1.80; Stored By Alice", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "200")
     End Sub
+
+    ''' <summary>
+    ''' The terminal's Clerk TimeOut at 10 s: a clerk left on with a sale is signed off about 10 s after the last touch (a
+    ''' touch in between starts the 10 s again), and the sale stored under the clerk comes back at sign-on.
+    ''' </summary>
+    <Fact>
+    Public Sub AnIdleClerkIsSignedOffAfterTheClerkTimeOutKeepingTheSale()
+        Day.SignedOn(m_objTill)
+        Dim iTimeOut As Integer = gblOptions.cThisECR.ClerkTimeOut
+        gblOptions.cThisECR.ClerkTimeOut = 10
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Thread.Sleep(6000)
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Thread.Sleep(6000)
+            Assert.Equal(1L, gblOptions.objCurrentClerk.ClerkID)
+            For iWait As Integer = 1 To 100
+                If gblOptions.objCurrentClerk.ClerkID < 1 Then Exit For
+                Thread.Sleep(100)
+            Next
+            Assert.True(gblOptions.objCurrentClerk.ClerkID < 1)
+        Finally
+            gblOptions.cThisECR.ClerkTimeOut = iTimeOut
+        End Try
+        Day.Menu(m_objTill, eNumMainMenuOptions.eSalesMode)
+        Day.Keypad(m_objTill, "1")
+        Day.Press(m_objTill, "FunctionBar", "Clerk Logon")
+        Assert.Contains("Tea 1.80; Tea 1.80; Stored By Alice", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, "400")
+    End Sub
 End Class
