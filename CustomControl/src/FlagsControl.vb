@@ -4,6 +4,8 @@ Public Class FlagsControl
 
     Private m_lFlag As Long
     Private Const ROW_HEIGHT As Integer = 24
+    ' The distances from the parent's right and bottom edges that the anchors keep.
+    Private m_objEdges As Size
 
     Public Property Flag As Long
         Get
@@ -68,6 +70,32 @@ Public Class FlagsControl
             ControlPaint.DrawCheckBox(e.Graphics, objRect.X + 2, objRect.Y + 4, 16, 16, If(FlagValue(arrBits(iIndex)), ButtonState.Checked, ButtonState.Normal))
             TextRenderer.DrawText(e.Graphics, m_objDescriptions(arrBits(iIndex)), Me.Font, New Rectangle(objRect.X + 22, objRect.Y, objRect.Width - 22, objRect.Height), Me.ForeColor, TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis)
         Next
+    End Sub
+
+    Protected Overrides Sub OnParentChanged(ByVal e As EventArgs)
+        MyBase.OnParentChanged(e)
+        KeepEdges()
+    End Sub
+
+    Protected Overrides Sub SetBoundsCore(ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal specified As BoundsSpecified)
+        MyBase.SetBoundsCore(x, y, width, height, specified)
+        KeepEdges()
+    End Sub
+
+    Private Sub KeepEdges()
+        If Me.Parent IsNot Nothing Then m_objEdges = New Size(Me.Parent.DisplayRectangle.Right - Me.Right, Me.Parent.DisplayRectangle.Bottom - Me.Bottom)
+    End Sub
+
+    ''' <summary>
+    ''' Shown, a control stretched by its anchors takes its edges' distances again. Mono lays out shown controls only and,
+    ''' when a form is shown, takes the distances afresh from where each control stands: a hidden one would keep the size
+    ''' it had before its form was fitted to the program area, and reach over the form's buttons.
+    ''' </summary>
+    Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+        If Me.Visible AndAlso Me.Parent IsNot Nothing AndAlso Me.Anchor = (AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right) Then
+            Me.Size = New Size(Math.Max(0, Me.Parent.DisplayRectangle.Right - m_objEdges.Width - Me.Left), Math.Max(0, Me.Parent.DisplayRectangle.Bottom - m_objEdges.Height - Me.Top))
+        End If
+        MyBase.OnVisibleChanged(e)
     End Sub
 
     ''' <summary>A click on a flag's box or text turns that flag over.</summary>
