@@ -196,9 +196,11 @@ Public Class frmRearScreen
                 For iIndex As Integer = 0 To iCount - 1
                     Dim objRec As cUpSellRec = m_arrUpSell(iIndex)
                     Dim objRect As New Rectangle(iWidth + 4, iTop + iIndex * iItemHeight, iUpSellWidth - 8, iItemHeight - 4)
-                    If objRec.m_objImage IsNot Nothing Then DrawImageScale(objRec.m_objImage, New Rectangle(objRect.Left, objRect.Top, objRect.Height, objRect.Height), g)
+                    ' The picture's square takes at most a third of the panel, none without a picture; the text has the rest.
+                    Dim iPicture As Integer = If(objRec.m_objImage Is Nothing, 0, Math.Min(objRect.Height, objRect.Width \ 3))
+                    If iPicture > 0 Then DrawImageScale(objRec.m_objImage, New Rectangle(objRect.Left, objRect.Top, iPicture, iPicture), g)
                     g.DrawString(objRec.m_szDescription & vbLf & objRec.m_dPrice.ToString("0.00") & vbLf & objRec.m_szNotes, objItem, objBrush,
-                                 New RectangleF(objRect.Left + objRect.Height + 4, objRect.Top, objRect.Width - objRect.Height - 4, objRect.Height))
+                                 New RectangleF(objRect.Left + iPicture + 4, objRect.Top, objRect.Width - iPicture - 4, objRect.Height))
                 Next
             End If
         End Using
