@@ -398,7 +398,7 @@ Partial Public Class cEposEngine
     ''' in turn through HandleKey, marked as from a macro. A line holds the kind its screen (frmMacros)
     ''' offered and an item of that kind's list, so it is pressed as the key that runs that item. The
     ''' keypad value goes with the first line only. The first line that fails ends the macro and
-    ''' its result is returned.
+    ''' its result is returned, without the text its own HandleKey has already shown.
     ''' </summary>
     Private Function Macro_Keyaction(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByRef objKey As CustomControl.KeyboardControl.cButton,
                                      ByVal bFromMacro As Boolean, ByRef objKeyboard As CustomControl.KeyboardControl, ByVal bFromKeySim As Boolean, ByVal szKeypadValue As String,
@@ -452,7 +452,10 @@ Partial Public Class cEposEngine
             K = HandleKey(objJournal, objTrans, objMacroKey, True, objKeyboard, bFromKeySim, szValue, String.Empty, Nothing, bUnattended, objRearDisplay,
                           objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
             szValue = String.Empty
-            If K.iRetCode <> eNumRetCode.ResultOK Then Exit For
+            If K.iRetCode <> eNumRetCode.ResultOK Then
+                K.szText = String.Empty ' the line's own HandleKey has shown and logged it
+                Exit For
+            End If
         Next
         Return K
     End Function
