@@ -69,7 +69,17 @@ Public Class ReceiptDesign
         Public Property MaxWidth As Object
         Public Property Orintation As Object
         Public Property Row As Object
+        Private m_objText As Object
+        ''' <summary>What the field shows; a text field prints all of its text, so its width follows it.</summary>
         Public Property Text As Object
+            Get
+                Return m_objText
+            End Get
+            Set(ByVal objValue As Object)
+                m_objText = objValue
+                If FieldType IsNot Nothing AndAlso CInt(FieldType) = eFieldType.eText Then MaxWidth = Math.Max(1, Convert.ToString(objValue).Length)
+            End Set
+        End Property
         Public Property Zone As Object
 
         ''' <summary>A copy of the field as it is now (the values it holds, not the objects they point to).</summary>
