@@ -269,7 +269,7 @@ Partial Public Class cEposEngine
 
     ''' <summary>
     ''' True until the start-up load has completed (LoadComplete), while nothing may free memory
-    ''' behind it.
+    ''' behind it; the terminal's settings taken up then are taken up as at boot.
     ''' </summary>
     Private m_bLoading As Boolean = True
 

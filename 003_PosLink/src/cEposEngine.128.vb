@@ -414,23 +414,24 @@ Partial Public Class cEposEngine
 
     End Function
 
-    Private Sub InitAfterTermConfig(ByRef objTrans As cTransaction, ByRef objCurrentClerk As cClerkRec, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast)
+    Private Sub InitAfterTermConfig(ByRef objTrans As cTransaction, ByRef objCurrentClerk As cClerkRec, ByRef objRearDisplay As cRearDisplay, ByRef objCCTVDevice As cCCTVDevice, ByRef objSalesBroadcast As cSalesBroadcast, Optional ByRef objLabel As Label = Nothing)
         ' Configuration is loaded first; the status, display and connection updates after it run
-        ' in this order on every terminal configuration change.
-        InitConfiguration(False, True, objCurrentClerk, False)
+        ' in this order on every terminal configuration change. At boot (until LoadComplete) the
+        ' start has just read the terminal, a new install keeping the new record's settings.
+        If Not m_bLoading Then InitConfiguration(False, True, objCurrentClerk, False)
         UpdateBusinessDate()
         UpdateReceiptStatus()
         UpdatePriceLevelStatus(m_ObjJournal, objTrans, True, objCurrentClerk, Me.m_objRearForm, objRearDisplay, objCCTVDevice, objSalesBroadcast)
         UpdateIRCLocation()
         UpdateThisTerminal()
-        InitRearScreen(Nothing)
+        InitRearScreen(objLabel)
         InitLayoutFonts()
         InitStockNetConnection()
-        InitWebSocketConnection(Nothing)
+        InitWebSocketConnection(objLabel)
         InitProxy()
         ' The next business date check is put 10 seconds ahead of the reload.
         Me.m_objNextBusDateCheck = DateTime.Now.AddSeconds(10)
-        StartFiscalEngine(Nothing)
+        StartFiscalEngine(objLabel)
         Try
             ' Failures setting the biometric beep are ignored so the rest of the reload still
             ' runs.
@@ -454,7 +455,7 @@ Partial Public Class cEposEngine
         ' bill manager start.
         RaiseEvent TerminalConfigChanged(Me, EventArgs.Empty)
         InitPLUStockAdvanced()
-        StartBillManager(Nothing, False)
+        StartBillManager(objLabel, m_bLoading)
     End Sub
 
     Public Sub CheckTLS12()

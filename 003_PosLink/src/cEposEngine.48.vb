@@ -429,9 +429,10 @@ Partial Public Class cEposEngine
 #Region "After Restore"
     ''' <summary>
     ''' Raised by frmRestoreProgram after a restore, to rebuild terminal state from the restored
-    ''' data. An empty file name in program mode reloads the program keyboard first.
+    ''' data. An empty file name in program mode reloads the program keyboard first. The start
+    ''' runs it too, before LoadComplete, to take up the terminal's settings at boot.
     ''' </summary>
-    Private Sub OnAfterRestore(ByVal sender As Object, ByVal szFileName As String, ByRef objTrans As EposDatabase.cTransaction, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef lblMessage As System.Windows.Forms.Label)
+    Friend Sub OnAfterRestore(ByVal sender As Object, ByVal szFileName As String, ByRef objTrans As EposDatabase.cTransaction, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByRef lblMessage As System.Windows.Forms.Label)
 
         If szFileName.Length = 0 AndAlso CurrentMode = EngineEnums.eMode.eProgramMode Then
             SafeInitProgramKeyboard(True)
@@ -458,7 +459,7 @@ Partial Public Class cEposEngine
         CheckCompanyCodeChanged(False)
 
         UpdateControlText(lblMessage, "Checking Terminal")
-        InitAfterTermConfig(objTrans, objCurrentClerk, Nothing, Nothing, Nothing)
+        InitAfterTermConfig(objTrans, objCurrentClerk, Nothing, Nothing, Nothing, lblMessage)
 
         UpdateControlText(lblMessage, "Checking Interfaces")
         InitResInterface()

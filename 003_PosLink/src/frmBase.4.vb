@@ -420,8 +420,9 @@ Partial Public Class frmBase
 
     ''' <summary>
     ''' The till's start once its licence is in force: the engine with the form's controls, the
-    ''' tables checked, the engine's background work, then the splash closes and the sales screen
-    ''' shows. Answers the engine, or Nothing when the tables check fails and the till closes.
+    ''' tables checked, the engine's background work and the terminal's settings, then the splash
+    ''' closes and the sales screen shows. Answers the engine, or Nothing when the tables check
+    ''' fails and the till closes.
     ''' </summary>
     Public Function StartAfterLicence() As cEposEngine
         ' The engine, given the form's controls.
@@ -476,8 +477,10 @@ Partial Public Class frmBase
         m_ProcessKeys.StartKioskOrdersKPSendThread(m_objLowThreadPriority)
         m_ProcessKeys.StartPollZapperThread(m_objLowThreadPriority)
         m_ProcessKeys.StartPollCheckinsThread(m_objLowThreadPriority)
-        ' The table reservation interface a table's opening asks (none set up: the internal one).
-        m_ProcessKeys.InitResInterface()
+        ' The terminal's settings taken up as after a restore (the table reservation interface a table's
+        ' opening asks among them), then the rear display; both as at boot, with the splash label.
+        m_ProcessKeys.OnAfterRestore(Me, String.Empty, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, SplashLabel())
+        m_ProcessKeys.InitRearDisplay(SplashLabel(), Me, True)
         m_ProcessKeys.InitGenericKiosk()
         If gblOptions.cThisECR.IsHandHeld Then
             m_ProcessKeys.StartBatteryMonitor(m_objLowThreadPriority)

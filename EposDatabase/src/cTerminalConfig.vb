@@ -72,6 +72,7 @@ Public Class cTerminalConfig
             .BillManagerPortNo = IntValue("BillManagerPortNo")
             .BillManagerTimeout = IntValue("BillManagerTimeout")
             .BillManagerRetrys = IntValue("BillManagerRetrys")
+            .BilManagerEFTBillReleaseTimeout = IntValue("BilManagerEFTBillReleaseTimeout")
             .MasterConnectRetrys = IntValue("MasterConnectAutoRetrys")
             .OciusAccountID = StringValue("OciusAccountID")
             .OciusAccountNo = StringValue("OciusAccountNo")

@@ -75,4 +75,34 @@ Public Class StartTests
             Call New cIRCFile().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The terminal's settings taken up as StartAfterLicence takes them up (OnAfterRestore, off the form's thread): with a
+    ''' Bill Manager media saved on the terminal (iLink, 1 as the enum stands), the bill manager listens on the terminal's
+    ''' port and the Release Lock button's time out is the one saved.
+    ''' </summary>
+    <Fact>
+    Public Sub StartTakesUpTheTerminalsBillManager()
+        Day.Seed(m_objTill)
+        Assert.True(New cRecordset().Execute("CREATE TABLE TerminalConfigBefore AS SELECT * FROM TerminalConfig; " &
+                                             "UPDATE TerminalConfig SET BillManagerMediaNo = 1, BillManagerEFTSystem = 1, BillManagerPortNo = 29001, BilManagerEFTBillReleaseTimeout = 45"))
+        Try
+            ' The company code in the options accepted as a global flags edit accepts it (a test before may have changed it),
+            ' so the take-up asks nothing about it.
+            m_objTill.Engine.CheckCompanyCodeChanged(True)
+            Dim objTakeUp As Reflection.MethodInfo = GetType(cEposEngine).GetMethod("OnAfterRestore", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            objTakeUp.Invoke(m_objTill.Engine, {m_objTill.Form, String.Empty, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, Nothing})
+            Assert.Equal(45, gblOptions.cThisECR.BilManagerEFTBillReleaseTimeout)
+            Using objClient As New Net.Sockets.TcpClient
+                objClient.Connect(Net.IPAddress.Loopback, 29001)
+            End Using
+        Finally
+            m_objTill.Engine.StopBillManager()
+            Assert.True(New cRecordset().Execute("DELETE FROM TerminalConfig; INSERT INTO TerminalConfig SELECT * FROM TerminalConfigBefore; DROP TABLE TerminalConfigBefore"))
+            Dim objTerminal As New cTerminalConfig
+            objTerminal.Find(String.Empty, True)
+            objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
+            objTerminal.Close()
+        End Try
+    End Sub
 End Class
