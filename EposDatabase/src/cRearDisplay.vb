@@ -25,7 +25,7 @@ Public Class cRearDisplay
 
     ''' <summary>
     ''' Opens the display with objRec's settings and resets it; an open display with the same
-    ''' settings is kept unless bReopen. A port that is missing fails with the system's "does not
+    ''' settings is kept unless bReopen. A port that is missing fails with the "does not
     ''' exist" text.
     ''' </summary>
     Public Function Init(ByVal szAppPath As String, ByVal objRec As cExternalDevicesRec, ByVal bReopen As Boolean) As cOpenPortResult
@@ -40,6 +40,8 @@ Public Class cRearDisplay
         m_objRec.CopyFromRec(objRec)
         m_objLink = New cDeviceLink("cRearDisplay", szAppPath)
         objRet.m_szError = m_objLink.Open(objRec)
+        ' A missing port says so in the words the start looks for, whatever the platform's wording.
+        If cUtilities.PortDoesNotExists(objRet.m_szError) Then objRet.m_szError = "The port 'COM" & objRec.m_iComPort & "' does not exist."
         objRet.m_bError = objRet.m_szError.Length > 0
         If objRet.m_bError Then
             cLog.Log(szAppPath, cLog.eLogType.PortOpenClose, "Rear Display: " & objRet.m_szError, cLog.SeverityLevel.Error)
