@@ -271,10 +271,10 @@ Partial Public Class cTransaction
         Next
     End Sub
 
-    ' The sale's taxes by rate: what its lines (not corrected) carry at each, a refunded line's taken off.
+    ' The taxes by rate of the bill being worked on: what its lines (not corrected) carry at each, a refunded line's taken off.
     <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property GetTaxTotals As cCollection
         Get
-            Return cTransaction.ToCollection(TaxTotals(AllLines).Values, Function(o) CStr(o.m_lTaxNo))
+            Return cTransaction.ToCollection(TaxTotals(Lines).Values, Function(o) CStr(o.m_lTaxNo))
         End Get
     End Property
 

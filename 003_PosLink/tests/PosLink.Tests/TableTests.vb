@@ -80,6 +80,29 @@ Public Class TableTests
         Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
     End Sub
 
+    ''' <summary>Table 6 split (Tea on bill 2, paid first, then Coffee): each bill's receipt prints its own lines' VAT (1.80 / 6, 2.50 / 6).</summary>
+    <Fact>
+    Public Sub SplitBillsReceiptsPrintTheirOwnVAT()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim bReceiptOff As Boolean = Not m_objTill.Engine.RecieptOn
+        If bReceiptOff Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Day.Keypad(m_objTill, "6")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.SplitTeaOff(m_objTill)
+            Day.Keypad(m_objTill, "200")
+            Day.Press(m_objTill, "FunctionBar", "Cash")
+            Assert.Matches("VAT\W+0\.30", objPrinter.Received("CHANGE"))
+            Day.Keypad(m_objTill, "300")
+            Day.Press(m_objTill, "FunctionBar", "Cash")
+            Assert.Matches("VAT\W+0\.42", objPrinter.Received("CHANGE"))
+        Finally
+            If bReceiptOff Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        End Try
+    End Sub
+
     ''' <summary>Transaction Name (its name set on the key) on the table plan, table 7 picked: the name goes on table 7's stored track.</summary>
     <Fact>
     Public Sub TransactionNameOnThePlanNamesTheTable()
