@@ -30,8 +30,17 @@ Public Class cKeyboardDetRec
     Public m_UseItemDescription As Boolean
     Public m_eTextAlignment As CustomControl.Theme.TextAlignment = CustomControl.Theme.TextAlignment.Center
     Public Property KeyText As String = String.Empty
-    ''' <summary>The key's button group (ButtonGroupNo), which count-down keys share; a PLU key with none counts down with its PLU's group.</summary>
+    ''' <summary>The key's button group (ButtonGroupNo), which count-down keys share; a PLU key with none counts down with its PLU's group, looked up when asked.</summary>
     Public Property CountDownGroup As Long
+        Get
+            If m_lCountDownGroup = 0 AndAlso m_KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.ePlu Then Return cPLUCountDownGroupsDet.FindGroupForPLU(m_KeyOffset)
+            Return m_lCountDownGroup
+        End Get
+        Set(ByVal value As Long)
+            m_lCountDownGroup = value
+        End Set
+    End Property
+    Private m_lCountDownGroup As Long
     ''' <summary>What the key carries for the engine (a voucher or reward number ...), not kept in the table.</summary>
     Public Property ItemData As Object
     Public Property UserID As String = String.Empty
@@ -61,7 +70,6 @@ Public Class cKeyboardDetRec
         m_iModifier = objRs.IntValue("Modifier")
         m_iPromptGroup = objRs.IntValue("PromptGroup")
         CountDownGroup = objRs.LongValue("ButtonGroupNo")
-        If CountDownGroup = 0 AndAlso m_KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.ePlu Then CountDownGroup = cPLUCountDownGroupsDet.FindGroupForPLU(m_KeyOffset)
     End Sub
 
     ' A hand-held quarter screen shows a page of the full keyboard as four sectors, two across and two

@@ -228,6 +228,47 @@ Public Class ProgrammingTests
         CType(objScreen.Controls.Find("ComKeyOffset" & szLine, True).First(), ComboBoxEx).SelectedItemData = lItem
     End Sub
 
+    ' Countdown group 1, Drinks (Tea added to it), saved on its screen (program 102) after the keys were read, with 2 in
+    ' stock, counting down and not sold below zero: back on the sales screen, two Teas count it to 0 and disable Tea's key.
+    <Fact>
+    Public Sub CountdownGroupSavedOnItsScreenDisablesItsKeysAtZero()
+        Try
+            Assert.True(m_objTill.OnUi(
+                Sub()
+                    Using objScreen As New frmPLUCountDownGroups
+                        objScreen.LoadRecord(1, String.Empty)
+                        objScreen.Controls.Find("txtDescription", True).First().Text = "Drinks"
+                        CType(objScreen.Controls.Find("lstPLUS", True).First(), RoundedListview).SelectItemFromItemDataNoScroll(102L)
+                        Dim objAdd As Control = objScreen.Controls.Find("btnAddRemove", True).First()
+                        objAdd.GetType().GetMethod("OnClick", NONPUBLIC).Invoke(objAdd, {EventArgs.Empty})
+                        objScreen.CloseDialog()
+                    End Using
+                End Sub, 10000))
+            Assert.True(New cPluStock().UpdateDatabase(New cPluStockRec With {.m_lOffset = 1, .m_eType = cPluStockRec.eNumCountDownType.Group,
+                                                                             .m_bEnablePluCountdown = True, .m_bPhohibitSaleBelowZero = True, .PluCountDownQty = 2}))
+            Day.SalesScreen(m_objTill)
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Dim objTea As KeyboardControl.cButton = CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl).GetKeys(1).Values.Cast(Of KeyboardControl.cButton).First(Function(k) k.KeyText = "Tea")
+            ' A group's count is taken on the countdown's own thread, which disables the key when done (up to 10 seconds).
+            For iTry As Integer = 1 To 50
+                If objTea.KeyDisabled Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.True(objTea.KeyDisabled)
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cPluStock().ClearStockLevels(1, cPluStockRec.eNumCountDownType.Group))
+            m_objTill.OnUi(Sub()
+                               m_objTill.Engine.EnableDisableItemProc(cPluStockRec.eNumCountDownType.Group, 1, EnumPluSelectMode.EnableItem, False, "Test")
+                               Using objScreen As New frmPLUCountDownGroups
+                                   objScreen.LoadRecord(1, String.Empty)
+                                   objScreen.DeleteRecord()
+                               End Using
+                           End Sub)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TimeRestrictionAddedOnTheMediasScreenRefusesCashOutsideIt()
         ' Today only, from two hours on to three: now is outside it.
