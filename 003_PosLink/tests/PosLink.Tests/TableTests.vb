@@ -63,26 +63,9 @@ Public Class TableTests
         End Try
     End Sub
 
+    ''' <summary>Table 6 split (Tea on bill 2, paid first, then Coffee): each bill is paid on its own, and its receipt prints its own lines' VAT (1.80 / 6, 2.50 / 6).</summary>
     <Fact>
     Public Sub SplitBillIsPaidABillAtATime()
-        Day.Keypad(m_objTill, "6")
-        Day.Press(m_objTill, "FunctionBar", "Open Table")
-        Day.Press(m_objTill, "MainKeyboard", "Coffee")
-        Day.Press(m_objTill, "MainKeyboard", "Tea")
-        Day.SplitTeaOff(m_objTill)
-        Day.Keypad(m_objTill, "200")
-        Day.Press(m_objTill, "FunctionBar", "Cash")
-        Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
-        Assert.EndsWith("SUBTOTAL 2.50 = 2.50", Day.Journal(m_objTill))
-        Day.Keypad(m_objTill, "300")
-        Day.Press(m_objTill, "FunctionBar", "Cash")
-        Assert.EndsWith("CHANGE 0.50 = 0.50", Day.Journal(m_objTill))
-        Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
-    End Sub
-
-    ''' <summary>Table 6 split (Tea on bill 2, paid first, then Coffee): each bill's receipt prints its own lines' VAT (1.80 / 6, 2.50 / 6).</summary>
-    <Fact>
-    Public Sub SplitBillsReceiptsPrintTheirOwnVAT()
         Dim objPrinter As LoopbackPrinter = Day.Printer()
         Dim bReceiptOff As Boolean = Not m_objTill.Engine.RecieptOn
         If bReceiptOff Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
@@ -95,9 +78,13 @@ Public Class TableTests
             Day.Keypad(m_objTill, "200")
             Day.Press(m_objTill, "FunctionBar", "Cash")
             Assert.Matches("VAT\W+0\.30", objPrinter.Received("CHANGE"))
+            Assert.StartsWith("Coffee 2.50", Day.Journal(m_objTill))
+            Assert.EndsWith("SUBTOTAL 2.50 = 2.50", Day.Journal(m_objTill))
             Day.Keypad(m_objTill, "300")
             Day.Press(m_objTill, "FunctionBar", "Cash")
             Assert.Matches("VAT\W+0\.42", objPrinter.Received("CHANGE"))
+            Assert.EndsWith("CHANGE 0.50 = 0.50", Day.Journal(m_objTill))
+            Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
         Finally
             If bReceiptOff Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
         End Try
