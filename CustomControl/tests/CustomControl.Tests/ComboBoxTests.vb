@@ -1,5 +1,8 @@
 Imports CustomControl
 
+' The controls draw through libgdiplus, which is not safe for two test classes drawing at once under Mono.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class ComboBoxTests
     ' The programming screens' designers set SelectedIndex = 0 before their lists are filled.
     <Fact>
