@@ -168,10 +168,12 @@ Public Class frmTaxGroupLinksAdd
             Title = Title & " For " & strTitle
         End If
 
-        ' Runs after the first-item defaults, so the record's stored area and tax group override
-        ' them whenever they match an item.
-        comSeatingArea.SelectedItemData = m_objRec.m_lSeatingArea
-        comTaxGroup.SelectedItemData = m_objRec.m_lTaxGroup
+        ' Runs after the first-item defaults, so an existing rule's stored area and tax group
+        ' replace them; a new rule holds none yet (0) and keeps the defaults.
+        If Not bNewRecord Then
+            comSeatingArea.SelectedItemData = m_objRec.m_lSeatingArea
+            comTaxGroup.SelectedItemData = m_objRec.m_lTaxGroup
+        End If
 
     End Sub
 

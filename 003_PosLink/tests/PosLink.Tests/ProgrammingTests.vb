@@ -3,7 +3,7 @@
 ''' one saved unchanged keeps its condiment list; a clerk added on its screen signs on; a key set on its keyboard's edit
 ''' screen does what it was set to; a media saved on its screen pays at once; a time restriction added on a media's screen
 ''' refuses the media outside its time; terminal configuration and a table plan saved on their screens are their rows; a
-''' tax rate saved on its screen is what the next sale uses.
+''' tax rate saved on its screen is what the next sale uses; a tax group link rule added on its screen is saved.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -393,6 +393,38 @@ Public Class ProgrammingTests
             Day.Press(m_objTill, "FunctionBar", "Cash")
         Finally
             SaveTaxRate("20")
+        End Try
+    End Sub
+
+    ' Tax group 1 (Eat In Group) beside seating area 1 (Bar): on program 114, Coffee's line chosen, Add Rule opens with
+    ' the first tax group and area chosen, and its Save then the program's save the rule Bar = Eat In Group.
+    <Fact>
+    Public Sub TaxGroupLinkAddedWithItsFirstChoicesIsSaved()
+        Dim objGroup As New cTaxGroupsHeader
+        objGroup.AddNew()
+        objGroup.SetFields("TaxGroupNo", 1)
+        objGroup.SetFields("Description", "Eat In Group")
+        Assert.True(objGroup.Update())
+        objGroup.Close()
+        ProgrammingMode()
+        Try
+            Key(KeyboardControl.cButton.enumKeyTypes.Program, cProgramItems.enumProgramOptions.eProgramTaxGroupLinks)
+            Dim objLinks As frmTaxGroupLinks = m_objTill.Dialog(Of frmTaxGroupLinks)()
+            m_objTill.OnUi(Sub()
+                               Dim objTree As TreeView = CType(objLinks.Controls.Find("treeTaxGroupLinks", True)(0), TreeView)
+                               objTree.SelectedNode = objTree.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).First(Function(n) n.Text = "101: Coffee")
+                           End Sub)
+            Assert.False(Click(objLinks, "btnaddRule"))
+            Dim objAdd As frmTaxGroupLinksAdd = m_objTill.Dialog(Of frmTaxGroupLinksAdd)()
+            Click(objAdd, "btnOK")
+            Assert.True(m_objTill.Closed(objAdd))
+            Click(objLinks, "btnOK")
+            Assert.True(m_objTill.Closed(objLinks))
+            Assert.Equal(1L, New cTaxGroupLinks().GetRecordCount("LinkType = 4 AND LinkTypeOffset = 101 AND SeatingArea = 1 AND TaxGroup = 1"))
+        Finally
+            Assert.True(New cTaxGroupLinks().DeleteALL())
+            Assert.True(New cTaxGroupsHeader().DeleteALL())
+            Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
         End Try
     End Sub
 
