@@ -198,7 +198,8 @@ Partial Public Class cEposEngine
 
 
     ''' <summary>
-    ''' Loads every table plan level and its tables into the table plan, on the plan's thread.
+    ''' Loads every table plan level and its tables into the table plan, on the plan's thread; the plan rebuilt,
+    ''' ReInitTablePan is cleared, so the plan's timer does not rebuild it again.
     ''' </summary>
     Private Sub SafeInitPlan(ByRef objLabel As Windows.Forms.Label)
         If m_objTablePlan Is Nothing Then Exit Sub
@@ -249,6 +250,7 @@ Partial Public Class cEposEngine
                 End While
             End If
             rstTablePlanDet.Close()
+            ReInitTablePan = False
         End SyncLock
     End Sub
 End Class

@@ -112,6 +112,41 @@ Public Class TableTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ''' <summary>
+    ''' Print Bill on the plan after the start's take-up (the fixture's start), table 12 stored and picked: a tick of the plan's
+    ''' timer that fetches no status leaves the table its status, and the table's bill prints.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintBillOnThePlanPrintsTheTablesBill()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Day.Keypad(m_objTill, "12")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Dim iLevel As Integer = Day.ShowPlan(m_objTill, 12)
+        Try
+            Dim objPlan As TablePlan = CType(m_objTill.Ctl("TablePlan1"), TablePlan)
+            Dim objTicks As Reflection.FieldInfo = GetType(TablePlan).GetField("m_iTicks", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim iStart As Integer = CInt(objTicks.GetValue(objPlan))
+            Dim iTick As Integer = iStart
+            For iTry As Integer = 1 To 100
+                If iTick <> iStart AndAlso iTick Mod 6 <> 0 Then Exit For
+                Thread.Sleep(200)
+                m_objTill.OnUi(Sub() iTick = CInt(objTicks.GetValue(objPlan)))
+            Next
+            Dim bStored As Boolean = False
+            m_objTill.OnUi(Sub() bStored = objPlan.Table(1, 12, 0).StatusInfo.Cast(Of cTablePlanStatusInfo).Any(Function(o) o.FileName.Length > 0))
+            Assert.True(bStored)
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePrintBill)})
+            Assert.Contains("Table: 12", objPrinter.Received("Total To Pay"))
+        Finally
+            Day.ClosePlan(m_objTill, iLevel)
+        End Try
+        Day.Keypad(m_objTill, "12")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
