@@ -429,8 +429,9 @@ Partial Public Class cEposEngine
         InitStockNetConnection()
         InitWebSocketConnection(objLabel)
         InitProxy()
-        ' The next business date check is put 10 seconds ahead of the reload.
-        Me.m_objNextBusDateCheck = DateTime.Now.AddSeconds(10)
+        ' The next business date check is put 10 seconds ahead of a reload; at boot it stays due, so
+        ' a business day that has ended closes before a sale can be rung.
+        If Not m_bLoading Then Me.m_objNextBusDateCheck = DateTime.Now.AddSeconds(10)
         StartFiscalEngine(objLabel)
         Try
             ' Failures setting the biometric beep are ignored so the rest of the reload still

@@ -105,4 +105,48 @@ Public Class StartTests
             objTerminal.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A till started after its business day ended (yesterday's on its row): the take-up as StartAfterLicence runs it, while the
+    ''' engine loads (until LoadComplete) and with the business date check due as a new engine holds it, leaves the check due, so
+    ''' the inactive thread's check (each second) closes yesterday at once, before a clerk can ring a sale.
+    ''' </summary>
+    <Fact>
+    Public Sub StartClosesAnEndedBusinessDayAtOnce()
+        Day.Seed(m_objTill)
+        m_objTill.Engine.CheckCompanyCodeChanged(True)
+        Const NONPUBLIC As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim objLastCheck As Reflection.FieldInfo = GetType(cEposEngine).GetField("m_dtLastCheckBusDate_Thread", NONPUBLIC)
+        Assert.True(New cRecordset().Execute("CREATE TABLE TerminalConfigBefore AS SELECT * FROM TerminalConfig"))
+        Try
+            ' The start is played just after one of the inactive thread's checks (a second apart), the thread starting after it.
+            Dim dtLastCheck As Date = CDate(objLastCheck.GetValue(m_objTill.Engine))
+            While CDate(objLastCheck.GetValue(m_objTill.Engine)) = dtLastCheck
+                Thread.Sleep(10)
+            End While
+            Dim objTerminal As New cTerminalConfig
+            objTerminal.Find(String.Empty, False)
+            objTerminal.Edit()
+            objTerminal.SetFields("BusinessDay", Date.Today.AddDays(-1))
+            Assert.True(objTerminal.Update())
+            objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
+            objTerminal.Close()
+            GetType(cEposEngine).GetField("m_bLoading", NONPUBLIC).SetValue(m_objTill.Engine, True)
+            GetType(cEposEngine).GetField("m_objNextBusDateCheck", NONPUBLIC).SetValue(m_objTill.Engine, Date.Now)
+            GetType(cEposEngine).GetMethod("OnAfterRestore", NONPUBLIC).Invoke(m_objTill.Engine, {m_objTill.Form, String.Empty, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, Nothing})
+            m_objTill.Engine.LoadComplete()
+            For iTry As Integer = 1 To 25
+                If gblOptions.cThisECR.BusinessDate.Date = Date.Today Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.Equal(Date.Today, gblOptions.cThisECR.BusinessDate.Date)
+        Finally
+            m_objTill.Engine.LoadComplete()
+            Assert.True(New cRecordset().Execute("DELETE FROM TerminalConfig; INSERT INTO TerminalConfig SELECT * FROM TerminalConfigBefore; DROP TABLE TerminalConfigBefore"))
+            Dim objTerminal As New cTerminalConfig
+            objTerminal.Find(String.Empty, True)
+            objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
+            objTerminal.Close()
+        End Try
+    End Sub
 End Class
