@@ -100,13 +100,20 @@ Public Class cFunctions
         Next
     End Sub
 
-    ''' <summary>Lists every function type (ItemData its value, ItemData2 its cFunctionKeyTypes) for the function screen.</summary>
+    ''' <summary>
+    ''' Lists every function type for the function screen, which lays out no columns of its own: column 1 the
+    ''' type's value, 2 its name (the screen's search column); ItemData its value, ItemData2 its cFunctionKeyTypes.
+    ''' </summary>
     Public Sub InitFunctionTypesListView(ByVal objList As CustomControl.RoundedListview)
         objList.ClearItems()
+        objList.ClearCols()
+        objList.AddCol(1, 1, "0000", StringAlignment.Near, cUsrTxt.Txt("No"))
+        objList.AddCol(2, 1, "XXXXXXXXXXXXXXXXXXXX", StringAlignment.Near, cUsrTxt.Txt("Description"))
         For Each eType As FunctionKey In [Enum].GetValues(GetType(FunctionKey)).Cast(Of FunctionKey).Distinct()
             Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
             Dim objType As cFunctionKeyTypes = GetFunction(eType)
-            objItem.SetItem(1, 1, objType.m_szDescription)
+            objItem.SetItem(1, 1, CInt(eType))
+            objItem.SetItem(2, 1, objType.m_szDescription)
             objItem.ItemData = CInt(eType)
             objItem.ItemData2 = objType
             objList.AddItem(objItem)

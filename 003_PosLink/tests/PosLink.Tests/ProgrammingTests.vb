@@ -2,8 +2,8 @@
 ''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings, and
 ''' one saved unchanged keeps its condiment list; a clerk added on its screen signs on; a key set on its keyboard's edit
 ''' screen does what it was set to; a media saved on its screen pays at once; a time restriction added on a media's screen
-''' refuses the media outside its time; terminal configuration and a table plan saved on their screens are their rows; a
-''' tax rate saved on its screen is what the next sale uses.
+''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration
+''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -102,11 +102,12 @@ Public Class ProgrammingTests
         Assert.Equal(eMode.eProgramMode, m_objTill.Engine.CurrentMode)
     End Sub
 
-    ''' <summary>A touch at the middle of objRect on the control (mouse down, then up).</summary>
+    ''' <summary>A touch at the middle of objRect on the control (mouse down, up, then the click that follows them).</summary>
     Private Shared Sub Touch(ByVal objControl As Control, ByVal objRect As Rectangle)
         Dim objArgs As New MouseEventArgs(MouseButtons.Left, 1, objRect.X + objRect.Width \ 2, objRect.Y + objRect.Height \ 2, 0)
         objControl.GetType().GetMethod("OnMouseDown", NONPUBLIC).Invoke(objControl, {objArgs})
         objControl.GetType().GetMethod("OnMouseUp", NONPUBLIC).Invoke(objControl, {objArgs})
+        objControl.GetType().GetMethod("OnMouseClick", NONPUBLIC).Invoke(objControl, {objArgs})
     End Sub
 
     ''' <summary>The button szName of the form clicked; False while a dialog it opened is open.</summary>
@@ -268,6 +269,60 @@ Public Class ProgrammingTests
                            End Sub)
         End Try
     End Sub
+
+    ' Function 90, new, on its screen (frmFunctions, program 62): the row under the chosen type touched in its Function Type
+    ' list is chosen, drawn highlighted with its name, and saved as the function's type.
+    <Fact>
+    Public Sub FunctionTypeTouchedOnItsScreenIsShownAndSaved()
+        Dim lTouched As Long = -1
+        Try
+            Assert.True(m_objTill.OnUi(
+                Sub()
+                    Using objScreen As New frmFunctions
+                        objScreen.LoadRecord(90, String.Empty)
+                        Dim objList As RoundedListview = CType(objScreen.Controls.Find("lstFunctionType", True).First(), RoundedListview)
+                        Dim objRow As Rectangle = HilightedRow(objList)
+                        objRow.Offset(0, objRow.Height + 1)
+                        Touch(objList, objRow)
+                        lTouched = CLng(objList.SelectedItem.ItemData)
+                        Assert.Equal(objRow.Top, HilightedRow(objList).Top)
+                        objScreen.CloseDialog()
+                    End Using
+                End Sub, 10000))
+            Dim objRec As New cFunctions
+            Assert.True(objRec.Find("FunctionNo = 90"))
+            Assert.True(lTouched > 0)
+            Assert.Equal(lTouched, objRec.LongValue("FunctionType"))
+            objRec.Close()
+        Finally
+            m_objTill.OnUi(Sub()
+                               Using objScreen As New frmFunctions
+                                   objScreen.LoadRecord(90, String.Empty)
+                                   objScreen.DeleteRecord()
+                               End Using
+                           End Sub)
+        End Try
+    End Sub
+
+    ''' <summary>The row of the list drawn in its highlight colour (at its right edge), which must hold text in its highlight text colour.</summary>
+    Private Shared Function HilightedRow(ByVal objList As RoundedListview) As Rectangle
+        Dim objRow As New Rectangle(0, -1, objList.ClientSize.Width, 0)
+        Dim bText As Boolean = False
+        Using objBitmap As New Bitmap(objList.ClientSize.Width, objList.ClientSize.Height), g As Graphics = Graphics.FromImage(objBitmap)
+            GetType(RoundedListview).GetMethod("DrawControl", NONPUBLIC).Invoke(objList, {g})
+            For iY As Integer = 0 To objBitmap.Height - 1
+                If objBitmap.GetPixel(objBitmap.Width - 3, iY).ToArgb() <> objList.HilightBackColour.ToArgb() Then Continue For
+                If objRow.Y < 0 Then objRow.Y = iY
+                objRow.Height = iY - objRow.Y + 1
+                For iX As Integer = 0 To objBitmap.Width - 1
+                    If objBitmap.GetPixel(iX, iY).ToArgb() = objList.HilightForeColour.ToArgb() Then bText = True
+                Next
+            Next
+        End Using
+        Assert.True(objRow.Height > 0)
+        Assert.True(bText)
+        Return objRow
+    End Function
 
     <Fact>
     Public Sub TimeRestrictionAddedOnTheMediasScreenRefusesCashOutsideIt()
