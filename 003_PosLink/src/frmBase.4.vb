@@ -711,7 +711,8 @@ Partial Public Class frmBase
     Private Delegate Sub DelegateHideScreenSaver()
 
     ''' <summary>
-    ''' Stops and hides the screen saver, and the idle count starts again; on the form's thread.
+    ''' Stops and hides the screen saver; on the form's thread. The idle count goes on: a caller that hides
+    ''' it for a touch calls ResetActivity, so the saver ending itself is no touch.
     ''' </summary>
     Public Sub HideScreenSaver()
         If Me.InvokeRequired Then
@@ -722,7 +723,6 @@ Partial Public Class frmBase
         Else
             ScreenSaver1.Running = False
             ScreenSaver1.Visible = False
-            ResetActivity()
         End If
     End Sub
 
@@ -1070,6 +1070,7 @@ Partial Public Class frmBase
     ' Handle the screen saver mouse down event
     Private Sub ScreenSaver1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ScreenSaver1.MouseDown
         HideScreenSaver()
+        ResetActivity()
     End Sub
 
     ' Handle the screen saver time out event anyways hide the screen saver

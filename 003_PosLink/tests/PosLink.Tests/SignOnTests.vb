@@ -43,13 +43,16 @@ Public Class SignOnTests
 
     ''' <summary>
     ''' The terminal's Clerk TimeOut at 10 s: a clerk left on with a sale is signed off about 10 s after the last touch (a
-    ''' touch in between starts the 10 s again), and the sale stored under the clerk comes back at sign-on.
+    ''' touch in between starts the 10 s again), though the screen saver, at 5 s with no pictures to show, comes and goes
+    ''' in between; the sale stored under the clerk comes back at sign-on.
     ''' </summary>
     <Fact>
     Public Sub AnIdleClerkIsSignedOffAfterTheClerkTimeOutKeepingTheSale()
         Day.SignedOn(m_objTill)
         Dim iTimeOut As Integer = gblOptions.cThisECR.ClerkTimeOut
+        Dim iSaverTimeOut As Integer = gblOptions.cThisECR.ScreenSaverTimeout
         gblOptions.cThisECR.ClerkTimeOut = 10
+        gblOptions.cThisECR.ScreenSaverTimeout = 5
         Try
             Day.Press(m_objTill, "MainKeyboard", "Tea")
             Thread.Sleep(6000)
@@ -63,6 +66,7 @@ Public Class SignOnTests
             Assert.True(gblOptions.objCurrentClerk.ClerkID < 1)
         Finally
             gblOptions.cThisECR.ClerkTimeOut = iTimeOut
+            gblOptions.cThisECR.ScreenSaverTimeout = iSaverTimeOut
         End Try
         Day.Menu(m_objTill, eNumMainMenuOptions.eSalesMode)
         Day.Keypad(m_objTill, "1")
