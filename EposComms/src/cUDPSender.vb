@@ -238,8 +238,11 @@ Public Class cUDPSender
         Return String.Join(vbLf, arrText)
     End Function
 
+    ''' <summary>The job's packet; a presence or configuration broadcast sent without data carries this terminal's record, which the receivers store.</summary>
     Private Function MakePacket() As cUDPDataBuffer2
-        Dim objPacket As New cUDPDataBuffer2(m_eJobCode, m_szData, m_objThisEcr)
+        Dim szData As String = m_szData
+        If szData.Length = 0 AndAlso m_objThisEcr IsNot Nothing AndAlso (m_eJobCode = eIRCJobTypes.BroadCast OrElse m_eJobCode = eIRCJobTypes.BroadcastIPAddress OrElse m_eJobCode = eIRCJobTypes.eSetECRConfig) Then szData = m_objThisEcr.TCPSendString
+        Dim objPacket As New cUDPDataBuffer2(m_eJobCode, szData, m_objThisEcr)
         If IgnoreVlan Then objPacket.VLan = 0
         Return objPacket
     End Function

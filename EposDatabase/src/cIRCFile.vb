@@ -157,12 +157,12 @@ Public Class cIRCFile
         Return Update()
     End Function
 
-    ''' <summary>Stores the terminal a broadcast describes (the fields cECRRec.DecodePacket reads).</summary>
+    ''' <summary>Stores the terminal a broadcast describes (the fields cECRRec.DecodePacket reads), on line: it has just been heard from.</summary>
     Public Function DecodePacket(ByVal arrFields As IList) As Boolean
         Dim objEcr As New cECRRec
         objEcr.DecodePacket(arrFields)
         If objEcr.EcrNo < 1 Then Return False
-        Return SaveEcrRec(objEcr, objEcr.OnLine)
+        Return SaveEcrRec(objEcr, True)
     End Function
 
     ''' <summary>No terminal is master any more (a new master is about to be written).</summary>

@@ -64,6 +64,28 @@ Public Class TerminalMessageTests
         Assert.False(LatteDisabled())
     End Sub
 
+    ' This till's start marked every other till off line; till 2 starts and says so (BroadCastOnLine's job, sent without
+    ' data as it sends it): till 2 is on line here, and program send and program get list it.
+    <Fact>
+    Public Sub AnotherTillsStartPutsItOnLineForProgramSendAndGet()
+        Day.SignedOn(m_objTill)
+        Try
+            Send(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.BroadCast, String.Empty)
+            Assert.True(WaitFor(Function() New cIRCFile().GetAllIRCCache(True).ContainsKey(2L)))
+            ' Each key's dialog is read, then closed (a message box in its place too).
+            For Each eKey As KeyboardControl.cButton.enumKeyTypes In {KeyboardControl.cButton.enumKeyTypes.SendDataToPOS, KeyboardControl.cButton.enumKeyTypes.GetDataFromPOS}
+                m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = eKey, .KeyOffset = cProgramItems.enumProgramOptions.PLU}, 3000)
+                Dim objDialog As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
+                Dim arrLists() As Control = objDialog.Controls.Find("RoundedListview1", True)
+                m_objTill.OnUi(Sub() objDialog.CloseForm(DialogResult.Cancel))
+                Assert.True(m_objTill.Closed(objDialog))
+                Assert.Contains(2, CType(Assert.Single(arrLists), RoundedListview).GetItems().Cast(Of RoundedListview.RoundedListViewItem).Select(Function(i) CInt(i.ItemData)))
+            Next
+        Finally
+            Call New cIRCFile().RemoveTerminal(2)
+        End Try
+    End Sub
+
     ''' <summary>The job's data for PLU 105: the mode, the offset, the countdown kind (a PLU).</summary>
     Private Shared Function ItemJob(ByVal eMode As EnumPluSelectMode) As String
         Return String.Join(vbLf, CInt(eMode), 105, CInt(cPluStockRec.eNumCountDownType.ePLu))
