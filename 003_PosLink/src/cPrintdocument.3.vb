@@ -609,7 +609,7 @@ Partial Public Class cPrintDocument
       Case CustomControl.ReceiptDesign.eFieldType.eValue
         objLine = m_arrItemLines(lOffset)
 
-        If objLine.Cols = 1 Then
+        If objLine.Cols < 3 Then
           szMatch = (szBlankText.PadRight(objDet.m_lWidth, "-"c))
         Else
           szMatch = objLine.ColInfo(2).szText

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Job 7, printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
-''' does not answer is reported, and the sale is stored all the same.
+''' does not answer is reported, and the sale is stored all the same; a receipt template designed on its screen prints the
+''' sale's items and taxes whole.
 ''' </summary>
 <Collection("Till")>
 Public Class PrintingTests
@@ -95,6 +96,63 @@ Public Class PrintingTests
         Assert.DoesNotContain("Cake", szReprint)
         m_objTill.OnUi(Sub() CType(objHistory.Controls.Find("btnOK", True)(0), Button).PerformClick())
         Assert.True(m_objTill.Closed(objHistory))
+    End Sub
+
+    ' Design 1 on its screen: each item and tax field dropped from the screen's field tree, as its drag carries it, on the items'
+    ' and taxes' rows, and saved. Print Receipt With Template (template 1) after 24 coffees, a tea and a cake at a second rate,
+    ' LOW VAT, prints each quantity, description, value and tax whole, as the plain receipt does.
+    <Fact>
+    Public Sub ReceiptDesignedOnItsScreenPrintsEachItemAndTaxWhole()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Assert.True(New cRecordset().Execute("INSERT INTO TaxRates (TaxNo, Description, TaxRate, Flags1) VALUES (2, 'LOW VAT', 5, 2); UPDATE PLUS SET TaxCode = 2 WHERE PLUNo = 103; " &
+                                             "INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue2) VALUES (178, 'Print Receipt With Template', 178, 1)"))
+        Caches()
+        If Not m_objTill.Engine.RecieptOn Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Assert.True(m_objTill.OnUi(
+                Sub()
+                    Using objScreen As New frmReceiptDesign
+                        objScreen.LoadRecord(1, String.Empty)
+                        Dim objTree As TreeView = CType(objScreen.Controls.Find("TriStateTreeViewEx1", True)(0), TreeView)
+                        Dim objDesign As ReceiptDesign = CType(objScreen.Controls.Find("ReceiptDesign1", True)(0), ReceiptDesign)
+                        For Each arrDrop As Object() In New Object()() {New Object() {"Item Fields", "Quantity", 11, 1}, New Object() {"Item Fields", "Description", 11, 5},
+                                New Object() {"Item Fields", "Value", 11, 39}, New Object() {"Tax Fields", "Tax Description", 16, 5}, New Object() {"Tax Fields", "Tax Amount", 16, 39}}
+                            Dim objField As cReceiptFieldsRec = CType(objTree.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = CStr(arrDrop(0))).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = CStr(arrDrop(1))).Tag, cReceiptFieldsRec)
+                            Dim szData As String = String.Join(Chr(2), {CInt(objField.m_eLineType), CInt(objField.m_eFieldType), CInt(objField.m_eJustfiy), objField.m_szColWidth, objField.m_szDesc, objField.m_szExampleText}) & Chr(2)
+                            Dim objAt As Point = objDesign.PointToScreen(New Point(CInt((CInt(arrDrop(3)) - 0.5) * objDesign.ClientSize.Width / objDesign.Cols), CInt((CInt(arrDrop(2)) - 0.5) * objDesign.ClientSize.Height / objDesign.Rows)))
+                            GetType(ReceiptDesign).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                                objDesign, {New DragEventArgs(New DataObject(DataFormats.Text, szData), 0, objAt.X, objAt.Y, DragDropEffects.Move, DragDropEffects.Move)})
+                        Next
+                        objScreen.CloseDialog()
+                    End Using
+                End Sub, 10000))
+
+            m_objTill.OnUi(Sub() CType(m_objTill.Ctl("NumericKeyboard"), KeyboardControl).QtyText = "24")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Day.PayCash(m_objTill, String.Empty)
+            Dim szPlain As String = objPrinter.Received("Cash")
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FUNCTION_KEY, .KeyOffset = 178})
+            Dim szTemplate As String = objPrinter.Received("Coffee")
+            ' VAT 60.00 + 1.80 / 6, LOW VAT 3.20 / 21.
+            For Each szValue As String In {"24", "Coffee", "60.00", "No Major Group SubTotal", "65.00", "VAT", "10.30", "LOW VAT", "0.15"}
+                Assert.Contains(szValue, szPlain)
+                Assert.Contains(szValue, szTemplate)
+            Next
+        Finally
+            Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+            Assert.True(New cRecordset().Execute("DELETE FROM TaxRates WHERE TaxNo = 2; UPDATE PLUS SET TaxCode = 1 WHERE PLUNo = 103; DELETE FROM Functions WHERE FunctionNo = 178; " &
+                                                 "DELETE FROM ReceiptDesignHead WHERE TemplateNo = 1; DELETE FROM ReceiptDesignDet WHERE TemplateNo = 1"))
+            Caches()
+        End Try
+    End Sub
+
+    ''' <summary>The tax rates, PLUs, functions and receipt designs read again.</summary>
+    Private Shared Sub Caches()
+        For Each objTable As cRecordset In {New cTaxRates, New cPlu, New cFunctions, New cReceiptDesignHead, New cReceiptDesignDet}
+            objTable.RemoveCacheRec(Nothing)
+        Next
     End Sub
 
     ''' <summary>Points the receipt printer's record at szAddress; the address it had.</summary>
