@@ -20,7 +20,7 @@ Public Class cIntervalAreas
 
     ''' <summary>Lists the intervals (number, description); the number listed.</summary>
     Public Function InitListView(ByVal objList As Object) As Integer
-        StartList(objList)
+        StartList(objList, True)
         For Each objRec As cIntervalAreasRec In m_objCache.Items.Values
             AddListItem(objList, objRec.m_lAreaNo, objRec.m_szDescription)
         Next

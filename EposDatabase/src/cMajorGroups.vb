@@ -40,7 +40,7 @@ Public Class cMajorGroups
     Public Sub InitListView(ByVal objList As Object, ByVal szAllText As String, ByVal bSortByDescription As Boolean)
         Dim arrRecs As List(Of cMajorGroupRec) = m_objCache.Items.Values.Cast(Of cMajorGroupRec).ToList()
         If bSortByDescription Then arrRecs.Sort(Function(objA, objB) String.Compare(objA.Description, objB.Description, StringComparison.CurrentCultureIgnoreCase))
-        StartList(objList)
+        StartList(objList, True)
         If Not String.IsNullOrEmpty(szAllText) Then AddListItem(objList, 0, szAllText)
         For Each objRec As cMajorGroupRec In arrRecs
             AddListItem(objList, objRec.m_iMajorGroup, objRec.Description)

@@ -42,7 +42,7 @@ Public Class cPrimaryGroups
             arrRecs.Add(objRec)
         Next
         If bSortByDescription Then arrRecs.Sort(Function(objA, objB) String.Compare(objA.Description, objB.Description, StringComparison.CurrentCultureIgnoreCase))
-        StartList(objList)
+        StartList(objList, True)
         If Not String.IsNullOrEmpty(szAllText) Then AddListItem(objList, 0, szAllText)
         For Each objRec As cPrimaryGroupsRec In arrRecs
             AddListItem(objList, objRec.m_lPrimaryGroup, objRec.Description)

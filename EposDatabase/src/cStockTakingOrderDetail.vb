@@ -111,10 +111,22 @@ Public Class cStockTakingOrderDetail
 
     ''' <summary>
     ''' Lists the lines of an order (a delivery from a supplier or a transfer) in line order: product, description,
-    ''' unit, price, quantity, subtotal, net, VAT, gross and temperature; ItemData the line's record.
+    ''' unit, price, quantity, subtotal, net, VAT, gross and temperature, in columns laid out here (the delivery and
+    ''' transfer screens lay out none); ItemData the line's record.
     ''' </summary>
     Public Sub InitRoundedListView(ByVal eType As cStockTakingOrderHeader.eNumOrderType, ByVal szLocation As String, ByVal szSupplier As String, ByVal szOrderNo As String, ByVal objList As CustomControl.RoundedListview)
         objList.ClearItems()
+        objList.ClearCols()
+        objList.AddCol(eColumnID.eProduct, 1, "0000000", StringAlignment.Near, cUsrTxt.Txt("Prod No"))
+        objList.AddCol(eColumnID.eDesc, 1, "XXXXXXXXXXXXXXXXXXXX", StringAlignment.Near, cUsrTxt.Txt("Description"))
+        objList.AddCol(eColumnID.eUnit, 1, "XXXXXXXX", StringAlignment.Near, cUsrTxt.Txt("Unit"))
+        objList.AddCol(eColumnID.eUnitPrice, 1, "0000.00", StringAlignment.Far, cUsrTxt.Txt("Price"))
+        objList.AddCol(eColumnID.eQty, 1, "0000.00", StringAlignment.Far, cUsrTxt.Txt("Qty"))
+        objList.AddCol(eColumnID.eSubTotal, 1, "0000.00", StringAlignment.Far, cUsrTxt.Txt("SubTotal"))
+        objList.AddCol(eColumnID.eNet, 1, "0000.00", StringAlignment.Far, cUsrTxt.Txt("Net"))
+        objList.AddCol(eColumnID.eVat, 1, "0000.00", StringAlignment.Far, cUsrTxt.Txt("Vat"))
+        objList.AddCol(eColumnID.eTotal, 1, "0000.00", StringAlignment.Far, cUsrTxt.Txt("Gross"))
+        objList.AddCol(eColumnID.eTemperature, 1, "0000.00", StringAlignment.Far, cUsrTxt.Txt("Temperature"))
         Dim objProducts As New cStockTakingProducts
         If Query("SELECT * FROM " & TableName & " WHERE Location=@p0 AND OrderType=@p1 AND Supplier=@p2 AND OrderNo=@p3 ORDER BY LineNum", True, szLocation, CInt(eType), szSupplier, szOrderNo) Then
             Do While Not EOF

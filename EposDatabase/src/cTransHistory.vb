@@ -43,9 +43,15 @@ Public Class cTransHistory
         Return objRet
     End Function
 
-    ' Today's sales, a row for each paid bill: time, track, total and transaction number.
+    ' Today's sales, a row for each paid bill: time, track, total and transaction number, in columns laid out here (the
+    ' transaction picker lays out none).
     Public Sub InitListView(ByVal objList As CustomControl.RoundedListview, ByVal eShow As eShowItems, ByVal szAppPath As String)
         objList.ClearItems()
+        objList.ClearCols()
+        objList.AddCol(1, 1, "00:00", StringAlignment.Near, cUsrTxt.Txt("Time"))
+        objList.AddCol(2, 1, "XXXXXXXXXXXXXXXXXXXX", StringAlignment.Near, cUsrTxt.Txt("Track"))
+        objList.AddCol(3, 1, "000000.00", StringAlignment.Far, cUsrTxt.Txt("Total"))
+        objList.AddCol(4, 1, "0000000", StringAlignment.Far, cUsrTxt.Txt("TransNo"))
         If Not IO.Directory.Exists(Folder(szAppPath)) Then Exit Sub
         For Each szFile As String In IO.Directory.GetFiles(Folder(szAppPath), "*.Bin").OrderByDescending(Function(f) IO.File.GetLastWriteTime(f))
             Dim objTrans As cTransaction = cTransaction.Deserialize(szFile)

@@ -28,10 +28,20 @@ Friend Module modTableControls
         Return cUsrTxt.Txt(szName.Trim())
     End Function
 
-    ''' <summary>Empties a list: a ListView, a ListBoxEx or a RoundedListview.</summary>
-    Public Sub StartList(ByVal objList As Object)
+    ''' <summary>
+    ''' Empties a list: a ListView, a ListBoxEx or a RoundedListview. bLayOutCols, for a screen that lays out no columns
+    ''' of its own, lays out a RoundedListview's columns for AddListItem's cells: 1 the number, 2 the description.
+    ''' </summary>
+    Public Sub StartList(ByVal objList As Object, Optional ByVal bLayOutCols As Boolean = False)
         If TypeOf objList Is CustomControl.RoundedListview Then
-            CType(objList, CustomControl.RoundedListview).ClearItems()
+            With CType(objList, CustomControl.RoundedListview)
+                .ClearItems()
+                If bLayOutCols Then
+                    .ClearCols()
+                    .AddCol(1, 1, "0000", StringAlignment.Near, cUsrTxt.Txt("No"))
+                    .AddCol(2, 1, "XXXXXXXXXXXXXXXXXXXX", StringAlignment.Near, cUsrTxt.Txt("Description"))
+                End If
+            End With
         Else
             objList.Items.Clear()
         End If

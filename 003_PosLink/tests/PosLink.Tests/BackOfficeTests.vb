@@ -3,7 +3,8 @@ Imports Mono.Data.Sqlite
 
 ''' <summary>
 ''' Job 10, the back office, by a clerk signed on (its number keyed, then the clerk logon function): the
-''' program backup and its restore into a new database, the database backup; a sale in the sales file for head office.
+''' program backup and its restore into a new database, the database backup; a sale in the sales file for head office; a
+''' delivery's stored line on the delivery screen that stock taking opens.
 ''' </summary>
 <Collection("Till")>
 Public Class BackOfficeTests
@@ -130,6 +131,64 @@ Public Class BackOfficeTests
                 Assert.True(Date.Now < dtStop, "no sales file holds " & szRow.Replace(ChrW(31), "|"))
                 Thread.Sleep(500)
             Loop
+        Finally
+            ClerkLogon(String.Empty)
+        End Try
+    End Sub
+
+    ' Stock taking's Delivery module (a function of that type, DropDownValue1 eDelivery), answered with the location, supplier
+    ' and note number of a delivery with a stored line, opens the delivery screen: its line, highlighted, is drawn with its text.
+    <Fact>
+    Public Sub DeliveryLineShowsOnTheDeliveryScreen()
+        Dim objLocation As New cStockTakingLocations
+        objLocation.AddNew()
+        objLocation.Fields("Location") = "BO"
+        objLocation.Update()
+        objLocation.Close()
+        Dim objLine As New cStockTakingOrderDetail
+        objLine.AddNew()
+        objLine.Fields("Location") = "BO"
+        objLine.Fields("OrderType") = cStockTakingOrderHeader.eNumOrderType.eDelivery
+        objLine.Fields("Supplier") = "SUP"
+        objLine.Fields("OrderNo") = "DN2512"
+        objLine.Fields("ProdNum") = 2512
+        objLine.Update()
+        objLine.Close()
+        Dim objFunction As New cFunctions
+        objFunction.AddNew()
+        objFunction.Fields("FunctionNo") = 2512
+        objFunction.Fields("FunctionType") = cFunctions.FunctionKey.eStockTaking
+        objFunction.Fields("DropDownValue1") = FunctionFlags.cStockTaking.eStockTakingType.eDelivery
+        objFunction.Update()
+        objFunction.RemoveCacheRec(2512)
+        objFunction.Close()
+        ClerkLogon(CStr(CLERK))
+        Try
+            PressKey(KeyboardControl.cButton.enumKeyTypes.FunctionKey, 2512)
+            Dim objAsk As frmGetStockTakingUpdates = m_objTill.Dialog(Of frmGetStockTakingUpdates)()
+            m_objTill.OnUi(Sub()
+                               CType(objAsk.Controls.Find("comLocation", True)(0), ComboBoxEx).SelectedItemData = "BO"
+                               objAsk.Controls.Find("txtSupplier", True)(0).Text = "SUP"
+                               objAsk.Controls.Find("txtNoteNumber", True)(0).Text = "DN2512"
+                               CType(objAsk.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                           End Sub, 3000)
+            Dim objDelivery As frmEnterDelivery = m_objTill.Dialog(Of frmEnterDelivery)()
+            Dim objList As RoundedListview = CType(objDelivery.Controls.Find("lstItems", True)(0), RoundedListview)
+            ' The screen's load reads the lines on a thread of its own.
+            Dim dtStop As Date = Date.Now.AddSeconds(10)
+            Do Until objList.ItemsCount = 1
+                Assert.True(Date.Now < dtStop, "the delivery's line is not listed")
+                Thread.Sleep(100)
+            Loop
+            m_objTill.OnUi(Sub()
+                               objList.HilightFirstItem()
+                               ProgrammingTests.HilightedRow(objList)
+                           End Sub)
+            m_objTill.OnUi(Sub() CType(objDelivery.Controls.Find("btnExit", True)(0), Button).PerformClick(), 3000)
+            ' Stock taking asks again once its screen is closed.
+            objAsk = m_objTill.Dialog(Of frmGetStockTakingUpdates)()
+            m_objTill.OnUi(Sub() CType(objAsk.Controls.Find("btnExit", True)(0), Button).PerformClick(), 3000)
+            Assert.True(m_objTill.Closed(objAsk))
         Finally
             ClerkLogon(String.Empty)
         End Try

@@ -306,7 +306,7 @@ Public Class ProgrammingTests
     End Sub
 
     ''' <summary>The row of the list drawn in its highlight colour (at its right edge), which must hold text in its highlight text colour.</summary>
-    Private Shared Function HilightedRow(ByVal objList As RoundedListview) As Rectangle
+    Friend Shared Function HilightedRow(ByVal objList As RoundedListview) As Rectangle
         Dim objRow As New Rectangle(0, -1, objList.ClientSize.Width, 0)
         Dim bText As Boolean = False
         Using objBitmap As New Bitmap(objList.ClientSize.Width, objList.ClientSize.Height), g As Graphics = Graphics.FromImage(objBitmap)
