@@ -20,6 +20,17 @@ Friend Module Day
         SalesScreen(objTill)
     End Sub
 
+    ''' <summary>The terminal's row given yesterday's business day (a day that has ended), and the terminal read from it again.</summary>
+    Friend Sub BusinessDayYesterday(ByVal objTill As TillFixture)
+        Dim objTerminal As New cTerminalConfig
+        objTerminal.Find(String.Empty, False)
+        objTerminal.Edit()
+        objTerminal.SetFields("BusinessDay", Date.Today.AddDays(-1))
+        Assert.True(objTerminal.Update())
+        objTerminal.LoadEcrRec(objTill.AppPath, gblOptions.cThisECR)
+        objTerminal.Close()
+    End Sub
+
     ''' <summary>Lays the sales screen out as the main menu's Sales option does (a test before may have left another mode).</summary>
     Friend Sub SalesScreen(ByVal objTill As TillFixture)
         objTill.OnUi(Sub()

@@ -152,13 +152,7 @@ Public Class EndOfDayTests
 
         Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
         File.WriteAllText(m_objTill.AppPath & "ManualEOD.txt", String.Empty)
-        Dim objTerminal As New cTerminalConfig
-        objTerminal.Find(String.Empty, False)
-        objTerminal.Edit()
-        objTerminal.SetFields("BusinessDay", Date.Today.AddDays(-1))
-        Assert.True(objTerminal.Update())
-        objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
-        objTerminal.Close()
+        Day.BusinessDayYesterday(m_objTill)
         ' The key is pressed on a thread of its own, which ends with the End of Day function: the work it goes on with
         ' after its answers is done before the service stops and the next test presses keys (a key pressed meanwhile
         ' went to End of Day and was lost).

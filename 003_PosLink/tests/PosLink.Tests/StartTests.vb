@@ -98,11 +98,7 @@ Public Class StartTests
             End Using
         Finally
             m_objTill.Engine.StopBillManager()
-            Assert.True(New cRecordset().Execute("DELETE FROM TerminalConfig; INSERT INTO TerminalConfig SELECT * FROM TerminalConfigBefore; DROP TABLE TerminalConfigBefore"))
-            Dim objTerminal As New cTerminalConfig
-            objTerminal.Find(String.Empty, True)
-            objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
-            objTerminal.Close()
+            PutTerminalConfigBack()
         End Try
     End Sub
 
@@ -124,13 +120,7 @@ Public Class StartTests
             While CDate(objLastCheck.GetValue(m_objTill.Engine)) = dtLastCheck
                 Thread.Sleep(10)
             End While
-            Dim objTerminal As New cTerminalConfig
-            objTerminal.Find(String.Empty, False)
-            objTerminal.Edit()
-            objTerminal.SetFields("BusinessDay", Date.Today.AddDays(-1))
-            Assert.True(objTerminal.Update())
-            objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
-            objTerminal.Close()
+            Day.BusinessDayYesterday(m_objTill)
             GetType(cEposEngine).GetField("m_bLoading", NONPUBLIC).SetValue(m_objTill.Engine, True)
             GetType(cEposEngine).GetField("m_objNextBusDateCheck", NONPUBLIC).SetValue(m_objTill.Engine, Date.Now)
             GetType(cEposEngine).GetMethod("OnAfterRestore", NONPUBLIC).Invoke(m_objTill.Engine, {m_objTill.Form, String.Empty, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, Nothing})
@@ -142,11 +132,16 @@ Public Class StartTests
             Assert.Equal(Date.Today, gblOptions.cThisECR.BusinessDate.Date)
         Finally
             m_objTill.Engine.LoadComplete()
-            Assert.True(New cRecordset().Execute("DELETE FROM TerminalConfig; INSERT INTO TerminalConfig SELECT * FROM TerminalConfigBefore; DROP TABLE TerminalConfigBefore"))
-            Dim objTerminal As New cTerminalConfig
-            objTerminal.Find(String.Empty, True)
-            objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
-            objTerminal.Close()
+            PutTerminalConfigBack()
         End Try
+    End Sub
+
+    ''' <summary>The terminal's row put back from the copy a test made of it (TerminalConfigBefore), and the terminal read from it again.</summary>
+    Private Sub PutTerminalConfigBack()
+        Assert.True(New cRecordset().Execute("DELETE FROM TerminalConfig; INSERT INTO TerminalConfig SELECT * FROM TerminalConfigBefore; DROP TABLE TerminalConfigBefore"))
+        Dim objTerminal As New cTerminalConfig
+        objTerminal.Find(String.Empty, True)
+        objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
+        objTerminal.Close()
     End Sub
 End Class
