@@ -277,6 +277,7 @@ Public Class EndOfDayTests
             Dim iLevel As Integer = Day.ShowPlan(m_objTill, 8)
             Try
                 m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePrintBill)})
+                Assert.Contains("Table: 8", Day.Printer().Received("Total To Pay"))
             Finally
                 Day.ClosePlan(m_objTill, iLevel)
             End Try
