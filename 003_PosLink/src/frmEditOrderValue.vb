@@ -38,9 +38,9 @@ Public Class frmEditOrderValue
 
             Select Case e.KeyType
 
-                ' Enter and Blank add nothing to the field; closing on Enter is handled in
-                ' OnButtonEnter.
-                Case Keypad.Keypadkey.enumButtonType.Enter, Keypad.Keypadkey.enumButtonType.Blank
+                ' Enter, Blank, OK and Cancel add nothing to the field; closing on them is handled in
+                ' OnButtonEnter, OnButtonOK and OnButtonCancel, which the keypad raises after this.
+                Case Keypad.Keypadkey.enumButtonType.Enter, Keypad.Keypadkey.enumButtonType.Blank, Keypad.Keypadkey.enumButtonType.Ok, Keypad.Keypadkey.enumButtonType.Cancel
 
                 ' Delete clears the whole field, not one character.
                 Case Keypad.Keypadkey.enumButtonType.Delete

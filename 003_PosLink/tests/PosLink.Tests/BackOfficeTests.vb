@@ -138,6 +138,8 @@ Public Class BackOfficeTests
 
     ' Stock taking's Delivery module (a function of that type, DropDownValue1 eDelivery), answered with the location, supplier
     ' and note number of a delivery with a stored line, opens the delivery screen: its line, highlighted, is drawn with its text.
+    ' The line double-clicked opens its quantity screen; 2 and OK keyed on its keypad list the line with quantity 2 and its
+    ' subtotal, and the screen's OK saves that quantity and the header's Net.
     <Fact>
     Public Sub DeliveryLineShowsOnTheDeliveryScreen()
         Dim objLocation As New cStockTakingLocations
@@ -152,6 +154,7 @@ Public Class BackOfficeTests
         objLine.Fields("Supplier") = "SUP"
         objLine.Fields("OrderNo") = "DN2512"
         objLine.Fields("ProdNum") = 2512
+        objLine.Fields("Price") = 12.5
         objLine.Update()
         objLine.Close()
         Dim objFunction As New cFunctions
@@ -180,11 +183,31 @@ Public Class BackOfficeTests
                 Assert.True(Date.Now < dtStop, "the delivery's line is not listed")
                 Thread.Sleep(100)
             Loop
+            Dim objRow As Rectangle
             m_objTill.OnUi(Sub()
                                objList.HilightFirstItem()
-                               ProgrammingTests.HilightedRow(objList)
+                               objRow = ProgrammingTests.HilightedRow(objList)
                            End Sub)
-            m_objTill.OnUi(Sub() CType(objDelivery.Controls.Find("btnExit", True)(0), Button).PerformClick(), 3000)
+            m_objTill.OnUi(Sub() GetType(RoundedListview).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                               objList, {New MouseEventArgs(MouseButtons.Left, 2, objRow.Left + objRow.Width \ 2, objRow.Top + objRow.Height \ 2, 0)}), 3000)
+            Dim objEdit As frmEditOrderValue = m_objTill.Dialog(Of frmEditOrderValue)()
+            Dim objPad As Keypad = CType(objEdit.Controls.Find("KeyPadControl1", True)(0), Keypad)
+            For Each szKey As String In {"2", "OK"}
+                m_objTill.Press(objPad, objPad.GetKeys().Values.Cast(Of Keypadkey)().First(Function(k) k.Text = szKey), 3000)
+            Next
+            Assert.True(m_objTill.Closed(objEdit))
+            Dim objItem As RoundedListview.RoundedListViewItem = CType(objList.Items(0), RoundedListview.RoundedListViewItem)
+            Assert.Equal("2", CStr(objItem.Item(cStockTakingOrderDetail.eColumnID.eQty, 1)))
+            Assert.Equal("25", CStr(objItem.Item(cStockTakingOrderDetail.eColumnID.eSubTotal, 1)))
+            m_objTill.OnUi(Sub() CType(objDelivery.Controls.Find("btnOK", True)(0), Button).PerformClick(), 3000)
+            Dim objSaved As New cStockTakingOrderDetail
+            Assert.True(objSaved.Open("SELECT * FROM StockTakingOrderDetail WHERE OrderNo=@p0", True, "DN2512"))
+            Assert.Equal(2.0, objSaved.DoubleValue("Qty"))
+            objSaved.Close()
+            Dim objHeader As New cStockTakingOrderHeader
+            Assert.True(objHeader.Open("SELECT * FROM StockTakingOrderHeader WHERE OrderNo=@p0", True, "DN2512"))
+            Assert.Equal(25.0, objHeader.DoubleValue("Net"))
+            objHeader.Close()
             ' Stock taking asks again once its screen is closed.
             objAsk = m_objTill.Dialog(Of frmGetStockTakingUpdates)()
             m_objTill.OnUi(Sub() CType(objAsk.Controls.Find("btnExit", True)(0), Button).PerformClick(), 3000)
