@@ -227,6 +227,8 @@ Public Class Keypad
                                           .ButtonNo = iButtonNo, .fsTheme = ButtonTheme, .TextColour = Me.ForeColor,
                                           .m_dtEnableAt = Date.Now.AddSeconds(Math.Max(0, iEnableAfterSeconds))}
         m_objKeys(CellKey(iCol, iRow)) = objKey
+        ' A key put below the last row (a screen's own Cancel and OK under its layout) adds its row to the pad.
+        If iRow > Rows Then Rows = iRow
         If iEnableAfterSeconds > 0 Then m_objTimer.Start()
         SafeInvalidate()
         Return objKey

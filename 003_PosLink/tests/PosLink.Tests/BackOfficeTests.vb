@@ -191,10 +191,10 @@ Public Class BackOfficeTests
             m_objTill.OnUi(Sub() GetType(RoundedListview).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
                                objList, {New MouseEventArgs(MouseButtons.Left, 2, objRow.Left + objRow.Width \ 2, objRow.Top + objRow.Height \ 2, 0)}), 3000)
             Dim objEdit As frmEditOrderValue = m_objTill.Dialog(Of frmEditOrderValue)()
+            Day.Answer(m_objTill, "2")
+            ' OK, two keys wide beside Cancel on the pad's fifth row, touched where it is drawn.
             Dim objPad As Keypad = CType(objEdit.Controls.Find("KeyPadControl1", True)(0), Keypad)
-            For Each szKey As String In {"2", "OK"}
-                m_objTill.Press(objPad, objPad.GetKeys().Values.Cast(Of Keypadkey)().First(Function(k) k.Text = szKey), 3000)
-            Next
+            m_objTill.OnUi(Sub() ProgrammingTests.Touch(objPad, New Rectangle(objPad.ClientSize.Width \ 3, objPad.ClientSize.Height * 4 \ 5, objPad.ClientSize.Width * 2 \ 3, objPad.ClientSize.Height \ 5)), 3000)
             Assert.True(m_objTill.Closed(objEdit))
             Dim objItem As RoundedListview.RoundedListViewItem = CType(objList.Items(0), RoundedListview.RoundedListViewItem)
             Assert.Equal("2", CStr(objItem.Item(cStockTakingOrderDetail.eColumnID.eQty, 1)))

@@ -104,7 +104,7 @@ Public Class ProgrammingTests
     End Sub
 
     ''' <summary>A touch at the middle of objRect on the control (mouse down, up, then the click that follows them).</summary>
-    Private Shared Sub Touch(ByVal objControl As Control, ByVal objRect As Rectangle)
+    Friend Shared Sub Touch(ByVal objControl As Control, ByVal objRect As Rectangle)
         Dim objArgs As New MouseEventArgs(MouseButtons.Left, 1, objRect.X + objRect.Width \ 2, objRect.Y + objRect.Height \ 2, 0)
         objControl.GetType().GetMethod("OnMouseDown", NONPUBLIC).Invoke(objControl, {objArgs})
         objControl.GetType().GetMethod("OnMouseUp", NONPUBLIC).Invoke(objControl, {objArgs})
