@@ -573,7 +573,7 @@ Partial Public Class cTracking
 			szTrackFileName = gblOptions.szAppPath + "TRACKS\" + cTrans.TransactionGUID + ".Bin"
 
 			If cTrans.Serialize(szTrackFileName, szErrorPath) > 0 Then
-				StoreTrackFile(cTrans, -1, True, True, objThisEcr)
+				StoreTrackFile(cTrans, If(bReleaseTrackLock, 0, -1), True, True, objThisEcr)
 			End If
 
 		End If

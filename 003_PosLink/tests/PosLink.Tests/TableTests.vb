@@ -114,7 +114,8 @@ Public Class TableTests
 
     ''' <summary>
     ''' Print Bill on the plan after the start's take-up (the fixture's start), table 12 stored and picked: a tick of the plan's
-    ''' timer that fetches no status leaves the table its status, and the table's bill prints.
+    ''' timer that fetches no status leaves the table its status, and the table's bill prints. With no tracking master the table
+    ''' is then open on no till (Bill Printed on the plan's next fetch), so Move takes it to table 9 at once.
     ''' </summary>
     <Fact>
     Public Sub PrintBillOnThePlanPrintsTheTablesBill()
@@ -123,7 +124,11 @@ Public Class TableTests
         Day.Press(m_objTill, "FunctionBar", "Open Table")
         Day.Press(m_objTill, "MainKeyboard", "Cake")
         Day.Press(m_objTill, "FunctionBar", "Store")
+        Assert.True(New cRecordset().Open("INSERT INTO TablePlanDet (LevelNo, TableNo, Description, xPos, yPos, Width, Height, SeatsAccross, SeatsDown) VALUES (1, @p0, 'T', 300, 50, 100, 100, 1, 1)", False, 9))
         Dim iLevel As Integer = Day.ShowPlan(m_objTill, 12)
+        ' A terminal number other than 0, so that a lock left on the table shows in its OnEcr.
+        Dim iEcrNo As Integer = gblOptions.cThisECR.EcrNo
+        gblOptions.cThisECR.EcrNo = 1
         Try
             Dim objPlan As TablePlan = CType(m_objTill.Ctl("TablePlan1"), TablePlan)
             Dim objTicks As Reflection.FieldInfo = GetType(TablePlan).GetField("m_iTicks", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -139,10 +144,31 @@ Public Class TableTests
             Assert.True(bStored)
             m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePrintBill)})
             Assert.Contains("Table: 12", objPrinter.Received("Total To Pay"))
+            Dim objTracks As New cTrackingMaster
+            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1", True, 12, CInt(cTransaction.eTrackType.ekTable))
+            Assert.Equal(0, objTracks.IntValue("OnEcr"))
+            objTracks.Close()
+
+            ' The statuses fetched as the plan's timer fetches them, then Move on table 12 and a touch on table 9.
+            m_objTill.OnUi(Sub() m_objTill.Engine.InitTableStatus(False, True, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, True))
+            Dim objTable As TablePlanDetRec = Nothing
+            m_objTill.OnUi(Sub() objTable = objPlan.Table(1, 12, 0))
+            Assert.Equal(TablePlanDetRec.TableStatus.BillPrinted, objTable.m_TableStatus)
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eMoveTable)})
+            Assert.Same(objTable, m_objTill.Engine.MoveFromTable)
+            m_objTill.OnUi(Sub()
+                               objPlan.Refresh()
+                               Dim objAt As Rectangle = objPlan.Table(1, 9, 0).getRect()
+                               GetType(TablePlan).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objPlan, {New MouseEventArgs(MouseButtons.Left, 1, objAt.X + objAt.Width \ 2, objAt.Y + objAt.Height \ 2, 0)})
+                           End Sub)
+            objTracks.Open("SELECT * FROM TrackingMaster WHERE Offset=@p0 AND TrackType=@p1", True, 9, CInt(cTransaction.eTrackType.ekTable))
+            Assert.False(objTracks.EOF)
+            objTracks.Close()
         Finally
+            gblOptions.cThisECR.EcrNo = iEcrNo
             Day.ClosePlan(m_objTill, iLevel)
         End Try
-        Day.Keypad(m_objTill, "12")
+        Day.Keypad(m_objTill, "9")
         Day.Press(m_objTill, "FunctionBar", "Open Table")
         Day.PayCash(m_objTill, String.Empty)
     End Sub
