@@ -17,7 +17,8 @@ Public Class cReceiptDesignRec
 
     Public Sub InitFromDatabase(ByVal objRs As cRecordset)
         m_lRow = objRs.LongValue("ObjectRow")
-        m_lCol = objRs.LongValue("ObjectCol")
+        ' The designer counts columns from 1; the print pads a field out to its column from 0.
+        m_lCol = objRs.LongValue("ObjectCol") - 1
         m_lWidth = objRs.LongValue("ObjectWidth")
         m_bDblHeight = objRs.BoolValue("DoubleHeight")
         m_bDblWidth = objRs.BoolValue("DoubleWidth")

@@ -15,8 +15,14 @@ Public Class cReceiptDesignRowRec
         End Get
     End Property
 
-    ''' <summary>Adds a field; a second field at the same column takes its place.</summary>
+    ''' <summary>
+    ''' Adds a field (they come left to right); a second field at the same column takes its place, and a field to its left
+    ''' that would run into it is cut where it starts, so each field prints at its column.
+    ''' </summary>
     Public Sub AddCol(ByVal objRec As cReceiptDesignRec)
+        For Each objLeft As cReceiptDesignRec In m_colDetails.Items
+            If objLeft.m_lCol < objRec.m_lCol Then objLeft.m_lWidth = Math.Min(objLeft.m_lWidth, objRec.m_lCol - objLeft.m_lCol)
+        Next
         m_colDetails.AddItem(CStr(objRec.m_lCol), objRec)
     End Sub
 

@@ -26,7 +26,8 @@ Public Class cReceiptFields
         Dim I = CustomControl.ReceiptDesign.eLineType.eItems, X = CustomControl.ReceiptDesign.eLineType.eTax
         Dim P = CustomControl.ReceiptDesign.eLineType.ePayments, F = CustomControl.ReceiptDesign.eLineType.eFooterLine
         ' An item or tax field is as wide as its column on the plain receipt's item and tax lines across the designer's 47
-        ' columns (quantity 4, amount 9, description the rest), so the template prints whole what that receipt prints.
+        ' columns (quantity 4, amount 9, description the rest), so the template prints whole what that receipt prints; on a
+        ' narrower printer the print cuts the description where the next field on its line starts.
         Dim iQty As Integer = 4, iAmount As Integer = 9, iDesc As Integer = 47 - iQty - iAmount
         Return New List(Of cReceiptFieldsRec) From {
             Field(L, CustomControl.ReceiptDesign.eFieldType.eHeaderInfo, "Header Line", If(szLocation.Length > 0, szLocation, "Header"), eCentre),
@@ -38,7 +39,7 @@ Public Class cReceiptFields
             Field(T, CustomControl.ReceiptDesign.eFieldType.eTransNo, "Transaction No", szTillNo & "0001", eFar),
             Field(T, CustomControl.ReceiptDesign.eFieldType.eTransInfo, "Transaction Info", "Table 1", eNear),
             Field(T, CustomControl.ReceiptDesign.eFieldType.eItemCount, "Item Count", "3", eFar),
-            Field(I, CustomControl.ReceiptDesign.eFieldType.eQty, "Quantity", "1", eFar, iQty),
+            Field(I, CustomControl.ReceiptDesign.eFieldType.eQty, "Quantity", "1", eNear, iQty),
             Field(I, CustomControl.ReceiptDesign.eFieldType.eDescription, "Description", "Item Description", eNear, iDesc),
             Field(I, CustomControl.ReceiptDesign.eFieldType.eValue, "Value", "10.00", eFar, iAmount),
             Field(X, CustomControl.ReceiptDesign.eFieldType.eTaxCurrAmount, "Tax Description", "VAT", eNear, iDesc),

@@ -99,8 +99,9 @@ Public Class PrintingTests
     End Sub
 
     ' Design 1 on its screen: each item and tax field dropped from the screen's field tree, as its drag carries it, on the items'
-    ' and taxes' rows, and saved. Print Receipt With Template (template 1) after 24 coffees, a tea and a cake at a second rate,
-    ' LOW VAT, prints each quantity, description, value and tax whole, as the plain receipt does.
+    ' and taxes' rows, quantity at the first column and the values ending at column 42, and saved. Print Receipt With Template
+    ' (template 1) after 24 coffees, a tea and a cake at a second rate, LOW VAT, prints each quantity, description, value and tax
+    ' whole, in the plain receipt's lines.
     <Fact>
     Public Sub ReceiptDesignedOnItsScreenPrintsEachItemAndTaxWhole()
         Dim objPrinter As LoopbackPrinter = Day.Printer()
@@ -116,7 +117,7 @@ Public Class PrintingTests
                         Dim objTree As TreeView = CType(objScreen.Controls.Find("TriStateTreeViewEx1", True)(0), TreeView)
                         Dim objDesign As ReceiptDesign = CType(objScreen.Controls.Find("ReceiptDesign1", True)(0), ReceiptDesign)
                         For Each arrDrop As Object() In New Object()() {New Object() {"Item Fields", "Quantity", 11, 1}, New Object() {"Item Fields", "Description", 11, 5},
-                                New Object() {"Item Fields", "Value", 11, 39}, New Object() {"Tax Fields", "Tax Description", 16, 5}, New Object() {"Tax Fields", "Tax Amount", 16, 39}}
+                                New Object() {"Item Fields", "Value", 11, 34}, New Object() {"Tax Fields", "Tax Description", 16, 5}, New Object() {"Tax Fields", "Tax Amount", 16, 34}}
                             Dim objField As cReceiptFieldsRec = CType(objTree.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = CStr(arrDrop(0))).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = CStr(arrDrop(1))).Tag, cReceiptFieldsRec)
                             Dim szData As String = String.Join(Chr(2), {CInt(objField.m_eLineType), CInt(objField.m_eFieldType), CInt(objField.m_eJustfiy), objField.m_szColWidth, objField.m_szDesc, objField.m_szExampleText}) & Chr(2)
                             Dim objAt As Point = objDesign.PointToScreen(New Point(CInt((CInt(arrDrop(3)) - 0.5) * objDesign.ClientSize.Width / objDesign.Cols), CInt((CInt(arrDrop(2)) - 0.5) * objDesign.ClientSize.Height / objDesign.Rows)))
@@ -139,6 +140,16 @@ Public Class PrintingTests
             For Each szValue As String In {"24", "Coffee", "60.00", "No Major Group SubTotal", "65.00", "VAT", "10.30", "LOW VAT", "0.15"}
                 Assert.Contains(szValue, szPlain)
                 Assert.Contains(szValue, szTemplate)
+            Next
+            ' On the 42-column printer each item and tax line prints as the plain receipt's: 42 wide from its first column, the
+            ' quantity first, the value ending at column 42.
+            For Each szStart As String In {"24  Coffee", "1   Tea", "1   Cake", "26  No Major Group SubTotal", "    VAT", "    LOW VAT"}
+                Dim szLine As String = String.Empty
+                For Each szPlainLine As String In szPlain.Split(Chr(10))
+                    If szPlainLine.StartsWith(szStart & " ") Then szLine = szPlainLine
+                Next
+                Assert.Equal(42, szLine.Length)
+                Assert.Contains(Chr(10) & szLine & Chr(10), szTemplate)
             Next
         Finally
             Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
