@@ -135,6 +135,8 @@ Public Class Keypad
 
     Public Sub New()
         Me.DoubleBuffered = True
+        ' A touch on a key leaves the focus where it was: a screen's keys type into its focused box.
+        SetStyle(ControlStyles.Selectable, False)
     End Sub
 
 #Region "Value"

@@ -192,21 +192,28 @@ Public Class BackOfficeTests
                                objList, {New MouseEventArgs(MouseButtons.Left, 2, objRow.Left + objRow.Width \ 2, objRow.Top + objRow.Height \ 2, 0)}), 3000)
             Dim objEdit As frmEditOrderValue = m_objTill.Dialog(Of frmEditOrderValue)()
             Day.Answer(m_objTill, "2")
-            ' OK, two keys wide beside Cancel on the pad's fifth row, touched where it is drawn.
+            ' The Price box touched, then 9 (the pad's first row, third column) touched: 12.5 becomes 12.59.
             Dim objPad As Keypad = CType(objEdit.Controls.Find("KeyPadControl1", True)(0), Keypad)
+            Dim objPrice As Control = objEdit.Controls.Find("txtPrice", True)(0)
+            m_objTill.OnUi(Sub()
+                               ProgrammingTests.Touch(objPrice, objPrice.ClientRectangle)
+                               ProgrammingTests.Touch(objPad, New Rectangle(objPad.ClientSize.Width * 2 \ 3, 0, objPad.ClientSize.Width \ 3, objPad.ClientSize.Height \ 5))
+                           End Sub, 3000)
+            ' OK, two keys wide beside Cancel on the pad's fifth row, touched where it is drawn.
             m_objTill.OnUi(Sub() ProgrammingTests.Touch(objPad, New Rectangle(objPad.ClientSize.Width \ 3, objPad.ClientSize.Height * 4 \ 5, objPad.ClientSize.Width * 2 \ 3, objPad.ClientSize.Height \ 5)), 3000)
             Assert.True(m_objTill.Closed(objEdit))
             Dim objItem As RoundedListview.RoundedListViewItem = CType(objList.Items(0), RoundedListview.RoundedListViewItem)
             Assert.Equal("2", CStr(objItem.Item(cStockTakingOrderDetail.eColumnID.eQty, 1)))
-            Assert.Equal("25", CStr(objItem.Item(cStockTakingOrderDetail.eColumnID.eSubTotal, 1)))
+            Assert.Equal("25.18", CStr(objItem.Item(cStockTakingOrderDetail.eColumnID.eSubTotal, 1)))
             m_objTill.OnUi(Sub() CType(objDelivery.Controls.Find("btnOK", True)(0), Button).PerformClick(), 3000)
             Dim objSaved As New cStockTakingOrderDetail
             Assert.True(objSaved.Open("SELECT * FROM StockTakingOrderDetail WHERE OrderNo=@p0", True, "DN2512"))
             Assert.Equal(2.0, objSaved.DoubleValue("Qty"))
+            Assert.Equal(12.59, objSaved.DoubleValue("Price"))
             objSaved.Close()
             Dim objHeader As New cStockTakingOrderHeader
             Assert.True(objHeader.Open("SELECT * FROM StockTakingOrderHeader WHERE OrderNo=@p0", True, "DN2512"))
-            Assert.Equal(25.0, objHeader.DoubleValue("Net"))
+            Assert.Equal(25.18, objHeader.DoubleValue("Net"), 2)
             objHeader.Close()
             ' Stock taking asks again once its screen is closed.
             objAsk = m_objTill.Dialog(Of frmGetStockTakingUpdates)()

@@ -103,12 +103,11 @@ Public Class ProgrammingTests
         Assert.Equal(eMode.eProgramMode, m_objTill.Engine.CurrentMode)
     End Sub
 
-    ''' <summary>A touch at the middle of objRect on the control (mouse down, up, then the click that follows them).</summary>
+    ''' <summary>A touch at the middle of objRect on the control: the left button's down and up messages as the window system sends them (a selectable control takes the focus, then mouse down, click and up).</summary>
     Friend Shared Sub Touch(ByVal objControl As Control, ByVal objRect As Rectangle)
-        Dim objArgs As New MouseEventArgs(MouseButtons.Left, 1, objRect.X + objRect.Width \ 2, objRect.Y + objRect.Height \ 2, 0)
-        objControl.GetType().GetMethod("OnMouseDown", NONPUBLIC).Invoke(objControl, {objArgs})
-        objControl.GetType().GetMethod("OnMouseUp", NONPUBLIC).Invoke(objControl, {objArgs})
-        objControl.GetType().GetMethod("OnMouseClick", NONPUBLIC).Invoke(objControl, {objArgs})
+        Dim objPoint As New IntPtr((objRect.Y + objRect.Height \ 2) << 16 Or (objRect.X + objRect.Width \ 2))
+        GetType(Control).GetMethod("WndProc", NONPUBLIC).Invoke(objControl, {Message.Create(objControl.Handle, &H201, New IntPtr(1), objPoint)})
+        GetType(Control).GetMethod("WndProc", NONPUBLIC).Invoke(objControl, {Message.Create(objControl.Handle, &H202, IntPtr.Zero, objPoint)})
     End Sub
 
     ''' <summary>The button szName of the form clicked; False while a dialog it opened is open.</summary>
