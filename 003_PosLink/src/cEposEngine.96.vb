@@ -183,8 +183,8 @@ Partial Public Class cEposEngine
 
     ''' <summary>
     ''' Leaves the current mode for the one above it and lays the screen out again: the payment,
-    ''' condiment, option and split bill screens go back to sales mode, the reward screens to the
-    ''' mode they were opened from, and every other mode to the main menu.
+    ''' condiment, option and split bill screens and the table plan go back to sales mode, the
+    ''' reward screens to the mode they were opened from, and every other mode to the main menu.
     ''' </summary>
     Public Sub DoExitModeEvent(ByRef objTrans As cTransaction)
         Dim eLastMode As eMode = CurrentMode
@@ -192,7 +192,7 @@ Partial Public Class cEposEngine
         Select Case CurrentMode
             Case eMode.eMenu, eMode.eNONE
                 Exit Sub
-            Case eMode.ePaymentScreen, eMode.eCondmentMode, eMode.ePluOptions, eMode.eSplitBill
+            Case eMode.ePaymentScreen, eMode.eCondmentMode, eMode.ePluOptions, eMode.eSplitBill, eMode.eTablePlan
                 CurrentMode = eMode.eSalesMode
             Case eMode.eAdjustmentRewards, eMode.eEmployeeRewards, eMode.eShowAdjustments
                 CurrentMode = m_objAdjustmentsRewardKeyboard.m_eExitToMode

@@ -172,6 +172,31 @@ Public Class TableTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ''' <summary>Table 11 stored, then touched twice on the plan: the table opens on the sales screen with its lines, and is paid there.</summary>
+    <Fact>
+    Public Sub TableOpenedOnThePlanShowsItsSale()
+        Day.Keypad(m_objTill, "11")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Dim iLevel As Integer = Day.ShowPlan(m_objTill, 11)
+        Try
+            Dim objPlan As TablePlan = CType(m_objTill.Ctl("TablePlan1"), TablePlan)
+            m_objTill.OnUi(Sub()
+                               Dim objRect As Rectangle = objPlan.Table(1, 11, 0).getRect()
+                               GetType(TablePlan).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                                   objPlan, {New MouseEventArgs(MouseButtons.Left, 2, objRect.X + objRect.Width \ 2, objRect.Y + objRect.Height \ 2, 0)})
+                           End Sub)
+            Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+            Assert.StartsWith("Tea 1.80; Stored By Alice", Day.Journal(m_objTill))
+            Assert.EndsWith(" = 1.80", Day.Journal(m_objTill))
+        Finally
+            Day.ClosePlan(m_objTill, iLevel)
+        End Try
+        Day.PayCash(m_objTill, String.Empty)
+        Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
+    End Sub
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
