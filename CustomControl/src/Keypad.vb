@@ -599,7 +599,7 @@ Public Class Keypad
                 If EnableRaisingEvents Then RaiseEvent OnButtonCancel(Me, objArgs)
             Case Keypadkey.enumButtonType.Quantity
                 If EnableRaisingEvents Then RaiseEvent OnButtonQuantity(Me, objArgs)
-            Case Keypadkey.enumButtonType.UserKey
+            Case Keypadkey.enumButtonType.UserKey, Keypadkey.enumButtonType.NoCursorSetUserKey
                 If EnableRaisingEvents Then RaiseEvent OnButtonUserKey(Me, objArgs)
             Case Keypadkey.enumButtonType.ssButton_StayDown
                 objKey.m_bDown = Not objKey.m_bDown

@@ -1049,8 +1049,8 @@ Public Class cTransItem
         ChargeToRoom
         ClubDiscount
         Column23
-        Como
-        Condiment
+        Como = eComoCustomer
+        Condiment = 1017
         CorrectItem
         creditLine
         DiscountCard

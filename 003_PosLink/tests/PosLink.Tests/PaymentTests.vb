@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked; a room charge and a ledger deposit pay through their services.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them; a room charge and a ledger deposit pay through their services.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -69,6 +69,51 @@ Public Class PaymentTests
             Day.PayCash(m_objTill, String.Empty)
         Finally
             ComoInterface(String.Empty)
+            objServer.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AComoMemberSwipedOnTheSaleIsAskedForACodeSentToTheMembersCard()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim objServer As Net.HttpListener = ComoService(arrCalls)
+        ComoInterface(objServer.Prefixes.First())
+        ' Rule 77: a card whose track 2 starts 77 is a Como member's card (eNumCardTypes.eComoLoyaltyCard), its number track 2.
+        AddRow("MagCardConfig", "RuleNo", 77, "Description", "Como Member", "RuleType", CInt(cMagCardConfig.eNumCardTypes.eComoLoyaltyCard),
+               "TrackNo", 2, "ContainsString", "77", "StartCheck", 1, "EndCheck", 2, "TrackForOffset", 2)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            ' The card swiped on the keyboard-wedge reader types its track into the till's form; the member is looked up by
+            ' e-mail and accepted, and goes on the sale.
+            m_objTill.OnUi(Sub()
+                               For Each chKey As Char In ";77123456?" & vbCr
+                                   GetType(frmBase).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m_objTill.Form, {New KeyPressEventArgs(chKey)})
+                               Next
+                           End Sub, 3000)
+            Day.Answer(m_objTill, "Email")
+            Dim objMember As frmComoMemberActions = m_objTill.Dialog(Of frmComoMemberActions)()
+            m_objTill.OnUi(Sub() CType(objMember.Controls.Find("btnOK", True)(0), Button).PerformClick())
+            Assert.True(m_objTill.Closed(objMember))
+
+            ' Como pays what is due; the code entry offers Generate Code, which asks Como to send a code to the member.
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
+            Day.Answer(m_objTill, "Enter")
+            Dim objCode As frmComoVerificationEntry = m_objTill.Dialog(Of frmComoVerificationEntry)()
+            Dim objPad As Keypad = objCode.Controls.Find("KeyPadControl1", True).OfType(Of Keypad).First()
+            Assert.Contains("Generate Code", objPad.GetKeys().Values.Cast(Of Keypad.Keypadkey).Select(Function(k) k.Text))
+            Day.Answer(m_objTill, "Generate Code", "4", "5", "6", "Enter")
+            Assert.True(m_objTill.Closed(objCode))
+            ' The member's line (Como gave no name) holds nothing to pay.
+            Assert.Equal("Coffee 2.50;  0.00; SUBTOTAL 2.50; Como 2.50; New Balance 0.00 = 0.00", JournalWhenPaid())
+            ' Both the code asked for and the payment name the member.
+            Dim arrPayments() As String = arrCalls.Where(Function(c) c.StartsWith("/como/api/v4/payment")).ToArray()
+            Assert.Equal(2, arrPayments.Length)
+            Assert.All(arrPayments, Sub(c) Assert.Contains("""customer"":{""email"": ""77123456""}", c))
+            Assert.Contains("""verificationCode"": ""456""", arrPayments(1))
+        Finally
+            ComoInterface(String.Empty)
+            DeleteRows("MagCardConfig", "RuleNo = 77")
             objServer.Stop()
         End Try
     End Sub
@@ -275,6 +320,7 @@ Public Class PaymentTests
         Call New cReasonCodes().RemoveCacheRec(Nothing)
         Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
         Call New cMediaPrompGroupsHead().RemoveCacheRec(Nothing)
+        Call New cMagCardConfig().RemoveCacheRec(Nothing)
     End Sub
 
     ''' <summary>
@@ -327,10 +373,11 @@ Public Class PaymentTests
         objRs.Close()
     End Sub
 
-    ''' <summary>Como on 127.0.0.1: a payment with a verification code is authorised for the amount asked; anything else is answered ok.</summary>
-    Private Shared Function ComoService() As Net.HttpListener
+    ''' <summary>Como on 127.0.0.1: a payment with a verification code is authorised for the amount asked; anything else is answered ok. Each request goes to arrCalls as its path and body.</summary>
+    Private Shared Function ComoService(Optional ByVal arrCalls As Concurrent.ConcurrentQueue(Of String) = Nothing) As Net.HttpListener
         Return Day.LoopbackService("como",
             Function(c, szBody)
+                If arrCalls IsNot Nothing Then arrCalls.Enqueue(c.Request.Url.PathAndQuery & " " & szBody)
                 c.Response.ContentType = "application/json"
                 If c.Request.Url.AbsolutePath.EndsWith("/payment") AndAlso szBody.Contains("""verificationCode""") Then
                     Return "{""status"": ""ok"", ""confirmation"": ""C1"", ""payments"": [{""paymentMethod"": ""meansOfPayment"", ""amount"": -" &
