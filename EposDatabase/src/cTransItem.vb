@@ -868,25 +868,29 @@ Public Class cTransItem
         ThankQ
     End Enum
 
+    ''' <summary>
+    ''' The member screen's keys, the ID prompt and the request writer name each identifier
+    ''' differently (Phone Number, Enter Phone No, phoneNumber ...): those names share one value.
+    ''' </summary>
     Public Enum eComoIdentifier
         None
         [Alias]
         AppClientId
-        AppID
         CardNo
-        ClientApp
-        ClientID
         Coupon
-        CustomeIdentifier
-        CustomerID
         eMail
         eMember
-        Member
-        MemberNumber
         MemberSale
         MobileNumber
         NoIdentifier
-        Phone
+        AppID = AppClientId
+        ClientApp = AppClientId
+        ClientID = MobileNumber
+        CustomeIdentifier = [Alias]
+        CustomerID = [Alias]
+        Member = CardNo
+        MemberNumber = CardNo
+        Phone = MobileNumber
     End Enum
 
     Public Enum eCorrectionType

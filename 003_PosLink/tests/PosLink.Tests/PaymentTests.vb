@@ -84,32 +84,36 @@ Public Class PaymentTests
         Try
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
             ' The card swiped on the keyboard-wedge reader types its track into the till's form; the member is looked up by
-            ' e-mail and accepted, and goes on the sale.
+            ' their card and accepted, and goes on the sale.
             m_objTill.OnUi(Sub()
                                For Each chKey As Char In ";77123456?" & vbCr
                                    GetType(frmBase).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m_objTill.Form, {New KeyPressEventArgs(chKey)})
                                Next
                            End Sub, 3000)
-            Day.Answer(m_objTill, "Email")
+            Day.Answer(m_objTill, "Member Card")
             Dim objMember As frmComoMemberActions = m_objTill.Dialog(Of frmComoMemberActions)()
             m_objTill.OnUi(Sub() CType(objMember.Controls.Find("btnOK", True)(0), Button).PerformClick())
             Assert.True(m_objTill.Closed(objMember))
 
-            ' Como pays what is due; the code entry offers Generate Code, which asks Como to send a code to the member.
+            ' Como pays what is due; the code entry offers Generate Code (Answer finds the screen by that key), which asks
+            ' Como to send a code to the member.
             Day.Press(m_objTill, "FunctionBar", "Payment Screen")
             Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
             Day.Answer(m_objTill, "Enter")
             Dim objCode As frmComoVerificationEntry = m_objTill.Dialog(Of frmComoVerificationEntry)()
-            Dim objPad As Keypad = objCode.Controls.Find("KeyPadControl1", True).OfType(Of Keypad).First()
-            Assert.Contains("Generate Code", objPad.GetKeys().Values.Cast(Of Keypad.Keypadkey).Select(Function(k) k.Text))
             Day.Answer(m_objTill, "Generate Code", "4", "5", "6", "Enter")
             Assert.True(m_objTill.Closed(objCode))
             ' The member's line (Como gave no name) holds nothing to pay.
             Assert.Equal("Coffee 2.50;  0.00; SUBTOTAL 2.50; Como 2.50; New Balance 0.00 = 0.00", JournalWhenPaid())
-            ' Both the code asked for and the payment name the member.
-            Dim arrPayments() As String = arrCalls.Where(Function(c) c.StartsWith("/como/api/v4/payment")).ToArray()
-            Assert.Equal(2, arrPayments.Length)
-            Assert.All(arrPayments, Sub(c) Assert.Contains("""customer"":{""email"": ""77123456""}", c))
+            ' Both the code asked for and the payment name the member by their card.
+            Dim arrPayments As New List(Of String)
+            For Each szCall As String In arrCalls
+                If szCall.StartsWith("/como/api/v4/payment") Then arrPayments.Add(szCall)
+            Next
+            Assert.Equal(2, arrPayments.Count)
+            For Each szCall As String In arrPayments
+                Assert.Matches("""customer"":{""memberId *"": ""77123456""}", szCall)
+            Next
             Assert.Contains("""verificationCode"": ""456""", arrPayments(1))
         Finally
             ComoInterface(String.Empty)
