@@ -48,10 +48,10 @@ Partial Public Class cPrintDocument
         Dim iRow As Integer = objRowRec.Zone
 
         Select Case iRow
-            Case eReceiptDesignRec.eZone.eHeaders  'Header Row
+            Case eReceiptDesignRec.eZone.eHeaders, eReceiptDesignRec.eZone.eFooters  'Header or Footer Row
                 If Not objRowRec Is Nothing Then
 
-                    ' The header zone formats just this one row, always with data index 0, so it
+                    ' A header or footer row formats just this one row, always with data index 0, so it
                     ' never repeats.
                     For Each objLineRec In objRowRec.Details.Items
 
@@ -99,7 +99,7 @@ Partial Public Class cPrintDocument
                     Next
 
                 End If
-                ' All header columns make up a single output line.
+                ' All the row's columns make up a single output line.
                 strLine = strLine & str2 & sPaperCut
             Case eReceiptDesignRec.eZone.eItem 'Item Lines
 
@@ -410,13 +410,6 @@ Partial Public Class cPrintDocument
                 Next
 
                 lTemplateRow = iNextLine
-            Case eReceiptDesignRec.eZone.eFooters  'Footer Row
-                If objDocLine.TemplateLineType = PosLink.cPrintDocLine.eTemplateLineType.eFooters Then
-
-                    Dim strText As String = objDocLine.ColInfo(0).szText
-
-                End If
-
             Case Else
 
         End Select

@@ -101,7 +101,7 @@ Public Class PrintingTests
     ' Design 1 on its screen: each item and tax field dropped from the screen's field tree, as its drag carries it, on the items'
     ' and taxes' rows, quantity at the first column and the values ending at column 42, and saved. Print Receipt With Template
     ' (template 1) after 24 coffees, a tea and a cake at a second rate, LOW VAT, prints each quantity, description, value and tax
-    ' whole, in the plain receipt's lines.
+    ' whole, in the plain receipt's lines; the footer's Text, dropped at column 17 of the footer's first row, prints there.
     <Fact>
     Public Sub ReceiptDesignedOnItsScreenPrintsEachItemAndTaxWhole()
         Dim objPrinter As LoopbackPrinter = Day.Printer()
@@ -117,7 +117,7 @@ Public Class PrintingTests
                         Dim objTree As TreeView = CType(objScreen.Controls.Find("TriStateTreeViewEx1", True)(0), TreeView)
                         Dim objDesign As ReceiptDesign = CType(objScreen.Controls.Find("ReceiptDesign1", True)(0), ReceiptDesign)
                         For Each arrDrop As Object() In New Object()() {New Object() {"Item Fields", "Quantity", 11, 1}, New Object() {"Item Fields", "Description", 11, 5},
-                                New Object() {"Item Fields", "Value", 11, 34}, New Object() {"Tax Fields", "Tax Description", 16, 5}, New Object() {"Tax Fields", "Tax Amount", 16, 34}}
+                                New Object() {"Item Fields", "Value", 11, 34}, New Object() {"Tax Fields", "Tax Description", 16, 5}, New Object() {"Tax Fields", "Tax Amount", 16, 34}, New Object() {"Footer Lines", "Text", 26, 17}}
                             Dim objField As cReceiptFieldsRec = CType(objTree.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = CStr(arrDrop(0))).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = CStr(arrDrop(1))).Tag, cReceiptFieldsRec)
                             Dim szData As String = String.Join(Chr(2), {CInt(objField.m_eLineType), CInt(objField.m_eFieldType), CInt(objField.m_eJustfiy), objField.m_szColWidth, objField.m_szDesc, objField.m_szExampleText}) & Chr(2)
                             Dim objAt As Point = objDesign.PointToScreen(New Point(CInt((CInt(arrDrop(3)) - 0.5) * objDesign.ClientSize.Width / objDesign.Cols), CInt((CInt(arrDrop(2)) - 0.5) * objDesign.ClientSize.Height / objDesign.Rows)))
@@ -151,6 +151,7 @@ Public Class PrintingTests
                 Assert.Equal(42, szLine.Length)
                 Assert.Contains(Chr(10) & szLine & Chr(10), szTemplate)
             Next
+            Assert.Contains(Chr(10) & Space(16) & "Thank You" & Chr(10), szTemplate)
         Finally
             Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
             Assert.True(New cRecordset().Execute("DELETE FROM TaxRates WHERE TaxNo = 2; UPDATE PLUS SET TaxCode = 1 WHERE PLUNo = 103; DELETE FROM Functions WHERE FunctionNo = 178; " &
