@@ -105,10 +105,7 @@ Public Class cFunctions
     ''' type's value, 2 its name (the screen's search column); ItemData its value, ItemData2 its cFunctionKeyTypes.
     ''' </summary>
     Public Sub InitFunctionTypesListView(ByVal objList As CustomControl.RoundedListview)
-        objList.ClearItems()
-        objList.ClearCols()
-        objList.AddCol(1, 1, "0000", StringAlignment.Near, cUsrTxt.Txt("No"))
-        objList.AddCol(2, 1, "XXXXXXXXXXXXXXXXXXXX", StringAlignment.Near, cUsrTxt.Txt("Description"))
+        StartList(objList, True)
         For Each eType As FunctionKey In [Enum].GetValues(GetType(FunctionKey)).Cast(Of FunctionKey).Distinct()
             Dim objItem As New CustomControl.RoundedListview.RoundedListViewItem
             Dim objType As cFunctionKeyTypes = GetFunction(eType)
