@@ -568,7 +568,7 @@ Public Class cComoRequests
                         objNewBenefits.m_arrExDataRec(j) = New cExtendedDataRec
                         objNewBenefits.m_arrExDataRec(j).m_dDiscount = (CType(objReader.GetInteger(szCoreObject, iArrPos, "benefits", i, "extendedData", j, "discount"), Double) / 100)
                         objNewBenefits.m_arrExDataRec(j).m_iDiscountedQuantity = objReader.GetInteger(szCoreObject, iArrPos, "benefits", i, "extendedData", j, "discountedQuantity")
-                        objNewBenefits.m_arrExDataRec(j).m_szItemLineID = objReader.GetString(szCoreObject, iArrPos, "benefits", i, "extendedData", j, "item.lineid")
+                        objNewBenefits.m_arrExDataRec(j).m_szItemLineID = objReader.GetString(szCoreObject, iArrPos, "benefits", i, "extendedData", j, "item.lineId")
                         objNewBenefits.m_arrExDataRec(j).m_szItemCode = objReader.GetString(szCoreObject, iArrPos, "benefits", i, "extendedData", j, "item.code")
                         objNewBenefits.m_arrExDataRec(j).m_szItemAction = objReader.GetString(szCoreObject, iArrPos, "benefits", i, "extendedData", j, "item.action")
                         objNewBenefits.m_arrExDataRec(j).m_iItemQty = objReader.GetInteger(szCoreObject, iArrPos, "benefits", i, "extendedData", j, "item.quantity")

@@ -1057,8 +1057,8 @@ Public Class cTransItem
         Condiment = 1017
         CorrectItem
         creditLine
-        DiscountCard
-        DRSItem
+        DiscountCard = eComoCustomer
+        DRSItem = 1021
         DRSPaidOut
         e5Loyalty
         e5LoyaltyCustomer
@@ -1092,8 +1092,8 @@ Public Class cTransItem
         eClockOnData
         eComment
         eComoCustomer
-        eComoLoyaltyItem_B
-        eCorrection
+        eComoLoyaltyItem_B = eComoCustomer
+        eCorrection = 1057
         eCredit
         eCreditScheme
         ecrInternalItem

@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them; a room charge and a ledger deposit pay through their services.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -92,6 +92,13 @@ Public Class PaymentTests
                            End Sub, 3000)
             Day.Answer(m_objTill, "Member Card")
             Dim objMember As frmComoMemberActions = m_objTill.Dialog(Of frmComoMemberActions)()
+            ' Coupon Codes (the third tab), Add Code, SAVE10: the code is kept on the member's line.
+            Dim objTabs As Control = objMember.Controls.Find("ButtonToggleControl1", True)(0)
+            m_objTill.OnUi(Sub() ProgrammingTests.Touch(objTabs, CType(objTabs.GetType().GetMethod("ButtonRect", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objTabs, {2}), Rectangle)))
+            m_objTill.OnUi(Sub() CType(objMember.Controls.Find("FsButton1", True)(0), Button).PerformClick(), 3000)
+            Dim objEntry As frmAlphaEntry = m_objTill.Dialog(Of frmAlphaEntry)()
+            Day.Answer(m_objTill, "S", "A", "V", "E", "1", "0", "Enter")
+            Assert.True(m_objTill.Closed(objEntry))
             m_objTill.OnUi(Sub() CType(objMember.Controls.Find("btnOK", True)(0), Button).PerformClick())
             Assert.True(m_objTill.Closed(objMember))
 
@@ -104,7 +111,7 @@ Public Class PaymentTests
             Day.Answer(m_objTill, "Generate Code", "4", "5", "6", "Enter")
             Assert.True(m_objTill.Closed(objCode))
             ' The member's line (Como gave no name) holds nothing to pay.
-            Assert.Equal("Coffee 2.50;  0.00; SUBTOTAL 2.50; Como 2.50; New Balance 0.00 = 0.00", JournalWhenPaid())
+            Assert.Equal("Coffee 2.50;  0.00; 10% Off -0.50; SUBTOTAL 2.00; Como 2.00; New Balance 0.00 = 0.00", JournalWhenPaid())
             ' Both the code asked for and the payment name the member by their card.
             Dim arrPayments As New List(Of String)
             For Each szCall As String In arrCalls
@@ -115,6 +122,25 @@ Public Class PaymentTests
                 Assert.Matches("""customer"":{""memberId *"": ""77123456""}", szCall)
             Next
             Assert.Contains("""verificationCode"": ""456""", arrPayments(1))
+            ' The subtotal's benefits step sent the member with their kept code; the sale's own submitPurchase, which the
+            ' till's sender posts on its next pass, names the member.
+            Dim szSale As String = Text.RegularExpressions.Regex.Match(arrPayments(1), """transactionId"": ""[^""]+""").Value
+            Dim szBenefits As String = String.Empty
+            Dim szPurchase As String = String.Empty
+            Dim dtUntil As Date = Date.Now.AddSeconds(60)
+            Do While szPurchase.Length = 0 AndAlso Date.Now < dtUntil
+                Thread.Sleep(500)
+                For Each szCall As String In arrCalls
+                    If szCall.StartsWith("/como/api/v4/getBenefits") Then szBenefits = szCall
+                    If szCall.StartsWith("/como/api/v4/submitPurchase") AndAlso szCall.Contains(szSale) Then szPurchase = szCall
+                Next
+            Loop
+            Assert.Matches("""customers"":\[\{""memberId *"": ""77123456""\}\]", szBenefits)
+            Assert.Matches("""redeemAssets"":\s*\[\s*\{\s*""code"": ""SAVE10""", szBenefits)
+            Assert.Matches("""customers"":\[\{""memberId *"": ""77123456""\}\]", szPurchase)
+            ' The deal is on the coffee: its net amount is what was paid, and the deal is reported back.
+            Assert.Contains("""netAmount"": 200", szPurchase)
+            Assert.Matches("""deals"":\[\s*\{""key"": ""D1""", szPurchase)
         Finally
             ComoInterface(String.Empty)
             DeleteRows("MagCardConfig", "RuleNo = 77")
@@ -377,7 +403,7 @@ Public Class PaymentTests
         objRs.Close()
     End Sub
 
-    ''' <summary>Como on 127.0.0.1: a payment with a verification code is authorised for the amount asked; anything else is answered ok. Each request goes to arrCalls as its path and body.</summary>
+    ''' <summary>Como on 127.0.0.1: a payment with a verification code is authorised for the amount asked; the benefits asked for are the deal 10% Off, 0.50 off the first line; anything else is answered ok. Each request goes to arrCalls as its path and body.</summary>
     Private Shared Function ComoService(Optional ByVal arrCalls As Concurrent.ConcurrentQueue(Of String) = Nothing) As Net.HttpListener
         Return Day.LoopbackService("como",
             Function(c, szBody)
@@ -386,6 +412,9 @@ Public Class PaymentTests
                 If c.Request.Url.AbsolutePath.EndsWith("/payment") AndAlso szBody.Contains("""verificationCode""") Then
                     Return "{""status"": ""ok"", ""confirmation"": ""C1"", ""payments"": [{""paymentMethod"": ""meansOfPayment"", ""amount"": -" &
                         Text.RegularExpressions.Regex.Match(szBody, """amount"":\s*(\d+)").Groups(1).Value & "}]}"
+                End If
+                If c.Request.Url.AbsolutePath.EndsWith("/getBenefits") Then
+                    Return "{""deals"": [{""key"": ""D1"", ""name"": ""10% Off"", ""benefits"": [{""type"": ""discount"", ""sum"": -50, ""extendedData"": [{""item"": {""lineId"": ""1""}, ""discount"": 50}]}]}]}"
                 End If
                 Return "{""status"": ""ok""}"
             End Function)
