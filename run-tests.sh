@@ -13,15 +13,28 @@ status=0
 found=0
 log=$(mktemp)
 out=$(mktemp)
+failed='\[FAIL\]|\[FATAL ERROR\]|Cleanup Failure|Failed: [1-9]|Errors: [1-9]'
 for dll in $(find . -path '*/tests/*/bin/Debug/*.Tests.dll' -not -path '*/obj/*' | sort); do
   found=1
   echo "== $dll"
-  rc=0
-  "${xvfb[@]}" mono "$runner" "$dll" -noshadow | tee "$out" || rc=$?
+  # libgdiplus can free a font twice as Mono's finalizer thread deletes it ("double free or corruption" under
+  # GdipDeleteFont): Mono reports a native crash, then the runner hangs or the form's thread stops answering. Each run
+  # has 15 minutes (003's take 6); one that Mono reports crashed, or that ran out of time, before all its tests passed
+  # is run again, up to three runs in all.
+  for attempt in 1 2 3; do
+    rc=0
+    "${xvfb[@]}" timeout -k 30 900 mono "$runner" "$dll" -noshadow | tee "$out" || rc=$?
+    if [ "$attempt" != 3 ] && { [ "$rc" = 124 ] || [ "$rc" = 137 ] || grep -q 'Native Crash Reporting' "$out"; } &&
+       { ! grep -q '^  Finished: ' "$out" || grep -qE "$failed" "$out"; }; then
+      echo "== $dll again: Mono crashed or the run ran out of time (exit $rc)"
+      continue
+    fi
+    break
+  done
   cat "$out" >> "$log"
   # Mono can die as the tests' domain is unloaded, after the runner printed "Finished" and before its summary: that
   # exit fails the run only when a test failed or erred (the runner printed that before "Finished") or none finished.
-  if [ "$rc" != 0 ] && grep -q '^  Finished: ' "$out" && ! grep -qE '\[FAIL\]|\[FATAL ERROR\]|Cleanup Failure|Failed: [1-9]|Errors: [1-9]' "$out"; then
+  if [ "$rc" != 0 ] && grep -q '^  Finished: ' "$out" && ! grep -qE "$failed" "$out"; then
     echo "mono exited with $rc after all of $(basename "$dll")'s tests finished, none failed (its count is not in the closing line)"
   elif [ "$rc" != 0 ]; then
     status=1
