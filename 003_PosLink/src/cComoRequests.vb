@@ -706,7 +706,7 @@ Public Class cComoRequests
                     ReDim Preserve arrApplyItems(iPos)
                     arrApplyItems(iPos) = New EposDatabase.cTransaction.cApplyDiscItem
                     arrApplyItems(iPos).m_lLineKey = Me.GetLineKey(objPurchase, oED.m_szItemLineID)
-                    arrApplyItems(iPos).m_dItemDisc = oED.m_dDiscount
+                    arrApplyItems(iPos).m_dItemDisc = If(dValue < 0, -Math.Abs(oED.m_dDiscount), oED.m_dDiscount)
                 End If
             Next
             If Not (arrApplyItems Is Nothing) Then

@@ -78,8 +78,7 @@ Partial Public Class cTransaction
         Return objRet
     End Function
 
-    ' A discount (or service charge) with each item's share given; a share given as an amount (Como's positive discount)
-    ' takes the discount's sign.
+    ' A discount (or service charge) with each item's share given.
     Public Function AddDiscount2(ByVal objJournal As CustomControl.CustomJournal, ByVal objCurrentClerk As cClerkRec, ByVal lAdjustMentNo As Long, ByVal szDescription As String,
                                  ByVal dValue As Double, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                                  ByVal objCCTVDevice As cCCTVDevice, ByVal objSalesBroadcast As cSalesBroadcast, ByVal arrApplyItems() As cApplyDiscItem, ByVal lEcrLocation As Long,
@@ -90,7 +89,7 @@ Partial Public Class cTransaction
         If arrApplyItems IsNot Nothing Then
             For Each objApply As cApplyDiscItem In arrApplyItems
                 Dim objItem As cTransItem = Lines.FirstOrDefault(Function(o) o.LineKey = objApply.m_lLineKey AndAlso Not o.ErrorCorrected)
-                If objItem IsNot Nothing Then arrShares.Add(New cTransItem.cAddAdjustmentTotal With {.m_objTransItem = objItem, .m_dValue = If(dValue < 0, -Math.Abs(objApply.m_dItemDisc), objApply.m_dItemDisc)})
+                If objItem IsNot Nothing Then arrShares.Add(New cTransItem.cAddAdjustmentTotal With {.m_objTransItem = objItem, .m_dValue = objApply.m_dItemDisc})
             Next
         End If
         If arrShares.Count = 0 Then arrShares = PortionDiscount(dValue, DiscountItems(Nothing))

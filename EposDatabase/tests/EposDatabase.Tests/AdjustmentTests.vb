@@ -46,4 +46,23 @@ Public Class AdjustmentTests
         Assert.Equal({-0.17, -0.17, -0.17, -0.49}, arrShares.ToArray)
     End Sub
 
+    ' A discount with each item's share given (as a refund by transaction gives the sale's) keeps the shares as given:
+    ' 10% Off -0.20 shared -0.25 on Coffee 2.50 and +0.05 on a Cup Return priced -0.50.
+    <Fact>
+    Public Sub DiscountSharesGivenStayAsGiven()
+        Row(New cPlu, "PLUNo", 208, "Description", "Coffee")
+        Row(New cPlu, "PLUNo", 209, "Description", "Cup Return")
+        Dim objTrans As New cTransaction
+        Dim objCoffee As cTransItem = Sell(objTrans, m_objEcr, 208, 2.5)
+        Dim objCup As cTransItem = Sell(objTrans, m_objEcr, 209, -0.5)
+        Dim arrApply() As cTransaction.cApplyDiscItem = {New cTransaction.cApplyDiscItem With {.m_lLineKey = objCoffee.LineKey, .m_dItemDisc = -0.25},
+                                                          New cTransaction.cApplyDiscItem With {.m_lLineKey = objCup.LineKey, .m_dItemDisc = 0.05}}
+
+        objTrans.AddDiscount2(Nothing, Nothing, 0, "10% Off", -0.2, m_objEcr, Nothing, Nothing, Nothing, Nothing, arrApply, 0)
+
+        Assert.Equal(2.25, objCoffee.AdjustedValue(False))
+        Assert.Equal(-0.45, objCup.AdjustedValue(False))
+        Assert.Equal(1.8D, objTrans.TotalToPay)
+    End Sub
+
 End Class
