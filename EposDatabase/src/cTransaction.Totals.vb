@@ -196,7 +196,7 @@ Partial Public Class cTransaction
 
     Public ReadOnly Property AnyRefundsDone As Boolean
         Get
-            Return RefundFlags.IsRefund OrElse Lines.Any(Function(o) o.Refunded AndAlso Not o.ErrorCorrected)
+            Return Lines.Any(Function(o) o.Refunded AndAlso Not o.ErrorCorrected)
         End Get
     End Property
 

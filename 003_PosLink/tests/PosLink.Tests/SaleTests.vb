@@ -137,6 +137,30 @@ Public Class SaleTests
         End Try
     End Sub
 
+    ' The Refund key turns refund mode off again while no line is refunded: REFUND goes from the journal and the next item
+    ' sells; once a line is refunded it is refused.
+    <Fact>
+    Public Sub TheRefundKeyLeavesRefundModeUntilALineIsRefunded()
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim szMode As String = Nothing
+        Day.Press(m_objTill, "FunctionBar", "Refund")
+        m_objTill.OnUi(Sub() szMode = objJournal.ModeText)
+        Assert.Equal("REFUND", szMode)
+        If Not Day.Press(m_objTill, "FunctionBar", "Refund", 3000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+        m_objTill.OnUi(Sub() szMode = objJournal.ModeText)
+        Assert.Equal(String.Empty, szMode)
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+
+        Day.Press(m_objTill, "FunctionBar", "Refund")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.False(Day.Press(m_objTill, "FunctionBar", "Refund", 3000))
+        Assert.Equal("Cannot Turn Off Refund Mode When Refunds Have Been Performed", Day.Answer(m_objTill, "OK"))
+        Assert.Equal("Tea 1.80 = -1.80", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ' Set Stock Qty's row for the muffin, 2 left, counting down and not sold below zero: two ring and count it to 0, the key
     ' goes disabled and the third is refused.
     <Fact>
