@@ -235,11 +235,11 @@ Partial Public Class cTransaction
         CorrectLines(GetAutoAddedVoucherItems(eVoucherSystem, szUserID).Cast(Of cTransItem), objJournal, szAppPath, "RemoveAutoAddedVoucherItems")
     End Sub
 
-    ' The Como vouchers whose code starts with the prefix taken off.
+    ' The Como vouchers whose code starts with the prefix, and the Como deals whose tag (GivexReplyData) starts with it, taken off.
     Public Sub RemoveComoItems(ByVal szAppPath As String, ByVal eLogType As cLog.eLogType, ByVal objJournal As CustomControl.CustomJournal, ByVal szCodePrefix As String,
                                ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice,
                                ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay, ByVal lSecurityClerkOverride As Long)
-        CorrectLines(Lines.Where(Function(o) o.VoucherSystem = FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.Como AndAlso o.VoucherCodeUsed.StartsWith(szCodePrefix)), objJournal, szAppPath, "RemoveComoItems")
+        CorrectLines(Lines.Where(Function(o) o.VoucherSystem = FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.Como AndAlso (o.VoucherCodeUsed.StartsWith(szCodePrefix) OrElse o.GivexReplyData.StartsWith(szCodePrefix))), objJournal, szAppPath, "RemoveComoItems")
     End Sub
 
     ' The Como customer and every Como voucher taken off.

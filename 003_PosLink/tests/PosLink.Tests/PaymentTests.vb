@@ -103,7 +103,8 @@ Public Class PaymentTests
             Assert.True(m_objTill.Closed(objMember))
 
             ' Como pays what is due; the code entry offers Generate Code (Answer finds the screen by that key), which asks
-            ' Como to send a code to the member.
+            ' Como to send a code to the member. Each subtotal asks for the benefits again: the deal replaces the earlier one.
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
             Day.Press(m_objTill, "FunctionBar", "Payment Screen")
             Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
             Day.Answer(m_objTill, "Enter")
@@ -111,7 +112,7 @@ Public Class PaymentTests
             Day.Answer(m_objTill, "Generate Code", "4", "5", "6", "Enter")
             Assert.True(m_objTill.Closed(objCode))
             ' The member's line (Como gave no name) holds nothing to pay.
-            Assert.Equal("Coffee 2.50;  0.00; 10% Off -0.50; SUBTOTAL 2.00; Como 2.00; New Balance 0.00 = 0.00", JournalWhenPaid())
+            Assert.Equal("Coffee 2.50;  0.00; 10% Off 0.00 voided; 10% Off -0.50; SUBTOTAL 2.00; Como 2.00; New Balance 0.00 = 0.00", JournalWhenPaid())
             ' Both the code asked for and the payment name the member by their card.
             Dim arrPayments As New List(Of String)
             For Each szCall As String In arrCalls
