@@ -473,9 +473,10 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' Refunds from an earlier sale: the refund dialog looks the sale up by the search method's
     ''' query (a Pepper order ID, a receipt's transaction number, or the list) and the reference,
-    ''' and the lines picked there are added to the refund through AddRefundToTransaction with
-    ''' their taxes; the tender is then taken as usual. A cancelled dialog, or none unattended,
-    ''' returns an error without text.
+    ''' and the lines picked there are added through AddRefundToTransaction with their taxes, as
+    ''' a refund of that sale (by transaction, its GUID and ID kept); the tender is then taken as
+    ''' usual, to the sale's media. A cancelled dialog, or none unattended, returns an error
+    ''' without text.
     ''' </summary>
     Private Function RefundTransactionProc(ByVal objThisECR As cECRRec, ByRef objJournal As CustomJournal, ByRef objCurrentClerk As cClerkRec, ByRef objTrans As cTransaction,
                                            ByVal eSearchMethod As FunctionFlags.cRefundTransaction.eTransSearchType, ByVal szOriginalRef As String, ByVal szPepperName As String,
@@ -512,6 +513,12 @@ Partial Public Class cEposEngine
             Return objReturn
         End If
 
+        ' A refund of that sale: the type the Refund key chose is kept, else a full automatic refund.
+        If Not objTrans.RefundFlags.IsRefund Then objTrans.RefundFlags.SetRefundType(cTransItem.eRefundType.eFullAutomaticRefund)
+        objTrans.RefundFlags.m_bRefundnByTransaction = True
+        objTrans.RefundFlags.OriginalTransGuid = objSelected.m_objTransaction.m_szTransactionGUID
+        objTrans.OriginalTransID = objSelected.m_objTransaction.m_lTransID
+        objJournal.ModeText = objTrans.RefundFlags.JournalText
         AddRefundToTransaction(objTrans, objSelected, Nothing, objJournal, szPepperName, objCurrentClerk, objThisECR, objRearDisplay, objCCTVDevice, objSalesBroadcast, True,
                                gblOptions.szAppPath, objRearForm, False, bUnattended, objKeyEventArgs)
         Return objReturn

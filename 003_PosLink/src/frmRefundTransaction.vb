@@ -1134,7 +1134,6 @@ Public Class frmRefundTransaction
     End Sub
 
     Private Sub frmCashDec_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Me.lstTransactions.ClearItems()
         Me.lstTransactions.ItemPadding = 15
     End Sub
 

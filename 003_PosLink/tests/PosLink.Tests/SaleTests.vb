@@ -104,6 +104,72 @@ Public Class SaleTests
         End Try
     End Sub
 
+    ' Refund Trans finds the sale on the sales posting service (answering at once with the sale as the till kept it) and lists
+    ' its lines at each look-up; Refund All makes them a refund of that sale, paid back to its media only.
+    <Fact>
+    Public Sub RefundTransRefundsTheSaleItFindsToItsMediaOnly()
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Dim szGuid As String = gblOptions.objCurrentTransaction.TransactionGUID
+        Day.PayCash(m_objTill, String.Empty)
+        cEposEngine.WaitForPendingSalesWrite(30)
+        Dim objSale As cTransaction = cTransaction.Deserialize(Path.Combine(m_objTill.AppPath, "TodaysTransactions", szGuid & ".Bin"))
+        Dim szPlus As String = String.Empty
+        Dim szMedias As String = String.Empty
+        For Each objLine As cTransItem In objSale.ClonedItemsArray
+            Dim szLine As String = "<m_dTotalValue>" & Xml.XmlConvert.ToString(objLine.TotalValue) & "</m_dTotalValue><m_iQty>" & objLine.Quantity & "</m_iQty><m_lLineNum>" &
+                objLine.LineKey & "</m_lLineNum><m_szDescription>" & objLine.Description & "</m_szDescription>"
+            If objLine.LineType = cTransItem.eLineTypes.PLU Then szPlus &= "<cReportingPlusRec>" & szLine & "<m_iModifierNo>" & objLine.ModifierNo & "</m_iModifierNo><m_lPluNo>" & objLine.Offset & "</m_lPluNo></cReportingPlusRec>"
+            If objLine.LineType = cTransItem.eLineTypes.eMedia Then szMedias &= "<cReportingMediaRec>" & szLine & "<m_iMediaNo>" & objLine.Offset & "</m_iMediaNo></cReportingMediaRec>"
+        Next
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("sales",
+            Function(c, szBody)
+                ' Each answer ends its connection, so the till waits for nothing more: the look-up is done at once.
+                c.Response.KeepAlive = False
+                Return Day.SoapResponse(Day.SoapAction(c.Request), "http://eposdataimport.example/", If(Day.SoapAction(c.Request) = "GetReceipt",
+                    "<m_arrMedias>" & szMedias & "</m_arrMedias><m_arrPlus>" & szPlus & "</m_arrPlus>",
+                    "<m_arrTransactions><cReportingTransRec><m_lTransID>" & objSale.TransNo & "</m_lTransID><m_lTransNo>" & objSale.TransNo & "</m_lTransNo><m_szTransactionGUID>" &
+                    objSale.TransactionGUID & "</m_szTransactionGUID></cReportingTransRec></m_arrTransactions>"))
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrOld() As Object = {objOptions.SalesPostingServiceURL, objOptions.EposDataImportTimeout}
+        objOptions.SalesPostingServiceURL = szURL
+        objOptions.EposDataImportTimeout = 10
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eRefundTransaction)}
+        Try
+            ' Looked up twice: Cancel the first time, Refund All the second.
+            For Each szButton As String In {"btnExit", "btnAddNew"}
+                Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+                Dim objRefund As frmRefundTransaction = m_objTill.Dialog(Of frmRefundTransaction)()
+                Dim objList As RoundedListview = CType(objRefund.Controls.Find("lstTransactions", True)(0), RoundedListview)
+                Dim dtStop As Date = Date.Now.AddSeconds(10)
+                Do Until objList.ItemsCount = 2 AndAlso objRefund.Controls.Find("btnAddNew", True)(0).Visible AndAlso objRefund.Controls.Find("btnExit", True)(0).Visible
+                    Assert.True(Date.Now < dtStop, "the sale's lines are not listed")
+                    Thread.Sleep(100)
+                Loop
+                m_objTill.OnUi(Sub() CType(objRefund.Controls.Find(szButton, True)(0), Button).PerformClick(), 3000)
+                Assert.True(m_objTill.Closed(objRefund))
+            Next
+            Assert.Equal("Coffee 2.50; Cake 3.20 = -5.70", Day.Journal(m_objTill))
+            Assert.Equal("REFUND", CType(m_objTill.Ctl("CustomJournal1"), CustomJournal).ModeText)
+            Assert.True(gblOptions.objCurrentTransaction.RefundFlags.m_bRefundnByTransaction)
+            Assert.Equal(objSale.TransactionGUID, gblOptions.objCurrentTransaction.RefundFlags.OriginalTransGuid)
+            Assert.Equal(objSale.TransNo, gblOptions.objCurrentTransaction.OriginalTransID)
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = 2}, 3000))
+            Assert.Equal("You Can Only Refund To The Following Medias" & vbCrLf & "Cash", Day.Answer(m_objTill, "OK"))
+            Day.PayCash(m_objTill, String.Empty)
+            Assert.EndsWith("Cash -5.70 = 0.00", Day.Journal(m_objTill))
+        Finally
+            objOptions.SalesPostingServiceURL = CStr(arrOld(0))
+            objOptions.EposDataImportTimeout = CInt(arrOld(1))
+            objServer.Stop()
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     ' A message PLU key (its offset the keyboard to go back to, sales keyboard 1) lists the message PLUs; its Exit goes back.
     <Fact>
     Public Sub TheMessagesKeyboardsExitGoesBackToTheSalesKeyboard()
