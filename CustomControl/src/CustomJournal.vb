@@ -204,7 +204,6 @@ Public Class CustomJournal
     Public Property KioskMode As Boolean
     Public Property LocalModeText As String = String.Empty
     Public Property Mode As eJournalMode
-    Public Property ModeText As String = String.Empty
     Public Property MultiSelectMode As Boolean
     Public Property NoTransactionText As String = String.Empty
     Public Property SeatingArea As String = String.Empty
@@ -243,6 +242,7 @@ Public Class CustomJournal
     Private m_arrItems As New ArrayList
     Private m_dSubTotal As Double
     Private m_lBillNo As Long
+    Private m_szModeText As String = String.Empty
     Private m_szMessage As String = String.Empty
     Private m_bMessageFlash As Boolean
     Private m_bFlashOn As Boolean = True
@@ -352,6 +352,16 @@ Public Class CustomJournal
         End Get
         Set(ByVal lValue As Long)
             m_lBillNo = lValue
+            SafeInvalidate(False)
+        End Set
+    End Property
+
+    Public Property ModeText As String
+        Get
+            Return m_szModeText
+        End Get
+        Set(ByVal szValue As String)
+            m_szModeText = szValue
             SafeInvalidate(False)
         End Set
     End Property

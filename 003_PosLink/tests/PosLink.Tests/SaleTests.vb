@@ -227,6 +227,34 @@ Public Class SaleTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ' The Refund key's REFUND is drawn on the journal's header when the key is pressed, and goes when it is pressed again.
+    <Fact>
+    Public Sub TheRefundKeysModeTextIsDrawnOnTheJournalAtOnce()
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim szBefore As String = Nothing, szRefund As String = Nothing, szAfter As String = Nothing
+        m_objTill.OnUi(Sub() szBefore = DrawnHeader(objJournal))
+        Day.Press(m_objTill, "FunctionBar", "Refund")
+        m_objTill.OnUi(Sub() szRefund = DrawnHeader(objJournal))
+        Day.Press(m_objTill, "FunctionBar", "Refund")
+        m_objTill.OnUi(Sub() szAfter = DrawnHeader(objJournal))
+        Assert.NotEqual(szBefore, szRefund)
+        Assert.Equal(szBefore, szAfter)
+    End Sub
+
+    ' The journal's header as the journal draws it: its pixels' colours, row by row.
+    Private Shared Function DrawnHeader(ByVal objJournal As CustomJournal) As String
+        Dim objPixels As New System.Text.StringBuilder
+        Using objBitmap As New Bitmap(objJournal.Width, objJournal.Height)
+            objJournal.DrawToBitmap(objBitmap, New Rectangle(0, 0, objBitmap.Width, objBitmap.Height))
+            For iY As Integer = 0 To objJournal.HeaderSize - 1
+                For iX As Integer = 0 To objBitmap.Width - 1
+                    objPixels.Append(objBitmap.GetPixel(iX, iY).ToArgb()).Append(","c)
+                Next
+            Next
+        End Using
+        Return objPixels.ToString()
+    End Function
+
     ' Set Stock Qty's row for the muffin, 2 left, counting down and not sold below zero: two ring and count it to 0, the key
     ' goes disabled and the third is refused.
     <Fact>
