@@ -362,8 +362,8 @@ Public Class cMediaRec
         eWastage = 187
         eWebGiftCard
         eWebOrders
-        eWriteOff
-        External_Redeem
+        eWriteOff = eWastage
+        External_Redeem = 191
         FiveLoyaltyMedia
         FiveLoyaltyMedia2
         FriendlyTokens
@@ -426,8 +426,8 @@ Public Class cMediaRec
         VivaMedia
         VoucherCard
         VoucherMedia
-        WastageMedia
-        westra
+        WastageMedia = eWastage
+        westra = 255
         YourCoffeeCardMedia
         YOYOMedia
         ZapperQRMedia

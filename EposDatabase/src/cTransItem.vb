@@ -952,7 +952,7 @@ Public Class cTransItem
         eCreditType_None
         eCreditType_SettlementReceived
         eCreditType_Voucher
-        eCreditUnknown
+        eCreditUnknown = eNone
         eDeposit = Deposit
         eDepositLedgerCredit = 28
         eDepositMoneyCredit

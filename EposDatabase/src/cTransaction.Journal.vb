@@ -10,7 +10,7 @@ Partial Public Class cTransaction
         If objJournal Is Nothing Then Exit Sub
         FillWith(objJournal, Lines.Where(Function(o) Not o.HiddenOnJournal), bClear AndAlso eAddType <> eJournalAddTypes.KeepSameList)
         objJournal.SubTotal = TotalToPay()
-        objJournal.ModeText = RefundFlags.JournalText
+        objJournal.ModeText = If(WastageFlags.IsWastage, WastageFlags.JournalText, RefundFlags.JournalText)
         If bSelectLast AndAlso Lines.Count > 0 Then objJournal.SelectItem(Lines.Last.Key)
         RefreshJournalOnNextKey = False
     End Sub

@@ -64,6 +64,13 @@ Partial Public Class cTransaction
             .CardNoUsed = If(szCardNoUsed, String.Empty)
             .SchemeNoUsed = lSchemeNoUsed
             .ModifierNo = iModifierNo
+            ' Its stock quantity is its quantity times its modifier's factor, else its quantity.
+            .StockModifier = 1
+            If iModifierNo > 0 Then
+                Dim objStockModifier As cModifiersRec = New cModifiers().FindCache(iModifierNo)
+                If objStockModifier IsNot Nothing AndAlso objStockModifier.Factor <> 0 Then .StockModifier = objStockModifier.Factor
+            End If
+            .StockQuantity = .Quantity * .StockModifier
             .AltDescription = If(szAltDescription, String.Empty)
             .ManualWeightEntry = bManualWeightEntry
             .PLUPrefix = If(szPLUPreFix, String.Empty)

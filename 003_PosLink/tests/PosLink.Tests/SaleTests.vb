@@ -271,4 +271,65 @@ Public Class SaleTests
         Assert.Equal("Muffin 2.00; Muffin 2.00 = 4.00", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, String.Empty)
     End Sub
+
+    ' The Wastage key puts the sale in wastage mode: Coffee and Cake sell, and WASTAGE stays on the journal when Tea is voided;
+    ' the wastage media (the Individual method) finishes it: both go to the clerk's wastage book entry for the business day,
+    ' the wastage receipt prints and the clerk is signed off. The next sale is an ordinary one.
+    <Fact>
+    Public Sub AWastageSaleGoesToTheWastageBookAndTheNextSaleIsOrdinary()
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim bReceipt As Boolean = m_objTill.Engine.RecieptOn
+        Dim szMode As String = Nothing
+        Dim lHeader As Long = 0
+        Dim objWastage As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eEnterWastage)}
+        Dim objMedia As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = 30}
+        Assert.True(New cRecordset().Open("INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (@p0, 'Wastage', @p1, 0)", False,
+                                          objMedia.KeyOffset, CInt(cMediaRec.eNumMediaTypes.eWastage)))
+        Call New cMedia().RemoveCacheRec(Nothing)
+        objPrinter.Received(String.Empty)
+        If Not bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), objWastage)
+            For Each szKey As String In {"Coffee", "Cake", "Tea"}
+                If Not Day.Press(m_objTill, "MainKeyboard", szKey, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+            Next
+            Day.TouchLine(m_objTill, 2)
+            Day.Press(m_objTill, "FunctionBar", "Error Correct")
+            m_objTill.OnUi(Sub() szMode = objJournal.ModeText)
+            Assert.Equal("WASTAGE", szMode)
+            Assert.Equal("Coffee 2.50; Cake 3.20; Tea 0.00 voided = 5.70", Day.Journal(m_objTill))
+            If Not m_objTill.Press(m_objTill.Ctl("FunctionBar"), objMedia, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+            Assert.Matches("WASTAGE[\s\S]*Coffee +2\.50[\s\S]*Cake +3\.20[\s\S]*Wastage\W+5\.70", objPrinter.Received("Wastage"))
+
+            Dim objBook As New cRecordset
+            Dim szBook As String = String.Empty
+            Assert.True(objBook.Open("SELECT h.ID, h.ClerkID, h.Busdate, d.Description, d.StockQty, d.RetailPrice, d.TotalValue FROM WastageBookHead h " &
+                                     "JOIN WastageBookDet d ON d.HeaderID = h.ID ORDER BY d.ID", True))
+            While Not objBook.EOF
+                lHeader = objBook.LongValue("ID")
+                Assert.Equal(1L, objBook.LongValue("ClerkID"))
+                Assert.Equal(gblOptions.cThisECR.BusinessDate.Date, objBook.DateValue("Busdate").Date)
+                szBook &= objBook.StringValue("Description") & " " & objBook.DoubleValue("StockQty") & " " & objBook.DoubleValue("RetailPrice").ToString("0.00") &
+                          " " & objBook.DoubleValue("TotalValue").ToString("0.00") & "; "
+                objBook.MoveNext()
+            End While
+            objBook.Close()
+            Assert.Equal("Coffee 1 2.50 2.50; Cake 1 3.20 3.20; ", szBook)
+
+            Day.SignedOn(m_objTill)
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            m_objTill.OnUi(Sub() szMode = objJournal.ModeText)
+            Assert.Equal(String.Empty, szMode)
+            Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+            Assert.Matches("Tea +1\.80[\s\S]*Cash\W+1\.80", objPrinter.Received("Cash"))
+        Finally
+            If m_objTill.Engine.RecieptOn <> bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+            Assert.True(New cRecordset().Open("DELETE FROM WastageBookDet WHERE HeaderID=@p0; DELETE FROM WastageBookHead WHERE ID=@p0; " &
+                                              "DELETE FROM Medias WHERE MediaNo=@p1; DELETE FROM Functions WHERE FunctionNo=@p2", False, lHeader, objMedia.KeyOffset, objWastage.KeyOffset))
+            Call New cMedia().RemoveCacheRec(Nothing)
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
 End Class
