@@ -24,16 +24,16 @@ Partial Public Class cImages
         eOrderButton
         ePrinterLogoImages
         eRearDisplay
-        eRearDisplayImages
+        eRearDisplayImages = eRearDisplay
         eRearDisplayPole
         eRearDisplayVideos
         eReceiptImages
         eScreenSaverImages
-        eSlideShow
+        eSlideShow = eScreenSaverImages
         eSlideShowVideo
         eSplashImage2
         eTablePlan
-        eTablePlanImages
+        eTablePlanImages = eTablePlan
         eWhiteZapper
         eZapperImages
         Image_Config_Xml

@@ -2,9 +2,9 @@
 ' TCP 16000 for the jobs other terminals (and the till itself) send through EposComms.cTCPClient2. It is
 ' not that service rebuilt: it answers only the jobs the till's own code sends for end of day, end of
 ' session, cash declarations, open tracks, a table's open, store, pay off, bill and bill number on the
-' master, the table and tab keys' jobs on the master's tracks, receipts, codes, reservations, time and attendance
-' and programs, from the till's database beside it (its TrackingMaster rows and track files) and from what
-' it has been told since it started; any other job gets the format's error answer.
+' master, the table and tab keys' jobs on the master's tracks, receipts, codes, reservations, images, time and
+' attendance and programs, from the till's database and folder beside it (its TrackingMaster rows and track
+' files) and from what it has been told since it started; any other job gets the format's error answer.
 
 ''' <summary>
 ''' The comms service of one till folder: CommsService.exe TillFolder [Address [Port]] (every address and
@@ -171,6 +171,10 @@ Public Module CommsService
                 Return ReservationList(CLng(arrJob(1)), CType(CInt(arrJob(2)), cReservationRec.eStatus))
             Case "UpdateReservationByID"
                 Return UpdateReservation(cTCPClient2.DecodeRecord(arrJob(1), New cReservationRec), arrJob(2) = "1")
+            Case "DeleteALLImages"
+                Return DeleteAllImages(CType(CInt(arrJob(1)), cImages.eImageType))
+            Case "SendImage"
+                Return SaveImage(CType(CInt(arrJob(1)), cImages.eImageType), arrJob(2), arrJob(3))
             Case Else
                 Return Failed("Job " & arrJob(0) & " Not Supported")
         End Select
@@ -665,6 +669,33 @@ Public Module CommsService
             If Not bOK Then Return Failed("Cannot Save Reservation " & objReservation.GetLastError.Description)
         End SyncLock
         Console.WriteLine("Table " & objRec.m_TableNo & " reservation " & If(bDelete, "deleted", "saved"))
+        Return Done()
+    End Function
+
+#End Region
+
+#Region "Images"
+
+    ''' <summary>Every image of a kind goes from the folder the till reads that kind from (before a terminal sends its own).</summary>
+    Private Function DeleteAllImages(ByVal eType As cImages.eImageType) As String()
+        Dim szFolder As String = cImages.GetImagePath(m_szAppPath, eType)
+        Dim iCount As Integer = 0
+        If Directory.Exists(szFolder) Then
+            For Each szFile As String In Directory.GetFiles(szFolder)
+                File.Delete(szFile)
+                iCount += 1
+            Next
+        End If
+        Console.WriteLine(iCount & " images deleted from " & szFolder)
+        Return Done()
+    End Function
+
+    ''' <summary>An image a terminal sent (its name and its bytes, szBase64) kept in the folder the till reads that kind from.</summary>
+    Private Function SaveImage(ByVal eType As cImages.eImageType, ByVal szFileName As String, ByVal szBase64 As String) As String()
+        Dim szFolder As String = cImages.GetImagePath(m_szAppPath, eType)
+        Directory.CreateDirectory(szFolder)
+        File.WriteAllBytes(szFolder & Path.GetFileName(szFileName), Convert.FromBase64String(szBase64))
+        Console.WriteLine("Image " & Path.GetFileName(szFileName) & " kept in " & szFolder)
         Return Done()
     End Function
 

@@ -85,16 +85,9 @@ Public Class EndOfDayTests
     Public Sub ProgramSentReachesAnotherTill()
         Dim szTill2 As String = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(szTill2)
-        Dim objRandom As New Random
-        Dim szAddress As String = "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)
-        Dim objInfo As New ProcessStartInfo("mono", """" & GetType(CommsService.CommsService).Assembly.Location & """ """ & szTill2 & """ " & szAddress)
-        objInfo.UseShellExecute = False
-        objInfo.RedirectStandardOutput = True
-        Dim objService As Process = Process.Start(objInfo)
+        Dim objService As Process = StartTill2(szTill2)
         Dim dOldPrice As Double = CoffeePrice(2.95)
         Try
-            Assert.StartsWith("Comms service for", objService.StandardOutput.ReadLine())
-            Assert.True(New cIRCFile().SaveEcrRec(New cECRRec With {.EcrNo = 2, .Description = "Till 2", .IPAddress = szAddress}, True))
             m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.SendDataToPOS, .KeyOffset = cProgramItems.enumProgramOptions.PLU}, 3000)
             Dim objSend As frmSendProgram = m_objTill.Dialog(Of frmSendProgram)()
             Dim objList As RoundedListview = CType(objSend.Controls.Find("RoundedListview1", True)(0), RoundedListview)
@@ -119,6 +112,69 @@ Public Class EndOfDayTests
             objService.Kill()
             objService.WaitForExit()
             Directory.Delete(szTill2, True)
+        End Try
+    End Sub
+
+    ''' <summary>Till 2's comms service, started as the README starts it on its folder szTill2, and till 2 on line in the terminal file at its address.</summary>
+    Private Function StartTill2(ByVal szTill2 As String) As Process
+        Dim objRandom As New Random
+        Dim szAddress As String = "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)
+        Dim objInfo As New ProcessStartInfo("mono", """" & GetType(CommsService.CommsService).Assembly.Location & """ """ & szTill2 & """ " & szAddress)
+        objInfo.UseShellExecute = False
+        objInfo.RedirectStandardOutput = True
+        Dim objService As Process = Process.Start(objInfo)
+        Assert.StartsWith("Comms service for", objService.StandardOutput.ReadLine())
+        Assert.True(New cIRCFile().SaveEcrRec(New cECRRec With {.EcrNo = 2, .Description = "Till 2", .IPAddress = szAddress}, True))
+        Return objService
+    End Function
+
+    ''' <summary>
+    ''' Update Rear Images with rear display, screen saver and table plan jpgs in the Images folders of the drive the till is on: till 2's
+    ''' comms service (till 2 in its own folder) replaces till 2's images of each kind with them, in the folders till 2 reads them from, and
+    ''' the key says how many it sent of each kind.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateRearImagesReplacesAnotherTillsImages()
+        Dim szTill2 As String = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N"))
+        Dim szDrive As String = Path.GetPathRoot(m_objTill.AppPath)
+        Dim arrKinds() As String = {"RearDisplay", "ScreenSaver", "TablePlan"}
+        Dim arrNames() As String = {"Rear Display", "Screen Saver", "Table Plan"}
+        Dim szImage As String = Guid.NewGuid().ToString("N") & ".jpg"
+        ' The drive's folders this test makes, to be taken away again (a folder that was there stays).
+        Dim arrMade As New List(Of String)
+        For Each szKind As String In arrKinds
+            Directory.CreateDirectory(Path.Combine(szTill2, "Images", szKind))
+            File.WriteAllText(Path.Combine(szTill2, "Images", szKind, "old.jpg"), "old")
+            If Not Directory.Exists(Path.Combine(szDrive, "Images", szKind)) Then arrMade.Add(Path.Combine(szDrive, "Images", szKind))
+            Directory.CreateDirectory(Path.Combine(szDrive, "Images", szKind))
+            File.WriteAllText(Path.Combine(szDrive, "Images", szKind, szImage), szKind)
+        Next
+        Dim objService As Process = StartTill2(szTill2)
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eUpdateRearImages)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction}, 3000))
+            For i As Integer = 0 To arrKinds.Length - 1
+                Dim iCount As Integer = Directory.GetFiles(Path.Combine(szDrive, "Images", arrKinds(i)), "*.jpg").Length
+                Assert.Equal("Sent " & iCount & " " & arrNames(i) & " Images From " & szDrive, Day.Answer(m_objTill, "OK"))
+            Next
+            For Each szKind As String In arrKinds
+                Assert.False(File.Exists(Path.Combine(szTill2, "Images", szKind, "old.jpg")))
+                Assert.Equal(szKind, File.ReadAllText(Path.Combine(szTill2, "Images", szKind, szImage)))
+            Next
+        Finally
+            Call New cIRCFile().RemoveTerminal(2)
+            objService.Kill()
+            objService.WaitForExit()
+            Directory.Delete(szTill2, True)
+            For Each szKind As String In arrKinds
+                File.Delete(Path.Combine(szDrive, "Images", szKind, szImage))
+            Next
+            For Each szFolder As String In arrMade
+                Directory.Delete(szFolder)
+            Next
+            If arrMade.Count = arrKinds.Length AndAlso Directory.GetFileSystemEntries(Path.Combine(szDrive, "Images")).Length = 0 Then Directory.Delete(Path.Combine(szDrive, "Images"))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, lFunction))
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
 
