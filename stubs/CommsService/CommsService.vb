@@ -2,9 +2,9 @@
 ' TCP 16000 for the jobs other terminals (and the till itself) send through EposComms.cTCPClient2. It is
 ' not that service rebuilt: it answers only the jobs the till's own code sends for end of day, end of
 ' session, cash declarations, open tracks, a table's open, store, pay off, bill and bill number on the
-' master, the table and tab keys' jobs on the master's tracks, receipts, codes, reservations, images, time and
-' attendance and programs, from the till's database and folder beside it (its TrackingMaster rows and track
-' files) and from what it has been told since it started; any other job gets the format's error answer.
+' master, the table and tab keys' jobs on the master's tracks, receipts, codes, reservations, the waiting list, images,
+' time and attendance and programs, from the till's database and folder beside it (its TrackingMaster rows and
+' track files) and from what it has been told since it started; any other job gets the format's error answer.
 
 ''' <summary>
 ''' The comms service of one till folder: CommsService.exe TillFolder [Address [Port]] (every address and
@@ -171,6 +171,10 @@ Public Module CommsService
                 Return ReservationList(CLng(arrJob(1)), CType(CInt(arrJob(2)), cReservationRec.eStatus))
             Case "UpdateReservationByID"
                 Return UpdateReservation(cTCPClient2.DecodeRecord(arrJob(1), New cReservationRec), arrJob(2) = "1")
+            Case "GetWaitingList"
+                Return WaitingList(CInt(arrJob(2)))
+            Case "RemoveWaitingList"
+                Return RemoveWaitingList(arrJob(1))
             Case "DeleteALLImages"
                 Return DeleteAllImages(CType(CInt(arrJob(1)), cImages.eImageType))
             Case "SendImage"
@@ -674,7 +678,45 @@ Public Module CommsService
 
 #End Region
 
-#Region "Images"
+#Region "Waiting list and images"
+
+    ''' <summary>The parties of a seating area's waiting list, as the till keeps them in its WaitingList rows.</summary>
+    Private Function WaitingList(ByVal iAreaNo As Integer) As String()
+        Dim arrParties As New List(Of cWaitingList.cWaitingListRec)
+        SyncLock m_objLock
+            Dim objList As New cWaitingList
+            If Not objList.Open("SELECT * FROM WaitingList WHERE AreaNo = @p0 ORDER BY ID", True, iAreaNo) Then Return Failed("Cannot Read Waiting List " & objList.GetLastError.Description)
+            Do While Not objList.EOF
+                Dim objRec As New cWaitingList.cWaitingListRec(objList.StringValue("GUID"))
+                objRec.m_iAreaNo = objList.IntValue("AreaNo")
+                objRec.m_iCovers = objList.IntValue("Covers")
+                objRec.m_lPagerID = objList.LongValue("PagerID")
+                objRec.m_lTableNo = objList.LongValue("TableNo")
+                objRec.m_szBillNo = objList.StringValue("BillNo")
+                objRec.m_szCustomerName = objList.StringValue("CustomerName")
+                objRec.m_szNotes = objList.StringValue("Notes")
+                objRec.m_szPhoneNo = objList.StringValue("PhoneNo")
+                objRec.m_dtAdded = objList.DateValue("DateAdded")
+                arrParties.Add(objRec)
+                objList.MoveNext()
+            Loop
+            objList.Close()
+        End SyncLock
+        Return Done(cTCPClient2.Encode(arrParties))
+    End Function
+
+    ''' <summary>A party taken off the waiting list: its row goes. The answer: "1" when this till held it.</summary>
+    Private Function RemoveWaitingList(ByVal szGUID As String) As String()
+        Dim bDeleted As Boolean
+        SyncLock m_objLock
+            Dim objList As New cWaitingList
+            bDeleted = objList.Open("SELECT * FROM WaitingList WHERE GUID = @p0", True, szGUID) AndAlso Not objList.EOF
+            If bDeleted AndAlso Not objList.Open("DELETE FROM WaitingList WHERE GUID = @p0", False, szGUID) Then Return Failed("Cannot Remove Party " & objList.GetLastError.Description)
+            objList.Close()
+        End SyncLock
+        If bDeleted Then Console.WriteLine("Party " & szGUID & " taken off the waiting list")
+        Return Done(If(bDeleted, "1", "0"))
+    End Function
 
     ''' <summary>Every image of a kind goes from the folder the till reads that kind from (before a terminal sends its own).</summary>
     Private Function DeleteAllImages(ByVal eType As cImages.eImageType) As String()

@@ -178,6 +178,82 @@ Public Class EndOfDayTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' View Waiting List (seating area 3) with this till's comms service: a party added (Smith, 4 covers, table 12) is kept in the till's
+    ''' WaitingList and listed from it; taken off the list (the party opened, Delete), it is gone from both.
+    ''' </summary>
+    <Fact>
+    Public Sub WaitingListListsAPartyAddedAndNotOneTakenOff()
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eViewWaitingList)
+        Dim objFunctions As New cFunctions
+        objFunctions.Open("SELECT * FROM Functions WHERE FunctionNo=@p0", False, lFunction)
+        objFunctions.Edit()
+        objFunctions.SetFields("DropDownValue2", 3)
+        Assert.True(objFunctions.Update())
+        objFunctions.Close()
+        objFunctions.RemoveCacheRec(Nothing)
+        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
+        Dim objWaiting As frmWaitingList = Nothing
+        Try
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction})
+            objWaiting = m_objTill.Dialog(Of frmWaitingList)()
+            Dim objList As RoundedListview = CType(objWaiting.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            Assert.False(m_objTill.OnUi(Sub() CType(objWaiting.Controls.Find("btnAddNew", True)(0), Button).PerformClick(), 3000))
+            Dim objAdd As frmAddEditWaitingList = m_objTill.Dialog(Of frmAddEditWaitingList)()
+            m_objTill.OnUi(Sub()
+                               objAdd.Controls.Find("txtCustomerName", True)(0).Text = "Smith"
+                               objAdd.Controls.Find("txtCovers", True)(0).Text = "4"
+                               objAdd.Controls.Find("txtTableNo", True)(0).Text = "12"
+                               CType(objAdd.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                           End Sub)
+            Assert.True(m_objTill.Closed(objAdd))
+            Dim objRows As New cWaitingList
+            Assert.True(objRows.Open("SELECT * FROM WaitingList WHERE CustomerName=@p0 AND AreaNo=@p1", True, "Smith", 3) AndAlso Not objRows.EOF)
+            Assert.Equal(4, objRows.IntValue("Covers"))
+            Assert.Equal(12L, objRows.LongValue("TableNo"))
+            Dim szGUID As String = objRows.StringValue("GUID")
+            objRows.Close()
+            Dim dtStop As Date = Date.Now.AddSeconds(15)
+            Do Until objList.ItemsCount = 1
+                Assert.True(Date.Now < dtStop, "the party is not listed")
+                Thread.Sleep(100)
+            Loop
+            Dim objItem As RoundedListview.RoundedListViewItem = CType(objList.Items(0), RoundedListview.RoundedListViewItem)
+            Assert.Equal("Smith", CStr(objItem.Item(2, 1)))
+            Assert.Equal("4", CStr(objItem.Item(4, 1)))
+            Assert.Equal("12", CStr(objItem.Item(5, 1)))
+
+            ' The party opened and deleted: it leaves the list and the till's rows.
+            Dim objRow As Rectangle
+            m_objTill.OnUi(Sub()
+                               objList.HilightFirstItem()
+                               objRow = ProgrammingTests.HilightedRow(objList)
+                           End Sub)
+            Assert.False(m_objTill.OnUi(Sub() GetType(RoundedListview).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                               objList, {New MouseEventArgs(MouseButtons.Left, 2, objRow.Left + objRow.Width \ 2, objRow.Top + objRow.Height \ 2, 0)}), 3000))
+            Dim objEdit As frmAddEditWaitingList = m_objTill.Dialog(Of frmAddEditWaitingList)()
+            m_objTill.OnUi(Sub() CType(objEdit.Controls.Find("btnDelete", True)(0), Button).PerformClick())
+            Assert.True(m_objTill.Closed(objEdit))
+            dtStop = Date.Now.AddSeconds(15)
+            Do Until objList.ItemsCount = 0
+                Assert.True(Date.Now < dtStop, "the party taken off is still listed")
+                Thread.Sleep(100)
+            Loop
+            Assert.True(objRows.Open("SELECT * FROM WaitingList WHERE GUID=@p0", True, szGUID) AndAlso objRows.EOF)
+            objRows.Close()
+        Finally
+            ' The list's Exit takes the till back to the sales screen.
+            If objWaiting IsNot Nothing Then
+                m_objTill.OnUi(Sub() CType(objWaiting.Controls.Find("btnExit", True)(0), Button).PerformClick())
+                Assert.True(m_objTill.Closed(objWaiting))
+            End If
+            StopService(objService, gblOptions.cThisECR.EcrNo)
+            Assert.True(New cRecordset().Execute("DELETE FROM WaitingList"))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, lFunction))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>Sets Coffee's (PLU 101) price at level 1; the price it had.</summary>
     Private Function CoffeePrice(ByVal dPrice As Double) As Double
         Dim objPrices As New cPluPrices
