@@ -2,9 +2,10 @@
 ' TCP 16000 for the jobs other terminals (and the till itself) send through EposComms.cTCPClient2. It is
 ' not that service rebuilt: it answers only the jobs the till's own code sends for end of day, end of
 ' session, cash declarations, open tracks, a table's open, store, pay off, bill and bill number on the
-' master, the table and tab keys' jobs on the master's tracks, receipts, codes, reservations, the waiting list, images,
-' time and attendance and programs, from the till's database and folder beside it (its TrackingMaster rows and
-' track files) and from what it has been told since it started; any other job gets the format's error answer.
+' master, the table and tab keys' jobs on the master's tracks, receipts, codes, reservations, the waiting list, the
+' wastage book, images, time and attendance and programs, from the till's database and folder beside it (its
+' TrackingMaster rows and track files) and from what it has been told since it started; any other job gets the
+' format's error answer.
 
 ''' <summary>
 ''' The comms service of one till folder: CommsService.exe TillFolder [Address [Port]] (every address and
@@ -175,6 +176,10 @@ Public Module CommsService
                 Return WaitingList(CInt(arrJob(2)))
             Case "RemoveWaitingList"
                 Return RemoveWaitingList(arrJob(1))
+            Case "GetWastageBook"
+                Return WastageBook()
+            Case "ResetWastage"
+                Return ResetWastage(arrJob(1))
             Case "DeleteALLImages"
                 Return DeleteAllImages(CType(CInt(arrJob(1)), cImages.eImageType))
             Case "SendImage"
@@ -678,7 +683,7 @@ Public Module CommsService
 
 #End Region
 
-#Region "Waiting list and images"
+#Region "Waiting list, wastage book and images"
 
     ''' <summary>The parties of a seating area's waiting list, as the till keeps them in its WaitingList rows.</summary>
     Private Function WaitingList(ByVal iAreaNo As Integer) As String()
@@ -716,6 +721,90 @@ Public Module CommsService
         End SyncLock
         If bDeleted Then Console.WriteLine("Party " & szGUID & " taken off the waiting list")
         Return Done(If(bDeleted, "1", "0"))
+    End Function
+
+    ''' <summary>
+    ''' The till's wastage book (its WastageBookHead rows, each with its WastageBookDet lines), as cTCPClient2.ReadWastage
+    ''' reads it: each header, then its lines.
+    ''' </summary>
+    Private Function WastageBook() As String()
+        Dim arrAnswer As New List(Of String)
+        SyncLock m_objLock
+            Dim objHeads As New cWastageBookHead
+            If Not objHeads.Open("SELECT * FROM WastageBookHead ORDER BY ID", True) Then Return Failed("Cannot Read Wastage Book " & objHeads.GetLastError.Description)
+            Do While Not objHeads.EOF
+                Dim objHead As New cWastageBookHead.cWastageBookHeadRec
+                objHead.m_dtBusdate = objHeads.DateValue("Busdate")
+                objHead.m_lClerkID = objHeads.LongValue("ClerkID")
+                objHead.m_lReasonCode = objHeads.LongValue("ReasonCode")
+                objHead.m_szComments = objHeads.StringValue("Comments")
+                objHead.m_szReasonDesc = objHeads.StringValue("ReasonDesc")
+                Dim arrLines As New List(Of cWastageBookDet.cWastageBookDetRec)
+                Dim objLines As New cWastageBookDet
+                If objLines.Open("SELECT * FROM WastageBookDet WHERE HeaderID = @p0 ORDER BY ID", True, objHeads.GetID()) Then
+                    Do While Not objLines.EOF
+                        Dim objLine As New cWastageBookDet.cWastageBookDetRec
+                        objLine.m_lID = objLines.LongValue("ID")
+                        objLine.m_lHeaderID = objLines.LongValue("HeaderID")
+                        objLine.m_lPluNo = objLines.LongValue("PluNo")
+                        objLine.m_iModifierNo = objLines.IntValue("ModifierNo")
+                        objLine.m_iPriceLevel = objLines.IntValue("PriceLevel")
+                        objLine.m_szDescription = objLines.StringValue("Description")
+                        objLine.m_dModifierFactor = objLines.DoubleValue("ModifierFactor")
+                        objLine.m_dRetailPrice = objLines.DoubleValue("RetailPrice")
+                        objLine.m_iQuantity = objLines.IntValue("Quantity")
+                        objLine.m_dStockQty = objLines.DoubleValue("StockQty")
+                        objLine.m_dWeight = objLines.DoubleValue("Weight")
+                        objLine.m_dTotalValue = objLines.DoubleValue("TotalValue")
+                        arrLines.Add(objLine)
+                        objLines.MoveNext()
+                    Loop
+                End If
+                objLines.Close()
+                arrAnswer.Add(cTCPClient2.Encode(objHead))
+                arrAnswer.Add(cTCPClient2.Encode(arrLines))
+                objHeads.MoveNext()
+            Loop
+            objHeads.Close()
+        End SyncLock
+        Return Done(arrAnswer.ToArray())
+    End Function
+
+    ''' <summary>
+    ''' The lines posted from the wastage book ("ID|Quantity", joined by ChrW(31)) taken off it: each line loses that quantity,
+    ''' its row going when none is left, and a header whose lines have all gone goes too. The answer: the book left.
+    ''' </summary>
+    Private Function ResetWastage(ByVal szData As String) As String()
+        SyncLock m_objLock
+            Dim arrHeaders As New List(Of Long)
+            For Each szLine As String In szData.Split(ChrW(31))
+                Dim arrValues() As String = szLine.Split("|"c)
+                Dim objLine As New cWastageBookDet
+                If Not objLine.Open("SELECT * FROM WastageBookDet WHERE ID = @p0", False, CLng(arrValues(0))) OrElse objLine.EOF Then Continue For
+                Dim lHeaderID As Long = objLine.LongValue("HeaderID")
+                Dim iLeft As Integer = objLine.IntValue("Quantity") - CInt(arrValues(1))
+                Dim bOK As Boolean
+                If iLeft > 0 Then
+                    objLine.Edit()
+                    objLine.SetFields("Quantity", iLeft)
+                    bOK = objLine.Update()
+                Else
+                    bOK = objLine.Open("DELETE FROM WastageBookDet WHERE ID = @p0", False, CLng(arrValues(0)))
+                End If
+                objLine.Close()
+                If Not bOK Then Return Failed("Cannot Reset Wastage Line " & arrValues(0) & " " & objLine.GetLastError.Description)
+                If Not arrHeaders.Contains(lHeaderID) Then arrHeaders.Add(lHeaderID)
+            Next
+            For Each lHeaderID As Long In arrHeaders
+                Dim objHead As New cWastageBookHead
+                If Not objHead.Open("DELETE FROM WastageBookHead WHERE ID = @p0 AND NOT EXISTS (SELECT ID FROM WastageBookDet WHERE HeaderID = @p0)", False, lHeaderID) Then
+                    Return Failed("Cannot Reset Wastage Entry " & lHeaderID & " " & objHead.GetLastError.Description)
+                End If
+                objHead.Close()
+            Next
+            Console.WriteLine("Wastage book: " & szData.Split(ChrW(31)).Length & " lines posted")
+            Return WastageBook()
+        End SyncLock
     End Function
 
     ''' <summary>Every image of a kind goes from the folder the till reads that kind from (before a terminal sends its own).</summary>

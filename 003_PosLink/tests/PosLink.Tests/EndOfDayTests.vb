@@ -254,6 +254,76 @@ Public Class EndOfDayTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A wastage sale (Coffee and Cake, finished by the wastage media) leaves its lines in the till's wastage book, which the till's
+    ''' comms service hands out: End of Session warns of them; View Wastage Record lists them, and its OK sends them to the data
+    ''' import service's SavePosLinkWastage and takes them off the book, so End of Session goes on to its terminal without a warning.
+    ''' </summary>
+    <Fact>
+    Public Sub WastageBookIsListedPostedAndTakenOff()
+        Dim objWastage As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eEnterWastage)}
+        Dim objMedia As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = 30}
+        Dim objView As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eViewWastageRecord)}
+        Dim objSession As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eEndOfSession)}
+        Assert.True(New cRecordset().Open("INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (@p0, 'Wastage', @p1, 0); " &
+                                          "UPDATE Functions SET Flag1=@p2, DropDownValue2=@p3 WHERE FunctionNo=@p4", False, objMedia.KeyOffset, CInt(cMediaRec.eNumMediaTypes.eWastage),
+                                          CLng(FunctionFlags.cStockNetEOS.Flags.eWastage), CInt(FunctionFlags.cStockNetEOS.eTerminalSelection.eNoneSameLocation), objSession.KeyOffset))
+        Call New cMedia().RemoveCacheRec(Nothing)
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim szPosted As String = String.Empty
+        Dim szURL As String = Nothing
+        Dim objImport As Net.HttpListener = Day.LoopbackService("import",
+            Function(c, szBody)
+                If Day.SoapAction(c.Request) = "SavePosLinkWastage" Then szPosted = szBody
+                Return Day.SoapResponse(Day.SoapAction(c.Request), "http://eposdataimport.example/", "<m_bError>false</m_bError><m_lWastageNo>7</m_lWastageNo>")
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrOld() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.SalesPostingServiceURL, objOptions.EposDataImportTimeout}
+        objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.SalesPostingServiceURL = szURL : objOptions.EposDataImportTimeout = 10
+        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
+        Try
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objWastage)
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            If Not m_objTill.Press(m_objTill.Ctl("FunctionBar"), objMedia, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+            Day.SignedOn(m_objTill)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objSession, 3000))
+            Assert.Equal("You Have Wastage Book Entries Not Yet Posted", Day.Answer(m_objTill, "Cancel"))
+
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objView)
+            Dim objBook As frmWastageBook = m_objTill.Dialog(Of frmWastageBook)()
+            Dim objList As RoundedListview = CType(objBook.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            Dim dtStop As Date = Date.Now.AddSeconds(15)
+            Do Until objList.Visible
+                Assert.True(Date.Now < dtStop, "the wastage book is not listed")
+                Thread.Sleep(100)
+            Loop
+            Dim szListed As String = String.Empty
+            For Each objItem As RoundedListview.RoundedListViewItem In objList.Items
+                szListed &= CStr(objItem.Item(4, 1)) & " " & CStr(objItem.Item(5, 1)) & "; "
+            Next
+            Assert.Equal("Coffee 1; Cake 1; ", szListed)
+            Assert.False(m_objTill.OnUi(Sub() CType(objBook.Controls.Find("btnOK", True)(0), Button).PerformClick(), 3000))
+            Assert.Equal("Add Wastage To StockLink", Day.Answer(m_objTill, "Yes"))
+            Assert.True(m_objTill.Closed(objBook))
+            Assert.Matches("Coffee[\s\S]*Cake", szPosted)
+            Dim objLines As New cWastageBookDet
+            Assert.True(objLines.Open("SELECT * FROM WastageBookDet", True) AndAlso objLines.EOF, "the lines posted are still in the book")
+            objLines.Close()
+
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objSession, 3000))
+            Assert.StartsWith("End Of Session For ", Day.Answer(m_objTill, "Cancel"))
+        Finally
+            StopService(objService, gblOptions.cThisECR.EcrNo)
+            objImport.Stop()
+            objOptions.CompanyCode = CStr(arrOld(0)) : objOptions.LocationCode = CStr(arrOld(1)) : objOptions.SalesPostingServiceURL = CStr(arrOld(2)) : objOptions.EposDataImportTimeout = CInt(arrOld(3))
+            Assert.True(New cRecordset().Open("DELETE FROM WastageBookDet; DELETE FROM WastageBookHead; DELETE FROM Medias WHERE MediaNo=@p0; " &
+                                              "DELETE FROM Functions WHERE FunctionNo IN (@p1, @p2, @p3)", False, objMedia.KeyOffset, objWastage.KeyOffset, objView.KeyOffset, objSession.KeyOffset))
+            Call New cMedia().RemoveCacheRec(Nothing)
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>Sets Coffee's (PLU 101) price at level 1; the price it had.</summary>
     Private Function CoffeePrice(ByVal dPrice As Double) As Double
         Dim objPrices As New cPluPrices
