@@ -85,16 +85,9 @@ Public Class EndOfDayTests
     Public Sub ProgramSentReachesAnotherTill()
         Dim szTill2 As String = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(szTill2)
-        Dim objRandom As New Random
-        Dim szAddress As String = "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)
-        Dim objInfo As New ProcessStartInfo("mono", """" & GetType(CommsService.CommsService).Assembly.Location & """ """ & szTill2 & """ " & szAddress)
-        objInfo.UseShellExecute = False
-        objInfo.RedirectStandardOutput = True
-        Dim objService As Process = Process.Start(objInfo)
+        Dim objService As Process = StartTill2(szTill2)
         Dim dOldPrice As Double = CoffeePrice(2.95)
         Try
-            Assert.StartsWith("Comms service for", objService.StandardOutput.ReadLine())
-            Assert.True(New cIRCFile().SaveEcrRec(New cECRRec With {.EcrNo = 2, .Description = "Till 2", .IPAddress = szAddress}, True))
             m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.SendDataToPOS, .KeyOffset = cProgramItems.enumProgramOptions.PLU}, 3000)
             Dim objSend As frmSendProgram = m_objTill.Dialog(Of frmSendProgram)()
             Dim objList As RoundedListview = CType(objSend.Controls.Find("RoundedListview1", True)(0), RoundedListview)
@@ -119,6 +112,215 @@ Public Class EndOfDayTests
             objService.Kill()
             objService.WaitForExit()
             Directory.Delete(szTill2, True)
+        End Try
+    End Sub
+
+    ''' <summary>Till 2's comms service, started as the README starts it on its folder szTill2, and till 2 on line in the terminal file at its address.</summary>
+    Private Function StartTill2(ByVal szTill2 As String) As Process
+        Dim objRandom As New Random
+        Dim szAddress As String = "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)
+        Dim objInfo As New ProcessStartInfo("mono", """" & GetType(CommsService.CommsService).Assembly.Location & """ """ & szTill2 & """ " & szAddress)
+        objInfo.UseShellExecute = False
+        objInfo.RedirectStandardOutput = True
+        Dim objService As Process = Process.Start(objInfo)
+        Assert.StartsWith("Comms service for", objService.StandardOutput.ReadLine())
+        Assert.True(New cIRCFile().SaveEcrRec(New cECRRec With {.EcrNo = 2, .Description = "Till 2", .IPAddress = szAddress}, True))
+        Return objService
+    End Function
+
+    ''' <summary>
+    ''' Update Rear Images with rear display, screen saver and table plan jpgs in the Images folders of the drive the till is on: till 2's
+    ''' comms service (till 2 in its own folder) replaces till 2's images of each kind with them, in the folders till 2 reads them from, and
+    ''' the key says how many it sent of each kind.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateRearImagesReplacesAnotherTillsImages()
+        Dim szTill2 As String = Path.Combine(Path.GetTempPath(), "PosLinkTests-" & Guid.NewGuid().ToString("N"))
+        Dim szDrive As String = Path.GetPathRoot(m_objTill.AppPath)
+        Dim arrKinds() As String = {"RearDisplay", "ScreenSaver", "TablePlan"}
+        Dim arrNames() As String = {"Rear Display", "Screen Saver", "Table Plan"}
+        Dim szImage As String = Guid.NewGuid().ToString("N") & ".jpg"
+        ' The drive's folders this test makes, to be taken away again (a folder that was there stays).
+        Dim arrMade As New List(Of String)
+        For Each szKind As String In arrKinds
+            Directory.CreateDirectory(Path.Combine(szTill2, "Images", szKind))
+            File.WriteAllText(Path.Combine(szTill2, "Images", szKind, "old.jpg"), "old")
+            If Not Directory.Exists(Path.Combine(szDrive, "Images", szKind)) Then arrMade.Add(Path.Combine(szDrive, "Images", szKind))
+            Directory.CreateDirectory(Path.Combine(szDrive, "Images", szKind))
+            File.WriteAllText(Path.Combine(szDrive, "Images", szKind, szImage), szKind)
+        Next
+        Dim objService As Process = StartTill2(szTill2)
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eUpdateRearImages)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction}, 3000))
+            For i As Integer = 0 To arrKinds.Length - 1
+                Dim iCount As Integer = Directory.GetFiles(Path.Combine(szDrive, "Images", arrKinds(i)), "*.jpg").Length
+                Assert.Equal("Sent " & iCount & " " & arrNames(i) & " Images From " & szDrive, Day.Answer(m_objTill, "OK"))
+            Next
+            For Each szKind As String In arrKinds
+                Assert.False(File.Exists(Path.Combine(szTill2, "Images", szKind, "old.jpg")))
+                Assert.Equal(szKind, File.ReadAllText(Path.Combine(szTill2, "Images", szKind, szImage)))
+            Next
+        Finally
+            Call New cIRCFile().RemoveTerminal(2)
+            objService.Kill()
+            objService.WaitForExit()
+            Directory.Delete(szTill2, True)
+            For Each szKind As String In arrKinds
+                File.Delete(Path.Combine(szDrive, "Images", szKind, szImage))
+            Next
+            For Each szFolder As String In arrMade
+                Directory.Delete(szFolder)
+            Next
+            If arrMade.Count = arrKinds.Length AndAlso Directory.GetFileSystemEntries(Path.Combine(szDrive, "Images")).Length = 0 Then Directory.Delete(Path.Combine(szDrive, "Images"))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, lFunction))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' View Waiting List (seating area 3) with this till's comms service: a party added (Smith, 4 covers, table 12) is kept in the till's
+    ''' WaitingList and listed from it; taken off the list (the party opened, Delete), it is gone from both.
+    ''' </summary>
+    <Fact>
+    Public Sub WaitingListListsAPartyAddedAndNotOneTakenOff()
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eViewWaitingList)
+        Dim objFunctions As New cFunctions
+        objFunctions.Open("SELECT * FROM Functions WHERE FunctionNo=@p0", False, lFunction)
+        objFunctions.Edit()
+        objFunctions.SetFields("DropDownValue2", 3)
+        Assert.True(objFunctions.Update())
+        objFunctions.Close()
+        objFunctions.RemoveCacheRec(Nothing)
+        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
+        Dim objWaiting As frmWaitingList = Nothing
+        Try
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction})
+            objWaiting = m_objTill.Dialog(Of frmWaitingList)()
+            Dim objList As RoundedListview = CType(objWaiting.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            Assert.False(m_objTill.OnUi(Sub() CType(objWaiting.Controls.Find("btnAddNew", True)(0), Button).PerformClick(), 3000))
+            Dim objAdd As frmAddEditWaitingList = m_objTill.Dialog(Of frmAddEditWaitingList)()
+            m_objTill.OnUi(Sub()
+                               objAdd.Controls.Find("txtCustomerName", True)(0).Text = "Smith"
+                               objAdd.Controls.Find("txtCovers", True)(0).Text = "4"
+                               objAdd.Controls.Find("txtTableNo", True)(0).Text = "12"
+                               CType(objAdd.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                           End Sub)
+            Assert.True(m_objTill.Closed(objAdd))
+            Dim objRows As New cWaitingList
+            Assert.True(objRows.Open("SELECT * FROM WaitingList WHERE CustomerName=@p0 AND AreaNo=@p1", True, "Smith", 3) AndAlso Not objRows.EOF)
+            Assert.Equal(4, objRows.IntValue("Covers"))
+            Assert.Equal(12L, objRows.LongValue("TableNo"))
+            Dim szGUID As String = objRows.StringValue("GUID")
+            objRows.Close()
+            Dim dtStop As Date = Date.Now.AddSeconds(15)
+            Do Until objList.ItemsCount = 1
+                Assert.True(Date.Now < dtStop, "the party is not listed")
+                Thread.Sleep(100)
+            Loop
+            Dim objItem As RoundedListview.RoundedListViewItem = CType(objList.Items(0), RoundedListview.RoundedListViewItem)
+            Assert.Equal("Smith", CStr(objItem.Item(2, 1)))
+            Assert.Equal("4", CStr(objItem.Item(4, 1)))
+            Assert.Equal("12", CStr(objItem.Item(5, 1)))
+
+            ' The party opened and deleted: it leaves the list and the till's rows.
+            Dim objRow As Rectangle
+            m_objTill.OnUi(Sub()
+                               objList.HilightFirstItem()
+                               objRow = ProgrammingTests.HilightedRow(objList)
+                           End Sub)
+            Assert.False(m_objTill.OnUi(Sub() GetType(RoundedListview).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                               objList, {New MouseEventArgs(MouseButtons.Left, 2, objRow.Left + objRow.Width \ 2, objRow.Top + objRow.Height \ 2, 0)}), 3000))
+            Dim objEdit As frmAddEditWaitingList = m_objTill.Dialog(Of frmAddEditWaitingList)()
+            m_objTill.OnUi(Sub() CType(objEdit.Controls.Find("btnDelete", True)(0), Button).PerformClick())
+            Assert.True(m_objTill.Closed(objEdit))
+            dtStop = Date.Now.AddSeconds(15)
+            Do Until objList.ItemsCount = 0
+                Assert.True(Date.Now < dtStop, "the party taken off is still listed")
+                Thread.Sleep(100)
+            Loop
+            Assert.True(objRows.Open("SELECT * FROM WaitingList WHERE GUID=@p0", True, szGUID) AndAlso objRows.EOF)
+            objRows.Close()
+        Finally
+            ' The list's Exit takes the till back to the sales screen.
+            If objWaiting IsNot Nothing Then
+                m_objTill.OnUi(Sub() CType(objWaiting.Controls.Find("btnExit", True)(0), Button).PerformClick())
+                Assert.True(m_objTill.Closed(objWaiting))
+            End If
+            StopService(objService, gblOptions.cThisECR.EcrNo)
+            Assert.True(New cRecordset().Execute("DELETE FROM WaitingList"))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, lFunction))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A wastage sale (Coffee and Cake, finished by the wastage media) leaves its lines in the till's wastage book, which the till's
+    ''' comms service hands out: End of Session warns of them; View Wastage Record lists them, and its OK sends them to the data
+    ''' import service's SavePosLinkWastage and takes them off the book, so End of Session goes on to its terminal without a warning.
+    ''' </summary>
+    <Fact>
+    Public Sub WastageBookIsListedPostedAndTakenOff()
+        Dim objWastage As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eEnterWastage)}
+        Dim objMedia As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = 30}
+        Dim objView As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eViewWastageRecord)}
+        Dim objSession As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eEndOfSession)}
+        Assert.True(New cRecordset().Open("INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (@p0, 'Wastage', @p1, 0); " &
+                                          "UPDATE Functions SET Flag1=@p2, DropDownValue2=@p3 WHERE FunctionNo=@p4", False, objMedia.KeyOffset, CInt(cMediaRec.eNumMediaTypes.eWastage),
+                                          CLng(FunctionFlags.cStockNetEOS.Flags.eWastage), CInt(FunctionFlags.cStockNetEOS.eTerminalSelection.eNoneSameLocation), objSession.KeyOffset))
+        Call New cMedia().RemoveCacheRec(Nothing)
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim szPosted As String = String.Empty
+        Dim szURL As String = Nothing
+        Dim objImport As Net.HttpListener = Day.LoopbackService("import",
+            Function(c, szBody)
+                If Day.SoapAction(c.Request) = "SavePosLinkWastage" Then szPosted = szBody
+                Return Day.SoapResponse(Day.SoapAction(c.Request), "http://eposdataimport.example/", "<m_bError>false</m_bError><m_lWastageNo>7</m_lWastageNo>")
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrOld() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.SalesPostingServiceURL, objOptions.EposDataImportTimeout}
+        objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.SalesPostingServiceURL = szURL : objOptions.EposDataImportTimeout = 10
+        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
+        Try
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objWastage)
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            If Not m_objTill.Press(m_objTill.Ctl("FunctionBar"), objMedia, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+            Day.SignedOn(m_objTill)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objSession, 3000))
+            Assert.Equal("You Have Wastage Book Entries Not Yet Posted", Day.Answer(m_objTill, "Cancel"))
+
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objView)
+            Dim objBook As frmWastageBook = m_objTill.Dialog(Of frmWastageBook)()
+            Dim objList As RoundedListview = CType(objBook.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            Dim dtStop As Date = Date.Now.AddSeconds(15)
+            Do Until objList.Visible
+                Assert.True(Date.Now < dtStop, "the wastage book is not listed")
+                Thread.Sleep(100)
+            Loop
+            Dim szListed As String = String.Empty
+            For Each objItem As RoundedListview.RoundedListViewItem In objList.Items
+                szListed &= CStr(objItem.Item(4, 1)) & " " & CStr(objItem.Item(5, 1)) & "; "
+            Next
+            Assert.Equal("Coffee 1; Cake 1; ", szListed)
+            Assert.False(m_objTill.OnUi(Sub() CType(objBook.Controls.Find("btnOK", True)(0), Button).PerformClick(), 3000))
+            Assert.Equal("Add Wastage To StockLink", Day.Answer(m_objTill, "Yes"))
+            Assert.True(m_objTill.Closed(objBook))
+            Assert.Matches("Coffee[\s\S]*Cake", szPosted)
+            Dim objLines As New cWastageBookDet
+            Assert.True(objLines.Open("SELECT * FROM WastageBookDet", True) AndAlso objLines.EOF, "the lines posted are still in the book")
+            objLines.Close()
+
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objSession, 3000))
+            Assert.StartsWith("End Of Session For ", Day.Answer(m_objTill, "Cancel"))
+        Finally
+            StopService(objService, gblOptions.cThisECR.EcrNo)
+            objImport.Stop()
+            objOptions.CompanyCode = CStr(arrOld(0)) : objOptions.LocationCode = CStr(arrOld(1)) : objOptions.SalesPostingServiceURL = CStr(arrOld(2)) : objOptions.EposDataImportTimeout = CInt(arrOld(3))
+            Assert.True(New cRecordset().Open("DELETE FROM WastageBookDet; DELETE FROM WastageBookHead; DELETE FROM Medias WHERE MediaNo=@p0; " &
+                                              "DELETE FROM Functions WHERE FunctionNo IN (@p1, @p2, @p3)", False, objMedia.KeyOffset, objWastage.KeyOffset, objView.KeyOffset, objSession.KeyOffset))
+            Call New cMedia().RemoveCacheRec(Nothing)
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
 
