@@ -18,17 +18,19 @@ Partial Public Class cECRRec
 
     Public Enum eChangeFlagOptions
         eNone
-        DefaultEFTDevice
-        DefaultFloorPlan
-        DefaultFunctionBarPage
-        DefaultKBLevel
-        DefaultPaymentValue
-        DfltScanningMode
-        DontUseDfltWeigh
-        DrawerKickBeforeSale
-        ECRLocation
-        ECRMode
-        eDefaultEFTDevice
+        ' The Edit Terminal Config dialog's names (frmEditTerminalConfigOptions) for the options its apply step names
+        ' (EditTerminalConfig_Function): each is one option.
+        DefaultEFTDevice = eDefaultEFTDevice
+        DefaultFloorPlan = eDefaultFloorPlanLevel
+        DefaultFunctionBarPage = eSpecifiedFunctionBarPage
+        DefaultKBLevel = eDefaultKeyboard
+        DefaultPaymentValue = ePaymentScreenPage
+        DfltScanningMode = eDisableBeep
+        DontUseDfltWeigh = eScaleLink
+        DrawerKickBeforeSale = eTablePlanAsScreenSaver
+        ECRLocation = eIRCLocation
+        ECRMode = eDefaultPriceLevel
+        eDefaultEFTDevice = 11
         eDefaultFloorPlanLevel
         eDefaultKeyboard
         eDefaultPriceLevel
@@ -79,46 +81,47 @@ Partial Public Class cECRRec
         eTableMode
         eTablePlanAsScreenSaver
         eTenderingDisabled
-        IsPetrolStation
-        KP10Enb
-        KP11Enb
-        KP12Enb
-        KP13Enb
-        KP14Enb
-        KP15Enb
-        KP16Enb
-        KP1Enb
-        KP2Enb
-        KP3Enb
-        KP4Enb
-        KP5Enb
-        KP6Enb
-        KP7Enb
-        KP8Enb
-        KP9Enb
-        KV10Enb
-        KV11Enb
-        KV12Enb
-        KV13Enb
-        KV14Enb
-        KV15Enb
-        KV16Enb
-        KV1Enb
-        KV2Enb
-        KV3Enb
-        KV4Enb
-        KV5Enb
-        KV6Enb
-        KV7Enb
-        KV8Enb
-        KV9Enb
-        ll186Count
-        PmslaGamingMachinePermissible
-        QuickServiceBottomKeyboard
-        QuickServiceTopKeyboard
-        ReceiptPrinter
-        ScreenSaverTimeout
-        UseFloorGuard
+        ' The dialog's names, as above.
+        IsPetrolStation = eQSRMode
+        KP10Enb = eEnableDisableKP10
+        KP11Enb = eEnableDisableKP11
+        KP12Enb = eEnableDisableKP12
+        KP13Enb = eEnableDisableKP13
+        KP14Enb = eEnableDisableKP14
+        KP15Enb = eEnableDisableKP15
+        KP16Enb = eEnableDisableKP16
+        KP1Enb = eEnableDisableKP1
+        KP2Enb = eEnableDisableKP2
+        KP3Enb = eEnableDisableKP3
+        KP4Enb = eEnableDisableKP4
+        KP5Enb = eEnableDisableKP5
+        KP6Enb = eEnableDisableKP6
+        KP7Enb = eEnableDisableKP7
+        KP8Enb = eEnableDisableKP8
+        KP9Enb = eEnableDisableKP9
+        KV10Enb = eEnableDisableKV10
+        KV11Enb = eEnableDisableKV11
+        KV12Enb = eEnableDisableKV12
+        KV13Enb = eEnableDisableKV13
+        KV14Enb = eEnableDisableKV14
+        KV15Enb = eEnableDisableKV15
+        KV16Enb = eEnableDisableKV16
+        KV1Enb = eEnableDisableKV1
+        KV2Enb = eEnableDisableKV2
+        KV3Enb = eEnableDisableKV3
+        KV4Enb = eEnableDisableKV4
+        KV5Enb = eEnableDisableKV5
+        KV6Enb = eEnableDisableKV6
+        KV7Enb = eEnableDisableKV7
+        KV8Enb = eEnableDisableKV8
+        KV9Enb = eEnableDisableKV9
+        ll186Count = eNoSaleDisabled
+        PmslaGamingMachinePermissible = eTableMode
+        QuickServiceBottomKeyboard = eQSRBottomKeyboard
+        QuickServiceTopKeyboard = eQSRTopKeyboard
+        ReceiptPrinter = eReceiptPrinter
+        ScreenSaverTimeout = eScreenSaverStartTime
+        UseFloorGuard = eTenderingDisabled
     End Enum
 
     Public Enum eEFTBillSystem
@@ -155,11 +158,13 @@ Partial Public Class cECRRec
         eTableBillLodge
         eTablePlanAsScreenSaver
         fBlindCloseMode
-        fDfltScanMode
-        fDrawerKickBeforeSale
-        fOneTimeCode
-        fPmslaGamingMachinePermissible
-        HideClockKey
+        ' The settings the Edit Terminal Config dialog shows under its names for the options eDisableBeep,
+        ' eTablePlanAsScreenSaver and eTableMode.
+        fDfltScanMode = eDisableBeep
+        fDrawerKickBeforeSale = eTablePlanAsScreenSaver
+        fOneTimeCode = 24
+        fPmslaGamingMachinePermissible = eTableMode
+        HideClockKey = 26
         HideExtendedMenuLockTerminal
         HideLockTerminal
         HideTimeSheet
@@ -274,8 +279,9 @@ Partial Public Class cECRRec
         FLAG2_BILLMANAGER_SHOW_TABLES_IN_ROUNDS
         FLAG2_BILLMANAGER_SHOW_TABNUMS_IN_ROUNDS
         FLAG2_ONLY_SHOW_TRACKS_IN_ROUNDS_WITH_BILL_PRINTED
-        fUseFloorGuard
-        ShowOffKeyOnFunctionMenu
+        ' The setting the Edit Terminal Config dialog shows for the option eTenderingDisabled.
+        fUseFloorGuard = eTenderingDisabled
+        ShowOffKeyOnFunctionMenu = 14
         UseECRButtonTheme
         ' The names the callers give the use of this terminal's button theme (ThisEcrButtonTheme).
         AppSpecificTheme = UseECRButtonTheme
@@ -351,8 +357,9 @@ Partial Public Class cECRRec
         eExitExplorer
         eNoSaleDisabled
         ePMSPaperless
-        f186Count
-        FLAG3_BILLMANAGER_RECEIPT_ON_PED
+        ' The setting the Edit Terminal Config dialog shows for the option eNoSaleDisabled.
+        f186Count = eNoSaleDisabled
+        FLAG3_BILLMANAGER_RECEIPT_ON_PED = 9
         fNetworkFunctions
         NoWebOrdersPoll
         OnlyTimeSheetOnPrevDay
@@ -411,8 +418,9 @@ Partial Public Class cECRRec
         ManagerPos
         ModeQuickService
         ModeRestaurant
-        PetrolStation
-        PosMode2
+        ' The mode the Edit Terminal Config dialog shows as on for the option eQSRMode.
+        PetrolStation = ePosModeQuickService
+        PosMode2 = 31
         QuickService
         QuickServiceMode
         SelfServe

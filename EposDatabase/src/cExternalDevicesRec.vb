@@ -117,8 +117,9 @@ Public Class cExternalDevicesRec
         eDeviceNotUsed
         eEthernet
         eNotSetUp
-        enumCommsMode2
-        ePortIo
+        ' The scale's mode the Edit Terminal Config dialog shows as on for the option eScaleLink.
+        enumCommsMode2 = eSerialPort
+        ePortIo = 13
         eSagem
         eSerial
         eSerialPort

@@ -4,7 +4,7 @@
 ''' screen does what it was set to; a media saved on its screen pays at once; a time restriction added on a media's screen
 ''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
-''' tax group link rule added on its screen is saved.
+''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -481,6 +481,47 @@ Public Class ProgrammingTests
             Assert.True(New cTaxGroupsHeader().DeleteALL())
             Key(KeyboardControl.cButton.enumKeyTypes.MainMenuOptions, cMainMenuProgOptions.eOptions.SalesMode)
         End Try
+    End Sub
+
+    ' Edit Terminal Config's key for the price level (its option ECRMode, as its dialog names it): Happy Hour (level 2) chosen
+    ' in the dialog's list and OK set the terminal's price level at once, so Latte and its oat milk ring at level 2; level 1
+    ' is chosen back after. The terminal's user-defined price levels are on meanwhile, so the clerk's level doesn't set the sale's.
+    <Fact>
+    Public Sub EditTerminalConfigSetsThePriceLevelItsDialogChooses()
+        Const lFunction As Long = 7101
+        Dim objFunctions As New cFunctions
+        objFunctions.AddNew()
+        objFunctions.Fields("FunctionNo") = lFunction
+        objFunctions.Fields("Description") = "Price Level"
+        objFunctions.Fields("FunctionType") = cFunctions.FunctionKey.eEditTerminalConfig
+        objFunctions.Fields("DropDownValue1") = cECRRec.eChangeFlagOptions.ECRMode
+        Assert.True(objFunctions.Update())
+        objFunctions.RemoveCacheRec(lFunction)
+        objFunctions.Close()
+        Dim bUserLevels As Boolean = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.UserDefinedPriceLevels)
+        gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.UserDefinedPriceLevels, True)
+        Try
+            ChoosePriceLevel(lFunction, 2)
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Assert.Equal("Latte 2.40; Oat Milk 0.30 = 2.70", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            ChoosePriceLevel(lFunction, 1)
+            gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.UserDefinedPriceLevels, bUserLevels)
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo = @p0", False, lFunction))
+            objFunctions.RemoveCacheRec(lFunction)
+        End Try
+    End Sub
+
+    ''' <summary>The Edit Terminal Config key lFunction pressed, the price level lLevel chosen in its dialog's list and OK clicked.</summary>
+    Private Sub ChoosePriceLevel(ByVal lFunction As Long, ByVal lLevel As Long)
+        Assert.False(Key(KeyboardControl.cButton.enumKeyTypes.FunctionKey, lFunction))
+        Dim objDialog As frmEditTerminalConfigOptions = m_objTill.Dialog(Of frmEditTerminalConfigOptions)()
+        Dim objList As RoundedListview = CType(objDialog.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+        m_objTill.OnUi(Sub() Assert.True(objList.SelectItemFromItemData(lLevel)))
+        Click(objDialog, "btnOK")
+        Assert.True(m_objTill.Closed(objDialog))
     End Sub
 
     ''' <summary>Tax rate 1 on its screen (frmTaxRates) at the rate given, then OK as its OK key does.</summary>
