@@ -28,6 +28,11 @@ Public Class TablePlan
         [Default]
         eHide
         TablePlan
+        ' The Table Info key's modes (FunctionFlags.cShowTableInfo.eMode) that show a value on each table, at that enum's
+        ' values: the till hands the key's mode to the plan by number.
+        eTableAmount = 6
+        eTableGuests = 7
+        eTableTime = 8
     End Enum
 
     Public Enum enumMode
@@ -61,7 +66,16 @@ Public Class TablePlan
     Public Property Running As Boolean
     Public Property ScaleHeight As Double
     Public Property ScaleWidth As Double
+    ''' <summary>What the tables show as their text (TableText); the plan is drawn again when it changes.</summary>
     Public Property ShowDataMode As eShowDataMode
+        Get
+            Return m_eShowDataMode
+        End Get
+        Set(ByVal eMode As eShowDataMode)
+            m_eShowDataMode = eMode
+            SafeInvalidate()
+        End Set
+    End Property
     Public Property ShowTableNoOnTablePlan As Boolean
     Public Property ShowTrackNameOnTablePlan As Boolean
     Public Property Status_BillPrintedColour As Color = Color.Blue
@@ -78,6 +92,7 @@ Public Class TablePlan
     Public ReadOnly Property SeatSize As Integer = 16
 
     Private m_objHeaders As New SortedList(Of Integer, cTablePlanHeadRec)
+    Private m_eShowDataMode As eShowDataMode
     Private m_arrTables As New List(Of TablePlanDetRec)
     Private m_arrHilightOrder As New List(Of TablePlanDetRec)
     Private m_objSelected As TablePlanDetRec
@@ -437,13 +452,31 @@ Public Class TablePlan
         Return Status_NotOpenColour
     End Function
 
-    ''' <summary>The text on a table: its number and name, and the bill's name and covers unless ShowDataMode hides them.</summary>
+    ''' <summary>
+    ''' The text on a table: its number and name, and the bill's name and covers unless ShowDataMode hides them; in the
+    ''' Table Info modes, the one value the mode asks for (the bills' amount, the time the first was opened, the covers).
+    ''' </summary>
     Private Function TableText(ByVal objTable As TablePlanDetRec) As String
         Dim szCaption As String = If(objTable.Caption Is Nothing, String.Empty, CStr(objTable.Caption))
         If ShowDataMode = eShowDataMode.TableNo OrElse szCaption.Length = 0 OrElse ShowTableNoOnTablePlan Then
             szCaption = CStr(objTable.m_lTableNo) & If(szCaption.Length > 0 AndAlso szCaption <> CStr(objTable.m_lTableNo), " " & szCaption, String.Empty)
         End If
         If ShowDataMode = eShowDataMode.eHide OrElse ShowDataMode = eShowDataMode.TableNo Then Return szCaption
+        Select Case ShowDataMode
+            Case eShowDataMode.eTableAmount, eShowDataMode.eTableTime, eShowDataMode.eTableGuests
+                Dim dAmount As Double = 0
+                Dim dtOpened As Date = Date.MaxValue
+                Dim szSymbol As String = String.Empty
+                For Each objBill As cTablePlanStatusInfo In objTable.StatusInfo
+                    dAmount += objBill.m_dSubTotal
+                    szSymbol = objBill.m_szCurrencySymbol
+                    If objBill.m_dtTimeOpened > Date.MinValue AndAlso objBill.m_dtTimeOpened < dtOpened Then dtOpened = objBill.m_dtTimeOpened
+                Next
+                If ShowDataMode = eShowDataMode.eTableAmount AndAlso objTable.StatusInfo.Count > 0 Then Return szCaption & vbLf & szSymbol & dAmount.ToString("0.00")
+                If ShowDataMode = eShowDataMode.eTableTime AndAlso dtOpened < Date.MaxValue Then Return szCaption & vbLf & dtOpened.ToString("HH:mm")
+                If ShowDataMode = eShowDataMode.eTableGuests AndAlso objTable.m_lCovers > 0 Then Return szCaption & vbLf & objTable.m_lCovers & " cvr"
+                Return szCaption
+        End Select
         Dim objInfo As cTablePlanStatusInfo = objTable.StatusInfo.Cast(Of cTablePlanStatusInfo).FirstOrDefault()
         If objInfo IsNot Nothing AndAlso ShowTrackNameOnTablePlan AndAlso objInfo.m_szTrackDesc.Length > 0 Then szCaption &= vbLf & objInfo.m_szTrackDesc
         If objTable.CustomerName.Length > 0 Then szCaption &= vbLf & objTable.CustomerName

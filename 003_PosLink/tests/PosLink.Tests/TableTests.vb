@@ -197,6 +197,50 @@ Public Class TableTests
         Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
     End Sub
 
+    ''' <summary>
+    ''' Table 14 holding 4.30 on the plan, and Table Info's key with its mode Amount: the table shows its amount under its name;
+    ''' the same key again takes it off.
+    ''' </summary>
+    <Fact>
+    Public Sub TableInfoAmountShowsTheTablesAmountOnThePlan()
+        Day.Keypad(m_objTill, "14")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Dim iLevel As Integer = Day.ShowPlan(m_objTill, 14)
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eTableInfo)
+        Try
+            Dim objFunctions As New cFunctions
+            objFunctions.Open("SELECT * FROM Functions WHERE FunctionNo=@p0", False, lFunction)
+            objFunctions.Edit()
+            objFunctions.SetFields("DropDownValue1", CInt(FunctionFlags.cShowTableInfo.eMode.eTableAmount))
+            Assert.True(objFunctions.Update())
+            objFunctions.Close()
+            objFunctions.RemoveCacheRec(Nothing)
+            Dim objPlan As TablePlan = CType(m_objTill.Ctl("TablePlan1"), TablePlan)
+            Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction}
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey)
+            Assert.EndsWith(vbLf & "4.30", TableText(objPlan, 14))
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey)
+            Assert.DoesNotContain("4.30", TableText(objPlan, 14))
+        Finally
+            Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = 0 WHERE FunctionNo = @p0", False, lFunction))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            Day.ClosePlan(m_objTill, iLevel)
+        End Try
+        Day.Keypad(m_objTill, "14")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ''' <summary>The text the plan draws on table lTableNo.</summary>
+    Private Function TableText(ByVal objPlan As TablePlan, ByVal lTableNo As Long) As String
+        Dim szText As String = Nothing
+        m_objTill.OnUi(Sub() szText = CStr(GetType(TablePlan).GetMethod("TableText", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objPlan, {objPlan.Table(1, lTableNo, 0)})))
+        Return szText
+    End Function
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
