@@ -40,7 +40,17 @@ Public Class TablePlanDetRec
     Public m_lLevelNo As Long
     Public m_lTableNo As Long
     Public m_lWidth As Long
-    Public m_TableStatus As TableStatus
+    ''' <summary>The table's status; a change sets m_bStatusUpdated, so the plan draws the table again at its next status check.</summary>
+    Public Property m_TableStatus As TableStatus
+        Get
+            Return m_eTableStatus
+        End Get
+        Set(ByVal eStatus As TableStatus)
+            If eStatus <> m_eTableStatus Then m_bStatusUpdated = True
+            m_eTableStatus = eStatus
+        End Set
+    End Property
+    Private m_eTableStatus As TableStatus
     Public m_TblType As TableType
     Public m_X1 As Object
     Public m_X2 As Object

@@ -11,9 +11,11 @@ Public Class cReservationRec
         eNone
         eBooked
         eConfirmed
-        eNotReserved
-        eReserved
-        ReservationHold
+        ' The table's status once its hold is removed or saved, which cTracking.UpdateReservations hands to the plan's
+        ' TablePlanDetRec.TableStatus by number (NotOpen 0, eReserved 5): not reserved is no reservation, reserved the hold.
+        eNotReserved = eNone
+        eReserved = ReservationHold
+        ReservationHold = 5
     End Enum
 
     Public Sub InitFromDatabase(ByVal objRs As cRecordset)

@@ -234,6 +234,48 @@ Public Class TableTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ''' <summary>
+    ''' Hold Table on the plan for table 16, free beside table 15 (stored), held for Smith: the table is reserved on the plan;
+    ''' Hold Table again offers to remove the hold, and once removed the table is free again.
+    ''' </summary>
+    <Fact>
+    Public Sub HeldTableShowsReservedAndFreeOnceTheHoldIsRemoved()
+        Day.Keypad(m_objTill, "15")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Assert.True(New cRecordset().Open("INSERT INTO TablePlanDet (LevelNo, TableNo, Description, xPos, yPos, Width, Height, SeatsAccross, SeatsDown) VALUES (1, @p0, 'T', 300, 50, 100, 100, 1, 1)", False, 16))
+        Dim iLevel As Integer = Day.ShowPlan(m_objTill, 15)
+        Try
+            Dim objPlan As TablePlan = CType(m_objTill.Ctl("TablePlan1"), TablePlan)
+            Dim objTable As TablePlanDetRec = Nothing
+            m_objTill.OnUi(Sub()
+                               objPlan.SelectedTableNo(16)
+                               objTable = objPlan.SelectedTable
+                           End Sub)
+            Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eHoldTable)}
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000))
+            Dim objReserve As frmReserveTable = m_objTill.Dialog(Of frmReserveTable)()
+            m_objTill.OnUi(Sub() objReserve.Controls.Find("txtCustomerName", True)(0).Text = "Smith")
+            Dim objOK As Control = objReserve.Controls.Find("btnOK", True)(0)
+            m_objTill.OnUi(Sub() objOK.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objOK, {EventArgs.Empty}))
+            Assert.True(m_objTill.Closed(objReserve))
+            Assert.Equal(TablePlanDetRec.TableStatus.eReserved, objTable.m_TableStatus)
+
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000))
+            Dim objAsk As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("Table Already On Hold For Customer" & vbCrLf & "Smith", Day.Answer(m_objTill, "Remove Hold"))
+            Assert.True(m_objTill.Closed(objAsk))
+            Assert.Equal(TablePlanDetRec.TableStatus.NotOpen, objTable.m_TableStatus)
+            Assert.Equal(0L, New cReservation().GetRecordCount("TableNo = 16"))
+        Finally
+            Day.ClosePlan(m_objTill, iLevel)
+        End Try
+        Day.Keypad(m_objTill, "15")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ''' <summary>The text the plan draws on table lTableNo.</summary>
     Private Function TableText(ByVal objPlan As TablePlan, ByVal lTableNo As Long) As String
         Dim szText As String = Nothing
