@@ -197,6 +197,92 @@ Public Class TableTests
         Assert.NotEqual(cTransaction.eTrackType.ekTable, gblOptions.objCurrentTransaction.TrackType)
     End Sub
 
+    ''' <summary>
+    ''' Table 14 holding 4.30 on the plan, and Table Info's key with its mode Amount: the table shows its amount under its name;
+    ''' the same key again takes it off.
+    ''' </summary>
+    <Fact>
+    Public Sub TableInfoAmountShowsTheTablesAmountOnThePlan()
+        Day.Keypad(m_objTill, "14")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Dim iLevel As Integer = Day.ShowPlan(m_objTill, 14)
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eTableInfo)
+        Try
+            Dim objFunctions As New cFunctions
+            objFunctions.Open("SELECT * FROM Functions WHERE FunctionNo=@p0", False, lFunction)
+            objFunctions.Edit()
+            objFunctions.SetFields("DropDownValue1", CInt(FunctionFlags.cShowTableInfo.eMode.eTableAmount))
+            Assert.True(objFunctions.Update())
+            objFunctions.Close()
+            objFunctions.RemoveCacheRec(Nothing)
+            Dim objPlan As TablePlan = CType(m_objTill.Ctl("TablePlan1"), TablePlan)
+            Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction}
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey)
+            Assert.EndsWith(vbLf & "4.30", TableText(objPlan, 14))
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey)
+            Assert.DoesNotContain("4.30", TableText(objPlan, 14))
+        Finally
+            Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = 0 WHERE FunctionNo = @p0", False, lFunction))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            Day.ClosePlan(m_objTill, iLevel)
+        End Try
+        Day.Keypad(m_objTill, "14")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Hold Table on the plan for table 16, free beside table 15 (stored), held for Smith: the table is reserved on the plan;
+    ''' Hold Table again offers to remove the hold, and once removed the table is free again.
+    ''' </summary>
+    <Fact>
+    Public Sub HeldTableShowsReservedAndFreeOnceTheHoldIsRemoved()
+        Day.Keypad(m_objTill, "15")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "FunctionBar", "Store")
+        Assert.True(New cRecordset().Open("INSERT INTO TablePlanDet (LevelNo, TableNo, Description, xPos, yPos, Width, Height, SeatsAccross, SeatsDown) VALUES (1, @p0, 'T', 300, 50, 100, 100, 1, 1)", False, 16))
+        Dim iLevel As Integer = Day.ShowPlan(m_objTill, 15)
+        Try
+            Dim objPlan As TablePlan = CType(m_objTill.Ctl("TablePlan1"), TablePlan)
+            Dim objTable As TablePlanDetRec = Nothing
+            m_objTill.OnUi(Sub()
+                               objPlan.SelectedTableNo(16)
+                               objTable = objPlan.SelectedTable
+                           End Sub)
+            Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eHoldTable)}
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000))
+            Dim objReserve As frmReserveTable = m_objTill.Dialog(Of frmReserveTable)()
+            m_objTill.OnUi(Sub() objReserve.Controls.Find("txtCustomerName", True)(0).Text = "Smith")
+            Dim objOK As Control = objReserve.Controls.Find("btnOK", True)(0)
+            m_objTill.OnUi(Sub() objOK.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objOK, {EventArgs.Empty}))
+            Assert.True(m_objTill.Closed(objReserve))
+            Assert.Equal(TablePlanDetRec.TableStatus.eReserved, objTable.m_TableStatus)
+
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000))
+            Dim objAsk As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("Table Already On Hold For Customer" & vbCrLf & "Smith", Day.Answer(m_objTill, "Remove Hold"))
+            Assert.True(m_objTill.Closed(objAsk))
+            Assert.Equal(TablePlanDetRec.TableStatus.NotOpen, objTable.m_TableStatus)
+            Assert.Equal(0L, New cReservation().GetRecordCount("TableNo = 16"))
+        Finally
+            Day.ClosePlan(m_objTill, iLevel)
+        End Try
+        Day.Keypad(m_objTill, "15")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ''' <summary>The text the plan draws on table lTableNo.</summary>
+    Private Function TableText(ByVal objPlan As TablePlan, ByVal lTableNo As Long) As String
+        Dim szText As String = Nothing
+        m_objTill.OnUi(Sub() szText = CStr(GetType(TablePlan).GetMethod("TableText", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objPlan, {objPlan.Table(1, lTableNo, 0)})))
+        Return szText
+    End Function
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
