@@ -316,10 +316,13 @@ Partial Public Class cTransaction
         objItem.IntData1 = iDirectSale
         AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
-    ' A print group set on the sale's items as they are sold.
+    ' A print group set on the sale's items that have none yet, under its header line.
     Public Sub AddAutoSetPrintGroupEntry(ByVal objJournal As CustomControl.CustomJournal, ByVal objPrintGroup As cPrintGroupRec, ByVal objCurrentClerk As cClerkRec,
                                          ByVal objThisEcr As cECRRec, ByVal lSecurityClerkOverride As Long)
         CourseStatusRec = objPrintGroup
+        For Each objLine As cTransItem In ItemLines(False)
+            If objLine.PrinterGroup = 0 Then objLine.PrinterGroup = objPrintGroup.m_lPrintGroupNo
+        Next
         Dim objItem As cTransItem = NewInfoLine(cTransItem.eLineTypes.eKPKVTextMessage, objPrintGroup.Description, objCurrentClerk, objThisEcr)
         objItem.PrinterGroup = objPrintGroup.m_lPrintGroupNo
         objItem.HiddenOnReceipt = True

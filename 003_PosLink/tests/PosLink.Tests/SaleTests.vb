@@ -332,4 +332,41 @@ Public Class SaleTests
             Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ' Auto Set Printer Group (group 0: the next above the sale's highest) puts Coffee and Tea in Starters under its Starters
+    ' line; pressed again it finds no item without a group; Cake, sold after, goes in Mains.
+    <Fact>
+    Public Sub AutoSetPrinterGroupPutsTheItemsWithNoGroupInTheNextGroup()
+        Assert.True(New cRecordset().Execute("INSERT INTO PrintingGroups (PrintGroupNo, Description, PrintOrder) VALUES (1, 'Starters', 1), (2, 'Mains', 2)"))
+        Call New cPrintGroup().RemoveCacheRec(Nothing)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAutoSetPrinterGroup)}
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey))
+            Assert.Equal("Coffee 2.50; Tea 1.80; Starters 0.00 = 4.30", Day.Journal(m_objTill))
+            Assert.Equal("1 1", ItemPrintGroups())
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Assert.Equal("No Items With Print Group Not Set", Day.Answer(m_objTill, "OK"))
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey))
+            Assert.Equal("Coffee 2.50; Tea 1.80; Starters 0.00; Cake 3.20; Mains 0.00 = 7.50", Day.Journal(m_objTill))
+            Assert.Equal("1 1 2", ItemPrintGroups())
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM PrintingGroups"))
+            Call New cPrintGroup().RemoveCacheRec(Nothing)
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' The print groups of the sale's items, in their order.
+    Private Shared Function ItemPrintGroups() As String
+        Dim szGroups As String = String.Empty
+        For Each objLine As cTransItem In gblOptions.objCurrentTransaction.GetLineItems(cTransItem.eLineTypes.eItem)
+            szGroups &= " " & objLine.PrinterGroup
+        Next
+        Return szGroups.Trim()
+    End Function
 End Class
