@@ -102,7 +102,7 @@ Partial Public Class cTransaction
         Dim objItem As cTransItem = NewInfoLine(cTransItem.eLineTypes.eTrackSpendLimit, cUsrTxt.Txt("Spend Limit"), objCurrentClerk, objThisEcr)
         objItem.TotalValue = dLimit
         objItem.ValueColoumHidden = False
-        objItem.MajorGroup = lPercentWarning
+        objItem.SalesGroup = lPercentWarning
         AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
 

@@ -369,4 +369,35 @@ Public Class SaleTests
         Next
         Return szGroups.Trim()
     End Function
+
+    ' Track Spend Limit keyed at 10.00, warning at 80 %: 7.50 goes by, Tea to 9.30 warns that the limit is near, and Cake,
+    ' which would pass it, is refused (Cancel).
+    <Fact>
+    Public Sub ASpendLimitWarnsAtItsPercentAndRefusesWhatPassesIt()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eTrackSpendLimit)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1=80 WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim objLimit As frmEntry = m_objTill.Dialog(Of frmEntry)()
+            Day.Answer(m_objTill, "1", "0", "0", "0", "Enter")
+            Assert.True(m_objTill.Closed(objLimit))
+            For Each szItem As String In {"Coffee", "Tea", "Cake"}
+                Assert.True(Day.Press(m_objTill, "MainKeyboard", szItem, 5000), szItem)
+            Next
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Tea", 3000))
+            Dim objWarning As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("Approaching Max Spend Limit Of 10.00", Day.Answer(m_objTill, "OK"))
+            Assert.True(m_objTill.Closed(objWarning))
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Cake", 3000))
+            Dim objRefusal As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("Selling This Item Will Exceed The Max Spend Limit Of 10.00", Day.Answer(m_objTill, "Cancel"))
+            Assert.True(m_objTill.Closed(objRefusal))
+            Assert.Equal("Spend Limit 10.00; Coffee 2.50; Tea 1.80; Cake 3.20; Tea 1.80 = 9.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
 End Class
