@@ -92,6 +92,7 @@ Partial Public Class cTransaction
                                   ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long)
         Dim objItem As cTransItem = NewInfoLine(cTransItem.eLineTypes.PickupCard, cUsrTxt.Txt("Pickup Card") & " " & szCardNo, objCurrentClerk, objThisEcr)
         objItem.CardNoUsed = szCardNo
+        objItem.AltDescription = szCardNo
         AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
 

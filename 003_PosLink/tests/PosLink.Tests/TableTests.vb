@@ -283,6 +283,25 @@ Public Class TableTests
         Return szText
     End Function
 
+    ''' <summary>Allocate Track Pickup Card on table 14: card 5555 goes on the table, and the same card again is refused.</summary>
+    <Fact>
+    Public Sub APickupCardGoesOnTheTableOnce()
+        Day.Keypad(m_objTill, "14")
+        Day.Press(m_objTill, "FunctionBar", "Open Table")
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAllocateTrackPickupCard)}
+        Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000))
+        Dim objCard As frmEntry = m_objTill.Dialog(Of frmEntry)()
+        Day.Answer(m_objTill, "5", "5", "5", "5", "Enter")
+        Assert.True(m_objTill.Closed(objCard))
+        Assert.Equal("Coffee 2.50; Pickup Card 5555 0.00 = 2.50", Day.Journal(m_objTill))
+        Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000))
+        Day.Answer(m_objTill, "5", "5", "5", "5", "Enter")
+        Assert.Equal("Card Already Allocated To This Track", Day.Answer(m_objTill, "OK"))
+        Assert.Equal("Coffee 2.50; Pickup Card 5555 0.00 = 2.50", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
