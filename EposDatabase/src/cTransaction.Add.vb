@@ -171,11 +171,11 @@ Partial Public Class cTransaction
         Return AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Function
 
-    ' A charge keyed on a function (quantity times value).
+    ' A charge keyed on a function: its quantity and its value, the quantity's total.
     Public Sub AddExtraCharge(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal iQty As Integer, ByVal dValue As Double,
                               ByVal szDescription As String, ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen,
                               ByVal objRearDisplay As cRearDisplay, ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long)
-        AddLine(NewLine(cTransItem.eLineTypes.ltCharges, szDescription, iQty * dValue, objCurrentClerk, objThisEcr, iQty), objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
+        AddLine(NewLine(cTransItem.eLineTypes.ltCharges, szDescription, dValue, objCurrentClerk, objThisEcr, iQty), objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
 
     ' A record of a charge posted to a hotel room: kept on the sale, not in its total (the room media paid it).

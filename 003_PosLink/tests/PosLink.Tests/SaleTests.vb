@@ -400,4 +400,25 @@ Public Class SaleTests
             Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ' Extra Charge 'Service' at 1.25 a time, asking its quantity: 2 charges 2.50.
+    <Fact>
+    Public Sub AnExtraChargeAskedItsQuantityChargesThatManyTimesItsValue()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eExtraCharge)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET Description='Service', DoubleValue1=1.25, DropDownValue1=@p0 WHERE FunctionNo=@p1", False,
+                                          CInt(FunctionFlags.cExtraCharge.ePromptType.PromptQty), objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim objQuantity As frmEntry = m_objTill.Dialog(Of frmEntry)()
+            Day.Answer(m_objTill, "2", "Enter")
+            Assert.True(m_objTill.Closed(objQuantity))
+            Assert.Equal("Coffee 2.50; Service 2.50 = 5.00", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
 End Class
