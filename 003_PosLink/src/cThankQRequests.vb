@@ -138,7 +138,7 @@ Public Class cThankQRequests
         Dim objData As New JObject From {{"transactionNo", lTransNo}, {"location", m_szLocationCode}, {"terminal", m_objThisEcr.EcrNo},
                                          {"date", m_objThisEcr.BusinessDate.ToString("yyyy-MM-dd")}, {"membershipCardNumber", objMemberLine.CardNoUsed},
                                          {"serialNumber", objMemberLine.Reference}, {"schemeId", objMemberLine.StringData1},
-                                         {"total", objTrans.TotalToPay}, {"items", arrItems}}
+                                         {"total", objTrans.SaleTotal(False)}, {"items", arrItems}}
         Dim objFileWriter As New cSalesFileWriter(cSalesFileWriter.eNumType.THANKQ, m_szAppPath, m_objThisEcr.BusinessDate, m_objThisEcr.EcrNo, 0, "txt")
         If Not (objFileWriter.OpenFile AndAlso objFileWriter.WriteLine(objData.ToString(Newtonsoft.Json.Formatting.None))) Then
             objResult.m_bError = True

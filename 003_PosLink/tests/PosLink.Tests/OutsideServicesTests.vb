@@ -130,4 +130,59 @@ Public Class OutsideServicesTests
             objServer.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A ThankQ member (card 1234 keyed, then Add Member) on a sale of Coffee and Tea paid 4.30: the transaction the till's
+    ''' sender posts to ThankQ carries both items and the sale's total.
+    ''' </summary>
+    <Fact>
+    Public Sub AThankQMembersSaleIsPostedWithItsItemsAndTotal()
+        Day.SignedOn(m_objTill)
+        Dim arrPosted As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("thankq",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then arrPosted.Enqueue(c.Request.Url.AbsolutePath & " " & szBody)
+                If c.Request.Url.AbsolutePath.EndsWith("/members/1234") Then Return "{""membershipCardNumber"": ""1234"", ""firstName"": ""Ann"", ""lastName"": ""Lee"", ""serialNumber"": ""S1"", ""schemeId"": ""G1""}"
+                Return "{}"
+            End Function, szURL)
+        Dim objInterface As New cRecordset
+        Assert.True(objInterface.Open("SELECT * FROM Interfaces WHERE 0 = 1", False))
+        objInterface.AddNew()
+        objInterface.SetFields("InterfaceType", CInt(cInterfaces.eInterfaceType.eThankQ))
+        objInterface.SetFields("StringVal1", szURL)
+        objInterface.SetFields("StringVal4", "key82")
+        objInterface.SetFields("Combo1", 10)
+        Assert.True(objInterface.Update())
+        objInterface.Close()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAddMember)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1=@p0 WHERE FunctionNo=@p1", False, CInt(FunctionFlags.cAddMember.eMemberTypes.eThankQ), objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Keypad(m_objTill, "1234")
+            If Not m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+            Assert.Equal(1, gblOptions.objCurrentTransaction.GetLineItemsNotCorrected(cTransItem.eLineTypes.eThankQCustomer).Count)
+            Day.PayCash(m_objTill, String.Empty)
+
+            Dim szPosted As String = String.Empty
+            Dim dtUntil As Date = Date.Now.AddSeconds(60)
+            Do While szPosted.Length = 0 AndAlso Date.Now < dtUntil
+                Thread.Sleep(500)
+                For Each szCall As String In arrPosted
+                    If szCall.StartsWith("/thankq/transactions ") Then szPosted = szCall
+                Next
+            Loop
+            Assert.Contains("""membershipCardNumber"":""1234""", szPosted)
+            Assert.Matches("""name"":""Coffee""[\s\S]*""name"":""Tea""", szPosted)
+            Assert.Matches("""total"":4\.30?[,}]", szPosted)
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType=@p0", False, CInt(cInterfaces.eInterfaceType.eThankQ)))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            objServer.Close()
+        End Try
+    End Sub
 End Class
