@@ -17,7 +17,7 @@ Public Class cCreditCardDetails
     ''' <summary>The payment system that took the authorisation.</summary>
     Public Property EftType As cEFTDevices.eEFTSystem
 
-    Public ReadOnly Property EncodedString As String
+    <Newtonsoft.Json.JsonIgnore> Public ReadOnly Property EncodedString As String
         Get
             Return Newtonsoft.Json.JsonConvert.SerializeObject(Me)
         End Get

@@ -235,7 +235,8 @@ Partial Public Class cTransaction
         With objItem
             .CardNoUsed = szMaskedCardNo
             .RoomDescription = szCardHolderName
-            .StringData1 = szStartDate
+            .StringData1 = New cCreditCardDetails With {.CardNumber = szMaskedCardNo, .CardHolderName = szCardHolderName, .StartDate = szStartDate, .CardExpiryDate = szExpiryDate,
+                                                        .IssueNo = iIssueNo, .Token = szToken, .AuthVal = dValue, .EftType = eEftSystem}.EncodedString
             .StringData2 = szExpiryDate
             .IntData1 = iIssueNo
             .CardNoHash = szToken

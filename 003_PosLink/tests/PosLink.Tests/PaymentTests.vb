@@ -299,6 +299,43 @@ Public Class PaymentTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Capture Credit Card Details takes a card for the sale on its screen; pressed again it opens that card's details to be
+    ''' edited, and the name changed there is kept on the card's line.
+    ''' </summary>
+    <Fact>
+    Public Sub ACapturedCardIsEditedFromItsDetails()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eCaptureCreditCardDetails)}
+        Dim arrFields() As String = {"txtCustomerName", "txtCardNo", "txtStartDate", "txtEndDate", "txtToken"}
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+        Dim objCapture As frmCaptureCreditCardDetails = m_objTill.Dialog(Of frmCaptureCreditCardDetails)()
+        Dim arrValues() As String = {"Ann Lee", "4111111111111111", "0124", "1228", "T1"}
+        m_objTill.OnUi(Sub()
+                           For iField As Integer = 0 To arrFields.Length - 1
+                               objCapture.Controls.Find(arrFields(iField), True)(0).Text = arrValues(iField)
+                           Next
+                           CType(objCapture.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                       End Sub, 3000)
+        Assert.True(m_objTill.Closed(objCapture))
+
+        Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+        Dim objEdit As frmCaptureCreditCardDetails = m_objTill.Dialog(Of frmCaptureCreditCardDetails)()
+        Dim szShown As String = Nothing
+        m_objTill.OnUi(Sub()
+                           szShown = String.Join(", ", arrFields.Select(Function(n) objEdit.Controls.Find(n, True)(0).Text))
+                           objEdit.Controls.Find("txtCustomerName", True)(0).Text = "Ann Smith"
+                           CType(objEdit.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                       End Sub, 3000)
+        Assert.True(m_objTill.Closed(objEdit))
+        Assert.Equal(String.Join(", ", arrValues), szShown)
+        Dim objCard As New cCreditCardDetails
+        objCard.DedcodeString(CType(gblOptions.objCurrentTransaction.GetCreditCardDetails(0)(0), cTransItem).StringData1)
+        Assert.Equal("Ann Smith", objCard.CardHolderName)
+        Assert.Equal("4111111111111111", objCard.CardNumber)
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
     Private Function Refusal(ByVal szKey As String) As String
         Dim objMessage As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
