@@ -186,9 +186,20 @@ Partial Public Class cUtilities
         szText = objElement.InnerText
     End Sub
 
-    ''' <summary>The text of the first element with the given tag in the text ("h1 class=..." matches that start tag).</summary>
+    ''' <summary>
+    ''' The text of the first element with the given tag in the text ("h1 class=..." matches that start tag); a tag
+    ''' ending "=" ("ret=") is an attribute, whose first value in the text is given.
+    ''' </summary>
     Public Shared Function GetXMLValue(ByVal szText As String, ByVal szTag As String) As String
         szText = StringtoString(szText)
+        If szTag.EndsWith("=") Then
+            Dim iValue As Integer = szText.IndexOf(" " & szTag, StringComparison.OrdinalIgnoreCase)
+            If iValue < 0 OrElse iValue + szTag.Length + 1 >= szText.Length Then Return String.Empty
+            iValue += szTag.Length + 1
+            Dim iClose As Integer = szText.IndexOf(szText(iValue), iValue + 1)
+            If iClose < 0 Then Return String.Empty
+            Return System.Net.WebUtility.HtmlDecode(szText.Substring(iValue + 1, iClose - iValue - 1))
+        End If
         Dim iStart As Integer = szText.IndexOf("<" & szTag, StringComparison.OrdinalIgnoreCase)
         If iStart < 0 Then Return String.Empty
         iStart = szText.IndexOf(">"c, iStart)

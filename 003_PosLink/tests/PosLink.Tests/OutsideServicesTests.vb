@@ -185,4 +185,79 @@ Public Class OutsideServicesTests
             objServer.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Buzz Pager for pager 7 on a network transmitter (PlusPaging, system 3), a stand-in on the transmitter's port 3700 at a
+    ''' loopback address: the till logs on to the service the transmitter offers, pages pager 7, reads the transmitter's answer
+    ''' to that page and hangs up.
+    ''' </summary>
+    <Fact>
+    Public Sub BuzzPagerPagesItsPagerThroughTheTransmitter()
+        Day.SignedOn(m_objTill)
+        Dim objTransmitter As Net.Sockets.TcpListener = Nothing
+        Dim objRandom As New Random
+        Do
+            objTransmitter = New Net.Sockets.TcpListener(Net.IPAddress.Parse("127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)), 3700)
+            Try
+                objTransmitter.Start()
+                Exit Do
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
+        ' The transmitter offers its service, takes a log-on to it, then answers a page by its id; it keeps what it hears,
+        ' and "closed" once the till hangs up.
+        Dim arrHeard As New List(Of String)
+        Dim objDone As New ManualResetEvent(False)
+        Dim objThread As New Thread(
+            Sub()
+                Try
+                    Using objClient As Net.Sockets.TcpClient = objTransmitter.AcceptTcpClient()
+                        Dim objReader As New StreamReader(objClient.GetStream(), Text.Encoding.ASCII)
+                        Dim objWriter As New StreamWriter(objClient.GetStream(), Text.Encoding.ASCII) With {.AutoFlush = True, .NewLine = vbLf}
+                        objWriter.WriteLine("<Welcome services=""paging"" />")
+                        arrHeard.Add(HeardLine(objReader))
+                        objWriter.WriteLine("<LoginReply ret=""0"" />")
+                        Dim szPage As String = HeardLine(objReader)
+                        arrHeard.Add(szPage)
+                        If szPage IsNot Nothing Then
+                            objWriter.WriteLine("<PageReply id=""" & Text.RegularExpressions.Regex.Match(szPage, "id=""(\d+)""").Groups(1).Value & """ ret=""0"" />")
+                            If HeardLine(objReader) Is Nothing Then arrHeard.Add("closed")
+                        End If
+                    End Using
+                Catch ex As Exception
+                End Try
+                objDone.Set()
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Dim szAddress As String = CType(objTransmitter.LocalEndpoint, Net.IPEndPoint).Address.ToString()
+        Assert.True(New cRecordset().Open("INSERT INTO PagerTypes (PagerTypeOffset, Description, DeviceType, CommsType, IPAddress, SystemID) VALUES (1, 'Transmitter', @p0, @p1, @p2, 3); " &
+                                          "INSERT INTO Pagers (PagerOffset, PagerID, PagerDeviceType, Description) VALUES (7, 7, 1, 'Pager 7')", False,
+                                          CInt(cPagerTypes.ePagerDeviceType.PlusPaging), CInt(cPagerTypes.ePagerCommsType.Network), szAddress))
+        Call New cPagers().RemoveCacheRec(Nothing)
+        Call New cPagerTypes().RemoveCacheRec(Nothing)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eBuzzPager)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1=7 WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey))
+            Assert.True(objDone.WaitOne(40000))
+            Assert.Matches("^<Login services=""paging"" />\|<PageRequest id=""\d+""><Pager Type=""Star"" SystemID=""3"" ID=""7""/></PageRequest>\|closed$", String.Join("|", arrHeard))
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM Pagers WHERE PagerOffset = 7; DELETE FROM PagerTypes WHERE PagerTypeOffset = 1"))
+            Call New cPagers().RemoveCacheRec(Nothing)
+            Call New cPagerTypes().RemoveCacheRec(Nothing)
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            objTransmitter.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>The next line the till sends the transmitter that holds something (its lines end in LF and CR); Nothing once it hangs up.</summary>
+    Private Shared Function HeardLine(ByVal objReader As StreamReader) As String
+        Dim szLine As String
+        Do
+            szLine = objReader.ReadLine()
+        Loop While szLine IsNot Nothing AndAlso szLine.Length = 0
+        Return szLine
+    End Function
 End Class
