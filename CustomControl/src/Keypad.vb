@@ -567,7 +567,8 @@ Public Class Keypad
 
     ''' <summary>
     ''' What a key does: OnButton first (the screen may cancel), then text keys type, Clear and
-    ''' Back Space edit, and Enter, OK, Cancel, Qty and the user key raise their own events.
+    ''' Back Space edit, and Enter (its text the entry, as Value gives it), OK, Cancel, Qty and the user key
+    ''' raise their own events.
     ''' </summary>
     Private Sub PressKey(ByVal objKey As Keypadkey)
         If Not BeepDisabled Then Sounds.KeyClick()
@@ -593,6 +594,7 @@ Public Class Keypad
                 If m_szEntry.Length > 0 Then m_szEntry = m_szEntry.Substring(0, m_szEntry.Length - 1)
                 ShowEntry()
             Case Keypadkey.enumButtonType.Enter, Keypadkey.enumButtonType.eBtnTypeENTER
+                objArgs.Text = Value
                 If m_szEntry.Length >= MinEntryLength AndAlso EnableRaisingEvents Then RaiseEvent OnButtonEnter(Me, objArgs)
             Case Keypadkey.enumButtonType.Ok
                 If EnableRaisingEvents Then RaiseEvent OnButtonOK(Me, objArgs)

@@ -74,4 +74,26 @@ Public Class SignOnTests
         Assert.Contains("Tea 1.80; Tea 1.80; Stored By Alice", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "400")
     End Sub
+
+    ''' <summary>Allocate Clerk Pin for the clerk on: 5678 keyed and the pad's Enter store it as the clerk's sign-on code, as OK does.</summary>
+    <Fact>
+    Public Sub APinKeyedAndEnteredOnThePadIsTheClerksSignOnCode()
+        Day.SignedOn(m_objTill)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAllocateClerkPin)}
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim objPin As frmAllocateClerkPin = m_objTill.Dialog(Of frmAllocateClerkPin)()
+            Day.Answer(m_objTill, "5", "6", "7", "8", "Enter")
+            Assert.True(m_objTill.Closed(objPin))
+            Dim objClerks As New cClerk
+            Assert.True(objClerks.Open("SELECT * FROM Clerks WHERE ClerkID=@p0", True, 1))
+            Assert.Equal(5678L, objClerks.LongValue("SignOnCode"))
+            objClerks.Close()
+            Assert.Equal(5678L, gblOptions.objCurrentClerk.SignOnCode)
+        Finally
+            Assert.True(New cRecordset().Open("UPDATE Clerks SET SignOnCode=1 WHERE ClerkID=1", False))
+            Call New cClerk().RemoveCacheRec(Nothing)
+            gblOptions.objCurrentClerk.SignOnCode = 1
+        End Try
+    End Sub
 End Class
