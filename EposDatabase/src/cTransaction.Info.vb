@@ -92,6 +92,7 @@ Partial Public Class cTransaction
                                   ByVal objSalesBroadcast As cSalesBroadcast, ByVal objCCTVDevice As cCCTVDevice, ByVal lSecurityClerkOverride As Long)
         Dim objItem As cTransItem = NewInfoLine(cTransItem.eLineTypes.PickupCard, cUsrTxt.Txt("Pickup Card") & " " & szCardNo, objCurrentClerk, objThisEcr)
         objItem.CardNoUsed = szCardNo
+        objItem.AltDescription = szCardNo
         AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
 
@@ -102,7 +103,7 @@ Partial Public Class cTransaction
         Dim objItem As cTransItem = NewInfoLine(cTransItem.eLineTypes.eTrackSpendLimit, cUsrTxt.Txt("Spend Limit"), objCurrentClerk, objThisEcr)
         objItem.TotalValue = dLimit
         objItem.ValueColoumHidden = False
-        objItem.MajorGroup = lPercentWarning
+        objItem.SalesGroup = lPercentWarning
         AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
 
@@ -234,7 +235,8 @@ Partial Public Class cTransaction
         With objItem
             .CardNoUsed = szMaskedCardNo
             .RoomDescription = szCardHolderName
-            .StringData1 = szStartDate
+            .StringData1 = New cCreditCardDetails With {.CardNumber = szMaskedCardNo, .CardHolderName = szCardHolderName, .StartDate = szStartDate, .CardExpiryDate = szExpiryDate,
+                                                        .IssueNo = iIssueNo, .Token = szToken, .AuthVal = dValue, .EftType = eEftSystem}.EncodedString
             .StringData2 = szExpiryDate
             .IntData1 = iIssueNo
             .CardNoHash = szToken
@@ -316,10 +318,13 @@ Partial Public Class cTransaction
         objItem.IntData1 = iDirectSale
         AddLine(objItem, objJournal, szCurrencySymbol, objRearForm, objRearDisplay, lSecurityClerkOverride)
     End Sub
-    ' A print group set on the sale's items as they are sold.
+    ' A print group set on the sale's items that have none yet, under its header line.
     Public Sub AddAutoSetPrintGroupEntry(ByVal objJournal As CustomControl.CustomJournal, ByVal objPrintGroup As cPrintGroupRec, ByVal objCurrentClerk As cClerkRec,
                                          ByVal objThisEcr As cECRRec, ByVal lSecurityClerkOverride As Long)
         CourseStatusRec = objPrintGroup
+        For Each objLine As cTransItem In ItemLines(False)
+            If objLine.PrinterGroup = 0 Then objLine.PrinterGroup = objPrintGroup.m_lPrintGroupNo
+        Next
         Dim objItem As cTransItem = NewInfoLine(cTransItem.eLineTypes.eKPKVTextMessage, objPrintGroup.Description, objCurrentClerk, objThisEcr)
         objItem.PrinterGroup = objPrintGroup.m_lPrintGroupNo
         objItem.HiddenOnReceipt = True

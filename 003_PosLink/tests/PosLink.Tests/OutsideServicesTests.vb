@@ -130,4 +130,134 @@ Public Class OutsideServicesTests
             objServer.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A ThankQ member (card 1234 keyed, then Add Member) on a sale of Coffee and Tea paid 4.30: the transaction the till's
+    ''' sender posts to ThankQ carries both items and the sale's total.
+    ''' </summary>
+    <Fact>
+    Public Sub AThankQMembersSaleIsPostedWithItsItemsAndTotal()
+        Day.SignedOn(m_objTill)
+        Dim arrPosted As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("thankq",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then arrPosted.Enqueue(c.Request.Url.AbsolutePath & " " & szBody)
+                If c.Request.Url.AbsolutePath.EndsWith("/members/1234") Then Return "{""membershipCardNumber"": ""1234"", ""firstName"": ""Ann"", ""lastName"": ""Lee"", ""serialNumber"": ""S1"", ""schemeId"": ""G1""}"
+                Return "{}"
+            End Function, szURL)
+        Dim objInterface As New cRecordset
+        Assert.True(objInterface.Open("SELECT * FROM Interfaces WHERE 0 = 1", False))
+        objInterface.AddNew()
+        objInterface.SetFields("InterfaceType", CInt(cInterfaces.eInterfaceType.eThankQ))
+        objInterface.SetFields("StringVal1", szURL)
+        objInterface.SetFields("StringVal4", "key82")
+        objInterface.SetFields("Combo1", 10)
+        Assert.True(objInterface.Update())
+        objInterface.Close()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAddMember)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1=@p0 WHERE FunctionNo=@p1", False, CInt(FunctionFlags.cAddMember.eMemberTypes.eThankQ), objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Keypad(m_objTill, "1234")
+            If Not m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+            Assert.Equal(1, gblOptions.objCurrentTransaction.GetLineItemsNotCorrected(cTransItem.eLineTypes.eThankQCustomer).Count)
+            Day.PayCash(m_objTill, String.Empty)
+
+            Dim szPosted As String = String.Empty
+            Dim dtUntil As Date = Date.Now.AddSeconds(60)
+            Do While szPosted.Length = 0 AndAlso Date.Now < dtUntil
+                Thread.Sleep(500)
+                For Each szCall As String In arrPosted
+                    If szCall.StartsWith("/thankq/transactions ") Then szPosted = szCall
+                Next
+            Loop
+            Assert.Contains("""membershipCardNumber"":""1234""", szPosted)
+            Assert.Matches("""name"":""Coffee""[\s\S]*""name"":""Tea""", szPosted)
+            Assert.Matches("""total"":4\.30?[,}]", szPosted)
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType=@p0", False, CInt(cInterfaces.eInterfaceType.eThankQ)))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Buzz Pager for pager 7 on a network transmitter (PlusPaging, system 3), a stand-in on the transmitter's port 3700 at a
+    ''' loopback address: the till logs on to the service the transmitter offers, pages pager 7, reads the transmitter's answer
+    ''' to that page and hangs up.
+    ''' </summary>
+    <Fact>
+    Public Sub BuzzPagerPagesItsPagerThroughTheTransmitter()
+        Day.SignedOn(m_objTill)
+        Dim objTransmitter As Net.Sockets.TcpListener = Nothing
+        Dim objRandom As New Random
+        Do
+            objTransmitter = New Net.Sockets.TcpListener(Net.IPAddress.Parse("127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255)), 3700)
+            Try
+                objTransmitter.Start()
+                Exit Do
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
+        ' The transmitter offers its service, takes a log-on to it, then answers a page by its id; it keeps what it hears,
+        ' and "closed" once the till hangs up.
+        Dim arrHeard As New List(Of String)
+        Dim objDone As New ManualResetEvent(False)
+        Dim objThread As New Thread(
+            Sub()
+                Try
+                    Using objClient As Net.Sockets.TcpClient = objTransmitter.AcceptTcpClient()
+                        Dim objReader As New StreamReader(objClient.GetStream(), Text.Encoding.ASCII)
+                        Dim objWriter As New StreamWriter(objClient.GetStream(), Text.Encoding.ASCII) With {.AutoFlush = True, .NewLine = vbLf}
+                        objWriter.WriteLine("<Welcome services=""paging"" />")
+                        arrHeard.Add(HeardLine(objReader))
+                        objWriter.WriteLine("<LoginReply ret=""0"" />")
+                        Dim szPage As String = HeardLine(objReader)
+                        arrHeard.Add(szPage)
+                        If szPage IsNot Nothing Then
+                            objWriter.WriteLine("<PageReply id=""" & Text.RegularExpressions.Regex.Match(szPage, "id=""(\d+)""").Groups(1).Value & """ ret=""0"" />")
+                            If HeardLine(objReader) Is Nothing Then arrHeard.Add("closed")
+                        End If
+                    End Using
+                Catch ex As Exception
+                End Try
+                objDone.Set()
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Dim szAddress As String = CType(objTransmitter.LocalEndpoint, Net.IPEndPoint).Address.ToString()
+        Assert.True(New cRecordset().Open("INSERT INTO PagerTypes (PagerTypeOffset, Description, DeviceType, CommsType, IPAddress, SystemID) VALUES (1, 'Transmitter', @p0, @p1, @p2, 3); " &
+                                          "INSERT INTO Pagers (PagerOffset, PagerID, PagerDeviceType, Description) VALUES (7, 7, 1, 'Pager 7')", False,
+                                          CInt(cPagerTypes.ePagerDeviceType.PlusPaging), CInt(cPagerTypes.ePagerCommsType.Network), szAddress))
+        Call New cPagers().RemoveCacheRec(Nothing)
+        Call New cPagerTypes().RemoveCacheRec(Nothing)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eBuzzPager)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1=7 WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey))
+            Assert.True(objDone.WaitOne(40000))
+            Assert.Matches("^<Login services=""paging"" />\|<PageRequest id=""\d+""><Pager Type=""Star"" SystemID=""3"" ID=""7""/></PageRequest>\|closed$", String.Join("|", arrHeard))
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM Pagers WHERE PagerOffset = 7; DELETE FROM PagerTypes WHERE PagerTypeOffset = 1"))
+            Call New cPagers().RemoveCacheRec(Nothing)
+            Call New cPagerTypes().RemoveCacheRec(Nothing)
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            objTransmitter.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>The next line the till sends the transmitter that holds something (its lines end in LF and CR); Nothing once it hangs up.</summary>
+    Private Shared Function HeardLine(ByVal objReader As StreamReader) As String
+        Dim szLine As String
+        Do
+            szLine = objReader.ReadLine()
+        Loop While szLine IsNot Nothing AndAlso szLine.Length = 0
+        Return szLine
+    End Function
 End Class

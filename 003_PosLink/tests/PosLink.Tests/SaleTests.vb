@@ -332,4 +332,93 @@ Public Class SaleTests
             Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ' Auto Set Printer Group (group 0: the next above the sale's highest) puts Coffee and Tea in Starters under its Starters
+    ' line; pressed again it finds no item without a group; Cake, sold after, goes in Mains.
+    <Fact>
+    Public Sub AutoSetPrinterGroupPutsTheItemsWithNoGroupInTheNextGroup()
+        Assert.True(New cRecordset().Execute("INSERT INTO PrintingGroups (PrintGroupNo, Description, PrintOrder) VALUES (1, 'Starters', 1), (2, 'Mains', 2)"))
+        Call New cPrintGroup().RemoveCacheRec(Nothing)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAutoSetPrinterGroup)}
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey))
+            Assert.Equal("Coffee 2.50; Tea 1.80; Starters 0.00 = 4.30", Day.Journal(m_objTill))
+            Assert.Equal("1 1", ItemPrintGroups())
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Assert.Equal("No Items With Print Group Not Set", Day.Answer(m_objTill, "OK"))
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey))
+            Assert.Equal("Coffee 2.50; Tea 1.80; Starters 0.00; Cake 3.20; Mains 0.00 = 7.50", Day.Journal(m_objTill))
+            Assert.Equal("1 1 2", ItemPrintGroups())
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM PrintingGroups"))
+            Call New cPrintGroup().RemoveCacheRec(Nothing)
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' The print groups of the sale's items, in their order.
+    Private Shared Function ItemPrintGroups() As String
+        Dim szGroups As String = String.Empty
+        For Each objLine As cTransItem In gblOptions.objCurrentTransaction.GetLineItems(cTransItem.eLineTypes.eItem)
+            szGroups &= " " & objLine.PrinterGroup
+        Next
+        Return szGroups.Trim()
+    End Function
+
+    ' Track Spend Limit keyed at 10.00, warning at 80 %: 7.50 goes by, Tea to 9.30 warns that the limit is near, and Cake,
+    ' which would pass it, is refused (Cancel).
+    <Fact>
+    Public Sub ASpendLimitWarnsAtItsPercentAndRefusesWhatPassesIt()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eTrackSpendLimit)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1=80 WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim objLimit As frmEntry = m_objTill.Dialog(Of frmEntry)()
+            Day.Answer(m_objTill, "1", "0", "0", "0", "Enter")
+            Assert.True(m_objTill.Closed(objLimit))
+            For Each szItem As String In {"Coffee", "Tea", "Cake"}
+                Assert.True(Day.Press(m_objTill, "MainKeyboard", szItem, 5000), szItem)
+            Next
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Tea", 3000))
+            Dim objWarning As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("Approaching Max Spend Limit Of 10.00", Day.Answer(m_objTill, "OK"))
+            Assert.True(m_objTill.Closed(objWarning))
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Cake", 3000))
+            Dim objRefusal As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("Selling This Item Will Exceed The Max Spend Limit Of 10.00", Day.Answer(m_objTill, "Cancel"))
+            Assert.True(m_objTill.Closed(objRefusal))
+            Assert.Equal("Spend Limit 10.00; Coffee 2.50; Tea 1.80; Cake 3.20; Tea 1.80 = 9.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' Extra Charge 'Service' at 1.25 a time, asking its quantity: 2 charges 2.50.
+    <Fact>
+    Public Sub AnExtraChargeAskedItsQuantityChargesThatManyTimesItsValue()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eExtraCharge)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET Description='Service', DoubleValue1=1.25, DropDownValue1=@p0 WHERE FunctionNo=@p1", False,
+                                          CInt(FunctionFlags.cExtraCharge.ePromptType.PromptQty), objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim objQuantity As frmEntry = m_objTill.Dialog(Of frmEntry)()
+            Day.Answer(m_objTill, "2", "Enter")
+            Assert.True(m_objTill.Closed(objQuantity))
+            Assert.Equal("Coffee 2.50; Service 2.50 = 5.00", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
 End Class
