@@ -1109,8 +1109,8 @@ Public Class cTransItem
         eEagleEyeStampCustomer
         eEFTPayment
         eEmployee
-        eEmployeeCard
-        eEmployeeID
+        eEmployeeCard = eEmployee
+        eEmployeeID = 74
         eEmployeePoints
         eEmployeeRedemption
         eEmployeeRewardAdjustment
@@ -1159,8 +1159,8 @@ Public Class cTransItem
         eMediaReward
         eMediaRound
         eMobileNumber
-        Employee
-        eNamedGuest
+        Employee = eEmployee
+        eNamedGuest = 1124
         eNewspaperReturn
         enumClearRoomData
         enumHolepunch

@@ -268,6 +268,47 @@ Public Class PaymentTests
         Assert.Equal({arrBefore(0) - 1.8D, arrBefore(1) - 4.5D}, {SalesTotal(cReportTotals.eNumReports.Plu, 102), SalesTotal(cReportTotals.eNumReports.Cash, 1)})
     End Sub
 
+    ''' <summary>
+    ''' An employee on the sale as the employee look-up adds them (10.00 to spend): Deduct Employee Balance, 1.00 keyed, posts the
+    ''' employee transaction to the loyalty service and pays 1.00 on its media; Show Employee Rewards finds the employee, who has none.
+    ''' </summary>
+    <Fact>
+    Public Sub DeductEmployeeBalancePostsTheEmployeesTransactionAndPaysOnItsMedia()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = SoapService("http://poslinkloyaltywebservice.example/", arrCalls, szURL,
+            "AddEmployeeTransaction", "<m_bError>false</m_bError><m_szGUID>G42</m_szGUID>")
+        Dim arrOld() As Object = WebServices(szURL)
+        ' Media 25, a plain tender (eNumMediaTypes.Cheque), is the function's media (DropDownValue1).
+        AddRow("Medias", "MediaNo", 25, "Description", "Staff", "MediaType", CInt(cMediaRec.eNumMediaTypes.Cheque), "OpensDrawerNo", 0)
+        Dim lDeduct As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eDeductEmployeeBalance)
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = 25 WHERE FunctionNo = @p0", False, lDeduct))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
+            m_objTill.OnUi(Sub() objTrans.AddEmployee(objJournal, String.Empty, "E100", "Ann Lee", gblOptions.cThisECR, gblOptions.objCurrentClerk, Nothing, Nothing, False, False, Nothing,
+                                                      Nothing, False, 3, False, False, 0, False, "E100", 10, 0, 0, 0, String.Empty, False, False, Date.MinValue, Date.MinValue, True,
+                                                      Nothing, Nothing, Nothing, "Points", "Cash"))
+            Day.Keypad(m_objTill, "100")
+            If Not m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lDeduct}, 5000) Then
+                Assert.Fail(Day.Answer(m_objTill, "OK"))
+            End If
+            Assert.Matches("^Coffee 2\.50; Ann Lee 0\.00; SUBTOTAL 2\.50; Staff 1\.00 = 1\.50$", Day.Journal(m_objTill))
+            Assert.Matches("(?m)^AddEmployeeTransaction .*<szEmployeeID>E100</szEmployeeID>.*<iSchemeNo>3</iSchemeNo>.*<dTransValue>1</dTransValue>", String.Join(vbLf, arrCalls))
+
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey,
+                                                                                                          .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eShowEmployeeRewards)}, 3000))
+            Assert.Equal("No Employee Rewards", Day.Answer(m_objTill, "OK"))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            WebServices(arrOld)
+            objServer.Stop()
+            DeleteRows("Medias", "MediaNo = 25")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AMediaKeyRunsTheTenderChecks()
         ' Media 23 refuses over-tendering and takes 3.00 at most; media 24 asks prompt group 1, 'Card signed?', whose Stop cancels.
