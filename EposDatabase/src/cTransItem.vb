@@ -1061,8 +1061,8 @@ Public Class cTransItem
         DRSItem = 1021
         DRSPaidOut
         e5Loyalty
-        e5LoyaltyCustomer
-        e5LoyaltyGroupcard
+        e5LoyaltyCustomer = eCustomer
+        e5LoyaltyGroupcard = 1025
         e5LoyaltyRewardProposition
         eAdjustment = 3
         eAgeCheck = 1029

@@ -421,4 +421,40 @@ Public Class SaleTests
             Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ' Verify Customer with two 5 Loyalty customers on the sale lists them; the one chosen is asked about and keeps the answer.
+    <Fact>
+    Public Sub VerifyCustomerAsksWhetherTheChosenLoyaltyCustomerIsAStudent()
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
+        Dim arrCustomers(1) As cTransItem
+        m_objTill.OnUi(Sub()
+                           For iCustomer As Integer = 0 To 1
+                               arrCustomers(iCustomer) = objTrans.Add5LoyaltyCustomer(objJournal, String.Empty, "C" & iCustomer, If(iCustomer = 0, "Pat", "Sam"), gblOptions.cThisECR, gblOptions.objCurrentClerk,
+                                   Nothing, Nothing, Nothing, Nothing, 0, String.Empty, "U" & iCustomer, cTransItem.eVerifyResult.eVerifyNotCarriedOut, cTransItem.eVerifyMethod.e5Loyalty, String.Empty, False)
+                           Next
+                       End Sub)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey,
+                                                                                                          .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eVerifyCustomer)}, 3000))
+            Dim objList As frmListSelection = m_objTill.Dialog(Of frmListSelection)()
+            Assert.NotNull(objList)
+            Dim objRows As RoundedListview = CType(objList.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub()
+                               objRows.SelectItemFromItem(objRows.GetItems().Cast(Of RoundedListview.RoundedListViewItem).First(Function(i) i.ItemData Is arrCustomers(1)))
+                               GetType(RoundedListview).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objRows, {New KeyEventArgs(Keys.Enter)})
+                           End Sub)
+            Dim objAsk As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("Is The Customer A Student", Day.Answer(m_objTill, "Yes"))
+            Assert.True(m_objTill.Closed(objAsk))
+            Assert.Equal(cTransItem.eVerifyResult.eIsStudent, arrCustomers(1).VerifyResult)
+            Assert.Equal(cTransItem.eVerifyResult.eVerifyNotCarriedOut, arrCustomers(0).VerifyResult)
+        Finally
+            m_objTill.OnUi(Sub()
+                               For Each objCustomer As cTransItem In arrCustomers
+                                   objTrans.RemoveItem(objJournal, objCustomer, False, Nothing)
+                               Next
+                           End Sub)
+        End Try
+    End Sub
 End Class
