@@ -309,9 +309,9 @@ Public Class cInterfaces
             eNone
             alchemy
             DESIGNMYNIGHT
-            dmn
-            eDesignMyNight
-            eDMNRes
+            dmn = DESIGNMYNIGHT
+            eDesignMyNight = DESIGNMYNIGHT
+            eDMNRes = 5
             eEpos
             eInternal
             eMatrixReservations

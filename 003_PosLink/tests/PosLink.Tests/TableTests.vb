@@ -302,6 +302,48 @@ Public Class TableTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ''' <summary>
+    ''' Booking Info with DesignMyNight set up (its settings saved and the interface started again, as the settings screen
+    ''' does) on table 16 holding booking 9001: DesignMyNight is asked for that booking and its details are shown.
+    ''' </summary>
+    <Fact>
+    Public Sub BookingInfoAsksDesignMyNightForTheSalesBooking()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("dmn",
+            Function(c, szBody)
+                arrCalls.Enqueue(c.Request.Url.PathAndQuery)
+                c.Response.ContentType = "application/json"
+                If c.Request.Url.AbsolutePath.EndsWith("/v4/bookings") Then
+                    Return "{""payload"":{""bookings"":[{""_id"":""B1"",""booking_id"":9001,""first_name"":""Ann"",""last_name"":""Lee"",""num_people"":4}]}}"
+                End If
+                Return "{""payload"":{""venue"":{""_id"":""V1"",""name"":""Cafe""}}}"
+            End Function, szURL)
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, StringVal1, StringVal2, StringVal3, StringVal4, Combo1, Combo3) VALUES (@p0, @p1, 'V1', 'app', 'secret', @p2, 5)", False,
+                                          CInt(cInterfaces.eInterfaceType.eTableReservation), szURL, CInt(cInterfaces.cTableResInterface.enumReservationInterface.eDesignMyNight)))
+        Try
+            m_objTill.OnUi(Sub() m_objTill.Engine.InitResInterface())
+            Day.Keypad(m_objTill, "16")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            gblOptions.objCurrentTransaction.ResCheckID = "B1"
+            gblOptions.objCurrentTransaction.ResBookingRef = "9001"
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey,
+                                                                                                          .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eResBookingInfo)}, 5000))
+            Dim objInfo As frmResBookingInfo = m_objTill.Dialog(Of frmResBookingInfo)()
+            Assert.NotNull(objInfo)
+            Assert.Equal("9001", objInfo.Controls.Find("txtBookingRef", True)(0).Text)
+            m_objTill.OnUi(Sub() objInfo.CloseForm(DialogResult.OK))
+            Assert.True(m_objTill.Closed(objInfo))
+            Assert.Contains(arrCalls, Function(szCall) szCall.Contains("/v4/bookings?booking_id=9001"))
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType = @p0", False, CInt(cInterfaces.eInterfaceType.eTableReservation)))
+            m_objTill.OnUi(Sub() m_objTill.Engine.InitResInterface())
+            objServer.Stop()
+        End Try
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
