@@ -582,8 +582,8 @@ Public Class cTransaction
         Check
         Clerk = 35
         ClerkTrack = 35
-        Cover = 16
-        Covers
+        Cover = ekTab
+        Covers = 17
         CT_CLERK = 35
         CT_TAB = 36
         CT_TABLE = 37

@@ -303,6 +303,36 @@ Public Class TableTests
     End Sub
 
     ''' <summary>
+    ''' Preset Track Pickup with track preset 1 as the preset screen saves it, a tab (the screen offers Table and Tab), number 4:
+    ''' the key opens tab 4, which is stored, opened again by the key with its coffee, and paid.
+    ''' </summary>
+    <Fact>
+    Public Sub ATabPresetOpensItsTabWhichIsStoredRecalledAndPaid()
+        Assert.True(New cRecordset().Open("INSERT INTO PresetItemsDetail (PresetType, LineNum, ItemText, ItemValue1, ItemValue2) VALUES (@p0, 1, 'Tab 4', @p1, '4')", False,
+                                          CInt(cPresetItemsHead.eNumType.TrackPreset), CStr(CInt(cTransaction.eTrackType.Tab))))
+        Call New cPresetItemsDetail().RemoveCacheRec(Nothing)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePresetTrackPickup)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = 1 WHERE FunctionNo = @p0", False, objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey)
+            Assert.Equal(cTransaction.eTrackType.ekTab, gblOptions.objCurrentTransaction.TrackType)
+            Assert.Equal(4L, gblOptions.objCurrentTransaction.Offset)
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Store")
+            Assert.EndsWith(" = 0.00", Day.Journal(m_objTill))
+
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey)
+            Assert.StartsWith("Coffee 2.50; Stored By Alice", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+            Assert.NotEqual(cTransaction.eTrackType.ekTab, gblOptions.objCurrentTransaction.TrackType)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM PresetItemsDetail WHERE PresetType = " & CInt(cPresetItemsHead.eNumType.TrackPreset)))
+            Call New cPresetItemsDetail().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Booking Info with DesignMyNight set up (its settings saved and the interface started again, as the settings screen
     ''' does) on table 16 holding booking 9001: DesignMyNight is asked for that booking and its details are shown.
     ''' </summary>
