@@ -646,8 +646,8 @@ Public Class cTransaction
         eTTRunningTotal = 77
         eWaiterTrack = ekTable
         eWebTrack = 79
-        InternalCleckTrack
-        Locator
+        InternalCleckTrack = ekSale
+        Locator = 81
         NormalSale = ekSale
         not_set = eNone
         NotUsed = 84

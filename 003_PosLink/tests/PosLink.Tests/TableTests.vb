@@ -332,6 +332,17 @@ Public Class TableTests
         End Try
     End Sub
 
+    ''' <summary>Allocate Track Pickup Card on a clerk's sale (Tea) is refused as its code says, and the sale stays as it was.</summary>
+    <Fact>
+    Public Sub ATrackPickupCardIsRefusedOnAClerkSale()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAllocateTrackPickupCard)}
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 3000))
+        Assert.Equal("Cannot Allocate To Clerk Tracks", Day.Answer(m_objTill, "OK"))
+        Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ''' <summary>
     ''' Booking Info with DesignMyNight set up (its settings saved and the interface started again, as the settings screen
     ''' does) on table 16 holding booking 9001: DesignMyNight is asked for that booking and its details are shown.
