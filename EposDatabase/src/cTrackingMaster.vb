@@ -46,11 +46,11 @@ Public Class cTrackingMaster
         Return Query(szSql & " ORDER BY TimeCreated", Not bReadWrite, CInt(eType), lOffset, bTraining, lBillNo, lLocation, lLockedToClerk, iSuspended, lPickupClerk)
     End Function
 
-    ' The tracks of a kind and number that a clerk may pick up: held for no clerk or for lClerk (any, lClerk 0); suspended sales when asked.
+    ' The tracks of a kind and number that a clerk may pick up: held for no clerk or for lClerk (any, lClerk 0); suspended sales when asked, else those not suspended.
     Public Function FindTrackWithClerkPickup(ByVal bReadWrite As Boolean, ByVal lLocation As Long, ByVal eType As cTransaction.eTrackType, ByVal lOffset As Long,
                                              ByVal lBillNo As Long, ByVal bRemoveTracksOnMasterIfNotOnLocal As Boolean, ByVal bSaleSuspended As Boolean,
                                              ByVal bTraining As Boolean, ByVal bInLocationOnly As Boolean, ByVal bAllowMixing As Boolean, ByVal lClerk As Long) As cFindTrackResult
-        Return Result(FindTracks(bReadWrite, lLocation, eType, lOffset, lBillNo, If(bSaleSuspended, 1, -1), bTraining, bInLocationOnly, bAllowMixing, -1, lClerk))
+        Return Result(FindTracks(bReadWrite, lLocation, eType, lOffset, lBillNo, If(bSaleSuspended, 1, 0), bTraining, bInLocationOnly, bAllowMixing, -1, lClerk))
     End Function
 
     ' Every track (this till's only, or training ones, when asked), backups too when asked.

@@ -593,8 +593,8 @@ Public Class cTransaction
         eBooked
         eCachedBill
         eCashier
-        eCashSale
-        eCheckInGuest
+        eCashSale = ekSale
+        eCheckInGuest = 28
         eCheckTrack
         eClerk = 35
         eClerkTrack = 35

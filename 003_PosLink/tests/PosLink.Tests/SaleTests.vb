@@ -422,6 +422,22 @@ Public Class SaleTests
         End Try
     End Sub
 
+    ' Suspend Sale parks Coffee and Tea and leaves an empty sale, and with nothing on it says so; Resume Sale brings the sale back.
+    <Fact>
+    Public Sub ASuspendedSaleLeavesAnEmptySaleAndIsResumed()
+        Dim objSuspend As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eSuspendSale)}
+        Dim objResume As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eResumeSale)}
+        Day.Press(m_objTill, "MainKeyboard", "Coffee")
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objSuspend)
+        Assert.Equal(" = 0.00", Day.Journal(m_objTill))
+        Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objSuspend, 3000))
+        Assert.Equal("No Sale To Suspend", Day.Answer(m_objTill, "OK"))
+        If Not m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objResume, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+        Assert.StartsWith("Coffee 2.50; Tea 1.80", Day.Journal(m_objTill))
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ' Verify Customer with two 5 Loyalty customers on the sale lists them; the one chosen is asked about and keeps the answer.
     <Fact>
     Public Sub VerifyCustomerAsksWhetherTheChosenLoyaltyCustomerIsAStudent()
