@@ -237,7 +237,7 @@ Partial Public Class cPrinting
                                                                         szRoomName, _
                                                                         szFeedBackID)
                                     eSection = eNumPrintSection.eFooter
-                                Case EposDatabase.cPrinterTextHead.eNumTextType.eFooter
+                                Case EposDatabase.cPrinterTextHead.eNumTextType.eFooter, EposDatabase.cPrinterTextHead.eNumTextType.TransCode
                                     szPrint = CustomControl.cStringVarReplacer.ReplaceString(CustomControl.cStringVarReplacer.eStringReplaceType.eStrReplace_Footer, objDetail.m_szText, _
                                                                         dRoundedSaleTotal, _
                                                                         _lClerkID, _

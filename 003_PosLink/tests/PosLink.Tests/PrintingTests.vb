@@ -160,6 +160,35 @@ Public Class PrintingTests
         End Try
     End Sub
 
+    ' The transaction code text (TextType TransCode) as its screen saves it: a line with the code and a QR code of it. Store
+    ' Transaction Code on a sale with a 5 Loyalty customer (as the customer's look-up adds one) whose order is A123 prints both with A123.
+    <Fact>
+    Public Sub StoreTransactionCodePrintsTheCustomersOrderInItsTextAndQRCode()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Assert.True(New cRecordset().Open("INSERT INTO PrinterTextHead (TextType) VALUES (@p0); INSERT INTO PrinterTextDetail (TextType, LineNum, LineText, Justification, Bold, DBLHeight, DBLWidth) " &
+                                          "VALUES (@p0, 1, 'CODE {ROOMNO}', 0, 0, 0, 0), (@p0, 2, '{QRCODE={ROOMNAME}}', 0, 0, 0, 0)", False, CInt(cPrinterTextHead.eNumTextType.TransCode)))
+        Call New cPrinterTextDetail().RemoveCacheRec(Nothing)
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
+        Dim objCustomer As cTransItem = Nothing
+        m_objTill.OnUi(Sub() objCustomer = objTrans.Add5LoyaltyCustomer(objJournal, String.Empty, "C1", "Pat", gblOptions.cThisECR, gblOptions.objCurrentClerk, Nothing, Nothing, Nothing, Nothing, 0,
+                                                                         "A123", "U1", cTransItem.eVerifyResult.eVerifyNotCarriedOut, cTransItem.eVerifyMethod.e5Loyalty, String.Empty, False))
+        Try
+            If Not m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey,
+                                                                                                    .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eStoreTransactionCode)}, 5000) Then
+                Assert.Fail(Day.Answer(m_objTill, "OK"))
+            End If
+            Dim szTicket As String = objPrinter.Received("A123")
+            Assert.Contains("CODE A123", szTicket)
+            ' The QR code's data as the printer stores it (GS ( k, its length, 1 P 0, the data).
+            Assert.Matches("\x1D\(k[\s\S]{2}1P0A123\x1D", szTicket)
+        Finally
+            m_objTill.OnUi(Sub() objTrans.RemoveItem(objJournal, objCustomer, False, Nothing))
+            Assert.True(New cRecordset().Open("DELETE FROM PrinterTextHead WHERE TextType = @p0; DELETE FROM PrinterTextDetail WHERE TextType = @p0", False, CInt(cPrinterTextHead.eNumTextType.TransCode)))
+            Call New cPrinterTextDetail().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>The tax rates, PLUs, functions and receipt designs read again.</summary>
     Private Shared Sub Caches()
         For Each objTable As cRecordset In {New cTaxRates, New cPlu, New cFunctions, New cReceiptDesignHead, New cReceiptDesignDet}
