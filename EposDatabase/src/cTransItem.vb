@@ -1061,8 +1061,8 @@ Public Class cTransItem
         DRSItem = 1021
         DRSPaidOut
         e5Loyalty
-        e5LoyaltyCustomer
-        e5LoyaltyGroupcard
+        e5LoyaltyCustomer = eCustomer
+        e5LoyaltyGroupcard = 1025
         e5LoyaltyRewardProposition
         eAdjustment = 3
         eAgeCheck = 1029
@@ -1109,8 +1109,8 @@ Public Class cTransItem
         eEagleEyeStampCustomer
         eEFTPayment
         eEmployee
-        eEmployeeCard
-        eEmployeeID
+        eEmployeeCard = eEmployee
+        eEmployeeID = 74
         eEmployeePoints
         eEmployeeRedemption
         eEmployeeRewardAdjustment
@@ -1159,8 +1159,8 @@ Public Class cTransItem
         eMediaReward
         eMediaRound
         eMobileNumber
-        Employee
-        eNamedGuest
+        Employee = eEmployee
+        eNamedGuest = 1124
         eNewspaperReturn
         enumClearRoomData
         enumHolepunch

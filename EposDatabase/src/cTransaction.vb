@@ -582,8 +582,8 @@ Public Class cTransaction
         Check
         Clerk = 35
         ClerkTrack = 35
-        Cover = 16
-        Covers
+        Cover = ekTab
+        Covers = 17
         CT_CLERK = 35
         CT_TAB = 36
         CT_TABLE = 37
@@ -593,8 +593,8 @@ Public Class cTransaction
         eBooked
         eCachedBill
         eCashier
-        eCashSale
-        eCheckInGuest
+        eCashSale = ekSale
+        eCheckInGuest = 28
         eCheckTrack
         eClerk = 35
         eClerkTrack = 35
@@ -646,8 +646,8 @@ Public Class cTransaction
         eTTRunningTotal = 77
         eWaiterTrack = ekTable
         eWebTrack = 79
-        InternalCleckTrack
-        Locator
+        InternalCleckTrack = ekSale
+        Locator = 81
         NormalSale = ekSale
         not_set = eNone
         NotUsed = 84
