@@ -309,7 +309,7 @@ Public Class cTCP
                 If m_bConnected Then
                     If IsConnected Then
                         If lAvail > 0 Then
-                            cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Has ", lAvail, " Bytes To Read On Port: ", m_iPort))
+                            cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Has ", CStr(lAvail), " Bytes To Read On Port: ", CStr(m_iPort)))
                             ' Packet window: 30 seconds, restarted after every successful read. If
                             ' no end is seen and the window runs out, whatever was gathered is
                             ' still raised below as a packet.
@@ -332,21 +332,21 @@ Public Class cTCP
                                 End While
 
                                 If lAvail > 0 Then
-                                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Is Reading ", lAvail, " Bytes To Read On Port: ", m_iPort))
+                                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Is Reading ", CStr(lAvail), " Bytes To Read On Port: ", CStr(m_iPort)))
                                     arrDataBuff.Initialize()
                                     ' Read returns -1 on a socket exception and 0 when the peer
                                     ' has closed. Neither counts as data.
                                     lDatabytes = Read(arrDataBuff, 0, arrDataBuff.Length)
                                     If lDatabytes > 0 Then
-                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Has Read ", lDatabytes, " Bytes To Read On Port: ", m_iPort))
+                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Has Read ", CStr(lDatabytes), " Bytes To Read On Port: ", CStr(m_iPort)))
                                         dtBuffEndTime = Now.AddSeconds(iBuffWaitSecs)
                                         ' The text is rebuilt from all bytes gathered so far, so
                                         ' end checks always see the whole packet, not just the
                                         ' latest chunk.
                                         AddToArray(arrDataBuff, arrStringData, lDatabytes)
                                         szCurrString = System.Text.Encoding.Default.GetString(arrStringData, 0, arrStringData.Length)
-                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", cUtilities.StringToHex(szCurrString), " On Port: ", m_iPort))
-                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", szCurrString, " On Port: ", m_iPort))
+                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", cUtilities.StringToHex(szCurrString), " On Port: ", CStr(m_iPort)))
+                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", szCurrString, " On Port: ", CStr(m_iPort)))
                                         bDetectedEol = False
                                         bBuffEnded = False
 
@@ -403,7 +403,7 @@ Public Class cTCP
                                                     If lCount >= 17 Then
                                                         bDetectedEol = True
                                                         bBuffEnded = True
-                                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Counted: ", lCount, " Commas On Port: ", m_iPort))
+                                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Counted: ", CStr(lCount), " Commas On Port: ", CStr(m_iPort)))
                                                     End If
                                                 End If
 
@@ -424,7 +424,7 @@ Public Class cTCP
                                     lAvail = Available
 
                                     If lAvail <> 0 Then
-                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Bytes Still Available ", lAvail, " On Port: ", m_iPort))
+                                        cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Bytes Still Available ", CStr(lAvail), " On Port: ", CStr(m_iPort)))
                                     End If
 
                                     ' PushOnNoData: a packet is whatever arrived up to the first
@@ -456,7 +456,7 @@ Public Class cTCP
                                     Exit While
                                 End If
                             End While
-                            cLog.Log(m_szAppPath, m_eLogType, String.Concat("GOT STRING REPLY FROM PORT: ", m_iPort, " DATA: ", szCurrString))
+                            cLog.Log(m_szAppPath, m_eLogType, String.Concat("GOT STRING REPLY FROM PORT: ", CStr(m_iPort), " DATA: ", szCurrString))
                             If m_iPort = 25000 Then
                                 Threading.Thread.Sleep(0)
                             End If
@@ -1904,18 +1904,18 @@ Public Class cTCP
             iGotBytes = Available
             If iGotBytes > 0 Then
 
-                cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Is Reading ", iGotBytes, " Bytes To Read On Port: ", m_iPort))
+                cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Is Reading ", CStr(iGotBytes), " Bytes To Read On Port: ", CStr(m_iPort)))
                 bOneChar.Initialize()
                 lDatabytes = Read(bOneChar, 0, bOneChar.Length)
 
                 If lDatabytes > 0 Then
 
-                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Has Read ", lDatabytes, " Bytes To Read On Port: ", m_iPort))
+                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Has Read ", CStr(lDatabytes), " Bytes To Read On Port: ", CStr(m_iPort)))
 
                     AddToArray(bOneChar, arrStringData, lDatabytes)
                     szData = System.Text.Encoding.Default.GetString(arrStringData, 0, arrStringData.Length)
-                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", cUtilities.StringToHex(szData), " On Port: ", m_iPort))
-                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", szData, " On Port: ", m_iPort))
+                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", cUtilities.StringToHex(szData), " On Port: ", CStr(m_iPort)))
+                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Current String Data Is: ", szData, " On Port: ", CStr(m_iPort)))
                     bDetectedEol = False
                     bBuffEnded = False
 
@@ -1954,7 +1954,7 @@ Public Class cTCP
                                 If lCount >= 17 Then
                                     bDetectedEol = True
                                     bBuffEnded = True
-                                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Counted: ", lCount, " Commas On Port: ", m_iPort))
+                                    cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Counted: ", CStr(lCount), " Commas On Port: ", CStr(m_iPort)))
                                 End If
                             End If
                         End If

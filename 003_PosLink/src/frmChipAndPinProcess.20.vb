@@ -761,7 +761,6 @@ Partial Public Class frmChipAndPinProcess
             m_objResult.EFTType = m_eEFTType
             m_objResult.ErrorText = e.Data
             SafeUpdateLabel(m_objOciusTRecord.TransactionError, cUsrTxt.Txt("#1 Transaction Complete #2", m_objOciusTRecord.CardType, FormatVal(m_objOciusTRecord.TotalValue)))
-            CloseThreads()
             CloseForm(DialogResult.OK)
         Else
             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError

@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -336,6 +336,32 @@ Public Class PaymentTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ' The day's card terminal made an Ocius one (eEFTSystem.eOcius) at 127.0.0.1: asked on its status link, the till logs on and
+    ' sends the sale; a decline is shown, and OK keeps the sale; an approval closes the terminal's screen with the card's payment
+    ' on the sale.
+    <Fact>
+    Public Sub AnOciusTerminalLogsOnAndPaysWhatItApproves()
+        Dim arrListeners() As Net.Sockets.TcpListener = OciusService("-90,0,4.30,0,0,,,,,,,,VISA,,,,,DECLINED", "0,0,4.30,0,0,476173******0010,1230,,,,,,VISA,,,123456,,APPROVED")
+        CardTerminal(cEFTDevices.eEFTSystem.eOcius)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Card", 3000))
+            Dim objTerminal As frmChipAndPinProcess = m_objTill.Dialog(Of frmChipAndPinProcess)()
+            Assert.StartsWith("DECLINED", Day.Answer(m_objTill, "OK"))
+            Assert.True(m_objTill.Closed(objTerminal))
+            Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30 = 4.30", Day.Journal(m_objTill))
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Card", 3000))
+            Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Card 4.30 = 0.00", JournalWhenPaid())
+        Finally
+            For Each objListener As Net.Sockets.TcpListener In arrListeners
+                objListener.Stop()
+            Next
+            CardTerminal(cEFTDevices.eEFTSystem.eeService)
+        End Try
+    End Sub
+
     ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
     Private Function Refusal(ByVal szKey As String) As String
         Dim objMessage As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
@@ -389,6 +415,7 @@ Public Class PaymentTests
         Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
         Call New cMediaPrompGroupsHead().RemoveCacheRec(Nothing)
         Call New cMagCardConfig().RemoveCacheRec(Nothing)
+        Call New cEFTDevices().RemoveCacheRec(Nothing)
     End Sub
 
     ''' <summary>
@@ -456,6 +483,81 @@ Public Class PaymentTests
                 End If
                 Return "{""status"": ""ok""}"
             End Function)
+    End Function
+
+    ''' <summary>The day's card terminal (device 1, at 127.0.0.1) on the card system eSystem, as its screen saves it, with no logon kept.</summary>
+    Private Shared Sub CardTerminal(ByVal eSystem As cEFTDevices.eEFTSystem)
+        Dim objDevices As New cEFTDevices
+        Assert.True(objDevices.Open("SELECT * FROM EFTDevices WHERE EFTNo=@p0", False, 1))
+        objDevices.Edit()
+        objDevices.SetFields("EFTSystem", CInt(eSystem))
+        objDevices.SetFields("LastLoggedInUser", String.Empty)
+        objDevices.SetFields("LastLoggedInPass", String.Empty)
+        Assert.True(objDevices.Update())
+        objDevices.Close()
+        RemoveCaches()
+    End Sub
+
+    ''' <summary>
+    ''' Ocius's integration service on 127.0.0.1 as the till's records read it (status port 25001, transaction port 25000): each
+    ''' status link is asked to log on; a logon is acknowledged, then answered logged on, and the status link told Ready; a T record
+    ''' is acknowledged, then answered with the next of arrResults. Its listeners, to stop.
+    ''' </summary>
+    Private Shared Function OciusService(ByVal ParamArray arrResults() As String) As Net.Sockets.TcpListener()
+        Dim objResults As New Concurrent.ConcurrentQueue(Of String)(arrResults)
+        Dim objStatusLink As Net.Sockets.NetworkStream = Nothing
+        Dim fnSend As Action(Of Net.Sockets.NetworkStream, String) = Sub(s, szText) s.Write(Text.Encoding.ASCII.GetBytes(szText), 0, szText.Length)
+        Dim objStatus As Net.Sockets.TcpListener = Serve(frmChipAndPinProcess.OCIUS_STATUS_PORT,
+            Sub(s)
+                objStatusLink = s
+                fnSend(s, "Login Required" & vbCrLf)
+            End Sub)
+        Dim objTransaction As Net.Sockets.TcpListener = Serve(frmChipAndPinProcess.OCIUS_TRANS_PORT,
+            Sub(s)
+                Dim objReader As New StreamReader(s, Text.Encoding.ASCII)
+                Dim szLine As String = objReader.ReadLine()
+                Do While szLine IsNot Nothing
+                    If szLine.StartsWith("L,") OrElse szLine.StartsWith("T,") Then
+                        fnSend(s, ChrW(6))
+                        Thread.Sleep(500)
+                    End If
+                    If szLine.StartsWith("L,") Then
+                        fnSend(s, "0,0,,,,,,,,,,,,,,,,Login Successful" & vbCrLf)
+                        fnSend(objStatusLink, "Ready" & vbCrLf)
+                    ElseIf szLine.StartsWith("T,") Then
+                        Dim szResult As String = String.Empty
+                        objResults.TryDequeue(szResult)
+                        fnSend(s, szResult & vbCrLf)
+                    End If
+                    szLine = objReader.ReadLine()
+                Loop
+            End Sub)
+        Return {objStatus, objTransaction}
+    End Function
+
+    ''' <summary>A listener on 127.0.0.1 port iPort; each link it takes is given to fnLink on a thread of its own.</summary>
+    Private Shared Function Serve(ByVal iPort As Integer, ByVal fnLink As Action(Of Net.Sockets.NetworkStream)) As Net.Sockets.TcpListener
+        Dim objListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, iPort)
+        objListener.Start()
+        Dim objThread As New Thread(
+            Sub()
+                Try
+                    Do
+                        Dim objClient As Net.Sockets.TcpClient = objListener.AcceptTcpClient()
+                        Dim objLink As New Thread(
+                            Sub()
+                                Try
+                                    fnLink(objClient.GetStream())
+                                Catch ex As IOException
+                                End Try
+                            End Sub) With {.IsBackground = True}
+                        objLink.Start()
+                    Loop
+                Catch ex As Net.Sockets.SocketException
+                End Try
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Return objListener
     End Function
 
     ''' <summary>Sets the date a receipt voucher runs to, as its design screen saves it.</summary>
