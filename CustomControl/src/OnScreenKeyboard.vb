@@ -1,6 +1,6 @@
 ''' <summary>
-''' A touch keyboard drawn as rows of keys: a top row of editing keys (escape, select all, the
-''' arrows when ArrowKeys is on, back space) and the two user keys, then the digits, the letters,
+''' A touch keyboard drawn as rows of keys: a top row of escape, select all, the arrows when
+''' ArrowKeys is on, the two user keys (columns 4 and 5) and back space, then the digits, the letters,
 ''' enter, caps lock and the space bar. A key pressed raises OnButton, types into FocusControl (a
 ''' text box is edited directly, any other control gets the key sent to it), then AfterOnButton;
 ''' enter on a single-line entry raises OnButtonEnter instead of typing. Key(row, col) gives a key
@@ -74,9 +74,9 @@ Public Class OnScreenKeyboard
                New sKeyDef With {.m_eKeyType = eKeyTypes.eSelectAll, .m_szKeyText = "Select All", .m_dKeyOffsetWidth = 1.2},
                New sKeyDef With {.m_eKeyType = eKeyTypes.eLeftArrow, .m_szKeyText = "<", .m_dKeyOffsetWidth = 1.2},
                New sKeyDef With {.m_eKeyType = eKeyTypes.eRightArrow, .m_szKeyText = ">", .m_dKeyOffsetWidth = 1.2},
-               New sKeyDef With {.m_eKeyType = eKeyTypes.ETBackSpace, .m_szKeyText = "Back Space", .m_dKeyOffsetWidth = 2.2},
                New sKeyDef With {.m_eKeyType = eKeyTypes.eUserDefined1, .m_dKeyOffsetWidth = 1.5},
-               New sKeyDef With {.m_eKeyType = eKeyTypes.eUserKey2, .m_dKeyOffsetWidth = 1.5})
+               New sKeyDef With {.m_eKeyType = eKeyTypes.eUserKey2, .m_dKeyOffsetWidth = 1.5},
+               New sKeyDef With {.m_eKeyType = eKeyTypes.ETBackSpace, .m_szKeyText = "Back Space", .m_dKeyOffsetWidth = 2.2})
         AddCharRow("1234567890", "!""£$%^&*()", 1)
         AddCharRow("qwertyuiop", "QWERTYUIOP", 1)
         AddCharRow("asdfghjkl", "ASDFGHJKL", 1)
@@ -105,20 +105,20 @@ Public Class OnScreenKeyboard
 
     Public Property UserKey1 As String
         Get
-            Return m_arrRows(0)(5).m_szKeyText
+            Return m_arrRows(0)(4).m_szKeyText
         End Get
         Set(ByVal szValue As String)
-            m_arrRows(0)(5).m_szKeyText = If(szValue, String.Empty)
+            m_arrRows(0)(4).m_szKeyText = If(szValue, String.Empty)
             Invalidate()
         End Set
     End Property
 
     Public Property UserKey2 As String
         Get
-            Return m_arrRows(0)(6).m_szKeyText
+            Return m_arrRows(0)(5).m_szKeyText
         End Get
         Set(ByVal szValue As String)
-            m_arrRows(0)(6).m_szKeyText = If(szValue, String.Empty)
+            m_arrRows(0)(5).m_szKeyText = If(szValue, String.Empty)
             Invalidate()
         End Set
     End Property

@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -359,6 +359,41 @@ Public Class PaymentTests
                 objListener.Stop()
             Next
             CardTerminal(cEFTDevices.eEFTSystem.eeService)
+        End Try
+    End Sub
+
+    ' A ledger sale (media 26, eNumMediaTypes.LedgerSaleMedia) on the stock system's database (an empty one here) opens the customer
+    ' search, whose keyboard shows its Add New key; touched, it opens the new customer's screen.
+    <Fact>
+    Public Sub ALedgerSalesCustomerSearchShowsAddNewOnItsKeyboard()
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim szStockDatabase As String = objOptions.StockLinkDataBasePath
+        objOptions.StockLinkDataBasePath = Path.Combine(m_objTill.AppPath, "Stock.db")
+        File.WriteAllBytes(objOptions.StockLinkDataBasePath, New Byte() {})
+        AddRow("Medias", "MediaNo", 26, "Description", "Ledger", "MediaType", CInt(cMediaRec.eNumMediaTypes.LedgerSaleMedia), "OpensDrawerNo", 0)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(PressMedia(26))
+            Dim objSearch As frmCustomerSearch = m_objTill.Dialog(Of frmCustomerSearch)()
+            Dim objKeys As OnScreenKeyboard = CType(objSearch.Controls.Find("InputKeyboard1", True)(0), OnScreenKeyboard)
+            Dim objKeyRects As List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle)) = Nothing
+            m_objTill.OnUi(Sub() objKeyRects = CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objKeys, Nothing),
+                                                     List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))))
+            Dim objAddNew As Rectangle = objKeyRects.FirstOrDefault(Function(k) k.Key.m_szKeyText = "Add New").Value
+            Assert.False(objAddNew.IsEmpty, "Add New is not shown")
+            Assert.False(m_objTill.OnUi(Sub() ProgrammingTests.Touch(objKeys, objAddNew), 3000))
+            Dim objCustomer As frmCustomerAddEdit = m_objTill.Dialog(Of frmCustomerAddEdit)()
+            Assert.NotNull(objCustomer)
+            m_objTill.OnUi(Sub() objCustomer.CloseForm(DialogResult.Cancel))
+            Assert.True(m_objTill.Closed(objCustomer))
+            m_objTill.OnUi(Sub() objSearch.CloseForm(DialogResult.Cancel))
+            Assert.True(m_objTill.Closed(objSearch))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            objOptions.StockLinkDataBasePath = szStockDatabase
+            cStockLinkRecordSet.CloseConnection()
+            DeleteRows("Medias", "MediaNo = 26")
         End Try
     End Sub
 
