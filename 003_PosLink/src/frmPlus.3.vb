@@ -773,6 +773,16 @@ Partial Public Class frmPlus
         comPrinterControlFlagsFrom.Items.Add(New ComboBoxExItem(cUsrTxt.Txt("Plu"), 0))
         comPrinterControlFlagsFrom.Items.Add(New ComboBoxExItem(cUsrTxt.Txt("Sales Group"), 1))
 
+        ' The note's image: none, or a picture of the note images' folder (the one List Images shows), by its file name.
+        comImage.Items.Clear()
+        comImage.Items.Add(New ComboBoxExItem("<NO IMAGE>", ""))
+        Dim arrNoteImages() As String = cUtilities.GetFilesEx(gblOptions.szImageFolders & "PluNotes", "*.*")
+        If arrNoteImages IsNot Nothing Then
+            For Each szNoteImage As String In arrNoteImages
+                comImage.Items.Add(New ComboBoxExItem(IO.Path.GetFileName(szNoteImage), IO.Path.GetFileName(szNoteImage)))
+            Next
+        End If
+
         m_rstPlu.InitFlagDescriptions("KPFlag", KPFlags)
         m_rstPlu.InitFlagDescriptions("KVFlag", KVFlags)
         m_rstPlu.InitFlagDescriptions("Flag1", Flags1)

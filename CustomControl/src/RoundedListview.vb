@@ -743,7 +743,7 @@ Public Class RoundedListview
         End Using
     End Sub
 
-    ''' <summary>Draws one row (a highlighted one in the highlight colours, over its row colour): each column's text, the toggle column's text or box, and a spin column's - and + keys.</summary>
+    ''' <summary>Draws one row (a highlighted one in the highlight colours, over its row colour): each column's text (or image), the toggle column's text or box, and a spin column's - and + keys.</summary>
     Private Sub DrawRow(ByVal g As Graphics, ByVal objItem As RoundedListViewItem, ByVal iTop As Integer, ByVal bHilight As Boolean,
                         ByVal objFore As Color, ByVal objFormat As StringFormat)
         If bHilight Then
@@ -756,6 +756,15 @@ Public Class RoundedListview
             Dim objCol As cColumn = objPair.Key
             Dim objRect As Rectangle = objPair.Value
             Dim objFont As Font = cFonts.SharedFont(ListFont.Name, ListFont.Size, If(objItem.RowBold(objCol.m_iLine), FontStyle.Bold, FontStyle.Regular))
+            If TypeOf objItem.Item(objCol.m_iCol, objCol.m_iLine) Is Image Then
+                ' An image cell (a photo, a note's picture) is drawn whole, centred, as large as its column and the row's height let it be.
+                Dim objImage As Image = CType(objItem.Item(objCol.m_iCol, objCol.m_iLine), Image)
+                Dim iPadding As Integer = Math.Max(0, ItemPadding)
+                Dim dScale As Double = Math.Min(objRect.Width / objImage.Width, (objRect.Height + iPadding) / objImage.Height)
+                Dim objSize As New Size(CInt(objImage.Width * dScale), CInt(objImage.Height * dScale))
+                g.DrawImage(objImage, New Rectangle(objRect.Left + (objRect.Width - objSize.Width) \ 2, objRect.Top - iPadding \ 2 + (objRect.Height + iPadding - objSize.Height) \ 2, objSize.Width, objSize.Height))
+                Continue For
+            End If
             Dim szText As String = CStr(If(objItem.Item(objCol.m_iCol, objCol.m_iLine), String.Empty))
             Using objText As New SolidBrush(If(bHilight, objFore, objItem.RowColour(objCol.m_iLine, objFore))), objPen As New Pen(objFore)
                 objFormat.Alignment = objCol.m_eAlign

@@ -4,7 +4,8 @@
 ''' screen does what it was set to; a media saved on its screen pays at once; a time restriction added on a media's screen
 ''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
-''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's.
+''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
+''' a PLU note's image is picked by its picture.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -125,6 +126,48 @@ Public Class ProgrammingTests
                            Touch(objKeys, CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", NONPUBLIC).Invoke(objKeys, Nothing), List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))).
                                  First(Function(k) k.Key.m_eKeyType = OnScreenKeyboard.eKeyTypes.eEnter).Value)
                        End Sub)
+    End Sub
+
+    ' A PLU note's image: cake.png, a plain blue picture, in the note images' folder. List Images on PLU 101's screen lists it with
+    ' its picture drawn in the list's first column, and the picture picked (OK) is the note's image.
+    <Fact>
+    Public Sub PluNoteImageIsPickedByItsPicture()
+        Dim szCake As String = Path.Combine(m_objTill.AppPath, "Images", "PluNotes", "cake.png")
+        Directory.CreateDirectory(Path.GetDirectoryName(szCake))
+        Using objCake As New Bitmap(40, 40)
+            Using g As Graphics = Graphics.FromImage(objCake)
+                g.Clear(Color.Blue)
+            End Using
+            objCake.Save(szCake, Imaging.ImageFormat.Png)
+        End Using
+        Dim objScreen As frmPlus = Nothing
+        m_objTill.OnUi(Sub()
+                           objScreen = New frmPlus
+                           objScreen.LoadRecord(101, String.Empty)
+                       End Sub)
+        Try
+            Assert.False(Click(objScreen, "FsButton1"))
+            Dim objImages As frmImageSelect = m_objTill.Dialog(Of frmImageSelect)()
+            Dim objList As RoundedListview = CType(objImages.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            ' The list as it paints: blue in the first row's picture cell.
+            Dim iBlue As Integer = 0
+            Using objShown As New Bitmap(objList.Width, objList.Height)
+                m_objTill.OnUi(Sub() objList.DrawToBitmap(objShown, New Rectangle(0, 0, objList.Width, objList.Height)))
+                For iY As Integer = 0 To objShown.Height - 1
+                    For iX As Integer = 0 To 99
+                        If objShown.GetPixel(iX, iY).ToArgb() = Color.Blue.ToArgb() Then iBlue += 1
+                    Next
+                Next
+            End Using
+            Assert.True(iBlue > 100, "the picture is not drawn")
+            m_objTill.OnUi(Sub() objList.SelectItemFromItem(CType(objList.GetItems()(0), RoundedListview.RoundedListViewItem)))
+            m_objTill.OnUi(Sub() CType(objImages.Controls.Find("btnOK", True)(0), Button).PerformClick())
+            Assert.True(m_objTill.Closed(objImages))
+            Assert.Equal("cake.png", CType(objScreen.Controls.Find("comImage", True)(0), ComboBoxEx).SelectedItemData)
+        Finally
+            m_objTill.OnUi(Sub() objScreen.Dispose())
+            File.Delete(szCake)
+        End Try
     End Sub
 
     <Fact>
