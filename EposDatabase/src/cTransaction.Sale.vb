@@ -532,9 +532,20 @@ Partial Public Class cTransaction
         End Get
     End Property
 
-    ' The payments, of the bill being worked on or of every bill.
+    ' The payments, of the bill being worked on or of every bill: its media lines, and its cash back as the payment out it
+    ' is (a copy of its line, on its cash back media, its value taken off).
     Public Function Medias(ByVal bAllBills As Boolean) As cCollection
-        Return ToCollection(If(bAllBills, AllLines, Lines).Where(Function(o) o.LineType = cTransItem.eLineTypes.eMedia), Function(o) o.Key)
+        Dim colRet As New cCollection
+        For Each objLine As cTransItem In If(bAllBills, AllLines, Lines)
+            If objLine.LineType = cTransItem.eLineTypes.eMedia Then
+                colRet.AddItem(objLine.Key, objLine)
+            ElseIf objLine.LineType = cTransItem.eLineTypes.Cashback Then
+                Dim objPaidOut As cTransItem = objLine.Clone()
+                objPaidOut.TotalValue = -objLine.TotalValue
+                colRet.AddItem(objLine.Key, objPaidOut)
+            End If
+        Next
+        Return colRet
     End Function
 #End Region
 

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Job 7, printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
 ''' does not answer is reported, and the sale is stored all the same; a receipt template designed on its screen prints the
-''' sale's items and taxes whole.
+''' sale's items and taxes whole; a sale's cash back is on its receipt.
 ''' </summary>
 <Collection("Till")>
 Public Class PrintingTests
@@ -156,6 +156,33 @@ Public Class PrintingTests
             Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
             Assert.True(New cRecordset().Execute("DELETE FROM TaxRates WHERE TaxNo = 2; UPDATE PLUS SET TaxCode = 1 WHERE PLUNo = 103; DELETE FROM Functions WHERE FunctionNo = 178; " &
                                                  "DELETE FROM ReceiptDesignHead WHERE TemplateNo = 1; DELETE FROM ReceiptDesignDet WHERE TemplateNo = 1"))
+            Caches()
+        End Try
+    End Sub
+
+    ' Coffee and Tea with 10.00 cash back (keyed, then the Cashback key), paid 14.30 in cash (the till asks for the cash back to be
+    ' given): the receipt shows the total, the cash back given and the cash taken.
+    <Fact>
+    Public Sub ReceiptShowsTheCashBackOfTheSale()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim objCashback As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FUNCTION_KEY, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eCashback)}
+        If Not m_objTill.Engine.RecieptOn Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Keypad(m_objTill, "1000")
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), objCashback)
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Day.Keypad(m_objTill, "1430")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Cash", 3000))
+            Assert.Equal("Issue Customer 10.00 CashBack", Day.Answer(m_objTill, "OK"))
+            Dim szReceipt As String = objPrinter.Received("CASHBACK")
+            For Each szLine As String In {"TOTAL\W+14\.30", "CASHBACK\W+10\.00", "Cash\W+14\.30"}
+                Assert.Matches(szLine, szReceipt)
+            Next
+        Finally
+            Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+            Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = " & objCashback.KeyOffset))
             Caches()
         End Try
     End Sub
