@@ -1,4 +1,4 @@
-''' <summary>Job 12, outside services: the till's web-orders poller against a head office on 127.0.0.1.</summary>
+''' <summary>Job 12, outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there.</summary>
 <Collection("Till")>
 Public Class OutsideServicesTests
     Private ReadOnly m_objTill As TillFixture
@@ -260,4 +260,75 @@ Public Class OutsideServicesTests
         Loop While szLine IsNot Nothing AndAlso szLine.Length = 0
         Return szLine
     End Function
+
+    ''' <summary>
+    ''' Get Updates on terminal 1, answered Yes, with the file import service listing two backdrop images: the one to delete
+    ''' (old.png, in the till's folder) is deleted, the one to update is fetched as the till's backdrop (scrnsave.png), and
+    ''' the background is read again (its in-use copy made); the service is told of both.
+    ''' </summary>
+    <Fact>
+    Public Sub GetUpdatesDeletesAndFetchesTheBackdropsTheServiceLists()
+        Day.SignedOn(m_objTill)
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim arrPicture() As Byte
+        Using objPicture As New Bitmap(2, 2), objStream As New MemoryStream
+            objPicture.Save(objStream, Imaging.ImageFormat.Png)
+            arrPicture = objStream.ToArray()
+        End Using
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("fileimport",
+            Function(c, szBody)
+                Dim szAction As String = Day.SoapAction(c.Request)
+                arrCalls.Enqueue(c.Request.Url.PathAndQuery & " " & szAction)
+                If szAction = "CheckForImageUpdates" Then
+                    Return Day.SoapResponse(szAction, "http://www.jalnodex.co.uk/FileImportService", "<m_arrFiles>" &
+                        "<ImageFileInfo><m_eImageType>Backdrop</m_eImageType><m_eUpdateType>Delete</m_eUpdateType><m_lFileSize>70</m_lFileSize><m_szCheckSum>a1</m_szCheckSum><m_szFileName>old.png</m_szFileName></ImageFileInfo>" &
+                        "<ImageFileInfo><m_eImageType>Backdrop</m_eImageType><m_eUpdateType>Update</m_eUpdateType><m_lFileSize>70</m_lFileSize><m_szCheckSum>b2</m_szCheckSum><m_szFileName>new.png</m_szFileName></ImageFileInfo>" &
+                        "</m_arrFiles><m_bError>false</m_bError>")
+                ElseIf szAction.Length > 0 Then
+                    Return Day.SoapResponse(szAction, "http://www.jalnodex.co.uk/FileImportService", "<m_bError>false</m_bError>")
+                End If
+                c.Response.ContentType = "application/json"
+                If c.Request.Url.AbsolutePath.Contains("/images/getupdatefile/") Then Return "{""IsError"": false, ""Data"": """ & Convert.ToBase64String(arrPicture) & """, ""Length"": " & arrPicture.Length & "}"
+                If c.Request.Url.AbsolutePath.EndsWith("/token") Then Return """token-85"""
+                If c.Request.Url.AbsolutePath.Contains("/images/updatecomplete/") Then Return "{""IsError"": false}"
+                c.Response.StatusCode = 404
+                Return String.Empty
+            End Function, szURL)
+
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.WebServiceUserName, objOptions.WebServicePassword, objOptions.FileImportServiceURL, objOptions.FileImportServiceTimeout}
+        Dim iEcrNo As Integer = gblOptions.cThisECR.EcrNo
+        Dim szOld As String = m_objTill.AppPath & "old.png"
+        File.WriteAllBytes(szOld, arrPicture)
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.WebServiceUserName = "updates" : objOptions.WebServicePassword = "pw"
+            objOptions.FileImportServiceURL = szURL
+            objOptions.FileImportServiceTimeout = 10
+            gblOptions.cThisECR.EcrNo = 1
+            Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eGetStockNetTillUpdates)}
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Assert.Equal("Check For Updates Now", Day.Answer(m_objTill, "Yes"))
+            Dim objUpdates As frmGetStockLinkUpdates = m_objTill.Dialog(Of frmGetStockLinkUpdates)()
+            Dim dtUntil As Date = Now.AddSeconds(60)
+            Do While Not File.Exists(m_objTill.AppPath & "InUse_scrnsave.png") AndAlso Now < dtUntil
+                Thread.Sleep(200)
+            Loop
+            Assert.False(File.Exists(szOld))
+            Assert.Equal(arrPicture, File.ReadAllBytes(m_objTill.AppPath & "scrnsave.png"))
+            Assert.Equal(arrPicture, File.ReadAllBytes(m_objTill.AppPath & "InUse_scrnsave.png"))
+            Assert.Contains(arrCalls, Function(s) s.Contains("/images/updatecomplete/C12/L1/1?file=old.png&imagetype=" & CInt(cEPOSFileImportRequests.ImageUpdateFileRec.PosImageType.Backdrop)))
+            Assert.Contains(arrCalls, Function(s) s.Contains("/images/updatecomplete/C12/L1/1?file=new.png&imagetype=" & CInt(cEPOSFileImportRequests.ImageUpdateFileRec.PosImageType.Backdrop)))
+            Day.Answer(m_objTill, "OK")
+            Assert.True(m_objTill.Closed(objUpdates))
+        Finally
+            gblOptions.cThisECR.EcrNo = iEcrNo
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.WebServiceUserName = CStr(arrWas(2)) : objOptions.WebServicePassword = CStr(arrWas(3))
+            objOptions.FileImportServiceURL = CStr(arrWas(4)) : objOptions.FileImportServiceTimeout = CInt(arrWas(5))
+            objServer.Close()
+            For Each szFile As String In {szOld, m_objTill.AppPath & "scrnsave.png", m_objTill.AppPath & "InUse_scrnsave.png"}
+                File.Delete(szFile)
+            Next
+        End Try
+    End Sub
 End Class

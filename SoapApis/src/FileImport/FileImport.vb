@@ -139,6 +139,15 @@ Namespace FileImport
 
     Public Enum eImageFileType
         None = 0
+        PrinterLogo
+        RearDisplay
+        ScreenSaver
+        TablePlan
+        Backdrop
+        Kiosk
+        KioskScreenSaver
+        KeyboardImage
+        PLUNotes
     End Enum
 
     Public Enum eImageUpdateType
