@@ -264,7 +264,7 @@ Partial Public Class cEposEngine
         End If
     End Sub
 
-    Private Sub ShowCondimentLists(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal bResetEditKey As Boolean, Optional ByVal bForceRefresh As Boolean = False, Optional ByVal bIsListAdvance As Boolean = False, Optional ByRef objCurrentClerk As cClerkRec = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing)
+    Private Sub ShowCondimentLists(ByRef objJournal As CustomJournal, ByRef objTrans As cTransaction, ByVal bResetEditKey As Boolean, Optional ByVal bForceRefresh As Boolean = False, Optional ByVal bIsListAdvance As Boolean = True, Optional ByRef objCurrentClerk As cClerkRec = Nothing, Optional ByVal objThisEcr As cECRRec = Nothing)
         ' Does nothing without a main PLU key. The keyboards change only on a list advance with a
         ' current condiment on the main item.
         If objTrans.ActiveCondiment.MainPluKey <> String.Empty Then

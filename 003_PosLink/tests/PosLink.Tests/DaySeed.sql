@@ -130,3 +130,15 @@ INSERT INTO Medias (MediaNo, Description, MediaType, OpensDrawerNo) VALUES (9, '
 INSERT INTO EFTDevices (EFTNo, Description, EFTSystem, CommsType, IPAddress, PortNo, EFTPrinting, EftMode, LogoffType) VALUES (1, 'eService', 14, 1, '127.0.0.1', 0, 3, 0, 0);
 INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
   VALUES (14, 1, 2, 10, 1, 1, 53, 9, 'Card', -12156236, -1, 'Arial', 10);
+-- The condiment function bar (eFunctionBarTypes.ePluCondiment 3): the condiment list keys Prev (eCondListPrev 54), Next
+-- (eCondListNext 52) and Cond OK (eCondListOK 53), numbered as their types; and a second condiment list, keyboard 21 (sweet,
+-- one sugar at most), which a test gives the latte.
+INSERT INTO Functions (FunctionNo, Description, FunctionType) VALUES (52, 'Next', 52), (53, 'Cond OK', 53), (54, 'Prev', 54);
+INSERT INTO FunctionBarDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize) VALUES
+  (3, 1, 1, 1, 1, 1, 27, 54, 'Prev', -12156236, -1, 'Arial', 10), (3, 1, 2, 1, 1, 1, 27, 52, 'Next', -12156236, -1, 'Arial', 10),
+  (3, 1, 1, 2, 1, 1, 27, 53, 'Cond OK', -12156236, -1, 'Arial', 10);
+INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (106, 'Sugar', 1, 1);
+INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (106, 0.10, 0.10, 1, 1);
+INSERT INTO KeyboardHead (KeyboardNo, KeyboardType, Description, ScreenMode, PriceLevel, MinItems, MaxItems) VALUES (21, 0, 'Sweet', 1, 0, 0, 1);
+INSERT INTO KeyboardDet (KeyboardNo, PageNo, KeyCol, KeyRow, KeysRight, KeysDown, KeyType, KeyOffset, KeyText, KeyColour, TextColour, FontFamily, FontSize)
+  VALUES (21, 1, 1, 1, 1, 1, 1, 106, 'Sugar', -12156236, -1, 'Arial', 10);

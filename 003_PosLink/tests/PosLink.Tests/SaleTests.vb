@@ -181,6 +181,29 @@ Public Class SaleTests
         Assert.Contains("Tea", KeyTexts(objKeyboard))
     End Sub
 
+    ' The latte given a second condiment list, Sweet: on its milk, the condiment bar's Next shows the sugar and Prev the milk
+    ' again, and each list takes its own item.
+    <Fact>
+    Public Sub NextAndPrevShowTheOtherCondimentListsKeys()
+        Dim objKeyboard As KeyboardControl = CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)
+        Assert.True(New cRecordset().Execute("UPDATE PLUS SET TriggerList02 = 21 WHERE PLUNo = 105"))
+        Call New cPlu().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "FunctionBar", "Next")
+            Assert.Equal("Sugar", KeyTexts(objKeyboard))
+            Day.Press(m_objTill, "FunctionBar", "Prev")
+            Assert.Equal("Oat Milk", KeyTexts(objKeyboard))
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Day.Press(m_objTill, "MainKeyboard", "Sugar")
+            Assert.Equal("Latte 2.80; Oat Milk 0.40; Sugar 0.10 = 3.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("UPDATE PLUS SET TriggerList02 = 0 WHERE PLUNo = 105"))
+            Call New cPlu().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     Private Function KeyTexts(ByVal objKeyboard As KeyboardControl) As String
         Dim szTexts As String = Nothing
         m_objTill.OnUi(Sub() szTexts = String.Join("; ", objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).Select(Function(k) k.KeyText)))
