@@ -1,6 +1,6 @@
 ''' <summary>
-''' A touch keyboard drawn as rows of keys: a top row of escape, select all, the arrows when
-''' ArrowKeys is on, the two user keys (columns 4 and 5) and back space, then the digits, the letters,
+''' A touch keyboard drawn as rows of keys: a top row of the arrows when ArrowKeys is on, the two
+''' user keys (columns 4 and 5) and back space, then the digits, the letters,
 ''' enter, caps lock and the space bar. A key pressed raises OnButton, types into FocusControl (a
 ''' text box is edited directly, any other control gets the key sent to it), then AfterOnButton;
 ''' enter on a single-line entry raises OnButtonEnter instead of typing. Key(row, col) gives a key
@@ -22,8 +22,11 @@ Public Class OnScreenKeyboard
         eSpace
         eLeftArrow
         eRightArrow
-        eUserDefined1
-        eUserKey2
+        ' The two user keys: the screens name the first eUserDefined1 or eESC, the second eSelectAll
+        ' (a screen's ESC and Select All are its user keys, so the top row's own escape and select
+        ' all places, columns 0 and 1, stay hidden).
+        eUserDefined1 = eESC
+        eUserKey2 = eSelectAll
     End Enum
 
     Public Class OnButtonEventArgs
@@ -43,7 +46,7 @@ Public Class OnScreenKeyboard
         ''' <summary>True for the keys the screen defines itself (the user keys), not letters or editing keys.</summary>
         Public ReadOnly Property IsUserKey As Boolean
             Get
-                Return m_eKeyType.ToString().StartsWith("eUser", StringComparison.OrdinalIgnoreCase)
+                Return m_eKeyType = eKeyTypes.eUserDefined1 OrElse m_eKeyType = eKeyTypes.eUserKey2
             End Get
         End Property
     End Class
@@ -70,8 +73,8 @@ Public Class OnScreenKeyboard
 
     Public Sub New()
         Me.DoubleBuffered = True
-        AddRow(New sKeyDef With {.m_eKeyType = eKeyTypes.eESC, .m_szKeyText = "Esc", .m_dKeyOffsetWidth = 1.2},
-               New sKeyDef With {.m_eKeyType = eKeyTypes.eSelectAll, .m_szKeyText = "Select All", .m_dKeyOffsetWidth = 1.2},
+        AddRow(New sKeyDef With {.m_eKeyType = eKeyTypes.eESC, .m_szKeyText = "Esc", .m_dKeyOffsetWidth = 0},
+               New sKeyDef With {.m_eKeyType = eKeyTypes.eSelectAll, .m_szKeyText = "Select All", .m_dKeyOffsetWidth = 0},
                New sKeyDef With {.m_eKeyType = eKeyTypes.eLeftArrow, .m_szKeyText = "<", .m_dKeyOffsetWidth = 1.2},
                New sKeyDef With {.m_eKeyType = eKeyTypes.eRightArrow, .m_szKeyText = ">", .m_dKeyOffsetWidth = 1.2},
                New sKeyDef With {.m_eKeyType = eKeyTypes.eUserDefined1, .m_dKeyOffsetWidth = 1.5},

@@ -15,11 +15,13 @@ Public Class cPluCountDownGroups
     ''' <summary>
     ''' Lists the countdowns of one kind (PLUs, countdown groups or adjustments), only those switched on with
     ''' bOnlyCountingDown: number, description and quantity; ItemData the number, ItemData2 the stock record.
+    ''' A row pressed is toggled, so several can be chosen.
     ''' </summary>
     Public Sub InitListViewForStockCountDown(ByVal objList As CustomControl.RoundedListview, ByVal eType As cPluStockRec.eNumCountDownType, ByVal bOnlyCountingDown As Boolean)
         Dim colNames As Dictionary(Of Long, String) = Descriptions(eType)
         objList.ClearItems()
         objList.ClearCols()
+        objList.MultiToggleMode = True
         objList.AddCol(1, 1, "0000000", StringAlignment.Near, cUsrTxt.Txt("No"))
         objList.AddCol(2, 1, "WWWWWWWWWWWWWWWWWWWW", StringAlignment.Near, cUsrTxt.Txt("Description"))
         objList.AddCol(3, 1, "000000.00", StringAlignment.Far, cUsrTxt.Txt("Qty"))

@@ -496,4 +496,89 @@ Public Class SaleTests
                            End Sub)
         End Try
     End Sub
+
+    ' Tea and Cake counted down to none: Reset Stock Countdown's PLU list, Cake's row pressed, then Enter and Yes, clears Cake's
+    ' countdown alone (Cake sells, Tea is still refused). The list's Select All chooses every row; its ESC goes back to the
+    ' menu, and the menu's ESC closes the screen.
+    <Fact>
+    Public Sub ResetStockCountdownClearsTheRowsChosen()
+        For Each lPlu As Long In {102L, 103L}
+            Assert.True(New cPluStock().UpdateDatabase(New cPluStockRec With {.m_lOffset = lPlu, .m_eType = cPluStockRec.eNumCountDownType.ePLu,
+                                                                             .m_bEnablePluCountdown = True, .m_bPhohibitSaleBelowZero = True, .PluCountDownQty = 1}))
+        Next
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Day.PayCash(m_objTill, String.Empty)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eResetStockCountDown)}
+        Dim objSelect As frmPLUCountDownSelect = Nothing
+        Try
+            objSelect = CountdownsOf(objKey, 103)
+            Dim objList As RoundedListview = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            TouchRow(objList, 103)
+            Assert.Equal({103L}, ToggledRows(objList))
+            TouchKey(objSelect, "Enter")
+            Assert.Equal("Reset The Selected PLU Countdowns", Day.Answer(m_objTill, "Yes"))
+            Assert.True(m_objTill.Closed(objSelect))
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Tea", 3000))
+            Assert.Equal("102 - Tea" & vbNewLine & "Disabled", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Cake 3.20 = 3.20", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+
+            objSelect = CountdownsOf(objKey, 102)
+            objList = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            TouchKey(objSelect, "Select All")
+            Assert.Contains(102L, ToggledRows(objList))
+            Assert.Equal(objList.ItemsCount, ToggledRows(objList).Length)
+            TouchKey(objSelect, "ESC")
+            Assert.Equal(frmPLUCountDownSelect.eSelectMode.eMain, objSelect.SelectMode)
+            TouchKey(objSelect, "ESC")
+            Assert.True(m_objTill.Closed(objSelect))
+        Finally
+            If objSelect IsNot Nothing AndAlso Not objSelect.IsDisposed Then m_objTill.OnUi(Sub() objSelect.Close())
+            For Each lPlu As Long In {102L, 103L}
+                Assert.True(New cPluStock().ClearStockLevels(lPlu, cPluStockRec.eNumCountDownType.ePLu))
+                m_objTill.OnUi(Sub() m_objTill.Engine.EnableDisableItemProc(cPluStockRec.eNumCountDownType.ePLu, lPlu, EnumPluSelectMode.EnableItem, False, "Test"))
+            Next
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>Reset Stock Countdown pressed and its PLU list chosen on its menu (its row chosen, then Enter), listing PLU lPlu.</summary>
+    Private Function CountdownsOf(ByVal objKey As KeyboardControl.cButton, ByVal lPlu As Long) As frmPLUCountDownSelect
+        Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+        Dim objSelect As frmPLUCountDownSelect = m_objTill.Dialog(Of frmPLUCountDownSelect)()
+        Dim objList As RoundedListview = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+        m_objTill.OnUi(Sub() objList.SelectItemFromItemData(frmPLUCountDownSelect.eSelectMode.ePlu))
+        TouchKey(objSelect, "Enter")
+        Assert.Equal(frmPLUCountDownSelect.eSelectMode.ePlu, objSelect.SelectMode)
+        Assert.True(objList.HasItemData(lPlu))
+        Return objSelect
+    End Function
+
+    ''' <summary>The list's row whose item data is lData touched, as a click on it does.</summary>
+    Private Sub TouchRow(ByVal objList As RoundedListview, ByVal lData As Long)
+        Const NONPUBLIC As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        m_objTill.OnUi(Sub()
+                           Dim iRow As Integer = objList.GetItems().Cast(Of RoundedListview.RoundedListViewItem).ToList().FindIndex(Function(i) CLng(i.ItemData) = lData)
+                           Dim objArea As Rectangle = CType(GetType(RoundedListview).GetProperty("RowsArea", NONPUBLIC).GetValue(objList), Rectangle)
+                           Dim iHeight As Integer = CInt(GetType(RoundedListview).GetProperty("RowHeight", NONPUBLIC).GetValue(objList))
+                           GetType(RoundedListview).GetMethod("OnMouseClick", NONPUBLIC).Invoke(objList, {New MouseEventArgs(MouseButtons.Left, 1, objArea.Left + 5, objArea.Top + iRow * iHeight + iHeight \ 2, 0)})
+                       End Sub)
+    End Sub
+
+    ''' <summary>The item data of the list's toggled rows.</summary>
+    Private Function ToggledRows(ByVal objList As RoundedListview) As Long()
+        Dim arrRows As Long() = Nothing
+        m_objTill.OnUi(Sub() arrRows = objList.GetSelectedToggledItems().Cast(Of RoundedListview.RoundedListViewItem).Select(Function(i) CLng(i.ItemData)).ToArray())
+        Return arrRows
+    End Function
+
+    ''' <summary>The last key showing szText on the screen's on-screen keyboard touched, as a press reaches it.</summary>
+    Private Sub TouchKey(ByVal objScreen As Form, ByVal szText As String)
+        Dim objKeys As OnScreenKeyboard = CType(objScreen.Controls.Find("InputKeyboard1", True)(0), OnScreenKeyboard)
+        m_objTill.OnUi(Sub() ProgrammingTests.Touch(objKeys, CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objKeys, Nothing),
+                                                                   List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))).Last(Function(k) k.Key.m_szKeyText = szText).Value), 3000)
+    End Sub
 End Class
