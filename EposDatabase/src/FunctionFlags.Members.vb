@@ -1530,6 +1530,11 @@ Namespace FunctionFlags
             MyBase.New(objRec)
         End Sub
 
+        ''' <summary>Whether the key turns kitchen printer iSlot (1 to 16) on: flag bit iSlot, 1 the lowest.</summary>
+        Public Overloads Function GetFlag(ByVal iSlot As Integer) As Boolean
+            Return MyBase.GetFlag(1L << (iSlot - 1))
+        End Function
+
     End Class
 
     Partial Public Class cSetTerminalKVEnabled
@@ -1540,6 +1545,11 @@ Namespace FunctionFlags
         Public Sub New(ByVal objRec As cFunctionsRec)
             MyBase.New(objRec)
         End Sub
+
+        ''' <summary>Whether the key turns kitchen video iSlot (1 to 16) on: flag bit iSlot, 1 the lowest.</summary>
+        Public Overloads Function GetFlag(ByVal iSlot As Integer) As Boolean
+            Return MyBase.GetFlag(1L << (iSlot - 1))
+        End Function
 
     End Class
 

@@ -217,6 +217,31 @@ Public Class PrintingTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Set Terminal KP Enabled set up for kitchen printer 1 (flag bit 1, eSetTerminalKPKVEnabled 221 numbered as its type) turns
+    ''' kitchen printer 1 alone on for the terminal, in its record and on its row.
+    ''' </summary>
+    <Fact>
+    Public Sub SetTerminalKPEnabledTurnsOnTheKitchenPrinterItNames()
+        ' The terminal's row is kept, to be given back. The key saves the row, which it finds again by its values: the seed's
+        ' business day (date text) is written as the program writes a date (yyyy-MM-dd HH:mm:ss), which the save matches.
+        Assert.True(New cRecordset().Execute("CREATE TABLE TerminalConfigBefore AS SELECT * FROM TerminalConfig; UPDATE TerminalConfig SET BusinessDay = datetime(BusinessDay)"))
+        Assert.True(New cRecordset().Execute("INSERT INTO Functions (FunctionNo, Description, FunctionType, Flag1) VALUES (221, 'KP 1 On', 221, 1)"))
+        Caches()
+        Try
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 221})
+            Assert.Equal(1L, gblOptions.cThisECR.KPFlags)
+            Dim objRow As New cTerminalConfig
+            Assert.True(objRow.Find(String.Empty, True))
+            Assert.Equal(1L, objRow.LongValue("EnabledPrinters"))
+            objRow.Close()
+        Finally
+            StartTests.PutTerminalConfigBack(m_objTill)
+            Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = 221"))
+            Caches()
+        End Try
+    End Sub
+
     ''' <summary>The tax rates, PLUs, functions and receipt designs read again.</summary>
     Private Shared Sub Caches()
         For Each objTable As cRecordset In {New cTaxRates, New cPlu, New cFunctions, New cReceiptDesignHead, New cReceiptDesignDet}

@@ -98,7 +98,7 @@ Public Class StartTests
             End Using
         Finally
             m_objTill.Engine.StopBillManager()
-            PutTerminalConfigBack()
+            PutTerminalConfigBack(m_objTill)
         End Try
     End Sub
 
@@ -132,16 +132,16 @@ Public Class StartTests
             Assert.Equal(Date.Today, gblOptions.cThisECR.BusinessDate.Date)
         Finally
             m_objTill.Engine.LoadComplete()
-            PutTerminalConfigBack()
+            PutTerminalConfigBack(m_objTill)
         End Try
     End Sub
 
     ''' <summary>The terminal's row put back from the copy a test made of it (TerminalConfigBefore), and the terminal read from it again.</summary>
-    Private Sub PutTerminalConfigBack()
+    Friend Shared Sub PutTerminalConfigBack(ByVal objTill As TillFixture)
         Assert.True(New cRecordset().Execute("DELETE FROM TerminalConfig; INSERT INTO TerminalConfig SELECT * FROM TerminalConfigBefore; DROP TABLE TerminalConfigBefore"))
         Dim objTerminal As New cTerminalConfig
         objTerminal.Find(String.Empty, True)
-        objTerminal.LoadEcrRec(m_objTill.AppPath, gblOptions.cThisECR)
+        objTerminal.LoadEcrRec(objTill.AppPath, gblOptions.cThisECR)
         objTerminal.Close()
     End Sub
 End Class
