@@ -58,7 +58,8 @@ Public Class cReportSummary
     End Sub
 
     ' A fixed report of a function key on the view: the PLUs switched off, or the PLUs counted down
-    ' and how many are left. False for another key.
+    ' and how many are left, each PLU a line that prints as a report's detail line (number,
+    ' description, quantity). False for another key.
     Public Function ProduceFixedReport(ByVal objCurrentClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal eFunction As cFunctions.FunctionKey,
                                        ByVal objReportView As CustomControl.ReportView, ByVal bClear As Boolean) As Boolean
         If objReportView Is Nothing Then Return False
@@ -68,14 +69,14 @@ Public Class cReportSummary
             Case cFunctions.FunctionKey.ePLUDisabled
                 objReportView.AddHeading(cUsrTxt.Txt("PLUs Disabled"), String.Empty)
                 For Each objPlu As cPluRec In arrPlus.Where(Function(o) o.m_bDisabled)
-                    objReportView.AddLine({CStr(objPlu.m_lPluNo), objPlu.Description})
+                    objReportView.AddLine({CStr(objPlu.m_lPluNo), objPlu.Description}, CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportDetail4Col)
                 Next
             Case cFunctions.FunctionKey.ePLUStockQty
                 objReportView.AddHeading(cUsrTxt.Txt("PLU Stock Quantities"), String.Empty)
                 Dim objStock As New cPluStock
                 For Each objPlu As cPluRec In arrPlus
                     Dim objRec As cPluStockRec = objStock.FindCache(cPluStockRec.eNumCountDownType.Plu, objPlu.m_lPluNo)
-                    If objRec IsNot Nothing AndAlso objRec.m_bEnablePluCountdown Then objReportView.AddLine({CStr(objPlu.m_lPluNo), objPlu.Description, objRec.m_dPluCountDownQty.ToString("0.###")})
+                    If objRec IsNot Nothing AndAlso objRec.m_bEnablePluCountdown Then objReportView.AddLine({CStr(objPlu.m_lPluNo), objPlu.Description, objRec.m_dPluCountDownQty.ToString("0.###")}, CustomControl.ReportViewLine.enumPrinterLineTypes.StdReportDetail4Col)
                 Next
             Case Else
                 Return False

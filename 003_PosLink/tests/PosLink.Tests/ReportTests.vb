@@ -156,6 +156,36 @@ Public Class ReportTests
     End Function
 
     ''' <summary>Waits until the till's posting thread (every 10 seconds) has recorded the paid sales in the day's totals.</summary>
+    ''' <summary>
+    ''' The fixed reports print their rows: PLU Disabled (two PLUs switched off) printed by Print Report, and PLU Stock Qty (the
+    ''' muffin counting down from 2), set to print itself.
+    ''' </summary>
+    <Fact>
+    Public Sub PluDisabledAndStockQtyReportsPrintTheirRows()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        objPrinter.Received(String.Empty)
+        ' ePLUDisabled 152 and ePLUStockQty 156 (its Flag1 eAutoPrint), numbered as their types.
+        Assert.True(New cRecordset().Execute("INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode, PluDisabled) VALUES (160, 'Old Scone', 1, 1, 1), (161, 'Old Bun', 1, 1, 1); " &
+                                             "INSERT INTO Functions (FunctionNo, Description, FunctionType, Flag1) VALUES (152, 'PLU Disabled', 152, 0), (156, 'PLU Stock Qty', 156, 1)"))
+        Call New cPlu().RemoveCacheRec(Nothing)
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Assert.True(New cPluStock().UpdateDatabase(New cPluStockRec With {.m_lOffset = 141, .m_eType = cPluStockRec.eNumCountDownType.ePLu, .m_bEnablePluCountdown = True, .PluCountDownQty = 2}))
+        Try
+            Day.Menu(m_objTill, eNumMainMenuOptions.eReports)
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 152})
+            Day.Press(m_objTill, "MainKeyboard", "Print Report")
+            Assert.Matches("PLUs Disabled(.|\n)*160 +Old Scone *\n161 +Old Bun", objPrinter.Received("Old Bun"))
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 156})
+            Assert.Matches("PLU Stock Quantities(.|\n)*141 +Muffin +2 ", objPrinter.Received("Muffin"))
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM PLUS WHERE PLUNo IN (160, 161); DELETE FROM Functions WHERE FunctionNo IN (152, 156)"))
+            Assert.True(New cPluStock().ClearStockLevels(141, cPluStockRec.eNumCountDownType.ePLu))
+            Call New cPlu().RemoveCacheRec(Nothing)
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            Day.SignedOn(m_objTill)
+        End Try
+    End Sub
+
     Private Sub Posted()
         Dim dtStop As Date = Date.Now.AddSeconds(30)
         Do While Directory.GetFiles(m_objTill.AppPath & "ReportTotals").Length > 0 AndAlso Date.Now < dtStop
