@@ -1348,11 +1348,12 @@ Namespace FunctionFlags
             Map(eSlot.eDropDown1, "m_enumVoucherSystem", "Num Voucher System")
         End Sub
 
-        ''' <summary>The voucher system's name as the till shows it: "FlyPay" gives "FlyPay Voucher".</summary>
+        ''' <summary>The voucher system's name as the till shows it: eVoucherSystemFlyPay gives "FlyPay"; none gives an empty name.</summary>
         Public Shared Function VoucherDescription(ByVal eSystem As enumVoucherSystem) As String
-            Dim szName As String = eSystem.ToString()
+            If eSystem = enumVoucherSystem.eNone Then Return String.Empty
+            Dim szName As String = eSystem.ToString().Replace("eVoucherSystem", String.Empty).Replace("eVoucher", String.Empty)
             If szName.Length > 1 AndAlso Char.IsLower(szName(0)) AndAlso Char.IsUpper(szName(1)) Then szName = szName.Substring(1)
-            Return szName & " " & cUsrTxt.Txt("Voucher")
+            Return szName
         End Function
 
     End Class

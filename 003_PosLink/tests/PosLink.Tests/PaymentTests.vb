@@ -438,6 +438,28 @@ Public Class PaymentTests
         End Try
     End Sub
 
+    ''' <summary>Redeem Web Voucher asks for its voucher system's code by the system's name, and for a voucher code when it names none.</summary>
+    <Fact>
+    Public Sub RedeemWebVoucherAsksForItsSystemsCode()
+        AddRow("Functions", "FunctionNo", 192, "Description", "FlyPay", "FunctionType", CInt(cFunctions.FunctionKey.eRedeemWebVoucher),
+               "DropDownValue1", CInt(FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eVoucherSystemFlyPay))
+        AddRow("Functions", "FunctionNo", 1920, "Description", "Web Voucher", "FunctionType", CInt(cFunctions.FunctionKey.eRedeemWebVoucher), "DropDownValue1", 0)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            For Each objTitle As KeyValuePair(Of Long, String) In {New KeyValuePair(Of Long, String)(192, "Enter FlyPay Voucher Code"), New KeyValuePair(Of Long, String)(1920, "Enter Voucher Code")}
+                Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = objTitle.Key}, 3000))
+                Dim objEntry As frmEntry = m_objTill.Dialog(Of frmEntry)()
+                Assert.Equal(objTitle.Value, objEntry.Title)
+                Dim objExit As Control = objEntry.Controls.Find("btnExit", True)(0)
+                m_objTill.OnUi(Sub() objExit.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objExit, {EventArgs.Empty}))
+                Assert.True(m_objTill.Closed(objEntry))
+            Next
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            DeleteRows("Functions", "FunctionNo IN (192, 1920)")
+        End Try
+    End Sub
+
     ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
     Private Function Refusal(ByVal szKey As String) As String
         Dim objMessage As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
@@ -487,6 +509,7 @@ Public Class PaymentTests
 
     Private Shared Sub RemoveCaches()
         Call New cMedia().RemoveCacheRec(Nothing)
+        Call New cFunctions().RemoveCacheRec(Nothing)
         Call New cReasonCodes().RemoveCacheRec(Nothing)
         Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
         Call New cMediaPrompGroupsHead().RemoveCacheRec(Nothing)
