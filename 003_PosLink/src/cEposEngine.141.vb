@@ -77,10 +77,11 @@ Partial Public Class cEposEngine
                 End If
 
                 ' Unlike HandlePresetTender, no compulsory checks or subtotal rebuild happen
-                ' before paying. The media is always sent as prepay with customer -1.
+                ' before paying. The media is sent with customer -1, as from the payment screen
+                ' only when the till is on it, so a key pressed in sales mode stays there.
                 If (IntelligentMedia_Function.iRetCode = EngineEnums.eNumRetCode.ResultOK) Then
                     'do the pay
-                    ProcessMediaFunction(objJournal, gblOptions.szAppPath, gblOptions.cThisECR, objMedia, dbValToPayMedia, True, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eNone, -1, False, objTrans, gblOptions.objClerkSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, Nothing, String.Empty).CopyIn(IntelligentMedia_Function)
+                    ProcessMediaFunction(objJournal, gblOptions.szAppPath, gblOptions.cThisECR, objMedia, dbValToPayMedia, CurrentMode = EngineEnums.eMode.ePaymentScreen, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eNone, -1, False, objTrans, gblOptions.objClerkSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, gblOptions.cThisECR.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, Nothing, String.Empty).CopyIn(IntelligentMedia_Function)
                 End If
             Else
                 IntelligentMedia_Function.bResetFunctionBarPage = False

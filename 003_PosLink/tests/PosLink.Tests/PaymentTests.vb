@@ -460,6 +460,22 @@ Public Class PaymentTests
         End Try
     End Sub
 
+    ''' <summary>Intelligent Media 'Cash Next 5' on a 4.30 sale pays 5.00 cash, 0.70 change, and the till stays in sales mode as the Cash key leaves it.</summary>
+    <Fact>
+    Public Sub IntelligentMediaPaysTheNextNoteAndStaysInSalesMode()
+        AddRow("Functions", "FunctionNo", 101, "Description", "Cash Next 5", "FunctionType", CInt(cFunctions.FunctionKey.eIntelligentMedia), "DropDownValue1", 1,
+               "DropDownValue2", CInt(FunctionFlags.cIntelligentMedia.eIntelligentTypes.Next500))
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 101})
+            Assert.EndsWith("Cash 5.00; CHANGE 0.70 = 0.70", Day.Journal(m_objTill))
+            Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+        Finally
+            DeleteRows("Functions", "FunctionNo = 101")
+        End Try
+    End Sub
+
     ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
     Private Function Refusal(ByVal szKey As String) As String
         Dim objMessage As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
