@@ -376,10 +376,10 @@ Public Class CustomJournal
         End Set
     End Property
 
-    ''' <summary>The sub total in the other currency (at AltSubTotalExchRate), to two places.</summary>
+    ''' <summary>The sub total in the other currency (the base sub total / AltSubTotalExchRate), to two places.</summary>
     Public ReadOnly Property AltSubTotal As Double
         Get
-            Return Math.Round(m_dSubTotal * AltSubTotalExchRate, 2)
+            Return Math.Round(m_dSubTotal / AltSubTotalExchRate, 2)
         End Get
     End Property
 

@@ -186,7 +186,8 @@ Partial Public Class cTransaction
         AddLine(objItem, Nothing, String.Empty, Nothing, Nothing, lSecurityClerkOverride)
     End Sub
 
-    ' A payment: the media's number and type, what it took and the card or voucher behind it.
+    ' A payment: the media's number and type, what it took and the card or voucher behind it. A media of
+    ' another currency takes dValue in its currency; the line keeps the rate and its base value (dValue x rate).
     Public Function AddMedia(ByVal objJournal As CustomControl.CustomJournal, ByVal szCurrencySymbol As String, ByVal objMediaRec As cMediaRec, ByVal dValue As Double,
                              ByVal objClerk As cClerkRec, ByVal objThisEcr As cECRRec, ByVal objRearForm As CustomControl.frmRearScreen, ByVal objRearDisplay As cRearDisplay,
                              ByVal objSalesBroadcast As cSalesBroadcast, Optional ByVal lCIDTotal As Long = 0, Optional ByVal szCardRedeemedOn As String = "", Optional ByVal dCardBalance As Double = 0,
@@ -206,7 +207,8 @@ Partial Public Class cTransaction
         With objItem
             .Offset = objMediaRec.m_lMediaNo
             .SalesGroup = objMediaRec.MediaType
-            .MediaBaseValue = dValue
+            .MediaBaseValue = If(objMediaRec.OtherCurrency AndAlso objMediaRec.m_dExchRate <> 0, Math.Round(dValue * objMediaRec.m_dExchRate, 2), dValue)
+            If objMediaRec.OtherCurrency Then .ExchRate = objMediaRec.m_dExchRate
             .SubTotalAtTime = CDbl(TotalToPay())
             .CardNoUsed = szCardRedeemedOn
             .CardBalance = dCardBalance

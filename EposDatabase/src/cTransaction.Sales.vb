@@ -27,7 +27,7 @@ Partial Public Class cTransaction
                     AddRow(colRows, iTerminal, If(objLine.IsServiceCharge, cReportTotals.eNumReports.SURCHARGES, cReportTotals.eNumReports.DISCOUNTS), objLine.Offset, 0, 0,
                            iSign, iSign * objLine.TotalValue, 0, 0)
                 Case cTransItem.eLineTypes.eMedia
-                    AddRow(colRows, iTerminal, cReportTotals.eNumReports.Cash, objLine.Offset, 0, 0, 1, objLine.TotalValue, 0, 0)
+                    AddRow(colRows, iTerminal, cReportTotals.eNumReports.Cash, objLine.Offset, 0, 0, 1, objLine.MediaBaseValue, 0, 0)
                 Case cTransItem.eLineTypes.eChange
                     AddRow(colRows, iTerminal, cReportTotals.eNumReports.Cash, objLine.Offset, 0, 0, 0, -objLine.TotalValue, 0, 0)
                 Case cTransItem.eLineTypes.ePaidIn, cTransItem.eLineTypes.ePaidOut

@@ -15,12 +15,12 @@ Partial Public Class cTransaction
         Return Math.Round(dTotal, 2)
     End Function
 
-    ' The media taken less the change given back.
+    ' The media taken (in the base currency) less the change given back.
     Private Shared Function TenderValue(ByVal arrLines As IEnumerable(Of cTransItem)) As Double
         Dim dTotal As Double = 0
         For Each objLine As cTransItem In arrLines
             If objLine.ErrorCorrected Then Continue For
-            If objLine.LineType = cTransItem.eLineTypes.eMedia Then dTotal += objLine.TotalValue
+            If objLine.LineType = cTransItem.eLineTypes.eMedia Then dTotal += objLine.MediaBaseValue
             If objLine.LineType = cTransItem.eLineTypes.eChange Then dTotal -= objLine.TotalValue
         Next
         Return Math.Round(dTotal, 2)
@@ -119,7 +119,7 @@ Partial Public Class cTransaction
                         objRet.m_dTotalDiscountsExServiceCharge += objLine.SaleValue
                     End If
                 Case cTransItem.eLineTypes.eMedia
-                    objRet.m_dTotalTakings += objLine.TotalValue
+                    objRet.m_dTotalTakings += objLine.MediaBaseValue
                     If Math.Abs(objLine.TotalValue) > dMainMedia Then
                         dMainMedia = Math.Abs(objLine.TotalValue)
                         objRet.m_lMainMedia = objLine.Offset

@@ -30,7 +30,7 @@ Public Class cTransactionItems
             For Each objLine As cTransItem In m_arrLines
                 If objLine.ErrorCorrected Then Continue For
                 Select Case objLine.LineType
-                    Case cTransItem.eLineTypes.eMedia : dTotal -= objLine.TotalValue
+                    Case cTransItem.eLineTypes.eMedia : dTotal -= objLine.MediaBaseValue
                     Case cTransItem.eLineTypes.eChange : dTotal += objLine.TotalValue
                     Case Else : If objLine.AddToSubTotal Then dTotal += objLine.SaleValue
                 End Select

@@ -476,6 +476,44 @@ Public Class PaymentTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A media of another currency, Euro at 1.20 (foreign = base / rate): the Euro key pays a 4.30 sale in full with EUR 3.58; EUR 2.00
+    ''' keyed counts 2.40 and leaves 1.90, the journal's EUR sub total 1.58; the Euro's report row holds the base values.
+    ''' </summary>
+    <Fact>
+    Public Sub AnotherCurrencyPaysAtItsRate()
+        ' A cash media in euros (eNumMediaTypes.Cash, OtherCurrency).
+        AddRow("Medias", "MediaNo", 25, "Description", "Euro", "MediaType", CInt(cMediaRec.eNumMediaTypes.Cash), "OpensDrawerNo", 0,
+               "OtherCurrency", True, "ExchRate", 1.2, "OtherCurrencyType", "EUR")
+        Day.SalesScreen(m_objTill)
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Try
+            cEposEngine.WaitForPendingSalesWrite(30)
+            Dim dBefore As Decimal = SalesTotal(cReportTotals.eNumReports.Cash, 25)
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            PressMedia(25, 20000)
+            Assert.EndsWith("Euro 3.58 = 0.00", JournalWhenPaid())
+
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Day.Keypad(m_objTill, "200")
+            PressMedia(25, 20000)
+            Assert.EndsWith("Euro 2.00 = 1.90", Day.Journal(m_objTill))
+            Dim dAlt As Double = 0
+            m_objTill.OnUi(Sub() dAlt = objJournal.AltSubTotal)
+            Assert.Equal(1.58, dAlt)
+            Day.PayCash(m_objTill, String.Empty)
+            cEposEngine.WaitForPendingSalesWrite(30)
+            Assert.Equal(dBefore + 6.7D, SalesTotal(cReportTotals.eNumReports.Cash, 25))
+        Finally
+            DeleteRows("Medias", "MediaNo = 25")
+            Day.SalesScreen(m_objTill)
+        End Try
+    End Sub
+
     ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
     Private Function Refusal(ByVal szKey As String) As String
         Dim objMessage As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
