@@ -549,8 +549,9 @@ Partial Public Class cEposEngine
     ''' <summary>
     ''' Loads an order the Steltronic system posted to this till onto the sale: the held orders
     ''' are listed by reference and time received, and the chosen one's order JSON is decoded and
-    ''' its items added through AddJSONItemsToTransaction, as other posted orders are. A cancel
-    ''' returns an error without text.
+    ''' its items added through AddJSONItemsToTransaction, as other posted orders are, and shown on the
+    ''' journal; an order taken onto the sale is taken off the held orders. A cancel returns an error
+    ''' without text.
     ''' </summary>
     Private Function OpenSteltronicOrder_Function(ByRef objJournal As CustomControl.CustomJournal, ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objCurrentClerk As cClerkRec,
                                                   ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objRearForm As CustomControl.frmRearScreen, ByVal bUnattended As Boolean,
@@ -616,9 +617,14 @@ Partial Public Class cEposEngine
         End If
         Dim objAdded As cAddJSONItemsToTransactionResult = AddJSONItemsToTransaction(objOrder, gblOptions.szAppPath, objTrans, objCurrentClerk, objThisEcr, objKeyEventArgs, Nothing,
                                                                                      objRearDisplay, objSalesBroadcast, objCCTVDevice, Nothing, cLog.eLogType.eGeneral, False, False, True)
+        objTrans.FillJournal(objJournal, True, objThisEcr, False, , objRearForm)
         If objAdded.HasError Then
             K.iRetCode = EngineEnums.eNumRetCode.ResultError
             K.szText = objAdded.m_szError
+        Else
+            Dim objPicked As New EposDatabase.cSteltronicOrdersHead.cSteltronicOrdersHeadRec
+            objPicked.DecodeJson(szJson)
+            Call New EposDatabase.cRecordset().Open("DELETE FROM SteltronicOrdersHead WHERE OrderRef=@p0", False, objPicked.OrderRef)
         End If
         Return K
     End Function

@@ -482,6 +482,7 @@ Partial Public Class frmBase
         m_ProcessKeys.OnAfterRestore(Me, String.Empty, gblOptions.objCurrentTransaction, gblOptions.objCurrentClerk, SplashLabel())
         m_ProcessKeys.InitRearDisplay(SplashLabel(), Me, True)
         m_ProcessKeys.InitGenericKiosk()
+        m_ProcessKeys.InitSteltronic()
         If gblOptions.cThisECR.IsHandHeld Then
             m_ProcessKeys.StartBatteryMonitor(m_objLowThreadPriority)
             m_ProcessKeys.StartWIFIMonitor(m_objLowThreadPriority)

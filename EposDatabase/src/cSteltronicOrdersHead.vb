@@ -47,7 +47,7 @@ Public Class cSteltronicOrdersHead
         If objOrder.OrderRef.Length = 0 Then
             objResult.m_bError = True
             objResult.m_szError = cUsrTxt.Txt("No Order Reference")
-        ElseIf Query("SELECT * FROM " & TableName & " WHERE OrderRef=@p0", True, objOrder.OrderRef) AndAlso Not EOF Then
+        ElseIf Query("SELECT * FROM " & TableName & " WHERE OrderRef=@p0", False, objOrder.OrderRef) AndAlso Not EOF Then
             objResult.m_bError = True
             objResult.m_szError = cUsrTxt.Txt("Order Already Received")
         Else

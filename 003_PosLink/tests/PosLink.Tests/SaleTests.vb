@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
-''' refused; a price level, a condiment, a discount and a refund.
+''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order.
 ''' </summary>
 <Collection("Till")>
 Public Class SaleTests
@@ -580,5 +580,48 @@ Public Class SaleTests
         Dim objKeys As OnScreenKeyboard = CType(objScreen.Controls.Find("InputKeyboard1", True)(0), OnScreenKeyboard)
         m_objTill.OnUi(Sub() ProgrammingTests.Touch(objKeys, CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objKeys, Nothing),
                                                                    List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))).Last(Function(k) k.Key.m_szKeyText = szText).Value), 3000)
+    End Sub
+
+    ''' <summary>
+    ''' An external order (Steltronic) posted to its interface's port is stored, the same reference again refused; External Order
+    ''' lists it, and the order picked is on the sale and its journal at once, is paid, and is listed no more.
+    ''' </summary>
+    <Fact>
+    Public Sub AnExternalOrderPickedIsRungAndTakenOff()
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim iPort As Integer = CType(objFree.LocalEndpoint, Net.IPEndPoint).Port
+        objFree.Stop()
+        ' The Steltronic interface (its port in Combo1), as its settings screen saves it.
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, Combo1) VALUES (@p0, @p1)", False, CInt(cInterfaces.eInterfaceType.eSteltronic), iPort))
+        Call New cInterfaces().RemoveCacheRec(Nothing)
+        m_objTill.Engine.InitSteltronic()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eExternalOrder)}
+        Try
+            Dim szOrder As String = "{""senderRef"":""B7"",""isOpen"":true,""transactionitems"":[{""linekey"":""L1"",""offset"":101,""quantity"":1,""useposprice"":true}," &
+                                    "{""linekey"":""L2"",""offset"":102,""quantity"":1,""useposprice"":true}]}"
+            Using objClient As New Net.WebClient With {.Proxy = Nothing}
+                Assert.DoesNotContain("Already", objClient.UploadString("http://127.0.0.1:" & iPort & "/ORDER", "POST", szOrder))
+                Assert.Contains("Order Already Received", objClient.UploadString("http://127.0.0.1:" & iPort & "/ORDER", "POST", szOrder))
+            End Using
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim objList As frmListSelection = m_objTill.Dialog(Of frmListSelection)()
+            Dim objRows As RoundedListview = CType(objList.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub()
+                               objRows.SelectItemFromItem(objRows.GetItems().Cast(Of RoundedListview.RoundedListViewItem).Single(Function(i) CStr(i.Item(1, 1)) = "B7"))
+                               GetType(RoundedListview).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objRows, {New KeyEventArgs(Keys.Enter)})
+                           End Sub)
+            Assert.True(m_objTill.Closed(objList))
+            Assert.Equal("Coffee 2.50; Tea 1.80 = 4.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Assert.Equal("No Orders", Day.Answer(m_objTill, "OK"))
+        Finally
+            m_objTill.Engine.CloseSteltronic()
+            Assert.True(New cRecordset().Execute("DELETE FROM Interfaces WHERE InterfaceType = " & CInt(cInterfaces.eInterfaceType.eSteltronic) & "; DELETE FROM SteltronicOrdersHead"))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            Call New cInterfaces().RemoveCacheRec(Nothing)
+        End Try
     End Sub
 End Class
