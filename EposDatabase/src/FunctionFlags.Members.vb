@@ -1348,11 +1348,12 @@ Namespace FunctionFlags
             Map(eSlot.eDropDown1, "m_enumVoucherSystem", "Num Voucher System")
         End Sub
 
-        ''' <summary>The voucher system's name as the till shows it: "FlyPay" gives "FlyPay Voucher".</summary>
+        ''' <summary>The voucher system's name as the till shows it: eVoucherSystemFlyPay gives "FlyPay"; none gives an empty name.</summary>
         Public Shared Function VoucherDescription(ByVal eSystem As enumVoucherSystem) As String
-            Dim szName As String = eSystem.ToString()
+            If eSystem = enumVoucherSystem.eNone Then Return String.Empty
+            Dim szName As String = eSystem.ToString().Replace("eVoucherSystem", String.Empty).Replace("eVoucher", String.Empty)
             If szName.Length > 1 AndAlso Char.IsLower(szName(0)) AndAlso Char.IsUpper(szName(1)) Then szName = szName.Substring(1)
-            Return szName & " " & cUsrTxt.Txt("Voucher")
+            Return szName
         End Function
 
     End Class
@@ -1530,6 +1531,11 @@ Namespace FunctionFlags
             MyBase.New(objRec)
         End Sub
 
+        ''' <summary>Whether the key turns kitchen printer iSlot (1 to 16) on: flag bit iSlot, 1 the lowest.</summary>
+        Public Overloads Function GetFlag(ByVal iSlot As Integer) As Boolean
+            Return MyBase.GetFlag(1L << (iSlot - 1))
+        End Function
+
     End Class
 
     Partial Public Class cSetTerminalKVEnabled
@@ -1540,6 +1546,11 @@ Namespace FunctionFlags
         Public Sub New(ByVal objRec As cFunctionsRec)
             MyBase.New(objRec)
         End Sub
+
+        ''' <summary>Whether the key turns kitchen video iSlot (1 to 16) on: flag bit iSlot, 1 the lowest.</summary>
+        Public Overloads Function GetFlag(ByVal iSlot As Integer) As Boolean
+            Return MyBase.GetFlag(1L << (iSlot - 1))
+        End Function
 
     End Class
 

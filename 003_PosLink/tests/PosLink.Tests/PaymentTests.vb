@@ -438,6 +438,82 @@ Public Class PaymentTests
         End Try
     End Sub
 
+    ''' <summary>Redeem Web Voucher asks for its voucher system's code by the system's name, and for a voucher code when it names none.</summary>
+    <Fact>
+    Public Sub RedeemWebVoucherAsksForItsSystemsCode()
+        AddRow("Functions", "FunctionNo", 192, "Description", "FlyPay", "FunctionType", CInt(cFunctions.FunctionKey.eRedeemWebVoucher),
+               "DropDownValue1", CInt(FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eVoucherSystemFlyPay))
+        AddRow("Functions", "FunctionNo", 1920, "Description", "Web Voucher", "FunctionType", CInt(cFunctions.FunctionKey.eRedeemWebVoucher), "DropDownValue1", 0)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            For Each objTitle As KeyValuePair(Of Long, String) In {New KeyValuePair(Of Long, String)(192, "Enter FlyPay Voucher Code"), New KeyValuePair(Of Long, String)(1920, "Enter Voucher Code")}
+                Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = objTitle.Key}, 3000))
+                Dim objEntry As frmEntry = m_objTill.Dialog(Of frmEntry)()
+                Assert.Equal(objTitle.Value, objEntry.Title)
+                Dim objExit As Control = objEntry.Controls.Find("btnExit", True)(0)
+                m_objTill.OnUi(Sub() objExit.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objExit, {EventArgs.Empty}))
+                Assert.True(m_objTill.Closed(objEntry))
+            Next
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            DeleteRows("Functions", "FunctionNo IN (192, 1920)")
+        End Try
+    End Sub
+
+    ''' <summary>Intelligent Media 'Cash Next 5' on a 4.30 sale pays 5.00 cash, 0.70 change, and the till stays in sales mode as the Cash key leaves it.</summary>
+    <Fact>
+    Public Sub IntelligentMediaPaysTheNextNoteAndStaysInSalesMode()
+        AddRow("Functions", "FunctionNo", 101, "Description", "Cash Next 5", "FunctionType", CInt(cFunctions.FunctionKey.eIntelligentMedia), "DropDownValue1", 1,
+               "DropDownValue2", CInt(FunctionFlags.cIntelligentMedia.eIntelligentTypes.Next500))
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 101})
+            Assert.EndsWith("Cash 5.00; CHANGE 0.70 = 0.70", Day.Journal(m_objTill))
+            Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+        Finally
+            DeleteRows("Functions", "FunctionNo = 101")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A media of another currency, Euro at 1.20 (foreign = base / rate): the Euro key pays a 4.30 sale in full with EUR 3.58; EUR 2.00
+    ''' keyed counts 2.40 and leaves 1.90, the journal's EUR sub total 1.58; the Euro's report row holds the base values.
+    ''' </summary>
+    <Fact>
+    Public Sub AnotherCurrencyPaysAtItsRate()
+        ' A cash media in euros (eNumMediaTypes.Cash, OtherCurrency).
+        AddRow("Medias", "MediaNo", 25, "Description", "Euro", "MediaType", CInt(cMediaRec.eNumMediaTypes.Cash), "OpensDrawerNo", 0,
+               "OtherCurrency", True, "ExchRate", 1.2, "OtherCurrencyType", "EUR")
+        Day.SalesScreen(m_objTill)
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Try
+            cEposEngine.WaitForPendingSalesWrite(30)
+            Dim dBefore As Decimal = SalesTotal(cReportTotals.eNumReports.Cash, 25)
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            PressMedia(25, 20000)
+            Assert.EndsWith("Euro 3.58 = 0.00", JournalWhenPaid())
+
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Day.Keypad(m_objTill, "200")
+            PressMedia(25, 20000)
+            Assert.EndsWith("Euro 2.00 = 1.90", Day.Journal(m_objTill))
+            Dim dAlt As Double = 0
+            m_objTill.OnUi(Sub() dAlt = objJournal.AltSubTotal)
+            Assert.Equal(1.58, dAlt)
+            Day.PayCash(m_objTill, String.Empty)
+            cEposEngine.WaitForPendingSalesWrite(30)
+            Assert.Equal(dBefore + 6.7D, SalesTotal(cReportTotals.eNumReports.Cash, 25))
+        Finally
+            DeleteRows("Medias", "MediaNo = 25")
+            Day.SalesScreen(m_objTill)
+        End Try
+    End Sub
+
     ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
     Private Function Refusal(ByVal szKey As String) As String
         Dim objMessage As frmPopupBase = m_objTill.Dialog(Of frmPopupBase)()
@@ -487,6 +563,7 @@ Public Class PaymentTests
 
     Private Shared Sub RemoveCaches()
         Call New cMedia().RemoveCacheRec(Nothing)
+        Call New cFunctions().RemoveCacheRec(Nothing)
         Call New cReasonCodes().RemoveCacheRec(Nothing)
         Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
         Call New cMediaPrompGroupsHead().RemoveCacheRec(Nothing)

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
-''' refused; a price level, a condiment, a discount and a refund.
+''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order.
 ''' </summary>
 <Collection("Till")>
 Public Class SaleTests
@@ -179,6 +179,29 @@ Public Class SaleTests
         Day.Press(m_objTill, "MainKeyboard", "Exit")
         Assert.Equal(1L, objKeyboard.KeyboardLevel)
         Assert.Contains("Tea", KeyTexts(objKeyboard))
+    End Sub
+
+    ' The latte given a second condiment list, Sweet: on its milk, the condiment bar's Next shows the sugar and Prev the milk
+    ' again, and each list takes its own item.
+    <Fact>
+    Public Sub NextAndPrevShowTheOtherCondimentListsKeys()
+        Dim objKeyboard As KeyboardControl = CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)
+        Assert.True(New cRecordset().Execute("UPDATE PLUS SET TriggerList02 = 21 WHERE PLUNo = 105"))
+        Call New cPlu().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "FunctionBar", "Next")
+            Assert.Equal("Sugar", KeyTexts(objKeyboard))
+            Day.Press(m_objTill, "FunctionBar", "Prev")
+            Assert.Equal("Oat Milk", KeyTexts(objKeyboard))
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Day.Press(m_objTill, "MainKeyboard", "Sugar")
+            Assert.Equal("Latte 2.80; Oat Milk 0.40; Sugar 0.10 = 3.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("UPDATE PLUS SET TriggerList02 = 0 WHERE PLUNo = 105"))
+            Call New cPlu().RemoveCacheRec(Nothing)
+        End Try
     End Sub
 
     Private Function KeyTexts(ByVal objKeyboard As KeyboardControl) As String
@@ -471,6 +494,134 @@ Public Class SaleTests
                                    objTrans.RemoveItem(objJournal, objCustomer, False, Nothing)
                                Next
                            End Sub)
+        End Try
+    End Sub
+
+    ' Tea and Cake counted down to none: Reset Stock Countdown's PLU list, Cake's row pressed, then Enter and Yes, clears Cake's
+    ' countdown alone (Cake sells, Tea is still refused). The list's Select All chooses every row; its ESC goes back to the
+    ' menu, and the menu's ESC closes the screen.
+    <Fact>
+    Public Sub ResetStockCountdownClearsTheRowsChosen()
+        For Each lPlu As Long In {102L, 103L}
+            Assert.True(New cPluStock().UpdateDatabase(New cPluStockRec With {.m_lOffset = lPlu, .m_eType = cPluStockRec.eNumCountDownType.ePLu,
+                                                                             .m_bEnablePluCountdown = True, .m_bPhohibitSaleBelowZero = True, .PluCountDownQty = 1}))
+        Next
+        Day.Press(m_objTill, "MainKeyboard", "Tea")
+        Day.Press(m_objTill, "MainKeyboard", "Cake")
+        Day.PayCash(m_objTill, String.Empty)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eResetStockCountDown)}
+        Dim objSelect As frmPLUCountDownSelect = Nothing
+        Try
+            objSelect = CountdownsOf(objKey, 103)
+            Dim objList As RoundedListview = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            TouchRow(objList, 103)
+            Assert.Equal({103L}, ToggledRows(objList))
+            TouchKey(objSelect, "Enter")
+            Assert.Equal("Reset The Selected PLU Countdowns", Day.Answer(m_objTill, "Yes"))
+            Assert.True(m_objTill.Closed(objSelect))
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Tea", 3000))
+            Assert.Equal("102 - Tea" & vbNewLine & "Disabled", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Cake 3.20 = 3.20", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+
+            objSelect = CountdownsOf(objKey, 102)
+            objList = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            TouchKey(objSelect, "Select All")
+            Assert.Contains(102L, ToggledRows(objList))
+            Assert.Equal(objList.ItemsCount, ToggledRows(objList).Length)
+            TouchKey(objSelect, "ESC")
+            Assert.Equal(frmPLUCountDownSelect.eSelectMode.eMain, objSelect.SelectMode)
+            TouchKey(objSelect, "ESC")
+            Assert.True(m_objTill.Closed(objSelect))
+        Finally
+            If objSelect IsNot Nothing AndAlso Not objSelect.IsDisposed Then m_objTill.OnUi(Sub() objSelect.Close())
+            For Each lPlu As Long In {102L, 103L}
+                Assert.True(New cPluStock().ClearStockLevels(lPlu, cPluStockRec.eNumCountDownType.ePLu))
+                m_objTill.OnUi(Sub() m_objTill.Engine.EnableDisableItemProc(cPluStockRec.eNumCountDownType.ePLu, lPlu, EnumPluSelectMode.EnableItem, False, "Test"))
+            Next
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>Reset Stock Countdown pressed and its PLU list chosen on its menu (its row chosen, then Enter), listing PLU lPlu.</summary>
+    Private Function CountdownsOf(ByVal objKey As KeyboardControl.cButton, ByVal lPlu As Long) As frmPLUCountDownSelect
+        Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+        Dim objSelect As frmPLUCountDownSelect = m_objTill.Dialog(Of frmPLUCountDownSelect)()
+        Dim objList As RoundedListview = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+        m_objTill.OnUi(Sub() objList.SelectItemFromItemData(frmPLUCountDownSelect.eSelectMode.ePlu))
+        TouchKey(objSelect, "Enter")
+        Assert.Equal(frmPLUCountDownSelect.eSelectMode.ePlu, objSelect.SelectMode)
+        Assert.True(objList.HasItemData(lPlu))
+        Return objSelect
+    End Function
+
+    ''' <summary>The list's row whose item data is lData touched, as a click on it does.</summary>
+    Private Sub TouchRow(ByVal objList As RoundedListview, ByVal lData As Long)
+        Const NONPUBLIC As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        m_objTill.OnUi(Sub()
+                           Dim iRow As Integer = objList.GetItems().Cast(Of RoundedListview.RoundedListViewItem).ToList().FindIndex(Function(i) CLng(i.ItemData) = lData)
+                           Dim objArea As Rectangle = CType(GetType(RoundedListview).GetProperty("RowsArea", NONPUBLIC).GetValue(objList), Rectangle)
+                           Dim iHeight As Integer = CInt(GetType(RoundedListview).GetProperty("RowHeight", NONPUBLIC).GetValue(objList))
+                           GetType(RoundedListview).GetMethod("OnMouseClick", NONPUBLIC).Invoke(objList, {New MouseEventArgs(MouseButtons.Left, 1, objArea.Left + 5, objArea.Top + iRow * iHeight + iHeight \ 2, 0)})
+                       End Sub)
+    End Sub
+
+    ''' <summary>The item data of the list's toggled rows.</summary>
+    Private Function ToggledRows(ByVal objList As RoundedListview) As Long()
+        Dim arrRows As Long() = Nothing
+        m_objTill.OnUi(Sub() arrRows = objList.GetSelectedToggledItems().Cast(Of RoundedListview.RoundedListViewItem).Select(Function(i) CLng(i.ItemData)).ToArray())
+        Return arrRows
+    End Function
+
+    ''' <summary>The last key showing szText on the screen's on-screen keyboard touched, as a press reaches it.</summary>
+    Private Sub TouchKey(ByVal objScreen As Form, ByVal szText As String)
+        Dim objKeys As OnScreenKeyboard = CType(objScreen.Controls.Find("InputKeyboard1", True)(0), OnScreenKeyboard)
+        m_objTill.OnUi(Sub() ProgrammingTests.Touch(objKeys, CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objKeys, Nothing),
+                                                                   List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))).Last(Function(k) k.Key.m_szKeyText = szText).Value), 3000)
+    End Sub
+
+    ''' <summary>
+    ''' An external order (Steltronic) posted to its interface's port is stored, the same reference again refused; External Order
+    ''' lists it, and the order picked is on the sale and its journal at once, is paid, and is listed no more.
+    ''' </summary>
+    <Fact>
+    Public Sub AnExternalOrderPickedIsRungAndTakenOff()
+        Dim objFree As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objFree.Start()
+        Dim iPort As Integer = CType(objFree.LocalEndpoint, Net.IPEndPoint).Port
+        objFree.Stop()
+        ' The Steltronic interface (its port in Combo1), as its settings screen saves it.
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, Combo1) VALUES (@p0, @p1)", False, CInt(cInterfaces.eInterfaceType.eSteltronic), iPort))
+        Call New cInterfaces().RemoveCacheRec(Nothing)
+        m_objTill.Engine.InitSteltronic()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eExternalOrder)}
+        Try
+            Dim szOrder As String = "{""senderRef"":""B7"",""isOpen"":true,""transactionitems"":[{""linekey"":""L1"",""offset"":101,""quantity"":1,""useposprice"":true}," &
+                                    "{""linekey"":""L2"",""offset"":102,""quantity"":1,""useposprice"":true}]}"
+            Using objClient As New Net.WebClient With {.Proxy = Nothing}
+                Assert.DoesNotContain("Already", objClient.UploadString("http://127.0.0.1:" & iPort & "/ORDER", "POST", szOrder))
+                Assert.Contains("Order Already Received", objClient.UploadString("http://127.0.0.1:" & iPort & "/ORDER", "POST", szOrder))
+            End Using
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim objList As frmListSelection = m_objTill.Dialog(Of frmListSelection)()
+            Dim objRows As RoundedListview = CType(objList.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub()
+                               objRows.SelectItemFromItem(objRows.GetItems().Cast(Of RoundedListview.RoundedListViewItem).Single(Function(i) CStr(i.Item(1, 1)) = "B7"))
+                               GetType(RoundedListview).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objRows, {New KeyEventArgs(Keys.Enter)})
+                           End Sub)
+            Assert.True(m_objTill.Closed(objList))
+            Assert.Equal("Coffee 2.50; Tea 1.80 = 4.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Assert.Equal("No Orders", Day.Answer(m_objTill, "OK"))
+        Finally
+            m_objTill.Engine.CloseSteltronic()
+            Assert.True(New cRecordset().Execute("DELETE FROM Interfaces WHERE InterfaceType = " & CInt(cInterfaces.eInterfaceType.eSteltronic) & "; DELETE FROM SteltronicOrdersHead"))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            Call New cInterfaces().RemoveCacheRec(Nothing)
         End Try
     End Sub
 End Class
