@@ -112,8 +112,8 @@ Public Class KeyboardControl
             MainMenu = 12
             ProgramMode
             kbPayments
-            NumericKeyBoard
-            FunctionKey
+            NumericKeyBoard = eMainKeyboard
+            FunctionKey = 16
             EmployeeReward
             AdjustmentsRewards
             TableReservation

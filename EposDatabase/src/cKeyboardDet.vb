@@ -12,6 +12,8 @@ Public Class cKeyboardDet
 
     ''' <summary>Each table's keyboards, by table name.</summary>
     Private Shared ReadOnly m_colCaches As New Dictionary(Of String, Dictionary(Of Long, cKeyboardDetCache))(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Each table's writes (TableWrites) when its keys were read: a key written since is read again.</summary>
+    Private Shared ReadOnly m_colCacheWrites As New Dictionary(Of String, Long)(StringComparer.OrdinalIgnoreCase)
 
     Public Sub New()
         MyBase.New("KeyboardDet")
@@ -27,6 +29,7 @@ Public Class cKeyboardDet
     ''' <summary>Reads every key of the table into one cache entry a keyboard.</summary>
     Public Overrides Sub Cache()
         Dim colKeyboards As New Dictionary(Of Long, cKeyboardDetCache)
+        Dim lWrites As Long = TableWrites(TableName)
         Dim objRs As New cRecordset
         If objRs.Open("SELECT * FROM " & TableName & " ORDER BY KeyboardNo, PageNo, KeyRow, KeyCol", True) Then
             Do While Not objRs.EOF
@@ -40,6 +43,7 @@ Public Class cKeyboardDet
         objRs.Close()
         SyncLock m_colCaches
             m_colCaches(TableName) = colKeyboards
+            m_colCacheWrites(TableName) = lWrites
         End SyncLock
     End Sub
 
@@ -53,10 +57,12 @@ Public Class cKeyboardDet
     ''' <summary>The keys of a keyboard, Nothing when it has none.</summary>
     Public Function FindCache(ByVal lKeyboardNo As Long) As cKeyboardDetCache
         Dim colKeyboards As Dictionary(Of Long, cKeyboardDetCache) = Nothing
+        Dim lWrites As Long
         SyncLock m_colCaches
             m_colCaches.TryGetValue(TableName, colKeyboards)
+            m_colCacheWrites.TryGetValue(TableName, lWrites)
         End SyncLock
-        If colKeyboards Is Nothing Then
+        If colKeyboards Is Nothing OrElse lWrites <> TableWrites(TableName) Then
             Cache()
             SyncLock m_colCaches
                 colKeyboards = m_colCaches(TableName)

@@ -5,7 +5,7 @@
 ''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
 ''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
-''' a PLU note's image is picked by its picture.
+''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -234,6 +234,38 @@ Public Class ProgrammingTests
         Day.Press(m_objTill, "MainKeyboard", "Cuppa")
         Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "200")
+    End Sub
+
+    ' Allocate PLU To Keyboard, then the Latte key, Cake chosen on the PLU list with its OK (Enter): the key's row holds Cake,
+    ' and the key, read again from it, sells Cake.
+    <Fact>
+    Public Sub AllocatePluToKeyboardPutsThePluChosenOnTheKeyPressed()
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eAllocatePLUToKeyboard)
+        Try
+            Key(KeyboardControl.cButton.enumKeyTypes.FunctionKey, lFunction)
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Latte", 3000))
+            Dim objEnquiry As frmEnquiry = m_objTill.Dialog(Of frmEnquiry)()
+            Dim objList As RoundedListview = CType(objEnquiry.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub()
+                               objList.SelectItemFromItem(objList.GetItems().Cast(Of RoundedListview.RoundedListViewItem).First(Function(i) CLng(i.ItemData) = 103))
+                               GetType(RoundedListview).GetMethod("OnKeyDown", NONPUBLIC).Invoke(objList, {New KeyEventArgs(Keys.Enter)})
+                           End Sub)
+            Assert.True(m_objTill.Closed(objEnquiry))
+            Dim objRow As New cKeyboardDet
+            Assert.True(objRow.Open("SELECT * FROM KeyboardDet WHERE KeyboardNo=1 AND PageNo=1 AND KeyCol=4 AND KeyRow=1", False))
+            Assert.Equal("Cake 103", objRow.StringValue("KeyText") & " " & objRow.LongValue("KeyOffset"))
+            objRow.Close()
+            Dim objKeyboard As KeyboardControl = CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)
+            Dim objKey As KeyboardControl.cButton = Nothing
+            m_objTill.OnUi(Sub() objKey = objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).First(Function(k) k.Col = 4 AndAlso k.Row = 1))
+            m_objTill.Press(objKeyboard, objKey)
+            Assert.Equal("Cake 3.20 = 3.20", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("UPDATE KeyboardDet SET KeyText = 'Latte', KeyOffset = 105 WHERE KeyboardNo = 1 AND PageNo = 1 AND KeyCol = 4 AND KeyRow = 1"))
+            Call New cKeyboardDet().RemoveCacheRec(Nothing)
+            Day.SalesScreen(m_objTill)
+        End Try
     End Sub
 
     ' Macro 1 saved on its screen with a line of the kind that lists the PLUs (Coffee) and one of the adjustments' kind
