@@ -41,8 +41,8 @@ Public Class cFunctionBarDet
         eGENERAL
         eMainFunctionBar
         ePluCondiment
-        eSalesMode
-        eTablePlan_Default
+        eSalesMode = SalesMode
+        eTablePlan_Default = 5
         FloorPlan
         ftOther
         ftSmallDeviceMainFunctionBar

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
-''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order.
+''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order;
+''' a language change keeps the sales function bar.
 ''' </summary>
 <Collection("Till")>
 Public Class SaleTests
@@ -622,6 +623,24 @@ Public Class SaleTests
             Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
             Call New cFunctions().RemoveCacheRec(Nothing)
             Call New cInterfaces().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' Change Language set to English: once the change is complete, the sales screen keeps its function bar.
+    <Fact>
+    Public Sub ChangeLanguageKeepsTheSalesFunctionBar()
+        Dim eLanguage As cUsrTxt.eCountrys = cUsrTxt.AutoTransLateLang
+        Assert.True(New cRecordset().Open("INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1) VALUES (9203, 'English', @p0, @p1)", False,
+                                          CInt(cFunctions.FunctionKey.eChangeLanguage), CInt(cUsrTxt.eCountrys.eEnglish)))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9203}, 3000))
+            Assert.Equal("Language Change Complete", Day.Answer(m_objTill, "OK"))
+            Assert.Contains("Payment Screen", KeyTexts(CType(m_objTill.Ctl("FunctionBar"), KeyboardControl)))
+        Finally
+            cUsrTxt.AutoTransLateLang = eLanguage
+            Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = 9203"))
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
 End Class
