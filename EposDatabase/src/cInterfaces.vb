@@ -470,8 +470,8 @@ Public Class cInterfaces
         eAtreemo = 13
         eAtreemoInterface = eAtreemo
         eColloCard = 15
-        eCommerceOneCards
-        eComo
+        eCommerceOneCards = eComo
+        eComo = 17
         eComoInterface = eComo
         eDMNBookingBooking = 81
         eDrinksExchane = 21

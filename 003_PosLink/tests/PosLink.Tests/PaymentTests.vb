@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard; a gift card added is credited through Como.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -145,6 +145,33 @@ Public Class PaymentTests
         Finally
             ComoInterface(String.Empty)
             DeleteRows("MagCardConfig", "RuleNo = 77")
+            objServer.Stop()
+        End Try
+    End Sub
+
+    ' Add Gift Card of Como's gift cards (CommerceOne) with Como set up: 5.00 for card 1234 goes to Como as a member credit
+    ' payment with the card's number.
+    <Fact>
+    Public Sub AGiftCardAddedIsCreditedThroughComo()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim objServer As Net.HttpListener = ComoService(arrCalls)
+        ComoInterface(objServer.Prefixes.First())
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAddGiftCard)}, 3000))
+            Day.Answer(m_objTill, "5", "0", "0", "Enter")
+            Day.Answer(m_objTill, "1", "2", "3", "4", "Enter")
+            Dim szCredit As String = String.Empty
+            Dim dtUntil As Date = Date.Now.AddSeconds(15)
+            Do While szCredit.Length = 0 AndAlso Date.Now < dtUntil
+                Thread.Sleep(200)
+                For Each szCall As String In arrCalls
+                    If szCall.StartsWith("/como/api/v4/payment?mode=pay") Then szCredit = szCall
+                Next
+            Loop
+            Assert.Contains("""type"": ""memberCredit""", szCredit)
+            Assert.Contains("""verificationCode"": ""1234""", szCredit)
+        Finally
+            ComoInterface(String.Empty)
             objServer.Stop()
         End Try
     End Sub
