@@ -58,9 +58,9 @@ Public Class cKeyboardWedge
         eScanner
         Fargo
         FingerPrint
-        Mag1
-        Mag2
-        Magnetic
+        Mag1 = eMagSwipe
+        Mag2 = eMagSwipe
+        Magnetic = 44
         MagTek
         MANENTRY
         MSR

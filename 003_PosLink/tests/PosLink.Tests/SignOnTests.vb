@@ -1,4 +1,4 @@
-''' <summary>Job 3, clerk sign-on: a clerk number keyed on the numeric pad and the Clerk Logon key; a wrong number is refused.</summary>
+''' <summary>Job 3, clerk sign-on: a clerk number keyed on the numeric pad and the Clerk Logon key; a wrong number is refused; a card allocated to a clerk signs the clerk on.</summary>
 <Collection("Till")>
 Public Class SignOnTests
     Private ReadOnly m_objTill As TillFixture
@@ -95,5 +95,54 @@ Public Class SignOnTests
             Call New cClerk().RemoveCacheRec(Nothing)
             gblOptions.objCurrentClerk.SignOnCode = 1
         End Try
+    End Sub
+
+    ' A clerk card (rule 44: track 1 starting 44, its number the whole track). Allocate Mag/Dallas Key for clerk 1 (the clerk
+    ' on): the card swiped on the keyboard-wedge reader ('%4455667788?') and OK keep its number as clerk 1's swipe code;
+    ' signed off, the same swipe on the clerk entry that Clerk Logon opens signs clerk 1 on.
+    <Fact>
+    Public Sub ACardAllocatedToAClerkSignsTheClerkOn()
+        Day.SignedOn(m_objTill)
+        Assert.True(New cRecordset().Open("INSERT INTO MagCardConfig (RuleNo, Description, RuleType, TrackNo, ContainsString, StartCheck, EndCheck, TrackForOffset) VALUES (44, 'Clerk Card', @p0, 1, '44', 1, 2, 1)",
+                                          False, CInt(cMagCardConfig.eNumCardTypes.Clerk)))
+        Call New cMagCardConfig().RemoveCacheRec(Nothing)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eMag_Dallas_Key)}, 3000))
+            Dim objDevice As frmAllocateClerkDevice = m_objTill.Dialog(Of frmAllocateClerkDevice)()
+            Swipe(objDevice, "%4455667788?")
+            Dim objCode As Control = objDevice.Controls.Find("lblDisplay", True)(0)
+            For iWait As Integer = 1 To 50
+                If objCode.Text = "4455667788" Then Exit For
+                Thread.Sleep(100)
+            Next
+            m_objTill.OnUi(Sub() CType(objDevice.Controls.Find("btnOK", True)(0), Button).PerformClick())
+            Assert.True(m_objTill.Closed(objDevice))
+            Dim objClerk As New cClerk
+            Assert.True(objClerk.Open("SELECT * FROM Clerks WHERE ClerkID=@p0", False, 1))
+            Assert.Equal("4455667788", objClerk.StringValue("SwipeCardCode"))
+            objClerk.Close()
+
+            m_objTill.OnUi(Sub() m_objTill.Engine.LogonLogoffCommand(CType(m_objTill.Ctl("CustomJournal1"), CustomJournal), String.Empty, cClerkRec.eLogonType.eLogoff, False, False, False, True, True, True,
+                                                                     Nothing, Nothing, Nothing, gblOptions.objCurrentClerk, gblOptions.objCurrentTransaction, "SignOnTests", gblOptions.cThisECR, False))
+            Assert.True(gblOptions.objCurrentClerk Is Nothing OrElse gblOptions.objCurrentClerk.ClerkID < 1)
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Clerk Logon", 3000))
+            Dim objEntry As frmClerkEntry = m_objTill.Dialog(Of frmClerkEntry)()
+            Swipe(objEntry, "%4455667788?")
+            Assert.True(m_objTill.Closed(objEntry))
+            Assert.Equal(1L, gblOptions.objCurrentClerk.ClerkID)
+        Finally
+            Assert.True(New cRecordset().Execute("UPDATE Clerks SET SwipeCardCode = '' WHERE ClerkID = 1; DELETE FROM MagCardConfig WHERE RuleNo = 44"))
+            Call New cClerk().RemoveCacheRec(Nothing)
+            Call New cMagCardConfig().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>A card's tracks typed into the form by the keyboard-wedge reader, as its key presses reach the form.</summary>
+    Private Sub Swipe(ByVal objForm As Form, ByVal szTracks As String)
+        m_objTill.OnUi(Sub()
+                           For Each chKey As Char In szTracks & vbCr
+                               GetType(Form).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objForm, {New KeyPressEventArgs(chKey)})
+                           Next
+                       End Sub, 3000)
     End Sub
 End Class
