@@ -419,7 +419,11 @@ Partial Public Class cEposEngine
                 Dim objEventTable As New cTimedEvent
                 Dim objEvent As cTimedEventRec = objEventTable.FindCache(cUtilities.StringToLong(arrData(0)))
                 If objEvent IsNot Nothing Then
-                    objEvent.DisableOnBusDay = cUtilities.MakeDate(cUtilities.StringToInt(DataField(arrData, 2)), cUtilities.StringToInt(DataField(arrData, 3)), cUtilities.StringToInt(DataField(arrData, 4)))
+                    If cUtilities.StringToInt(DataField(arrData, 1)) = 0 Then
+                        objEvent.DisableOnBusDay = Nothing
+                    Else
+                        objEvent.DisableOnBusDay = cUtilities.MakeDate(cUtilities.StringToInt(DataField(arrData, 2)), cUtilities.StringToInt(DataField(arrData, 3)), cUtilities.StringToInt(DataField(arrData, 4)))
+                    End If
                     objEventTable.Save(objEvent)
                 End If
             Case EposComms.cUDPSender.eIRCJobTypes.eGetStockLinkUpdatesNow

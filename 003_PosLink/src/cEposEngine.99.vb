@@ -190,8 +190,12 @@ Partial Public Class cEposEngine
          objKeyReturn.szText = cUsrTxt.Txt("No Timed Event Selected In Function")
       End If
       If objEvent IsNot Nothing Then
-         ' Stamps the current business date on the event before saving.
-         objEvent.DisableOnBusDay = gblOptions.cThisECR.BusinessDate
+         ' Disabling stamps the current business date on the event before saving; enabling (type 0) clears it.
+         If objFlags.m_iType = 0 Then
+            objEvent.DisableOnBusDay = Nothing
+         Else
+            objEvent.DisableOnBusDay = gblOptions.cThisECR.BusinessDate
+         End If
          ' Other terminals are told only after this terminal's save succeeds. The payload is event
          ' number, type, day, month and year separated by vbLf, e.g. "12" vbLf "1" vbLf "5" vbLf
          ' "3" vbLf "2024".

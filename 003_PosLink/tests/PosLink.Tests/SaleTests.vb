@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
 ''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order;
-''' a language change keeps the sales function bar.
+''' a timed event enabled again prices the next sale, and a language change keeps the sales function bar.
 ''' </summary>
 <Collection("Till")>
 Public Class SaleTests
@@ -623,6 +623,40 @@ Public Class SaleTests
             Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
             Call New cFunctions().RemoveCacheRec(Nothing)
             Call New cInterfaces().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' Happy hour as a timed event (Select Price Level, level 2, all day): its key disables it for the business day, so a latte
+    ' sells at level 1; the key that enables it clears that day, so the next sale's latte sells at happy hour again.
+    <Fact>
+    Public Sub AnEnabledTimedEventPricesTheNextSaleAgain()
+        Assert.True(New cRecordset().Open("INSERT INTO TimedEvents (EventNo, EventType, Description, Offset1, Offset2, StartTime, EndTime) VALUES (1, @p0, 'Happy Hour', 2, 0, @p1, @p2); " &
+                                          "INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (9201, 'Disable', @p3, 1, 1), (9202, 'Enable', @p3, 0, 1)",
+                                          False, CInt(cTimedEventRec.eEventTypes.SelectPriceLevel), Date.Today, Date.Today.AddDays(1).AddSeconds(-1), CInt(cFunctions.FunctionKey.eDisableTimedEvents)))
+        Call New cTimedEvent().RemoveCacheRec(Nothing)
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim objKeyboard As Control = m_objTill.Ctl("MainKeyboard")
+        Try
+            Assert.False(m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9201}, 3000))
+            Assert.Equal("Happy Hour Event Disabled", Day.Answer(m_objTill, "OK"))
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Assert.Equal("Latte 2.80; Oat Milk 0.40 = 3.20", Day.Journal(m_objTill))
+            Assert.False(m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9202}, 3000))
+            Assert.Equal("Happy Hour Event Enabled", Day.Answer(m_objTill, "OK"))
+            Day.PayCash(m_objTill, String.Empty)
+
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Assert.Equal("Latte 2.40; Oat Milk 0.30 = 2.70", Day.Journal(m_objTill))
+            ' Disabled again, so the sale after this one starts at level 1.
+            Assert.False(m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9201}, 3000))
+            Day.Answer(m_objTill, "OK")
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM TimedEvents WHERE EventNo = 1; DELETE FROM Functions WHERE FunctionNo IN (9201, 9202)"))
+            Call New cTimedEvent().RemoveCacheRec(Nothing)
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
 

@@ -64,6 +64,32 @@ Public Class TerminalMessageTests
         Assert.False(LatteDisabled())
     End Sub
 
+    ' Another till disables happy hour (a timed event: Select Price Level, level 2, all day) for the business day, then enables
+    ' it again, during a sale here: the enable job clears the day here too, so the next sale's latte sells at happy hour.
+    <Fact>
+    Public Sub ATimedEventEnabledFromAnotherTillPricesTheNextSaleHere()
+        Day.SignedOn(m_objTill)
+        Assert.True(New cRecordset().Open("INSERT INTO TimedEvents (EventNo, EventType, Description, Offset1, Offset2, StartTime, EndTime) VALUES (2, @p0, 'Happy Hour', 2, 0, @p1, @p2)",
+                                          False, CInt(cTimedEventRec.eEventTypes.SelectPriceLevel), Date.Today, Date.Today.AddDays(1).AddSeconds(-1)))
+        Call New cTimedEvent().RemoveCacheRec(Nothing)
+        Dim dtDay As Date = gblOptions.cThisECR.BusinessDate
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eToggleTimedEvent, String.Join(vbLf, 2, 1, dtDay.Day, dtDay.Month, dtDay.Year))
+            Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eToggleTimedEvent, String.Join(vbLf, 2, 0, dtDay.Day, dtDay.Month, dtDay.Year))
+            Day.PayCash(m_objTill, String.Empty)
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Assert.Equal("Latte 2.40; Oat Milk 0.30 = 2.70", Day.Journal(m_objTill))
+            ' Disabled again, so the sale after this one starts at level 1.
+            Receive(m_objOtherTill, EposComms.cUDPSender.eIRCJobTypes.eToggleTimedEvent, String.Join(vbLf, 2, 1, dtDay.Day, dtDay.Month, dtDay.Year))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM TimedEvents WHERE EventNo = 2"))
+            Call New cTimedEvent().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     ' This till's start marked every other till off line; till 2 starts and says so (BroadCastOnLine's job, sent without
     ' data as it sends it): till 2 is on line here, and program send and program get list it.
     <Fact>
