@@ -21,6 +21,7 @@ Partial Public Class cPrintDocument
     Dim iColumn As Integer
     Dim iRow As Integer
 
+    GetLogoData = New cGetLogoDataResult
     GetLogoData.m_szError = String.Empty
 
     Try

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Job 7, printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
 ''' does not answer is reported, and the sale is stored all the same; a receipt template designed on its screen prints the
-''' sale's items and taxes whole; a sale's cash back is on its receipt.
+''' sale's items and taxes whole; a sale's cash back is on its receipt; Send Logo sends the logo to the printer chosen.
 ''' </summary>
 <Collection("Till")>
 Public Class PrintingTests
@@ -260,5 +260,55 @@ Public Class PrintingTests
         objPrinters.Close()
         objPrinters.RemoveCacheRec(Nothing)
         Return szWas
+    End Function
+
+    ' Send Logo, the receipt printer chosen on its list and OK (Enter): with no logo file, 'No Logo Data To Send'; the logo, a
+    ' black 16 by 8 LOGO.BMP, reaches the printer as its 16 bytes and 'Logo Data Sent' shows.
+    <Fact>
+    Public Sub SendLogoSendsTheLogoToThePrinterChosen()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Assert.Equal("No Logo Data To Send", SendLogo())
+        Dim szLogo As String = Path.Combine(m_objTill.AppPath, "Images", "PrinterLogo", "LOGO.BMP")
+        ' The till's own path to it holds backslashes: the file checks find it through MONO_IOMAP, but the image library
+        ' opens the path as given, a file of that name in the till's folder, so the logo is saved there too (and removed
+        ' with the system's own unlink, which that name needs).
+        Dim szAsGiven As String = m_objTill.AppPath & "Images\PrinterLogo\LOGO.BMP"
+        Directory.CreateDirectory(Path.GetDirectoryName(szLogo))
+        Using objLogo As New Bitmap(16, 8)
+            Using objGraphics As Graphics = Graphics.FromImage(objLogo)
+                objGraphics.Clear(Color.Black)
+            End Using
+            objLogo.Save(szLogo, Imaging.ImageFormat.Bmp)
+            objLogo.Save(szAsGiven, Imaging.ImageFormat.Bmp)
+        End Using
+        Try
+            Assert.Equal("Logo Data Sent", SendLogo())
+            Assert.Contains(New String(ChrW(255), 16), objPrinter.Received(New String(ChrW(255), 16)))
+        Finally
+            File.Delete(szLogo)
+            File.Delete(Path.ChangeExtension(szLogo, "CNV"))
+            Mono.Unix.Native.Syscall.unlink(szAsGiven)
+        End Try
+    End Sub
+
+    ''' <summary>Send Logo's key, printer 1 chosen on its list with the list's OK (Enter): what the screen shows once the send ends; the screen closed.</summary>
+    Private Function SendLogo() As String
+        Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eSendLogo)}, 3000))
+        Dim objSend As frmResendGraphicLogo = m_objTill.Dialog(Of frmResendGraphicLogo)()
+        Dim objList As RoundedListview = CType(objSend.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+        Dim objStatus As Control = objSend.Controls.Find("lblStatus", True)(0)
+        m_objTill.OnUi(Sub()
+                           objList.SelectItemFromItem(objList.GetItems().Cast(Of RoundedListview.RoundedListViewItem).First(Function(i) CType(i.ItemData, cPrintersRec).m_lPrinterNo = 1))
+                           GetType(RoundedListview).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objList, {New KeyEventArgs(Keys.Enter)})
+                       End Sub)
+        Dim szStatus As String = Nothing
+        For iWait As Integer = 1 To 150
+            m_objTill.OnUi(Sub() szStatus = objStatus.Text)
+            If szStatus.Contains("Logo Data") AndAlso Not szStatus.EndsWith("Logo Data") Then Exit For
+            Thread.Sleep(200)
+        Next
+        m_objTill.OnUi(Sub() objSend.CloseForm(DialogResult.Cancel))
+        Assert.True(m_objTill.Closed(objSend))
+        Return szStatus
     End Function
 End Class
