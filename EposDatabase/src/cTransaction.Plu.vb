@@ -115,6 +115,11 @@ Partial Public Class cTransaction
             CheckAutoApplyAdjustents(szAppPath, objJournal, szCurrencySymbol, objClerk, objThisEcr, objRearForm, objRearDisplay, objSalesBroadcast, objCCTV,
                                      lClerkManagerOverride, bUnattended, lEcrLocation)
         End If
+        ' A PLU shift not marked to stay after an item goes once the item is sold.
+        If PluShift > 0 AndAlso Not PluShiftStaysAfterItem Then
+            PluShift = 0
+            PluShiftFunctionNo = 0
+        End If
         Return objItem
     End Function
 

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
 ''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order;
-''' a timed event enabled again prices the next sale, and a language change keeps the sales function bar.
+''' a timed event enabled again prices the next sale, a PLU shift not set to stay goes after one item, and a language
+''' change keeps the sales function bar.
 ''' </summary>
 <Collection("Till")>
 Public Class SaleTests
@@ -657,6 +658,39 @@ Public Class SaleTests
             Assert.True(New cRecordset().Execute("DELETE FROM TimedEvents WHERE EventNo = 1; DELETE FROM Functions WHERE FunctionNo IN (9201, 9202)"))
             Call New cTimedEvent().RemoveCacheRec(Nothing)
             Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' PLU Shift 100 (Coffee's key sells Large Coffee, PLU 201): not set to stay after an item, the shift goes with Coffee and
+    ' Tea sells as Tea; set to stay, Tea sells as Large Tea too.
+    <Fact>
+    Public Sub APluShiftNotSetToStayGoesAfterOneItem()
+        Assert.True(New cRecordset().Open("INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (201, 'Large Coffee', 1, 1), (202, 'Large Tea', 1, 1); " &
+                                          "INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (201, 3.50, 0, 1, 1), (202, 2.20, 0, 1, 1); " &
+                                          "INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, Flag1) VALUES (9204, 'Large', @p0, 100, 0), (9205, 'Large Stays', @p0, 100, @p1)",
+                                          False, CInt(cFunctions.FunctionKey.ePLUShift), CInt(FunctionFlags.cPluShift.Flags.StaysAfterItem)))
+        For Each objTable As cRecordset In {New cPlu, New cPluPrices, New cFunctions}
+            objTable.RemoveCacheRec(Nothing)
+        Next
+        Dim objKeyboard As Control = m_objTill.Ctl("MainKeyboard")
+        Try
+            m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9204})
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.Equal("Large Coffee 3.50; Tea 1.80 = 5.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+
+            m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9205})
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.Equal("Large Coffee 3.50; Large Tea 2.20 = 5.70", Day.Journal(m_objTill))
+            m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9205})
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM PLUS WHERE PLUNo IN (201, 202); DELETE FROM PluPrices WHERE PLUNo IN (201, 202); DELETE FROM Functions WHERE FunctionNo IN (9204, 9205)"))
+            For Each objTable As cRecordset In {New cPlu, New cPluPrices, New cFunctions}
+                objTable.RemoveCacheRec(Nothing)
+            Next
         End Try
     End Sub
 
