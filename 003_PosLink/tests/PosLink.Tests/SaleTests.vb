@@ -1,6 +1,8 @@
 ''' <summary>
 ''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
-''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order.
+''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order;
+''' a timed event enabled again prices the next sale, a PLU shift not set to stay goes after one item, and a language
+''' change keeps the sales function bar.
 ''' </summary>
 <Collection("Till")>
 Public Class SaleTests
@@ -622,6 +624,91 @@ Public Class SaleTests
             Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
             Call New cFunctions().RemoveCacheRec(Nothing)
             Call New cInterfaces().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' Happy hour as a timed event (Select Price Level, level 2, all day): its key disables it for the business day, so a latte
+    ' sells at level 1; the key that enables it clears that day, so the next sale's latte sells at happy hour again.
+    <Fact>
+    Public Sub AnEnabledTimedEventPricesTheNextSaleAgain()
+        Assert.True(New cRecordset().Open("INSERT INTO TimedEvents (EventNo, EventType, Description, Offset1, Offset2, StartTime, EndTime) VALUES (1, @p0, 'Happy Hour', 2, 0, @p1, @p2); " &
+                                          "INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, DropDownValue2) VALUES (9201, 'Disable', @p3, 1, 1), (9202, 'Enable', @p3, 0, 1)",
+                                          False, CInt(cTimedEventRec.eEventTypes.SelectPriceLevel), Date.Today, Date.Today.AddDays(1).AddSeconds(-1), CInt(cFunctions.FunctionKey.eDisableTimedEvents)))
+        Call New cTimedEvent().RemoveCacheRec(Nothing)
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim objKeyboard As Control = m_objTill.Ctl("MainKeyboard")
+        Try
+            Assert.False(m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9201}, 3000))
+            Assert.Equal("Happy Hour Event Disabled", Day.Answer(m_objTill, "OK"))
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Assert.Equal("Latte 2.80; Oat Milk 0.40 = 3.20", Day.Journal(m_objTill))
+            Assert.False(m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9202}, 3000))
+            Assert.Equal("Happy Hour Event Enabled", Day.Answer(m_objTill, "OK"))
+            Day.PayCash(m_objTill, String.Empty)
+
+            Day.Press(m_objTill, "MainKeyboard", "Latte")
+            Day.Press(m_objTill, "MainKeyboard", "Oat Milk")
+            Assert.Equal("Latte 2.40; Oat Milk 0.30 = 2.70", Day.Journal(m_objTill))
+            ' Disabled again, so the sale after this one starts at level 1.
+            Assert.False(m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9201}, 3000))
+            Day.Answer(m_objTill, "OK")
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM TimedEvents WHERE EventNo = 1; DELETE FROM Functions WHERE FunctionNo IN (9201, 9202)"))
+            Call New cTimedEvent().RemoveCacheRec(Nothing)
+            Call New cFunctions().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' PLU Shift 100 (Coffee's key sells Large Coffee, PLU 201): not set to stay after an item, the shift goes with Coffee and
+    ' Tea sells as Tea; set to stay, Tea sells as Large Tea too.
+    <Fact>
+    Public Sub APluShiftNotSetToStayGoesAfterOneItem()
+        Assert.True(New cRecordset().Open("INSERT INTO PLUS (PLUNo, Description, SalesGroupNo, TaxCode) VALUES (201, 'Large Coffee', 1, 1), (202, 'Large Tea', 1, 1); " &
+                                          "INSERT INTO PluPrices (PLUNo, Price, CondimentPrice, PriceLevel, ModifierNo) VALUES (201, 3.50, 0, 1, 1), (202, 2.20, 0, 1, 1); " &
+                                          "INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1, Flag1) VALUES (9204, 'Large', @p0, 100, 0), (9205, 'Large Stays', @p0, 100, @p1)",
+                                          False, CInt(cFunctions.FunctionKey.ePLUShift), CInt(FunctionFlags.cPluShift.Flags.StaysAfterItem)))
+        For Each objTable As cRecordset In {New cPlu, New cPluPrices, New cFunctions}
+            objTable.RemoveCacheRec(Nothing)
+        Next
+        Dim objKeyboard As Control = m_objTill.Ctl("MainKeyboard")
+        Try
+            m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9204})
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.Equal("Large Coffee 3.50; Tea 1.80 = 5.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+
+            m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9205})
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.Equal("Large Coffee 3.50; Large Tea 2.20 = 5.70", Day.Journal(m_objTill))
+            m_objTill.Press(objKeyboard, New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9205})
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM PLUS WHERE PLUNo IN (201, 202); DELETE FROM PluPrices WHERE PLUNo IN (201, 202); DELETE FROM Functions WHERE FunctionNo IN (9204, 9205)"))
+            For Each objTable As cRecordset In {New cPlu, New cPluPrices, New cFunctions}
+                objTable.RemoveCacheRec(Nothing)
+            Next
+        End Try
+    End Sub
+
+    ' Change Language set to English: once the change is complete, the sales screen keeps its function bar.
+    <Fact>
+    Public Sub ChangeLanguageKeepsTheSalesFunctionBar()
+        Dim eLanguage As cUsrTxt.eCountrys = cUsrTxt.AutoTransLateLang
+        Assert.True(New cRecordset().Open("INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1) VALUES (9203, 'English', @p0, @p1)", False,
+                                          CInt(cFunctions.FunctionKey.eChangeLanguage), CInt(cUsrTxt.eCountrys.eEnglish)))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = 9203}, 3000))
+            Assert.Equal("Language Change Complete", Day.Answer(m_objTill, "OK"))
+            Assert.Contains("Payment Screen", KeyTexts(CType(m_objTill.Ctl("FunctionBar"), KeyboardControl)))
+        Finally
+            cUsrTxt.AutoTransLateLang = eLanguage
+            Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = 9203"))
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
 End Class
