@@ -137,7 +137,14 @@ Friend Module Day
     Friend Sub SplitTeaOff(ByVal objTill As TillFixture)
         Assert.False(Press(objTill, "FunctionBar", "Split Bill", 3000))
         Answer(objTill, "2", "Enter")
-        Dim szFull As String = If(CType(WaitFor(objTill, "Journal1"), CustomJournal).ItemCount > 0, "Journal1", "Journal0")
+        ' The split screen fills its journals once it shows: the full one is the one that has the table's lines.
+        WaitFor(objTill, "Journal1")
+        Dim szFull As String = "Journal0"
+        For iTry As Integer = 1 To 150
+            If CType(objTill.Ctl("Journal1"), CustomJournal).ItemCount > 0 Then szFull = "Journal1"
+            If szFull = "Journal1" OrElse CType(objTill.Ctl("Journal0"), CustomJournal).ItemCount > 0 Then Exit For
+            Thread.Sleep(200)
+        Next
         Dim szNew As String = If(szFull = "Journal1", "Journal0", "Journal1")
         JournalKey(objTill, szFull, "Select All")
         TouchLine(objTill, 0, szFull)
