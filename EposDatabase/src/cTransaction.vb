@@ -615,8 +615,8 @@ Public Class cTransaction
         ePos
         ePreReceiptOrChit
         eQuickSale
-        eRegularSale
-        eRestaurant
+        eRegularSale = ekSale
+        eRestaurant = 50
         eRetail
         eSale = ekSale
         eSaleTrack = ekSale

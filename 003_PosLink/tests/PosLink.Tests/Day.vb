@@ -277,6 +277,38 @@ Friend Module Day
         Return "<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><" & szAction & "Response xmlns=""" & szNamespace & """><" &
                szAction & "Result>" & szResult & "</" & szAction & "Result></" & szAction & "Response></soap:Body></soap:Envelope>"
     End Function
+
+    ''' <summary>The comms service on a loopback address, and terminal iEcrNo (the master when asked) in the terminal file there.</summary>
+    Friend Function StartService(ByVal objTill As TillFixture, ByVal iEcrNo As Integer, ByVal bMaster As Boolean) As Net.Sockets.TcpListener
+        Dim objService As Net.Sockets.TcpListener = Nothing
+        Dim objRandom As New Random
+        Do While objService Is Nothing
+            Try
+                objService = CommsService.CommsService.Start(objTill.AppPath, "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255), CommsService.CommsService.SERVICE_PORT)
+            Catch ex As Net.Sockets.SocketException
+            End Try
+        Loop
+        Dim objIRC As New cIRCFile
+        objIRC.Find(iEcrNo, False)
+        objIRC.AddNew()
+        objIRC.SetFields("EcrNo", iEcrNo)
+        objIRC.SetFields("Description", "Till")
+        objIRC.SetFields("IpAddress", CType(objService.LocalEndpoint, Net.IPEndPoint).Address.ToString())
+        objIRC.SetFields("EcrOnLine", True)
+        objIRC.SetFields("IsMaster", bMaster)
+        objIRC.SetFields("Location", 0)
+        objIRC.SetFields("VLanNo", gblOptions.cThisECR.VLan)
+        Assert.True(objIRC.Update())
+        objIRC.Close()
+        objIRC.RemoveCacheRec(Nothing)
+        Return objService
+    End Function
+
+    Friend Sub StopService(ByVal objService As Net.Sockets.TcpListener, ByVal iEcrNo As Integer)
+        objService.Stop()
+        Dim objIRC As New cIRCFile
+        objIRC.RemoveTerminal(iEcrNo)
+    End Sub
 End Module
 
 ''' <summary>

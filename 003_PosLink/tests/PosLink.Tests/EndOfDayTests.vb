@@ -192,7 +192,7 @@ Public Class EndOfDayTests
         Assert.True(objFunctions.Update())
         objFunctions.Close()
         objFunctions.RemoveCacheRec(Nothing)
-        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
+        Dim objService As Net.Sockets.TcpListener = Day.StartService(m_objTill, gblOptions.cThisECR.EcrNo, False)
         Dim objWaiting As frmWaitingList = Nothing
         Try
             m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction})
@@ -247,7 +247,7 @@ Public Class EndOfDayTests
                 m_objTill.OnUi(Sub() CType(objWaiting.Controls.Find("btnExit", True)(0), Button).PerformClick())
                 Assert.True(m_objTill.Closed(objWaiting))
             End If
-            StopService(objService, gblOptions.cThisECR.EcrNo)
+            Day.StopService(objService, gblOptions.cThisECR.EcrNo)
             Assert.True(New cRecordset().Execute("DELETE FROM WaitingList"))
             Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, lFunction))
             Call New cFunctions().RemoveCacheRec(Nothing)
@@ -280,7 +280,7 @@ Public Class EndOfDayTests
         Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
         Dim arrOld() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.SalesPostingServiceURL, objOptions.EposDataImportTimeout}
         objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.SalesPostingServiceURL = szURL : objOptions.EposDataImportTimeout = 10
-        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
+        Dim objService As Net.Sockets.TcpListener = Day.StartService(m_objTill, gblOptions.cThisECR.EcrNo, False)
         Try
             m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objWastage)
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
@@ -314,7 +314,7 @@ Public Class EndOfDayTests
             Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objSession, 3000))
             Assert.StartsWith("End Of Session For ", Day.Answer(m_objTill, "Cancel"))
         Finally
-            StopService(objService, gblOptions.cThisECR.EcrNo)
+            Day.StopService(objService, gblOptions.cThisECR.EcrNo)
             objImport.Stop()
             objOptions.CompanyCode = CStr(arrOld(0)) : objOptions.LocationCode = CStr(arrOld(1)) : objOptions.SalesPostingServiceURL = CStr(arrOld(2)) : objOptions.EposDataImportTimeout = CInt(arrOld(3))
             Assert.True(New cRecordset().Open("DELETE FROM WastageBookDet; DELETE FROM WastageBookHead; DELETE FROM Medias WHERE MediaNo=@p0; " &
@@ -352,7 +352,7 @@ Public Class EndOfDayTests
         objFunctions.Close()
         objFunctions.RemoveCacheRec(Nothing)
 
-        Dim objService As Net.Sockets.TcpListener = StartService(gblOptions.cThisECR.EcrNo, False)
+        Dim objService As Net.Sockets.TcpListener = Day.StartService(m_objTill, gblOptions.cThisECR.EcrNo, False)
         File.WriteAllText(m_objTill.AppPath & "ManualEOD.txt", String.Empty)
         Day.BusinessDayYesterday(m_objTill)
         ' The key is pressed on a thread of its own, which ends with the End of Day function: the work it goes on with
@@ -365,7 +365,7 @@ Public Class EndOfDayTests
             Return Day.Answer(m_objTill, "OK")
         Finally
             objPress.Join(60000)
-            StopService(objService, gblOptions.cThisECR.EcrNo)
+            Day.StopService(objService, gblOptions.cThisECR.EcrNo)
             File.Delete(m_objTill.AppPath & "ManualEOD.txt")
         End Try
     End Function
@@ -375,38 +375,12 @@ Public Class EndOfDayTests
         m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objKey, 60000)
     End Sub
 
-    ''' <summary>The comms service on a loopback address, and terminal iEcrNo (the master when asked) in the terminal file there.</summary>
-    Private Function StartService(ByVal iEcrNo As Integer, ByVal bMaster As Boolean) As Net.Sockets.TcpListener
-        Dim objService As Net.Sockets.TcpListener = Nothing
-        Dim objRandom As New Random
-        Do While objService Is Nothing
-            Try
-                objService = CommsService.CommsService.Start(m_objTill.AppPath, "127." & objRandom.Next(1, 255) & "." & objRandom.Next(1, 255) & "." & objRandom.Next(2, 255), CommsService.CommsService.SERVICE_PORT)
-            Catch ex As Net.Sockets.SocketException
-            End Try
-        Loop
-        Dim objIRC As New cIRCFile
-        objIRC.Find(iEcrNo, False)
-        objIRC.AddNew()
-        objIRC.SetFields("EcrNo", iEcrNo)
-        objIRC.SetFields("Description", "Till")
-        objIRC.SetFields("IpAddress", CType(objService.LocalEndpoint, Net.IPEndPoint).Address.ToString())
-        objIRC.SetFields("EcrOnLine", True)
-        objIRC.SetFields("IsMaster", bMaster)
-        objIRC.SetFields("Location", 0)
-        objIRC.SetFields("VLanNo", gblOptions.cThisECR.VLan)
-        Assert.True(objIRC.Update())
-        objIRC.Close()
-        objIRC.RemoveCacheRec(Nothing)
-        Return objService
-    End Function
-
     ''' <summary>
     ''' The master (terminal 99) as the service beside this till, on its database; table tracking floats through it.
     ''' StopMaster gives back every shared setting this changes.
     ''' </summary>
     Private Sub StartMaster()
-        m_objMaster = StartService(99, True)
+        m_objMaster = Day.StartService(m_objTill, 99, True)
         m_bFloat = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.kFTSTableEnable)
         gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, True)
         cTracking.m_objMasterTerminal = Nothing
@@ -418,7 +392,7 @@ Public Class EndOfDayTests
         If gblOptions.objCurrentTransaction IsNot Nothing AndAlso gblOptions.objCurrentTransaction.TrackType = cTransaction.eTrackType.ekTable Then Day.Press(m_objTill, "FunctionBar", "Store")
         gblOptions.cThisECR.SetFlag1(cECRRec.eFlags1.kFTSTableEnable, m_bFloat)
         ' The master leaves the terminal file before the till looks for it again.
-        StopService(m_objMaster, 99)
+        Day.StopService(m_objMaster, 99)
         cTracking.m_objMasterTerminal = Nothing
         Dim objTracks As New cTrackingMaster
         objTracks.Open("SELECT * FROM TrackingMaster WHERE (Offset=@p0 AND TrackType=@p1) OR LocalTrack=0", True, 8, CInt(cTransaction.eTrackType.ekTable))
@@ -432,12 +406,6 @@ Public Class EndOfDayTests
             File.Delete(m_objTill.AppPath & "TRACKS\" & szFile & ".Bin")
             objTracks.DeleteTrack(szFile, True)
         Next
-    End Sub
-
-    Private Sub StopService(ByVal objService As Net.Sockets.TcpListener, ByVal iEcrNo As Integer)
-        objService.Stop()
-        Dim objIRC As New cIRCFile
-        objIRC.RemoveTerminal(iEcrNo)
     End Sub
 
     <Fact>

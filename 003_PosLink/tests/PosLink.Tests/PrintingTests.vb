@@ -160,32 +160,51 @@ Public Class PrintingTests
         End Try
     End Sub
 
-    ' The transaction code text (TextType TransCode) as its screen saves it: a line with the code and a QR code of it. Store
-    ' Transaction Code on a sale with a 5 Loyalty customer (as the customer's look-up adds one) whose order is A123 prints both with A123.
+    ' The transaction code text (TextType TransCode) as its screen saves it: a line with the code and a QR code of it. The 5 Loyalty
+    ' key (the keypad holding the customer's QR code) looks the customer up on the clerk's sale; in offline mode the customer's order
+    ' is a code the master hands out. Store Transaction Code prints both with that order.
     <Fact>
     Public Sub StoreTransactionCodePrintsTheCustomersOrderInItsTextAndQRCode()
         Dim objPrinter As LoopbackPrinter = Day.Printer()
         Assert.True(New cRecordset().Open("INSERT INTO PrinterTextHead (TextType) VALUES (@p0); INSERT INTO PrinterTextDetail (TextType, LineNum, LineText, Justification, Bold, DBLHeight, DBLWidth) " &
                                           "VALUES (@p0, 1, 'CODE {ROOMNO}', 0, 0, 0, 0), (@p0, 2, '{QRCODE={ROOMNAME}}', 0, 0, 0, 0)", False, CInt(cPrinterTextHead.eNumTextType.TransCode)))
         Call New cPrinterTextDetail().RemoveCacheRec(Nothing)
+        Dim szURL As String = Nothing
+        Dim objLoyalty As Net.HttpListener = Day.LoopbackService("5loyalty", Function(c, szBody) "{""id"": 7, ""profile"": {""user_token"": ""U1"", ""first_name"": ""Pat""}}", szURL)
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, StringVal1, StringVal2, StringVal3, Combo1, Flags1) VALUES (@p0, @p1, 'till', 'secret', 10, @p2)", False,
+                                          CInt(cInterfaces.eInterfaceType.e5Loyalty), szURL, CInt(cInterfaces.c5LoyaltyInterface.eNumFlags1.e5LoyaltyOffLineMode)))
+        Dim objMaster As Net.Sockets.TcpListener = Day.StartService(m_objTill, 99, True)
+        cTracking.m_objMasterTerminal = Nothing
+        Dim lLoyalty As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eLoyalty)
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = @p1 WHERE FunctionNo = @p0", False, lLoyalty, CInt(FunctionFlags.cLoyalty.eLoyaltyType.eStockLink5Loyalty)))
+        Call New cFunctions().RemoveCacheRec(Nothing)
         Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
         Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
-        Dim objCustomer As cTransItem = Nothing
-        m_objTill.OnUi(Sub() objCustomer = objTrans.Add5LoyaltyCustomer(objJournal, String.Empty, "C1", "Pat", gblOptions.cThisECR, gblOptions.objCurrentClerk, Nothing, Nothing, Nothing, Nothing, 0,
-                                                                         "A123", "U1", cTransItem.eVerifyResult.eVerifyNotCarriedOut, cTransItem.eVerifyMethod.e5Loyalty, String.Empty, False))
         Try
+            Day.Keypad(m_objTill, "123")
+            If Not m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lLoyalty}, 5000) Then
+                Assert.Fail(Day.Answer(m_objTill, "OK"))
+            End If
+            Dim szOrder As String = objTrans.GetLineItem(cTransItem.eLineTypes.e5LoyaltyCustomer).OrderID
+            Assert.Matches("^\d{4}$", szOrder)
             If Not m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey,
                                                                                                     .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eStoreTransactionCode)}, 5000) Then
                 Assert.Fail(Day.Answer(m_objTill, "OK"))
             End If
-            Dim szTicket As String = objPrinter.Received("A123")
-            Assert.Contains("CODE A123", szTicket)
+            Dim szTicket As String = objPrinter.Received(szOrder)
+            Assert.Contains("CODE " & szOrder, szTicket)
             ' The QR code's data as the printer stores it (GS ( k, its length, 1 P 0, the data).
-            Assert.Matches("\x1D\(k[\s\S]{2}1P0A123\x1D", szTicket)
+            Assert.Matches("\x1D\(k[\s\S]{2}1P0" & szOrder & "\x1D", szTicket)
         Finally
-            m_objTill.OnUi(Sub() objTrans.RemoveItem(objJournal, objCustomer, False, Nothing))
-            Assert.True(New cRecordset().Open("DELETE FROM PrinterTextHead WHERE TextType = @p0; DELETE FROM PrinterTextDetail WHERE TextType = @p0", False, CInt(cPrinterTextHead.eNumTextType.TransCode)))
+            Dim objCustomer As cTransItem = objTrans.GetLineItem(cTransItem.eLineTypes.e5LoyaltyCustomer)
+            If objCustomer IsNot Nothing Then m_objTill.OnUi(Sub() objTrans.RemoveItem(objJournal, objCustomer, False, Nothing))
+            Day.StopService(objMaster, 99)
+            cTracking.m_objMasterTerminal = Nothing
+            objLoyalty.Stop()
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType = @p0; DELETE FROM PrinterTextHead WHERE TextType = @p1; DELETE FROM PrinterTextDetail WHERE TextType = @p1; " &
+                                              "DELETE FROM Functions WHERE FunctionNo = @p2", False, CInt(cInterfaces.eInterfaceType.e5Loyalty), CInt(cPrinterTextHead.eNumTextType.TransCode), lLoyalty))
             Call New cPrinterTextDetail().RemoveCacheRec(Nothing)
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
 
