@@ -327,7 +327,7 @@ Public Class PaymentTests
 
             Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey,
                                                                                                           .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eShowEmployeeRewards)}, 3000))
-            Assert.Equal("No Employee Rewards", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("No Employee Rewards", Refusal("OK"))
             Day.PayCash(m_objTill, String.Empty)
         Finally
             WebServices(arrOld)
