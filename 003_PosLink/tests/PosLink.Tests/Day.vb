@@ -153,6 +153,18 @@ Friend Module Day
         Assert.StartsWith("Tea 1.80", Journal(objTill))
     End Sub
 
+    ''' <summary>The first of the calls a loopback service took that starts with szStart, once the till has made it (up to iSeconds); empty when none came.</summary>
+    Friend Function CallTo(ByVal arrCalls As IEnumerable(Of String), ByVal szStart As String, ByVal iSeconds As Integer) As String
+        Dim dtUntil As Date = Date.Now.AddSeconds(iSeconds)
+        Do While Date.Now < dtUntil
+            For Each szCall As String In arrCalls
+                If szCall.StartsWith(szStart) Then Return szCall
+            Next
+            Thread.Sleep(200)
+        Loop
+        Return String.Empty
+    End Function
+
     ''' <summary>A control of the till once it shows (up to 30 seconds).</summary>
     Private Function WaitFor(ByVal objTill As TillFixture, ByVal szName As String) As Control
         For iTry As Integer = 1 To 150

@@ -167,14 +167,7 @@ Public Class OutsideServicesTests
             Assert.Equal(1, gblOptions.objCurrentTransaction.GetLineItemsNotCorrected(cTransItem.eLineTypes.eThankQCustomer).Count)
             Day.PayCash(m_objTill, String.Empty)
 
-            Dim szPosted As String = String.Empty
-            Dim dtUntil As Date = Date.Now.AddSeconds(60)
-            Do While szPosted.Length = 0 AndAlso Date.Now < dtUntil
-                Thread.Sleep(500)
-                For Each szCall As String In arrPosted
-                    If szCall.StartsWith("/thankq/transactions ") Then szPosted = szCall
-                Next
-            Loop
+            Dim szPosted As String = Day.CallTo(arrPosted, "/thankq/transactions ", 60)
             Assert.Contains("""membershipCardNumber"":""1234""", szPosted)
             Assert.Matches("""name"":""Coffee""[\s\S]*""name"":""Tea""", szPosted)
             Assert.Matches("""total"":4\.30?[,}]", szPosted)

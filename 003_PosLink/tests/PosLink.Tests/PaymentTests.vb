@@ -160,14 +160,7 @@ Public Class PaymentTests
             Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eAddGiftCard)}, 3000))
             Day.Answer(m_objTill, "5", "0", "0", "Enter")
             Day.Answer(m_objTill, "1", "2", "3", "4", "Enter")
-            Dim szCredit As String = String.Empty
-            Dim dtUntil As Date = Date.Now.AddSeconds(15)
-            Do While szCredit.Length = 0 AndAlso Date.Now < dtUntil
-                Thread.Sleep(200)
-                For Each szCall As String In arrCalls
-                    If szCall.StartsWith("/como/api/v4/payment?mode=pay") Then szCredit = szCall
-                Next
-            Loop
+            Dim szCredit As String = Day.CallTo(arrCalls, "/como/api/v4/payment?mode=pay", 15)
             Assert.Contains("""type"": ""memberCredit""", szCredit)
             Assert.Contains("""verificationCode"": ""1234""", szCredit)
         Finally
