@@ -174,6 +174,8 @@ Public Module CommsService
                 Return UpdateReservation(cTCPClient2.DecodeRecord(arrJob(1), New cReservationRec), arrJob(2) = "1")
             Case "GetWaitingList"
                 Return WaitingList(CInt(arrJob(2)))
+            Case "UpdateWaitingList"
+                Return UpdateWaitingList(cTCPClient2.DecodeRecord(arrJob(1), New cWaitingList.cWaitingListRec))
             Case "RemoveWaitingList"
                 Return RemoveWaitingList(arrJob(1))
             Case "GetWastageBook"
@@ -708,6 +710,19 @@ Public Module CommsService
             objList.Close()
         End SyncLock
         Return Done(cTCPClient2.Encode(arrParties))
+    End Function
+
+    ''' <summary>A party edited on the waiting list: its row is written again when this till holds it.</summary>
+    Private Function UpdateWaitingList(ByVal objRec As cWaitingList.cWaitingListRec) As String()
+        Dim bHeld As Boolean
+        SyncLock m_objLock
+            Dim objList As New cWaitingList
+            bHeld = objList.Open("SELECT * FROM WaitingList WHERE GUID = @p0", True, objRec.m_szGUID) AndAlso Not objList.EOF
+            objList.Close()
+            If bHeld AndAlso Not objRec.SaveWithGUID() Then Return Failed("Cannot Save Party " & objRec.m_szGUID)
+        End SyncLock
+        If bHeld Then Console.WriteLine("Party " & objRec.m_szGUID & " saved on the waiting list")
+        Return Done()
     End Function
 
     ''' <summary>A party taken off the waiting list: its row goes. The answer: "1" when this till held it.</summary>

@@ -180,7 +180,8 @@ Public Class EndOfDayTests
 
     ''' <summary>
     ''' View Waiting List (seating area 3) with this till's comms service: a party added (Smith, 4 covers, table 12) is kept in the till's
-    ''' WaitingList and listed from it; taken off the list (the party opened, Delete), it is gone from both.
+    ''' WaitingList and listed from it; edited (the party opened, 5 covers, OK), the edit is kept in both; taken off the list (the party
+    ''' opened, Delete), it is gone from both.
     ''' </summary>
     <Fact>
     Public Sub WaitingListListsAPartyAddedAndNotOneTakenOff()
@@ -223,15 +224,25 @@ Public Class EndOfDayTests
             Assert.Equal("4", CStr(objItem.Item(4, 1)))
             Assert.Equal("12", CStr(objItem.Item(5, 1)))
 
-            ' The party opened and deleted: it leaves the list and the till's rows.
-            Dim objRow As Rectangle
+            ' The party opened, 5 covers, OK: the till's row and the list show the edit.
+            Dim objEdit As frmAddEditWaitingList = OpenFirstParty(objList)
             m_objTill.OnUi(Sub()
-                               objList.HilightFirstItem()
-                               objRow = ProgrammingTests.HilightedRow(objList)
+                               objEdit.Controls.Find("txtCovers", True)(0).Text = "5"
+                               CType(objEdit.Controls.Find("btnOK", True)(0), Button).PerformClick()
                            End Sub)
-            Assert.False(m_objTill.OnUi(Sub() GetType(RoundedListview).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
-                               objList, {New MouseEventArgs(MouseButtons.Left, 2, objRow.Left + objRow.Width \ 2, objRow.Top + objRow.Height \ 2, 0)}), 3000))
-            Dim objEdit As frmAddEditWaitingList = m_objTill.Dialog(Of frmAddEditWaitingList)()
+            Assert.True(m_objTill.Closed(objEdit))
+            Assert.True(objRows.Open("SELECT * FROM WaitingList WHERE GUID=@p0", True, szGUID) AndAlso Not objRows.EOF)
+            Assert.Equal(5, objRows.IntValue("Covers"))
+            objRows.Close()
+            dtStop = Date.Now.AddSeconds(15)
+            Do Until CStr(objItem.Item(4, 1)) = "5"
+                Assert.True(Date.Now < dtStop, "the party's edit is not listed")
+                Thread.Sleep(100)
+                m_objTill.OnUi(Sub() objItem = CType(objList.Items(0), RoundedListview.RoundedListViewItem))
+            Loop
+
+            ' The party opened and deleted: it leaves the list and the till's rows.
+            objEdit = OpenFirstParty(objList)
             m_objTill.OnUi(Sub() CType(objEdit.Controls.Find("btnDelete", True)(0), Button).PerformClick())
             Assert.True(m_objTill.Closed(objEdit))
             dtStop = Date.Now.AddSeconds(15)
@@ -253,6 +264,18 @@ Public Class EndOfDayTests
             Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ''' <summary>The waiting list's first party double-clicked: its edit form.</summary>
+    Private Function OpenFirstParty(ByVal objList As RoundedListview) As frmAddEditWaitingList
+        Dim objRow As Rectangle
+        m_objTill.OnUi(Sub()
+                           objList.HilightFirstItem()
+                           objRow = ProgrammingTests.HilightedRow(objList)
+                       End Sub)
+        Assert.False(m_objTill.OnUi(Sub() GetType(RoundedListview).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                           objList, {New MouseEventArgs(MouseButtons.Left, 2, objRow.Left + objRow.Width \ 2, objRow.Top + objRow.Height \ 2, 0)}), 3000))
+        Return m_objTill.Dialog(Of frmAddEditWaitingList)()
+    End Function
 
     ''' <summary>
     ''' A wastage sale (Coffee and Cake, finished by the wastage media) leaves its lines in the till's wastage book, which the till's
