@@ -25,16 +25,16 @@ Partial Public Class cImages
         ePrinterLogoImages
         eRearDisplay
         eRearDisplayImages = eRearDisplay
-        eRearDisplayPole
+        eRearDisplayPole = 24
         eRearDisplayVideos
         eReceiptImages
         eScreenSaverImages
         eSlideShow = eScreenSaverImages
-        eSlideShowVideo
+        eSlideShowVideo = 29
         eSplashImage2
         eTablePlan
         eTablePlanImages = eTablePlan
-        eWhiteZapper
+        eWhiteZapper = 33
         eZapperImages
         Image_Config_Xml
         KEYBOARD
