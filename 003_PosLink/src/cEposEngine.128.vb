@@ -624,7 +624,7 @@ Partial Public Class cEposEngine
         Else
             Dim objPicked As New EposDatabase.cSteltronicOrdersHead.cSteltronicOrdersHeadRec
             objPicked.DecodeJson(szJson)
-            Call New EposDatabase.cRecordset().Open("DELETE FROM SteltronicOrdersHead WHERE OrderRef=@p0", False, objPicked.OrderRef)
+            Call New EposDatabase.cSteltronicOrdersHead().DeleteOrder(gblOptions.szAppPath, objPicked.OrderRef)
         End If
         Return K
     End Function
