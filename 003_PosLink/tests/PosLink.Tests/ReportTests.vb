@@ -155,7 +155,6 @@ Public Class ReportTests
         Return arrPrompts
     End Function
 
-    ''' <summary>Waits until the till's posting thread (every 10 seconds) has recorded the paid sales in the day's totals.</summary>
     ''' <summary>
     ''' The fixed reports print their rows: PLU Disabled (two PLUs switched off) printed by Print Report, and PLU Stock Qty (the
     ''' muffin counting down from 2), set to print itself.
@@ -186,6 +185,7 @@ Public Class ReportTests
         End Try
     End Sub
 
+    ''' <summary>Waits until the till's posting thread (every 10 seconds) has recorded the paid sales in the day's totals.</summary>
     Private Sub Posted()
         Dim dtStop As Date = Date.Now.AddSeconds(30)
         Do While Directory.GetFiles(m_objTill.AppPath & "ReportTotals").Length > 0 AndAlso Date.Now < dtStop
