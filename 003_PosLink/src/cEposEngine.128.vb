@@ -621,10 +621,9 @@ Partial Public Class cEposEngine
         If objAdded.HasError Then
             K.iRetCode = EngineEnums.eNumRetCode.ResultError
             K.szText = objAdded.m_szError
-        Else
-            Dim objPicked As New EposDatabase.cSteltronicOrdersHead.cSteltronicOrdersHeadRec
-            objPicked.DecodeJson(szJson)
-            Call New EposDatabase.cSteltronicOrdersHead().DeleteOrder(gblOptions.szAppPath, objPicked.OrderRef)
+        ElseIf Not New EposDatabase.cSteltronicOrdersHead().DeleteOrder(gblOptions.szAppPath, szJson) Then
+            K.iRetCode = EngineEnums.eNumRetCode.ResultError
+            K.szText = cUsrTxt.Txt("Order Not Taken Off")
         End If
         Return K
     End Function

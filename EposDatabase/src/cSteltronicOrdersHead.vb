@@ -66,10 +66,10 @@ Public Class cSteltronicOrdersHead
         Return objResult
     End Function
 
-    ''' <summary>Takes an order off once it is on a sale (its row, by its reference); False, logged, when it fails.</summary>
-    Public Function DeleteOrder(ByVal szAppPath As String, ByVal szOrderRef As String) As Boolean
-        Dim bOK As Boolean = Query("DELETE FROM " & TableName & " WHERE OrderRef=@p0", False, szOrderRef)
-        If Not bOK Then cLog.Log(szAppPath, cLog.eLogType.GlobalError, "Steltronic order " & szOrderRef & " not taken off: " & GetLastError().Description)
+    ''' <summary>Takes an order off once it is on a sale (its row, by the JSON it came in); False, logged, when it fails.</summary>
+    Public Function DeleteOrder(ByVal szAppPath As String, ByVal szJson As String) As Boolean
+        Dim bOK As Boolean = Query("DELETE FROM " & TableName & " WHERE OrderJson=@p0", False, szJson)
+        If Not bOK Then cLog.Log(szAppPath, cLog.eLogType.GlobalError, "Steltronic order not taken off: " & GetLastError().Description)
         Close()
         Return bOK
     End Function
