@@ -779,7 +779,7 @@ Partial Public Class frmPlus
         Dim arrNoteImages() As String = cUtilities.GetFilesEx(gblOptions.szImageFolders & "PluNotes", "*.*")
         If arrNoteImages IsNot Nothing Then
             For Each szNoteImage As String In arrNoteImages
-                comImage.Items.Add(New ComboBoxExItem(IO.Path.GetFileName(szNoteImage), IO.Path.GetFileName(szNoteImage)))
+                If cFileItem.GetFileType(szNoteImage) Then comImage.Items.Add(New ComboBoxExItem(IO.Path.GetFileName(szNoteImage), IO.Path.GetFileName(szNoteImage)))
             Next
         End If
 

@@ -128,12 +128,15 @@ Public Class ProgrammingTests
                        End Sub)
     End Sub
 
-    ' A PLU note's image: cake.png, a plain blue picture, in the note images' folder. List Images on PLU 101's screen lists it with
-    ' its picture drawn in the list's first column, and the picture picked (OK) is the note's image.
+    ' A PLU note's image: cake.png, a plain blue picture, in the note images' folder beside notes.txt. The screen's image list
+    ' offers the picture alone; List Images on PLU 101's screen lists it with its picture drawn in the list's first column, and
+    ' the picture picked (OK) is the note's image.
     <Fact>
     Public Sub PluNoteImageIsPickedByItsPicture()
         Dim szCake As String = Path.Combine(m_objTill.AppPath, "Images", "PluNotes", "cake.png")
+        Dim szNotes As String = Path.Combine(m_objTill.AppPath, "Images", "PluNotes", "notes.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(szCake))
+        File.WriteAllText(szNotes, "not a picture")
         Using objCake As New Bitmap(40, 40)
             Using g As Graphics = Graphics.FromImage(objCake)
                 g.Clear(Color.Blue)
@@ -146,6 +149,11 @@ Public Class ProgrammingTests
                            objScreen.LoadRecord(101, String.Empty)
                        End Sub)
         Try
+            Dim objOffered As New List(Of String)
+            For Each objItem As ComboBoxExItem In CType(objScreen.Controls.Find("comImage", True)(0), ComboBoxEx).Items
+                objOffered.Add(CStr(objItem.ItemData))
+            Next
+            Assert.Equal({"", "cake.png"}, objOffered)
             Assert.False(Click(objScreen, "FsButton1"))
             Dim objImages As frmImageSelect = m_objTill.Dialog(Of frmImageSelect)()
             Dim objList As RoundedListview = CType(objImages.Controls.Find("RoundedListview1", True)(0), RoundedListview)
@@ -167,6 +175,7 @@ Public Class ProgrammingTests
         Finally
             m_objTill.OnUi(Sub() objScreen.Dispose())
             File.Delete(szCake)
+            File.Delete(szNotes)
         End Try
     End Sub
 
