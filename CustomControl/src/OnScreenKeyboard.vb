@@ -23,8 +23,8 @@ Public Class OnScreenKeyboard
         eLeftArrow
         eRightArrow
         ' The two user keys: the screens name the first eUserDefined1 or eESC, the second eSelectAll
-        ' (a screen's ESC and Select All are its user keys, so the top row's own escape and select
-        ' all places, columns 0 and 1, stay hidden).
+        ' (a screen's ESC and Select All are its user keys, which do only what the screen does with
+        ' them, so the top row's own escape and select all places, columns 0 and 1, stay hidden).
         eUserDefined1 = eESC
         eUserKey2 = eSelectAll
     End Enum
@@ -242,8 +242,6 @@ Public Class OnScreenKeyboard
                 ElseIf FocusControl IsNot Nothing Then
                     DoKeySim("{BACKSPACE}")
                 End If
-            Case eKeyTypes.eSelectAll
-                If objBox IsNot Nothing Then objBox.SelectAll()
             Case eKeyTypes.eLeftArrow, eKeyTypes.eRightArrow
                 If objBox IsNot Nothing Then
                     Dim iPos As Integer = objBox.SelectionStart + If(objKey.m_eKeyType = eKeyTypes.eLeftArrow, -1, 1)
