@@ -486,7 +486,8 @@ Public Class cRecordset
 
     ''' <summary>
     ''' A column of the current row (with any value set since AddNew/Edit); setting it is SetFields.
-    ''' With no current row (none found, or past the last) it is Nothing, which reads as 0 or empty.
+    ''' With no current row (none found, or past the last), or for a column not set on a row being added, it is Nothing,
+    ''' which reads as 0 or empty.
     ''' </summary>
     Public Property Fields(ByVal szField As String) As Object
         Get
@@ -494,7 +495,7 @@ Public Class cRecordset
             If m_colPending IsNot Nothing AndAlso m_colPending.TryGetValue(szField, objValue) Then
                 Return If(objValue, DBNull.Value)
             End If
-            If m_bAdding Then Return DBNull.Value
+            If m_bAdding Then Return Nothing
             Dim iCol As Integer = ColumnIndex(szField, False)
             If iCol < 0 Then
                 SetError("No column " & szField)

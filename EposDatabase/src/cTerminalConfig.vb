@@ -34,7 +34,7 @@ Public Class cTerminalConfig
             .VLan = IntValue("VLanNo")
             .EcrModel = CType(IntValue("TillModel"), cECRRec.eTillModels)
             .PosMode = CType(IntValue("PosMode"), cECRRec.eNumPosMode)
-            If Not IsDBNull(Fields("BusinessDay")) Then .BusinessDate = DateValue("BusinessDay").Date
+            If GetField("BusinessDay", Nothing) IsNot Nothing Then .BusinessDate = DateValue("BusinessDay").Date
             .RoomSiteID = LongValue("RoomSiteID")
             .LicenceNo = LongValue("LicenceNo")
             .ReceiptPrinter = IntValue("ReceiptPrinter")

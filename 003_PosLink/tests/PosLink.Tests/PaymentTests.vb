@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard; a gift card added is credited through Como.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -427,23 +427,13 @@ Public Class PaymentTests
     ' search, whose keyboard shows its Add New key; touched, it opens the new customer's screen.
     <Fact>
     Public Sub ALedgerSalesCustomerSearchShowsAddNewOnItsKeyboard()
-        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
-        Dim szStockDatabase As String = objOptions.StockLinkDataBasePath
-        objOptions.StockLinkDataBasePath = Path.Combine(m_objTill.AppPath, "Stock.db")
-        File.WriteAllBytes(objOptions.StockLinkDataBasePath, New Byte() {})
-        AddRow("Medias", "MediaNo", 26, "Description", "Ledger", "MediaType", CInt(cMediaRec.eNumMediaTypes.LedgerSaleMedia), "OpensDrawerNo", 0)
+        Dim szStockDatabase As String = StockDatabase(String.Empty)
         Try
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
             Day.Press(m_objTill, "FunctionBar", "Payment Screen")
             Assert.False(PressMedia(26))
             Dim objSearch As frmCustomerSearch = m_objTill.Dialog(Of frmCustomerSearch)()
-            Dim objKeys As OnScreenKeyboard = CType(objSearch.Controls.Find("InputKeyboard1", True)(0), OnScreenKeyboard)
-            Dim objKeyRects As List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle)) = Nothing
-            m_objTill.OnUi(Sub() objKeyRects = CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objKeys, Nothing),
-                                                     List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))))
-            Dim objAddNew As Rectangle = objKeyRects.FirstOrDefault(Function(k) k.Key.m_szKeyText = "Add New").Value
-            Assert.False(objAddNew.IsEmpty, "Add New is not shown")
-            Assert.False(m_objTill.OnUi(Sub() ProgrammingTests.Touch(objKeys, objAddNew), 3000))
+            Assert.False(TouchKey(objSearch, "Add New"))
             Dim objCustomer As frmCustomerAddEdit = m_objTill.Dialog(Of frmCustomerAddEdit)()
             Assert.NotNull(objCustomer)
             m_objTill.OnUi(Sub() objCustomer.CloseForm(DialogResult.Cancel))
@@ -452,9 +442,47 @@ Public Class PaymentTests
             Assert.True(m_objTill.Closed(objSearch))
             Day.PayCash(m_objTill, String.Empty)
         Finally
-            objOptions.StockLinkDataBasePath = szStockDatabase
-            cStockLinkRecordSet.CloseConnection()
-            DeleteRows("Medias", "MediaNo = 26")
+            EndStockDatabase(szStockDatabase)
+        End Try
+    End Sub
+
+    ' A ledger sale to a new ledger: customer Ann Lee picked, Add Ledger, a contact entered and OK: the sale is paid and its receipt
+    ' shows the ledger; the ledger is written with the sale's total, the next bill reference (1) and the contact, and its Balances row
+    ' with that total. A second sale on that ledger, picked from the list, adds to its total.
+    <Fact>
+    Public Sub ASaleToANewLedgerWritesItAndTheNextSaleAddsToIt()
+        Dim szStockDatabase As String = StockDatabase(
+            "CREATE TABLE Location (Code, Type); INSERT INTO Location VALUES ('L1', 'M'); CREATE TABLE Control (SeqType, NextNo); " &
+            "CREATE TABLE WrbdDates (Location, BusDate, Complete); INSERT INTO WrbdDates VALUES ('L1', '2024-03-04', 0); " &
+            "CREATE TABLE Customer (Code, Location, Title, FName, Name, Address, Address2, Address3, Address4, PostCode, Phone, Email, Fax, DOB, CompanyName, Mobile); " &
+            "INSERT INTO Customer VALUES (7, 'L1', 'Ms', 'Ann', 'Lee', '', '', '', '', '', '', '', '', '1980-01-01', '', ''); " &
+            "CREATE TABLE Ledger (ID INTEGER PRIMARY KEY, Location, Type, CustomerCode, BillRef, BillTotal, ContactName, ContactNum, ContactEMail, ContactFax, " &
+            "EntryDate, BookingDate, WCDate, CreatedBy, Complete, Editable, CreditCardNum, ExpiryDate, ValidFromDate, NumberInParty, issueNum, BillOutStanding, PayMethod); " &
+            "CREATE TABLE Balances (Location, Invoice, CustCode, LedgerType, BalanceType, Amount, BalDate, PaymentType)")
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim bReceipt As Boolean = m_objTill.Engine.RecieptOn
+        If Not bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Assert.False(TouchKey(LedgerCustomer(), "Add Ledger"))
+            Dim objDetails As frmEnterLedgerDetails = m_objTill.Dialog(Of frmEnterLedgerDetails)()
+            m_objTill.OnUi(Sub()
+                               objDetails.Controls.Find("txtContactName", True)(0).Text = "Bob Lee"
+                               CType(objDetails.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                           End Sub)
+            Assert.EndsWith("Ledger 4.30 = 0.00", JournalWhenPaid())
+            Assert.Matches("Ledger\W+4\.30", objPrinter.Received("Ledger"))
+            Assert.Equal("L1 7 1 4.3 Bob Lee; L1 7 1 - 4.3", Ledgers())
+
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            ChooseFirst(LedgerCustomer())
+            Assert.EndsWith("Ledger 2.50 = 0.00", JournalWhenPaid())
+            Assert.Matches("Ledger\W+2\.50", objPrinter.Received("Ledger"))
+            Assert.Equal("L1 7 1 6.8 Bob Lee; L1 7 1 - 6.8", Ledgers())
+        Finally
+            If m_objTill.Engine.RecieptOn <> bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+            EndStockDatabase(szStockDatabase)
         End Try
     End Sub
 
@@ -533,6 +561,63 @@ Public Class PaymentTests
             Day.SalesScreen(m_objTill)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The stock system's database (an empty one, or one made with szSql) in the options, and a Ledger media (26, LedgerSaleMedia);
+    ''' the database path the options had.
+    ''' </summary>
+    Private Function StockDatabase(ByVal szSql As String) As String
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim szOld As String = objOptions.StockLinkDataBasePath
+        objOptions.StockLinkDataBasePath = Path.Combine(m_objTill.AppPath, "Stock.db")
+        File.WriteAllBytes(objOptions.StockLinkDataBasePath, New Byte() {})
+        If szSql.Length > 0 Then Assert.True(New cStockLinkRecordSet(objOptions.StockLinkDataBasePath, "", "", "", True).Execute(szSql))
+        AddRow("Medias", "MediaNo", 26, "Description", "Ledger", "MediaType", CInt(cMediaRec.eNumMediaTypes.LedgerSaleMedia), "OpensDrawerNo", 0)
+        Return szOld
+    End Function
+
+    ''' <summary>The stock database closed and deleted, the options' path szOld again, and the Ledger media taken off.</summary>
+    Private Shared Sub EndStockDatabase(ByVal szOld As String)
+        cStockLinkRecordSet.CloseConnection()
+        File.Delete(cGlobalOptions.GetOption.StockLinkDataBasePath)
+        cGlobalOptions.GetOption.StockLinkDataBasePath = szOld
+        DeleteRows("Medias", "MediaNo = 26")
+    End Sub
+
+    ''' <summary>The payment screen's Ledger media pressed and the customer search's first customer chosen: the ledgers' screen.</summary>
+    Private Function LedgerCustomer() As frmSelectLedger
+        Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+        Assert.False(PressMedia(26))
+        ChooseFirst(m_objTill.Dialog(Of frmCustomerSearch)())
+        Return m_objTill.Dialog(Of frmSelectLedger)()
+    End Function
+
+    ''' <summary>The first row of a popup's list chosen with its keyboard's Enter.</summary>
+    Private Sub ChooseFirst(ByVal objForm As Form)
+        m_objTill.OnUi(Sub() CType(objForm.Controls.Find("RoundedListview1", True)(0), RoundedListview).SelectedIndex = 0)
+        TouchKey(objForm, "Enter")
+    End Sub
+
+    ''' <summary>The key szText of a popup's on-screen keyboard touched; False while a dialog it opened is open.</summary>
+    Private Function TouchKey(ByVal objForm As Form, ByVal szText As String) As Boolean
+        Dim objKeys As OnScreenKeyboard = CType(objForm.Controls.Find("InputKeyboard1", True)(0), OnScreenKeyboard)
+        Dim objKeyRects As List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle)) = Nothing
+        m_objTill.OnUi(Sub() objKeyRects = CType(GetType(OnScreenKeyboard).GetMethod("KeyRects", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objKeys, Nothing),
+                                                 List(Of KeyValuePair(Of OnScreenKeyboard.sKeyDef, Rectangle))))
+        Dim objKey As Rectangle = objKeyRects.FirstOrDefault(Function(k) k.Key.m_szKeyText = szText).Value
+        Assert.False(objKey.IsEmpty, szText & " is not shown")
+        Return m_objTill.OnUi(Sub() ProgrammingTests.Touch(objKeys, objKey), 3000)
+    End Function
+
+    ''' <summary>The stock database's ledgers (location, customer, bill reference, total, contact), then its Balances rows (location, customer, invoice, type, amount).</summary>
+    Private Shared Function Ledgers() As String
+        Dim objRows As New cStockLinkRecordSet(cGlobalOptions.GetOption.StockLinkDataBasePath, "", "", "", False)
+        Assert.True(objRows.Open("SELECT (SELECT group_concat(Location || ' ' || CustomerCode || ' ' || BillRef || ' ' || BillTotal || ' ' || ContactName, '; ') FROM Ledger) || '; ' || " &
+                                 "(SELECT group_concat(Location || ' ' || CustCode || ' ' || Invoice || ' ' || BalanceType || ' ' || Amount, '; ') FROM Balances) AS Rows"))
+        Dim szRows As String = objRows.StringValue("Rows")
+        objRows.Close()
+        Return szRows
+    End Function
 
     ''' <summary>The prompt a key refused with, answered by its key szKey, once the key has gone on to its end.</summary>
     Private Function Refusal(ByVal szKey As String) As String
