@@ -26,14 +26,14 @@ Partial Public Class cPrinting
                 thisLine.AddHeader("Wastage No:" & lWastageNo, False, False, True, cPrintDocLine.enumJustify.eCentre)
                 objPrintDoc.AddLine = thisLine
             End If
-            thisLine.BlankLine()
+            objPrintDoc.AddBlankLine()
 
             For Each objWastageRec As EposDatabase.cWastageBookDet.cWastageBookDetRec In arrWastageRecs
                 Dim itemLine As New cPrintDocLine
                 itemLine.AddItem(String.Empty, objWastageRec.m_dStockQty, objWastageRec.m_szDescription, objWastageRec.m_dTotalValue, False, False, True, True, String.Empty)
                 objPrintDoc.AddLine = itemLine
             Next
-            thisLine.BlankLine()
+            objPrintDoc.AddBlankLine()
             '
             thisLine = New cPrintDocLine
             objPrintDoc.AddFooterLine(objClerkRec, objThisEcr, "W")

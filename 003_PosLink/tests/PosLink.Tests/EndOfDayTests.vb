@@ -256,8 +256,9 @@ Public Class EndOfDayTests
 
     ''' <summary>
     ''' A wastage sale (Coffee and Cake, finished by the wastage media) leaves its lines in the till's wastage book, which the till's
-    ''' comms service hands out: End of Session warns of them; View Wastage Record lists them, and its OK sends them to the data
-    ''' import service's SavePosLinkWastage and takes them off the book, so End of Session goes on to its terminal without a warning.
+    ''' comms service hands out: End of Session warns of them; View Wastage Record lists them, its Print prints them under the business
+    ''' date, and its OK sends them to the data import service's SavePosLinkWastage, journals the book with the wastage number it gives
+    ''' and takes them off the book, so End of Session goes on to its terminal without a warning.
     ''' </summary>
     <Fact>
     Public Sub WastageBookIsListedPostedAndTakenOff()
@@ -303,10 +304,21 @@ Public Class EndOfDayTests
                 szListed &= CStr(objItem.Item(4, 1)) & " " & CStr(objItem.Item(5, 1)) & "; "
             Next
             Assert.Equal("Coffee 1; Cake 1; ", szListed)
+            Dim szDate As String = cUtilities.FormatDate(gblOptions.cThisECR.BusinessDate)
+            Day.Printer()
+            m_objTill.OnUi(Sub() CType(objBook.Controls.Find("btnPrint", True)(0), Button).PerformClick())
+            Assert.Matches("Wastage Book\W+" & szDate & "\W+\n *\n1 +Coffee", Day.Printer().Received("Cake"))
             Assert.False(m_objTill.OnUi(Sub() CType(objBook.Controls.Find("btnOK", True)(0), Button).PerformClick(), 3000))
             Assert.Equal("Add Wastage To StockLink", Day.Answer(m_objTill, "Yes"))
             Assert.True(m_objTill.Closed(objBook))
             Assert.Matches("Coffee[\s\S]*Cake", szPosted)
+            Dim szJournal As String = m_objTill.AppPath & "Journal\" & gblOptions.cThisECR.BusinessDate.ToString("yyyyMMdd") & ".txt"
+            dtStop = Date.Now.AddSeconds(20)
+            Do Until cUtilities.ReadFile(szJournal, True).Contains("Wastage No:7")
+                Assert.True(Date.Now < dtStop, "the journal of the book has no wastage number")
+                Thread.Sleep(200)
+            Loop
+            Assert.Matches("Wastage Book.*\n.*" & szDate & ".*\n.*Wastage No:7.*\n.*\t +\r\n.*\t1 +Coffee", cUtilities.ReadFile(szJournal, True))
             Dim objLines As New cWastageBookDet
             Assert.True(objLines.Open("SELECT * FROM WastageBookDet", True) AndAlso objLines.EOF, "the lines posted are still in the book")
             objLines.Close()
