@@ -52,8 +52,11 @@ Public Class cBioMetricEnrollmentV1
 
 
         If Not fs Is Nothing Then
-            m_objTemplate.Serialize(fs)
-            cUtilities.CloseFileStream(fs)
+            Try
+                m_objTemplate.Serialize(fs)
+            Finally
+                cUtilities.CloseFileStream(fs)
+            End Try
             Return True
         Else
             Return False
@@ -159,7 +162,12 @@ Public Class cBioMetricEnrollmentV1
                     Case Enrollment.Status.Ready 'report success and stop capturing
                         m_objTemplate = m_objEnroller.Template
                         RaiseEvent UpdateStatus(Me, New BioMetricEnrollmentEventArgs("Fingerprint Verification Complete", 0, 1))
-                        Call StopCapture()
+                        If Not (m_objCapturer Is Nothing) Then
+                            Try
+                                m_objCapturer.StopCapture()
+                            Catch ex As Exception
+                            End Try
+                        End If
                 End Select
             End Try
         End If

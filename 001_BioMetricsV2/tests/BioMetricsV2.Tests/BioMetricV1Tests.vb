@@ -32,6 +32,7 @@ Public Class BioMetricV1Tests
         Assert.Equal({"Fingerprint Samples Needed: 3", "Fingerprint Samples Needed: 2", "Fingerprint Samples Needed: 1",
                       "Fingerprint Samples Needed: 0", "Fingerprint Verification Complete"},
                      lstMessages.Where(Function(sz) sz.StartsWith("Fingerprint ")).ToArray())
+        Assert.True(objEnrol.TemplateComplete)
         Assert.True(objEnrol.SaveTemplate(TemplateFile("16-2-Template.bin")))
         Assert.True(New FileInfo(TemplateFile("16-2-Template.bin")).Length > 0)
     End Sub
