@@ -710,7 +710,6 @@ Public Class cNewBioMetricV2
                                         ' which becomes the template used for matching once it is
                                         ' saved as .dat and loaded by the pass below.
                                         objR = Importer.ImportFmd(objBT.m_arrBytes, Constants.Formats.Fmd.DP_REGISTRATION, Constants.Formats.Fmd.DP_REGISTRATION)
-                                        objRes.m_iTemplatesRead += 1
                                     Catch ex As Exception
 
                                     End Try
