@@ -21,7 +21,7 @@ Public Class cUtilities
                     cs.FlushFinalBlock()
                     sReturn = System.Convert.ToBase64String(ms.ToArray())
                 Catch ex As Exception
-                    sReturn = ex.Message
+                    sReturn = String.Empty
                 End Try
                 des.Clear()
                 CloseCryptoStream(cs)
@@ -53,7 +53,7 @@ Public Class cUtilities
                     Dim outputByteArray() As Byte = ms.ToArray()
                     sReturn = objEncoding.GetString(outputByteArray, 0, outputByteArray.Length)
                 Catch ex As Exception
-                    sReturn = ex.Message
+                    sReturn = String.Empty
                 End Try
                 des.Clear()
                 CloseCryptoStream(cs)
