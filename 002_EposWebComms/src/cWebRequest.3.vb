@@ -108,6 +108,8 @@ Partial Public Class cWebRequest
                                 objStream.Write(arrBuffer, 0, bRead)
                                 iBytesRead += bRead
                             Catch ex As Exception
+                                objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                                objRet.m_szError = ex.Message
                                 Exit While
                             End Try
                         End If

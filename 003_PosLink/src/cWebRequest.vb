@@ -1276,6 +1276,8 @@ Public Class cWebRequest
                                 lBytesDownloaded += lCount
 
                             Catch ex As Exception
+                                objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                                objRet.m_szError = ex.Message
                                 Exit While
                             End Try
                         End If
