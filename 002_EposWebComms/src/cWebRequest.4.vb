@@ -59,6 +59,8 @@ Partial Public Class cWebRequest
             bAmount = dataStream.Read(arrBuffer, 0, arrBuffer.Length)
         Catch ex As Exception
             cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.eServerExLog, "HandleResponseStream Read Ex: " + ex.Message)
+            objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+            objRet.m_szError = ex.Message
             bAmount = 0
         End Try
 
@@ -77,8 +79,10 @@ Partial Public Class cWebRequest
             Catch ex As Exception
                 bAmount = 0
                 ' A read failure part-way through discards every byte received, so m_szData ends
-                ' up empty. The error code is not changed.
+                ' up empty. The error code is set to eError.
                 objRet.m_arrBytes = Nothing
+                objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                objRet.m_szError = ex.Message
             End Try
 
         End While

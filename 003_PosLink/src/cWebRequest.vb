@@ -1391,6 +1391,8 @@ Public Class cWebRequest
                 Try
                     lCount = objStream.Read(arrBytes, 0, arrBytes.Length)
                 Catch ex As Exception
+                    objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                    objRet.m_szError = ex.Message
                     lCount = 0
                 End Try
                 While lCount > 0
@@ -1406,6 +1408,8 @@ Public Class cWebRequest
                     Catch ex As Exception
                         lCount = 0
                         objRet.m_arrBytes = Nothing
+                        objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                        objRet.m_szError = ex.Message
                     End Try
                 End While
 

@@ -164,6 +164,9 @@ Public Class PaymentTests
             Assert.Contains("""type"": ""memberCredit""", szCredit)
             Assert.Contains("""verificationCode"": ""1234""", szCredit)
         Finally
+            ' The till has read Como's reply (the form's thread is free again) before the service stops.
+            m_objTill.OnUi(Sub()
+                           End Sub)
             ComoInterface(String.Empty)
             objServer.Stop()
         End Try
