@@ -203,8 +203,6 @@ Partial Public Class cWebRequest
 
                         End If
 
-                        Exit For
-
                     End If
                 Next
             End If

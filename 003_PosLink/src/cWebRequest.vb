@@ -1642,11 +1642,6 @@ Public Class cWebRequest
 
                         Next
                     End If
-
-                    ' Leaves the loop at Content-Type, so headers enumerated after it are not
-                    ' copied into m_objResponseHeaders, and the 301 handling in the Do*Request
-                    ' methods only sees headers recorded before this point.
-                    Exit For
                 End If
 
             Next
