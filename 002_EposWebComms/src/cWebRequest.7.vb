@@ -131,6 +131,7 @@ Partial Public Class cWebRequest
             Try
                 objImageSteam = New System.IO.MemoryStream
                 objImageSteam.Write(objResp.m_arrBytes, 0, objResp.m_arrBytes.Length)
+                objImageSteam.Position = 0
             Catch ex As Exception
                 objImageSteam = Nothing
             End Try
@@ -147,7 +148,10 @@ Partial Public Class cWebRequest
                 objRet.m_objImage = Nothing
             End If
 
-            cUtilities.CloseMemoryStream(objImageSteam)
+            ' The bitmap reads from the stream for its whole lifetime, so it stays open while an image exists.
+            If objRet.m_objImage Is Nothing Then
+                cUtilities.CloseMemoryStream(objImageSteam)
+            End If
         Else
             objRet.m_bError = True
             objRet.m_szError = "No Data"

@@ -1774,6 +1774,7 @@ Public Class cWebRequest
                 Try
                     objStream = New MemoryStream
                     objStream.Write(objRetData.m_arrBytes, 0, objRetData.m_arrBytes.Length)
+                    objStream.Position = 0
                 Catch ex As Exception
                     objStream = Nothing
                 End Try
@@ -1789,7 +1790,10 @@ Public Class cWebRequest
                     objResult.m_objImage = Nothing
                 End If
 
-                cUtilities.CloseMemoryStream(objStream)
+                ' The bitmap reads from the stream for its whole lifetime, so it stays open while an image exists.
+                If objResult.m_objImage Is Nothing Then
+                    cUtilities.CloseMemoryStream(objStream)
+                End If
 
             Else
                 objResult.m_bError = True
