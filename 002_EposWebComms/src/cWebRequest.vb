@@ -539,6 +539,9 @@ Public Class cWebRequest
                 If iPos > -1 Then
                     Dim szBody As String = Mid(szError, iPos + szStartTag.Length + 1)
                     iPos = szBody.ToLower.IndexOf(szEndTag)
+                    If iPos = -1 Then
+                        iPos = szBody.Length
+                    End If
                     szError = Mid(szBody, 1, iPos)
                 End If
 
@@ -546,9 +549,9 @@ Public Class cWebRequest
                     Dim szCheck As String = szError
                     iPos = szCheck.ToLower.IndexOf("<p xmlns="""">")
                     If iPos > -1 Then
-                        Dim szPara As String = Mid(szCheck, iPos)
+                        Dim szPara As String = Mid(szCheck, iPos + "<p xmlns="""">".Length + 1)
                         iPos = szPara.ToLower.IndexOf("</p>")
-                        objRet.m_szError = Mid(szPara, 1, iPos - 1)
+                        objRet.m_szError = Mid(szPara, 1, iPos)
                         Return
                     End If
                 Else

@@ -941,7 +941,10 @@ Public Class cWebRequest
                 objRet.m_szError = objRet.m_szError.Replace(vbCr, "")
                 Dim szWork As String = Mid(objRet.m_szError, lI + 7)
                 lI = szWork.IndexOf("</BODY>")
-                objRet.m_szError = Mid(szWork, 1, lI - 1)
+                If lI = -1 Then
+                    lI = szWork.Length
+                End If
+                objRet.m_szError = Mid(szWork, 1, lI)
             End If
 
             If lI = -1 Then
@@ -950,9 +953,9 @@ Public Class cWebRequest
                 szH = szH.Replace(vbCr, "")
                 lI = szH.IndexOf("<p xmlns="""">")
                 If lI > -1 Then
-                    Dim szX As String = Mid(szH, lI)
+                    Dim szX As String = Mid(szH, lI + "<p xmlns="""">".Length + 1)
                     lI = szX.IndexOf("</p>")
-                    objRet.m_szError = Mid(szX, 1, lI - 1)
+                    objRet.m_szError = Mid(szX, 1, lI)
                 End If
             End If
         End If

@@ -94,6 +94,8 @@ Public Class RequestTests
             Sub(c, szBody)
                 If c.Request.Url.AbsolutePath = "/page" Then
                     LocalServer.Reply(c, 404, "text/html", "<html>" & vbCrLf & "<BODY>No such <b>PLU</b></BODY></html>")
+                ElseIf c.Request.Url.AbsolutePath = "/cut" Then
+                    LocalServer.Reply(c, 404, "text/html", "<html><body>No such PLU")
                 Else
                     LocalServer.Reply(c, 500, String.Empty, String.Empty)
                 End If
@@ -105,6 +107,9 @@ Public Class RequestTests
             Assert.Equal(HttpStatusCode.NotFound, objRes.m_iStatusCode)
             Assert.Equal("No such <b>PLU</b>", objRes.m_szError)
             Assert.Equal(String.Empty, objRes.m_szData)
+
+            objRes = objReq.DoGETRequest(objServer.BaseUrl & "cut", Nothing, String.Empty, String.Empty)
+            Assert.Equal("No such PLU", objRes.m_szError)
 
             objRes = objReq.DoGETRequest(objServer.BaseUrl & "empty", Nothing, String.Empty, String.Empty)
             Assert.Equal(Codes.eError, objRes.m_eErrorCode)
