@@ -781,7 +781,9 @@ Public Class cOrderGenieExport
         ' On a thread, an empty result comes back at once, and the thread's own result is not
         ' returned to the caller.
         If bOnThread = True Then
-            Dim objThread As New Threading.Thread(Sub() DoExportProc())
+            Dim objRun As New cOrderGenieExport
+            objRun.m_bSendIt = bSendIt
+            Dim objThread As New Threading.Thread(Sub() objRun.DoExportProc())
             objThread.Start()
             Return New cDoExportResult
         Else

@@ -9,15 +9,19 @@ Namespace Classes.OrderGenie
         ''' errors, JSON and sent flag are never returned to the caller.
         ''' </summary>
         Public Function DoExport(bSendIt As Boolean, bOnThread As Boolean) As cDoExportResult
-            ' This is stored on the instance, and the worker thread reads it only when it reaches
-            ' the upload step. A second DoExport call on this instance before then decides whether
-            ' this run uploads.
+            ' This is stored on the instance, and the export reads it only when it reaches the
+            ' upload step. A threaded run uses its own instance, so a later DoExport call does not
+            ' change whether that run uploads.
             m_bSendIt = bSendIt
 
             If bOnThread Then
                 ' A new Thread is a foreground thread by default, so the process stays alive until
                 ' the export finishes. The lambda discards DoExportProc's result.
-                Dim t As New Threading.Thread(New Threading.ThreadStart(Sub() DoExportProc()))
+                Dim objRun As New cOrderGenieExport()
+
+                objRun.m_bSendIt = bSendIt
+
+                Dim t As New Threading.Thread(New Threading.ThreadStart(Sub() objRun.DoExportProc()))
 
                 t.Start()
 
@@ -248,6 +252,7 @@ Namespace Classes.OrderGenie
 
                     ' Get all the modifiers
                     Dim objMods As New EposDatabase.cModifiers()
+                    Dim arrModifiersUsed As New HashSet(Of Long)()
 
                     If objMods.Open("Select * From Modifiers Order By ModifierNo", True) Then
                         Do While Not objMods.EOF
@@ -258,6 +263,7 @@ Namespace Classes.OrderGenie
                             ' Modifiers with a factor of zero or less are not exported.
                             If objModifier.Factor > 0 Then
                                 objMenus.AddModifier(objModifier)
+                                arrModifiersUsed.Add(objMods.LongValue("ModifierNo"))
                             End If
 
                             objMods.MoveNext()
@@ -288,9 +294,9 @@ Namespace Classes.OrderGenie
                                         bAdd = arrCondPlus.ContainsKey(objGroupsDetailRec.m_lOffset)
                                     End If
 
-                                    ' for modifiers only add if the offset is on the list of all plus
+                                    ' for modifiers only add if the offset is on the list of exported modifiers
                                     If objGroupsDetailRec.m_ePromptType = EposDatabase.cPrompGroupsDetail.ePromptType.MODIFIER Then
-                                        bAdd = arrCondPlus.ContainsKey(objGroupsDetailRec.m_lOffset)
+                                        bAdd = arrModifiersUsed.Contains(objGroupsDetailRec.m_lOffset)
                                     End If
 
                                     ' Lines of any other prompt type are always added. A group
