@@ -201,9 +201,9 @@ Partial Public Class cPrinting
 
         If bUseGlobalFlags Then
             If GetOption(eFlagOptions.ePrinterTextReplacesHeaderText) AndAlso bForEFT Then
-                iLineCount = AddPrinterTextLines(objPrintDoc, cPrinterTextHead.eNumTextType.eEFTReceiptRegistered, True, dRoundedSaleTotal, objClerk, String.Empty, String.Empty, Nothing, String.Empty, Nothing)
+                iLineCount += AddPrinterTextLines(objPrintDoc, cPrinterTextHead.eNumTextType.eEFTReceiptRegistered, True, dRoundedSaleTotal, objClerk, String.Empty, String.Empty, Nothing, String.Empty, Nothing)
             Else
-                iLineCount = AddPrinterTextLines(objPrintDoc, cPrinterTextHead.eNumTextType.eReceiptRegistered, True, dRoundedSaleTotal, objClerk, String.Empty, String.Empty, Nothing, String.Empty, Nothing)
+                iLineCount += AddPrinterTextLines(objPrintDoc, cPrinterTextHead.eNumTextType.eReceiptRegistered, True, dRoundedSaleTotal, objClerk, String.Empty, String.Empty, Nothing, String.Empty, Nothing)
             End If
         End If
 
