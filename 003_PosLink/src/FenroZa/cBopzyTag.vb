@@ -133,10 +133,9 @@ L0:
                 m_bInternetOnline = False
             End If
 
-            ' The Is Nothing test allows at most one poll thread for the object's lifetime. The
-            ' field is never reset, so later offline periods rely on that same thread still
-            ' running.
-            If m_bInternetOnline = False AndAlso m_objCheckInternetThread Is Nothing Then
+            ' At most one poll thread runs at a time. A poll thread that has ended after CloseHost
+            ' is replaced by a new one.
+            If m_bInternetOnline = False AndAlso (m_objCheckInternetThread Is Nothing OrElse m_objCheckInternetThread.IsAlive = False) Then
                 m_objCheckInternetThread = New Threading.Thread(AddressOf CheckInternet)
                 m_objCheckInternetThread.Priority = Threading.ThreadPriority.BelowNormal
                 m_objCheckInternetThread.Start()
@@ -606,10 +605,12 @@ L0:
                     If objResponse.Balance IsNot Nothing Then
                         objBeginTransResult.m_objBalance = objResponse.Balance ' Update balance
                     End If
-                    objResult.m_dVal = CalcVal(objResponse.TotalDiscount, objResponse.Balance.PointsBalance.MinorUnit)
+                    objResult.m_dVal = CalcVal(objResponse.TotalDiscount, objBeginTransResult.m_objBalance.PointsBalance.MinorUnit)
                     objResult.m_iPointsUsed = iPointsUse
-                    objResult.m_iPointsBalance = CalcVal(objResponse.Balance.PointsBalance.Value, objResponse.Balance.PointsBalance.MinorUnit)
-                    objResult.m_dCashBalance = CalcVal(objResponse.Balance.PointsBalance.ActualValue.Value, objResponse.Balance.PointsBalance.ActualValue.MinorUnit)
+                    If objResponse.Balance IsNot Nothing Then
+                        objResult.m_iPointsBalance = CalcVal(objResponse.Balance.PointsBalance.Value, objResponse.Balance.PointsBalance.MinorUnit)
+                        objResult.m_dCashBalance = CalcVal(objResponse.Balance.PointsBalance.ActualValue.Value, objResponse.Balance.PointsBalance.ActualValue.MinorUnit)
+                    End If
                     If objHostRes IsNot Nothing Then
                         objResult.m_szRRN = objHostRes.RRN
                     End If
@@ -663,14 +664,16 @@ L0:
                 End If
 
                 If objResponse IsNot Nothing Then
-                    lBalanceDifference = objResponse.Balance.EMoneyBalance.Value
-                    ' Example at 2 minor units: opening 2000 and new 1500 give 5.00. On a refund
-                    ' the balance rises (1500 to 2000), the difference is -5.00, and the sign flip
-                    ' below reports 5.00. So m_dVal is positive for both spend and refund.
-                    Dim lDifference As Int64 = lOpeningBalance - lBalanceDifference
-                    objResult.m_dVal = CalcVal(lDifference, objResponse.Balance.EMoneyBalance.MinorUnit)
-                    If bRefund = True Then
-                        objResult.m_dVal = objResult.m_dVal * -1
+                    If objResponse.Balance IsNot Nothing Then
+                        lBalanceDifference = objResponse.Balance.EMoneyBalance.Value
+                        ' Example at 2 minor units: opening 2000 and new 1500 give 5.00. On a refund
+                        ' the balance rises (1500 to 2000), the difference is -5.00, and the sign flip
+                        ' below reports 5.00. So m_dVal is positive for both spend and refund.
+                        Dim lDifference As Int64 = lOpeningBalance - lBalanceDifference
+                        objResult.m_dVal = CalcVal(lDifference, objResponse.Balance.EMoneyBalance.MinorUnit)
+                        If bRefund = True Then
+                            objResult.m_dVal = objResult.m_dVal * -1
+                        End If
                     End If
                     If objResponse.Balance IsNot Nothing Then
                         objResult.m_dNewBalance = CalcVal(objResponse.Balance.EMoneyBalance.Value, objResponse.Balance.EMoneyBalance.MinorUnit)
@@ -773,6 +776,7 @@ L0:
                 Dim objRedeemedItem As SoapApis.BopzyWebService2.LoyaltyItem
                 For Each objRedeemedItem In objResult.AllItems
                     szTillMessage = String.Empty
+                    arrItems = New ArrayList
                     If objRedeemedItem.ItemType = ItemType.None Then
                         Dim iQty As Integer = 0
                         Dim szDesc2 As String = String.Empty
@@ -1432,9 +1436,11 @@ L0:
             If objBalance IsNot Nothing Then
                 ' Deal with balance
                 Call HandleInternetOnline()
-                sResult.MinorUnits = objBalance.PointsBalance.MinorUnit
-                sResult.AvailablePoints = objBalance.PointsBalance
-                sResult.ConvFactor = sResult.AvailablePoints.ConversionRatio
+                If objBalance.PointsBalance IsNot Nothing Then
+                    sResult.MinorUnits = objBalance.PointsBalance.MinorUnit
+                    sResult.AvailablePoints = objBalance.PointsBalance
+                    sResult.ConvFactor = sResult.AvailablePoints.ConversionRatio
+                End If
                 sResult.AvailableCoupons = objBalance.AvailableVouchers
                 sResult.AvailableEMoney = objBalance.EMoneyBalance
                 sResult.CardRegistered = objBalance.CardRegistered
@@ -1500,6 +1506,8 @@ L0:
             objSig.TerminalIdentity.TransactionId = lTransactionID
             If lTransactionID > 0 Then
                 objSig.TerminalIdentity.TransactionIdSpecified = True
+            Else
+                objSig.TerminalIdentity.TransactionIdSpecified = False
             End If
             Return objSig
         End Function
