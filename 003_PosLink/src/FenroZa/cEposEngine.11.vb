@@ -365,6 +365,7 @@ Partial Public Class cEposEngine
                         objTranEvent.ApiStatus = objTranResult.m_eApiStatus
                         objTranEvent.CardPointsGained = objTranResult.m_iStampNewBalance
                     End If
+                    objEndTranReq.Dispose()
                 Next
             End If
         End If
