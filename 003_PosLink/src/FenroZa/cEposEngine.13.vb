@@ -381,7 +381,7 @@ Partial Public Class cEposEngine
             If gblOptions.objCurrentClerk.ClerkID > 0 Then
 
                 If Me.CurrentMode = EngineEnums.eMode.eSalesMode Then
-                    If gblOptions.objCurrentTransaction IsNot Nothing Then
+                    If gblOptions.objCurrentTransaction IsNot Nothing AndAlso e.JournalItem IsNot Nothing Then
                         m_objItem = gblOptions.objCurrentTransaction.Item(e.JournalItem.VisibleKey)
                         ' In quick mode, tapping a sold line switches back to the keyboard it was
                         ' sold from, unless it was a condiment or that keyboard is already
@@ -407,7 +407,7 @@ Partial Public Class cEposEngine
                 End If
 
 
-                If CurrentMode = EngineEnums.eMode.eCondmentMode Then
+                If CurrentMode = EngineEnums.eMode.eCondmentMode AndAlso e.JournalItem IsNot Nothing Then
 
                     m_objItem = gblOptions.objCurrentTransaction.Item(e.JournalItem.VisibleKey)
 
