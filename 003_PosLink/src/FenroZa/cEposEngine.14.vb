@@ -112,6 +112,7 @@ Partial Public Class cEposEngine
                                 Dim szLine1Text As String = String.Empty
                                 Dim szLine2Text As String = String.Empty
 
+                                If Not objResult.LoyaltyCard.SchemeDetails Is Nothing Then
                                 Select Case objResult.LoyaltyCard.SchemeDetails.LoyaltySchemeType
                                     Case cPosLinkLoyaltyRequests.LoyaltySchemeRec.SchemeItemType.Points
                                         ' Points are converted to money at the scheme redemption
@@ -157,6 +158,7 @@ Partial Public Class cEposEngine
                                     ' the two. For example, 50.00 - 32.75 = 17.25, even if the
                                     ' balance is smaller.
                                     If objResult.LoyaltyCard.SchemeDetails.MaxDailySpend <> 0 Then dAvailableSpend = objResult.LoyaltyCard.SchemeDetails.MaxDailySpend - objResult.LoyaltyCard.CustomerDetails.TotalSpendToday
+                                End If
                                 End If
 
                                 ' Negative results from any rule above are shown as zero, so the
