@@ -390,7 +390,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
                                 ' With this option on, the preview result replaces the bill print
                                 ' result. Whether the table is stored and the clerk logged off
                                 ' then depends on the preview alone.
-                                KeyReturn = ShowKPPreview(objTrans, objCurrentClerk)
+                                KeyReturn = ShowKPPreview(objCurrentTrans, objCurrentClerk)
                             End If
 
                             ' A failed print or preview leaves a fetched table unstored.
