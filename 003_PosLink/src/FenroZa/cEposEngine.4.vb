@@ -244,6 +244,8 @@ Partial Public Class cEposEngine
             Else
                 vReturnVal.iRetCode = EngineEnums.eNumRetCode.ResultError
                 vReturnVal.szText = cUsrTxt.Txt("Invalid Key")
+                Me.m_ObjBaseForm.SafeShowWaitCursor(False)
+                objSelectProgram.Dispose()
                 Return vReturnVal
             End If
             Me.m_ObjBaseForm.SafeShowWaitCursor(False)
