@@ -64,6 +64,7 @@ Partial Public Class cEposEngine
         If Not rstCache Is Nothing Then
           If rstCache.HasKeys = True Then
             bUsingStandardKeyboard = False
+            iThisKeyboardNo = 1
           End If
         End If
 
