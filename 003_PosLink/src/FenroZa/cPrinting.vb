@@ -357,6 +357,7 @@ Partial Public Class cPrinting
                                     szPrint = objDetail.m_szText
                             End Select
                             'found {QRCODE=
+                            Dim szQRPayload As String = szRoomName
 
                             If Not (eSection = eNumPrintSection.eQRCODE) Then
                                 ' A line can also carry an inline QR code written as
@@ -378,12 +379,9 @@ Partial Public Class cPrinting
                                     ' as plain text with the marker left in place.
                                     If iy > 1 Then
                                         eSection = eNumPrintSection.eQRCODE
-                                        ' The payload is stored in szRoomName. Because szRoomName
-                                        ' is passed ByVal, the caller's value is not changed.
-                                        ' Every later line in this loop does see the payload
-                                        ' wherever szRoomName is substituted, and so does any
-                                        ' later bare {QRCODE} line.
-                                        szRoomName = Mid(sub_str, 1, iy)
+                                        ' The payload is stored in szQRPayload for this line only,
+                                        ' so szRoomName keeps its value for later lines.
+                                        szQRPayload = Mid(sub_str, 1, iy)
                                     End If
                                 End If
                             End If
@@ -403,7 +401,7 @@ Partial Public Class cPrinting
                                             eJ = cPrintDocLine.enumJustify.eRight
                                     End Select
 
-                                    objDoc.AddQRCode(szRoomName, eJ, 5)
+                                    objDoc.AddQRCode(szQRPayload, eJ, 5)
                                 Case eNumPrintSection.eFooter
                                     objDoc.AddFooter(szPrint, objDetail.m_bDBLHeight, objDetail.m_bDBLWidth, objDetail.m_bBold, eJustify, False)
                                 Case eNumPrintSection.eHeading
