@@ -413,7 +413,7 @@ Partial Public Class frmChipAndPinProcess
 
             ' Display notifications that arrive after the transaction result are ignored, so late
             ' events cannot overwrite the result text.
-            If Not m_objAdyenRequest.m_bTransactionResultReceived Then
+            If m_objAdyenRequest Is Nothing OrElse Not m_objAdyenRequest.m_bTransactionResultReceived Then
                 Dim objJSON As New cSimpleJSONRead(e.m_szData)
                 Dim objMsg As New cAdyenRequests.cPredefinedContent
 
