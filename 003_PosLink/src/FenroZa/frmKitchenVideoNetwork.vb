@@ -147,6 +147,7 @@ Public Class frmKitchenVideoNetwork
 
         If m_rstKVNetwork.Find("KVNo = " & m_lCurrentOffset, False) = True Then
             COPYButtonVisible = True
+            DELETEButtonVisible = True
             Me.txtDescription.Text = m_rstKVNetwork.StringValue("Description")
             Me.txtIPAddress.Text = m_rstKVNetwork.StringValue("IPAddress")
             comPrintModel.SelectedItemData = m_rstKVNetwork.Fields("ModelNo")
