@@ -245,6 +245,30 @@ Public Class ProgrammingTests
         Day.PayCash(m_objTill, "200")
     End Sub
 
+    ' A new keyboard's setup screen, Copy From the Bar keyboard (2) answered Yes: its Bar Tea key is on the screen.
+    <Fact>
+    Public Sub KeysCopiedFromAKeyboardShowOnTheSetupScreen()
+        Dim objSetup As frmMainKeyboardSetup = Nothing
+        m_objTill.OnUi(Sub()
+                           objSetup = New frmMainKeyboardSetup
+                           objSetup.LoadRecord(30, String.Empty)
+                           CType(objSetup.Controls.Find("comCopyFrom", True)(0), ComboBoxEx).SelectedItemData = "2:0"
+                       End Sub)
+        Try
+            Assert.False(Click(objSetup, "btnCopyFrom"))
+            Dim objAsk As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Day.Answer(m_objTill, "Yes")
+            ' The question is disposed once the keys are copied.
+            Assert.True(m_objTill.Closed(objAsk))
+            Dim objKeyboard As KeyboardControl = CType(objSetup.Controls.Find("KeyboardControl1", True)(0), KeyboardControl)
+            Dim bCopied As Boolean = False
+            m_objTill.OnUi(Sub() bCopied = objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).Any(Function(k) k.KeyText = "Bar Tea" AndAlso k.KeyOffset = 102))
+            Assert.True(bCopied)
+        Finally
+            m_objTill.OnUi(Sub() objSetup.Dispose())
+        End Try
+    End Sub
+
     ' Allocate PLU To Keyboard, then the Latte key, Cake chosen on the PLU list with its OK (Enter): the key's row holds Cake,
     ' and the key, read again from it, sells Cake.
     <Fact>
