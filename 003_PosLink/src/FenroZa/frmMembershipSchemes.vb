@@ -47,7 +47,7 @@ Public Class frmMembershipSchemes
 
         ' Detail lines are written only after the scheme row itself has been stored.
         If blnOK Then
-            Call SaveDetails(m_rstMembershipSchemesAdjustments, m_lCurrentOffset)
+            blnOK = SaveDetails(m_rstMembershipSchemesAdjustments, m_lCurrentOffset)
         End If
 
 
