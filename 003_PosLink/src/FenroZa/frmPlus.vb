@@ -231,6 +231,7 @@ Partial Public Class frmPlus
         If m_rstPlu.Find("PluNo = " & m_lCurrentOffset, True) Then
 
             COPYButtonVisible = True
+            DELETEButtonVisible = True
 
             txtDescription.Text = m_rstPlu.StringValue("Description")
             txtSecondaryDescription.Text = m_rstPlu.StringValue("SecondaryReceiptDesc")
@@ -388,6 +389,9 @@ Partial Public Class frmPlus
             chkDisableWhenZero.Checked = False
 
         End If
+
+        txtNotes.Text = String.Empty
+        comImage.SelectedItemData = String.Empty
 
         If m_rstPluInfo.Open("Select PluNotes,PluImage From PluInfo Where PluNo = " & m_lCurrentOffset, True) Then
             If (m_rstPluInfo.EOF = False) Then

@@ -179,6 +179,26 @@ Public Class ProgrammingTests
         End Try
     End Sub
 
+    ' Cake (103) given a note on its screen, then Next: Oat Milk (104), which has none, shows no note.
+    <Fact>
+    Public Sub PluSteppedToShowsItsOwnNote()
+        Dim objScreen As frmPlus = Nothing
+        m_objTill.OnUi(Sub()
+                           objScreen = New frmPlus
+                           objScreen.LoadRecord(103, String.Empty)
+                           objScreen.Controls.Find("txtNotes", True)(0).Text = "Contains nuts"
+                       End Sub)
+        Try
+            Click(objScreen, "Button1")
+            Assert.Equal("104", objScreen.Controls.Find("txtOffset", True)(0).Text)
+            Assert.Equal(String.Empty, objScreen.Controls.Find("txtNotes", True)(0).Text)
+        Finally
+            m_objTill.OnUi(Sub() objScreen.Dispose())
+            Assert.True(New cRecordset().Execute("DELETE FROM PluInfo WHERE PluNo IN (103, 104)"))
+            Call New cPluInfo().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ClerkAddedOnItsScreenSignsOn()
         ProgrammingMode()
