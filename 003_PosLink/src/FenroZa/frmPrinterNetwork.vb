@@ -805,7 +805,7 @@ Public Class frmPrinterNetwork
                                                 ShowError("Baud Rate", "Baud Rate Changed From " & iOpenBaud & " To " & iNewBaud)
                                                 Exit For
                                             Else
-                                                If (iIdx = 5) Then
+                                                If (iIdx = 7) Then
                                                     ShowError("Error", "Failed To Set Baud - No Reply")
                                                 Else
                                                     System.Threading.Thread.Sleep(1000)
