@@ -43,7 +43,7 @@ Public Class frmSendSMS
     End Sub
 
     ''' <summary>
-    ''' If anything throws, m_objRes stays Nothing and the service is not disposed.
+    ''' If anything throws, m_objRes stays Nothing and the popup shows the error with an exit button.
     ''' </summary>
     Private Sub DoWork()
         Try
@@ -57,10 +57,15 @@ Public Class frmSendSMS
 
             m_objRes = m_objService.SendSMS(m_szPhoneNo, m_szMessage, m_bGetDelivery, False)
 
-            m_objService.Dispose()
+        Catch exAbort As System.Threading.ThreadAbortException
 
         Catch ex As Exception
-
+            Prompt = ex.Message
+            WantExitButton = True
+        Finally
+            If m_objService IsNot Nothing Then
+                m_objService.Dispose()
+            End If
         End Try
     End Sub
 
