@@ -18,6 +18,7 @@ Public Class frmShowKitchenOrders
     Private m_eShowOrderType As EposDatabase.FunctionFlags.cViewKitchenOrders.enumShowOrders
     Private m_objKVDoc As cKVDocument
     Private m_eListMode As eListMode = eListMode.eOrders
+    Private m_szNoRecordsText As String
 
     ''' <summary>
     ''' WithEvents so m_objTimer_Tick is wired up. Dispose stops and disposes it before the base
@@ -69,6 +70,7 @@ Public Class frmShowKitchenOrders
                     ' below and the error text shows instead. A successful fetch with no order
                     ' array also empties the list.
                     If objResult.m_bResult Then
+                        RoundedListview1.NoRecordsText = m_szNoRecordsText
                         Dim lCount As Integer = 0
 
                         If Not objResult.m_arrOrders Is Nothing Then
@@ -233,6 +235,8 @@ Public Class frmShowKitchenOrders
         RoundedListview1.HeaderHeight = 42
         RoundedListview1.Font = cFonts.GetDefaultFont(10)
 
+        m_szNoRecordsText = RoundedListview1.NoRecordsText
+
         ' Columns must exist before the first fetch fills rows.
         OutPutData()
 
@@ -392,6 +396,7 @@ Public Class frmShowKitchenOrders
             Dim objItem As RoundedListview.RoundedListViewItem = RoundedListview1.SelectedItem
 
             If Not objItem Is Nothing Then
+                If Not objItem.ItemData Is Nothing Then m_objSelectedHeaderRec = objItem.ItemData
 
                 Select Case m_objSelectedHeaderRec.m_eOrderStatus
                     Case cKVDocument.cKVDocHeadRec.eOrderStatus.eInPreparation
