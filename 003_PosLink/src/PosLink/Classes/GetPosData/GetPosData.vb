@@ -67,7 +67,7 @@ Namespace Classes.GetPosData
             Dim tables As New List(Of PosDataTable)
 
             ' Get tables for level
-            If oRs.Open("SELECT TableNo, xPos, yPos, Height, Width, TableType, Description, SeatsAccross, SeatsDown, AutoSizeTable, TableJoinNo " &
+            If oRs.Open("SELECT TableNo, xPos, yPos, Height, Width, TableType, Description, SeatsAccross, SeatsDown, AutoSizeTable, TableJoinNo, TableDisabled " &
                         "FROM TablePlanDet " &
                         "WHERE LevelNo = " & CStr(levelNo) & " " &
                         "ORDER BY TableNo", True) Then
@@ -75,7 +75,7 @@ Namespace Classes.GetPosData
                     ' IIf evaluates both branches, so StringValue and LongValue are read for every
                     ' row. The Object it returns puts the number as text into the String field, so
                     ' table 12 with no description is sent as "12".
-                    If Not oRs.StringValue("TableDisabled") = "1" Then
+                    If Not oRs.BoolValue("TableDisabled") Then
                         ' A failed Open here is not reported. The level is still sent, with an
                         ' empty tables list.
                         tables.Add(New PosDataTable With {
