@@ -265,13 +265,12 @@ Public Class WlanClient
       Else
 
          ' Rows whose Tag equals the new item's Tag, compared as strings, are overwritten in place
-         ' instead of appended. In this comparison a Nothing Tag equals another Nothing or an
-         ' empty Tag.
+         ' instead of appended. A new item with no Tag is always appended.
          Dim bAdd As Boolean = False
          For Each objRow As ListViewItem In objList.Items
             Dim szValue As String = objRow.Tag
             Dim szValue2 As String = objItem.Tag
-            If szValue = szValue2 Then
+            If objItem.Tag IsNot Nothing AndAlso szValue = szValue2 Then
 
                objRow.Text = objItem.Text
                objRow.Tag = objItem.Tag
