@@ -100,7 +100,7 @@ Public Class cAdyenRequests
         szLine &= """SaleData"":{"
         szLine &= """SaleTransactionID"":{"
         szLine &= AddJSONField("TransactionID", m_lSeqNum, True, True)
-        szLine &= AddJSONField("TimeStamp", DateTime.Now.ToString("yyyy-MM-dd'T'HH:mm:ssZ"), True, False)
+        szLine &= AddJSONField("TimeStamp", DateTime.UtcNow.ToString("yyyy-MM-dd'T'HH:mm:ss'Z'"), True, False)
         szLine &= "}"
         ' SaleToAcquirerData is sent only for sales, so a refund never asks the terminal for a
         ' gratuity.
@@ -294,7 +294,7 @@ Public Class cAdyenRequests
                 ' Reset array
                 arrReceiptLines = Nothing
 
-                For x As Integer = 0 To strTestLine.ArrayFields.Count
+                For x As Integer = 0 To strTestLine.ArrayFields.Count - 1
                     ' Extract fields from json
                     objLine = New cReceiptLine
                     objLine.DecodeJSON(objDecoder, "SaleToPOIResponse.PaymentResponse.PaymentReceipt[" & arrPos & "].OutputContent.OutputText", x)
@@ -351,7 +351,7 @@ Public Class cAdyenRequests
         objRet.m_dAmountBase = objDecoder.GetDouble("SaleToPOIResponse.PaymentResponse.PaymentResult.AmountsResp.AuthorizedAmount") - dTipAmount
         objRet.m_szauthCode = objDecoder.GetString("SaleToPOIResponse.PaymentResponse.PaymentResult.PaymentAcquirerData.ApprovalCode")
 
-        objRet.m_damountCashback = StringToDouble(objAdditionalResponse.m_szAmountCashbackValue)
+        objRet.m_damountCashback = StringToDouble(objAdditionalResponse.m_szAmountCashbackValue) / 100
 
         objRet.CardSchemeName = objAdditionalResponse.m_szCardScheme
 
@@ -473,7 +473,7 @@ Public Class cAdyenRequests
         End If
 
         ' Add positional fields with / and query style fields with ?
-        szUrlString &= "/sync/" & szEndPoint
+        szUrlString &= "sync/" & szEndPoint
         If szQuery.Length > 0 Then
             szUrlString &= "/" & szQuery
         End If
