@@ -128,7 +128,7 @@ Public Class cBelriLor
             MerchantReference = ConvertByteArrayToString(arrBytes, 114 + iPosMod, 101)
             ServiceIdentifier = ConvertByteArrayToString(arrBytes, 215 + iPosMod, 2)
             AuthorizationCode = ConvertByteArrayToString(arrBytes, 217 + iPosMod, 7)
-            Transaction_Identifier = ConvertByteArrayToString(arrBytes, 226 + iPosMod, 4)
+            Transaction_Identifier = ConvertByteArrayToString(arrBytes, 224 + iPosMod, 4)
             AcquirerID = ConvertByteArrayToString(arrBytes, 228 + iPosMod, 4)
             PointOfServiceEntryMode = ConvertByteArrayToString(arrBytes, 232 + iPosMod, 1)
             TransactionTreatmentRes = ConvertByteArrayToString(arrBytes, 233 + iPosMod, 2)
@@ -830,13 +830,14 @@ Public Class cBelriLor
             szTerminalCurrencyCode = "10"
         End If
 
+        Dim iVal As Integer = m_iVal
         If m_eTransType = eNumTransType.eRefund Then
-            m_iVal = m_iVal * -1
+            iVal = m_iVal * -1
         End If
         Dim objReceipt As Char() = _
         (szVal & _
         m_iTillNo.ToString.PadLeft(2, "0") & _
-        m_iVal.ToString.PadLeft(8, "0") & _
+        iVal.ToString("D7").PadLeft(8, "0") & _
         szTerminalCurrencyCode & _
         szTranType & _
         m_iCurrencyCode.ToString.PadLeft(3, "0") & _
