@@ -137,9 +137,11 @@ Public Class cBillLodgeProcess
         If Not objSession Is Nothing Then
             RemoveHandler objSession.OnThreadComplete, AddressOf OnThreadComplete
         End If
-        If m_objSessionThreadMap.Contains(szTransID) Then
-            m_objSessionThreadMap.Remove(szTransID)
-        End If
+        SyncLock m_objSessionThreadMap.SyncRoot
+            If m_objSessionThreadMap.Contains(szTransID) Then
+                m_objSessionThreadMap.Remove(szTransID)
+            End If
+        End SyncLock
     End Sub
 
     Public Function Start(ByVal objTrans As cTransaction,
@@ -192,12 +194,18 @@ Public Class cBillLodgeProcess
 
                 Dim objConnectResult As cBillLodgeSession.cConnectResult = objSession.Connect()
                 If objConnectResult.m_bError = False Then
+                    AddHandler objSession.OnThreadComplete, AddressOf OnThreadComplete
+                    SyncLock m_objSessionThreadMap.SyncRoot
+                        m_objSessionThreadMap.Add(objSession.TransGUID, objSession)
+                    End SyncLock
                     objResult = objSession.StartThread(bPrintBill, bPrintReceipt, bInternetOK)
                     If objResult.m_bResult Then
-                        AddHandler objSession.OnThreadComplete, AddressOf OnThreadComplete
-                        m_objSessionThreadMap.Add(objSession.TransGUID, objSession)
                         objSession.Transaction.AddJournalEntry("Eft Bill Lodged", cTransaction.eManualJournalTypes.eEftBillLodge, objThisEcr, objCurentClerk, 0, 0)
                     Else
+                        RemoveHandler objSession.OnThreadComplete, AddressOf OnThreadComplete
+                        SyncLock m_objSessionThreadMap.SyncRoot
+                            m_objSessionThreadMap.Remove(objSession.TransGUID)
+                        End SyncLock
                         objSession.Transaction.AddJournalEntry("Bill Lodge Err: " & objResult.m_szErrorText, cTransaction.eManualJournalTypes.eEftBillLodge, objThisEcr, objCurentClerk, 0, 0)
                     End If
                 Else
@@ -217,16 +225,25 @@ Public Class cBillLodgeProcess
 
     Public Sub Close()
         m_bRunning = False
+        If m_objListener_29020 IsNot Nothing Then
+            Try
+                m_objListener_29020.Stop()
+            Catch ex As Exception
+            End Try
+            m_objListener_29020 = Nothing
+        End If
         If m_objSessionThreadMap IsNot Nothing Then
-            Dim objSession As cBillLodgeSession
-            For Each objEntry As DictionaryEntry In m_objSessionThreadMap
-                objSession = CType(objEntry.Value, cBillLodgeSession)
-                If Not objSession.ThreadRunning Then
-                    objSession.CancelBill()
-                    objSession.Close()
-                End If
-                objSession.AbortThread = True
-            Next
+            SyncLock m_objSessionThreadMap.SyncRoot
+                Dim objSession As cBillLodgeSession
+                For Each objEntry As DictionaryEntry In m_objSessionThreadMap
+                    objSession = CType(objEntry.Value, cBillLodgeSession)
+                    If Not objSession.ThreadRunning Then
+                        objSession.CancelBill()
+                        objSession.Close()
+                    End If
+                    objSession.AbortThread = True
+                Next
+            End SyncLock
         End If
     End Sub
 
@@ -512,7 +529,7 @@ Public Class cBillLodgeProcess
 
                 If iSocketBytes < 1 Then
                     'This will happen if the remote socket has died
-                    objResult.eErrorCode = eTCPErrorCodes.eTimeOut
+                    If objResult.eErrorCode <> eTCPErrorCodes.eSocketClosed Then objResult.eErrorCode = eTCPErrorCodes.eTimeOut
                     Exit While
                 End If
 
@@ -549,7 +566,7 @@ Public Class cBillLodgeProcess
                         End If
                     End If
 
-                    objResult.Data = objResult.Data & szNew
+                    objResult.Data = szNew
 
                     If bTerminatorFound Then
                         Exit While
@@ -638,7 +655,7 @@ Public Class cBillLodgeProcess
 
                 If iSocketBytes < 1 Then
                     'This will happen if the remote socket has died
-                    objResult.eErrorCode = eTCPErrorCodes.eTimeOut
+                    If objResult.eErrorCode <> eTCPErrorCodes.eSocketClosed Then objResult.eErrorCode = eTCPErrorCodes.eTimeOut
                     Exit While
                 End If
 
@@ -679,7 +696,7 @@ Public Class cBillLodgeProcess
                         End While
                     End If
 
-                    objResult.Data = objResult.Data & szNew
+                    objResult.Data = szNew
 
                     Dim iNumCommas As Integer = 0
                     For Each ch As Char In objResult.Data
@@ -859,7 +876,7 @@ Public Class cBillLodgeProcess
 
                 If iSocketBytes < 1 Then
                     'This will happen if the remote socket has died
-                    objResult.eErrorCode = eTCPErrorCodes.eTimeOut
+                    If objResult.eErrorCode <> eTCPErrorCodes.eSocketClosed Then objResult.eErrorCode = eTCPErrorCodes.eTimeOut
                     Exit While
                 End If
 
@@ -900,7 +917,7 @@ Public Class cBillLodgeProcess
                         End While
                     End If
 
-                    objResult.Data = objResult.Data & szNew
+                    objResult.Data = szNew
 
                     Dim iNumCommas As Integer = 0
                     For Each ch As Char In objResult.Data
@@ -1222,6 +1239,9 @@ Public Class cBillLodgeProcess
                                 Catch ex As Exception
                                 End Try
                                 m_objiLinkSocket = Nothing
+                            End If
+                            If objResult.m_bResult Then
+                                RaiseEvent OnThreadComplete(Me, m_szTransID, True)
                             End If
                         Case Else
                             If objResult.m_bResult Then
