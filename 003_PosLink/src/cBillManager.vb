@@ -344,6 +344,7 @@ Public Class cBillManager
                     objStart = Me.m_objPaymentSenseCloud.Start()
                     objResult.m_bError = objStart.m_bError
                     objResult.m_szError = objStart.m_szError
+                    m_bServerRunning = Not objResult.m_bError
                 End If
 
             Case EposDatabase.cECRRec.eEFTBillSystem.EFT_VERIFONE_ENGAGE
@@ -355,6 +356,7 @@ Public Class cBillManager
                 objPort = Me.m_objVerifoneEngage.Start()
                 objResult.m_bError = objPort.m_bError
                 objResult.m_szError = objPort.m_szError
+                m_bServerRunning = Not objResult.m_bError
 
             Case EposDatabase.cECRRec.eEFTBillSystem.EFT_PAYSENSE_SAGEPAY
                 ' As with the cloud provider, only the master terminal starts SagePay; other
@@ -368,6 +370,7 @@ Public Class cBillManager
                     objPort = Me.m_objSagePay.Start()
                     objResult.m_bError = objPort.m_bError
                     objResult.m_szError = objPort.m_szError
+                    m_bServerRunning = Not objResult.m_bError
                 End If
 
             Case EposDatabase.cECRRec.eEFTBillSystem.EFT_PAYSENSE_INGENICO
@@ -380,6 +383,7 @@ Public Class cBillManager
                 objStart = Me.m_objIngenico.Start()
                 objResult.m_bError = objStart.m_bError
                 objResult.m_szError = objStart.m_szError
+                m_bServerRunning = Not objResult.m_bError
 
             Case EposDatabase.cECRRec.eEFTBillSystem.EFT_PAYSENSE_ILINK
                 If m_objiLinkServer Is Nothing Then
@@ -390,6 +394,7 @@ Public Class cBillManager
                 objStart = Me.m_objiLinkServer.StartServer()
                 objResult.m_bError = objStart.m_bError
                 objResult.m_szError = objStart.m_szError
+                m_bServerRunning = Not objResult.m_bError
 
             Case EposDatabase.cECRRec.eEFTBillSystem.EFT_PAYSENSE_WORLDPAY
                 If Me.m_objWorldPay Is Nothing Then
@@ -400,6 +405,7 @@ Public Class cBillManager
                 objPort = Me.m_objWorldPay.Start()
                 objResult.m_bError = objPort.m_bError
                 objResult.m_szError = objPort.m_szError
+                m_bServerRunning = Not objResult.m_bError
 
             Case EposDatabase.cECRRec.eEFTBillSystem.EFT_VERIFONE_VX805
                 If (Me.m_objVerifonePsdk Is Nothing) = True Then
@@ -413,6 +419,7 @@ Public Class cBillManager
                 objPort = Me.m_objVerifonePsdk.Start()
                 objResult.m_bError = objPort.m_bError
                 objResult.m_szError = objPort.m_szError
+                m_bServerRunning = Not objResult.m_bError
         End Select
         Return objResult
 

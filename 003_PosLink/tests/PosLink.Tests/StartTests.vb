@@ -79,7 +79,7 @@ Public Class StartTests
     ''' <summary>
     ''' The terminal's settings taken up as StartAfterLicence takes them up (OnAfterRestore, off the form's thread): with a
     ''' Bill Manager media saved on the terminal (iLink, 1 as the enum stands), the bill manager listens on the terminal's
-    ''' port and the Release Lock button's time out is the one saved.
+    ''' port (so a bill is not lodged from the till) and the Release Lock button's time out is the one saved.
     ''' </summary>
     <Fact>
     Public Sub StartTakesUpTheTerminalsBillManager()
@@ -96,6 +96,10 @@ Public Class StartTests
             Using objClient As New Net.Sockets.TcpClient
                 objClient.Connect(Net.IPAddress.Loopback, 29001)
             End Using
+            Day.SignedOn(m_objTill)
+            Dim objLodge As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eBillPayments)}
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), objLodge, 3000))
+            Assert.Equal("Function Not Allowed With PosLink Bill Manager", Day.Answer(m_objTill, "OK"))
         Finally
             m_objTill.Engine.StopBillManager()
             PutTerminalConfigBack(m_objTill)
