@@ -392,8 +392,12 @@ Public Class cBioMetric
                 Case eBioVersion.eV1
                     m_bCheckThreadRunning = False
                 Case eBioVersion.eV2
-                    If m_objNewBioV2 Is Nothing = False Then
-                        m_objNewBioV2.GetStatus(True)
+                    Dim objV2 As cNewBioMetricV2 = m_objNewBioV2
+                    If objV2 Is Nothing = False Then
+                        Try
+                            objV2.GetStatus(True)
+                        Catch ex As Exception
+                        End Try
                     End If
             End Select
             cBioMetric.WaitSec(30)
@@ -968,7 +972,7 @@ Public Class cBioMetric
                         objResult.m_szError = objLoadTemplatesResult.m_szError
                     Catch ex As Exception
                         objResult.m_bError = True
-                        objResult.m_iVersion = 2
+                        objResult.m_iVersion = 1
                         objResult.m_szError = ex.Message
                     End Try
                 End If
