@@ -6,7 +6,7 @@ Partial Public Class cCashDraw2
     Public Sub WaitForSerialDrawerClosed(ByVal objRearDisplay As cRearDisplay)
         Dim oDrawerExternalDevice As cExternalDevicesRec = Nothing
         Dim bReadFrame As Byte = 0
-        Dim bCloseOK As Boolean = False
+        Dim bCloseOK As Boolean = True
         Dim bCloseAlarm As Boolean = False
         Dim iStep As Integer
 
@@ -460,6 +460,7 @@ Partial Public Class cCashDraw2
                                     End If
                                 Else
                                     bValue1 = True
+                                    bCloseOK = True
                                     Exit While
                                 End If
                                 CheckAlarm(iTimeInterval, bDataFound, bCloseAlarm)
