@@ -213,6 +213,7 @@ Partial Public Class cCashDraw2
 
         If (bDrawer1Closed And bDrawer2Closed) Then
           cLog.Log(Me.m_szAppPath, cLog.eLogType.Hardware, "WaitForDatavanIO We Are Closed", cLog.SeverityLevel.Information)
+          bDrawerCloseWaitForced = True
           bWaitForCashDrawer = False
         Else
           'Drawer is not closed - wait for a drawer timeout
@@ -364,6 +365,7 @@ Partial Public Class cCashDraw2
           Case cMicrosComms.DrawerStatusResult.Opened
             'Drawer is not closed (yet) - we need to wait 
             bDrawer1Closed = False
+            bWaitForCashDrawer = True
         End Select
       Else
         bDrawer1Closed = True
@@ -382,6 +384,7 @@ Partial Public Class cCashDraw2
           Case cMicrosComms.DrawerStatusResult.Opened
             'Drawer is not closed (yet) - we need to wait 
             bDrawer2Closed = False
+            bWaitForCashDrawer = True
         End Select
       Else
         bDrawer2Closed = True
@@ -808,9 +811,14 @@ Partial Public Class cCashDraw2
       'REENTRANT!
 
       Dim DELEGATE_DoOPOSCashDrawerProc As New DelegateDoOPOSCashDrawerProc(AddressOf DoOPOSCashDrawerProc)
+      Dim objInvokeArgs() As Object = {objMainForm, bWaitForOposPort, szOposDeviceNames, _
+                           bDrawer1Closed, bDrawer2Closed, bDrawer3Closed, bRet}
       Try
-        objMainForm.Invoke(DELEGATE_DoOPOSCashDrawerProc, objMainForm, bWaitForOposPort, szOposDeviceNames, _
-                           bDrawer1Closed, bDrawer2Closed, bDrawer3Closed, bRet)
+        objMainForm.Invoke(DELEGATE_DoOPOSCashDrawerProc, objInvokeArgs)
+        bDrawer1Closed = CBool(objInvokeArgs(3))
+        bDrawer2Closed = CBool(objInvokeArgs(4))
+        bDrawer3Closed = CBool(objInvokeArgs(5))
+        bRet = CBool(objInvokeArgs(6))
       Catch ex As Exception
       End Try
 
