@@ -20,7 +20,7 @@ Public Class cCashLessRequests
     If objResult.m_bResult Then
       If objResult.m_bResult Then
         GetCashLessToken(szURL)
-        If m_objCashLessToken.m_szToken.Length > 0 Then
+        If m_objCashLessToken.m_szToken IsNot Nothing AndAlso m_objCashLessToken.m_szToken.Length > 0 Then
           Try
             objTest = m_objService.ServiceTest(m_objCashLessToken.m_szToken, Me.UserName, Me.Password)
             Call InternetBackOnLine()
@@ -248,6 +248,7 @@ Public Class cCashLessRequests
                         Call InternetBackOnLine()
                     Catch ex As Exception
                         HandleException(ex, 4944)
+                        m_objCashLessToken = Nothing
                     End Try
 
 

@@ -133,7 +133,7 @@ Partial Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements 
         Dim iTries As Integer
         For iTries = 1 To 2
           GetTokenProc(szURL)
-          If m_objGiftToken.m_szToken.Length > 0 Then
+          If Not m_objGiftToken.m_szToken Is Nothing AndAlso m_objGiftToken.m_szToken.Length > 0 Then
             Dim szEncrypted As String
             szEncrypted = DesEncryption.Encrypt(LocationCode & Chr(3) & TerminalNo & Chr(3) & UserName & Chr(3) & Password, m_objGiftToken.m_szToken)
             Try
@@ -340,6 +340,7 @@ Partial Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements 
             InternetBackOnLine()
           Catch ex As Exception
             HandleException(ex, 4944)
+            m_objGiftToken = Nothing
           End Try
           If Not m_objGiftToken Is Nothing Then
             m_objGiftToken.m_dtIssueTime = Now
