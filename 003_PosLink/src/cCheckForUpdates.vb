@@ -559,7 +559,7 @@ Public Class cCheckForUpdates
                                 End Try
 
                                 If objBasicCreds IsNot Nothing Then
-                                    objCredsCache.Add(uriProxy, "Basic", objBasicCreds)
+                                    objCredsCache.Add(proxyObject.Address, "Basic", objBasicCreds)
                                 End If
                                 proxyObject.Credentials = objCredsCache
 
@@ -900,10 +900,11 @@ Public Class cCheckForUpdates
                 Dim iMin As Integer = StringToInt(szMin)
 
                 If szAMPM = "PM" Then
-                    iHour = iHour + 12
-                    If iHour >= 24 Then
-                        iHour = 0
+                    If iHour < 12 Then
+                        iHour = iHour + 12
                     End If
+                ElseIf iHour = 12 Then
+                    iHour = 0
                 End If
 
                 Try
@@ -1044,6 +1045,15 @@ Public Class cCheckForUpdates
 
         Dim objLocalFileInfo As cFileInfoResult = GetFileInfo(szCheckFilePath & szFileNAme)
         If objLocalFileInfo.m_bFound Then
+
+            If Me.m_arrServerFilesList IsNot Nothing AndAlso Me.m_arrServerFilesList.m_arrFiles IsNot Nothing Then
+                For Each objFileCheck As cGetFilesResult.cServerListFileInfo In Me.m_arrServerFilesList.m_arrFiles
+                    If objFileCheck.m_szFileName.ToLower = szFileNAme.ToLower Then
+                        objServerFile = objFileCheck
+                        Exit For
+                    End If
+                Next
+            End If
 
             If Me.m_arrBaseFilesList IsNot Nothing AndAlso Me.m_arrBaseFilesList.m_arrFiles IsNot Nothing Then
                 For Each objFileCheck As cGetFilesResult.cServerListFileInfo In Me.m_arrBaseFilesList.m_arrFiles
@@ -1264,6 +1274,7 @@ Public Class cCheckForUpdates
                         Dim objSubFiles As cCheckForUpdates.cGetFilesResult = GetFilesOnServer(szFolderDomain & objFS.m_szFileName, 10, objProgressBar)
                         If objSubFiles.m_bError = False Then
 
+                            If objSubFiles.m_arrFiles IsNot Nothing Then
                             For Each objFile As cCheckForUpdates.cGetFilesResult.cServerListFileInfo In objSubFiles.m_arrFiles
 
                                 Dim bAddFile As Boolean = True
@@ -1302,6 +1313,7 @@ Public Class cCheckForUpdates
                                 End If
 
                             Next
+                            End If
 
                         Else
                             RaiseEvent OnGetFileComplete(Me, New CheckForUpdatesEventArgs(objFS.m_szFileName, False, False))
@@ -1769,6 +1781,8 @@ Public Class cCheckForUpdates
                                 objResponseStream.Write(bByte0, 0, lNumBytesToRead)
                                 lBytesDown = lBytesDown + lNumBytesToRead
                             Catch ex As Exception
+                                objRet.m_eStatus = cCheckForUpdates.cGetFileResult.eStatus.eError
+                                objRet.m_szError = ex.Message
                                 Exit Do
                             End Try
                         Else
