@@ -202,7 +202,7 @@ Public Class cCheckForUpdatesV2
 
                                 End Try
                                 If objNetCreds Is Nothing = False Then
-                                    objCredsCache.Add(objURI, "Basic", objNetCreds)
+                                    objCredsCache.Add(If(objURI, objThisProxy.Address), "Basic", objNetCreds)
                                 End If
                                 objThisProxy.Credentials = objCredsCache
                             Else
@@ -525,7 +525,7 @@ Public Class cCheckForUpdatesV2
     Public Function DownLoadFrameWork(ByVal szAppPath As String, ByVal szCabFile As String, ByVal szFrameWorkVer As String, ByVal szJalnoDexDomain As String, ByVal lblMessage As Label, ByVal ProgressBar1 As ProgressBar) As Boolean
 
         Dim objRet As cGetFileResult
-        If cUtilities.FileExists(szAppPath & szCabFile) = False Then
+        If cUtilities.FileExists(szAppPath & "FrameWork\" & szCabFile) = False Then
             objRet = GetFile(szCabFile, szAppPath & "FrameWork", lblMessage, String.Empty, "", ProgressBar1, szJalnoDexDomain, 0, False, "FrameWork")
         Else
             objRet = New cGetFileResult
@@ -536,7 +536,8 @@ Public Class cCheckForUpdatesV2
             Try
                 Shell(szAppPath & "FrameWork\" & szCabFile & " /passive /norestart", vbNormalFocus, True)
             Catch ex As Exception
-
+                RaiseEvent OnCheckUpdateMessage(Me, New CheckForUpdatesMessageEventArgs("Failed To Install .Net " & szFrameWorkVer & vbCrLf & ex.Message))
+                Return False
             End Try
             Directory.SetCurrentDirectory(szAppPath)
             RaiseEvent OnCheckUpdateMessage(Me, New CheckForUpdatesMessageEventArgs(szFrameWorkVer & vbCrLf & "Installed"))
@@ -1066,8 +1067,9 @@ Public Class cCheckForUpdatesV2
                 Dim iHour As Integer = StringToInt(szHour)
                 Dim iMin As Integer = StringToInt(szMin)
                 If szType = "PM" Then
-                    iHour += 12
-                    If iHour >= 24 Then iHour = 0
+                    If iHour < 12 Then iHour += 12
+                ElseIf iHour = 12 Then
+                    iHour = 0
                 End If
                 Try
                     Dim dtLocal As New Date(dtDate.Year, dtDate.Month, dtDate.Day, iHour, iMin, 0)
@@ -1256,7 +1258,7 @@ Public Class cCheckForUpdatesV2
                         Dim szURLFolder As String = GetDomain(szDomain, szSubFolder)
                         Dim objFolderResult As cGetFilesResult = GetFilesOnServer(szURLFolder & objServerFile.m_szFileName, 10, objProgressBar)
                         If objFolderResult.m_bError = False Then
-                            For Each objInnerFile As cGetFilesResult.cServerListFileInfo In objFolderResult.m_arrFiles
+                            For Each objInnerFile As cGetFilesResult.cServerListFileInfo In If(objFolderResult.m_arrFiles, New cGetFilesResult.cServerListFileInfo() {})
                                 Dim bDownLoad As Boolean = True
                                 If bDownLoad = True Then
                                     If String.IsNullOrEmpty(objServerFile.CopyToRootPath) = False Then
@@ -1691,6 +1693,8 @@ Public Class cCheckForUpdatesV2
                                     objCreate.Write(arrData, 0, lRead)
                                     lBytesGot += lRead
                                 Catch ex As Exception
+                                    objRet.m_eStatus = cGetFileResult.eStatus.eError
+                                    objRet.m_szError = ex.Message
                                     Exit While
                                 End Try
 
