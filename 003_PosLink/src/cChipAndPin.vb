@@ -382,6 +382,7 @@ Public Class cChipAndPin
                     objRes.m_bLoaded = True
                 End If
             Case cEFTDevices.eEFTSystem.WorldPayPosDriver
+                objRes.m_szAppName = "WorldPay Hospitality"
                 Dim objTCP As cTCP = Nothing
                 Dim iPort As Integer = objDeviceRec.PortNo
                 Dim szIP As String = objDeviceRec.IP
@@ -705,7 +706,7 @@ Public Class cChipAndPin
             Dim iAvail As Integer = Available(objSock)
             lGot = 0
             If iAvail < 1 Then
-                objRes.ErrorCode = cGetPayScenceResult.eTCPErrorCodes.eTimeOut
+                If objRes.ErrorCode <> cGetPayScenceResult.eTCPErrorCodes.eSocketClosed Then objRes.ErrorCode = cGetPayScenceResult.eTCPErrorCodes.eTimeOut
                 Exit Sub
             Else
                 barrData.Initialize()
@@ -886,8 +887,10 @@ Public Class cChipAndPin
             Dim iAvail As Integer = Available(objSock)
             lGot = 0
             If iAvail < 1 Then
-                objRes.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRes.Data = "Timeout"
+                If objRes.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRes.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRes.Data = "Timeout"
+                End If
                 Exit Do
             Else
                 'Always led me to believe that a class, once declared, i.e. dim barrData
@@ -986,8 +989,10 @@ Public Class cChipAndPin
             Dim iAvail As Integer = Available(objSock)
             lGot = 0
             If iAvail < 1 Then
-                objRes.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRes.Data = "Timeout"
+                If objRes.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRes.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRes.Data = "Timeout"
+                End If
                 Exit Do
             Else
                 'Always led me to believe that a class, once declared, i.e. dim barrData
@@ -1075,8 +1080,10 @@ Public Class cChipAndPin
             Dim iAvail As Integer = Available(objSock)
             lGot = 0
             If iAvail < 1 Then
-                objRes.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRes.Data = "Timeout"
+                If objRes.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRes.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRes.Data = "Timeout"
+                End If
                 Exit Do
             Else
                 'Always led me to believe that a class, once declared, i.e. dim barrData
@@ -1097,7 +1104,7 @@ Public Class cChipAndPin
                 If lGot > 0 Then
                     'got something
 
-                    For iLoop As Integer = 0 To lGot
+                    For iLoop As Integer = 0 To lGot - 1
                         Dim VAL As Byte = barrData(iLoop)
                     Next
                     AddToArray(barrData, objRes.m_arrBytes, lGot)

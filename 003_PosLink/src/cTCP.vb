@@ -617,8 +617,10 @@ Public Class cTCP
             ' On timeout Data becomes "Timeout" even if some bytes were already read; those bytes
             ' remain in m_arrBytes.
             If Available < 1 Then
-                objRet.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRet.Data = "Timeout"
+                If objRet.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRet.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRet.Data = "Timeout"
+                End If
                 Exit While
             End If
             arrBuff.Initialize()
@@ -693,8 +695,10 @@ Public Class cTCP
             End Try
             lReceived = 0
             If Available < 1 Then
-                objRet.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRet.Data = "Timeout"
+                If objRet.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRet.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRet.Data = "Timeout"
+                End If
                 Exit While
             End If
             arrBuff.Initialize()
@@ -768,8 +772,10 @@ Public Class cTCP
             End Try
             lReceived = 0
             If Available < 1 Then
-                objRet.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRet.Data = "Timeout"
+                If objRet.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRet.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRet.Data = "Timeout"
+                End If
                 Exit While
             End If
             arrBuff.Initialize()
@@ -845,8 +851,10 @@ Public Class cTCP
             End Try
             lReceived = 0
             If Available < 1 Then
-                objRet.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRet.Data = "Timeout"
+                If objRet.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRet.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRet.Data = "Timeout"
+                End If
                 Exit While
             End If
             arrBuff.Initialize()
@@ -975,8 +983,10 @@ Public Class cTCP
             End Try
             lReceived = 0
             If Available < 1 Then
-                objRet.eErrorCode = eTCPErrorCodes.eTimeOut
-                objRet.Data = "Timeout"
+                If objRet.eErrorCode <> eTCPErrorCodes.eSocketClosed Then
+                    objRet.eErrorCode = eTCPErrorCodes.eTimeOut
+                    objRet.Data = "Timeout"
+                End If
                 Exit While
             End If
             arrBuff.Initialize()
