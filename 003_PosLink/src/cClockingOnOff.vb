@@ -369,9 +369,8 @@ Public Class cClockingOnOff
                         If objLocalAndMasterTrackList Is Nothing Then objLocalAndMasterTrackList = New Microsoft.VisualBasic.Collection
                         If objLocalAndMasterTrackList.Contains(objRec.m_szFileName) Then
                             objLocalAndMasterTrackList.Remove(objRec.m_szFileName)
-                        Else
-                            objLocalAndMasterTrackList.Add(objRec, objRec.m_szFileName)
                         End If
+                        objLocalAndMasterTrackList.Add(objRec, objRec.m_szFileName)
                     End If
                 End If
             End If
@@ -984,9 +983,9 @@ Public Class cClockingOnOff
                 objRetvalue.ResetFunctionBarPage = False
             End If
 
-            quinyxService1.Dispose()
-            quinyxService1 = Nothing
         End If
+        quinyxService1.Dispose()
+        quinyxService1 = Nothing
 
         Return objRetvalue
 
@@ -1258,7 +1257,7 @@ Public Class cClockingOnOff
                                     Next
                                 End If
 
-                                If objResult.m_arrJobCodes.Length > 1 Then
+                                If dhtJobCodes.Count > 1 Then
                                     Dim frmSelect As New frmSelectReasonCode
                                     frmSelect.InitList(dhtJobCodes, EposDatabase.cUsrTxt.Txt("Select Job Code"))
                                     frmSelect.AutoCloseTimeOut = EposDatabase.cGlobalOptions.GetOption.DialogTimeoutSeconds
@@ -2333,8 +2332,13 @@ Public Class cClockingOnOff
                         objRetvalue.m_eNewStatus = EposComms.cTAClerkStatus.cTAClerkStatusRec.eStatus.eClockedOn
                         AddJournalEntry(objClerkRec, EposDatabase.cTransaction.eManualJournalTypes.eClockOn, objPosError, objThisEcr, objCurrentTAStatus.m_dtTimeOn, objCurrentTAStatus.m_szEmployeeCode, objCurrentTAStatus.m_lJobCode, objCurrentTransaction, iSessionNo)
                         If bPrintConfirmation Then Call cPrinting.PrintTAData(objCurrentTAStatus, objThisEcr, objClerkRec)
+                        objRetvalue.ReturnCode = cClockOnResult.eNumRetCode.ResultOK
+                    Else
+                        objRetvalue.m_eNewStatus = EposComms.cTAClerkStatus.cTAClerkStatusRec.eStatus.eUnknown
+                        objRetvalue.Text = EposDatabase.cUsrTxt.Txt("Comms Error Connecting To") & vbNewLine & objMasterEcr.FormattedDescriptionWithIP
+                        objRetvalue.ResetFunctionBarPage = False
+                        objRetvalue.ReturnCode = cClockOnResult.eNumRetCode.ResultError
                     End If
-                    objRetvalue.ReturnCode = cClockOnResult.eNumRetCode.ResultOK
                 Else
                     objRetvalue.m_bCancel = True
                     objRetvalue.ResetFunctionBarPage = False
@@ -2426,8 +2430,13 @@ Public Class cClockingOnOff
                             AddJournalEntry(objClerkRec, EposDatabase.cTransaction.eManualJournalTypes.eClockOff, objPosError, objThisEcr, objCurrentTAStatus.m_dtTimeOff, objCurrentTAStatus.m_szEmployeeCode, objCurrentTAStatus.m_lJobCode, objCurrentTransaction, iSessionNo)
                             If bPrintConfirmation Then Call cPrinting.PrintTAData(objCurrentTAStatus, objThisEcr, objClerkRec)
                             objRetvalue.LogOffClerk = True
+                            objRetvalue.ReturnCode = cClockOnResult.eNumRetCode.ResultOK
+                        Else
+                            objRetvalue.m_eNewStatus = EposComms.cTAClerkStatus.cTAClerkStatusRec.eStatus.eUnknown
+                            objRetvalue.Text = EposDatabase.cUsrTxt.Txt("Comms Error Connecting To") & vbNewLine & objMasterEcr.FormattedDescriptionWithIP
+                            objRetvalue.ResetFunctionBarPage = False
+                            objRetvalue.ReturnCode = cClockOnResult.eNumRetCode.ResultError
                         End If
-                        objRetvalue.ReturnCode = cClockOnResult.eNumRetCode.ResultOK
                     Else
                         objRetvalue.m_bCancel = True
                         objRetvalue.ResetFunctionBarPage = False
@@ -2688,7 +2697,7 @@ Public Class cClockingOnOff
                                            EposDatabase.cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, _
                                            gblOptions.szVersionString, gblOptions.objProxyDetails)
 
-                Dim objResult As SoapApis.EposDataImport.cClockOffByIDResult = objImport.TaLogoffByID(EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, gblOptions.cThisECR.EcrNo, objRec.m_lDataBaseID, iDay, iMonth, iYear, iHour, iMin)
+                Dim objResult As SoapApis.EposDataImport.cClockOffByIDResult = objImport.TaLogoffByID(EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.TALocationCode, gblOptions.cThisECR.EcrNo, objRec.m_lDataBaseID, iDay, iMonth, iYear, iHour, iMin)
 
                 If objResult.m_eErrorCode = SoapApis.EposDataImport.eNumErrorStatus.eOK Then
                     objReturn.ReturnCode = cClockOnResult.eNumRetCode.ResultOK

@@ -144,6 +144,36 @@ Public Class MainMenuTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The master till's time attendance system (PosLink): the master answers the clerk's status, then is gone when the clerk
+    ''' confirms the clock on; the till says it cannot reach the master and the clerk is not counted as clocked on.
+    ''' </summary>
+    <Fact>
+    Public Sub ClockOnWithTheMasterGoneShowsTheCommsError()
+        m_objTill.AddFunction(cFunctions.FunctionKey.eEmployeeClocking)
+        Dim objMaster As Net.Sockets.TcpListener = Day.StartService(m_objTill, 99, True)
+        cTracking.m_objMasterTerminal = Nothing
+        Try
+            WebTimeAttendance(String.Empty)
+            Assert.True(New cRecordset().Open("UPDATE Interfaces SET Combo1=@p0 WHERE InterfaceType=@p1", False,
+                                              CInt(cInterfaces.cTimeAttendanceInterface.enumTimeAttendanceSystem.ePosLink), CInt(cInterfaces.eInterfaceType.eTimeAttendance)))
+            Assert.False(Choose(cMainMenuProgOptions.eOptions.ClockOn))
+            Keys(m_objTill.Dialog(Of frmClerkEntry)(), "2", "5", "0", "2", "Enter")
+            Dim objConfirm As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.StartsWith("Clock On As", objConfirm.Prompt)
+            objMaster.Stop()
+            Keys(objConfirm, "OK")
+            Dim objError As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.StartsWith("Comms Error Connecting To", objError.Prompt)
+            Keys(objError, "OK")
+            Assert.False(EposComms.cTAClerkStatus.GetClerkStatus(STAFF).CheckLogon)
+        Finally
+            Day.StopService(objMaster, 99)
+            cTracking.m_objMasterTerminal = Nothing
+            WebTimeAttendance(String.Empty)
+        End Try
+    End Sub
+
     ''' <summary>Clock On/Off from the main menu for the clerk numbered lClerk; the prompt of the message box that follows, answered with szKey.</summary>
     Private Function ClockOnOff(ByVal lClerk As Long, Optional ByVal szKey As String = "OK") As String
         Assert.False(Choose(cMainMenuProgOptions.eOptions.ClockOn))
