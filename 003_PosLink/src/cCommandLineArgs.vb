@@ -1,3 +1,5 @@
+Imports System.Text.RegularExpressions
+
 ''' <summary>
 ''' Parses the program's own command line once, at construction, against the fixed table of switches
 ''' built below; callers then query it by enum value.
@@ -122,8 +124,8 @@ Public Class cCommandLineArgs
 
         Dim szArg As String
 
-        ' Both characters split the text, so any '-' or '/' anywhere starts a new switch,
-        ' including one inside a value.
+        ' Either character starts a new switch only where it begins a word and is followed by a
+        ' known switch name; elsewhere it stays inside the value.
         szArg = "-/"
 
         Dim szParams As String = String.Empty
@@ -153,9 +155,13 @@ Public Class cCommandLineArgs
         End If
 
         If szParams.Length > 0 Then
-            ' For "-WIDTH 500 /nobackup" this gives "", "WIDTH 500 " and "nobackup"; the empty
+            ' For "-WIDTH 500 /nobackup" this gives "", "WIDTH 500" and "nobackup"; the empty
             ' first part is skipped below.
-            args = szParams.Split(szArg.ToCharArray())
+            Dim szNames As String = String.Empty
+            For Each nameArg As cArg In m_arrCommands
+                szNames = szNames & "|" & Regex.Escape(nameArg.Command)
+            Next
+            args = Regex.Split(szParams, "(?:^|\s)[" & szArg & "](?=(?:" & szNames.Substring(1) & ")(?:\s|$))", RegexOptions.IgnoreCase)
         End If
 
         If args Is Nothing = False AndAlso args.Length >= 0 Then
@@ -174,13 +180,13 @@ Public Class cCommandLineArgs
                 If Not szParam Is Nothing AndAlso szParam.Length > 0 Then
 
                     ' The first word is the switch and the remaining words form its value, so
-                    ' "DROP sales x" gives command "DROP" and data "SALES X".
+                    ' "DROP sales x" gives command "DROP" and data "sales x".
                     Dim p() As String = szParam.Split(" "c)
 
                     If Not p Is Nothing Then
                         Try
                             ' Upper-casing makes matching case-insensitive against the upper-case
-                            ' names; the value is upper-cased as well.
+                            ' names; the value keeps its case.
                             szCommand = p(0).ToUpper
                         Catch objExcept As Exception
 
@@ -189,7 +195,7 @@ Public Class cCommandLineArgs
                             Try
                                 Dim i As Int32
                                 For i = 1 To p.Length - 1
-                                    szData = szData & p(i).ToUpper & " "
+                                    szData = szData & p(i) & " "
                                 Next
                             Catch objExcept As Exception
                             End Try

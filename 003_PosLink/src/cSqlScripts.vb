@@ -38,7 +38,7 @@ Public Class cSqlScripts
             Dim szTable As String = String.Empty
             ' Takes the text from the eighth character, after "UPDATE ", up to SET. For example,
             ' "UPDATE PLU SET PRICE=1" gives "PLU".
-            szTable = Mid(szSql, 8)
+            szTable = Mid(szSqlUp, 8)
             Dim iPos As Integer = szTable.IndexOf("SET")
             If iPos <> -1 Then
                 szTable = Mid(szTable, 1, iPos)
@@ -222,8 +222,9 @@ Public Class cSqlScripts
                     End Try
                 End If
             Case eActions.eBroadcast
-                ' Lines are already upper-cased, so y, true and yes also count. Any other value
-                ' leaves broadcast off, and once it is on, later values cannot turn it off.
+                ' Compared upper-cased, so y, true and yes also count. Any other value leaves
+                ' broadcast off, and once it is on, later values cannot turn it off.
+                szCommand = szCommand.ToUpper
                 If szCommand = "Y" Then
                     m_bBroadCast = True
                 End If
@@ -258,11 +259,10 @@ Public Class cSqlScripts
             While True
                 szLine = sStream.ReadLine()
                 If szLine Is Nothing Then Exit While
-                ' Whole lines are upper-cased, so SQL text, including string literals, is stored
-                ' and executed in upper case. Header lines must match exactly, with no surrounding
+                ' Headers are matched upper-cased; SQL text, string literals included, is stored
+                ' and executed as written. Header lines must match exactly, with no surrounding
                 ' spaces.
-                szLine = szLine.ToUpper
-                Select Case szLine
+                Select Case szLine.ToUpper
                     Case "[RUNDATE]"
                         eCurrentAction = eActions.eRunDate
                     Case "[RUNTIME]"
