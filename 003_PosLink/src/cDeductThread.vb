@@ -212,7 +212,10 @@ Public Class cDeductThread
             If m_objEventArgs.m_bIRCSend = False Then
                 cLog.Log(m_szAppPath, cLog.eLogType.PLUCountDown, "No StockRec For Type: " & CInt(m_eType) & " Offset: " & m_lCountDownOffset)
             End If
-            RaiseEvent OnComplete(Me, Nothing)
+            ' The advanced deduction path has already raised OnComplete in DoNonThreadPart.
+            If m_objEventArgs.m_bAdvancedSystem = False OrElse m_objEventArgs.m_bValueIsSETValueNotDeduction Then
+                RaiseEvent OnComplete(Me, Nothing)
+            End If
         End If
     End Sub
     Public Function StartWastage(ByVal objThisEcr As cECRRec, _
@@ -248,7 +251,7 @@ Public Class cDeductThread
         m_lReasonCode = lReasonCode
 
         If bIRCSend Then
-            Dim sr As cPluStockRec = GetCacheRec(m_eType, m_lOriginalPLU, dQtyToDeduct, True)
+            Dim sr As cPluStockRec = GetCacheRec(m_eType, m_lCountDownOffset, dQtyToDeduct, True)
             If sr IsNot Nothing Then
                 objRet.m_dStockQty = sr.PluCountDownQty
                 ' An item is disabled only when countdown is enabled, the quantity is at or below
@@ -276,8 +279,7 @@ Public Class cDeductThread
     Private Shared Function GetCacheRec(ByVal eType As cPluStockRec.eNumCountDownType, ByVal lOffset As Long, ByVal dDeductVal As Double, ByVal bCreate As Boolean) As cPluStockRec
         Dim objRet As cPluStockRec = Nothing
         SyncLock _Lock
-            ' The key is the numeric type and offset, for example "2:1501". StartProcess and
-            ' StartWastage pass the original PLU as the offset.
+            ' The key is the numeric type and offset, for example "2:1501".
             Dim sz As String = CInt(eType) & ":" & lOffset
             If m_objCache.ContainsKey(sz) = False Then
                 If bCreate Then
@@ -360,7 +362,7 @@ Public Class cDeductThread
         End With
 
         If bIRCSend Then
-            Dim sr As cPluStockRec = GetCacheRec(m_eType, m_lOriginalPLU, dQtyToDeduct, True)
+            Dim sr As cPluStockRec = GetCacheRec(m_eType, m_lCountDownOffset, dQtyToDeduct, True)
             If sr IsNot Nothing Then
                 objRet.m_dStockQty = sr.PluCountDownQty
                 If sr.m_bEnablePluCountdown AndAlso sr.PluCountDownQty <= 0 AndAlso sr.m_bPhohibitSaleBelowZero Then
