@@ -26,8 +26,8 @@ Public Class cDialogWait
         Call Thread.Sleep(700)
         Call EposDatabase.cLog.Log(m_szAppPath, cLog.eLogType.eBarcodeScanner, "DoWorkForForm Start")
         If Not m_objForm Is Nothing Then
-            ' This loop spins with no pause until m_objForm reads Nothing.
-            While Not m_objForm Is Nothing
+            ' This loop spins with no pause until m_objForm is closed or disposed.
+            While Not m_objForm.IsDisposed AndAlso m_objForm.Visible
                 'Wait
             End While
         End If
