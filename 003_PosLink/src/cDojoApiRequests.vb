@@ -1416,7 +1416,7 @@ Public Class cDojoApiRequests
         Public Sub DecodeJSON(ByVal objDecoder As cSimpleJSONRead, ByVal szObjectID As String, ByVal x As Integer)
             If x > -1 Then
                 m_objText.DecodeJSON(objDecoder, szObjectID & "[" & x.ToString & "].text")
-                m_objLogo.DecodeJSON(objDecoder, szObjectID & "[" & x.ToString & "].inageLogo")
+                m_objLogo.DecodeJSON(objDecoder, szObjectID & "[" & x.ToString & "].imageLogo")
                 Me.LineType = objDecoder.GetString(szObjectID, x, "lineType")
             End If
         End Sub
