@@ -152,6 +152,10 @@ Public Class cDrinksExchangeSending
             m_iPriceLevel = m_objInterface.DefaultPriceLevel
 
             If m_bRunning = False Then
+                ' Wait for a previous worker to finish its pass before starting another.
+                If m_objDrinksExchangeThread IsNot Nothing AndAlso m_objDrinksExchangeThread.IsAlive Then
+                    m_objDrinksExchangeThread.Join()
+                End If
                 Try
                     m_objDrinksExchangeThread = New Thread(AddressOf SendDrinksExhangeData)
                     m_objDrinksExchangeThread.Priority = ThreadPriority.BelowNormal
@@ -184,13 +188,17 @@ Public Class cDrinksExchangeSending
                 ' Prices are cleared only after a successful fetch, so a failed call keeps the old
                 ' table.
                 If objResult.m_bError = False Then
-                    ResetPrices()
-                    If objResult.m_arrPrices IsNot Nothing AndAlso objResult.m_arrPrices.Count > 0 Then
+                    SyncLock _PriceLock
+                        If m_bRunning OrElse Thread.CurrentThread IsNot m_objDrinksExchangeThread Then
+                            ResetPrices()
+                            If objResult.m_arrPrices IsNot Nothing AndAlso objResult.m_arrPrices.Count > 0 Then
 
-                        For Each objPrice As cDrinksExchange.PriceRec In objResult.m_arrPrices
-                            UpdatePrice(objPrice.m_ItemNr, objPrice.m_dItemPrice)
-                        Next
-                    End If
+                                For Each objPrice As cDrinksExchange.PriceRec In objResult.m_arrPrices
+                                    UpdatePrice(objPrice.m_ItemNr, objPrice.m_dItemPrice)
+                                Next
+                            End If
+                        End If
+                    End SyncLock
 
                     bReturn = True
                 End If
@@ -437,6 +445,7 @@ Public Class cDrinksExchangeSending
                     Case "updateprices"
                         Dim arrPrices As New ArrayList
                         Dim objNode As cSimpleJSONRead.cFieldRec = objSimpleJson.GetValue("prices")
+                        SyncLock _PriceLock
                         If objNode IsNot Nothing Then
                             ' An updateprices message replaces the whole table, not just the PLUs
                             ' it lists. A missing or empty prices array clears every price.
@@ -462,6 +471,7 @@ Public Class cDrinksExchangeSending
                             'No prices So reset all 
                             szTextString = "All Prices Reset"
                         End If
+                        End SyncLock
                         ' The event fires even when no prices arrived, with an empty list.
                         RaiseEvent onPricesChanges(Me, arrPrices)
 
