@@ -160,7 +160,7 @@ Public Class cEPOSDataImportRequests
             objResult.m_eCompanyError = SoapApis.EposDataImport.eNumErrorStatus.HandledError
             objResult.m_szCompanyError = LastException
             objResult.m_szVersion = String.Empty
-        Else
+        ElseIf objResult.m_eCompanyError = SoapApis.EposDataImport.eNumErrorStatus.NoError Then
             cCompanyResultCheck.SetCompanyCodeValid(szCompanyCode, True, szURL)
         End If
 

@@ -158,7 +158,7 @@ Partial Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements 
       objRes.m_eCompanyError = eNumErrorStatus.eError
       objRes.m_szCompanyError = LastException
       objRes.m_szVersion = String.Empty
-    Else
+    ElseIf objRes.m_eCompanyError = eNumErrorStatus.NoError Then
       cCompanyResultCheck.SetCompanyCodeValid(CompanyCode, True, szURL)
     End If
     m_objGiftToken = Nothing

@@ -163,7 +163,7 @@ Public Class cPosLinkLedgerDepositRequests
             objResult.m_eCompanyError = eNumErrorStatus._TXT_ERROR
             objResult.m_szCompanyError = LastException
             objResult.m_szVersion = String.Empty
-        Else
+        ElseIf objResult.m_eCompanyError = eNumErrorStatus.NoError Then
             cCompanyResultCheck.SetCompanyCodeValid(CompanyCode, True, szURL)
         End If
         Return objResult

@@ -29,7 +29,7 @@ Public Class cPosLinkPlayLinkRequests
             objReturn.m_eCompanyError = SoapApis.PlayLinkReference.eNumErrorStatus.ErrorOccurred
             objReturn.m_szCompanyError = LastException
             objReturn.m_szVersion = String.Empty
-        Else
+        ElseIf objReturn.m_eCompanyError = SoapApis.PlayLinkReference.eNumErrorStatus.eNoError Then
             Call cCompanyResultCheck.SetCompanyCodeValid(CompanyCode, True, szURL)
         End If
 

@@ -247,7 +247,7 @@ Public Class cPosLinkRoomRequests
             objReturn.m_eCompanyError = eNumErrorStatus.ErrorOccurred
             objReturn.m_szCompanyError = LastException
             objReturn.m_szVersion = String.Empty
-        Else
+        ElseIf objReturn.m_eCompanyError = eNumErrorStatus.NoError Then
             Call cCompanyResultCheck.SetCompanyCodeValid(CompanyCode, True, szURL)
         End If
 

@@ -112,7 +112,7 @@ Public Class cPosLinkTableResRequests
             objResult.m_bCompanyError = True
             objResult.m_szCompanyError = LastException
             objResult.m_szVersion = String.Empty
-        Else
+        ElseIf Not objResult.m_bCompanyError Then
             'Save the flag in the database so we can do a db only check in future
             cCompanyResultCheck.SetCompanyCodeValid(CompanyCode, True, szURL)
         End If

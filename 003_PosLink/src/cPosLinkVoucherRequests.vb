@@ -116,7 +116,7 @@ Public Class cPosLinkVoucherRequests
             objResult.m_eCompanyError = SoapApis.PosLinkVouchersReference.eNumErrorStatus.WebServiceCallFailed
             objResult.m_szCompanyError = LastException
             objResult.m_szVersion = String.Empty
-        Else
+        ElseIf objResult.m_eCompanyError = SoapApis.PosLinkVouchersReference.eNumErrorStatus.NoError Then
             cCompanyResultCheck.SetCompanyCodeValid(CompanyCode, True, szURL)
         End If
         Return objResult
