@@ -289,7 +289,7 @@ Public Class cEMail
 
             Next
 
-            If iAttachments = 1 AndAlso szAttachError.Length > 0 Then
+            If iAttachments = 0 AndAlso szAttachError.Length > 0 Then
                 m_szLastError = szAttachError
                 bOK = False
             End If
@@ -373,6 +373,8 @@ Public Class cEMail
                     m_szLastError = objExcept.Message
                     m_bSentOK = False
                 End Try
+
+                objSMTP.Dispose()
 
             End If
 
