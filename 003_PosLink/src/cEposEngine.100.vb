@@ -425,6 +425,11 @@ Partial Public Class cEposEngine
 
         End If
 
+        If objImportRequests IsNot Nothing Then
+            objImportRequests.Dispose()
+            objImportRequests = Nothing
+        End If
+
         Return objReturn
 
     End Function
