@@ -181,7 +181,8 @@ Partial Public Class cEposEngine
                         lReason = GetGiftCardReason(bCancel)
 
                         If bCancel Then
-                            'do nothing
+                            objret.bResetFunctionBarPage = False
+                            objret.iRetCode = EngineEnums.eNumRetCode.ResultError
                         Else
 
                             Dim objStockLink As New cGiftCardRequests(gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, _
