@@ -228,7 +228,7 @@ Partial Public Class cEposEngine
                                 objTerminalECR = cIRCFile.FindTerminal(objItem.ItemData, gblOptions.cThisECR)
 
                                 'We only need to run this once on a shared machine
-                                If Not hshIPAddresses.ContainsKey(objTerminalECR.IPAddress) Then
+                                If objTerminalECR IsNot Nothing AndAlso Not hshIPAddresses.ContainsKey(objTerminalECR.IPAddress) Then
                                     hshIPAddresses.Add(objTerminalECR.IPAddress, objTerminalECR.IPAddress)
                                     ' After the local end of day has run (bDone), a loopback entry
                                     ' or another entry matching this ECR is dropped, so the local
@@ -303,6 +303,7 @@ Partial Public Class cEposEngine
                                                         'none succeeded so return the error and abort
                                                         szFailure = cUsrTxt.Txt("Cannot Run EOD Error On #1 Error #2", objTerminalECR.FormattedDescriptionWithNo, objUDPSender2.JobResponse.DataArray()(1))
                                                         udtReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                                                        objUDPSender2.CloseSocket()
                                                         Exit For
                                                         'Else one other than this one did succeed.
                                                     Else
@@ -318,6 +319,7 @@ Partial Public Class cEposEngine
                                                 'none succeeded so return the error and abort
                                                 szFailure = cUsrTxt.Txt("Cannot Run EOD Error On #1", objTerminalECR.FormattedDescriptionWithNo)
                                                 udtReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                                                objUDPSender2.CloseSocket()
                                                 Exit For
                                                 'Else one other than this one did succeed.
                                             Else
