@@ -131,9 +131,9 @@ Partial Public Class cEposEngine
 
                 Dim szBetweenString As String = String.Empty
 
-                ' After the clamp at 120, equal date-times fail this test. For those bookings no
-                ' date or time window is enforced and szBetweenString stays empty.
-                If rstHeader.m_dtDepartDateTime > rstHeader.m_dtPartyDateTime Then
+                ' After the clamp at 120, equal date-times also pass this test, so their date and
+                ' time window is enforced as well.
+                If rstHeader.m_dtDepartDateTime >= rstHeader.m_dtPartyDateTime Then
                     'ok Within The same Day? Or a peiod Of date ?
                     If EposDatabase.cUtilities.inDateRange(rstHeader.m_dtPartyDateTime, rstHeader.m_dtDepartDateTime) = True Then
                         'See If the Tiems Are correct
@@ -332,17 +332,17 @@ Partial Public Class cEposEngine
                                         Dim dDepositPayments As Decimal = 0
                                         Dim objBalPayAvailable As SoapApis.EposDataImport.cPreSalesBookingResult
 
-                                        ' dDepositPayments is overwritten, not summed, so only the
-                                        ' last payment or header record decides whether 296 runs.
+                                        ' dDepositPayments sums the remaining value of every
+                                        ' payment and header record to decide whether 296 runs.
                                         ' It acts only as a gate; the actual amounts are worked
                                         ' out again in the loop at 304.
                                         For Each objDetailItem In arDetailRecs
                                             Select Case objDetailItem.m_eItemType
                                                 Case SoapApis.EposDataImport.enumPreSalesItemType.ePreSalesPayment 'PayAll
-                                                    dDepositPayments = objDetailItem.m_dTotalValue - objDetailItem.m_dTotalValueUsed
+                                                    dDepositPayments += objDetailItem.m_dTotalValue - objDetailItem.m_dTotalValueUsed
 
                                                 Case SoapApis.EposDataImport.enumPreSalesItemType.ePreSalesHeader 'Deposits
-                                                    dDepositPayments = objDetailItem.m_dTotalValue - objDetailItem.m_dTotalValueUsed
+                                                    dDepositPayments += objDetailItem.m_dTotalValue - objDetailItem.m_dTotalValueUsed
 
                                                 Case Else
 
