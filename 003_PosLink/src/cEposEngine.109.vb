@@ -361,7 +361,7 @@ Partial Public Class cEposEngine
                 ' Barcode sales need sales mode as well as a clerk. The clamped keypad quantity is
                 ' passed into the sale.
                 If CurrentMode = eMode.eSalesMode AndAlso Not objCurrentClerk Is Nothing AndAlso objCurrentClerk.ClerkID > 0 Then
-                    Dim szBarCode As String = StringToLong((objMagRules.OffsetString))
+                    Dim szBarCode As String = objMagRules.OffsetString
                     If szBarCode.Length > 0 AndAlso isLoggedOn() Then
                         Dim objKEyResult As KEYRETURN_STRUCT = SellBarCode(objJournal, Nothing, objTrans, szBarCode, QtyValue, False, objKeyEventArgs, objRearForm, bUnattended, objCurrentClerk, objRearDisplay, objSalesBroadcast, objCCTVDevice, True)
                         If objKEyResult.iRetCode = eNumRetCode.ResultError AndAlso objKEyResult.szText.Length > 0 Then
@@ -384,7 +384,7 @@ Partial Public Class cEposEngine
                         objKey.KeyText = "MagCard Sell Plu: " & lPlu
                         ' The quantity goes in as the keypad's raw text, not as the clamped
                         ' QtyValue.
-                        HandleKey(objJournal, objTrans, objKey, False, Nothing, False, m_ObjKeyPad.QtyText, String.Empty, eSwipeType, bUnattended, objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
+                        HandleKey(objJournal, objTrans, objKey, False, Nothing, False, If(m_ObjKeyPad Is Nothing, String.Empty, m_ObjKeyPad.QtyText), String.Empty, eSwipeType, bUnattended, objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
                     End If
                 End If
 
@@ -402,7 +402,7 @@ Partial Public Class cEposEngine
                         ' key handling.
                         objKey.KeyOffset = lPrice
                         objKey.KeyText = "MagCard Sell Adjustment: " & lPrice
-                        HandleKey(objJournal, objTrans, objKey, False, Nothing, False, m_ObjKeyPad.QtyText, String.Empty, eSwipeType, bUnattended, objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
+                        HandleKey(objJournal, objTrans, objKey, False, Nothing, False, If(m_ObjKeyPad Is Nothing, String.Empty, m_ObjKeyPad.QtyText), String.Empty, eSwipeType, bUnattended, objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
                     End If
                 End If
 
@@ -416,7 +416,7 @@ Partial Public Class cEposEngine
                         objKey.KeyType = cButton.enumKeyTypes.eMacro
                         objKey.KeyOffset = lMacro
                         objKey.KeyText = "MagCard Sell Macro: " & lMacro
-                        HandleKey(objJournal, objTrans, objKey, False, Nothing, False, m_ObjKeyPad.QtyText, String.Empty, eSwipeType, bUnattended, objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
+                        HandleKey(objJournal, objTrans, objKey, False, Nothing, False, If(m_ObjKeyPad Is Nothing, String.Empty, m_ObjKeyPad.QtyText), String.Empty, eSwipeType, bUnattended, objRearDisplay, objSalesBroadcast, objCCTVDevice, objCurrentClerk, objThisEcr)
                     End If
                 End If
 
