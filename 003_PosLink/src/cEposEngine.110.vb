@@ -605,9 +605,9 @@ Partial Public Class cEposEngine
             ' Blocks the caller for up to one minute, checking every 200 ms.
             Dim dtFinishTime As DateTime = DateTime.Now.AddMinutes(1)
 
-            ' The wait ends when the state is anything other than exactly Running. A thread that
-            ' is sleeping or blocked shows WaitSleepJoin, so the wait ends at once.
-            While m_objPostSalesThread2.ThreadState = ThreadState.Running
+            ' The wait ends once the thread has finished, whether it was running, sleeping or
+            ' blocked when the stop was requested.
+            While m_objPostSalesThread2.IsAlive
 
                 System.Threading.Thread.Sleep(200)
 
