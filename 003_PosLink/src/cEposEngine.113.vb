@@ -385,7 +385,7 @@ ByRef objThisECR As cECRRec _
                 While objOrder.EOF = False
                     arrDbIDs.Add(objOrder.LongValue("ID"))
 
-                    ' In this pass only detail and payment rows are removed before the header.
+                    ' In this pass all child rows are removed before the header.
                     Dim objDetail As cRecordset = New cWebOrdersDetail
                     objDetail.DeleteALL("Customer=" & objOrder.LongValue("Customer") & " AND OrderNo=" & objOrder.LongValue("OrderNo"))
                     objDetail.Close()
@@ -393,6 +393,18 @@ ByRef objThisECR As cECRRec _
                     Dim objPayments As cRecordset = New cWebOrdersPayments
                     objPayments.DeleteALL("Customer=" & objOrder.LongValue("Customer") & " AND OrderNo=" & objOrder.LongValue("OrderNo"))
                     objPayments.Close()
+
+                    Dim objAdjust As cRecordset = New cWebOrdersAdjustments
+                    objAdjust.DeleteALL("Customer=@p0 AND OrderNo=@p1", objOrder.LongValue("Customer"), objOrder.LongValue("OrderNo"))
+                    objAdjust.Close()
+
+                    Dim objReceipt As cRecordset = New cWebOrdersReceiptText
+                    objReceipt.DeleteALL("Customer=@p0 AND OrderNo=@p1", objOrder.LongValue("Customer"), objOrder.LongValue("OrderNo"))
+                    objReceipt.Close()
+
+                    Dim objKP As cRecordset = New cWebOrdersKPText
+                    objKP.DeleteALL("Customer=@p0 AND OrderNo=@p1", objOrder.LongValue("Customer"), objOrder.LongValue("OrderNo"))
+                    objKP.Close()
 
                     objOrder.MoveNext()
                 End While

@@ -754,7 +754,12 @@ Public Class cRecordset
 
     ''' <summary>Deletes the table's rows that match szWhere (all when empty).</summary>
     Public Function DeleteALL(Optional ByVal szWhere As String = "") As Boolean
-        Dim bOK As Boolean = Execute("DELETE FROM " & WriteTable & WhereClause(szWhere))
+        Return DeleteALL(szWhere, New Object() {})
+    End Function
+
+    ''' <summary>DeleteALL with values for the "@p0", "@p1" ... of szWhere.</summary>
+    Public Function DeleteALL(ByVal szWhere As String, ByVal ParamArray arrValues() As Object) As Boolean
+        Dim bOK As Boolean = Execute("DELETE FROM " & WriteTable & WhereClause(szWhere), False, arrValues)
         TableWritten(WriteTable)
         Return bOK
     End Function
@@ -778,10 +783,15 @@ Public Class cRecordset
 
     ''' <summary>Runs SQL that returns no rows; False, with the error kept (and logged when bLogError), when it fails.</summary>
     Public Function Execute(ByVal szSql As String, Optional ByVal bLogError As Boolean = False) As Boolean
+        Return Execute(szSql, bLogError, New Object() {})
+    End Function
+
+    ''' <summary>Execute with values for the "@p0", "@p1" ... of szSql.</summary>
+    Public Function Execute(ByVal szSql As String, ByVal bLogError As Boolean, ByVal ParamArray arrValues() As Object) As Boolean
         SetError(String.Empty)
         Try
             SyncLock m_objDbLock
-                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, New Object() {})
+                Using objCmd As Mono.Data.Sqlite.SqliteCommand = MakeCommand(GetConnection(), szSql, arrValues)
                     objCmd.ExecuteNonQuery()
                 End Using
             End SyncLock
