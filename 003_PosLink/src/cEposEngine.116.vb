@@ -130,18 +130,6 @@ Partial Public Class cEposEngine
                         Case cClerkRec.eLogonType.eSignoff
 
 
-                            ' The rear screen is reset before compulsions and the track store are
-                            ' checked, so it shows the clerk as off even when sign-off is then
-                            ' refused.
-                            If objRearForm IsNot Nothing Then
-
-                                objRearForm.ClearUpSellRecs()
-                                objRearForm.NewTransaction()
-                                objRearForm.DisplayUpSelling(0, "", False, 0, 0, 0, 0)
-                                objRearForm.SetClerkOnOff(False)
-
-                            End If
-
                             If objTrans IsNot Nothing Then
 
                                 If bCheckCompulsions Then
@@ -213,6 +201,17 @@ Partial Public Class cEposEngine
                             objTracking.Disconnect()
 
                             If bRes Then
+
+                                ' The rear screen is reset only once compulsions and the track
+                                ' store have let the sign-off go ahead.
+                                If objRearForm IsNot Nothing Then
+
+                                    objRearForm.ClearUpSellRecs()
+                                    objRearForm.NewTransaction()
+                                    objRearForm.DisplayUpSelling(0, "", False, 0, 0, 0, 0)
+                                    objRearForm.SetClerkOnOff(False)
+
+                                End If
 
                                 LogDebug(Nothing, objTrans, Nothing, "LogOFF From: " & szFromFunc)
 
@@ -577,10 +576,10 @@ Partial Public Class cEposEngine
                                 If bRes Then
 
                                     ' From here on objCurrentClerk is a clone of the new clerk.
-                                    ' Every later failure path restores only its ClerkID to
-                                    ' lCurrentClerk (-1 when nobody was signed on) and puts
-                                    ' objTrans2 back, so the caller keeps the new clerk's other
-                                    ' fields.
+                                    ' Every later failure path restores the previous clerk record
+                                    ' (or, when nobody was signed on, sets the clone's ClerkID to
+                                    ' -1) and puts objTrans2 back.
+                                    Dim objPrevClerk As cClerkRec = objCurrentClerk
                                     objCurrentClerk = DirectCast(objNextClerk.Clone, cClerkRec)
 
 
@@ -989,6 +988,7 @@ Partial Public Class cEposEngine
 
                                         Else
 
+                                            If objPrevClerk IsNot Nothing Then objCurrentClerk = objPrevClerk
                                             objCurrentClerk.ClerkID = lCurrentClerk
                                             objTrans = objTrans2
 
@@ -999,6 +999,7 @@ Partial Public Class cEposEngine
 
                                     Else
 
+                                        If objPrevClerk IsNot Nothing Then objCurrentClerk = objPrevClerk
                                         objCurrentClerk.ClerkID = lCurrentClerk
                                         objTrans = objTrans2
                                         cLog.Log(gblOptions.szAppPath, eLogType.eDebug, "Setting Existing Trans Back To Trans #2")

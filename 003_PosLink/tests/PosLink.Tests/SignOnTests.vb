@@ -29,6 +29,28 @@ Public Class SignOnTests
         Next
     End Sub
 
+    ' Clerk 2505, whose level only clocks on and off (Flags2 ClockOnClockOffOnly), keyed in while Alice is on: the clock on
+    ' fails with no time attendance interface, the sign-on is refused and Alice stays on as herself.
+    <Fact>
+    Public Sub AClockOnlyClerkKeyedInLeavesTheClerkOnAsSheWas()
+        Day.SignedOn(m_objTill)
+        m_objTill.AddClerk(2505, 0)
+        Assert.True(New cRecordset().Execute("UPDATE ClerkSecurity SET Flags2 = 262144 WHERE SecurityLevel = 2505"))
+        Call New cClerkSecurity().RemoveCacheRec(Nothing)
+        Try
+            Day.Keypad(m_objTill, "2505")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Clerk Logon", 3000))
+            Dim objMessage As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Assert.Equal("No Interface Configured", Day.Answer(m_objTill, "OK"))
+            Assert.True(m_objTill.Closed(objMessage))
+            Assert.Equal(1L, gblOptions.objCurrentClerk.ClerkID)
+            Assert.Equal("Alice", gblOptions.objCurrentClerk.Description)
+        Finally
+            Assert.True(New cRecordset().Execute("UPDATE ClerkSecurity SET Flags2 = NULL WHERE SecurityLevel = 2505"))
+            Call New cClerkSecurity().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TheSaleLeftAtSignOffComesBackAtSignOn()
         Day.SignedOn(m_objTill)
