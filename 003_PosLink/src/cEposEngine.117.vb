@@ -159,7 +159,7 @@ Partial Public Class cEposEngine
                                                  szStringData1:=objTransItem.StringData1, _
                                                  szGuestName:=objTransItem.RoomDescription, _
                                                  lClerkManagerOverride:=objKeyEventArgs.SecurityClerkOverride, _
-                                                 bAdHocCondiment:=objTransItem.AdHocCondiment, bUnattended:=bUnattended, lEcrLocation:=objThisEcr.EcrLocation, eSource:=objTransItem.AddSource, dCondimentValue:=objTransItem.CondimentValue, dtCardIssuedDate:=objTransItem.CardExpireDate, bCardEnabled:=objTransItem.CardEnabled, _
+                                                 bAdHocCondiment:=objTransItem.AdHocCondiment, bUnattended:=bUnattended, lEcrLocation:=objThisEcr.EcrLocation, eSource:=objTransItem.AddSource, dCondimentValue:=objTransItem.CondimentValue, dtCardIssuedDate:=objTransItem.CardIssuedDate, bCardEnabled:=objTransItem.CardEnabled, _
                                                  szPLUSuffix:=objTransItem.PLUSuffix, iSoldFromKeyboardPageNo:=objTransItem.SoldFrom_KeyboardPageNo, iSeatingArea:=objTransItem.SeatingArea)
 
         ' When the add fails, no stock is deducted and no condiment lists are opened.
@@ -498,7 +498,7 @@ Partial Public Class cEposEngine
 
         ' When the Suffix global flag is on, the line is sent to kitchen video straight away as a
         ' one-item collection.
-        If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.Suffix) Then
+        If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.Suffix) AndAlso Not objTransItem Is Nothing Then
             Dim cTransItemsColl As New ArrayList
             cTransItemsColl.Add(objTransItem)
             cPrinting.RealTimeKVSend(objTrans, cTransItemsColl, objThisEcr, objClerk)
