@@ -152,9 +152,9 @@ Partial Public Class cEposEngine
                                                         ' The person reference is always empty and the cash
                                                         ' back is always 0. With fund 3, customer 1024,
                                                         ' sub-customer 0, 12.5 to spend and description
-                                                        ' Coffee, a culture with a point decimal separator
+                                                        ' Coffee, every culture
                                                         ' gives "3,1024,0,,12.5,0,Coffee".
-                                                        MyReturn.m_szStringData1 = objFund.m_iFundNo.ToString + "," + objGetCardDetailsResult.m_objCustomer.m_lCustomer.ToString + "," + objGetCardDetailsResult.m_objCustomer.m_lSubCustomerNo.ToString + "," + String.Empty + "," + CStr(objFund.m_dBalanceAvailableToSpend) + ",0," + objFund.m_szDescription
+                                                        MyReturn.m_szStringData1 = objFund.m_iFundNo.ToString + "," + objGetCardDetailsResult.m_objCustomer.m_lCustomer.ToString + "," + objGetCardDetailsResult.m_objCustomer.m_lSubCustomerNo.ToString + "," + String.Empty + "," + objFund.m_dBalanceAvailableToSpend.ToString(System.Globalization.CultureInfo.InvariantCulture) + ",0," + objFund.m_szDescription
 
                                                         'FundNo,CustNo,SubCustomerNo,PersonReference,AmountAvailable,CashBack,Description
 
@@ -513,6 +513,7 @@ Partial Public Class cEposEngine
             End If
 
 
+            If MyReturn.m_bError = False Then
             Dim objList As New frmStockNetSelectLedgerDeposit(dTotalVal, frmStockNetSelectLedgerDeposit.enumMode.eMTMIngredientListMode, gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year, frmStockNetSelectLedgerDeposit.ePrintType.eNone, MyReturn.m_bRefund)
             Dim objSize As Size = cUtilities.ScaleDimensions(objList.Size, WorkingArea, 0)
             ' With a working area 1024 wide and a scaled form 800 wide, the gap of 224 exceeds 60,
@@ -632,6 +633,7 @@ Partial Public Class cEposEngine
                 Else
                     MyReturn.m_bError = True
                 End If
+            End If
             End If
         End If
 

@@ -389,7 +389,7 @@ Partial Public Class cEposEngine
                               ' The fields, comma-separated in this order, are fund number,
                               ' customer, sub-customer, the sent GUID, the balance from the card
                               ' lookup, the new balance, and the description.
-                              objResult.m_szStringData1 = objFundRes.m_iFundNo & "," & objCardRes.m_objCustomer.m_lCustomer & "," & objCardRes.m_objCustomer.m_lSubCustomerNo & "," & sztransguid & "," & objSel.m_dBalanceAvailableToSpend & "," & objFundRes.m_objNewBalance.m_dAvailable & "," & objSel.m_szDescription
+                              objResult.m_szStringData1 = objFundRes.m_iFundNo & "," & objCardRes.m_objCustomer.m_lCustomer & "," & objCardRes.m_objCustomer.m_lSubCustomerNo & "," & sztransguid & "," & objSel.m_dBalanceAvailableToSpend.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & objFundRes.m_objNewBalance.m_dAvailable.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & objSel.m_szDescription
                               ' The reference is the GUID returned by the service, which may
                               ' differ from sztransguid.
                               objResult.m_szReference = objFundRes.m_szTransGUID

@@ -41,8 +41,8 @@ Partial Public Class cPrinting
                             objLineItem.StringData1.Length > 0 AndAlso objLineItem.SalesGroup = 18 Then
 
                             ' StringData1 must hold at least seven comma-separated fields, because
-                            ' fields 4 and 6 are read. CDbl parses field 4 with the current
-                            ' culture.
+                            ' fields 4 and 6 are read. Field 4 is parsed with a point as its
+                            ' decimal separator, as it is written.
                             cardData = objLineItem.StringData1.Split(","c)
 
                             'GIVEX TERMINAL CODE : value for card no used
@@ -56,7 +56,7 @@ Partial Public Class cPrinting
                             If Not colCards.ContainsKey(szKey) Then
                                 objCard = New cCardBalance(objLineItem.CardNoUsed, 0.0, objLineItem.CardExpireDate)
 
-                                objCard.OpeningBalance = CDbl(cardData(4))
+                                objCard.OpeningBalance = Double.Parse(cardData(4), System.Globalization.CultureInfo.InvariantCulture)
                                 objCard.CustomerName = objLineItem.RoomDescription
                                 objCard.GivexTransCode = cardData(6)
 
