@@ -296,6 +296,11 @@ Partial Public Class cEposEngine
                 WaitSeconds(3)
             End If
         End While
+
+        If Not cZaproClient Is Nothing Then
+            cZaproClient.Dispose()
+            cZaproClient = Nothing
+        End If
     End Sub
 
     ''' <summary>
