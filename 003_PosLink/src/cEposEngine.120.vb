@@ -138,8 +138,9 @@ Partial Public Class cEposEngine
                     If dAvailableBalance < dTotalVal Then
                         dTotalVal = dAvailableBalance
                     End If
-                    ' After capping, an exact zero means the ledger has nothing left to settle.
-                    If dTotalVal = 0.0 Then
+                    ' After capping, an exact zero or a negative available balance means the ledger
+                    ' has nothing left to settle.
+                    If dTotalVal = 0.0 OrElse dAvailableBalance < 0.0 Then
                         If Not bUnattended Then
                             SafeShowMsgBox("Ledger Balance", "No Balance Available", 30, cUsrTxt.Txt("OK"), _
                                            String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)

@@ -292,6 +292,40 @@ Public Class PaymentTests
     End Sub
 
     ''' <summary>
+    ''' A ledger settlement item (PLU 9120, eCreditType.eLedgerSettlement) at 10.00 on a ledger in credit (sales 20.00, settlements
+    ''' 50.00) has no balance to settle: it is refused and nothing goes on the sale.
+    ''' </summary>
+    <Fact>
+    Public Sub ALedgerInCreditHasNoBalanceToSettle()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = SoapService("http://poslinkledgerdepositservice.example/", arrCalls, szURL,
+            "GetLedgerDepositList", "<m_arrRecords><cLedgerDepositListRec><m_bEnabledOnPOS>true</m_bEnabledOnPOS><m_dTotalCredits>50</m_dTotalCredits>" &
+            "<m_dTotalDebits>20</m_dTotalDebits><m_lCustomerNo>789</m_lCustomerNo><m_lRef>1234</m_lRef><m_szDescription>Party</m_szDescription><m_szEmail></m_szEmail>" &
+            "<m_szForename>Ann</m_szForename><m_szSurname>Lee</m_szSurname><m_szTitle></m_szTitle></cLedgerDepositListRec></m_arrRecords><m_eErrorCode>eNone</m_eErrorCode>")
+        Dim arrOld() As Object = WebServices(szURL)
+        AddRow("PLUS", "PLUNo", 9120, "Description", "Settle", "CreditPluType", CInt(cTransItem.eCreditType.eLedgerSettlement))
+        AddRow("PluPrices", "PLUNo", 9120, "Price", 10.0, "PriceLevel", 1, "ModifierNo", 1)
+        Call New cPlu().RemoveCacheRec(Nothing)
+        Try
+            Dim szJournal As String = Day.Journal(m_objTill)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.PLU, .KeyOffset = 9120}, 3000))
+            Dim objLedgers As frmStockNetSelectLedgerDeposit = m_objTill.Dialog(Of frmStockNetSelectLedgerDeposit)()
+            Dim objList As RoundedListview = CType(objLedgers.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub() objList.SelectItemFromItem(CType(objList.GetItems()(0), RoundedListview.RoundedListViewItem)))
+            m_objTill.OnUi(Sub() CType(objLedgers.Controls.Find("btnOK", True)(0), Button).PerformClick(), 3000)
+            Assert.Equal("No Balance Available", Day.Answer(m_objTill, "OK"))
+            Assert.Equal(szJournal, Day.Journal(m_objTill))
+        Finally
+            WebServices(arrOld)
+            objServer.Stop()
+            DeleteRows("PLUS", "PLUNo = 9120")
+            DeleteRows("PluPrices", "PLUNo = 9120")
+            Call New cPlu().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' An employee on the sale as the employee look-up adds them (10.00 to spend): Deduct Employee Balance, 1.00 keyed, posts the
     ''' employee transaction to the loyalty service and pays 1.00 on its media; Show Employee Rewards finds the employee, who has none.
     ''' </summary>
