@@ -84,6 +84,7 @@ Partial Public Class cEposEngine
 								' later file stay in place for the next call.
 								Exit For
 							End If
+							Try
 							Do
 								Try
 									' A read error ends this file the same way as end of stream.
@@ -194,14 +195,16 @@ Partial Public Class cEposEngine
 									End If
 								End If
 							Loop
+							Finally
 							' The reader must be closed before the file can be deleted.
 							cUtilities.CloseStreamReader(srTextStream)
-							cUtilities.DeleteFile(strFileName)
 
 							If Not objStockNetWriter Is Nothing Then
 								objStockNetWriter.CloseFile()
 								objStockNetWriter = Nothing
 							End If
+							End Try
+							cUtilities.DeleteFile(strFileName)
 						Case ".JNL"
 							Dim bOK As Boolean
 							If cUtilities.Filesize(strFileName) = 0 Then
