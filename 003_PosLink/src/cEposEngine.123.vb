@@ -712,11 +712,17 @@ Exit_Routine:
                                                 ' posts order 1234 with status 2.
                                                 If iFields.Length >= 14 Then
 
-                                                    ' Only the order ID is reset for each file. Status,
-                                                    ' rewards, totals and error code are not, so an
-                                                    ' empty field keeps the value an earlier file in
-                                                    ' this same call left, or zero for the first file.
+                                                    ' The order ID, status, rewards, totals and error
+                                                    ' code are all reset for each file, so an empty
+                                                    ' field posts zero.
                                                     lOrderID = 0
+                                                    eOrderStatus = Nothing
+                                                    iMerchantReward = 0
+                                                    iAssignedReward = 0
+                                                    iCustomerReward = 0
+                                                    iOrderTotal = 0
+                                                    iDeliveryCharge = 0
+                                                    iErrorCode = 0
 
                                                     For iFieldNo = 0 To iFields.Length - 1
                                                         iField = iFields(iFieldNo)
