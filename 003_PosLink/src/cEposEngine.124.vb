@@ -87,6 +87,8 @@ Partial Public Class cEposEngine
         ' option changes mid-pass.
         Dim bCompress As Boolean = CompressionEnabled
 
+        Try
+
 
         ' All three settings must be non-empty, otherwise nothing is read, sent or deleted.
         If cGlobalOptions.GetOption.CompanyCode.Length > 0 AndAlso cGlobalOptions.GetOption.LocationCode.Length > 0 AndAlso cGlobalOptions.GetOption.LoyaltyWebServiceURL.Length > 0 Then
@@ -897,8 +899,9 @@ Partial Public Class cEposEngine
 
 
         End If
-        ' The clients are disposed after the loop whether it ended normally or through Exit
-        ' For, so each pass starts with fresh clients.
+        Finally
+        ' The clients are disposed after the loop whether it ended normally, through Exit For
+        ' or through an exception, so each pass starts with fresh clients.
         If br IsNot Nothing Then
             br.Dispose()
             br = Nothing
@@ -909,6 +912,7 @@ Partial Public Class cEposEngine
             bl = Nothing
         End If
 
+        End Try
         Return bSentOK
 
 
