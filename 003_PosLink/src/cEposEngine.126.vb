@@ -316,7 +316,6 @@ Partial Public Class cEposEngine
         If (objEposDataImportService Is Nothing = False) Then
             objEposDataImportService.Dispose()
             objEposDataImportService = Nothing
-            fResult = True
         End If
 
         Return (fResult)
@@ -433,7 +432,7 @@ Partial Public Class cEposEngine
                                                     rReturnFileRes = objEposDataImportService.ReceivePosLinkReport(EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, _
                                                                                                                             DateResult.m_iTerminalNo, DateResult.Day, DateResult.Month, DateResult.Year, szFileName, cCompressedFileResultsFile.m_arrRet, cCompressedFileResultsFile.m_arrRet.Length, szEodSerialNumber, iEcrNo, cCompressedFileResultsFile.m_iCompressType)
 
-                                                    If (rReturnFileRes.m_eErrorCode = SoapApis.EposDataImport.eNumErrorStatus.OK) Then
+                                                    If (rReturnFileRes Is Nothing = False) AndAlso (rReturnFileRes.m_eErrorCode = SoapApis.EposDataImport.eNumErrorStatus.OK) Then
                                                         m_szLastEposDataImport_ServiceException = String.Empty
 
                                                         bDeleteFile = True
