@@ -328,7 +328,7 @@ Partial Public Class cEposEngine
                 If RestoringProgram = False AndAlso cGlobalOptions.GetOption.CompanyCode.Length > 0 Then
                     If m_bPostSales2ThreadRunning Then SendSalesFilesV2()
                     If m_bPostSales2ThreadRunning Then SendJournalSalesFiles()
-                    If m_bPostSales1ThreadRunning Then SendTransactions()
+                    If m_bPostSales2ThreadRunning Then SendTransactions()
                 End If
             Catch ex As Exception
                 DoAssert(ex)
