@@ -82,6 +82,7 @@ Partial Public Class cEposEngine
                 End If
             Loop
         Catch ex As Exception
+            DoAssert(ex)
 
         End Try
     End Sub
