@@ -244,10 +244,9 @@ Partial Public Class cEposEngine
                                         For Each szSql In arySql
                                             If Not sent.Execute(szSql, True) Then
                                                 lErrors += 1
-                                            Else
-                                                szOut = "SQL Executed " & lErrors & " Error(s)"
                                             End If
                                         Next
+                                        szOut = "SQL Executed " & lErrors & " Error(s)"
                                     Else
                                         szOut = "No SQL To Execute"
                                     End If
@@ -324,6 +323,7 @@ Partial Public Class cEposEngine
                 If Not result.IsError AndAlso result.Files IsNot Nothing AndAlso result.Files.Count > 0 Then
                     For Each clerkFile In result.Files
                         bSkip = False
+                        msg = Nothing
                         If Not IsFileInFolder(szFolder, clerkFile.FileName) Then
                             bSkip = True
                         ElseIf Not htReturn.ContainsKey(clerkFile.FileName) Then
@@ -393,6 +393,7 @@ Partial Public Class cEposEngine
                                 szFileName = aryDetails(1)
 
                                 bSkip = False
+                                msg = Nothing
                                 If Not IsFileInFolder(szFolder, szFileName & ".Txt") Then
                                     bSkip = True
                                 ElseIf Not htReturn.ContainsKey(szFileName) Then
@@ -450,9 +451,10 @@ Partial Public Class cEposEngine
                 End If
             End If
 
-            request.Dispose()
-            request = Nothing
         End If
+
+        request.Dispose()
+        request = Nothing
 
         If aryReturn.Count > 0 Then
             'now need to send those msgs to any pos terminals that we know about...
