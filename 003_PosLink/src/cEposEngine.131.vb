@@ -195,6 +195,15 @@ Partial Public Class cEposEngine
                                     End If
                                 Catch ex As Exception
                                     DoAssert(ex)
+                                    If m_objGetStockLinkUpdates IsNot Nothing Then
+                                        Dim objForm As frmGetStockLinkUpdates = m_objGetStockLinkUpdates
+                                        m_objGetStockLinkUpdates = Nothing
+                                        Try
+                                            objForm.Dispose()
+                                        Catch exDispose As Exception
+                                            DoAssert(exDispose)
+                                        End Try
+                                    End If
                                 End Try
                             Else
                                 iheartbeatcountdown = 2

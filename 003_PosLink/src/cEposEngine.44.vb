@@ -429,9 +429,12 @@ Partial Public Class cEposEngine
             Case EposComms.cUDPSender.eIRCJobTypes.eGetStockLinkUpdatesNow
                 If m_objGetStockLinkUpdates Is Nothing Then
                     m_objGetStockLinkUpdates = New frmGetStockLinkUpdates()
-                    m_objGetStockLinkUpdates.CheckForUpdates(False, Nothing)
-                    m_objGetStockLinkUpdates.Dispose()
-                    m_objGetStockLinkUpdates = Nothing
+                    Try
+                        m_objGetStockLinkUpdates.CheckForUpdates(False, Nothing)
+                    Finally
+                        m_objGetStockLinkUpdates.Dispose()
+                        m_objGetStockLinkUpdates = Nothing
+                    End Try
                 End If
         End Select
     End Sub
