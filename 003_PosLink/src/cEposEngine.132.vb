@@ -429,9 +429,15 @@ Partial Public Class cEposEngine
                               ElseIf iConnectRes = eNumConnectResult.eAbort Then
                                  bAbort = True
                                  cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eErrors, "Failed To Connect To " + objECR.FormattedDescriptionWithIP)
+                                 KeyDown.bResetFunctionBarPage = False
+                                 KeyDown.iRetCode = eNumRetCode.ResultError
+                                 KeyDown.szText = cUsrTxt.Txt("Failed To Connect To") & " " & objECR.FormattedDescriptionWithNo
                               Else
                                  cLog.Log(mainModule.gblOptions.szAppPath, cLog.eLogType.eErrors, "Failed To Connect To " + objECR.FormattedDescriptionWithIP)
                                  bAbort = True
+                                 KeyDown.bResetFunctionBarPage = False
+                                 KeyDown.iRetCode = eNumRetCode.ResultError
+                                 KeyDown.szText = cUsrTxt.Txt("Failed To Connect To") & " " & objECR.FormattedDescriptionWithNo
                               End If
                               objClient.Disconnect()
                            End If
@@ -545,6 +551,9 @@ Partial Public Class cEposEngine
                         End If
                      End If
 
+                  Else
+                     KeyDown.bResetFunctionBarPage = False
+                     KeyDown.iRetCode = eNumRetCode.ResultError
                   End If
 
                Else
