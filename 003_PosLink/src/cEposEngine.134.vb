@@ -345,10 +345,9 @@ Partial Public Class cEposEngine
             Dim objReloadClerk As cClerkRec = (New cClerk).FindCache(objPosLinkItem.m_lClerkId)
             If objReloadClerk IsNot Nothing Then
                 cLog.Log(szAppPath, eLogId, "AddJSONItemsToTransaction Swapping Clerk From " & objClerk.ClerkID & " To " & objPosLinkItem.m_lClerkId)
-                ' Only the ID on the caller's clerk record changes. The looked-up clerk only
-                ' confirms the ID exists, and its other fields are not copied. An unknown ID keeps
-                ' the current clerk and is only logged.
-                objClerk.ClerkID = objPosLinkItem.m_lClerkId
+                ' The caller's clerk is replaced by a copy of the looked-up clerk. An unknown ID
+                ' keeps the current clerk and is only logged.
+                objClerk = DirectCast(objReloadClerk.Clone, cClerkRec)
             Else
                 cLog.Log(szAppPath, eLogId, "AddJSONItemsToTransaction Clerk Not Found " & objPosLinkItem.m_lClerkId)
             End If
