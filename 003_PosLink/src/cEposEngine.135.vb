@@ -493,7 +493,7 @@ Partial Public Class cEposEngine
                         ' set, so the file is neither marked sent nor reported as a connection
                         ' error.
                         If objInter.Flag1(cInterfaces.cAtreeMoInterface.eNumFlags.eSendEMenu) Then
-                            Dim szFileExt As String = cUtilities.GetFilesExtension(szFileName)
+                            Dim szFileExt As String = cUtilities.GetFileExtension(szFileName)
                             Dim bVersion2 As Boolean = False
                             ' A file whose extension is "v2", in any letter case, is sent in the
                             ' version 2 format.

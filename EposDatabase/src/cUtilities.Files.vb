@@ -100,10 +100,6 @@ Partial Public Class cUtilities
         Return szName.Substring(iPos + 1)
     End Function
 
-    Public Shared Function GetFilesExtension(ByVal szFile As String) As String
-        Return GetFileExtension(szFile)
-    End Function
-
     Public Shared Function GetFileNameWithoutExt(ByVal szFile As String) As String
         Dim szName As String = GetFileName(szFile)
         Dim iPos As Integer = szName.LastIndexOf("."c)
