@@ -428,9 +428,9 @@ Partial Public Class cEposEngine
                                     End If
                                 End If
                             End If
-                        Else
-                            ' Reached when no card result is available after the handler call.
-                            ' The payment is then refused.
+                        ElseIf pObjMediaResult.iRetCode = 0 Then
+                            ' Reached when the handler call returns without a card result and
+                            ' without throwing. The payment is then refused.
                             pObjMediaResult.iRetCode = EngineEnums.eNumRetCode.ResultError
                             pObjMediaResult.szText = cUsrTxt.Txt("No Card Result")
                         End If
