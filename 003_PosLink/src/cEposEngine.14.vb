@@ -679,6 +679,10 @@ Partial Public Class cEposEngine
                 objReceiptViewer = Nothing
             End If
 
+        ElseIf (Not objReceiptViewer Is Nothing) Then
+            'dispose of the receipt viewer
+            objReceiptViewer.Dispose()
+            objReceiptViewer = Nothing
         End If
 
         Return ret_struct
