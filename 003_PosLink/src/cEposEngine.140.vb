@@ -410,9 +410,9 @@ Partial Public Class cEposEngine
                 ' dValue is reset to the checked value, so a zero dValue becomes the rounded total
                 ' here. bRecalcValue marks a partial tender, meaning an amount different from the
                 ' total to pay.
-                dValue = dNewValue
                 Dim bRecalcValue As Boolean = False
-                If objTotals.m_dTotalToPay <> dValue Then bRecalcValue = True
+                If dValue <> 0 AndAlso objTotals.m_dTotalToPay <> dNewValue Then bRecalcValue = True
+                dValue = dNewValue
                 Dim res As frmPopupBase.eButtonSelected = frmPopupBase.eButtonSelected.eButton1
                 ' When unattended, no question is asked and the default button, continue, is
                 ' taken.
