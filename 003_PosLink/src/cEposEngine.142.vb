@@ -80,6 +80,7 @@ Partial Public Class cEposEngine
         Dim bUseKeyboardGroupsKeyboard As Boolean
         Dim eSendCode As cUDPSender.eIRCJobTypes
         Dim bAdHocPlu As Boolean
+        Dim bQtyFromRefundedMain As Boolean = False
 
         If Not objKey Is Nothing Then
 
@@ -862,7 +863,7 @@ Partial Public Class cEposEngine
                                     objPluStockRec = New cPluStockRec()
                                     objPluStockRec.m_lOffset = lOffset
                                     objPluStockRec.m_bEnablePluCountdown = bEnableCountDown
-                                    objPluStockRec.m_bPhohibitSaleBelowZero = bAllowStockBelowZero 'tick as part of above statement
+                                    objPluStockRec.m_bPhohibitSaleBelowZero = Not bAllowStockBelowZero 'tick as part of above statement
                                     objPluStockRec.PluCountDownQty = 0.0#
                                     objPluStockRec.m_eType = eType
                                 End If
@@ -1777,6 +1778,7 @@ Partial Public Class cEposEngine
 
                             If objMainPluItem.Refunded Then
                                 dPluQty = objMainPluItem.Quantity * -1
+                                bQtyFromRefundedMain = True
                             Else
                                 dPluQty = objMainPluItem.Quantity
                             End If
@@ -1807,9 +1809,9 @@ Partial Public Class cEposEngine
 
                     End If
 
-                    ' This checks the quantity already in the transaction before this sale is
-                    ' added. With a limit of 2, a press is refused once two are on the bill.
-                    If objPlu.m_iMaxQtyPerSale > 0 AndAlso objTrans.GetPluQty(objPlu.m_lPluNo) >= objPlu.m_iMaxQtyPerSale Then
+                    ' This checks the quantity already in the transaction plus this sale. With a
+                    ' limit of 2, a press is refused once two are on the bill.
+                    If objPlu.m_iMaxQtyPerSale > 0 AndAlso objTrans.GetPluQty(objPlu.m_lPluNo) + dPluQty > objPlu.m_iMaxQtyPerSale Then
 
                         bCheckMoreCompulsions.szText = cUsrTxt.Txt("Cannot Sell More Than") & " " & objPlu.m_iMaxQtyPerSale
                         bCheckMoreCompulsions.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -1919,9 +1921,9 @@ Partial Public Class cEposEngine
                     iPriceLevelUsed = objPluValue.m_iPriceLevelUsed
                     dItemPrice = objPluValue.m_dPrice
 
-                    ' Any zero or negative quantity reaching this point is sold as 1, including
+                    ' Any zero or negative quantity reaching this point is sold as 1, except
                     ' one copied from a refunded main item.
-                    If dPluQty <= 0 Then
+                    If dPluQty <= 0 AndAlso Not (bQtyFromRefundedMain AndAlso dPluQty < 0) Then
                         dPluQty = 1
                     End If
 

@@ -297,6 +297,24 @@ Public Class SaleTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ' Cake at most 2 a sale (MaxQtyPerSale): with one on the bill, 2 keyed and Cake is refused, as the bill would pass 2.
+    <Fact>
+    Public Sub AMultipliedSaleThatWouldPassTheMaxQtyPerSaleIsRefused()
+        Assert.True(New cRecordset().Execute("UPDATE PLUS SET MaxQtyPerSale = 2 WHERE PLUNo = 103"))
+        Call New cPlu().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Cake")
+            Day.Keypad(m_objTill, "2")
+            Assert.False(Day.Press(m_objTill, "MainKeyboard", "Cake", 3000))
+            Assert.Equal("Cannot Sell More Than 2", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Cake 3.20 = 3.20", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            Assert.True(New cRecordset().Execute("UPDATE PLUS SET MaxQtyPerSale = NULL WHERE PLUNo = 103"))
+            Call New cPlu().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     ' The Wastage key puts the sale in wastage mode: Coffee and Cake sell, and WASTAGE stays on the journal when Tea is voided;
     ' the wastage media (the Individual method) finishes it: both go to the clerk's wastage book entry for the business day,
     ' the wastage receipt prints and the clerk is signed off. The next sale is an ordinary one.
