@@ -76,7 +76,7 @@ Partial Public Class cEposEngine
                         End If
                     End If
                 Else
-                    If objTransTotals.m_bHasDepositRecieved = True Then
+                    If objTransTotals.m_bHasLedgerSettlement = True Then
                         objRetValue.iRetCode = eNumRetCode.ResultError
                         objRetValue.szText = EposDatabase.cUsrTxt.Txt("Not Allowed During Ledger Settlement")
                     End If
