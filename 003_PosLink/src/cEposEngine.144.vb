@@ -796,6 +796,7 @@ Partial Public Class cEposEngine
                 ' The error text is read only when the error state is nonzero.
                 If CInt(objResult.m_eErrorState) <> 0 Then
                     szErrorMessage = objResult.m_szError
+                    cLog.Log(gblOptions.szAppPath, cLog.eLogType.eTrace, "CloseTable error: " & szErrorMessage)
                 End If
                 ' The send file is written whether or not CloseTable reported an error.
                 m_objResInterface.CreateResSendFile(objTrans, True, objCurrentClerk, lCurrentTransNo)
