@@ -399,7 +399,7 @@ Partial Public Class cEposEngine
                             ' A missing account mapping stops here, before any logon is attempted.
                             If szAccountCode.Length = 0 Then
                                 Toret.iRetCode = EngineEnums.eNumRetCode.ResultError
-                                Toret.szText = cUsrTxt.Txt("No Media Posting Code For Media: " & objMediaRec.m_lMediaNo)
+                                Toret.szText = cUsrTxt.Txt("No Media Posting Code For Media: " & If(objMediaRec Is Nothing, String.Empty, objMediaRec.m_lMediaNo.ToString))
                             End If
                             If Toret.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
                                 Dim szOperator As String = New String("")
@@ -422,8 +422,7 @@ Partial Public Class cEposEngine
                                             Exit While
                                     End Select
                                     If Toret.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
-                                        If objResponse Is Nothing Then Continue While
-                                        If objResponse.ExceptionCode = 0 Then
+                                        If objResponse Is Nothing = False AndAlso objResponse.ExceptionCode = 0 Then
                                             'Carry On To The next Stage
                                             CurrentStage += 1
                                         Else
