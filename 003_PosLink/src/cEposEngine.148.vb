@@ -268,6 +268,9 @@ Partial Public Class cEposEngine
                                 RetStruct.szText = "No Guests"
                             End If
                         End If
+                    Else
+                        RetStruct.iRetCode = eNumRetCode.ResultError
+                        RetStruct.szText = cUsrTxt.Txt("Unknown Error")
                     End If
                     objWelcome.Dispose()
                     objWelcome = Nothing
