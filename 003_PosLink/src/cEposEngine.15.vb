@@ -67,6 +67,7 @@ Partial Public Class cEposEngine
         Dim objDevices As New EposDatabase.cEFTDevices
 
         Dim iCount As Integer = 0
+        Dim bReportCleared As Boolean = False
 
         Dim arrDevices As New ArrayList
         If objSelectedDevice IsNot Nothing Then
@@ -105,11 +106,11 @@ Partial Public Class cEposEngine
                     Dim objChipPin As New frmChipAndPinProcess(gblOptions.szAppPath, 0, False, Nothing, cChipAndPin.enumChipPinMode.eEFTReport, Nothing, objReportView, objDevice, False, gblOptions.cThisECR.EcrNo, Nothing, CurrencySymbol, Nothing, False, objCurrentClerk, gblOptions.cThisECR, False, False, gblOptions.cThisECR.BusinessDate, EposDatabase.cGlobalOptions.GetOption.LocationCode, m_objILinkServer, Me)
                     Dim objSummaryRecord As cOciusEFTRecord = objChipPin.GetEFTInfo()
                     objChipPin.Dispose()
-                    ' The report is cleared while iCount is still 0. iCount rises only after a
-                    ' device reports without TransactionError, so lines from several devices
-                    ' build up in one view.
-                    If iCount = 0 Then
+                    ' The report is cleared once, before the first device's lines, so lines
+                    ' from several devices build up in one view.
+                    If bReportCleared = False Then
                         objReportView.ClearReport()
+                        bReportCleared = True
                     End If
 
                     ' A device error is shown in red on the report but is not added to
