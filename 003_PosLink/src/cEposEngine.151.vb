@@ -103,6 +103,9 @@ Partial Public Class cEposEngine
                                     objResult.m_szError = String.Empty
                                     bSignaturePrinted = True
                             End Select
+                        Else
+                            ' Unattended, a failed print goes on without a slip.
+                            bSignaturePrinted = True
                         End If
                     End If
                 End While
