@@ -315,8 +315,8 @@ Partial Public Class cEposEngine
                         objRetValue.m_szError = objGuestInfo.m_szError
                     Else
                         If objGuestInfo.m_arrRoomInfo Is Nothing Then
-                            objGuestInfo.m_bError = True
-                            objGuestInfo.m_szError = "No Guests"
+                            objRetValue.m_bError = True
+                            objRetValue.m_szError = EposDatabase.cUsrTxt.Txt("No Guests Found")
                         Else
                             If objGuestInfo.m_arrRoomInfo.Length > 0 Then
                                 '//============================================================
@@ -393,12 +393,15 @@ Partial Public Class cEposEngine
                                 oListSelection.Dispose()
                                 oListSelection = Nothing
                             Else
-                                objGuestInfo.m_bError = True
-                                objGuestInfo.m_szError = "No Guests"
+                                objRetValue.m_bError = True
+                                objRetValue.m_szError = EposDatabase.cUsrTxt.Txt("No Guests Found")
                             End If
                         End If
                     End If
 
+                Else
+                    objRetValue.m_bError = True
+                    objRetValue.m_szError = EposDatabase.cUsrTxt.Txt("Logon Failed")
                 End If
 
                 ows.Dispose()
