@@ -300,6 +300,8 @@ Partial Public Class cEposEngine
                             objRetValue.m_bError = True
                             objRetValue.m_szError = String.Empty
                         End If
+                        frmGuest.Dispose()
+                        frmGuest = Nothing
                     Else
                         objRetValue.m_bError = True
                         objRetValue.m_szError = "No Guests Check In"
@@ -392,6 +394,9 @@ Partial Public Class cEposEngine
                         objRetValue.m_bError = True
                         objRetValue.m_szError = "No Guests"
                     End If
+                Else
+                    objRetValue.m_bError = True
+                    objRetValue.m_szError = EposDatabase.cUsrTxt.Txt("Unknown Error")
                 End If
                 ' Runs whether or not logon succeeded.
                 objWelcome.Dispose()
