@@ -262,12 +262,14 @@ Partial Public Class cEposEngine
                                                                         If objAddedItems.m_objPepperCustomer IsNot Nothing Then
                                                                             objOrder.ibsOrderID = objAddedItems.m_objPepperCustomer.PepperLineKey
                                                                         End If
-                                                                        objProcResult = FinalStockNetConnectionProc(objAddedItems.m_objMediaRec, objAddedItems.m_objPaymentItem, objTrans, objTracking, objEcr, objExternalAppClerk, objPOSLinkKeyEventArgs, bError, szError, objOrder.IsOpen, objAddedItems.m_dTotalPayments, bResult, objOrder, objTabInterface, cLog.eLogType.ePosLinkLog, objAddedItems.m_iChanges, objAddedItems.m_iMediaChanges, objAddedItems.m_iItemEdits)
-                                                                        objResponse.AddResponseData(9, objProcResult.m_szJSON)
                                                                         If objAddedItems.HasError Then
                                                                             bError = True
                                                                             szError = objAddedItems.m_szError
+                                                                            objProcResult = FinalStockNetConnectionError(objTracking, objAddedItems.m_objOriginalTrans, objExternalAppClerk, objEcr, bError, szError, objOrder, objTrans.TransactionPos, eReplyJob, objAddedItems)
+                                                                        Else
+                                                                            objProcResult = FinalStockNetConnectionProc(objAddedItems.m_objMediaRec, objAddedItems.m_objPaymentItem, objTrans, objTracking, objEcr, objExternalAppClerk, objPOSLinkKeyEventArgs, bError, szError, objOrder.IsOpen, objAddedItems.m_dTotalPayments, bResult, objOrder, objTabInterface, cLog.eLogType.ePosLinkLog, objAddedItems.m_iChanges, objAddedItems.m_iMediaChanges, objAddedItems.m_iItemEdits)
                                                                         End If
+                                                                        objResponse.AddResponseData(9, objProcResult.m_szJSON)
                                                                     Else
                                                                         If szTrackError.Length = 0 Then
                                                                             szTrackError = "Failed To Create Transaction"
@@ -1605,9 +1607,16 @@ Partial Public Class cEposEngine
                                     objAddedItems = New cAddJSONItemsToTransactionResult
                                     objAddedItems.AddError(gblOptions.szAppPath, cLog.eLogType.ePosLinkLog, "", "Exception", "AddJSONItemsToTransaction Ex: " & ex.Message)
                                 End Try
+                                If objAddedItems.HasError Then
+                                    bError = True
+                                    szError = objAddedItems.m_szError
+                                    objProcResult = FinalStockNetConnectionError(objTracking, objAddedItems.m_objOriginalTrans, objExternalAppClerk, objEcr, bError, szError, objActionHeldOrderResult.m_objOrder.m_objOrder, objActionHeldOrderResult.m_objOrder.m_objTrans.TransactionPos, eReplyJob, objAddedItems)
+                                End If
                             End If
 
-                            objProcResult = FinalStockNetConnectionProc(Nothing, Nothing, objActionHeldOrderResult.m_objOrder.m_objTrans, objTracking, objEcr, objExternalAppClerk, objPOSLinkKeyEventArgs, bError, szError, objActionHeldOrderResult.m_objOrder.m_objOrder.IsOpen, 0, bResult, objActionHeldOrderResult.m_objOrder.m_objOrder, objTabInterface, cLog.eLogType.ePosLinkLog, 0, 0, 0)
+                            If bError = False Then
+                                objProcResult = FinalStockNetConnectionProc(Nothing, Nothing, objActionHeldOrderResult.m_objOrder.m_objTrans, objTracking, objEcr, objExternalAppClerk, objPOSLinkKeyEventArgs, bError, szError, objActionHeldOrderResult.m_objOrder.m_objOrder.IsOpen, 0, bResult, objActionHeldOrderResult.m_objOrder.m_objOrder, objTabInterface, cLog.eLogType.ePosLinkLog, 0, 0, 0)
+                            End If
                             objResponse.AddResponseData(9, objProcResult.m_szJSON)
                         Else
                             bError = True
