@@ -196,7 +196,7 @@ Partial Public Class cEposEngine
                         objInstoreOrders.SetFields("KPStatus", cKioskOrdersRec.eKPSendStatus.eKPNotSend)
                         objInstoreOrders.SetFields("IntegratorId", objPosLinkOrder.IntegratorId)
                         objInstoreOrders.SetFields("TrackGUID", objKioskTrans.TransactionGUID)
-                        objInstoreOrders.SetFields("Training", objKioskTrans.TrainingTrack)
+                        objInstoreOrders.SetFields("Training", objPosLinkOrder.IsTraining)
 
                         If Not (objKioskTrans Is Nothing) Then
                             objKioskTrans.OrderType = cTransaction.eNumOrderType.eInstore
