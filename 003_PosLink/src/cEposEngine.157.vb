@@ -948,7 +948,7 @@ Partial Public Class cEposEngine
                                                 ' Media types in this Case skip the training check
                                                 ' and ProcessMediaType and go straight to
                                                 ' ApplyMediaToTrans.
-                                                Case cMediaRec.eNumMediaTypes.eCashlessAuthCode, cMediaRec.eNumMediaTypes.eCheque, cMediaRec.eNumMediaTypes.eGuestLinkHotel, cMediaRec.eNumMediaTypes.eTabCard Or cMediaRec.eNumMediaTypes.eGroupOnAccount, cMediaRec.eNumMediaTypes.ePepper
+                                                Case cMediaRec.eNumMediaTypes.eCashlessAuthCode, cMediaRec.eNumMediaTypes.eCheque, cMediaRec.eNumMediaTypes.eGuestLinkHotel, cMediaRec.eNumMediaTypes.eTabCard, cMediaRec.eNumMediaTypes.eGroupOnAccount, cMediaRec.eNumMediaTypes.ePepper
 
                                                 Case Else
                                                     CheckMediaTrainingFlags(objProcResult, objMediaRec, objCurrClerk)
