@@ -85,13 +85,13 @@ Partial Public Class cEposEngine
             ' Pre-auth runs first so the card is secured before the kitchen system, the fiscal
             ' order and the stored bill are told about the order. It opens a card dialog, so
             ' unattended stores skip it.
-            If bUnattended = False Then
+            If bUnattended = False AndAlso Not objTrans Is Nothing Then
                 HandlePreAuth(objTrans, objJournal, objCurrentClerk)
             End If
 
             'Send KP Changes
-            Me.HandleKitchenBrains(objTrans, objCurrentClerk, False, "")
-            If Not Me.m_objFiscalEngine Is Nothing Then
+            If Not objTrans Is Nothing Then Me.HandleKitchenBrains(objTrans, objCurrentClerk, False, "")
+            If Not Me.m_objFiscalEngine Is Nothing AndAlso Not objTrans Is Nothing Then
                 ' Only a bill that resolves to a long-term order is registered here. It passes
                 ' False as the last argument, like the preliminary call in EndFiscalTransaction.
                 If cFiscalEngine.GetDocumentType(cRetailForceRequests.eDocumentType.LongTermOrder, objTrans) = cRetailForceRequests.eDocumentType.LongTermOrder Then
@@ -215,15 +215,23 @@ Partial Public Class cEposEngine
                                                                                    "MoveClerkTrackToClerk_Function", Me.GetCurrentSession, mainModule.gblOptions.szAppPath)
                                                 objTrans = objGetTrack.m_objTrans
                                             Else
+                                                objCurrentClerk = objFromClerk.Clone
                                                 objRetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
                                                 objRetStruct.szText = objStoreTrack.m_szError
                                             End If
                                         Else
+                                            objCurrentClerk = objFromClerk.Clone
                                             objRetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
                                             objRetStruct.szText = objStoreTrack.m_szError
                                         End If
+                                    Else
+                                        objCurrentClerk = objFromClerk.Clone
+                                        objRetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
                                     End If
 
+                                Case Else
+                                    objRetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
+                                    objRetStruct.szText = objStoreTrack.m_szError
                             End Select
                         Else
                             objRetStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
