@@ -413,7 +413,11 @@ Partial Public Class cEposEngine
         End If
 
         ' Zero, negative or unreadable entries add nothing.
-        If dTip > 0 Then
+        If dTip > 0 AndAlso objTrans Is Nothing Then
+            KeyReturn.bResetFunctionBarPage = False
+            KeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+            KeyReturn.szText = EposDatabase.cUsrTxt.NoTransaction
+        ElseIf dTip > 0 Then
             ' Subtotal lines are removed before the tip is added. They are rebuilt afterwards only
             ' if one existed, so a shown subtotal includes the tip.
             Dim bHasSubTotalLine As Boolean = objTrans.RemoveSubTotalLines(szAppPath, cLog.eLogType.Normal, objJournal, CurrencySymbolFormatted _
