@@ -265,6 +265,14 @@ Partial Public Class cEposEngine
                                 End If
                         End Select
                     Next
+                    ' Vouchers redeemed in this call have been reversed, so their lines go back to
+                    ' Pending with no value.
+                    For Each objVoucherLine As cKioskOrders.cKioskOrdersRec.cKioskOrderVoucherItem In e.VoucherLines
+                        If objVoucherLine.m_eStatus = cKioskOrders.cKioskOrdersRec.cKioskOrderVoucherItem.eVoucherStatus.Processed Then
+                            objVoucherLine.m_eStatus = cKioskOrders.cKioskOrdersRec.cKioskOrderVoucherItem.eVoucherStatus.Pending
+                            objVoucherLine.m_dValue = 0
+                        End If
+                    Next
                 End If
             End If
         End If
