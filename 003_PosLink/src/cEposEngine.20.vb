@@ -34,9 +34,10 @@ Partial Public Class cEposEngine
 
     If eStatus = EposDatabase.cTransaction.eNumResStatus.NotSet Then
 
-      Dim colStatus As ArrayList = m_objResInterface.GetStatusItems
+      Dim colStatus As ArrayList = Nothing
+      If m_objResInterface Is Nothing = False Then colStatus = m_objResInterface.GetStatusItems
       ' An empty status list is an error because there is nothing to pick.
-      If colStatus.Count > 0 Then
+      If colStatus Is Nothing = False AndAlso colStatus.Count > 0 Then
 
         Dim objSelect As New PosLink.frmListSelection
 
