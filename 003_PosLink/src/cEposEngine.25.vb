@@ -292,10 +292,10 @@ Partial Public Class cEposEngine
                         End If
 
                     Case cCheckGiftCardBalance.eGiftCardSystem.eGiftColloLink
-                        ' The Como lookup runs only when eDlgResult is OK, that is, when the
-                        ' number was entered in this call's dialog. A number passed in by the
-                        ' caller leaves eDlgResult at its default, DialogResult.None.
-                        If eDlgResult = DialogResult.OK Then
+                        ' The Como lookup runs when the number was entered in this call's dialog
+                        ' (eDlgResult is OK) or passed in by the caller, which leaves eDlgResult
+                        ' at its default, DialogResult.None.
+                        If eDlgResult = DialogResult.OK OrElse eDlgResult = DialogResult.None Then
 
                             Dim objInterface As cInterfaces.cComoInterface = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eColloCard, gblOptions.szAppPath)
                             Dim objComoServer As New cComoRequests(objThisEcr.EcrNo, objThisEcr.Description, cGlobalOptions.GetOption.LocationCode, gblOptions.szAppPath, objInterface.URL, objInterface.APIKey, objInterface.TimeOut, cGlobalOptions.GetOption.CompanyCode, gblOptions.szVersionString)
