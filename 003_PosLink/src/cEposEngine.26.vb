@@ -182,10 +182,10 @@ Partial Public Class cEposEngine
         Dim KeyreturnStructure As New KEYRETURN_STRUCT
 
         Dim aryOut As New ArrayList
-        ' The password is the day and month, each padded to two digits, followed by a fixed
-        ' suffix. On 5 March it starts "0503", so support needs the same day's value to open the
-        ' key file.
-        szPassword = Date.Now.Day.ToString.PadLeft(2, "0") & Date.Now.Month.ToString.PadLeft(2, "0") & "PASSWORD_SUFFIX"
+        ' The password is random letters and digits, as long as a two-digit day and month followed
+        ' by the fixed suffix. It is returned to the caller and sent with the email so support can
+        ' open the key file.
+        szPassword = NewRemoteKeyPassword(4 + "PASSWORD_SUFFIX".Length)
         Dim szFile As String = gblOptions.szAppPath & "RemoteKey"
         Dim szCommand As String = "/saveasfile """ & szFile & """ " & szPassword
         ' A leftover incident file from an earlier run would satisfy the wait loop below at once,
@@ -239,6 +239,19 @@ Partial Public Class cEposEngine
         End If
         Return KeyreturnStructure
 
+    End Function
+
+    Private Shared Function NewRemoteKeyPassword(ByVal iLength As Integer) As String
+        Const szChars As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789"
+        Dim arrRandom(iLength - 1) As Byte
+        Using objRng As New System.Security.Cryptography.RNGCryptoServiceProvider()
+            objRng.GetBytes(arrRandom)
+        End Using
+        Dim sb As New System.Text.StringBuilder(iLength)
+        For Each b As Byte In arrRandom
+            sb.Append(szChars.Chars(b Mod szChars.Length))
+        Next
+        Return sb.ToString
     End Function
 
     Private Function RemoteAssistance_Function(ByRef objTrans As cTransaction, ByVal objRec As cFunctionsRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByRef objCurrentClerk As cClerkRec) As KEYRETURN_STRUCT
