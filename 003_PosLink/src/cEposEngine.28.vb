@@ -110,7 +110,7 @@ Partial Public Class cEposEngine
                                             If (objReason Is Nothing) Then
                                                 objReturn.bResetFunctionBarPage = False
                                                 objReturn.iRetCode = eNumRetCode.ResultError
-                                                objReturn.szText = cUsrTxt.Txt("Complimentary Reason #1 Not Found", CStr(objCompRec.m_iCompReason))
+                                                objReturn.szText = cUsrTxt.Txt("Complimentary Reason #1 Not Found", CStr(CLng(objI.LongItemData)))
                                             End If
                                         Else
                                             objReturn.iRetCode = eNumRetCode.ResultError
