@@ -370,6 +370,9 @@ Partial Public Class cEposEngine
                     sResult.iRetCode = EngineEnums.eNumRetCode.ResultError
                     sResult.szText = EposDatabase.cUsrTxt.NoTransaction
                 End If
+            Else
+                sResult.iRetCode = EngineEnums.eNumRetCode.ResultError
+                sResult.bResetFunctionBarPage = False
             End If
         End If
         Return sResult
