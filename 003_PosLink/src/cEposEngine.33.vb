@@ -201,8 +201,8 @@ Partial Public Class cEposEngine
                     '* table plan mode above
                     '*************************************************************
                     If lTableOffset > 0 Then
-                        ' An unknown track type skips the update but still leaves ResultOK, with
-                        ' no message.
+                        ' An unknown track type skips the update and returns an error with a
+                        ' message.
                         If eTrackType <> cTransaction.eTrackType.eUnknown Then
 
                             ' The Long offset goes into a one-element String array by implicit
@@ -214,6 +214,10 @@ Partial Public Class cEposEngine
                             KeyReturn.szMsgBoxTitleText = cUsrTxt.Txt("Course Away")
                             KeyReturn.szText = cUsrTxt.Txt("Course Updated")
                             KeyReturn.bShowTextIfOKResult = True
+                        Else
+                            KeyReturn.bResetFunctionBarPage = False
+                            KeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                            KeyReturn.szText = cUsrTxt.Txt("Course Not Updated")
                         End If
 
                         ' Still OK here only when the course update above ran.
