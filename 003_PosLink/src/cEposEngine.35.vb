@@ -507,6 +507,11 @@ Partial Public Class cEposEngine
 
                         End If
 
+                    Else
+
+                        ReturnInfo.iRetCode = EngineEnums.eNumRetCode.ResultError
+                        ReturnInfo.szText = cUsrTxt.Txt("Invalid PLU Options List #1", objPluRec.m_lPluOptionsList)
+
                     End If
                     ' Closed on every path, including when the open failed.
                     objHeader.Close()
