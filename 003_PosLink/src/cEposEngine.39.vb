@@ -497,12 +497,12 @@ Partial Public Class cEposEngine
                 If objAdjustmentResult.iRetCode = eNumRetCode.ResultError Then
                     objCheckResult = objEagleEyeRequests.CheckVoucher(szVoucherCode, objCurrentClerk, eReaderType, cEagleEyeRequests.eNumMessageType.eUNLOCK, objCheckResult.m_szTransNo, objTrans.RefundFlags.IsRefund, BaseCurrency)
                     If objCheckResult.m_bError = True Then
-
+                        cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
                     End If
                 ElseIf bValidateOnly = True Then
                     objCheckResult = objEagleEyeRequests.CheckVoucher(szVoucherCode, objCurrentClerk, eReaderType, cEagleEyeRequests.eNumMessageType.eUNLOCK, objCheckResult.m_szTransNo, objTrans.RefundFlags.IsRefund, BaseCurrency)
                     If objCheckResult.m_bError = True Then
-
+                        cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
                     End If
 
                 End If
@@ -515,7 +515,7 @@ Partial Public Class cEposEngine
             If objCheckResult.m_bDontReleaseLock = False Then
                 objCheckResult = objEagleEyeRequests.CheckVoucher(szVoucherCode, objCurrentClerk, eReaderType, cEagleEyeRequests.eNumMessageType.eUNLOCK, objCheckResult.m_szTransNo, objTrans.RefundFlags.IsRefund, BaseCurrency)
                 If objCheckResult.m_bError = True Then
-
+                    cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
                 End If
             End If
         End If
