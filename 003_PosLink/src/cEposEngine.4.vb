@@ -122,8 +122,11 @@ Partial Public Class cEposEngine
                 ' the logoff.
                 If bRepatch Then
                     Dim objFileImport As New cEPOSFileImportRequests(cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.cThisECR, gblOptions.szAppPath, gblOptions.szVersionString, gblOptions.objProxyDetails)
-                    objFileImport.UnflagRepatch(szTillsDone)
-                    objFileImport.Dispose()
+                    Try
+                        objFileImport.UnflagRepatch(szTillsDone)
+                    Finally
+                        objFileImport.Dispose()
+                    End Try
                 End If
 
                 ' A logoff failure is asserted but does not stop the updater from starting.
