@@ -95,8 +95,8 @@ Partial Public Class cEposEngine
                       ' anything higher is refused. Example: a 20.00 voucher on a 12.50 sale
                       ' offers 12.50, and staff may enter 15.00 but not 20.01.
                       If dblValue > objResult.m_dValue Then
-                        objRet.iRetCode = ResultError
-                        objRet.szText = EposDatabase.cUsrTxt.Txt("Can Only Redeem UpTo #1", New String() {FormatVal(objResult.m_dValue)})
+                        objVoucherResult.iRetCode = ResultError
+                        objVoucherResult.szText = EposDatabase.cUsrTxt.Txt("Can Only Redeem UpTo #1", New String() {FormatVal(objResult.m_dValue)})
                         Exit Select
                       End If
                       If dblValue > 0 Then
@@ -140,8 +140,8 @@ Partial Public Class cEposEngine
                       End If
                     Else
                       objvoucherResult.szMsgBoxTitleText = EposDatabase.cUsrTxt.Txt("PassBook Voucher Error")
-                      objRet.iRetCode = ResultError
-                      objRet.szText = EposDatabase.cUsrTxt.Txt("Media #1 Not Found", New String() {objResult.m_lOffset})
+                      objVoucherResult.iRetCode = ResultError
+                      objVoucherResult.szText = EposDatabase.cUsrTxt.Txt("Media #1 Not Found", New String() {objResult.m_lOffset})
                     End If
                   ' Adjustment_KeyAction fills objAdjustmentResult through its ByRef argument. In
                   ' validate-only mode the adjustment stays on the sale.
@@ -177,8 +177,8 @@ Partial Public Class cEposEngine
                         Exit Select
                       End If
                     Else
-                      objRet.iRetCode = ResultError
-                      objRet.szText = EposDatabase.cUsrTxt.Txt("Adjustment #1 Not Found", New String() {objResult.m_lOffset})
+                      objVoucherResult.iRetCode = ResultError
+                      objVoucherResult.szText = EposDatabase.cUsrTxt.Txt("Adjustment #1 Not Found", New String() {objResult.m_lOffset})
                     End If
                   Case 3 'PLU Redemption
                     Dim objPlu As EposDatabase.cPluRec = New EposDatabase.cPlu().FindCache(objResult.m_lOffset)
@@ -218,14 +218,14 @@ Partial Public Class cEposEngine
                         Exit Select
                       End If
                     Else
-                      objRet.iRetCode = ResultError
-                      objRet.szText = EposDatabase.cUsrTxt.Txt("PLU #1 Not Found", New String() {objResult.m_lOffset})
+                      objVoucherResult.iRetCode = ResultError
+                      objVoucherResult.szText = EposDatabase.cUsrTxt.Txt("PLU #1 Not Found", New String() {objResult.m_lOffset})
                     End If
                   ' Types other than 1, 2 and 3 are refused without changing the sale.
                   Case Else
                     objvoucherResult.szMsgBoxTitleText = EposDatabase.cUsrTxt.Txt("PassBook Voucher Error")
-                    objRet.iRetCode = ResultError
-                    objRet.szText = EposDatabase.cUsrTxt.Txt("Unsupported Voucher Type #1", New String() {objResult.m_iType})
+                    objVoucherResult.iRetCode = ResultError
+                    objVoucherResult.szText = EposDatabase.cUsrTxt.Txt("Unsupported Voucher Type #1", New String() {objResult.m_iType})
                 End Select
               Else
                 objvoucherResult.szMsgBoxTitleText = EposDatabase.cUsrTxt.Txt("PassBook Voucher Error")
