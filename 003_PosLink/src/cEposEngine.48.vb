@@ -171,7 +171,7 @@ Partial Public Class cEposEngine
                             End If
                         Else
                             objResult.iRetCode = EngineEnums.eNumRetCode.ResultError
-                            objResult.szText = objFindTrks.m_szError
+                            objResult.szText = "Failed To Connect To Local Terminal"
                         End If
                         ' Disconnect runs whether or not Connect succeeded.
                         objCTCPConnect.Disconnect()
