@@ -370,7 +370,7 @@ Partial Public Class cEposEngine
                                 If objAdjResult IsNot Nothing AndAlso objAdjResult.AdjustmentLines IsNot Nothing Then
                                     For Each objTrLine As cTransItem In objAdjResult.AdjustmentLines
                                         objTrLine.CardTypeUsed = eCardType.LoyaltyCard
-                                        objTrLine.CardNoUsed = objLoyaltyInfo.CardNo
+                                        If objLoyaltyInfo IsNot Nothing Then objTrLine.CardNoUsed = objLoyaltyInfo.CardNo
                                     Next
                                 End If
                                 If bUnattended = False Then
