@@ -155,12 +155,14 @@ Partial Public Class cEposEngine
 
 					Try
 						' The key offset picks the reward by position. An out-of-range offset
-						' throws, is only asserted, and leaves no reward chosen, so the key does
-						' nothing and still returns success.
+						' throws, is asserted, and leaves no reward chosen, so the key returns
+						' an error.
 						objLoyaltyRewardChosen = objLoyaltyRewardsArray(CInt(lKeyOffset))
 
 					Catch ex As Exception
 						DoAssert(ex)
+						retStruct.iRetCode = EngineEnums.eNumRetCode.ResultError
+						retStruct.szText = "Invalid Reward Selected"
 					End Try
 
 					If (objLoyaltyRewardChosen IsNot Nothing) Then
@@ -210,7 +212,7 @@ Partial Public Class cEposEngine
 							' Each key press applies a single unit of the reward.
 							Dim lQuantity As Integer = 1
 
-							If (lRemainingQty > 0) Then
+							If (objLoyaltyRewardChosen.m_lQtyAllowed <= 0) OrElse (lRemainingQty > 0) Then
 
 								Dim objAdjustmentCache As EposDatabase.cAdjustmentsItem = New EposDatabase.cAdjustments().FindCache(objLoyaltyRewardChosen.m_lAdjustMentNo)
 
