@@ -244,6 +244,9 @@ Partial Public Class cEposEngine
             End If
             objEnquiry.Dispose()
             objEnquiry = Nothing
+        Else
+            objEnquiry.Dispose()
+            objEnquiry = Nothing
         End If
 
         ' Choosing the PLU already on the key, or no PLU, changes and sends nothing.
@@ -341,7 +344,7 @@ Partial Public Class cEposEngine
                         Dim objAllocatePLUSend As cWebOrdersAPI.cSendAllocatePLU
                         objAllocatePLUSend = New cWebOrdersAPI.cSendAllocatePLU
                         objAllocatePLUSend.SendAllocatePLU(gblOptions.cThisECR, gblOptions.szAppPath, GetOption.CompanyCode, GetOption.LocationCode, GetOption.WebServiceUserName, GetOption.WebServicePassword, _
-                                                           objKey.KeyboardNo, objKey.PageNo, objKey.Row, objKey.Col, objKey.KeyText, lGetPluNo, lOldPluNo, gblOptions.cThisECR.BusinessDate, gblOptions.InstanceGUID)
+                                                           objKey.KeyboardNo, objKey.PageNo, objKey.Row, objKey.Col, objPluRec.Description, lGetPluNo, lOldPluNo, gblOptions.cThisECR.BusinessDate, gblOptions.InstanceGUID)
                     End If
                 End If
             End If
@@ -439,6 +442,7 @@ Partial Public Class cEposEngine
             ' The key text is only rewritten when keyboard description editing is flagged and the
             ' text actually changed.
             If objFlags IsNot Nothing _
+            AndAlso objKey IsNot Nothing _
             AndAlso objFlags.GetFlag(cEditPluFlags.Flags.DisableKeyboardDesc) = True _
             AndAlso (szPreviousKeyText <> objEditPlu.KeyboardText) Then
 
@@ -546,6 +550,12 @@ Partial Public Class cEposEngine
 
             arrIDs.Add(objPluRec.m_lPluNo)
 
+            Dim szPluList As String = String.Empty
+            For iID As Integer = 0 To arrIDs.Count - 1
+                If szPluList.Length > 0 Then szPluList &= ","
+                szPluList &= "@p" & iID
+            Next
+
             ' Get PLU info
             Dim objEposDataImport As cEPOSDataImportRequests = New cEPOSDataImportRequests(GetOption.CompanyCode, GetOption.LocationCode, gblOptions.cThisECR, gblOptions.szAppPath, GetOption.WebServiceUserName, GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
             Dim objNutrtionRecs As SoapApis.EposDataImport.cGetNutritionResult = objEposDataImport.GetNutrition(GetOption.CompanyCode, GetOption.LocationCode, gblOptions.cThisECR.EcrNo, GetOption.WebServiceUserName, GetOption.WebServicePassword, objPluRec.m_lPluNo)
@@ -571,7 +581,7 @@ Partial Public Class cEposEngine
             ' Only allergens marked 'Yes' count, along with any linked allergen. Names are listed
             ' once each. Every Offset and non-zero LinkedAllergen must exist in Allergens, or the
             ' Dictionary indexer throws.
-            If objPLUAllergens.Open("SELECT Offset, LinkedAllergen FROM PLUAllergens WHERE (PLU=" & objPluRec.m_lPluNo & " ) AND (IsAllergenPresent = 'Yes')", True) = True Then
+            If objPLUAllergens.Open("SELECT Offset, LinkedAllergen FROM PLUAllergens WHERE (PLU IN (" & szPluList & ") ) AND (IsAllergenPresent = 'Yes')", True, arrIDs.ToArray()) = True Then
                 Dim lAllergenID As Long
                 Do While objPLUAllergens.EOF = False
                     lAllergenID = objPLUAllergens.LongValue("Offset")
