@@ -612,6 +612,10 @@ Partial Public Class cEposEngine
             ' A last page beyond the first gets a back arrow after its final key, because no
             ' forward arrow leads on from it.
             If iPageNo > 1 Then
+                If iStartCol > m_objMainKeyboard.KeysAccross AndAlso iStartRow < m_objMainKeyboard.KeysDown Then
+                    iStartRow += 1
+                    iStartCol = 1
+                End If
                 objNewKey = New cKeyboardDetRec()
                 objNewKey.m_KeyRow = iStartRow
                 objNewKey.m_KeyCol = iStartCol
