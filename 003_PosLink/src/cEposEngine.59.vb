@@ -88,9 +88,9 @@ Partial Public Class cEposEngine
                 ' Small-device top bar: sign-on and no-comms split the width in half. Multiplying
                 ' by zero reserves no narrow slot. For a width of 240 each item gets 120.
                 Dim lTopSectionSignOnWidth As Double = (objSizeOfButtons.Width - (lWidthOfButton * 0)) / 2
-                ' Small-device bottom bar: three wide items share the width left after the four 20
-                ' px slots. For a width of 240 that is (240 - 80) / 3 = 53.3 each.
-                Dim lBottomSectionSignOnWidth As Double = (objSizeOfButtons.Width - (lWidthOfButton * 4)) / 3
+                ' Small-device bottom bar: three wide items share the width left after the five 20
+                ' px slots. For a width of 240 that is (240 - 100) / 3 = 46.7 each.
+                Dim lBottomSectionSignOnWidth As Double = (objSizeOfButtons.Width - (lWidthOfButton * 5)) / 3
 
                 m_objStatusBarTop.AddItem(CustomControl.StatusBarControl.eStatusTypes.eSignOn, _
                    New CustomControl.StatusBarControlItem(-1, _
@@ -945,7 +945,7 @@ Partial Public Class cEposEngine
 		Dim objIface As cInterfaces.cDrinkExchangeInterface
 		objIface = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eDrinksExchane)
 
-		If objIface.Enabled = True Then
+		If objIface IsNot Nothing AndAlso objIface.Enabled = True Then
 			UpdateControlText(objLabel, "Starting DrinksExchange")
 			' An existing sender object is reused. Only the first start creates one.
 			If m_objDrinksExchange Is Nothing Then
