@@ -371,11 +371,17 @@ Partial Public Class cEposEngine
                 If szData Is Nothing Then Exit Do
 
                 ' Each line must hold at least two comma-separated fields: a numeric type and a
-                ' numeric number. CInt and CLng throw if either field is missing or not numeric.
+                ' numeric number. A line with a missing or non-numeric field is skipped.
                 ' Types other than 1 and 2 are ignored.
                 Dim arrItems() As String = szData.Split(","c)
-                Dim iType As Integer = CInt(arrItems(0))
-                Dim lNo As Long = CLng(arrItems(1))
+                Dim iType As Integer
+                Dim lNo As Long
+                Try
+                    iType = CInt(arrItems(0))
+                    lNo = CLng(arrItems(1))
+                Catch ex As Exception
+                    Continue Do
+                End Try
 
                 Select Case iType
                     Case 1 'PLUs
