@@ -479,7 +479,7 @@ Partial Public Class cEposEngine
                                                             sReturn.m_szMsgBoxTitleText = cUsrTxt.Txt("Givex Error Card: #1", cUtilities.MaskCard(szCardNo))
                                                         Else
                                                             sReturn.m_szCardRedeemedOn = szCardNo
-                                                            sReturn.m_dCardBalance = Math.Round(objRequest.PointsBalance * objItem.OnePointWorth)
+                                                            sReturn.m_dCardBalance = Math.Round(objRequest.PointsBalance * objItem.OnePointWorth, 2)
                                                             sReturn.m_szGivexReplyData = objRequest.ReplyData
                                                             sReturn.m_szStringData1 = objRequest.TransItemData
                                                             sReturn.m_szReference = objRequest.GivexTransactionReference
