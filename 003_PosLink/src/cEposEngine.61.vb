@@ -134,6 +134,8 @@ Partial Public Class cEposEngine
                                 ' szPin is kept across passes and sent with every later charge
                                 ' attempt in this loop.
                                 szPin = fEntry.ReturnString
+                            Else
+                                szPin = String.Empty
                             End If
                             fEntry.Dispose()
                             fEntry = Nothing
@@ -315,6 +317,7 @@ Partial Public Class cEposEngine
             If objTrans.TrainingTrack Then
                 objResult = New cToggleRequests.cGiftCardCreditDebitResult
                 objResult.m_iErrorCode = 0
+                objRetValue.m_dValue = dValue
                 objResult.m_szError = String.Empty
             Else
                 Dim objInterface As cToggleInterface = _
@@ -546,7 +549,7 @@ Partial Public Class cEposEngine
             End If
         Else
             objRetValue.m_iRetCode = eNumRetCode.ResultError
-            objRetValue.m_szText = String.Empty
+            If Not bUnattended Then objRetValue.m_szText = String.Empty
 
         End If
 
@@ -736,8 +739,8 @@ Partial Public Class cEposEngine
                                             fEntry.Dispose()
                                             fEntry = Nothing
                                         Else
-                                            objCustomerDetails.m_bError = True
-                                            objCustomerDetails.m_szText = cUsrTxt.Txt("5Loyalty Not Allowed Unattended")
+                                            objRetValue.m_iRetCode = eNumRetCode.ResultError
+                                            objRetValue.m_szText = cUsrTxt.Txt("5Loyalty Not Allowed Unattended")
                                         End If
                                     End If
 
