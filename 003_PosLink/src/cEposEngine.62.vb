@@ -71,6 +71,10 @@ Partial Public Class cEposEngine
                     ' passed in.
                     dValue = dlgComoPayment.ReturnValue
                     dlgComoPayment.Dispose()
+                    If eResponse <> System.Windows.Forms.DialogResult.OK Then
+                        objretValue.m_iRetCode = eNumRetCode.ResultError
+                        Return objretValue
+                    End If
                 End If
 
                 If Not objComoCustomerInfo Is Nothing Then
@@ -307,10 +311,12 @@ Partial Public Class cEposEngine
                         End If
 
                         ' This is reached when the list is cancelled, or when several vouchers are
-                        ' found unattended. Both cases return an error with empty text.
+                        ' found unattended. A cancelled list returns an error with empty text.
                         If objRefundRec Is Nothing Then
+                            If objretValue.m_iRetCode = eNumRetCode.ResultOK Then
+                                objretValue.m_szText = String.Empty
+                            End If
                             objretValue.m_iRetCode = eNumRetCode.ResultError
-                            objretValue.m_szText = String.Empty
                             Return objretValue
                         End If
 

@@ -57,9 +57,17 @@ Public Class PaymentTests
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
             Day.Press(m_objTill, "MainKeyboard", "Cake")
             Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            ' The amount cancelled, no code is asked and nothing is paid.
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
+            Dim objAmount As frmComoPayment = m_objTill.Dialog(Of frmComoPayment)()
+            Dim objExit As Control = objAmount.Controls.Find("btnExit", True)(0)
+            m_objTill.OnUi(Sub() objExit.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objExit, {EventArgs.Empty}))
+            Assert.True(m_objTill.Closed(objAmount))
+            Assert.Null(m_objTill.Dialog(Of frmComoVerificationEntry)(2000))
+            Assert.Equal("Coffee 2.50; Cake 3.20; SUBTOTAL 5.70 = 5.70", Day.Journal(m_objTill))
             Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
             ' The amount asked starts at what is due; 2.00 of it is keyed, then the customer's verification code.
-            Dim objAmount As frmComoPayment = m_objTill.Dialog(Of frmComoPayment)()
+            objAmount = m_objTill.Dialog(Of frmComoPayment)()
             Assert.Equal("5.70", objAmount.Controls.Find("lblDisplay", True).First().Text)
             Day.Answer(m_objTill, "Clear", "2", "0", "0", "Enter")
             Dim objCode As frmComoVerificationEntry = m_objTill.Dialog(Of frmComoVerificationEntry)()
