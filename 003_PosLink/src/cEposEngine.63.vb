@@ -283,8 +283,8 @@ Partial Public Class cEposEngine
             Case "monetary"
                 ' A zero or negative balance is refused with the balance shown.
                 If objVres.m_dBalance > 0 Then
-                    ' When unattended, a positive balance is always refused, even if it covers the
-                    ' amount, because the partial-redeem prompt cannot be shown.
+                    ' When unattended, a positive balance that does not cover the amount is refused,
+                    ' because the partial-redeem prompt cannot be shown.
                     If bUnattended = False Then
                         If objVres.m_dBalance < dUseAmount Then
                             ' This runs only when the balance is short. Button 1 (Cancel) is
@@ -300,7 +300,7 @@ Partial Public Class cEposEngine
                                 objRetValue.m_szText = String.Empty
                             End If
                         End If
-                    Else
+                    ElseIf objVres.m_dBalance < dUseAmount Then
                         objRetValue.m_iRetCode = eNumRetCode.ResultError
                         objRetValue.m_szText = EposDatabase.cUsrTxt.Txt("Insufficient Funds - Current Balance") & ": " & FormatVal(objVres.m_dBalance)
                     End If
