@@ -274,7 +274,7 @@ Partial Public Class cEposEngine
                                                          bFlag12, bFlag13, bFlag14, bFlag15, bFlag16)
 
             Dim objTransTotal As cTotals = objTrans.getMediaTotal(cMediaRec.eNumMediaTypes.eEmployeeCash, True, True)
-            Dim dAvailableBudget As Double = dCardBalance - objTransTotal.dValue
+            Dim dAvailableBudget As Double = dCardBalance
             If bAllowedToUseAllBalance Then
                 dAvailableBudget = dTransactionValue
                 If dAvailableBudget > dCardBalance Then
@@ -645,10 +645,10 @@ Partial Public Class cEposEngine
                                 objRetValue.m_szTransRef = objVivaRes.m_szGUID
                                 For Each objThisTransItem As EposDatabase.cTransItem In objEmployeePoints
                                     Dim objPluRec As cPluRec = objPLU.FindCache(objThisTransItem.Offset)
-                                    If objPluRec IsNot Nothing Then
+                                    If objPluRec IsNot Nothing AndAlso objPluRec.EmployeePoints > 0 Then
                                         'Work Out Qty Remaining
                                         Dim lQty As Integer = objThisTransItem.Quantity - objThisTransItem.EmployeeRedemptionQty
-                                        If lQty Then
+                                        If lQty > 0 Then
                                             Dim dSingleVal As Decimal = 0
                                             If objThisTransItem.Quantity Then
                                                 ' The unit value is the line total over its
