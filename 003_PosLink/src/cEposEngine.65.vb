@@ -461,11 +461,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
                                     If dNewLoyalty < 0 AndAlso dNewLoyalty * -1 > objLoyaltyInfo.m_dMaxCreditLimit Then
                                         ' Example: a credit limit of 20.00 and a balance of -5.00
                                         ' leave 15.00 still redeemable.
-                                        If dBalance < 0 Then
-                                            dAllowedToRedeem = CDec(objLoyaltyInfo.m_dMaxCreditLimit + dBalance)
-                                        Else
-                                            dAllowedToRedeem = CDec(objLoyaltyInfo.m_dMaxCreditLimit - dBalance)
-                                        End If
+                                        dAllowedToRedeem = CDec(objLoyaltyInfo.m_dMaxCreditLimit + dBalance)
                                         If dAllowedToRedeem > 0 Then
                                             If bErrorOnInsuffienctBalance = True Then
                                                 objResult.m_szText = cUsrTxt.Txt("Max Credit Limit Would Be Exceeded")
@@ -594,7 +590,7 @@ Partial Public Class cEposEngine : Inherits cEngineBase
                                             End If
                                             Dim dValueCheck As Double = objResult.m_dValue
                                             If objTrans.RefundFlags.IsRefund = True Then dValueCheck = dValueCheck * -1
-                                            If dValueCheck > dAmoutnCanPayWithPoints Then
+                                            If dValueCheck > If(objTrans.RefundFlags.IsRefund = True, dAmoutnCanPayWithPoints * -1, dAmoutnCanPayWithPoints) Then
                                                 If bErrorOnInsuffienctBalance = True Then
                                                     objResult.m_szText = cUsrTxt.Txt("You Can Only Redeem Up to #1% (#2)", objLoyaltyInfo.m_dpercOfSaleAllowedToRedeem, FormatVal(dAmoutnCanPayWithPoints))
                                                     objResult.m_iRetCode = EngineEnums.eNumRetCode.ResultError
