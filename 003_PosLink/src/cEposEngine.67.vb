@@ -312,6 +312,9 @@ Partial Public Class cEposEngine
                         End If
                     End If
 
+                    objPepperService.Dispose()
+                    objPepperService = Nothing
+
                 End If
 
                 ' Check-in runs only once an ID has been found. Any error from the search or
@@ -717,6 +720,7 @@ Partial Public Class cEposEngine
 
                     Case Else
                         szCriteria = String.Empty
+                        objResult.m_bError = True
                 End Select
 
             ' Shows the checked-in users from the cached list, and offers manual check-in from the
