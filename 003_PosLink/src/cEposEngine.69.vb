@@ -368,7 +368,7 @@ Partial Public Class cEposEngine
 
                                     ' PepperRefundProc writes its own errors into objRetValue,
                                     ' which it takes ByRef. When it returns Nothing, the return
-                                    ' code is whatever it left there.
+                                    ' code is set to an error and any text it left there stays.
                                     objPaymentResult = PepperRefundProc(objThisEcr, objRetValue, dValue,
                                                                 szCurrencyCode,
                                                                  objPepperInterface, objGetCheckedInCustomer,
@@ -386,6 +386,8 @@ Partial Public Class cEposEngine
                                             objRetValue.m_dValue = objPaymentResult.m_dTotalPayment
 
                                         End If
+                                    Else
+                                        objRetValue.m_iRetCode = eNumRetCode.ResultError
                                     End If
                                 Else
 
