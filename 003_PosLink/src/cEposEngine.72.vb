@@ -162,22 +162,17 @@ Partial Public Class cEposEngine
                         dEventTopUp = Math.Round(dEventTopUp, 2)
 
                         If dEventTopUp <> 0 Then
-                            ' The whole applied amount goes to the first matching item where it
-                            ' fits. On a refund that is the first item whose remainder is at most
-                            ' the applied total; otherwise it is the first whose remainder is at
-                            ' least it. After that dTotalTopUps is 0, so later items gain nothing.
-                            ' If no item fits, no LastTopUpValue changes.
+                            ' The applied amount is shared out in order. Each matching item gains
+                            ' the smaller of its remainder and what is left of the applied total
+                            ' (on a refund, where both are negative, the one nearer zero). Once
+                            ' dTotalTopUps is 0, later items gain nothing.
                             If objTrans.RefundFlags.IsRefund = True Then
-                                If dEventTopUp <= dTotalTopUps Then
-                                    objItem.LastTopUpValue += dTotalTopUps
-                                    dTotalTopUps -= dTotalTopUps  'Reset as used up for that top up.
-                                End If
+                                dEventTopUp = Math.Max(dEventTopUp, dTotalTopUps)
                             Else
-                                If dEventTopUp >= dTotalTopUps Then
-                                    objItem.LastTopUpValue += dTotalTopUps
-                                    dTotalTopUps -= dTotalTopUps  'Reset as used up for that top up.
-                                End If
+                                dEventTopUp = Math.Min(dEventTopUp, dTotalTopUps)
                             End If
+                            objItem.LastTopUpValue += dEventTopUp
+                            dTotalTopUps -= dEventTopUp  'Reduce by the amount used for that top up.
                         End If
 
                     End If
@@ -253,6 +248,7 @@ Partial Public Class cEposEngine
 
                             objRet.m_iRetCode = EngineEnums.eNumRetCode.ResultError
                             objRet.m_szText = EposDatabase.cUsrTxt.Txt("Transaction cancelled")
+                            objRequests.Dispose()
                             Return objRet
 
                         End If
@@ -260,6 +256,7 @@ Partial Public Class cEposEngine
 
                         objRet.m_iRetCode = EngineEnums.eNumRetCode.ResultError
                         objRet.m_szText = EposDatabase.cUsrTxt.Txt("Insufficient Funds")
+                        objRequests.Dispose()
                         Return objRet
 
                     End If
@@ -274,10 +271,10 @@ Partial Public Class cEposEngine
 
             If bDo Then
 
-                ' The cap compares against the transaction total, not the requested value. With
-                ' 30.00 available and 40.00 to pay, dValue becomes 30.00. If the total to pay is
-                ' within the available funds, dValue stays as requested.
-                If objTrans.TotalToPay > dAvailFunds Then
+                ' The cap compares against the requested value. With 30.00 available and 40.00
+                ' requested, dValue becomes 30.00. If the requested value is within the available
+                ' funds, dValue stays as requested.
+                If dValue > dAvailFunds Then
 
                     dValue = dAvailFunds
 
