@@ -423,9 +423,15 @@ Partial Public Class cEposEngine
                                     oMLN2RS.SetFields("PayMethod", objMediaRec.m_lMediaNo)
                                     oMLN2RS.SetFields("WCDate", objCustomerDepositDetails.WCDate)
                                     oMLN2RS.Update()
+                                Else
+                                    keyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                                    keyReturn.szText = oMLN2RS.GetLastError()
+                                    If keyReturn.szText.Length = 0 Then
+                                        keyReturn.szText = EposDatabase.cUsrTxt.Txt("Cannot Add Deposit Received")
+                                    End If
                                 End If
                                 oMLN2RS.Close()
-                                bTest = oMLN2RS.Open("Select * From Balances where id = -1")
+                                bTest = bTest AndAlso oMLN2RS.Open("Select * From Balances where id = -1")
                                 If bTest Then
                                     oMLN2RS.AddNew()
                                     oMLN2RS.SetFields("Location", objSelectedCustomer.m_szLocation)                'Location
@@ -443,7 +449,8 @@ Partial Public Class cEposEngine
 
                                 'Veriy settlement lines correctaly
                                 For Each objTransLine As EposDatabase.cTransItem In objTrans.TransItems.Items()
-                                    If objTransLine.LineType = EposDatabase.cTransItem.eLineTypes.eLineType_MoneyRecieved AndAlso _
+                                    If keyReturn.iRetCode = EngineEnums.eNumRetCode.ResultOK AndAlso _
+                                        objTransLine.LineType = EposDatabase.cTransItem.eLineTypes.eLineType_MoneyRecieved AndAlso _
                                             objTransLine.ErrorCorrected = False AndAlso _
                                                 objTransLine.CreditType = EposDatabase.cTransItem.eCreditType.eCreditType_DepositReceived AndAlso _
                                                     objTransLine.LastTopUpValue <> objTransLine.TotalValue Then
