@@ -113,12 +113,15 @@ Partial Public Class cEposEngine
                                     recStockLink2.SetFields("WCDate", objDepositDetailsRet.WCDate)
                                     recStockLink2.Update()
 
+                                Else
+                                    objRetValues.iRetCode = eNumRetCode.ResultError
+                                    objRetValues.szText = recStockLink2.GetLastError
                                 End If
                                 recStockLink2.Close()
 
 
                                 '----- ADD BALANCES Record
-                                If recStockLink2.Open("Select * From Balances where id = -1") = True Then
+                                If objRetValues.iRetCode = eNumRetCode.ResultOK AndAlso recStockLink2.Open("Select * From Balances where id = -1") = True Then
                                     recStockLink2.AddNew()
                                     recStockLink2.SetFields("Location", currCustomer.m_szLocation)
                                     recStockLink2.SetFields("Invoice", lInvoiceRef)
@@ -134,7 +137,7 @@ Partial Public Class cEposEngine
 
                                 '--- Update Customer Number On All Deposit Transitems
                                 For Each objTransItem As cTransItem In objTrans.TransItems.Items()
-                                    If objTransItem.LineType = cTransItem.eLineTypes.LineItem _
+                                    If objRetValues.iRetCode = eNumRetCode.ResultOK AndAlso objTransItem.LineType = cTransItem.eLineTypes.LineItem _
                                             AndAlso objTransItem.ErrorCorrected = False _
                                             AndAlso objTransItem.CreditType = cTransItem.eCreditType.SaleOrReturn Then
                                         If objTransItem.LastTopUpValue <> objTransItem.TotalValue Then
