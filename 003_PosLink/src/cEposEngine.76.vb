@@ -70,6 +70,8 @@ Partial Public Class cEposEngine
                 ' Sizing runs on every call, after the hide pass and before the mode case sets key
                 ' counts and initialises keyboards.
                 SafeSizeControls()
+                'Set the numeric keyboards decimal places to zero (it may have been set for pluoptions)
+                Me.NumericKeyboard.DecimalPlaces = 0
 
                 Select Case Me.CurrentMode
                     Case eMode.eProgramMode
