@@ -1113,11 +1113,11 @@ Partial Public Class cEposEngine
                 MainKeyboard.Size = sizeKeysArea
 
             Case EngineEnums.eMode.ePluOptions
-                ' With the journal on the right, the list is placed directly under the top
-                ' status bar instead of under the journal section.
+                ' With the journal on the right, the list is still placed at the left edge
+                ' directly under the journal section.
                 If bClerkJournalOnRight = True Then
                     m_objButtonOptionsListControl.Left = 0
-                    m_objButtonOptionsListControl.Top = m_objStatusBarTop.Top + iTopBarSize
+                    m_objButtonOptionsListControl.Top = m_objStatusBarTop.Top + iTopBarSize + iTopSectionHeight
                 Else
                     m_objButtonOptionsListControl.Location = pointKeys
                 End If
@@ -1139,7 +1139,7 @@ Partial Public Class cEposEngine
             Case EngineEnums.eMode.eAdjustmentRewards
                 If bClerkJournalOnRight = True Then
                     MainKeyboard.Left = 0
-                    MainKeyboard.Top = m_objStatusBarTop.Top + iTopBarSize
+                    MainKeyboard.Top = m_objStatusBarTop.Top + iTopBarSize + iTopSectionHeight
                 Else
                     MainKeyboard.Location = pointKeys
                 End If
@@ -1217,31 +1217,31 @@ Partial Public Class cEposEngine
                 FunctionBar.Size = sizeFunctKeys
 
                 ' Self-serve stacks the quick-service keyboard over the main keyboard, each
-                ' taking half of the height between the status bars.
+                ' taking half of the height below the journal section.
                 If gblOptions.cThisECR.PosMode = EposDatabase.cECRRec.eNumPosMode.SelfServe Then
                     Dim iKeysHeight As Integer
 
-                    iKeysHeight = objClientRec.Height - (iTopBarSize + iTopBarSize)
+                    iKeysHeight = objClientRec.Height - (iTopBarSize + iTopBarSize + sizeJournalArea.Height)
                     iKeysHeight = CInt((iKeysHeight / 2))
 
                     If bClerkJournalOnRight = True Then
                         MainKeyboard.Left = 0
-                        MainKeyboard.Top = iKeysHeight + iTopBarSize
+                        MainKeyboard.Top = pointKeys.Y + iKeysHeight
                         MainKeyboard.Height = iKeysHeight
-                        MainKeyboard.Width = objClientRec.Width - sizeJournalArea.Width
+                        MainKeyboard.Width = objClientRec.Width
 
                         QuickServiceKeyboard.Left = MainKeyboard.Left
-                        QuickServiceKeyboard.Top = m_objStatusBarTop.Top + iTopBarSize
+                        QuickServiceKeyboard.Top = pointKeys.Y
                         QuickServiceKeyboard.Height = iKeysHeight
                         QuickServiceKeyboard.Width = MainKeyboard.Width
                     Else
-                        MainKeyboard.Left = pointJournalArea.X + sizeJournalArea.Width
-                        MainKeyboard.Top = iKeysHeight + iTopBarSize
+                        MainKeyboard.Left = pointJournalArea.X
+                        MainKeyboard.Top = pointKeys.Y + iKeysHeight
                         MainKeyboard.Height = iKeysHeight
-                        MainKeyboard.Width = objClientRec.Width - sizeJournalArea.Width
+                        MainKeyboard.Width = objClientRec.Width
 
                         QuickServiceKeyboard.Left = MainKeyboard.Left
-                        QuickServiceKeyboard.Top = m_objStatusBarTop.Top + iTopBarSize
+                        QuickServiceKeyboard.Top = pointKeys.Y
                         QuickServiceKeyboard.Height = iKeysHeight
                         QuickServiceKeyboard.Width = MainKeyboard.Width
                     End If
