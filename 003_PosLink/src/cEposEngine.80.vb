@@ -176,7 +176,7 @@ Partial Public Class cEposEngine
             cLog.Log(gblOptions.szAppPath, cLog.eLogType.eltLoyalty, "In ProcessLoyaltyMedia")
 
             Dim objLoyaltyPointsResult As cLoyaltyPointsResult
-            objLoyaltyPointsResult = objTrans.LoyaltyQualifyBalance(objLoyaltyInfo.m_bAddPointsOnRedeem)
+            objLoyaltyPointsResult = objTrans.LoyaltyQualifyBalance(objLoyaltyInfo IsNot Nothing AndAlso objLoyaltyInfo.m_bAddPointsOnRedeem)
 
             If objLoyaltyInfo Is Nothing = False Then
                 If objLoyaltyInfo.m_arrStampRecs IsNot Nothing Then
@@ -249,7 +249,7 @@ Partial Public Class cEposEngine
                 End If
             End If
 
-            If objLoyaltyPointsResult.HasMovement Then
+            If objLoyaltyInfo IsNot Nothing AndAlso objLoyaltyPointsResult.HasMovement Then
                 'Perform Loyalty Actions
                 'Qualifying cash balance
                 'Perform Gain Points
