@@ -286,6 +286,9 @@ Partial Public Class cEposEngine
         Dim objReturn As KEYRETURN_STRUCT
 
         objReturn = New KEYRETURN_STRUCT
+        objReturn.szText = String.Empty
+        objReturn.iRetCode = eNumRetCode.ResultOK
+        objReturn.bResetFunctionBarPage = True
         ' A price level of 0 means the area sets no level. Nothing is done when the transaction is
         ' already at the area's level.
         If objSeatAreaRec.PriceLevel > 0 AndAlso objTrans.PriceLevel <> objSeatAreaRec.PriceLevel Then
@@ -485,6 +488,7 @@ Partial Public Class cEposEngine
                                     ' even though OpenTable succeeded.
                                     If objTrans IsNot Nothing Then
                                         objTrans.WebOrderNo = lOrderNumAllocated
+                                        arrRemoveAdjustmentLines.Clear()
                                         ' The price level is checked again on the transaction
                                         ' after OpenTable, using the same rules as
                                         ' SetPriceLevelFromSeatingArea.
@@ -521,6 +525,14 @@ Partial Public Class cEposEngine
                                         If objReturn.iRetCode = eNumRetCode.ResultOK Then
                                             'change other Seating details
                                             objTrans.ChangeSeatingArea(objJournal, objSeatAreaRec, CurrencySymbolFormatted, objCurrentClerk, gblOptions.cThisECR, objSalesBroadcast, objCCTVDevice, bOnceOnly, objRearForm, False)
+                                            For Each objItem As cTransItem In arrRemoveAdjustmentLines
+                                                objTrans.TriggerAdjustment(gblOptions.szAppPath, cLog.eLogType.eEventLog,
+                                                                           objJournal, objItem.CurrencySymbol,
+                                                                           objCurrentClerk, gblOptions.cThisECR,
+                                                                           objItem.Offset,
+                                                                           objRearForm, objRearDisplay, objSalesBroadcast, objItem.SubTotalAppliedAdjustment, objItem.CoversAppliedAdjustment, objItem.AutoAddedLine, objCCTVDevice, objItem.VoucherCodeUsed, -1, objItem.VoucherSystem, objItem.CardNoUsed, objItem.SchemeNoUsed, objItem.ClerkManagerOverride, True,
+                                                                           objItem.RedeemVoucherAtEnd, objItem.AdjustmentRewardType, objItem.EcrLocationSoldAt, objItem.ReasonCode, objItem.CardPointsUsed)
+                                            Next
                                         End If
                                     Else
                                         objReturn.iRetCode = eNumRetCode.ResultError
