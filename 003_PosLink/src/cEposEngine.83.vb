@@ -255,7 +255,7 @@ Partial Public Class cEposEngine
                                                         Case cInterfaces.cPepperInterface.eNumAutoApplyMetods.eAutoApplyBasedOnOffer
                                                             bAutoApply = Rec.m_bAutoApply
                                                         Case cInterfaces.cPepperInterface.eNumAutoApplyMetods.eAlwaysApply
-                                                            bAutoApply = Rec.m_bAutoApply
+                                                            bAutoApply = True
                                                         Case cInterfaces.cPepperInterface.eNumAutoApplyMetods.eNeverApply
                                                             bAutoApply = False
                                                     End Select
