@@ -360,6 +360,7 @@ Partial Public Class cEposEngine
                         If m_objMainKeyboard.Init(gblOptions.szAppPath, rstDet.m_KeyboardNo, lRow, lPage, lColNo, rstDet.m_TextColour, rstDet.m_KeyColour, rstDet.m_KeyType, rstDet.KeyText, rstDet.m_KeyOffset, 1, 1, _
                                                         rstDet.m_SecurityEnabled, rstDet.m_SecurityGroups, rstDet.m_BtnImagePos, rstDet.m_szImageFileName, szDefaultFont, 7, rstDet.m_FontStyle, rstDet.m_UseItemDescription, rstDet.CountDownGroup, rstDet.ItemData, eReportsKeyboard, String.Empty, rstDet.m_eTextAlignment, rstDet.m_iModifier, rstDet.m_iPromptGroup) IsNot Nothing Then
                             lKeyCount = lKeyCount + 1
+                            bKeyboardAdded = True
                             lPage = lPage + 1
                             ' With the 5 by 5 small grid, the 26th included key starts page 2 at
                             ' column 1, row 1.
