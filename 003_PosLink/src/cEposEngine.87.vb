@@ -275,7 +275,7 @@ Partial Public Class cEposEngine
                     '++++++++++++++++++++++++++++++++++++++++++
                     'Add a new row if we go over the column limit
                     '++++++++++++++++++++++++++++++++++++++++++
-                    If lBtnCol > m_objMainKeyboard.KeysAccross Then
+                    If lBtnCol > m_objMainKeyboard.KeysAccross OrElse (lBtnRow < m_objMainKeyboard.KeysDown AndAlso Not objKeyNext Is Nothing AndAlso lBtnCol + objKeyNext.m_KeysRight - 1 > m_objMainKeyboard.KeysAccross) Then
 
                         lBtnRow = lBtnRow + 1
 
@@ -302,6 +302,20 @@ Partial Public Class cEposEngine
             '   Do we need to add a page turn to go back to the original keyboard
             '+++++++++++++++++++++++++++++++++++++++++++++++++++
             If lBtnPage > 1 Then
+
+                If lBtnCol > m_objMainKeyboard.KeysAccross Then
+
+                    lBtnCol = 1
+                    lBtnRow = lBtnRow + 1
+
+                    If lBtnRow > m_objMainKeyboard.KeysDown Then
+
+                        lBtnRow = 1
+                        lBtnPage = lBtnPage + 1
+
+                    End If
+
+                End If
 
                 objNewKey = New EposDatabase.cKeyboardDetRec
                 objNewKey.m_KeyRow = lBtnRow
