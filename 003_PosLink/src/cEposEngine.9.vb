@@ -229,7 +229,7 @@ Partial Public Class cEposEngine
             cButton.ButtonColour = EposDatabase.cGlobalOptions.GetOption.m_ButtonColour
             cButton.KeyType = cButton.enumKeyTypes.eNumeric
             cButton.KeyOffset = 51
-            NumericKeyboard.InitFromButton(gblOptions.szAppPath, 1, 1, cButton)
+            objControl.InitFromButton(gblOptions.szAppPath, 1, 1, cButton)
         Else
             'ok
             cButton = New cButton(EposDatabase.cGlobalOptions.GetOption.m_ButtonColour, 3, 4, 1, 1, cButton.eKeyBoardType.eNumeric)
