@@ -208,7 +208,7 @@ Partial Public Class cEposEngine
                             If objGetCheckedInCustomer.m_objPlayTechNeonTab IsNot Nothing Then
                                 objCustomer = objGetCheckedInCustomer.m_objPlayTechNeonTab
                                 If Not objResult.m_bError Then
-                                    If bAddToTransaction Then
+                                    If bAddToTransaction AndAlso Not objTrans Is Nothing Then
                                         Dim oItems = objTrans.GetLineItemsNotCorrected(cTransItem.eLineTypes.ePlaytechNeonCustomer)
                                         For Each oTransItem As cTransItem In oItems
                                             If oTransItem.CardNoUsed = objCustomer.CardNumber Then
