@@ -346,6 +346,7 @@ ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, objThisEcr As cECRRec) 
                 Else
                     result.m_bError = True
                 End If
+                objLogic.Dispose()
             End With
         End With
 
