@@ -394,7 +394,9 @@ Partial Public Class cEposEngine
                             End If
                             Dim eKPSendStatus As cKioskOrders.cKioskOrdersRec.eKPSendStatus = cKioskOrders.cKioskOrdersRec.eKPSendStatus.eNotSent
                             If cKP.AnyThingSent Then
-                                eKPSendStatus = cKioskOrders.cKioskOrdersRec.eKPSendStatus.eSentToPrinter
+                                ' A print that reached neither a kitchen printer nor a kitchen video stays pending, so
+                                ' the next pass tries it again.
+                                If cKP.m_iKPDocPrinted > 0 OrElse cKP.m_iKVDocPrinted > 0 Then eKPSendStatus = cKioskOrders.cKioskOrdersRec.eKPSendStatus.eSentToPrinter
                                 If cKP.m_iKPDocPrinted > 0 Then
                                     cLog.Log(gblOptions.szAppPath, eLogId, "KP Print OK Order: " & szOrderRef & " Printed = " & cKP.m_iKPDocPrinted)
                                 Else

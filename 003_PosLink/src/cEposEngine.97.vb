@@ -266,10 +266,10 @@ Partial Public Class cEposEngine
 
                             End If
 
-                            ' All three branches below end with bSaveOrder True, so any order that
-                            ' reaches this point is marked as printed (status 2), even when the
-                            ' print failed or nothing was flagged to send. A failed print is
-                            ' logged and not retried by this routine.
+                            ' An order that printed, or had nothing flagged to send, is marked as
+                            ' printed (status 2). A print that reached neither a kitchen printer nor
+                            ' a kitchen video is logged and keeps status 1, so the next pass of this
+                            ' routine tries it again.
                             bSaveOrder = False
 
                             If (objKPResult.AnyThingSent) Then
@@ -277,7 +277,7 @@ Partial Public Class cEposEngine
                                     bSaveOrder = True
                                     EposDatabase.cLog.Log(gblOptions.szAppPath, EposDatabase.cLog.eLogType.eWebOrdersEngine, "KP Print OK Order: " & objURN.WebOrderNo)
                                 Else
-                                    bSaveOrder = True
+                                    bSaveOrder = objKPResult.m_iKVDocPrinted > 0
                                     EposDatabase.cLog.Log(gblOptions.szAppPath, EposDatabase.cLog.eLogType.eWebOrdersEngine, "KP Print Fail Order: " & objURN.WebOrderNo & " " & objKPResult.m_szError)
                                 End If
                             Else
