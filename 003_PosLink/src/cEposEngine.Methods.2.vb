@@ -274,7 +274,7 @@ Partial Public Class cEposEngine
 	''' <summary>
 	''' Takes a Zapper QR payment. The dialog returns the value plus any tip, voucher or discount,
 	''' and these are added to the transaction before the subtotal is rebuilt. When no Zapper
-	''' interface is found, the result stays ResultOK with the requested dValue and no dialog is
+	''' interface is found, the result is ResultError and no dialog is
 	''' shown.
 	''' </summary>
 	Private Function HandleZapperQRMedia(ByVal objThisEcr As EposDatabase.cECRRec, ByRef objJournal As CustomControl.CustomJournal, ByVal dValue As Double,
@@ -400,6 +400,8 @@ Partial Public Class cEposEngine
 				objReturn.m_iRetCode = eNumRetCode.ResultError
 				objReturn.m_szText = objResult.m_szError
 			End If
+		Else
+			objReturn.m_iRetCode = eNumRetCode.ResultError
 		End If
 		objZapper.Dispose()
 		objZapper = Nothing
