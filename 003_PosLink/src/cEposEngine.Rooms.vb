@@ -152,7 +152,7 @@ Partial Public Class cEposEngine
                       ' When values are posted after discount, the discount argument is 0.
                       ' Otherwise TotalDiscount is sent separately next to the line value.
                       If objRoomDetailsToPost.m_bPostItemValuesAfterDiscount Then
-                        objRoomDetailsToPost.AddItem(objPostItem.m_objItem.LineType, objSum.PostingCode, String.Empty, objPostItem.Quantity, CDbl(objPostItem.TotalValue), _
+                        objRoomDetailsToPost.AddItem(objPostItem.m_objItem.LineType, objSum.PostingCode, String.Empty, objPostItem.Quantity, CDbl(objPostItem.AdjustedVal), _
                                                      CDbl(objPostItem.TotalNonAddOnTax), True, objRoomsInterface, 0, CDbl(objPostItem.TotalAddOnTax), CDbl(objPostItem.TotalService))
                       Else
                         objRoomDetailsToPost.AddItem(objPostItem.m_objItem.LineType, objSum.PostingCode, String.Empty, objPostItem.Quantity, CDbl(objPostItem.TotalValue), _
