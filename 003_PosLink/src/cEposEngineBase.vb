@@ -27,7 +27,7 @@ Partial Public Class cEposEngine
 
 
         ' Flag -1 asks the user to pick a network printer. Flag 0 uses this terminal's own receipt
-        ' printer. Any other value sets nothing here and is left to the check below.
+        ' printer. Any other value is taken as the printer number and is left to the check below.
         Select Case iPrinterFlag
             Case -1
                 frmNetworkPrinters = New frmEnquiry(frmEnquiry.eEnquiryType.ePrintNetworkReceipts, gblOptions.cThisECR, -1, -1, False, False, Nothing)
@@ -54,6 +54,9 @@ Partial Public Class cEposEngine
                     rVal.m_bError = True
                     rVal.m_szError = cUsrTxt.Txt("No Local Printer Setup")
                 End If
+
+            Case Else
+                rVal.m_lPrinterNo = iPrinterFlag
         End Select
 
         ' Whatever the source, the printer number must be above 0 and found in the printer cache.

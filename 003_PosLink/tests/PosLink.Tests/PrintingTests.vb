@@ -98,6 +98,29 @@ Public Class PrintingTests
         Assert.True(m_objTill.Closed(objHistory))
     End Sub
 
+    ' Print Receipt set up for printer 1 (its printer setting) after a paid sale with receipts on: the last receipt is printed
+    ' again on printer 1.
+    <Fact>
+    Public Sub PrintReceiptSetUpForAPrinterPrintsTheLastReceiptThere()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = CInt(cFunctions.FunctionKey.ePrintReceipt)}
+        Assert.True(New cRecordset().Open("INSERT INTO Functions (FunctionNo, Description, FunctionType, DropDownValue1) VALUES (@p0, 'Print Receipt', @p0, 1)", False, objKey.KeyOffset))
+        Caches()
+        Dim bReceipt As Boolean = m_objTill.Engine.RecieptOn
+        If Not bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.PayCash(m_objTill, String.Empty)
+            objPrinter.Received("Cash")
+            If Not m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 5000) Then Assert.Fail(Day.Answer(m_objTill, "OK"))
+            Assert.Matches("Coffee[\s\S]*TOTAL\W+2\.50", objPrinter.Received("Cash"))
+        Finally
+            If m_objTill.Engine.RecieptOn <> bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+            Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = " & objKey.KeyOffset))
+            Caches()
+        End Try
+    End Sub
+
     ' Design 1 on its screen: each item and tax field dropped from the screen's field tree, as its drag carries it, on the items'
     ' and taxes' rows, quantity at the first column and the values ending at column 42, and saved. Print Receipt With Template
     ' (template 1) after 24 coffees, a tea and a cake at a second rate, LOW VAT, prints each quantity, description, value and tax
