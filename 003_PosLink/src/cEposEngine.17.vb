@@ -57,7 +57,7 @@ Partial Public Class cEposEngine
 			Dim szProgramToRun As String = ""
 			szProgramToRun = StockLinkFolder & "StockLink.exe"
 
-			If szProgramToRun.Length > 0 Then
+			If Not String.IsNullOrEmpty(StockLinkFolder) Then
 				' For a location code of 01 the arguments are "-WRBDPOSLINK,01".
 				Dim szArgs As String = "-WRBDPOSLINK," & cGlobalOptions.GetOption.StockLinkLocationCode
 				' Any StockLink instance is closed first so the new one starts with this

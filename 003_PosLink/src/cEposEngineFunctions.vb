@@ -349,7 +349,7 @@ Partial Public Class cEposEngine
                     szBusDate = gblOptions.cThisECR.BusinessDate.Year & gblOptions.cThisECR.BusinessDate.Month.ToString.PadLeft(2, "0"c) & gblOptions.cThisECR.BusinessDate.Day.ToString.PadLeft(2, "0"c)
                 End If
                 If szBusDate Is Nothing Then szBusDate = String.Empty
-                If szBusDate.Length < 0 Then
+                If szBusDate.Length = 0 Then
                     objRetData.bResetFunctionBarPage = False
                     objRetData.iRetCode = eNumRetCode.ResultError
                     objRetData.szText = EposDatabase.cUsrTxt.Txt("Failed To Get Date")
@@ -361,8 +361,7 @@ Partial Public Class cEposEngine
             End If
             objRec2.Close()
         End If
-        ' With an empty date string, the confirmation and the run are skipped and no message is
-        ' returned.
+        ' With an empty date string, the confirmation and the run are skipped.
         If objRetData.iRetCode = eNumRetCode.ResultOK AndAlso szBusDate.Length > 0 Then
             ' Characters 1-4 are the year, 5-6 the month and 7-8 the day. Val returns 0 for text
             ' that does not start with digits, so malformed text reaches MakeDate as zeros.
@@ -382,7 +381,7 @@ Partial Public Class cEposEngine
             If SafeShowMsgBox(EposDatabase.cUsrTxt.Txt("End Of Day"), szText, 30, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) = frmPopupBase.eButtonSelected.eButton1 Then
                 Dim szToFolder As String = String.Empty
                 szToFolder = StockLinkFolder & "StockLink.exe"
-                If szToFolder.Length > 0 Then
+                If Not String.IsNullOrEmpty(StockLinkFolder) Then
                     Dim objRun As New cRunProgram
                     ' Any running StockLink instance is ended before the end-of-day instance is
                     ' launched.
@@ -556,6 +555,7 @@ Partial Public Class cEposEngine
                                     objRec5.MoveNext()
                                 Loop
                             End If
+                            objRec5.Close()
                             ' Each selected row's ItemData is its terminal number. A terminal
                             ' missing from the online list only raises a warning, and the run
                             ' still continues with that terminal included.
