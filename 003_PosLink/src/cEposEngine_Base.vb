@@ -53,6 +53,7 @@ Partial Public Class cEposEngine
         ' are shown.
         m_lHandleKeyCount += 1
         InactiveTimerEnabled = False
+        Try
 
         bAllowed = True
 
@@ -315,6 +316,7 @@ Partial Public Class cEposEngine
             End If
         End If
 
+        Finally
         ' Resetting activity on the base form before re-enabling the inactivity timer means the
         ' idle period is measured from the end of this key, not from its start.
         If m_ObjBaseForm Is Nothing = False Then m_ObjBaseForm.ResetActivity()
@@ -325,6 +327,7 @@ Partial Public Class cEposEngine
         ' give -1 and is clamped back to 0.
         m_lHandleKeyCount -= 1
         If m_lHandleKeyCount < 0 Then m_lHandleKeyCount = 0
+        End Try
 
         Return K
 
