@@ -261,7 +261,6 @@ Partial Public Class cEposEngine
                 Else
                     objKeyBoardReturn.bResetFunctionBarPage = False
                     objKeyBoardReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
-                    objKeyBoardReturn.szText = ""
 
                 End If
 
@@ -491,6 +490,7 @@ Partial Public Class cEposEngine
                             objKeyBoardReturn.bResetFunctionBarPage = False
                             objKeyBoardReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
                             objKeyBoardReturn.szText = EposDatabase.cUsrTxt.Txt("Invalid EFT Bill Lodging Media")
+                            Return objKeyBoardReturn
 
                         End If
 
@@ -573,8 +573,8 @@ Partial Public Class cEposEngine
                         End If
 
                         ' The store runs only while the return code is still ResultOk. A kitchen
-                        ' print preview that returns anything else leaves the sale unstored and
-                        ' the lodging started.
+                        ' print preview that returns anything else leaves the sale unstored,
+                        ' aborts the lodging and removes a subtotal added by this call.
                         If objKeyBoardReturn.iRetCode = EngineEnums.eNumRetCode.ResultOk Then
                             Dim objTrack As New cTracking()
 
@@ -606,6 +606,11 @@ Partial Public Class cEposEngine
                                 objKeyBoardReturn.szText = cUsrTxt.Txt("Failed To Store Transaction") & " " & objRes.m_szError
                             End If
 
+                        Else
+                            m_objBillLodege.AbortEFT(objTrans.TransactionGUID)
+                            If bHaveTakenSubTotal = True Then
+                                objTrans.RemoveSubTotalLines(gblOptions.szAppPath, cLog.eLogType.Errors, objJournal, CurrencySymbolFormatted, Nothing, objCurrentClerk, gblOptions.cThisECR, objSalesBroadcast, True, objRearForm, objRearDisplay, objCCTVDevice)
+                            End If
                         End If
 
                     End If
