@@ -75,12 +75,11 @@ Public Class cEposTabSoapRequests
 
             Dim objXmlDocument As New System.Xml.XmlDocument
 
-            ' When parsing fails the document stays empty, so the stored copy and the returned
-            ' reader both hold an empty string.
+            ' When parsing fails the parse error is passed on to the caller.
             Try
                 objXmlDocument.Load(objXmlReader)
             Catch ex As Exception
-
+                Throw
             End Try
 
             Dim objStringWriter As New StringWriter

@@ -76,12 +76,11 @@ Public Class cGiftCardSoapRequests
 
             Dim objXmlDocument As New System.Xml.XmlDocument
 
-            ' If the body cannot be parsed, the document stays empty, the stored copy becomes
-            ' empty and the returned reader reads an empty string.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 objXmlDocument.Load(objXmlReader)
             Catch ex As Exception
-
+                Throw
             End Try
 
             Dim objStringWriter As New StringWriter

@@ -369,11 +369,10 @@ Public Class cPayPalSoapRequests
             Dim objXmlReader As XmlReader = MyBase.GetReaderForMessage(message, bufferSize)
             Dim objXmlDoc As XmlDocument = New XmlDocument()
             Try
-                ' A load failure is not rethrown, and processing continues with whatever the
-                ' document holds.
+                ' A load failure is passed on to the caller with its original cause.
                 objXmlDoc.Load(objXmlReader)
             Catch ex As Exception
-
+                Throw
             End Try
             ' The indented copy is used only by GetResponseXml. It is taken before the header
             ' is removed, so the logged response still shows the header. The deserializer gets

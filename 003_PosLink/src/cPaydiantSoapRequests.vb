@@ -201,11 +201,10 @@ Public Class cPaydiantSoapRequests
 
             Dim xdoc As New System.Xml.XmlDocument()
             Try
-                ' A load error is swallowed, so the stored text and the returned reader hold
-                ' only what the document managed to read.
+                ' A load failure is passed on to the caller with its original cause.
                 xdoc.Load(reader)
             Catch ex As Exception
-
+                Throw
             End Try
 
 

@@ -93,11 +93,11 @@ Public Class cPosLinkCashLessSoapRequests
 
             Dim objDoc As New Xml.XmlDocument
 
-            ' A load failure is swallowed. The kept copy and the new reader reflect whatever the
-            ' document holds afterwards.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 objDoc.Load(objBaseXmlReader)
             Catch ex As Exception
+                Throw
             End Try
 
             Dim sw As New System.IO.StringWriter

@@ -69,11 +69,11 @@ Public Class cPosLinkLedgerSoapRequests
 
             objXmlDocument = New XmlDocument
 
-            ' A load error is ignored, so the document can be incomplete or empty, and that is
-            ' what is both recorded and passed on.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 objXmlDocument.Load(objXmlReader)
             Catch ex As Exception
+                Throw
             End Try
 
             ' The indented copy is taken before the header is cut out, so GetResponseXml still

@@ -253,11 +253,11 @@ Public Class cPosLinkLoyaltySoapRequests
         Protected Overrides Function GetReaderForMessage(ByVal message As SoapClientMessage, ByVal bufferSize As Integer) As XmlReader
             Dim objXmlReader As XmlReader = MyBase.GetReaderForMessage(message, bufferSize)
             Dim objDoc As New Xml.XmlDocument
-            ' A load failure is swallowed. The document then stays empty, so m_sResponse and the
-            ' reader below are built from empty text.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 objDoc.Load(objXmlReader)
             Catch ex As Exception
+                Throw
             End Try
 
             Dim objWriter As New StringWriter

@@ -68,11 +68,11 @@ Public Class cPosLinkPlayLinkSoapRequests
 
             objXmlDocument = New XmlDocument
 
-            ' A load failure is swallowed. The document may then be incomplete or empty, and that
-            ' is what gets recorded and returned.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 objXmlDocument.Load(objXmlReader)
             Catch ex As Exception
+                Throw
             End Try
 
             ' m_sResponse is captured before the header is removed, so GetResponseXml shows the

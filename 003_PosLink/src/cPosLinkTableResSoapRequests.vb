@@ -81,12 +81,11 @@ Public Class cPosLinkTableResSoapRequests
         Protected Overrides Function GetReaderForMessage(ByVal message As System.Web.Services.Protocols.SoapClientMessage, ByVal bufferSize As Integer) As System.Xml.XmlReader
             Dim objXmlReader As XmlReader = MyBase.GetReaderForMessage(message, bufferSize)
             Dim ObjXmlDoc As New XmlDocument
-            ' On a load error the exception is dropped and both the stored response and the
-            ' returned XML are empty.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 ObjXmlDoc.Load(objXmlReader)
             Catch ex As Exception
-
+                Throw
             End Try
 
             Dim writer As New StringWriter()

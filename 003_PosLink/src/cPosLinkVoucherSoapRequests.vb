@@ -86,12 +86,11 @@ Public Class cPosLinkVoucherSoapRequests
         Protected Overrides Function GetReaderForMessage(ByVal message As System.Web.Services.Protocols.SoapClientMessage, ByVal bufferSize As Integer) As System.Xml.XmlReader
             Dim objXmlReader As XmlReader = MyBase.GetReaderForMessage(message, bufferSize)
             Dim ObjXmlDoc As New XmlDocument
-            ' A parse failure is swallowed and the document stays empty. The captured response is
-            ' then empty and the returned reader has no content.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 ObjXmlDoc.Load(objXmlReader)
             Catch ex As Exception
-
+                Throw
             End Try
 
             ' The indented copy is taken before the header is removed, so GetResponseXml still

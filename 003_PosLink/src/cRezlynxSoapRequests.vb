@@ -461,11 +461,11 @@ Public Class cRezlynxSoapRequests
 
             objXmlReader = MyBase.GetReaderForMessage(message, bufferSize)
             Dim docX As New XmlDocument()
-            ' If Load fails, the document stays empty. The saved response is then empty and the
-            ' proxy is given a reader over an empty string.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 docX.Load(objXmlReader)
             Catch EX As Exception
+                Throw
             End Try
             Dim sw As New System.IO.StringWriter()
             Dim xw As New Xml.XmlTextWriter(sw)

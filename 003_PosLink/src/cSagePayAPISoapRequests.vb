@@ -398,12 +398,11 @@ Public Class cSagePayAPISoapRequests
 
             ' Load XML
             Dim doc As New XmlDocument()
-            ' If loading fails, the document stays empty. The stored response copy and the string
-            ' handed back to the parser are then both empty.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 doc.Load(reader)
             Catch exp As Exception
-                ' Ignore 
+                Throw
             End Try
 
             ' Write the doc to a string

@@ -247,8 +247,8 @@ Public Class cTelvoLioSoapRequests
         End Function
         ''' <summary>
         ''' Reads the whole response into a document, keeps an indented copy for GetResponseXml,
-        ''' then removes the SOAP header before deserialization. If the load throws, the empty
-        ''' document leaves retVal empty.
+        ''' then removes the SOAP header before deserialization. If the load throws, the error is
+        ''' passed on to the caller.
         ''' </summary>
         Protected Overrides Function GetReaderForMessage(ByVal message As SoapClientMessage, ByVal bufferSize As Integer) As System.Xml.XmlReader
             Dim baseReader As XmlReader = MyBase.GetReaderForMessage(message, bufferSize)
@@ -256,7 +256,7 @@ Public Class cTelvoLioSoapRequests
             Try
                 doc.Load(baseReader)
             Catch ex As Exception
-
+                Throw
             End Try
             Dim sw As New StringWriter()
             Dim xwt As New XmlTextWriter(sw)

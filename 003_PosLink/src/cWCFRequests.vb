@@ -251,13 +251,12 @@ Public Class cPosLinkRoomSoapRequests
 
             Dim objReader As Xml.XmlReader = MyBase.GetReaderForMessage(message, bufferSize)
 
-            ' If Load throws, the document stays empty, the kept response becomes an empty string
-            ' and the returned reader has no content.
+            ' A load failure is passed on to the caller with its original cause.
             Dim objDoc As XmlDocument = New XmlDocument
             Try
                 objDoc.Load(objReader)
             Catch ex As Exception
-
+                Throw
             End Try
 
             ' The indented copy is taken before the header is cut, so the diagnostic text still
@@ -647,7 +646,7 @@ Public Class cPosLinkConnectSoapRequests
         ''' <summary>
         ''' Works as in the room service: the response is buffered, an indented copy is kept, and
         ''' the first literal "&lt;s:Header&gt;…&lt;/s:Header&gt;" block is cut before the proxy
-        ''' reads it. A failed load yields an empty response.
+        ''' reads it. A failed load is passed on to the caller.
         ''' </summary>
         Protected Overloads Overrides Function GetReaderForMessage(ByVal message As System.Web.Services.Protocols.SoapClientMessage, ByVal bufferSize As Integer) As System.Xml.XmlReader
 
@@ -657,7 +656,7 @@ Public Class cPosLinkConnectSoapRequests
             Try
                 objDoc.Load(objReader)
             Catch ex As Exception
-
+                Throw
             End Try
 
             Dim objSW As System.IO.StringWriter = New System.IO.StringWriter()

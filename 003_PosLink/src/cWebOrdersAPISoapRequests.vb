@@ -206,15 +206,14 @@ Public Class cWebOrdersAPISoapRequests
         Protected Overrides Function GetReaderForMessage(ByVal message As System.Web.Services.Protocols.SoapClientMessage, ByVal bufferSize As Integer) As System.Xml.XmlReader
 
             ' The whole response is loaded into a document so it can be both kept as text and
-            ' edited. A load error is swallowed, and the steps below then work on whatever the
-            ' document holds.
+            ' edited. A load failure is passed on to the caller with its original cause.
             Dim reader As System.Xml.XmlReader = MyBase.GetReaderForMessage(message, bufferSize)
 
             Dim xdoc As New System.Xml.XmlDocument()
             Try
                 xdoc.Load(reader)
             Catch ex As Exception
-
+                Throw
             End Try
 
 
