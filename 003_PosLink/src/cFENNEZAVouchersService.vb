@@ -93,11 +93,11 @@ Public Class cFENNEZAVouchersSoapRequests
 
             Dim objDoc As New Xml.XmlDocument
 
-            ' A load failure is swallowed. The kept response and the reader below are then built
-            ' from whatever the document holds.
+            ' A load failure is passed on to the caller with its original cause.
             Try
                 objDoc.Load(objBaseXmlReader)
             Catch ex As Exception
+                Throw
             End Try
 
             Dim sw As New System.IO.StringWriter
