@@ -941,7 +941,10 @@ Public Class cWebRequest
                 objRet.m_szError = objRet.m_szError.Replace(vbCr, "")
                 Dim szWork As String = Mid(objRet.m_szError, lI + 7)
                 lI = szWork.IndexOf("</BODY>")
-                objRet.m_szError = Mid(szWork, 1, lI - 1)
+                If lI = -1 Then
+                    lI = szWork.Length
+                End If
+                objRet.m_szError = Mid(szWork, 1, lI)
             End If
 
             If lI = -1 Then
@@ -950,9 +953,9 @@ Public Class cWebRequest
                 szH = szH.Replace(vbCr, "")
                 lI = szH.IndexOf("<p xmlns="""">")
                 If lI > -1 Then
-                    Dim szX As String = Mid(szH, lI)
+                    Dim szX As String = Mid(szH, lI + "<p xmlns="""">".Length + 1)
                     lI = szX.IndexOf("</p>")
-                    objRet.m_szError = Mid(szX, 1, lI - 1)
+                    objRet.m_szError = Mid(szX, 1, lI)
                 End If
             End If
         End If
@@ -1276,6 +1279,8 @@ Public Class cWebRequest
                                 lBytesDownloaded += lCount
 
                             Catch ex As Exception
+                                objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                                objRet.m_szError = ex.Message
                                 Exit While
                             End Try
                         End If
@@ -1389,6 +1394,8 @@ Public Class cWebRequest
                 Try
                     lCount = objStream.Read(arrBytes, 0, arrBytes.Length)
                 Catch ex As Exception
+                    objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                    objRet.m_szError = ex.Message
                     lCount = 0
                 End Try
                 While lCount > 0
@@ -1404,6 +1411,8 @@ Public Class cWebRequest
                     Catch ex As Exception
                         lCount = 0
                         objRet.m_arrBytes = Nothing
+                        objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                        objRet.m_szError = ex.Message
                     End Try
                 End While
 
@@ -1636,11 +1645,6 @@ Public Class cWebRequest
 
                         Next
                     End If
-
-                    ' Leaves the loop at Content-Type, so headers enumerated after it are not
-                    ' copied into m_objResponseHeaders, and the 301 handling in the Do*Request
-                    ' methods only sees headers recorded before this point.
-                    Exit For
                 End If
 
             Next
@@ -1773,6 +1777,7 @@ Public Class cWebRequest
                 Try
                     objStream = New MemoryStream
                     objStream.Write(objRetData.m_arrBytes, 0, objRetData.m_arrBytes.Length)
+                    objStream.Position = 0
                 Catch ex As Exception
                     objStream = Nothing
                 End Try
@@ -1788,7 +1793,10 @@ Public Class cWebRequest
                     objResult.m_objImage = Nothing
                 End If
 
-                cUtilities.CloseMemoryStream(objStream)
+                ' The bitmap reads from the stream for its whole lifetime, so it stays open while an image exists.
+                If objResult.m_objImage Is Nothing Then
+                    cUtilities.CloseMemoryStream(objStream)
+                End If
 
             Else
                 objResult.m_bError = True

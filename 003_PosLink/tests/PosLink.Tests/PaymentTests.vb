@@ -57,9 +57,17 @@ Public Class PaymentTests
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
             Day.Press(m_objTill, "MainKeyboard", "Cake")
             Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            ' The amount cancelled, no code is asked and nothing is paid.
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
+            Dim objAmount As frmComoPayment = m_objTill.Dialog(Of frmComoPayment)()
+            Dim objExit As Control = objAmount.Controls.Find("btnExit", True)(0)
+            m_objTill.OnUi(Sub() objExit.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objExit, {EventArgs.Empty}))
+            Assert.True(m_objTill.Closed(objAmount))
+            Assert.Null(m_objTill.Dialog(Of frmComoVerificationEntry)(2000))
+            Assert.Equal("Coffee 2.50; Cake 3.20; SUBTOTAL 5.70 = 5.70", Day.Journal(m_objTill))
             Assert.False(Day.Press(m_objTill, "FunctionBar", "Como", 3000))
             ' The amount asked starts at what is due; 2.00 of it is keyed, then the customer's verification code.
-            Dim objAmount As frmComoPayment = m_objTill.Dialog(Of frmComoPayment)()
+            objAmount = m_objTill.Dialog(Of frmComoPayment)()
             Assert.Equal("5.70", objAmount.Controls.Find("lblDisplay", True).First().Text)
             Day.Answer(m_objTill, "Clear", "2", "0", "0", "Enter")
             Dim objCode As frmComoVerificationEntry = m_objTill.Dialog(Of frmComoVerificationEntry)()
@@ -164,6 +172,9 @@ Public Class PaymentTests
             Assert.Contains("""type"": ""memberCredit""", szCredit)
             Assert.Contains("""verificationCode"": ""1234""", szCredit)
         Finally
+            ' The till has read Como's reply (the form's thread is free again) before the service stops.
+            m_objTill.OnUi(Sub()
+                           End Sub)
             ComoInterface(String.Empty)
             objServer.Stop()
         End Try
@@ -286,6 +297,40 @@ Public Class PaymentTests
         Day.PayCash(m_objTill, String.Empty)
         cEposEngine.WaitForPendingSalesWrite(30)
         Assert.Equal({arrBefore(0) - 1.8D, arrBefore(1) - 4.5D}, {SalesTotal(cReportTotals.eNumReports.Plu, 102), SalesTotal(cReportTotals.eNumReports.Cash, 1)})
+    End Sub
+
+    ''' <summary>
+    ''' A ledger settlement item (PLU 9120, eCreditType.eLedgerSettlement) at 10.00 on a ledger in credit (sales 20.00, settlements
+    ''' 50.00) has no balance to settle: it is refused and nothing goes on the sale.
+    ''' </summary>
+    <Fact>
+    Public Sub ALedgerInCreditHasNoBalanceToSettle()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = SoapService("http://poslinkledgerdepositservice.example/", arrCalls, szURL,
+            "GetLedgerDepositList", "<m_arrRecords><cLedgerDepositListRec><m_bEnabledOnPOS>true</m_bEnabledOnPOS><m_dTotalCredits>50</m_dTotalCredits>" &
+            "<m_dTotalDebits>20</m_dTotalDebits><m_lCustomerNo>789</m_lCustomerNo><m_lRef>1234</m_lRef><m_szDescription>Party</m_szDescription><m_szEmail></m_szEmail>" &
+            "<m_szForename>Ann</m_szForename><m_szSurname>Lee</m_szSurname><m_szTitle></m_szTitle></cLedgerDepositListRec></m_arrRecords><m_eErrorCode>eNone</m_eErrorCode>")
+        Dim arrOld() As Object = WebServices(szURL)
+        AddRow("PLUS", "PLUNo", 9120, "Description", "Settle", "CreditPluType", CInt(cTransItem.eCreditType.eLedgerSettlement))
+        AddRow("PluPrices", "PLUNo", 9120, "Price", 10.0, "PriceLevel", 1, "ModifierNo", 1)
+        Call New cPlu().RemoveCacheRec(Nothing)
+        Try
+            Dim szJournal As String = Day.Journal(m_objTill)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.PLU, .KeyOffset = 9120}, 3000))
+            Dim objLedgers As frmStockNetSelectLedgerDeposit = m_objTill.Dialog(Of frmStockNetSelectLedgerDeposit)()
+            Dim objList As RoundedListview = CType(objLedgers.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            m_objTill.OnUi(Sub() objList.SelectItemFromItem(CType(objList.GetItems()(0), RoundedListview.RoundedListViewItem)))
+            m_objTill.OnUi(Sub() CType(objLedgers.Controls.Find("btnOK", True)(0), Button).PerformClick(), 3000)
+            Assert.Equal("No Balance Available", Day.Answer(m_objTill, "OK"))
+            Assert.Equal(szJournal, Day.Journal(m_objTill))
+        Finally
+            WebServices(arrOld)
+            objServer.Stop()
+            DeleteRows("PLUS", "PLUNo = 9120")
+            DeleteRows("PluPrices", "PLUNo = 9120")
+            Call New cPlu().RemoveCacheRec(Nothing)
+        End Try
     End Sub
 
     ''' <summary>

@@ -179,6 +179,26 @@ Public Class ProgrammingTests
         End Try
     End Sub
 
+    ' Cake (103) given a note on its screen, then Next: Oat Milk (104), which has none, shows no note.
+    <Fact>
+    Public Sub PluSteppedToShowsItsOwnNote()
+        Dim objScreen As frmPlus = Nothing
+        m_objTill.OnUi(Sub()
+                           objScreen = New frmPlus
+                           objScreen.LoadRecord(103, String.Empty)
+                           objScreen.Controls.Find("txtNotes", True)(0).Text = "Contains nuts"
+                       End Sub)
+        Try
+            Click(objScreen, "Button1")
+            Assert.Equal("104", objScreen.Controls.Find("txtOffset", True)(0).Text)
+            Assert.Equal(String.Empty, objScreen.Controls.Find("txtNotes", True)(0).Text)
+        Finally
+            m_objTill.OnUi(Sub() objScreen.Dispose())
+            Assert.True(New cRecordset().Execute("DELETE FROM PluInfo WHERE PluNo IN (103, 104)"))
+            Call New cPluInfo().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ClerkAddedOnItsScreenSignsOn()
         ProgrammingMode()
@@ -243,6 +263,30 @@ Public Class ProgrammingTests
         Day.Press(m_objTill, "MainKeyboard", "Cuppa")
         Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "200")
+    End Sub
+
+    ' A new keyboard's setup screen, Copy From the Bar keyboard (2) answered Yes: its Bar Tea key is on the screen.
+    <Fact>
+    Public Sub KeysCopiedFromAKeyboardShowOnTheSetupScreen()
+        Dim objSetup As frmMainKeyboardSetup = Nothing
+        m_objTill.OnUi(Sub()
+                           objSetup = New frmMainKeyboardSetup
+                           objSetup.LoadRecord(30, String.Empty)
+                           CType(objSetup.Controls.Find("comCopyFrom", True)(0), ComboBoxEx).SelectedItemData = "2:0"
+                       End Sub)
+        Try
+            Assert.False(Click(objSetup, "btnCopyFrom"))
+            Dim objAsk As frmMsgBox = m_objTill.Dialog(Of frmMsgBox)()
+            Day.Answer(m_objTill, "Yes")
+            ' The question is disposed once the keys are copied.
+            Assert.True(m_objTill.Closed(objAsk))
+            Dim objKeyboard As KeyboardControl = CType(objSetup.Controls.Find("KeyboardControl1", True)(0), KeyboardControl)
+            Dim bCopied As Boolean = False
+            m_objTill.OnUi(Sub() bCopied = objKeyboard.GetKeys(1).Values.Cast(Of KeyboardControl.cButton).Any(Function(k) k.KeyText = "Bar Tea" AndAlso k.KeyOffset = 102))
+            Assert.True(bCopied)
+        Finally
+            m_objTill.OnUi(Sub() objSetup.Dispose())
+        End Try
     End Sub
 
     ' Allocate PLU To Keyboard, then the Latte key, Cake chosen on the PLU list with its OK (Enter): the key's row holds Cake,
