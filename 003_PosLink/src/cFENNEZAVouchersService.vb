@@ -181,7 +181,7 @@ Public Class cFENNEZAVouchersSoapRequests
                 ' The value is sent as it stands after "Basic ", so it must already be the encoded
                 ' credentials. An empty value sends no header. A failure to add the header is
                 ' swallowed and the request goes without it.
-                If (m_szAuthHeader.Length > 0) Then
+                If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         objWebRequest.Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception

@@ -203,7 +203,7 @@ Partial Public Class cFileImportSoapRequests
                 ' An empty AuthHeader sends no Authorization header. The value is appended to
                 ' "Basic " unchanged, so it must already be in the encoded form the server
                 ' expects.
-                If m_szAuthHeader.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     ' If the header cannot be added, the call still goes out, without
                     ' authorisation.
                     Try

@@ -157,7 +157,7 @@ Public Class cGiftCardSoapRequests
                 DirectCast(GetWebRequest, HttpWebRequest).KeepAlive = m_bKeepAlive
                 DirectCast(GetWebRequest, HttpWebRequest).SendChunked = m_bSendChunked
 
-                If m_szAuthHeader.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     Try
                         DirectCast(GetWebRequest, HttpWebRequest).Headers.Add("Authorization", "Basic " + m_szAuthHeader)
                     Catch ex As Exception

@@ -273,7 +273,7 @@ Public Class cPaydiantSoapRequests
 
                 ' An empty AuthHeader means no Authorization header. A failed Add sends the
                 ' request without it.
-                If m_szAuthHeader.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     Try
                         DirectCast(objWR, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception

@@ -181,7 +181,7 @@ Public Class cPosLinkCashLessSoapRequests
                 ' Sent unchanged after "Basic ", so the value must already be the encoded
                 ' credentials. An empty value sends no Authorization header. If adding the header
                 ' fails, the error is swallowed and the request goes without it.
-                If (m_szAuthHeader.Length > 0) Then
+                If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         objWebRequest.Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception

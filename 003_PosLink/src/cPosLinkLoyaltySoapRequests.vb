@@ -331,7 +331,7 @@ Public Class cPosLinkLoyaltySoapRequests
                 ' AuthHeader must already hold the encoded Basic credentials, because only the
                 ' "Basic " prefix is added here. An empty value sends no Authorization header, and
                 ' a failure adding it is swallowed.
-                If Me.m_szAuthHeader.Length > 0 Then
+                If Not String.IsNullOrEmpty(Me.m_szAuthHeader) Then
                     Try
                         DirectCast(objRequest, HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                     Catch ex As Exception

@@ -148,7 +148,7 @@ Public Class cPosLinkTableResSoapRequests
                 CType(objWebRequest, System.Net.HttpWebRequest).KeepAlive = Me.m_bKeepAlive
                 CType(objWebRequest, System.Net.HttpWebRequest).SendChunked = Me.m_bSendChunked
 
-                If m_szAuthHeader.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     ' A failure to add the header is swallowed; the request is still sent.
                     Try
                         CType(objWebRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " + m_szAuthHeader)

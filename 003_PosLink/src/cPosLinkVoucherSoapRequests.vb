@@ -38,8 +38,7 @@ Public Class cPosLinkVoucherSoapRequests
         Private m_bSendChunked As Boolean
         ''' <summary>
         ''' Sent after "Basic " exactly as given, so it must already hold the encoded credential.
-        ''' Empty means no Authorization header is sent. It must not be Nothing, because
-        ''' GetWebRequest reads its Length on every request.
+        ''' Empty or Nothing means no Authorization header is sent.
         ''' </summary>
         Private m_szAuthHeader As String = String.Empty
         Private m_objSerivePoint As ServicePoint
@@ -159,7 +158,7 @@ Public Class cPosLinkVoucherSoapRequests
                 CType(objWebRequest, System.Net.HttpWebRequest).KeepAlive = Me.m_bKeepAlive
                 CType(objWebRequest, System.Net.HttpWebRequest).SendChunked = Me.m_bSendChunked
 
-                If m_szAuthHeader.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     ' If the header cannot be added, the error is swallowed and the request goes
                     ' out without it.
                     Try

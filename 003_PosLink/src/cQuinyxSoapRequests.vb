@@ -93,8 +93,8 @@ Public Class cQuinyxSoapRequests
 
     ''' <summary>
     ''' The value is sent exactly as given after "Basic ", so it must already be the Base64
-    ''' user:password form that basic authentication expects. An empty string sends no
-    ''' Authorization header. Do not set Nothing, because GetWebRequest reads its Length.
+    ''' user:password form that basic authentication expects. An empty string or Nothing sends
+    ''' no Authorization header.
     ''' </summary>
     Public Property AuthHeader() As String
         Get
@@ -370,7 +370,7 @@ Public Class cQuinyxSoapRequests
                 CType(objWebReq, HttpWebRequest).SendChunked = m_bSendChunked
                 ' If adding the header fails, the failure is swallowed and the request goes
                 ' out without it.
-                If (m_szAuthHeader.Length > 0) Then
+                If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         CType(objWebReq, HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
@@ -457,8 +457,7 @@ Public Class cQuinyxSoapRequests
 
         ''' <summary>
         ''' Defaults are up to 6 connections, keep-alive on, chunking off and no Authorization
-        ''' header. m_szAuthHeader starts empty rather than Nothing because GetWebRequest reads
-        ''' its Length.
+        ''' header.
         ''' </summary>
         Public Sub New()
             MyBase.New()

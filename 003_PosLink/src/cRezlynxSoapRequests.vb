@@ -536,9 +536,8 @@ Public Class cRezlynxSoapRequests
                 CType(objRequest, System.Net.HttpWebRequest).KeepAlive = m_bKeepAlive
                 CType(objRequest, System.Net.HttpWebRequest).SendChunked = m_bSendChunked
                 ' The value follows "Basic " unchanged, so AuthHeader must already hold the
-                ' encoded credentials. An empty string sends no Authorization header. The value
-                ' must not be Nothing, because its Length is read here.
-                If (m_szAuthHeader.Length > 0) Then
+                ' encoded credentials. An empty string or Nothing sends no Authorization header.
+                If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         CType(objRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception

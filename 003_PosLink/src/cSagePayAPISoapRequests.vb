@@ -483,7 +483,7 @@ Public Class cSagePayAPISoapRequests
                 ' The stored value is sent after "Basic " exactly as given, so it must already be
                 ' in the encoded user:password form. If adding the header fails, the request goes
                 ' out without it.
-                If (Me.m_szAuthHeader.Length > 0) Then
+                If (Not String.IsNullOrEmpty(Me.m_szAuthHeader)) Then
                     Try
                         CType(w, HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                     Catch exAddAuth As Exception

@@ -286,7 +286,7 @@ Public Class cWebOrdersAPISoapRequests
 
                 ' An empty AuthHeader sends no Authorization header. If Add fails, the error
                 ' is swallowed and the request goes out without it.
-                If m_szAuthHeader.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     Try
                         DirectCast(objWR, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
