@@ -29,7 +29,9 @@ Public Class cFileSender
         m_szAppPath = szAppPath
         m_szSubFolder = szSubFolder
         ' Each call appends, so repeated calls add more extensions instead of replacing the list.
-        m_arrExt.Add(szExt)
+        Dim arrExt As ArrayList = CType(m_arrExt.Clone, ArrayList)
+        arrExt.Add(szExt)
+        m_arrExt = arrExt
         m_eLogID = eLogID
         m_bRunning = True
         m_szFailedPath = szFailedPath
@@ -154,7 +156,7 @@ Public Class cFileSender
         ' The folder is fixed when the thread starts. Later StartThread calls with another folder
         ' do not move the running loop.
         Dim szPath As String = m_szAppPath & m_szSubFolder
-        Do While (m_bRunning)
+        Do While (IsCurrentWorker())
             Try
                 If (EposDatabase.cUtilities.DirectoryExists(szPath)) Then
                     For Each oExt As String In m_arrExt
@@ -166,7 +168,7 @@ Public Class cFileSender
                                 ' is sent.
                                 m_dtLastRunDate = Date.Now
                                 For Each oFile As String In arrFiles
-                                    If (oFile IsNot Nothing) AndAlso (oFile.Length > 0) Then
+                                    If (oFile IsNot Nothing) AndAlso (oFile.Length > 0) AndAlso IsCurrentWorker() Then
                                         bDeleteFile = False
                                         bConnectionError = False
                                         szFileName = System.IO.Path.GetFileName(oFile)
@@ -259,9 +261,13 @@ Public Class cFileSender
 
     Private Sub WaitSeconds(ByVal iSeconds As Integer)
         For i As Integer = 1 To iSeconds
-            If (m_bRunning = False) Then Exit For
+            If Not IsCurrentWorker() Then Exit For
             System.Threading.Thread.Sleep(1000)
         Next
     End Sub
+
+    Private Function IsCurrentWorker() As Boolean
+        Return m_bRunning AndAlso (System.Threading.Thread.CurrentThread Is m_objThread)
+    End Function
 
 End Class
