@@ -293,7 +293,7 @@ Public Class cDrinksExchange
                             szTmp &= EposDatabase.cUtilities.AddJSONField("itemNr", objPlus.LongValue("PluNo").ToString, False, True)
                             szTmp &= EposDatabase.cUtilities.AddJSONField("itemNrAlpha", objPlus.StringValue("PluNo"), True, True)
                             szTmp &= EposDatabase.cUtilities.AddJSONField("itemName", objPlus.StringValue("Description"), True, True)
-                            szTmp &= EposDatabase.cUtilities.AddJSONField("itemPrice", CStr(objPPrice.Price(1)), False, True)
+                            szTmp &= EposDatabase.cUtilities.AddJSONField("itemPrice", objPPrice.Price(1), False, True)
                             szTmp &= EposDatabase.cUtilities.AddJSONField("itemCategory", CStr(objPlus.LongValue("SalesGroupNo")), False, False)
                             szTmp &= "}"
                             If szJSON.Length > 0 Then szJSON &= ","

@@ -203,9 +203,9 @@ Public Class cFiscalEngine
 								Dim objVatId As cFiscalisationVatId.cFiscalisationVatIdRec = GetVatId(dVatPercent)
 								If objVatId Is Nothing = False Then
 									lVatId = objVatId.m_lId
-									' Replace swaps every remaining `"VatIdentification": 0` in
-									' the text, not only the one whose rate was just read.
-									szJson = szJson.Replace("""VatIdentification"": 0", """VatIdentification"": " & lVatId)
+									' Only the `"VatIdentification": 0` whose rate was just read
+									' is swapped.
+									szJson = szJson.Remove(iVatId, """VatIdentification"": 0".Length).Insert(iVatId, """VatIdentification"": " & lVatId)
 									bSave = True
 								End If
 							End If
@@ -516,7 +516,7 @@ Public Class cFiscalEngine
 						objAdjustmentJson.Append("{")
 
 						Dim objAdjustment As cAdjustmentsItem = objAdjust.FindCache(objAdjustTotal.lAdjustMentNo)
-						objAdjustmentJson.Append(cUtilities.AddJSONField("discountValue", CStr(dItemAdjustmentValue), False, True))
+						objAdjustmentJson.Append(cUtilities.AddJSONField("discountValue", dItemAdjustmentValue, False, True))
 						If objAdjustment Is Nothing = False Then
 							objAdjustmentJson.Append(cUtilities.AddJSONField("caption", objAdjustment.Description(True), True, True)) 'Adjustment Description
 						Else
@@ -1144,7 +1144,7 @@ Public Class cFiscalEngine
 	''' </summary>
 	Private Sub DoThread()
 		Try
-			Do While m_bRunning = True
+			Do While m_bRunning = True AndAlso m_objThread Is Threading.Thread.CurrentThread
 				Select Case m_eEngineType
 					Case eEngineType.eRetailForce
 						DoRetailForcePoll()

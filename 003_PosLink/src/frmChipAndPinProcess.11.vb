@@ -109,8 +109,9 @@ Partial Public Class frmChipAndPinProcess
                 szMessageText = String.Empty
                 szMessageText &= ChrW(2)
                 szMessageText &= "{"
-                ' For each field, the third argument is True for text values and False for values
-                ' that come from CStr of a number, Boolean or enum.
+                ' For each field, the third argument is True for text values and False for numbers,
+                ' Booleans and enums; an amount goes in as a Double, which AddJSONField writes in the
+                ' invariant culture.
                 szMessageText &= EposDatabase.cUtilities.AddJSONField("EftType", CStr(eEftSystem), False, True)
                 szMessageText &= EposDatabase.cUtilities.AddJSONField("TerminalIP", m_objDevice.IP, True, True)
                 ' CStr of an enum gives its underlying number, so the bridge receives EftType,
@@ -284,10 +285,9 @@ Partial Public Class frmChipAndPinProcess
 
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("transactionType", CStr(eTransactionType), False, True)
 
-                                ' CStr of a Double follows the current culture's decimal
-                                ' separator, so 12.5 is written as "12.5" or "12,5" depending on
-                                ' the till's regional settings.
-                                szMessageText &= EposDatabase.cUtilities.AddJSONField("TransactionAmount", CStr(dAmountToProcess), False, True)
+                                ' The amount goes in as a Double, so 12.5 is written as 12.5
+                                ' whatever the till's regional settings.
+                                szMessageText &= EposDatabase.cUtilities.AddJSONField("TransactionAmount", dAmountToProcess, False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("CustomerNotPresent", CStr(m_bCNP), False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("EftMode", CStr(eEftMode), False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("EftPrinting", CStr(m_objDevice.m_eEftPrinting), False, True)
@@ -351,7 +351,7 @@ Partial Public Class frmChipAndPinProcess
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("TillNumber", CStr(m_iThisEcrNo), False, True)
 
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("transactionType", CStr(eTransactionType), False, True)
-                                szMessageText &= EposDatabase.cUtilities.AddJSONField("TransactionAmount", CStr(dAmountToProcess), False, True)
+                                szMessageText &= EposDatabase.cUtilities.AddJSONField("TransactionAmount", dAmountToProcess, False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("CustomerNotPresent", CStr(m_bCNP), False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("EftMode", CStr(eEftMode), False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("EftPrinting", CStr(m_objDevice.m_eEftPrinting), False, True)
@@ -374,7 +374,7 @@ Partial Public Class frmChipAndPinProcess
                                         szMessageText &= EposDatabase.cUtilities.AddJSONField("ExpireDate", m_objGotCardDetails.CardExpiryDate, True, True)
                                         ' Here PreAuthVal is the same value as TransactionAmount.
                                         ' The sale branch sends the card details' AuthVal instead.
-                                        szMessageText &= EposDatabase.cUtilities.AddJSONField("PreAuthVal", CStr(m_dAmountToProcess), False, True)
+                                        szMessageText &= EposDatabase.cUtilities.AddJSONField("PreAuthVal", m_dAmountToProcess, False, True)
                                     End If
                                 End If
 
@@ -483,8 +483,8 @@ Partial Public Class frmChipAndPinProcess
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("TillNumber", CStr(m_iThisEcrNo), False, True)
 
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("transactionType", CStr(eTransactionType), False, True)
-                                szMessageText &= EposDatabase.cUtilities.AddJSONField("TransactionAmount", CStr(dAmountToProcess), False, True)
-                                szMessageText &= EposDatabase.cUtilities.AddJSONField("Gratuity", CStr(dTipsAmount), False, True)
+                                szMessageText &= EposDatabase.cUtilities.AddJSONField("TransactionAmount", dAmountToProcess, False, True)
+                                szMessageText &= EposDatabase.cUtilities.AddJSONField("Gratuity", dTipsAmount, False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("CustomerNotPresent", CStr(m_bCNP), False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("EftMode", CStr(eEftMode), False, True)
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("EftPrinting", CStr(m_objDevice.m_eEftPrinting), False, True)
@@ -506,7 +506,7 @@ Partial Public Class frmChipAndPinProcess
                                     If m_objGotCardDetails.Token.Length > 0 Then
                                         szMessageText &= EposDatabase.cUtilities.AddJSONField("Token", m_objGotCardDetails.Token, True, True)
                                         szMessageText &= EposDatabase.cUtilities.AddJSONField("ExpireDate", m_objGotCardDetails.CardExpiryDate, True, True)
-                                        szMessageText &= EposDatabase.cUtilities.AddJSONField("PreAuthVal", CStr(m_objGotCardDetails.AuthVal), False, True)
+                                        szMessageText &= EposDatabase.cUtilities.AddJSONField("PreAuthVal", m_objGotCardDetails.AuthVal, False, True)
                                     End If
                                 End If
 
