@@ -205,7 +205,7 @@ Public Class cFishBowlRequests
                         tmpCoupoun = New cBillLineItem
                         tmpCoupoun.m_iItemId = objDecoder.GetInteger(m_szObjectID & ".eligibleBillLineItems", ii, "itemId")
                         tmpCoupoun.m_dQuantity = objDecoder.GetDouble(m_szObjectID & ".eligibleBillLineItems", ii, "quantity")
-                        tmpCoupoun.m_dAmount = objDecoder.GetInteger(m_szObjectID & ".eligibleBillLineItems", ii, "amount")
+                        tmpCoupoun.m_dAmount = objDecoder.GetDouble(m_szObjectID & ".eligibleBillLineItems", ii, "amount")
                         tmpCoupoun.m_szItemName = objDecoder.GetString(m_szObjectID & ".eligibleBillLineItems", ii, "itemName")
                         tmpCoupoun.m_bSelected = objDecoder.GetBool(m_szObjectID & ".eligibleBillLineItems", ii, "selected")
                         tmpCoupoun.m_bMatchedPOS = objDecoder.GetBool(m_szObjectID & ".eligibleBillLineItems", ii, "matchedPOS")
@@ -285,6 +285,8 @@ Public Class cFishBowlRequests
             m_lDiscountId = objDecoder.GetLong(m_szObjectID & ".discountId")
             m_szReceiptText = objDecoder.GetString(m_szObjectID & ".receiptText")
             m_objOutCome.Decode(objDecoder)
+            ' The outcome is written back under its own key inside the redemption object.
+            m_objOutCome.ObjectID = "outcome"
         End Sub
         ReadOnly Property ReceiptText As String
             Get
@@ -518,6 +520,7 @@ Public Class cFishBowlRequests
         End Function
         Public Function JSONString(bWantComma As Boolean) As String
             JSONString = String.Empty
+            JSONString &= """bill"": {"
             JSONString &= cUtilities.AddJSONField("checkNumber", m_iCheckNumber, False, True)
             JSONString &= m_objServer.JSONString(True)
             JSONString &= m_objManager.JSONString(True)
@@ -621,6 +624,7 @@ Public Class cFishBowlRequests
             JSONString = String.Empty
             JSONString &= "{" & szSeperator
             JSONString &= cUtilities.AddJSONField("majorGroupid", m_lid, False, True) & szSeperator
+            JSONString &= cUtilities.AddJSONField("name", m_szName, True, False) & szSeperator
             JSONString &= "}" & szSeperator
             If JSONString.Length > 0 Then
                 If bWantComma Then JSONString &= ","
@@ -1112,7 +1116,7 @@ Public Class cFishBowlRequests
                 End If
                 tmp1 &= cUtilities.AddJSONField("isAuthorization", bisAuthorization, False, True)
                 If objMember IsNot Nothing Then
-                    tmp1 &= objMember.JSONString(False)
+                    tmp1 &= objMember.JSONString(True)
                 End If
                 tmp1 &= cUtilities.AddJSONField("revenueCenter", irevenueCenter, False, True)
                 tmp1 &= cUtilities.AddJSONField("managerSwipe", bmanagerSwipe, False, False)
@@ -1189,10 +1193,9 @@ Public Class cFishBowlRequests
                             Else
                                 objRet.m_lAdjustMentNo = objRet.m_objRedeption.m_lDiscountId
                             End If
-                            ' objBill is read here without a Nothing check, so a redeem that can
-                            ' return a discount needs a bill. Every bill line's transaction item
-                            ' is returned to receive the adjustment.
-                            If objBill.m_arrBillLineItems IsNot Nothing Then
+                            ' Without a bill no items are returned. Every bill line's transaction
+                            ' item is returned to receive the adjustment.
+                            If objBill IsNot Nothing AndAlso objBill.m_arrBillLineItems IsNot Nothing Then
                                 For Each ditem As cBillLineItem In objBill.m_arrBillLineItems
                                     objRet.m_arrApplyItems.Add(ditem.m_objTransItem)
                                 Next
