@@ -135,7 +135,10 @@ Public Class cFunctionEngine
     If objFlags.m_lVoucherNo > 0 Then
       Dim objVoucherHead As New EposDatabase.cReceiptVoucherHead
       If objVoucherHead.Open("Select * From ReceiptVoucherHead Where VoucherNo=" & objFlags.m_lVoucherNo, False) Then
-        If objVoucherHead.EOF = False Then
+        If objVoucherHead.EOF = False AndAlso objTrans Is Nothing Then
+          objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+          objReturn.szText = EposDatabase.cUsrTxt.NoTransaction
+        ElseIf objVoucherHead.EOF = False Then
           Dim objVoucher As New cVoucherPrinting.cVoucherRec()
           objVoucher.m_objHeadRec = New cReceiptVoucherHeadRec
           objVoucher.m_objHeadRec.InitFromDatabase(objVoucherHead)
@@ -209,7 +212,10 @@ Public Class cFunctionEngine
       If objListSelection.DialogResult = DialogResult.OK AndAlso objListSelection.SelectedItem IsNot Nothing Then
         Dim lReasonNo As Integer = objListSelection.SelectedItemAsInt
         ' A selected code below 1 records nothing and never logs off.
-        If lReasonNo > 0 Then
+        If lReasonNo > 0 AndAlso objTrans Is Nothing Then
+          objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+          objReturn.szText = EposDatabase.cUsrTxt.NoTransaction
+        ElseIf lReasonNo > 0 Then
           objTrans.AddCustomerValidation(objJournal, objThisEcr, lReasonNo, 0, objCurrentClerk, objKeyEventArgs.SecurityClerkOverride)
           ' The logoff flag only acts after a validation has been recorded.
           If objFlags.GetFlag(FunctionFlags.cCustomerValidation.Flags.Logoff) Then
