@@ -569,7 +569,7 @@ Public Class cGammaRequests
 
             For iCntr As Integer = 1 To iRetryCount
 
-                Dim szPostData As String = "grant_type=password&username=" & UserName & "&password=" & m_szPassword
+                Dim szPostData As String = "grant_type=password&username=" & cUtilities.UrlEncode2(UserName) & "&password=" & cUtilities.UrlEncode2(m_szPassword)
 
                 Dim dtStart As DateTime = DateTime.Now
 
@@ -646,8 +646,8 @@ Public Class cGammaRequests
     End Function
 
     ''' <summary>
-    ''' Posts szRequest as JSON to the path under the service URL. When bIncludeToken is set, a
-    ''' bearer token is fetched first.
+    ''' Posts szRequest to the path under the service URL, as JSON when bIncludeToken is set and
+    ''' as form data otherwise. When bIncludeToken is set, a bearer token is fetched first.
     ''' </summary>
     Private Function MakePostCall(ByVal szURLPart As String, ByVal szRequest As String, ByVal bIncludeToken As Boolean) As EposWebComms.cWebRequest.cWebRequestResult
 
@@ -669,7 +669,7 @@ Public Class cGammaRequests
         ' Token requests have no bearer token and their body holds the password, so the body is
         ' not logged.
         cLog.Log(m_szAppPath, m_eLogID, "POST: " & szURL & " DATA: " & szLogRequest & " TimeOut: " & m_iTimeOutSeconds)
-        objWebRes = m_objWebRequests.DoPostRequest(szURL, objOtherHeaders, szRequest, "application/json",
+        objWebRes = m_objWebRequests.DoPostRequest(szURL, objOtherHeaders, szRequest, If(bIncludeToken, "application/json", "application/x-www-form-urlencoded"),
                                                        String.Empty)
 
         If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then

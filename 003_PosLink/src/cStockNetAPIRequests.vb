@@ -290,8 +290,8 @@ Public Class cStockNetAPIRequests
                "&existingSession=" & szSessionKey & _
                "&location=" & Me.LocationCode & _
                "&terminalNo=" & m_objThisEcr.EcrNo & _
-               "&userName=" & Me.UserName & _
-               "&password=" & Me.Password)
+               "&userName=" & cUtilities.UrlEncode2(Me.UserName) & _
+               "&password=" & cUtilities.UrlEncode2(Me.Password))
 
             HandleWebResponse(ReqResult, sReturn.m_bError, sReturn.m_szError)
 
@@ -333,8 +333,8 @@ Public Class cStockNetAPIRequests
                    "&sessionKey=" & szSessionKey & _
                    "&location=" & Me.LocationCode & _
                    "&terminalNo=" & m_objThisEcr.EcrNo & _
-                   "&userName=" & Me.UserName & _
-                   "&password=" & Me.Password & _
+                   "&userName=" & cUtilities.UrlEncode2(Me.UserName) & _
+                   "&password=" & cUtilities.UrlEncode2(Me.Password) & _
                    "&posLocation=" & m_objThisEcr.EcrLocation)
 
             HandleWebResponse(ReqResult, sReturn.m_bError, sReturn.m_szError)
@@ -419,10 +419,10 @@ Public Class cStockNetAPIRequests
     End Function
 
     Private Function MaskPassword(ByVal szURL As String) As String
-        ' The URL is built from the trimmed password, so replacing "password=" plus that same
-        ' value hides it in the log. With no password the URL is logged unchanged.
+        ' The URL is built from the trimmed password, encoded, so replacing "password=" plus that
+        ' same encoded value hides it in the log. With no password the URL is logged unchanged.
         If Me.Password.Length = 0 Then Return szURL
-        Return szURL.Replace("password=" & Me.Password, "password=*****")
+        Return szURL.Replace("password=" & cUtilities.UrlEncode2(Me.Password), "password=*****")
     End Function
 
     Private Function MakePostCall(ByVal szURLPart As String,
