@@ -96,7 +96,7 @@ Public Class cGetStockNetProgramData
                                         ' Product tables get a second data set, which is decoded
                                         ' into the same recordset with the same where clause.
                                         objRes = m_objService.GetProgram("PLUPosLink", objProgInfo.StockNetWhereClause, 0, 0, szEncoding)
-                                        If Not objRes.IsError Then
+                                        If objRes IsNot Nothing AndAlso Not objRes.IsError Then
                                             GetProgProc(objRes, objProgInfo, obj, iCount, szEncoding)
                                         ElseIf iCount = 0 Then
                                             ' A failure stops the download only while nothing has
