@@ -354,10 +354,9 @@ Public Class cGuestPayRequests : Implements IDisposable
         szCmd = szCmd & "{"
 
         szCmd = szCmd & cUtilities.AddJSONField("terminalSerialNumber", szTID, True, True)
-        ' CStr uses the current culture, so 12.5 is written as "12.5" under a dot-decimal culture
-        ' and "12,5" under a comma-decimal one. The third argument is False only for this numeric
-        ' field.
-        szCmd = szCmd & cUtilities.AddJSONField("amount", CStr(dAmount), False, True)
+        ' AddJSONField writes the number in the invariant culture, so 12.5 is written as 12.5
+        ' whatever the till's culture. The third argument is False only for this numeric field.
+        szCmd = szCmd & cUtilities.AddJSONField("amount", dAmount, False, True)
         ' The last argument is False only here because currencyCode is the final field in the
         ' payment body.
         szCmd = szCmd & cUtilities.AddJSONField("currencyCode", szCurrency, True, False)
@@ -464,18 +463,18 @@ Public Class cGuestPayRequests : Implements IDisposable
                             objRet.m_bIsRefund = True
                         End If
                     Else
-                        m_objGetTransactionDetailsRet.m_bError = True
-                        m_objGetTransactionDetailsRet.m_szError = "Failed to get status"
+                        objRet.m_bError = True
+                        objRet.m_szError = "Failed to get status"
 
-                        RaiseEvent OnStatus(Me, New StatusEventArgs("GuestPay Error", m_objGetTransactionDetailsRet.m_szError, ""))
+                        RaiseEvent OnStatus(Me, New StatusEventArgs("GuestPay Error", objRet.m_szError, ""))
                         m_bPolling = False
                     End If
                 Catch ex As Exception
                     cLog.Log(m_szAppPath, m_eLogType, "DeserializeJsonObject Error: " & ex.Message, SeverityLevel.eError)
-                    m_objGetTransactionDetailsRet.m_bError = True
-                    m_objGetTransactionDetailsRet.m_szError = ex.Message
+                    objRet.m_bError = True
+                    objRet.m_szError = ex.Message
 
-                    RaiseEvent OnStatus(Me, New StatusEventArgs("GuestPay Error", m_objGetTransactionDetailsRet.m_szError, ""))
+                    RaiseEvent OnStatus(Me, New StatusEventArgs("GuestPay Error", objRet.m_szError, ""))
                     m_bPolling = False
                 End Try
             End If
@@ -530,7 +529,7 @@ Public Class cGuestPayRequests : Implements IDisposable
         szCmd = szCmd & "{"
 
         szCmd = szCmd & cUtilities.AddJSONField("terminalSerialNumber", szTID, True, True)
-        szCmd = szCmd & cUtilities.AddJSONField("amount", CStr(dAmount), False, True)
+        szCmd = szCmd & cUtilities.AddJSONField("amount", dAmount, False, True)
         ' Unlike the payment body, currencyCode is not the last field here, since transactionId
         ' follows it.
         szCmd = szCmd & cUtilities.AddJSONField("currencyCode", szCurrency, True, True)
