@@ -67,7 +67,8 @@ Public Class cHelpAlert
             Try
                 m_objBaseForm.Invoke(d)
             Catch ex As Exception
-
+                cEngineBase.DoAssert(ex)
+                m_bActive = False
             End Try
         Else
             m_objHelpAlert = New frmHelpCall
