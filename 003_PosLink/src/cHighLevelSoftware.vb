@@ -127,6 +127,12 @@ Public Class cHighLevelSoftware
                                 objReqHeader.AddHeader("username", UserName)
                                 objReqHeader.AddHeader("password", Password)
 
+                                If m_objThisEcr Is Nothing Then
+                                    objResult.m_bError = True
+                                    objResult.m_szError = "No ECR Configured"
+                                    Return objResult
+                                End If
+
                                 Dim szData As String = String.Empty
                                 Dim szItems As String = String.Empty
 
@@ -147,9 +153,9 @@ Public Class cHighLevelSoftware
                                     ' Total Cash
                                     szItems = szItems & FormatValAsString(objItem.m_dTotalVal, 0) & ","
 
-                                    szItems = szItems & objItem.m_szDescription & ","
+                                    szItems = szItems & Replace(objItem.m_szDescription, ",", " ") & ","
 
-                                    szItems = szItems & objItem.m_szSalesGroupDescription & ","
+                                    szItems = szItems & Replace(objItem.m_szSalesGroupDescription, ",", " ") & ","
 
                                     szItems = szItems & objItem.m_iSalesGroupNo & ","
 
