@@ -304,6 +304,12 @@ Public Class cHugggRequests
               objReturn.m_szRefreshToken = objRec.StringValue
             End If
 
+            ' A reply without access_token counts as an error and is not cached.
+            If objReturn.m_szAccessToken.Length = 0 Then
+              objReturn.m_bError = True
+              objReturn.m_szError = cUsrTxt.Txt("No Token")
+            End If
+
             If objReturn.m_bError = False Then
               m_objCachecUserLogonToken = objReturn
             End If
