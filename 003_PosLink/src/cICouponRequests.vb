@@ -318,8 +318,8 @@ Public Class cICouponRequests
 		' grant_type=client_credentials&client_id=<id>&client_secret=<secret>
 
 		szPayload += "grant_type=client_credentials&"
-		szPayload += "client_id=" + m_szClientID + "&"
-		szPayload += "client_secret=" + m_szAPIKey
+		szPayload += "client_id=" + cUtilities.UrlEncode2(m_szClientID) + "&"
+		szPayload += "client_secret=" + cUtilities.UrlEncode2(m_szAPIKey)
 
 		Dim dtStart As DateTime = DateTime.Now
 
