@@ -586,7 +586,7 @@ Partial Public Class cILinkSession
             End If
         Next
 
-        Return objThisTerminal
+        Return Nothing
 
     End Function
 
