@@ -583,6 +583,7 @@ Partial Public Class cILinkSession
                                 cLog.Log(m_szAppPath,
                                cLog.eLogType.Comms,
                                Me.ClientIP & " Connect CallBack Fail To Send BillText Command")
+                                Me.UnlockTransaction(objCGBRes.m_lTrackMasterID)
 
                             End If
 
