@@ -276,8 +276,6 @@ Partial Public Class cEposEngine
                                 Dim bTopupBarFirst As Integer  'NOT NEEDED HERE NOT A TOPUP
                                 Dim bTopupBarSecond As Integer 'NOT NEEDED HERE
                                 Dim lRechargeValue As Integer   'NOT NEEDED HERE as not a topup
-                                ' The guest name from the card mapping is passed to AddMedia only
-                                ' on this path, not when a swap media is used.
                                 If objMediaRecSwap Is Nothing Then
                                     'USE SERVICE CARD MEDIA
                                     HandleTopUpServices(gblOptions.cThisECR, Nothing, o_objTrans, False, bTopupBarFirst, bTopupBarSecond, lRechargeValue, True, objMediaRec, e.ClerkRecord, oKeyEvent, Nothing, True, Nothing, Nothing, Nothing)
@@ -287,7 +285,7 @@ Partial Public Class cEposEngine
                                 Else
                                     HandleTopUpServices(gblOptions.cThisECR, Nothing, o_objTrans, False, bTopupBarFirst, bTopupBarSecond, lRechargeValue, True, objMediaRecSwap, e.ClerkRecord, oKeyEvent, Nothing, True, Nothing, Nothing, Nothing)
                                     'USE SWAP MEDIA
-                                    objTransItemTender = o_objTrans.AddMedia(Nothing, objCurrencySettings.CurrencySymbol, objMediaRecSwap, valPayed, e.ClerkRecord, gblOptions.cThisECR, Nothing, Nothing, Nothing, -1, "", 0, Nothing, Nothing, "", 0, "", "", "", 0, 0, 0, 0, e.TransRef, 1, False, lLastEcrLocation, 0, cTransItem.eAddSource.EftPos, "", "", 0, "", 0, 0, Nothing, e.AuthCode, objCurrencySettings.BaseCurrency, Nothing, "", "", "", Nothing, "", "", "", 0, "")
+                                    objTransItemTender = o_objTrans.AddMedia(Nothing, objCurrencySettings.CurrencySymbol, objMediaRecSwap, valPayed, e.ClerkRecord, gblOptions.cThisECR, Nothing, Nothing, Nothing, -1, "", 0, Nothing, Nothing, szGuestName, 0, "", "", "", 0, 0, 0, 0, e.TransRef, 1, False, lLastEcrLocation, 0, cTransItem.eAddSource.EftPos, "", "", 0, "", 0, 0, Nothing, e.AuthCode, objCurrencySettings.BaseCurrency, Nothing, "", "", "", Nothing, "", "", "", 0, "")
                                 End If
 
                                 'Checks Topups - Display Service Charge - I Have A C/F etc

@@ -167,7 +167,7 @@ Partial Public Class cILinkSession
                                                     ' A mapping for this payment type can swap the
                                                     ' media. When the swap media is found in the cache,
                                                     ' it replaces the card media for the top-up and
-                                                    ' media lines. Only the card media line gets the
+                                                    ' media lines. Either media line gets the
                                                     ' guest name.
                                                     Dim objSwapResult As cEFTCardMappings.CheckSwapMediaResult = New cEFTCardMappings().CheckSwapMedia(m_szAppPath, objSplit.PaymentType, cLog.eLogType.Comms)
                                                     lSwapMedia = objSwapResult.m_lSwapMedia
@@ -197,7 +197,7 @@ Partial Public Class cILinkSession
                                                     Else
                                                         m_objEngine.HandleTopUpServices(m_objThisEcr, Nothing, objTransaction, False, iTopUpParam1, iTopUpParam2, iTopUpParam3, True, objSwapMedia, objClerk, objKeyArgs, Nothing, True, Nothing, Nothing, Nothing)
 
-                                                        objTrackItem = objTransaction.AddMedia(Nothing, objGlobalSettings.CurrencySymbol, objSwapMedia, dTotalPaidIn, objClerk, m_objThisEcr, Nothing, Nothing, Nothing, -1, String.Empty, 0, Nothing, Nothing, String.Empty, 0, String.Empty, String.Empty, String.Empty, 0, 0, 0, 0, sGUID, 1, False, lEcrUsed, 0, cTransItem.eAddSource.SecurityPED, String.Empty, String.Empty, 0, String.Empty, 0, 0, cKeyboardWedge.ReaderTypes.None, String.Empty, objGlobalSettings.BaseCurrency)
+                                                        objTrackItem = objTransaction.AddMedia(Nothing, objGlobalSettings.CurrencySymbol, objSwapMedia, dTotalPaidIn, objClerk, m_objThisEcr, Nothing, Nothing, Nothing, -1, String.Empty, 0, Nothing, Nothing, sGuestName, 0, String.Empty, String.Empty, String.Empty, 0, 0, 0, 0, sGUID, 1, False, lEcrUsed, 0, cTransItem.eAddSource.SecurityPED, String.Empty, String.Empty, 0, String.Empty, 0, 0, cKeyboardWedge.ReaderTypes.None, String.Empty, objGlobalSettings.BaseCurrency)
                                                     End If
 
                                                     ' The top-up second stage is always given the card
