@@ -219,6 +219,7 @@ Partial Public Class cILinkSession
                 lLen = m_Client.Client.Receive(bBuffer, 0, bBuffer.Length, SocketFlags.None)
             Catch ex As Exception
                 lLen = -1
+                objBuffer.Status = ciLinkDataBuffer.StatusTypes.DISCONNECTED
                 Return
             End Try
 
@@ -354,6 +355,7 @@ Partial Public Class cILinkSession
                 lLen = m_Client.Client.Receive(bBuffer, 0, bBuffer.Length, SocketFlags.None)
             Catch ex As Exception
                 lLen = -1
+                objBuffer.Status = ciLinkDataBuffer.StatusTypes.DISCONNECTED
                 Return
             End Try
 
