@@ -131,7 +131,7 @@ Partial Public Class cILinkSession
                                                 BillResult.m_bError = True
                                             Case cTransItem.eCreditType.eGiftCards
                                                 bOK = False
-                                                BillResult.DataString = "NOT ALLOWED WITH DEPOSIT"
+                                                BillResult.DataString = "NOT ALLOWED WITH GIFT CARD"
                                                 BillResult.m_bError = True
                                         End Select
                                     End If
