@@ -185,6 +185,8 @@ Public Class cImageData
             Catch ex As Exception
                 bdResult.HasError = True
                 bdResult.ErrorText = "Failed To Load Bitmap: " & ex.Message
+                objRet.m_bError = True
+                objRet.m_szError = bdResult.ErrorText
                 bmpMain = Nothing
             End Try
             If bmpMain IsNot Nothing Then
@@ -314,7 +316,9 @@ Public Class cImageData
             If bImageData IsNot Nothing Then
                 stream = New MemoryStream(bImageData)
                 Try
-                    bmp = New Bitmap(stream)
+                    Using bmpTemp As New Bitmap(stream)
+                        bmp = New Bitmap(bmpTemp)
+                    End Using
                 Catch ex As Exception
                     bmp = Nothing
                 End Try
