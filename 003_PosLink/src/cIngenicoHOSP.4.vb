@@ -72,7 +72,7 @@ Partial Public Class cIngenicoHosp
                                  For Each objBillItem As cIngenicoHosp.cSession.BillItemRec In arrBillItems.Values
                                     If objBillItem.m_arrBills IsNot Nothing Then
                                        For Each objBill As cIngenicoHosp.cSession.BillItemRec.BillRec In objBillItem.m_arrBills
-                                          szTableData += "<TABLE>" & objBill.DisplayText & "</TABLE>"
+                                          szTableData += "<TABLE>" & objBill.DisplayText.Replace("<", " ").Replace(">", " ") & "</TABLE>"
                                        Next
                                     End If
                                  Next
