@@ -186,16 +186,21 @@ Partial Public Class cIngenicoHosp
                             LogData("Exit Main DoWhile Loop Abort Session")
                         End If
                     Loop Until m_bAbortSession
-                    m_iThreadCount -= 1
-                    ' This order matters: the result is reported before the track is locked again
-                    ' and the client is closed.
-                    CompleteTrans()
-                    If m_lTrackMasterID > 0 Then
-                        LockTransaction(m_lTrackMasterID, m_szTrackMasterFileName, m_iTransPos, 0)
-                    End If
-                    Close(False)
                 Catch ex As Exception
                     LogData("DoWork ex: " & ex.Message)
+                Finally
+                    Try
+                        m_iThreadCount -= 1
+                        ' This order matters: the result is reported before the track is locked again
+                        ' and the client is closed.
+                        CompleteTrans()
+                        If m_lTrackMasterID > 0 Then
+                            LockTransaction(m_lTrackMasterID, m_szTrackMasterFileName, m_iTransPos, 0)
+                        End If
+                        Close(False)
+                    Catch ex As Exception
+                        LogData("DoWork ex: " & ex.Message)
+                    End Try
                 End Try
             End SyncLock
             ' Raised after the lock is released and after the catch, so OnSessionEnd fires even
@@ -478,6 +483,7 @@ Partial Public Class cIngenicoHosp
                         img = Nothing
                         g.Dispose()
                         g = Nothing
+                        bmpSmall.Dispose()
 
                         Return True
                     Else
