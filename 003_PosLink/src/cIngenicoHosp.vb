@@ -444,26 +444,28 @@ Partial Public Class cIngenicoHosp
                                                         szDescription = szDescription & " Media: " & objItem.Offset & " - " & objItem.Description & " Val: " & objItem.TotalValue
                                                     End If
 
-                                                    If objSwapMedia IsNot Nothing Then
-                                                        LogData("Using Swap Media: " & objSwapMedia.m_lMediaNo & " " & objSwapMedia.Description, args.ClientIP, args.ClientPort, args.m_eLogid)
-                                                        objFinalRes = m_objEngine.ProcessMediaFinal(m_objThisEcr, m_szAppPath, Nothing, objTrans, objSwapMedia, False, -1, objItem, True, objClerk, 0, objReceiptOption.ReceiptNo, Nothing, False, False, objKeyArgs, Nothing, True, False, Nothing, lLocation, cTransItem.eAddSource.eEFT, Nothing, Nothing, Nothing, False, False, objReceiptOption.ReceiptOn, m_objEngine.TabNotifications, True, cStockNetConnection.enumOrderType.eUnknown, cPrinters.eNumPrinterModels.eEFTTerminal, cPepperRequests.ePrintOption.eNone)
-                                                    Else
-                                                        LogData("Using Card Media: " & objPayMedia.m_lMediaNo & " " & objPayMedia.Description, args.ClientIP, args.ClientPort, args.m_eLogid)
-                                                        objFinalRes = m_objEngine.ProcessMediaFinal(m_objThisEcr, m_szAppPath, Nothing, objTrans, objPayMedia, False, -1, objItem, True, objClerk, 0, objReceiptOption.ReceiptNo, Nothing, False, False, objKeyArgs, Nothing, True, False, Nothing, lLocation, cTransItem.eAddSource.eEFT, Nothing, Nothing, Nothing, False, False, objReceiptOption.ReceiptOn, m_objEngine.TabNotifications, True, cStockNetConnection.enumOrderType.eUnknown, cPrinters.eNumPrinterModels.eEFTTerminal, cPepperRequests.ePrintOption.eNone)
-                                                    End If
+                                                    If m_objEngine IsNot Nothing Then
+                                                        If objSwapMedia IsNot Nothing Then
+                                                            LogData("Using Swap Media: " & objSwapMedia.m_lMediaNo & " " & objSwapMedia.Description, args.ClientIP, args.ClientPort, args.m_eLogid)
+                                                            objFinalRes = m_objEngine.ProcessMediaFinal(m_objThisEcr, m_szAppPath, Nothing, objTrans, objSwapMedia, False, -1, objItem, True, objClerk, 0, objReceiptOption.ReceiptNo, Nothing, False, False, objKeyArgs, Nothing, True, False, Nothing, lLocation, cTransItem.eAddSource.eEFT, Nothing, Nothing, Nothing, False, False, objReceiptOption.ReceiptOn, m_objEngine.TabNotifications, True, cStockNetConnection.enumOrderType.eUnknown, cPrinters.eNumPrinterModels.eEFTTerminal, cPepperRequests.ePrintOption.eNone)
+                                                        Else
+                                                            LogData("Using Card Media: " & objPayMedia.m_lMediaNo & " " & objPayMedia.Description, args.ClientIP, args.ClientPort, args.m_eLogid)
+                                                            objFinalRes = m_objEngine.ProcessMediaFinal(m_objThisEcr, m_szAppPath, Nothing, objTrans, objPayMedia, False, -1, objItem, True, objClerk, 0, objReceiptOption.ReceiptNo, Nothing, False, False, objKeyArgs, Nothing, True, False, Nothing, lLocation, cTransItem.eAddSource.eEFT, Nothing, Nothing, Nothing, False, False, objReceiptOption.ReceiptOn, m_objEngine.TabNotifications, True, cStockNetConnection.enumOrderType.eUnknown, cPrinters.eNumPrinterModels.eEFTTerminal, cPepperRequests.ePrintOption.eNone)
+                                                        End If
 
-                                                    ' Overwritten on every payment, so with several
-                                                    ' payments only the last receipt text is returned to
-                                                    ' the terminal.
-                                                    args.m_szReceiptText = objFinalRes.m_szReceiptText
+                                                        ' Overwritten on every payment, so with several
+                                                        ' payments only the last receipt text is returned to
+                                                        ' the terminal.
+                                                        args.m_szReceiptText = objFinalRes.m_szReceiptText
 
-                                                    ' A non-zero return code is only logged. The loop
-                                                    ' carries on with the next payment and the bill is
-                                                    ' still saved afterwards.
-                                                    If objFinalRes.m_iRetCode <> 0 Then
-                                                        LogData("**** WARNING  ProcessMediaFinal Returned: " & objFinalRes.m_iRetCode & " " & objFinalRes.m_szText & " ****", args.ClientIP, args.ClientPort, args.m_eLogid)
-                                                    Else
-                                                        LogData("ProcessMediaFinal Returned OK", args.ClientIP, args.ClientPort, args.m_eLogid)
+                                                        ' A non-zero return code is only logged. The loop
+                                                        ' carries on with the next payment and the bill is
+                                                        ' still saved afterwards.
+                                                        If objFinalRes.m_iRetCode <> 0 Then
+                                                            LogData("**** WARNING  ProcessMediaFinal Returned: " & objFinalRes.m_iRetCode & " " & objFinalRes.m_szText & " ****", args.ClientIP, args.ClientPort, args.m_eLogid)
+                                                        Else
+                                                            LogData("ProcessMediaFinal Returned OK", args.ClientIP, args.ClientPort, args.m_eLogid)
+                                                        End If
                                                     End If
                                                 End If
                                             Else
@@ -480,7 +482,7 @@ Partial Public Class cIngenicoHosp
                                     If objTrans IsNot Nothing Then
                                         LogData("**** TRANS NOT YET FINAL **** " & szDescription, args.ClientIP, args.ClientPort, args.m_eLogid)
                                         objTrans.RemoveSubTotalLines(m_szAppPath, args.m_eLogid, Nothing, objCurrency.CurrencySymbol, Nothing, objClerk, m_objThisEcr, Nothing, False, Nothing, Nothing, Nothing)
-                                        m_objEngine.WritePendingSales(objTrans, m_szAppPath, m_objThisEcr, m_objThisEcr.BusinessDate, False, m_iSendSalesToTerminal, 0, objClerk, False, True, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ePendingSalesFlag))
+                                        If m_objEngine IsNot Nothing Then m_objEngine.WritePendingSales(objTrans, m_szAppPath, m_objThisEcr, m_objThisEcr.BusinessDate, False, m_iSendSalesToTerminal, 0, objClerk, False, True, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.ePendingSalesFlag))
                                         SerializeWithVerify("BILLRESULT", objTrans, objTrackRec.GetTrackPath(m_szAppPath), args.ClientIP, args.ClientPort, args.m_eLogid)
                                     Else
                                         LogData("**** TRANS FINAL **** " & szDescription, args.ClientIP, args.ClientPort, args.m_eLogid)
