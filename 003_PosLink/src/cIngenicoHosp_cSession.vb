@@ -201,9 +201,9 @@ Partial Public Class cIngenicoHosp
             If Not m_bIsRefund Then
                 ' The amount goes out in minor units as a string, so 12.34 becomes 1234; for a
                 ' refund it becomes -1234.
-                m_szSentValue = dValue * 100
+                m_szSentValue = CLng(dValue * 100).ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
-                m_szSentValue = (dValue * 100) * -1
+                m_szSentValue = CLng((dValue * 100) * -1).ToString(System.Globalization.CultureInfo.InvariantCulture)
             End If
 
             If IsConnected Then
