@@ -34,9 +34,9 @@ Public Class cInstallFrameWork
             }
             Dim objRet1 As EposWebComms.cWebRequest.cWebRequestResult = objClient.GetFile(szURL, "dotNetFx40_Full_x86_x64.exe", m_szAppPath, Nothing, m_szCabFilev4)
             If objRet1.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
-                objRet = objCheckUpdates.GetFile(m_szCabFilev4, "", m_szAppPath, Nothing, String.Empty, String.Empty, Nothing, m_szDomain, 0, cCheckForUpdates.cServerFileInfo.eFileType.eUnknown)
-            Else
                 objRet = New cCheckForUpdates.cGetFileResult : objRet.m_eStatus = cCheckForUpdates.cGetFileResult.eStatus.eOK
+            Else
+                objRet = objCheckUpdates.GetFile(m_szCabFilev4, "", m_szAppPath, Nothing, String.Empty, String.Empty, Nothing, m_szDomain, 0, cCheckForUpdates.cServerFileInfo.eFileType.eUnknown)
             End If
         Else
             objRet = New cCheckForUpdates.cGetFileResult : objRet.m_eStatus = cCheckForUpdates.cGetFileResult.eStatus.eOK
@@ -56,6 +56,9 @@ Public Class cInstallFrameWork
                 p.Start()
             Catch ex As Exception
                 e = ex
+                cEngineBase.DoAssert(ex)
+                p.Dispose()
+                Return
             End Try
             Try
                 ' WaitForInputIdle throws for a process with no message loop. The error is caught
@@ -76,6 +79,7 @@ Public Class cInstallFrameWork
                 If bExit = True Then Exit For
                 Threading.Thread.Sleep(10)
             Next
+            p.Dispose()
         End If
     End Sub
 End Class
