@@ -501,10 +501,12 @@ Partial Public Class cKVDocument
             Get
                 Dim szData As String = String.Empty
                 If Not m_arrData Is Nothing Then
+                    Dim bFirst As Boolean = True
                     For Each szLine As String In m_arrData
-                        If szData.Length > 0 Then
+                        If Not bFirst Then
                             szData &= ChrW(5)
                         End If
+                        bFirst = False
                         szData &= szLine
                     Next
                 End If
