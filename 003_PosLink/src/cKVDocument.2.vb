@@ -402,9 +402,9 @@ Partial Public Class cKVDocument
                 ' When the caller has none yet (below 1), a new one is made and passed back
                 ' through the ByRef argument, so the caller can send the same print group header
                 ' with the same number next time.
-                If lPrintGroupKVLineNo < 1 Then
-                    lPrintGroupKVLineNo = BitConverter.ToInt64(System.Guid.NewGuid.ToByteArray(), 0)
-                End If
+                Do While lPrintGroupKVLineNo < 1
+                    lPrintGroupKVLineNo = BitConverter.ToInt64(System.Guid.NewGuid.ToByteArray(), 0) And Long.MaxValue
+                Loop
 
                 objLine.m_lLineNo = lPrintGroupKVLineNo
 
