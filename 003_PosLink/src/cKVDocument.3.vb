@@ -520,17 +520,23 @@ Partial Public Class cKVDocument
                 If nw.OpenComPort("COM" & CStr(m_objKVRec.m_lCommPort), m_objKVRec.m_lBaudRate, 0, 3, cPrinters.eHandShake.eCTSRTS, 300, False, True).m_eResult = cTCPClient2.eComPortStatus.eComOpen Then
 
 
-                    ' Success is decided by the port opening; the replies to the line and
-                    ' terminator sends are not checked.
+                    ' Success needs the port to open and every line and terminator send to be
+                    ' answered OK.
                     objResult.m_bOK = True
 
                     'Actually send the data now !
                     For Each objLine As cKVDocument.cKVLine In m_arrLines
-                        nw.SendAndReply(objLine.PluByteArray(), 0)
+                        If nw.SendAndReply(objLine.PluByteArray(), 0).Status <> cTCPDataBuffer2.StatusTypes.eOK Then
+                            objResult.m_bOK = False
+                            objResult.m_szError = "Failed To Send Data"
+                        End If
                     Next
 
                     'Send the terminating code
-                    nw.SendAndReply(FinalByteArray(), 0)
+                    If nw.SendAndReply(FinalByteArray(), 0).Status <> cTCPDataBuffer2.StatusTypes.eOK Then
+                        objResult.m_bOK = False
+                        objResult.m_szError = "Failed To Send Data"
+                    End If
 
                     'Close the port - we've finished with it.
                     nw.CloseComPort()
@@ -653,7 +659,8 @@ Partial Public Class cKVDocument
         ' Fields are separated by Chr(2): doc id, status as its number, then day, month, year,
         ' hour, minute, second. For doc 42 the payload starts "42", Chr(2), the status value,
         ' Chr(2), the day.
-        Dim szData As String = lKVDocID & Chr(2) & eNewStatus & Chr(2) & Date.Now.Day & Chr(2) & Date.Now.Month & Chr(2) & Date.Now.Year & Chr(2) & Date.Now.Hour & Chr(2) & Date.Now.Minute & Chr(2) & Date.Now.Second
+        Dim dtStatusNow As Date = Date.Now
+        Dim szData As String = lKVDocID & Chr(2) & eNewStatus & Chr(2) & dtStatusNow.Day & Chr(2) & dtStatusNow.Month & Chr(2) & dtStatusNow.Year & Chr(2) & dtStatusNow.Hour & Chr(2) & dtStatusNow.Minute & Chr(2) & dtStatusNow.Second
         Dim objResult As New cUpdateOrderStatusResult
         Dim objKVs As Hashtable
         Dim objKVRec As cKitchenVideoRec
@@ -675,6 +682,13 @@ Partial Public Class cKVDocument
 
                     If nw.Connect(objKVRec.IPAddress, 27000) Then
                         eJobStatus = nw.InitKVJob(cTCPServer2.IRCKV2JobTypes.eIRCGetKVLink2, szData, 30).Status
+                        If eJobStatus <> cTCPDataBuffer2.StatusTypes.eOK Then
+                            objResult.m_bError = True
+                            objResult.m_szError = "Failed To Send Data To: " & objKVRec.IPAddress
+                        End If
+                    Else
+                        objResult.m_bError = True
+                        objResult.m_szError = "Failed To Connect To: " & objKVRec.IPAddress
                     End If
 
                     ' Called whether or not the connect succeeded.
