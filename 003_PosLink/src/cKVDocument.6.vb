@@ -199,11 +199,24 @@ Partial Public Class cKVDocument
             sString &= m_objBusDate.Day & sPrefix
             sString &= m_objBusDate.Month & sPrefix
             sString &= m_objBusDate.Year & sPrefix
+            ' Indexes 60 to 64 (ticket colours) and 67 to 69 are sent as empty fields.
+            sString &= sPrefix & sPrefix & sPrefix & sPrefix & sPrefix
             sString &= m_lTrackNumber & sPrefix
             sString &= PagerNo & sPrefix
+            sString &= sPrefix & sPrefix & sPrefix
             sString &= TableDescription & sPrefix
             sString &= WebOrderDisplayNo & sPrefix
             sString &= MobileNo & sPrefix
+            sString &= EposDatabase.cUtilities.BoolToNumber(m_bRealTime) & sPrefix
+            sString &= CInt(m_eOrderStatus) & sPrefix
+            sString &= m_objOrderStatusTime.Day & sPrefix
+            sString &= m_objOrderStatusTime.Month & sPrefix
+            sString &= m_objOrderStatusTime.Year & sPrefix
+            sString &= m_objOrderStatusTime.Hour & sPrefix
+            sString &= m_objOrderStatusTime.Minute & sPrefix
+            sString &= m_objOrderStatusTime.Second & sPrefix
+            sString &= m_szPagerOrderGUID & sPrefix
+            sString &= EposDatabase.cUtilities.BoolToNumber(m_bIsWastage) & sPrefix
             sString &= DeliveryLocation & sPrefix
             ' DontMerge and HasAllergen are appended as Booleans directly, so they go out as the
             ' words True or False, not the 1 or 0 that BoolToNumber writes.
