@@ -237,12 +237,12 @@ Partial Public Class cKVDocument
 
                             lItemNo = 1
                             For Each objCondimentPlu As EposDatabase.cPluConsolidator.cPluRec In objItemSold.CondimentPlus
-                                ' Each condiment line is given the main item's TransItemKey rather
-                                ' than its own, which ties it to its parent item.
+                                ' Each condiment line is given the main item's TransItemKey, when
+                                ' there is one, rather than its own, which ties it to its parent item.
                                 Me.AddLine(CInt(objCondimentPlu.SoldOnEcr), objCondimentPlu.SoldClerkName, objCondimentPlu.PluNo, objCondimentPlu.Description, CInt(objCondimentPlu.Quantity), objCondimentPlu.Value, _
                                      objCondimentPlu.IsCondiment, objCondimentPlu.ErrorCorrected, objCondimentPlu.PrinterGroup, objCondimentPlu.DoubleWidth, _
                                      objCondimentPlu.DoubleHeight, objCondimentPlu.Bold, objCondimentPlu.Red, objCondimentPlu.HasCondiments, _
-                                     objCondimentPlu.ModifierNo, objCondimentPlu.AddToStats, objCondimentPlu.PriceLevel, objCondimentPlu.TimeSold, objCondimentPlu.DateSold, objCondimentPlu.SoldClerkID, objCondimentPlu.Refunded, objMainPlu.TransItemKey)
+                                     objCondimentPlu.ModifierNo, objCondimentPlu.AddToStats, objCondimentPlu.PriceLevel, objCondimentPlu.TimeSold, objCondimentPlu.DateSold, objCondimentPlu.SoldClerkID, objCondimentPlu.Refunded, If(objMainPlu IsNot Nothing, objMainPlu.TransItemKey, objCondimentPlu.TransItemKey))
                                 lItemNo += 1
                             Next
                         Next
