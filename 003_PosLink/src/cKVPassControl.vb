@@ -250,7 +250,7 @@ Public Class cKVPassControl
                     ' Cashed-off item groups are skipped.
                     If oTransItems.CashedOff = False Then
                         For lIndex = 0 To oTransItems.Items.Count() - 1
-                            oTransItem = objTransaction.TransItems.Item(lIndex)
+                            oTransItem = oTransItems.Items.Item(lIndex)
                             If oTransItem Is Nothing = False Then
                                 If oTransItem.LineType = cTransItem.eLineTypes.ePluLine Then
                                     iQuantity = oTransItem.Quantity
