@@ -1731,6 +1731,7 @@ Public Class cKeyboardInput
                 m_objScanner1Data.m_szOpenError = objR.m_szError
                 CloseScanner1Ports(False)
             Else
+                bOK = True
                 If (m_objScanner1Data.m_objThread Is Nothing) Then
                     m_objScanner1Data.m_objThread = New Threading.Thread(AddressOf Scanner1OPOSReadThread)
                     m_objScanner1Data.m_objThread.Name = "Scanner1OPOSReadThread"
@@ -1768,6 +1769,7 @@ Public Class cKeyboardInput
                 m_objScanner2Data.m_szOpenError = objR.m_szError
                 CloseScanner2Ports(False)
             Else
+                bOK = True
                 If (m_objScanner2Data.m_objThread Is Nothing) Then
                     m_objScanner2Data.m_objThread = New Threading.Thread(AddressOf Scanner2OPOSReadThread)
                     m_objScanner2Data.m_objThread.Name = "Scanner2OPOSReadThread"
@@ -1804,6 +1806,7 @@ Public Class cKeyboardInput
                 m_objMSRData.m_szOpenError = objR.m_szError
                 CloseMagSwipePorts(False)
             Else
+                bOK = True
                 If (m_objMSRData.m_objThread Is Nothing) Then
                     m_objMSRData.m_objThread = New Threading.Thread(AddressOf MSROPOSReadThread)
                     m_objMSRData.m_objThread.Name = "MSROPOSReadThread"
