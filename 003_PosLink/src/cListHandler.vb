@@ -385,7 +385,7 @@ Public Class cListHandler
 
         If objListOfIndex.Count > 0 Then
             For Each szKey As String In objListOfIndex.Keys
-                m_objRecordSet.DeleteALL(szWhere & " AND " & m_szLineKeyField & " = " & szSep & szKey.Replace("'", "''") & szSep)
+                m_objRecordSet.DeleteALL(If(szWhere.Length > 0, szWhere & " AND ", "") & m_szLineKeyField & " = " & szSep & szKey.Replace("'", "''") & szSep)
             Next
         End If
 
