@@ -63,7 +63,7 @@ Public Class cLokeRequests
         ''' </summary>
         Public Sub Decode(ByVal objReader As cSimpleJSONRead)
             m_sztransactionId = objReader.GetString("transactionId")
-            m_szrefId = objReader.GetString("transactionId")
+            m_szrefId = objReader.GetString("refId")
             m_szterminalId = objReader.GetString("terminalId")
             m_szclientId = objReader.GetString("clientId")
             m_szstate = objReader.GetString("state")
@@ -496,6 +496,8 @@ Public Class cLokeRequests
         Dim objJsonErr As New cSimpleJSONRead(szErr)                ' {"error":{"message":"Unauthorized","status":401,"errorType":"authorization"}}
         If objJsonErr.GetString("message").Length > 0 Then
             szAns = objJsonErr.GetString("message")
+        ElseIf objJsonErr.GetString("error.message").Length > 0 Then
+            szAns = objJsonErr.GetString("error.message")
         End If
         Return szAns
     End Function
@@ -756,6 +758,7 @@ Public Class cLokeRequests
                         objItem.m_szId = "OTHER_" & objTrans.Offset
                         objItem.m_szName = objLine.Description
                         arrItems.Add(objItem)
+                        iItemTotal += objItem.m_iAmount
 
                 End Select
             Else
