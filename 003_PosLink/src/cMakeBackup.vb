@@ -27,6 +27,7 @@ Public Class cMakeBackup
         m_bBackupTermConfig = bBackupTermConfig
         m_szFolderToBackupTo = szFolderToBackupTo
         m_bResult = True
+        m_bBackupRunning = True
         If m_bOnThread Then
             Dim objThread = New Threading.Thread(AddressOf MakeBackup) With {
                .Name = "MakeBackup"
@@ -73,6 +74,7 @@ Public Class cMakeBackup
         SyncLock m_objBackupLock
             cLog.Log(m_szAppPath, cLog.eLogType.SupportOnly, "In MakeBackup OnThread: " & m_bOnThread & " FileName: " & m_szFileName & " Folder: " & m_szFolderToBackupTo)
             m_bBackupRunning = True
+            Dim outFile As FileStream = Nothing
 
             Try
 
@@ -115,8 +117,6 @@ Public Class cMakeBackup
                         Exit Do
                     End If
                 Loop
-
-                Dim outFile As FileStream = Nothing
 
                 If gblOptions.arrDataBaseTypes IsNot Nothing Then
 
@@ -184,6 +184,9 @@ Public Class cMakeBackup
 
             Catch ex As Exception
                 m_bResult = False
+                If outFile IsNot Nothing Then
+                    cUtilities.CloseFileStream(outFile)
+                End If
                 cLog.Log(m_szAppPath, cLog.eLogType.SupportOnly, "MakeBackup Ex: " & ex.Message, cLog.SeverityLevel.eError)
             End Try
 
