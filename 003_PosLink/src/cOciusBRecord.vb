@@ -712,9 +712,13 @@ Public Class cOciusBRecord
             Select Case iLoop
                 Case 0
                     Try
-                        ' Val reads the leading number, so "-1" gives -1 and text with no leading
-                        ' number gives 0.
-                        m_iTransStatus = CInt(Val(szValue))
+                        ' Val reads the number, so "-1" gives -1. An empty or non-numeric field
+                        ' gives -1.
+                        If IsNumeric(szValue) Then
+                            m_iTransStatus = CInt(Val(szValue))
+                        Else
+                            m_iTransStatus = -1
+                        End If
                     Catch ex As Exception
                         m_iTransStatus = -1
                     End Try
