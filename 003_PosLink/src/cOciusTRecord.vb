@@ -508,7 +508,7 @@ Public Class cOciusTRecord
         'Note reg account on file is now shared through all integration versions (used to be MRN field)
         If m_eModifierHexbitmap = eModifier.eNoSpecialHandling Then
             'Get this from the device rec if not set somewhere else 
-            If m_eRegAccountOnFile = eRegAccountOnFile.eNotSet Then
+            If m_eRegAccountOnFile = eRegAccountOnFile.eNotSet AndAlso objDevice IsNot Nothing Then
                 ' Applies only when no modifier is set and nothing chose a registration mode. The
                 ' device's value is then kept on this record for later calls.
                 m_eRegAccountOnFile = objDevice.m_eRegisterAccountOnFile
@@ -576,7 +576,7 @@ Public Class cOciusTRecord
         szMessage &= ","        'Street
         szMessage &= Format(dTransactionValue, "#0.00") & ","   'Sales value
 
-        If objDevice.IsVerifoneEngage Then
+        If objDevice IsNot Nothing AndAlso objDevice.IsVerifoneEngage Then
             szMessage &= ","
         Else
             ' Empty when the terminal prompts for cash back; otherwise a zero is sent as "0.00".
@@ -601,7 +601,7 @@ Public Class cOciusTRecord
         szMessage &= m_AccountID
 
         'Note the following 4 bits are only for Verifone Engage
-        If objDevice.IsVerifoneEngage Then
+        If objDevice IsNot Nothing AndAlso objDevice.IsVerifoneEngage Then
             szMessage &= "," 'AmountAdditionalInfo
             szMessage &= "," 'VATAnO
             szMessage &= "," 'VATValue('INT): integer. VAT amount.Only for India Rural
@@ -829,16 +829,16 @@ Public Class cOciusTRecord
                 Case 0
                     ' Transaction result
                     Try
-                        ' Val reads the leading number and gives 0 for text it cannot parse, so
-                        ' non-numeric text reads as result 0. Only a number outside Integer range
-                        ' reaches the catch and gives -1.
+                        ' Val reads the leading number; empty or non-numeric text gives -1, as
+                        ' does a number outside Integer range through the catch.
                         m_iTransStatus = CInt(Val(szStubb))
+                        If Not IsNumeric(szStubb) Then m_iTransStatus = -1
                     Catch ex As Exception
                         m_iTransStatus = -1
                     End Try
                     ' Any code of 0 or more counts as OK here, while OKTransactionResult accepts
-                    ' only 0, 6 and 170. An empty reply splits into one empty field and Val gives
-                    ' 0 for it, so that also sets TransactionOK.
+                    ' only 0, 6 and 170. An empty reply splits into one empty field, which gives
+                    ' -1, so it leaves TransactionOK False.
                     If m_iTransStatus >= 0 Then m_bTransactionOK = True
                     ' -85 asks for a login. Being negative, it also leaves TransactionOK False.
                     If m_iTransStatus = -85 Then m_bNeedLogon = True

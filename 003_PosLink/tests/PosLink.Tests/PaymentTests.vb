@@ -468,6 +468,30 @@ Public Class PaymentTests
         End Try
     End Sub
 
+    ' An Ocius terminal's answer with nothing in its result field is no approval: the till shows it as an error, and OK keeps the
+    ' sale unpaid.
+    <Fact>
+    Public Sub AnOciusAnswerWithoutAResultPaysNothing()
+        Dim arrListeners() As Net.Sockets.TcpListener = OciusService(",0,4.30,0,0,476173******0010,1230,,,,,,VISA,,,123456,,")
+        CardTerminal(cEFTDevices.eEFTSystem.eOcius)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Card", 3000))
+            Dim objTerminal As frmChipAndPinProcess = m_objTill.Dialog(Of frmChipAndPinProcess)()
+            Day.Answer(m_objTill, "OK")
+            Assert.True(m_objTill.Closed(objTerminal))
+            Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30 = 4.30", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            For Each objListener As Net.Sockets.TcpListener In arrListeners
+                objListener.Stop()
+            Next
+            CardTerminal(cEFTDevices.eEFTSystem.eeService)
+        End Try
+    End Sub
+
     ' A ledger sale (media 26, eNumMediaTypes.LedgerSaleMedia) on the stock system's database (an empty one here) opens the customer
     ' search, whose keyboard shows its Add New key; touched, it opens the new customer's screen.
     <Fact>
