@@ -1337,6 +1337,7 @@ Public Class cOrderGenieExport
     Private Function GetAllChildKeyboards(ByVal keyboardNo As Long) As List(Of Long)
         Dim objRetVal As New List(Of Long)
         Me.FindChildKeyboards(keyboardNo, objRetVal)
+        objRetVal.Remove(keyboardNo)
         Return objRetVal
     End Function
 
