@@ -35,9 +35,11 @@ Public Class cPagerDeviceComms
 		' The session is registered before Page runs because a synchronous page raises
 		' PageComplete before Page returns, and the handler must find the entry to remove it.
 		' CancelPage looks sessions up here while a threaded page waits out its delay.
-		If Not m_arrPagerSessions.ContainsKey(objProc.SessionGUID) Then
-			m_arrPagerSessions.Add(objProc.SessionGUID, objProc)
-		End If
+		SyncLock m_arrPagerSessions
+			If Not m_arrPagerSessions.ContainsKey(objProc.SessionGUID) Then
+				m_arrPagerSessions.Add(objProc.SessionGUID, objProc)
+			End If
+		End SyncLock
 
 		objProc.Page(bOnThread)
 
@@ -116,9 +118,11 @@ Public Class cPagerDeviceComms
 
 		objProc = CType(sender, cPageDeviceProc)
 
-		If m_arrPagerSessions.ContainsKey(objProc.SessionGUID) Then
-			m_arrPagerSessions.Remove(objProc.SessionGUID)
-		End If
+		SyncLock m_arrPagerSessions
+			If m_arrPagerSessions.ContainsKey(objProc.SessionGUID) Then
+				m_arrPagerSessions.Remove(objProc.SessionGUID)
+			End If
+		End SyncLock
 
 		RemoveHandler objProc.PageComplete, AddressOf OnPageComplete
 
@@ -467,7 +471,8 @@ Public Class cPagerDeviceComms
 								' The order name holds the pager ID as text, as CreateOrderProc
 								' posts it with CStr, so the match is numeric. A failed lookup is
 								' not reported, and creation goes ahead.
-								If CDbl(o.m_szName) = m_objPageDevice.PagerID Then
+								Dim dName As Double
+								If Double.TryParse(o.m_szName, dName) AndAlso dName = m_objPageDevice.PagerID Then
 									objRet.m_bError = True
 									objRet.m_szError = "Order already active for pager"
 									' The caller gets the existing order's uuid in place of a new
@@ -849,7 +854,8 @@ Public Class cPagerDeviceComms
 										' and left in place after paging.
 										If Not objActiveOrders.m_bError AndAlso objActiveOrders.m_arrRecs IsNot Nothing Then
 											For Each o As cPagerDeviceComms.cOrderRec In objActiveOrders.m_arrRecs
-												If CDbl(o.m_szName) = m_objPageDevice.PagerID Then
+												Dim dName As Double
+												If Double.TryParse(o.m_szName, dName) AndAlso dName = m_objPageDevice.PagerID Then
 													objCreateResult.m_objOrder = o
 													objCreateResult.m_bCreated = False 'Set Order already created
 												End If
@@ -900,6 +906,9 @@ Public Class cPagerDeviceComms
 											objJSON = New cSimpleJSONRead(objWebReturn.m_szError)
 											objRet.m_bError = True
 											objRet.m_szError = objJSON.GetString("message")
+											If objRet.m_szError.Length = 0 Then
+												objRet.m_szError = objWebReturn.m_szError
+											End If
 										End If
 
 										' Only an order created by this page is deleted
@@ -974,9 +983,9 @@ Public Class cPagerDeviceComms
 														objSend = SendData(szData, objPagerTypesRec)
 														If Not objSend.m_bError Then
 															Dim bGotReply As Boolean = False
-															' Replies with a different id, or whose ret is not
-															' "0", are skipped. The wait ends on a matching
-															' success or when the socket drops.
+															' Replies with a different id are skipped. The wait
+															' ends on the reply with this id, when no reply
+															' arrives in time, or when the socket drops.
 															Do While m_objSocket.Connected
 																objDataReturn = GetReply(Chr(10), 10, objPagerTypesRec)
 																If Not objDataReturn.m_bError Then
@@ -986,8 +995,10 @@ Public Class cPagerDeviceComms
 																			bGotReply = True
 																			Exit Do
 																		End If
-
+																		Exit Do
 																	End If
+																Else
+																	Exit Do
 																End If
 															Loop
 															If Not bGotReply Then

@@ -182,10 +182,12 @@ Public Class OutsideServicesTests
     ''' <summary>
     ''' Buzz Pager for pager 7 on a network transmitter (PlusPaging, system 3), a stand-in on the transmitter's port 3700 at a
     ''' loopback address: the till logs on to the service the transmitter offers, pages pager 7, reads the transmitter's answer
-    ''' to that page and hangs up.
+    ''' to that page (ret 0 taken, ret 1 refused) and hangs up.
     ''' </summary>
-    <Fact>
-    Public Sub BuzzPagerPagesItsPagerThroughTheTransmitter()
+    <Theory>
+    <InlineData("0")>
+    <InlineData("1")>
+    Public Sub BuzzPagerPagesItsPagerThroughTheTransmitter(ByVal szRet As String)
         Day.SignedOn(m_objTill)
         Dim objTransmitter As Net.Sockets.TcpListener = Nothing
         Dim objRandom As New Random
@@ -213,7 +215,7 @@ Public Class OutsideServicesTests
                         Dim szPage As String = HeardLine(objReader)
                         arrHeard.Add(szPage)
                         If szPage IsNot Nothing Then
-                            objWriter.WriteLine("<PageReply id=""" & Text.RegularExpressions.Regex.Match(szPage, "id=""(\d+)""").Groups(1).Value & """ ret=""0"" />")
+                            objWriter.WriteLine("<PageReply id=""" & Text.RegularExpressions.Regex.Match(szPage, "id=""(\d+)""").Groups(1).Value & """ ret=""" & szRet & """ />")
                             If HeardLine(objReader) Is Nothing Then arrHeard.Add("closed")
                         End If
                     End Using
