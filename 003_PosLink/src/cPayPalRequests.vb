@@ -262,6 +262,7 @@ Public Class cPayPalRequests
                         m_objService.Proxy = objProxy.m_objProxy
                     End If
                     m_objService.KeepAliveService = Me.KeepAliveService
+                    m_objService.SendChunked = Me.SendChunked
                 End If
             Else
                 LastException = "Invalid WebService URL Setup"
