@@ -294,9 +294,12 @@ Public Class cPaymentSenseCloud
         szJSON &= """jsonrpc"": ""2.0"","
         szJSON &= """result"": {"
         objTrans = GetTransaction(objRes)
-        Dim objClerk As EposDatabase.cClerkRec = objTrans.LastActiveClerk
-        Dim objPrintRes As cPrinting.cPrintResult = cPrinting.PrintBill(Nothing, objTrans, 1, False, objClerk, True, cPrinting.eStubPrintOptions.eNone, False, m_iBillManagerPrinterNo, 0, Nothing, True, False, m_objThisEcr, cPrinting.eNumSendType.ePrinter,
+        Dim objPrintRes As cPrinting.cPrintResult = Nothing
+        If (objTrans IsNot Nothing) Then
+            Dim objClerk As EposDatabase.cClerkRec = objTrans.LastActiveClerk
+            objPrintRes = cPrinting.PrintBill(Nothing, objTrans, 1, False, objClerk, True, cPrinting.eStubPrintOptions.eNone, False, m_iBillManagerPrinterNo, 0, Nothing, True, False, m_objThisEcr, cPrinting.eNumSendType.ePrinter,
                                                                         m_bInternetOK, Nothing, Nothing, Nothing, True, True)
+        End If
         If (objPrintRes IsNot Nothing) Then
             If (objPrintRes.PrintDocument IsNot Nothing) Then
                 Dim szArray() As String = objPrintRes.PrintDocument.PrintText(Nothing, EposDatabase.cPrinters.eNumPrinterModels.ePC436, False, cPrintDocument.eFormatLineEndMarker.eCr).Split(vbLf)
