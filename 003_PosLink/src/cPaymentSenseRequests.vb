@@ -391,6 +391,7 @@ Public Class cPaymentSenseRequests
             'Report receipt lines
             objFieldRec = objDecoder.GetValue(szPrefix + "reportLines")
             If objFieldRec Is Nothing = False AndAlso objFieldRec.m_iMaxArray > -1 Then
+                m_arrReportLines = Nothing
                 For x = 0 To objFieldRec.m_iMaxArray
                     objReceiptLine = New cReceiptLine
                     objReceiptLine.DecodeJSON(objDecoder, szPrefix + "reportLines", x)
@@ -877,6 +878,9 @@ Public Class cPaymentSenseRequests
                     m_objDoTransactionResult.m_szError = DecodeError(objResult.m_szError)
                     m_bTransactionPollRunning = False
                     cLog.Log(m_szAppPath, m_eLogType, "In TransactionPoll Error: " & objResult.m_szError)
+                Else
+                    ' Wait the normal poll interval before retrying
+                    Threading.Thread.Sleep(700)
                 End If
             Else
                 iRetries = 0
