@@ -94,7 +94,7 @@ Partial Public Class cPepperRequests
             szData &= AddJSONField("orderId", objPayResult.OrderID, True) & ","
 
 
-            szData &= AddJSONField("value", dTotalToPay, False) & ","
+            szData &= AddJSONField("value", dTotalToPay.ToString(System.Globalization.CultureInfo.InvariantCulture), False) & ","
 
             ' Each case ends with a comma because shortCode is always written last. A payment type
             ' not listed here simply leaves paymentType out of the body.
@@ -208,7 +208,7 @@ Partial Public Class cPepperRequests
         szData = String.Empty
         szData &= "{"
 
-        szData &= AddJSONField("totalPrice", dTotalToPay, False) & ","
+        szData &= AddJSONField("totalPrice", dTotalToPay.ToString(System.Globalization.CultureInfo.InvariantCulture), False) & ","
 
         szData &= AddJSONField("state", "COMPLETED", True)
 
@@ -221,8 +221,13 @@ Partial Public Class cPepperRequests
             ' With bString False, the value is written raw, so this emits "basket": [ and opens
             ' the array. The matching ] is written later with an empty field name.
             szData &= AddJSONField("basket", "[", False)
+            Dim bItemAdded As Boolean = False
             For iCnt As Integer = 0 To arrItems.Length - 1
                 If Not arrItems(iCnt) Is Nothing Then
+                    If bItemAdded Then
+                        szData &= ", "
+                    End If
+                    bItemAdded = True
                     szData &= "{"
                     szData &= AddJSONField("id", arrItems(iCnt).m_szID, True) & ","
                     szData &= AddJSONField("category", arrItems(iCnt).m_szCat, True) & ","
@@ -253,9 +258,6 @@ Partial Public Class cPepperRequests
                     End If
 
                     szData &= "}"
-                    If iCnt <> arrItems.Length - 1 Then
-                        szData &= ", "
-                    End If
                 End If
             Next
             szData &= AddJSONField("", "]", False)
@@ -331,12 +333,12 @@ Partial Public Class cPepperRequests
 
             objRes.m_szData &= AddJSONField("locationId", LocationID, True) & ","
 
-            objRes.m_szData &= AddJSONField("totalPrice", dTotalToPay, False) & ","
+            objRes.m_szData &= AddJSONField("totalPrice", dTotalToPay.ToString(System.Globalization.CultureInfo.InvariantCulture), False) & ","
             ' Tax and payment are always sent as zero. Price and amount to pay both take the
             ' rounded total.
             objRes.m_szData &= AddJSONField("totalTax", 0, False) & ","
             objRes.m_szData &= AddJSONField("totalPayment", 0, False) & ","
-            objRes.m_szData &= AddJSONField("totalToPay", dTotalToPay, False) & ","
+            objRes.m_szData &= AddJSONField("totalToPay", dTotalToPay.ToString(System.Globalization.CultureInfo.InvariantCulture), False) & ","
 
             objRes.m_szData &= AddJSONField("loyaltyBurned", lLoyaltyUsedPoints, False) & ","
 
