@@ -28,7 +28,7 @@ Partial Public Class cPepperRequests
       Dim dRefund As Double = dTotalToPay * -1
 
       szData &= "{"
-      szData &= AddJSONField("refundAmount", CStr(dRefund), False)
+      szData &= AddJSONField("refundAmount", dRefund.ToString(System.Globalization.CultureInfo.InvariantCulture), False)
       szData &= "}"
 
       ' The refund is a PUT to the transaction itself, with refund=true in the query string.
@@ -271,7 +271,7 @@ Partial Public Class cPepperRequests
 
     Public Property FullName As String
       Get
-        ' The getter returns an empty string for an unset name, but Compare reads the raw field.
+        ' The getter returns an empty string for an unset name.
         If m_szUserFullName Is Nothing Then
           Return String.Empty
         Else
@@ -355,15 +355,15 @@ Partial Public Class cPepperRequests
           ' Here x is compared against y, so the earliest created record sorts first.
           iResult = objX.m_dtCreated.Ticks.CompareTo(objY.m_dtCreated.Ticks)
         Case eSortOrder.eNameAsc
-          ' This reads the private field rather than FullName, so both names must be set or
-          ' CompareTo is called on Nothing. String.CompareTo is culture-sensitive.
-          iResult = objX.m_szUserFullName.CompareTo(objY.m_szUserFullName)
+          ' This reads FullName, so an unset name compares as an empty string.
+          ' String.CompareTo is culture-sensitive.
+          iResult = objX.FullName.CompareTo(objY.FullName)
         Case eSortOrder.eNameDesc
-          iResult = objY.m_szUserFullName.CompareTo(objX.m_szUserFullName)
+          iResult = objY.FullName.CompareTo(objX.FullName)
         Case Else
           ' eNone and any unlisted value fall through to the same descending name order as
           ' eNameDesc.
-          iResult = objY.m_szUserFullName.CompareTo(objX.m_szUserFullName)
+          iResult = objY.FullName.CompareTo(objX.FullName)
       End Select
 
       Return iResult
