@@ -449,8 +449,7 @@ Partial Public Class cPepperRequests
                     objItem.PassPhrase = objJSON.GetString(szKey, "passphrase")
                     objItem.PhotoBase64 = objJSON.GetString(szKey, "photo")
                     objItem.m_lPoints = objJSON.GetLong(szKey, "points")
-                    ' Balance is read with GetLong, while the other totals use GetDouble.
-                    objItem.m_dTotalValue = objJSON.GetLong(szKey, "balance")
+                    objItem.m_dTotalValue = objJSON.GetDouble(szKey, "balance")
                     objItem.m_szDescription = objJSON.GetString(szKey, "fullname")
                     objItem.m_bDeleted = objJSON.GetBool(szKey, "deleted")
                     ' With no linekey the user id serves as the key. If both are empty, the key

@@ -412,7 +412,7 @@ Partial Public Class cPepperRequests
                         itemCust.PassPhrase = objJSONR.GetString(iDX, "passphrase")
                         itemCust.PhotoBase64 = objJSONR.GetString(iDX, "photo")
                         itemCust.m_lPoints = objJSONR.GetLong(iDX, "points")
-                        itemCust.m_dTotalValue = objJSONR.GetLong(iDX, "balance")
+                        itemCust.m_dTotalValue = objJSONR.GetDouble(iDX, "balance")
 
                         itemCust.m_szDescription = objJSONR.GetString(iDX, "fullname")
                         itemCust.m_bDeleted = objJSONR.GetBool(iDX, "deleted")
