@@ -632,7 +632,7 @@ Partial Public Class cPepperRequests
         Public Sub DeCode(objDecoder As cSimpleJSONRead, x As Integer)
             m_szID = objDecoder.GetString("items", x, "id")
             m_szPrimaryUserID = objDecoder.GetString("items", x, "primaryUserId")
-            m_szLocationID = objDecoder.GetString("items", x, "locationid")
+            m_szLocationID = objDecoder.GetString("items", x, "locationId")
         End Sub
     End Class
     Public Class cGetOpenOrdersResult
