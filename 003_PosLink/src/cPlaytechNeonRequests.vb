@@ -659,7 +659,7 @@ Public Class cPlaytechNeonRequests
     End Function
 
     ''' <summary>
-    ''' The names are inserted into the request exactly as given.
+    ''' The names are escaped as XML text before they are inserted into the request.
     ''' </summary>
     Public Function FindNeonCustomers(ByVal szForename As String, szSurname As String) As cGetCustomersInCasinoResult
 
@@ -672,8 +672,8 @@ Public Class cPlaytechNeonRequests
         szRequest.Append("<int:FindCustomers>")
         szRequest.Append("<int:request>")
         szRequest.Append("<ig:ComputerName>" & szEcrInformation & "</ig:ComputerName>")
-        szRequest.Append("<ig:Forename>" & szForename & "</ig:Forename>")
-        szRequest.Append("<ig:Surname>" & szSurname & "</ig:Surname>")
+        szRequest.Append("<ig:Forename>" & System.Security.SecurityElement.Escape(szForename) & "</ig:Forename>")
+        szRequest.Append("<ig:Surname>" & System.Security.SecurityElement.Escape(szSurname) & "</ig:Surname>")
         szRequest.Append("</int:request>")
         szRequest.Append("</int:FindCustomers>")
         szRequest.Append("</soapenv:Body>")
@@ -1296,9 +1296,9 @@ Public Class cPlaytechNeonRequests
         szRequest.Append("<ig:ComputerName>" & szEcrInformation & "</ig:ComputerName>")
         ' The same reference goes in both Comment and Reference.
         szRequest.Append("<ig:Comment>" & objResult.m_szRef & "</ig:Comment>")
-        ' Concatenating a Double uses the current culture's format, so 12.5 becomes "12,5" under a
-        ' comma-decimal culture.
-        szRequest.Append("<ig:Cost>" & dValue & "</ig:Cost>")
+        ' The Cost is formatted with the invariant culture, so 12.5 is always sent as "12.5",
+        ' whatever the current culture.
+        szRequest.Append("<ig:Cost>" & dValue.ToString(Globalization.CultureInfo.InvariantCulture) & "</ig:Cost>")
         szRequest.Append("<ig:CustomerNumber>" & objCheckedinCustomer.CustomerNo & "</ig:CustomerNumber>")
 
         AddItemJson(szRequest, lItemPostingCode)
@@ -1403,7 +1403,7 @@ Public Class cPlaytechNeonRequests
         szRequest.Append("<int:request>")
         szRequest.Append("<ig:ComputerName>" & szEcrInformation & "</ig:ComputerName>")
         szRequest.Append("<ig:Comment>" & objResult.m_szRef & "</ig:Comment>")
-        szRequest.Append("<ig:Cost>" & dValue & "</ig:Cost>")
+        szRequest.Append("<ig:Cost>" & dValue.ToString(Globalization.CultureInfo.InvariantCulture) & "</ig:Cost>")
         szRequest.Append("<ig:CustomerNumber>" & objCheckedinCustomer.CustomerNo & "</ig:CustomerNumber>")
 
         AddItemJson(szRequest, lItemPostingCode)
@@ -1505,14 +1505,14 @@ Public Class cPlaytechNeonRequests
         Dim dTotalClosingWalletAmount As Double = objTotals.dValue + objGameSaveTotals.dValue
         Dim dTotalLoyaltyPaid As Double = objLoadTotals.dValue + dTotalClosingWalletAmount
         ' Example: dTotalToPay 50, closing wallet 10, NCR card 5 and registered-on-card 15 give a
-        ' closing amount of 15, loyalty paid of 30 and customer paid of 20. The Decimal total
-        ' becomes a Double in this subtraction.
-        Dim dTotalCustomerPaid As Double = dTotalToPay - dTotalLoyaltyPaid
+        ' closing amount of 15, loyalty paid of 30 and customer paid of 20. The loyalty sum
+        ' becomes a Decimal for this subtraction, which drops floating-point remainders.
+        Dim dTotalCustomerPaid As Double = CDbl(dTotalToPay - CDec(dTotalLoyaltyPaid))
 
 
         ' When loyalty media covered the whole bill, nothing is written and no reference number is
         ' used up.
-        If dTotalCustomerPaid = 0 Then
+        If dTotalCustomerPaid <= 0 Then
             objResult.m_bSuccess = True
             objResult.m_szError = ""
             Return objResult
@@ -1539,7 +1539,7 @@ Public Class cPlaytechNeonRequests
         szRequest.Append("<ig:CasinoPaid>" & dCasinoPaid & "</ig:CasinoPaid>")
         szRequest.Append("<ig:Comment>" & lTransNo.ToString & "</ig:Comment>") ' Trans No
         szRequest.Append("<ig:CustomerNumber>" & objCheckedinCustomer.CustomerNo & "</ig:CustomerNumber>")
-        szRequest.Append("<ig:CustomerPaid>" & dTotalCustomerPaid & "</ig:CustomerPaid>")
+        szRequest.Append("<ig:CustomerPaid>" & dTotalCustomerPaid.ToString(Globalization.CultureInfo.InvariantCulture) & "</ig:CustomerPaid>")
         ' szTransFinalizedDate is inserted exactly as passed, so it must already be in the format
         ' the service expects for GamingDate.
         szRequest.Append("<ig:GamingDate>" & szTransFinalizedDate & "</ig:GamingDate>") ' cash_deskdate on payment requests response
@@ -1557,6 +1557,9 @@ Public Class cPlaytechNeonRequests
                 If Not objFileWriter.WriteLine(szRequest.ToString) Then
                     objResult.m_bSuccess = False
                     objResult.m_szError = objFileWriter.LastError
+                Else
+                    objResult.m_bSuccess = True
+                    objResult.m_szError = ""
                 End If
             Else
                 objResult.m_bSuccess = False
