@@ -36,6 +36,9 @@ Public Class cPosLinkConnectionRequests
     ''' <returns>true if setup</returns>
     ''' <remarks></remarks>
     Private Function SetupService(ByVal szURL As String) As cSetupServiceResult
+        If szURL Is Nothing Then
+            Return SetupService()
+        End If
         Dim objResult As New cSetupServiceResult
         objResult.m_bResult = True
         objResult.m_szError = String.Empty
