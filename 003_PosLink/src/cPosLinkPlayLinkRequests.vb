@@ -145,9 +145,7 @@ Public Class cPosLinkPlayLinkRequests
 
         Dim objReturn As SoapApis.PlayLinkReference.cGetPlayLinkBookingsResult = Nothing
 
-        Call SetupService()
-
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If SetupService().m_bResult = True AndAlso Me.CheckVars(CompanyCode, LocationCode) = True Then
 
             Try
                 objReturn = m_objService.GetPlayLinkBookings(m_szKey, iBookingArea, iDay, iMonth, iYear, eStatus)
@@ -167,9 +165,7 @@ Public Class cPosLinkPlayLinkRequests
 
         Dim objReturn As SoapApis.PlayLinkReference.cGetCheckInDataResult = Nothing
 
-        Call SetupService()
-
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If SetupService().m_bResult = True AndAlso Me.CheckVars(CompanyCode, LocationCode) = True Then
 
             Try
                 objReturn = m_objService.GetCheckInData(m_szKey, iDay, iMonth, iyear)
@@ -189,9 +185,7 @@ Public Class cPosLinkPlayLinkRequests
 
         Dim objReturn As SoapApis.PlayLinkReference.cGetPlayLinkBookingResult = Nothing
 
-        Call SetupService()
-
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If SetupService().m_bResult = True AndAlso Me.CheckVars(CompanyCode, LocationCode) = True Then
 
             Try
                 objReturn = m_objService.GetPlayLinkBooking(m_szKey, lBookingRef)
@@ -211,9 +205,7 @@ Public Class cPosLinkPlayLinkRequests
 
         Dim objReturn As SoapApis.PlayLinkReference.cGetPlayLinkBookingsDetailResult = Nothing
 
-        Call SetupService()
-
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If SetupService().m_bResult = True AndAlso Me.CheckVars(CompanyCode, LocationCode) = True Then
 
             Try
                 objReturn = m_objService.GetPlayLinkBookingsDetail(m_szKey, lBookingRef)
@@ -233,10 +225,7 @@ Public Class cPosLinkPlayLinkRequests
 
         Dim objReturn As SoapApis.PlayLinkReference.cHandlePlayLinkCheckInCheckOutResult = Nothing
 
-        Call SetupService()
-
-
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If SetupService().m_bResult = True AndAlso Me.CheckVars(CompanyCode, LocationCode) = True Then
 
             Try
                 objReturn = m_objService.HandlePlayLinkCheckInCheckOut(m_szKey, sFileName, arrBuff, lDataLength, eCheckMode)
@@ -256,9 +245,7 @@ Public Class cPosLinkPlayLinkRequests
 
         Dim objReturn As SoapApis.PlayLinkReference.cUpdatePlayLinkBookingResult = Nothing
 
-        Call SetupService()
-
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If SetupService().m_bResult = True AndAlso Me.CheckVars(CompanyCode, LocationCode) = True Then
 
             Try
                 objReturn = m_objService.UpdatePlayLinkBooking(m_szKey, sFileName, arrBuff, lDataLength)
