@@ -18,11 +18,12 @@ Public Class cPosLinkRoomRequests
 
         Dim objReturn As cCheckOutRoomResult = Nothing
 
-        Call SetupService()
+        Dim objSetup As cSetupServiceResult = SetupService()
 
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If Me.CheckVars(CompanyCode, LocationCode) = True AndAlso objSetup.m_bResult = True Then
             Try
-                objReturn = m_objService.CheckOutRoom(m_szKey, iSiteID, lBookingRef, iClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year, Date.Now.Hour, Date.Now.Minute)
+                Dim dtNow As Date = Date.Now
+                objReturn = m_objService.CheckOutRoom(m_szKey, iSiteID, lBookingRef, iClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year, dtNow.Hour, dtNow.Minute)
                 Call InternetBackOnLine()
             Catch ex As Exception
                 HandleException(ex, 8323)
@@ -38,12 +39,13 @@ Public Class cPosLinkRoomRequests
 
         Dim objReturn As cAddRoomSettleMentResult = Nothing
 
-        Call SetupService()
+        Dim objSetup As cSetupServiceResult = SetupService()
 
-        If Me.CheckVars(CompanyCode, LocationCode) = True Then
+        If Me.CheckVars(CompanyCode, LocationCode) = True AndAlso objSetup.m_bResult = True Then
 
             Try
-                objReturn = m_objService.AddRoomSettleMent(m_szKey, iSiteID, iRoomNo, lBookingRef, dTotalVal, iClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year, Date.Now.Hour, Date.Now.Minute, lOffset, szDescription)
+                Dim dtNow As Date = Date.Now
+                objReturn = m_objService.AddRoomSettleMent(m_szKey, iSiteID, iRoomNo, lBookingRef, dTotalVal, iClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year, dtNow.Hour, dtNow.Minute, lOffset, szDescription)
                 Call InternetBackOnLine()
             Catch ex As Exception
                 HandleException(ex, 4256)
@@ -62,7 +64,8 @@ Public Class cPosLinkRoomRequests
         With SetupService()
             If Me.CheckVars(CompanyCode, LocationCode) = True AndAlso .m_bResult = True Then
                 Try
-                    objReturn = m_objService.AddRoomCharge(m_szKey, iSiteID, iRoomNo, lBookingRef, eItemType, lOffset, iQty, szDescription, dTotalVal, iClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year, Date.Now.Hour, Date.Now.Minute, iModifier, iPriceLevel)
+                    Dim dtNow As Date = Date.Now
+                    objReturn = m_objService.AddRoomCharge(m_szKey, iSiteID, iRoomNo, lBookingRef, eItemType, lOffset, iQty, szDescription, dTotalVal, iClerkID, dtBusDate.Day, dtBusDate.Month, dtBusDate.Year, dtNow.Hour, dtNow.Minute, iModifier, iPriceLevel)
 
                     Call InternetBackOnLine()
                 Catch ex As Exception
