@@ -786,7 +786,7 @@ Partial Public Class cPrintDocLine
                 ' this string.
                 ZplText.Add("^BQ,2,10")     'model 2, magnification. There is also an Error Correction option
 
-                ZplText.Add("^FDHM,N" & szQRData)  'Contains the data
+                ZplText.Add("^FDHA," & szQRData)  'Contains the data
                 ZplText.Add("^FS")  'End the field
 
                 For Each sz As String In ZplText
