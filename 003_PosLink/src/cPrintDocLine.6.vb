@@ -254,7 +254,7 @@ Partial Public Class cPrintDocLine
 
                     ' The first character is repeated to fill the column. For example, "-" at
                     ' width 10 gives "----------". Text longer than the width is not shortened.
-                    If (szCol2.Length > 0) Then
+                    If ((szCol2 IsNot Nothing) AndAlso (szCol2.Length > 0)) Then
                         szColChar = Mid(szCol2, 1, 1)
                         szColString = szCol2.PadLeft(iColWidth, szColChar)
                     End If
@@ -275,9 +275,13 @@ Partial Public Class cPrintDocLine
                         szCol2 = String.Empty
                     End Try
 
-                    iColWidth = objPrinterConfig.ColWidth(m_LineType, i + 1)
+                    If (objPrinterConfig IsNot Nothing) Then
+                        iColWidth = objPrinterConfig.ColWidth(m_LineType, i + 1)
+                    Else
+                        iColWidth = 0
+                    End If
 
-                    If (szCol2.Length > 0) Then
+                    If ((szCol2 IsNot Nothing) AndAlso (szCol2.Length > 0)) Then
                         szColChar = Mid(szCol2, 1, 1)
                         szColString = szCol2.PadLeft(iColWidth, szColChar)
                     End If
@@ -696,7 +700,7 @@ Partial Public Class cPrintDocLine
             '
             Select Case eEndmarker
                 Case cPrintDocument.eFormatLineEndMarker.eCr
-                    If (szLine1.Length < objPrinterConfig.MaxWidth) Then
+                    If (Not (objPrinterConfig Is Nothing) AndAlso (szLine1.Length < objPrinterConfig.MaxWidth)) Then
                         szLine1 = szLine1.PadRight(objPrinterConfig.MaxWidth, " "c)
                     End If
                     ' eCr ends the line with szNL, which is empty on ZPL. eCRLF below always
@@ -810,7 +814,9 @@ Partial Public Class cPrintDocLine
                 ' The current line is closed and the word that did not fit starts the next one.
                 ' For example, "CHICKEN BURGER LARGE" at width 10 gives "CHICKEN", "BURGER",
                 ' "LARGE".
-                alRes.Add(szThisLine)
+                If (szThisLine.Length > 0) Then
+                    alRes.Add(szThisLine)
+                End If
                 szThisLine = szWord
             End If
 
