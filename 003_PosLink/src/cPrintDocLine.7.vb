@@ -338,8 +338,8 @@ Partial Public Class cPrintDocLine
                szColText = szColText.PadRight(iVal, " "c)
 
 
-               If szColText.Length > iColWidth Then
-                  szColText = Mid(szColText, 1, iColWidth)
+               If szColText.Length > iVal Then
+                  szColText = Mid(szColText, 1, iVal)
                End If
 
          End Select
