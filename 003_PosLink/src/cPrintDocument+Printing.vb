@@ -304,14 +304,15 @@ Partial Public Class cPrintDocument
         objConfig.SetColWidth(cPrintDocLine.eLineType.eTAClerkDescJobCode, 3, 16)
 
         ' The "/" operator divides as Double and CInt rounds to the nearest whole number, so
-        ' CInt(32 / 3) turns 10.67 into 11 and each of these three columns gets 11.
+        ' CInt(32 / 3) turns 10.67 into 11. The first two columns get 11 and the third takes
+        ' the remaining 10.
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 1, CInt(lngWidth / 3))
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 2, CInt(lngWidth / 3))
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 3, CInt(lngWidth / 3))
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 3, lngWidth - (CInt(lngWidth / 3) * 2))
 
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 1, CInt(lngWidth / 3))
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 2, CInt(lngWidth / 3))
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, CInt(lngWidth / 3))
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, lngWidth - (CInt(lngWidth / 3) * 2))
 
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 1, CInt(lngWidth / 2))
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 2, CInt(lngWidth / 2))
