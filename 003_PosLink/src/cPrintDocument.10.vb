@@ -350,11 +350,11 @@ Partial Public Class cPrintDocument
         ' Two types of EFT data line 1
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 1, intWidth / 3)
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 2, intWidth / 3)
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 3, intWidth / 3)
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 3, intWidth - 2 * CInt(intWidth / 3))
 
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 1, intWidth / 3)
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 2, intWidth / 3)
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, intWidth / 3)
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, intWidth - 2 * CInt(intWidth / 3))
 
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 1, intHalfWidth)
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 2, intHalfWidth)

@@ -295,11 +295,11 @@ Partial Public Class cPrintDocument
         'For ServiceEFT Data
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 1, CInt(intLineWidth / 3))
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 2, CInt(intLineWidth / 3))
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 3, CInt(intLineWidth / 3))
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine1, 3, intLineWidth - 2 * CInt(intLineWidth / 3))
 
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 1, CInt(intLineWidth / 3))
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 2, CInt(intLineWidth / 3))
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, CInt(intLineWidth / 3))
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, intLineWidth - 2 * CInt(intLineWidth / 3))
 
         ' CInt(47 / 2) rounds 23.5 to the even value 24, so both columns are 24 wide.
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 1, CInt(intLineWidth / 2))

@@ -330,14 +330,14 @@ Partial Public Class cPrintDocument
 
         'Service EFT Number
         objConfig.SetColWidth(eServiceEFTDataLine1, 1, CInt(col / 3))
-        ' As in column 1, CInt(35 / 3) rounds 11.67 up to 12, so each of the three columns is 12
-        ' wide.
+        ' As in column 1, CInt(35 / 3) rounds 11.67 up to 12, so the first two columns are 12
+        ' wide and the third takes the remaining 11.
         objConfig.SetColWidth(eServiceEFTDataLine1, 2, CInt(col / 3))
-        objConfig.SetColWidth(eServiceEFTDataLine1, 3, CInt(col / 3))
+        objConfig.SetColWidth(eServiceEFTDataLine1, 3, col - 2 * CInt(col / 3))
 
         objConfig.SetColWidth(eServiceEFTDataLine2, 1, CInt(col / 3))
         objConfig.SetColWidth(eServiceEFTDataLine2, 2, CInt(col / 3))
-        objConfig.SetColWidth(eServiceEFTDataLine2, 3, CInt(col / 3))
+        objConfig.SetColWidth(eServiceEFTDataLine2, 3, col - 2 * CInt(col / 3))
 
         ' CInt(35 / 2) rounds half to even, giving 18 for each column.
         objConfig.SetColWidth(eServiceEFTDataLine3, 1, CInt(col / 2))
