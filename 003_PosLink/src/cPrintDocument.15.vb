@@ -702,7 +702,7 @@ Partial Public Class cPrintDocument
         objConfig.SetColWidth(
           eStdReportDetail_1Qty_2Val,
           1,
-          intWidth1Col - 7 - intWidth4Col - intWidth4Col)
+          intWidth1Col - 7 - intWidth3Col1 - intWidth3Col1)
 
         objConfig.SetColWidth(
           eStdReportDetail_1Qty_2Val,
@@ -712,12 +712,12 @@ Partial Public Class cPrintDocument
         objConfig.SetColWidth(
           eStdReportDetail_1Qty_2Val,
           3,
-          intWidth4Col)
+          intWidth3Col1)
 
         objConfig.SetColWidth(
           eStdReportDetail_1Qty_2Val,
           4,
-          intWidth4Col)
+          intWidth3Col1)
 
         '
         ' Standard report 4 column line
@@ -1126,8 +1126,8 @@ Partial Public Class cPrintDocument
         'Time Attendance Details Line
         '
         objConfig.SetColWidth(eTADetailsLine, 1, 12)
-        objConfig.SetColWidth(eTADetailsLine, 2, 12)
-        objConfig.SetColWidth(eTADetailsLine, 3, intWidth1Col - 24)
+        objConfig.SetColWidth(eTADetailsLine, 2, intWidth3Col1)
+        objConfig.SetColWidth(eTADetailsLine, 3, intWidth1Col - 12 - intWidth3Col1)
 
         'Report Subheading line override
         objConfig.SetColWidth(eReportSubHeadingLine, 1, intWidth1Col)
