@@ -221,7 +221,7 @@ Partial Public Class cPrintDocument
             .SetColWidth(cPrintDocLine.eLineType.eTabLineWithCovers, 2, MAX_WIDTH - HALF_WIDTH)
             .SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine1, 1, MAX_WIDTH)
             .SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine2, 1, HALF_WIDTH - 4)
-            .SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine2, 2, HALF_WIDTH + 4)
+            .SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine2, 2, MAX_WIDTH - (HALF_WIDTH - 4))
             .SetColWidth(cPrintDocLine.eLineType.eBillNoLine, 1, MAX_WIDTH)
             .SetColWidth(cPrintDocLine.eLineType.eCoversLine, 1, MAX_WIDTH)
             .SetColWidth(cPrintDocLine.eLineType.eSeatAreaLine, 1, MAX_WIDTH)
@@ -300,7 +300,7 @@ Partial Public Class cPrintDocument
             .SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 2, CInt(MAX_WIDTH / 3))
             .SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, CInt(MAX_WIDTH / 3))
             .SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 1, CInt(MAX_WIDTH / 2))
-            .SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 2, CInt(MAX_WIDTH / 2))
+            .SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 2, MAX_WIDTH - CInt(MAX_WIDTH / 2))
 
             .SetColWidth(cPrintDocLine.eLineType.eReportTitle_TwoValues, 1, MAX_WIDTH - VALUE_WIDTH - VALUE_WIDTH)
             .SetColWidth(cPrintDocLine.eLineType.eReportTitle_TwoValues, 2, VALUE_WIDTH)

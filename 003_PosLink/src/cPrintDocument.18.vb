@@ -215,9 +215,9 @@ Partial Public Class cPrintDocument
         objConfig.SetColWidth(cPrintDocLine.eLineType.eTabLineWithCovers, 2, intLineWidth - intHalfLineWidth)
 
         objConfig.SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine1, 1, intLineWidth)
-        ' Moves 4 characters from the left half to the right, giving widths of 20 and 28.
+        ' Moves 4 characters from the left half to the right, giving widths of 20 and 27.
         objConfig.SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine2, 1, intHalfLineWidth - 4)
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine2, 2, intHalfLineWidth + 4)
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eEFTReceiptLine2, 2, intLineWidth - (intHalfLineWidth - 4))
         objConfig.SetColWidth(cPrintDocLine.eLineType.eBillNoLine, 1, intLineWidth)
         objConfig.SetColWidth(cPrintDocLine.eLineType.eCoversLine, 1, intLineWidth)
         objConfig.SetColWidth(cPrintDocLine.eLineType.eSeatAreaLine, 1, intLineWidth)
@@ -301,9 +301,9 @@ Partial Public Class cPrintDocument
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 2, CInt(intLineWidth / 3))
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine2, 3, intLineWidth - 2 * CInt(intLineWidth / 3))
 
-        ' CInt(47 / 2) rounds 23.5 to the even value 24, so both columns are 24 wide.
+        ' CInt(47 / 2) rounds 23.5 to the even value 24, so the first column is 24 wide and the second 23.
         objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 1, CInt(intLineWidth / 2))
-        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 2, CInt(intLineWidth / 2))
+        objConfig.SetColWidth(cPrintDocLine.eLineType.eServiceEFTDataLine3, 2, intLineWidth - CInt(intLineWidth / 2))
 
 
         'For Report Data

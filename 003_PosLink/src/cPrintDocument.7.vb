@@ -255,9 +255,9 @@ Partial Public Class cPrintDocument
 
         objConfig.SetColWidth(eEFTReceiptLine1, 1, col)
 
-        ' With col2 at 18 these two columns are 14 and 22.
+        ' With col2 at 18 these two columns are 14 and 21.
         objConfig.SetColWidth(eEFTReceiptLine2, 1, (col2 - 4))
-        objConfig.SetColWidth(eEFTReceiptLine2, 2, col2 + 4)
+        objConfig.SetColWidth(eEFTReceiptLine2, 2, col - (col2 - 4))
 
         objConfig.SetColWidth(eBillNoLine, 1, col)
         objConfig.SetColWidth(eCoversLine, 1, col)
@@ -339,9 +339,9 @@ Partial Public Class cPrintDocument
         objConfig.SetColWidth(eServiceEFTDataLine2, 2, CInt(col / 3))
         objConfig.SetColWidth(eServiceEFTDataLine2, 3, col - 2 * CInt(col / 3))
 
-        ' CInt(35 / 2) rounds half to even, giving 18 for each column.
+        ' CInt(35 / 2) rounds half to even, giving 18 for the first column and 17 for the second.
         objConfig.SetColWidth(eServiceEFTDataLine3, 1, CInt(col / 2))
-        objConfig.SetColWidth(eServiceEFTDataLine3, 2, CInt(col / 2))
+        objConfig.SetColWidth(eServiceEFTDataLine3, 2, col - CInt(col / 2))
 
         objConfig.SetColWidth(eReportTitle_TwoValues, 1, col - colMoney - colMoney)
         objConfig.SetColWidth(eReportTitle_TwoValues, 2, colMoney)
