@@ -811,7 +811,7 @@ Partial Public Class cPrintDocument
         ' eZT410. A serial ESC/POS printer therefore gets 9 bytes: 2 feeds, 3 feeds, the 3-byte
         ' cut and 1 feed.
         If ePrinterType <> cPrinterConfig.ePrintType.eZPL _
-            AndAlso objPrinterConfig.ModelNo <> cPrinters.eNumPrinterModels.eZT410 Then
+            AndAlso (objPrinterConfig Is Nothing OrElse objPrinterConfig.ModelNo <> cPrinters.eNumPrinterModels.eZT410) Then
             Dim arrLines(0) As Byte
             arrLines(0) = 10
             AddToArray(arrLines, arrFinal)
