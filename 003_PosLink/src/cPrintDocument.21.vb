@@ -509,6 +509,7 @@ Partial Public Class cPrintDocument
                                 SetLabelText(lblStatus, "Logo Data Sent")
                             Else
                                 SetLabelText(lblStatus, "Failed To Send Logo Data")
+                                bError = True
                             End If
                             ' Runs whether or not lblStatus is Nothing, so the thread always
                             ' pauses for 1 s here.
@@ -636,7 +637,7 @@ Partial Public Class cPrintDocument
                                     If (bPrintOnSend) Then
                                         Dim arrSendtoPrinterData2() As Byte = Nothing
 
-                                        AddToArray(StartPrintArray(objPrinterRec), arrSendtoPrinterData)
+                                        AddToArray(StartPrintArray(objPrinterRec), arrSendtoPrinterData2)
 
                                         AddToArray(PrintLogoArray(objPrinterRec, PrinterConfig, cPrintDocLine.enumJustify.eCentre, iNothingCount), arrSendtoPrinterData2)
 
@@ -649,7 +650,7 @@ Partial Public Class cPrintDocument
                                         arrSendtoPrinterData2 = Nothing
 
                                         AddToArray(FeedAndTotalCut(objPrinterRec, PrinterConfig), arrSendtoPrinterData2)
-                                        AddToArray(EndPrintArray(objPrinterRec), arrSendtoPrinterData)
+                                        AddToArray(EndPrintArray(objPrinterRec), arrSendtoPrinterData2)
                                         SendSerialData(objSendTCPClient, objSerialPort, PrinterConfig, arrSendtoPrinterData2, objPrinterRec, _
                                         lblStatus, ProgressBar1, bError)
 
@@ -836,7 +837,7 @@ Partial Public Class cPrintDocument
 
                                     If (bPrintOnSend) Then
                                         Dim arrSendtoPrinterData2() As Byte = Nothing
-                                        AddToArray(StartPrintArray(objPrinterRec), arrSendtoPrinterData)
+                                        AddToArray(StartPrintArray(objPrinterRec), arrSendtoPrinterData2)
 
                                         AddToArray(PrintLogoArray(objPrinterRec, PrinterConfig, cPrintDocLine.enumJustify.eCentre, iNothingCount), arrSendtoPrinterData2)
 
@@ -845,7 +846,7 @@ Partial Public Class cPrintDocument
                                         'Cut the logo off the roll.
                                         arrSendtoPrinterData2 = Nothing
                                         AddToArray(FeedAndTotalCut(objPrinterRec, PrinterConfig), arrSendtoPrinterData2)
-                                        AddToArray(EndPrintArray(objPrinterRec), arrSendtoPrinterData)
+                                        AddToArray(EndPrintArray(objPrinterRec), arrSendtoPrinterData2)
                                         SendWindowsPrinterData(objSendTCPClient, objWindowsPort, PrinterConfig, arrSendtoPrinterData2, objPrinterRec, _
                                          lblStatus, ProgressBar1, bError)
                                     End If
