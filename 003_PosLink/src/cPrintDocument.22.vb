@@ -269,7 +269,6 @@ Partial Public Class cPrintDocument
                                 End If
                                 If iHtLines > 1 Then
                                     iFmtBorderTopBottom += iObjHt + (iFmtLineSpace * iHtLines)
-                                    iFmtBorderTopBottom += iFmtLineSpace
                                 Else
                                     iFmtBorderTopBottom += iObjHt + iFmtLineSpace
                                 End If
@@ -299,6 +298,11 @@ Partial Public Class cPrintDocument
                     End If
                 Catch ex As Exception
 
+                Finally
+                    If objImageLogo Is Nothing = False Then
+                        objImageLogo.Dispose()
+                        objImageLogo = Nothing
+                    End If
                 End Try
             End If
         End If
