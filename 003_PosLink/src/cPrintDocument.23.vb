@@ -26,7 +26,7 @@ Partial Public Class cPrintDocument
 
         ' For example, m_iCommPort 3 gives "COM3". The same string is used as the lock key and as
         ' PortName, so the lock always matches the physical port.
-        objFullPortAddress = "COM" & objPrinterRec.m_iCommPort
+        If objPrinterRec Is Nothing = False Then objFullPortAddress = "COM" & objPrinterRec.m_iCommPort
 
         If iMaxTrys < 1 Then iMaxTrys = 1
 
@@ -244,7 +244,7 @@ Partial Public Class cPrintDocument
 
         ' For example, m_iCommPort 1 gives "LPT1:". Parallel ports are opened without the per-port
         ' lock used for serial.
-        szLPTAddress = "LPT" & objPrinterRec.m_iCommPort & ":"
+        If objPrinterRec Is Nothing = False Then szLPTAddress = "LPT" & objPrinterRec.m_iCommPort & ":"
 
         ' A count below 1 is raised to 1, so at least one attempt is always made.
         If iMaxTrys < 1 Then iMaxTrys = 1
@@ -325,7 +325,7 @@ Partial Public Class cPrintDocument
         objResult.m_szError = String.Empty
         objResult.m_eResult = EposComms.cTCPClient2.eComPortStatus.eError
 
-        szIP = objPrinterRec.IPAddress
+        If objPrinterRec Is Nothing = False Then szIP = objPrinterRec.IPAddress
 
         bConnected = False
 
@@ -443,7 +443,7 @@ Partial Public Class cPrintDocument
         objResult.m_szError = String.Empty
         objResult.m_eResult = EposComms.cTCPClient2.eComPortStatus.eError
 
-        szDeviceName = objPI.GetDeviceString(objPrinterRec.USBPortNo)
+        If objPrinterRec Is Nothing = False Then szDeviceName = objPI.GetDeviceString(objPrinterRec.USBPortNo)
 
         If iMaxTrys < 1 Then iMaxTrys = 1
 
