@@ -629,7 +629,7 @@ Partial Public Class cPrintDocument
           ReDim Preserve arrHeader(iPacketSize - 1)
         End If
 
-        If objUSBPort.Write(arrHeader, 0, 1023) = True Then
+        If objUSBPort.Write(arrHeader, 0, arrHeader.Length) = True Then
 
           ' After a successful write the printer's reply is read into a scratch buffer and
           ' discarded. Success depends only on Write, and the size returned is iSize, the data
