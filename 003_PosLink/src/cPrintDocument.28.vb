@@ -42,11 +42,12 @@ Partial Public Class cPrintDocument
         bSmallLogo = True
       End If
 
-      ' A cached converted logo of the other size is dropped here, so the conversion runs again
-      ' for the size this printer needs.
-      If m_objLastLogoData.m_bSmallLogo <> bSmallLogo Then
+      ' A cached converted logo of the other size or packing is dropped here, so the conversion
+      ' runs again for the logo this printer needs.
+      If m_objLastLogoData.m_bSmallLogo <> bSmallLogo OrElse m_objLastLogoData.m_bRowPacked <> (objPrinterRec.m_eModelNo = cPrinters.eNumPrinterModels.STAR_RECEIPT_TSP847) Then
         m_objLastLogoData.m_LogoPackets = Nothing
       End If
+      m_objLastLogoData.m_bRowPacked = (objPrinterRec.m_eModelNo = cPrinters.eNumPrinterModels.STAR_RECEIPT_TSP847)
 
       With objPrinterRec
 
@@ -132,21 +133,28 @@ Partial Public Class cPrintDocument
                 Dim objMyNewLogo As Bitmap
                 Dim objMyGraphics As Graphics
                 objMyNewLogo = New Bitmap(iWidth, iHeight)
+                objMyGraphics = Nothing
                 Try
-                  objMyGraphics = Graphics.FromImage(objMyNewLogo)
-                Catch Ex As Exception
-                  objMyGraphics = Nothing
+                  Try
+                    objMyGraphics = Graphics.FromImage(objMyNewLogo)
+                  Catch Ex As Exception
+                    objMyGraphics = Nothing
+                  End Try
+                  If objMyGraphics IsNot Nothing Then
+                    objMyGraphics.DrawImage(objMyLogo, New Rectangle(0, 0, objMyNewLogo.Width, objMyNewLogo.Height), New Rectangle(0, 0, objMyLogo.Width, objMyLogo.Height), GraphicsUnit.Pixel)
+                  End If
+                  objMyNewLogo.Save(szAppPath & "Images\PrinterLogo\SmallLOGO.BMP", System.Drawing.Imaging.ImageFormat.Bmp)
+                Catch
+                  objMyLogo.Dispose()
+                  Throw
+                Finally
+                  If objMyGraphics IsNot Nothing Then
+                    objMyGraphics.Dispose()
+                    objMyGraphics = Nothing
+                  End If
+                  objMyNewLogo.Dispose()
+                  objMyNewLogo = Nothing
                 End Try
-                If objMyGraphics IsNot Nothing Then
-                  objMyGraphics.DrawImage(objMyLogo, New Rectangle(0, 0, objMyNewLogo.Width, objMyNewLogo.Height), New Rectangle(0, 0, objMyLogo.Width, objMyLogo.Height), GraphicsUnit.Pixel)
-                End If
-                objMyNewLogo.Save(szAppPath & "Images\PrinterLogo\SmallLOGO.BMP", System.Drawing.Imaging.ImageFormat.Bmp)
-                If objMyGraphics IsNot Nothing Then
-                  objMyGraphics.Dispose()
-                  objMyGraphics = Nothing
-                End If
-                objMyNewLogo.Dispose()
-                objMyNewLogo = Nothing
 
               End If
 
@@ -177,6 +185,8 @@ Partial Public Class cPrintDocument
             szFileName = szAppPath & "Images\PrinterLogo\" & szLogoFileName & ".BMP"
           Case cPrinters.eNumPrinterModels.ANKER_K80
             szFileName = szAppPath & "Images\PrinterLogo\" & szLogoFileName & ".BMP"
+          Case cPrinters.eNumPrinterModels.STAR_RECEIPT_TSP847
+            szFileName = szAppPath & "Images\PrinterLogo\" & szLogoFileName & "_ROW.CNV"
           Case Else
             szFileName = szAppPath & "Images\PrinterLogo\" & szLogoFileName & ".CNV"
         End Select
@@ -563,9 +573,9 @@ Partial Public Class cPrintDocument
         objFile = Nothing
         ' Writing the .CNV file means later calls for models that read the .CNV file skip the
         ' pixel conversion.
-        objFile = CreateFileStream(szAppPath & "Images\PrinterLogo\" & szLogoFileName & ".CNV")
+        objFile = CreateFileStream(szFileName)
         If objFile Is Nothing Then
-          GetLogoData.m_szError = "Failed To Open File: " & szAppPath & "Images\PrinterLogo\" & szLogoFileName & ".CNV"
+          GetLogoData.m_szError = "Failed To Open File: " & szFileName
           Exit Function
         End If
 

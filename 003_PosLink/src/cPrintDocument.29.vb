@@ -131,6 +131,7 @@ Partial Public Class cPrintDocument
         Public m_LogoRows As Integer
         Public m_LogoCols As Integer
         Public m_bSmallLogo As Boolean
+        Public m_bRowPacked As Boolean
     End Class
 
     Public Class cSaveToFileResult

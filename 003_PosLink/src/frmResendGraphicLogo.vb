@@ -178,6 +178,8 @@ Public Class frmResendGraphicLogo
         If m_bDeleteLogoCNV Then
             cUtilities.DeleteFile(gblOptions.szAppPath & "Images\PrinterLogo\Logo.cnv")
             cUtilities.DeleteFile(gblOptions.szAppPath & "Images\PrinterLogo\SmallLogo.cnv")
+            cUtilities.DeleteFile(gblOptions.szAppPath & "Images\PrinterLogo\Logo_ROW.cnv")
+            cUtilities.DeleteFile(gblOptions.szAppPath & "Images\PrinterLogo\SmallLogo_ROW.cnv")
             m_bDeleteLogoCNV = False
         End If
 
