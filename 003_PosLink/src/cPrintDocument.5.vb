@@ -174,20 +174,20 @@ Partial Public Class cPrintDocument
             End If
 
 
-            If Not objPrinterConfig.LeftMarginBytes Is Nothing Then
+            If Not objPrinterConfig Is Nothing AndAlso Not objPrinterConfig.LeftMarginBytes Is Nothing Then
                 If bWantSpecialPrintChars Then
                     ' We are sending pixel left margin cmd
                     AddToArray(objPrinterConfig.LeftMarginBytes, arrData)
                 End If
             End If
 
-            If Not objPrinterConfig.PrintAreaWidth Is Nothing Then
+            If Not objPrinterConfig Is Nothing AndAlso Not objPrinterConfig.PrintAreaWidth Is Nothing Then
                 If bWantSpecialPrintChars Then
                     AddToArray(objPrinterConfig.PrintAreaWidth, arrData)
                 End If
             End If
 
-            If Not objPrinterConfig.FontSize Is Nothing Then
+            If Not objPrinterConfig Is Nothing AndAlso Not objPrinterConfig.FontSize Is Nothing Then
                 If bWantSpecialPrintChars Then
                     AddToArray(objPrinterConfig.FontSize, arrData)
                 End If
@@ -206,9 +206,9 @@ Partial Public Class cPrintDocument
             End If
 
             ' Send the logo even if not printing a 10/20/9x receipt
-            If bSendLogo Then
+            If bSendLogo AndAlso Not objPrinterRec Is Nothing Then
                 If Not objPrinterRec.m_bDontSendGraphicLogo Then
-                    If Not objPrinterConfig.LabelPrinter Then
+                    If objPrinterConfig Is Nothing OrElse Not objPrinterConfig.LabelPrinter Then
                         If bWantSpecialPrintChars Then
                             AddToArray(PrintLogoArray(objPrinterRec, objPrinterConfig, cPrintDocLine.enumJustify.eCentre, iYpos), arrData)
                             AddToArray(BlankLine, arrData)
@@ -229,7 +229,7 @@ Partial Public Class cPrintDocument
 
             ' Widths are reset and then measured over every line before any line is formatted, so
             ' auto widths reflect the whole document.
-            objPrinterConfig.ClearAutoCalcWidths()
+            If Not objPrinterConfig Is Nothing Then objPrinterConfig.ClearAutoCalcWidths()
             If Not m_CollLines Is Nothing Then
                 Dim iPrintPos As Integer = 0
 
@@ -242,7 +242,7 @@ Partial Public Class cPrintDocument
                 End If
 
                 For Each line In m_CollLines
-                    objPrinterConfig.CalcAutoWidth(line)
+                    If Not objPrinterConfig Is Nothing Then objPrinterConfig.CalcAutoWidth(line)
 
                     ' Footers are kept apart, and KP item and category lines are excluded so they
                     ' print only on dockets. Every other line becomes a KP header candidate.
@@ -376,7 +376,7 @@ Partial Public Class cPrintDocument
 
             ' A label printer never gets the graphic logo, cut-after-each-item dockets or the
             ' closing feed and cut.
-            Dim bIsLabel As Boolean = objPrinterConfig.LabelPrinter  ' Label Printing only implemnted for KP printing at present as is only supported for Wands
+            Dim bIsLabel As Boolean = Not objPrinterConfig Is Nothing AndAlso objPrinterConfig.LabelPrinter  ' Label Printing only implemnted for KP printing at present as is only supported for Wands
             Dim bGroupCondimentsOnLabel As Boolean = False
             Dim bCutAfterEachItem As Boolean = False
 
@@ -658,7 +658,7 @@ Partial Public Class cPrintDocument
                     End If
                     If WantFeedAndCut Then
                         ' A slip printer gets its own feed sequence instead of a partial cut.
-                        If objPrinterConfig.SlipPrinter Then
+                        If Not objPrinterConfig Is Nothing AndAlso objPrinterConfig.SlipPrinter Then
                             ' Feed and cut for Slipmate
                             If bWantSpecialPrintChars Then
                                 AddToArray(SlipFeedArray, arrData)
