@@ -215,7 +215,7 @@ Partial Public Class cPrintDocument
 						AddLine = objLine
 
 						objLine = New cPrintDocLine()
-						Dim objPageRec As cPrinters.cCodePageRec = cPrinters.GetCodePageRec(objPrinterRec.m_eCodePage)
+						Dim objPageRec As cPrinters.cCodePageRec = If(objPrinterRec IsNot Nothing, cPrinters.GetCodePageRec(objPrinterRec.m_eCodePage), Nothing)
 						If (objPageRec IsNot Nothing) Then
 							objLine.AddPrintTestLine("Code Page: " & objPageRec.m_szDescription, cPrintDocLine.enumJustify.eLeft, False, False, False, False, False, False, cPrintDocLine.eTemplateLineType.eNone, False)
 						Else
@@ -305,7 +305,7 @@ Partial Public Class cPrintDocument
 							AddLine = objLine
 
 							objLine = New cPrintDocLine()
-							Dim objPageRec As cPrinters.cCodePageRec = cPrinters.GetCodePageRec(objPrinterRec.m_eCodePage)
+							Dim objPageRec As cPrinters.cCodePageRec = If(objPrinterRec IsNot Nothing, cPrinters.GetCodePageRec(objPrinterRec.m_eCodePage), Nothing)
 							If (objPageRec IsNot Nothing) Then
 								objLine.AddPrintTestLine("Code Page: " & objPageRec.m_szDescription, cPrintDocLine.enumJustify.eLeft, False, False, False, False, False, False, cPrintDocLine.eTemplateLineType.eNone, False)
 							Else
@@ -352,7 +352,7 @@ Partial Public Class cPrintDocument
 							iStartNumber = 30
 						End If
 
-						' Each accepted code goes in at a one-based position, and a line is
+						' Each accepted code goes in at a zero-based position, and a line is
 						' flushed once iMaxWidth codes are held. With the default width of 32 and
 						' a start of 1, skipping 10, 13 and 27 leaves 252 codes. These give seven
 						' full lines of 32 and a last line of 28. Starting at 30 for Star printers
@@ -366,18 +366,16 @@ Partial Public Class cPrintDocument
 								' and would take over the bytes after it.
 								Case 27
 								Case Else
-									iPos += 1
-
 									If (iPos = 0) Then
 										ReDim bByteArray(iPos)
 									Else
 										' The array is resized to iPos + 1 each time. After a
-										' flush this cuts it back to the new position, so the
-										' earlier line's codes are not kept beyond it.
+										' flush the branch above starts a new array.
 										ReDim Preserve bByteArray(iPos)
 									End If
 
 									bByteArray(iPos) = CByte(iLoop)
+									iPos += 1
 
 									If (iPos >= iMaxWidth) Then
 										objLine = New cPrintDocLine()

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Job 7, printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
 ''' does not answer is reported, and the sale is stored all the same; a receipt template designed on its screen prints the
-''' sale's items and taxes whole; a sale's cash back is on its receipt; Send Logo sends the logo to the printer chosen.
+''' sale's items and taxes whole; a sale's cash back is on its receipt; Send Logo sends the logo to the printer chosen; Test
+''' Print on the printers' screen prints its character table.
 ''' </summary>
 <Collection("Till")>
 Public Class PrintingTests
@@ -281,6 +282,27 @@ Public Class PrintingTests
             StartTests.PutTerminalConfigBack(m_objTill)
             Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = 221"))
             Caches()
+        End Try
+    End Sub
+
+    ' Test Print on the printers' screen, printer 1 loaded: its character table starts at code 1, with no NUL before it.
+    <Fact>
+    Public Sub TestPrintOnThePrintersScreenPrintsTheCharacterTableWithoutNul()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim objScreen As frmPrinterNetwork = Nothing
+        m_objTill.OnUi(Sub()
+                           objScreen = New frmPrinterNetwork
+                           objScreen.LoadRecord(1, String.Empty)
+                       End Sub)
+        Try
+            ' The test print ends on its result box, which waits for its OK.
+            m_objTill.OnUi(Sub() GetType(frmPrinterNetwork).GetMethod("Button1_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objScreen, {Nothing, EventArgs.Empty}), 500)
+            Assert.StartsWith("Test Print OK", Day.Answer(m_objTill, "OK"))
+            Dim szPrint As String = objPrinter.Received(ChrW(1) & ChrW(2) & ChrW(3))
+            Assert.Contains(ChrW(1) & ChrW(2) & ChrW(3), szPrint)
+            Assert.DoesNotContain(ChrW(0) & ChrW(1) & ChrW(2) & ChrW(3), szPrint, StringComparison.Ordinal)
+        Finally
+            m_objTill.OnUi(Sub() objScreen.Dispose())
         End Try
     End Sub
 
