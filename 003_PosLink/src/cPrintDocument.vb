@@ -565,6 +565,14 @@ Partial Public Class cPrintDocument
                 'Remember the only file
                 szFileName = CStr(objExtractResult.m_arrFiles(0))
                 bFileExtracted = True
+            Else
+                'Remove anything that was extracted and do not load the archive
+                If objExtractResult.m_arrFiles IsNot Nothing Then
+                    For Each objFile As Object In objExtractResult.m_arrFiles
+                        cUtilities.DeleteFile(CStr(objFile))
+                    Next
+                End If
+                Return False
             End If
         End If
 
