@@ -243,6 +243,14 @@ Public Class cPrintFileWatcher
         Next
     End Sub
     Public Sub StopMonitor(ByVal bAppShutDown As Boolean)
+        If m_bRunning Then
+            ' Unless shutting down, the loop keeps running for another 1.2 seconds before the flag
+            ' is cleared. This method then waits for the thread to end before the sockets are
+            ' disconnected.
+            If Not bAppShutDown Then Thread.Sleep(1200)
+            m_bRunning = False
+            If m_objThread IsNot Nothing AndAlso m_objThread IsNot Thread.CurrentThread Then m_objThread.Join()
+        End If
         For Each ent As DictionaryEntry In m_arrMonitorPaths
             Dim objMonitorInfo As cMonitorInfo = CType(ent.Value, cMonitorInfo)
             Select Case objMonitorInfo.m_eType
@@ -252,12 +260,6 @@ Public Class cPrintFileWatcher
                     End If
             End Select
         Next
-        If m_bRunning Then
-            ' Unless shutting down, the loop keeps running for another 1.2 seconds before the flag
-            ' is cleared. This method does not wait for the thread to end.
-            If Not bAppShutDown Then Thread.Sleep(1200)
-            m_bRunning = False
-        End If
     End Sub
     Private Class cFileMask
         Public m_szMask As String
