@@ -343,9 +343,13 @@ Public Class cPrinterConfig
         ElseIf eLineType = cPrintDocLine.eLineType.eTotalCutterLine Then
             Return 0
         Else
-            ' Auto-calc lines always report MaxWidth here, whatever CalcAutoWidth has stored
-            ' for their columns.
+            ' Auto-calc lines report the width CalcAutoWidth has stored for their columns,
+            ' or MaxWidth when none is stored.
             If eLineType = cPrintDocLine.eLineType.eAutoCalcLine Then
+                Dim szAutoKey As String = CStr(eLineType) & ":" & iCol
+                If m_CollWidths.Contains(szAutoKey) Then
+                    Return CInt(m_CollWidths.Item(szAutoKey))
+                End If
                 Return m_MaxWidth
             Else
                 ' iCol is used as given, so it must use the same numbering that SetColWidth
