@@ -8,10 +8,10 @@ Partial Public Class cPrinting
         Dim objRet As New cSendToKPsResult
 
         If Not objTransaction Is Nothing Then
-            ' A wastage sale returns m_bRet True with no document unless
+            ' A wastage sale returns m_bRet True with no document when
             ' fl_WastageSettings_NoKPorKV is set.
             If objTransaction.WastageFlags.IsWastage = True Then
-                If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.fl_WastageSettings_NoKPorKV) = False Then
+                If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.fl_WastageSettings_NoKPorKV) = True Then
                     objRet.m_bRet = True
                     Return objRet
                 End If
@@ -684,7 +684,8 @@ Partial Public Class cPrinting
                     ' sent, Nothing is returned.
                     If objRet Is Nothing Then
                         ' Create the object
-                        CreateKVPrintDoc(objRet, rsKV.m_lKVNo, objThisEcr, lCurrentQSRCourseNo, lCurrentQsrCourse, curBusinessDate, objCurrentClerk, objTransaction, bOnlyPrintKPQtyGreaterThan1 _
+                        Dim lKVDocumentID As Long = 0
+                        CreateKVPrintDoc(objRet, rsKV.m_lKVNo, objThisEcr, lKVDocumentID, lCurrentQsrCourse, curBusinessDate, objCurrentClerk, objTransaction, bOnlyPrintKPQtyGreaterThan1 _
                                               , bOnlyPrintKPCondimentQtyGreaterThan1, szLocation, iCovers, objSeatingAreaRec, 1, rstKpKvOptions, String.Empty, False, iTicketType)
                         ' if for whatever reason the line has changed..
                         If objRet.SeatingArea = 0 Then
