@@ -158,6 +158,13 @@ Partial Public Class cPrinting
                             Else
                                 iPrinterOverride = 0
                             End If
+                        Else
+                            bPrintDbl1 = False
+                            bPrintDbl2 = False
+                            bPrintDbl2BeforeItem = False
+                            bPrintDbl2AfterCondiments = False
+                            bAsCondiment = False
+                            iPrinterOverride = 0
                         End If
                         ' Walks up the MainPlu chain to the top-level line, so a condiment on a
                         ' modifier links to the main item's key. The walk is capped at 50 levels,
@@ -399,9 +406,7 @@ Partial Public Class cPrinting
                                             szClerkSoldItem = cUsrTxt.Txt("Clerk") & " " & objTransItem.ClerkSoldItem
                                         End If
                                         Dim objPLURec As cPluRec = objPLU.FindCache(objTransItem.Offset)
-                                        If objPLURec IsNot Nothing Then
-                                            GetPrinterFlags(objPLURec, objTransItem.SoldAsCondiment, bPrintDbl1, bPrintDbl2, bPrintDbl2BeforeItem, bPrintDbl2AfterCondiments, bAsCondiment, objTransaction.RefundFlags.IsRefund)
-                                        End If
+                                        GetPrinterFlags(objPLURec, objTransItem.SoldAsCondiment, bPrintDbl1, bPrintDbl2, bPrintDbl2BeforeItem, bPrintDbl2AfterCondiments, bAsCondiment, objTransaction.RefundFlags.IsRefund)
                                         If objTransItem.MainPlu IsNot Nothing Then
                                             objMainMod = objTransItem.MainPlu
                                             Dim iLevelDone As Integer = 0
@@ -815,6 +820,13 @@ Partial Public Class cPrinting
                                 Next
                             End If
                         End If
+                    End If
+                Next
+            Else
+                objResult.m_szError = objSendResult.m_szError
+                For Each objItem In arrItems
+                    If objItem IsNot Nothing Then
+                        objItem.SentToKPKV = False
                     End If
                 Next
             End If
