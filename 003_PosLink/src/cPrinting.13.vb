@@ -358,8 +358,8 @@ Partial Public Class cPrinting
         Dim arrAllIntervals As ArrayList
         Dim arrAllTicketTypes As ArrayList
         Dim objPrintGroup As cPrintGroup
-        Dim bWantDeliveryLocation As Boolean
-        Dim bWantKVTicketType As Boolean
+        Dim bOnlyPrintKPQtyGreaterThan1 As Boolean
+        Dim bOnlyPrintKPCondimentQtyGreaterThan1 As Boolean
         Dim iKVTicketType As Integer
         Dim objCurrencySettings As cGlobalSettings.cCurrencySettings
         Dim bDeliveryLocationScenario As Boolean
@@ -554,29 +554,29 @@ Partial Public Class cPrinting
                     retVal.m_bNeedsKVSending = False
             End Select
 
-            bWantDeliveryLocation = cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.FlgOptWantDeliveryLocationPrinting)
-            bWantKVTicketType = cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.FlgOptTicketTypesToPrint)
+            bOnlyPrintKPQtyGreaterThan1 = cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.PrintOnlyKPQTYOver1)
+            bOnlyPrintKPCondimentQtyGreaterThan1 = cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.Print1KPCondimentOver1)
 
             If Not objThisEcr Is Nothing Then
                 objLocRec = objLoc.FindCache(objThisEcr.EcrLocation)
             End If
             If Not objLocRec Is Nothing Then
                 szLocation = objLocRec.m_szDescription
-            Else
+            ElseIf Not objThisEcr Is Nothing Then
                 szLocation = cUsrTxt.Txt("Location") & " " & objThisEcr.EcrLocation
             End If
 
             InitSeatingArea(objTransaction, objThisEcr, objSeatingAreaRec, objSeatingAreaPrinterRec)
 
-            ' Arguments are positional: bWantDeliveryLocation fills bOnlyPrintKPQtyGreaterThan1
-            ' and bWantKVTicketType fills bOnlyPrintKPCondimentQtyGreaterThan1. szChitPrefix and
+            ' Arguments are positional; the quantity options fill bOnlyPrintKPQtyGreaterThan1 and
+            ' bOnlyPrintKPCondimentQtyGreaterThan1, as in RealTimeKVSend. szChitPrefix and
             ' lChitNo are still empty and 0 here, and lPrinterNo has never been assigned, so it is
             ' 0.
-            DoKPSendingProc(retVal, arrAllIntervals, objThisEcr, objTransaction, szChitPrefix, lChitNo, lPrinterNo, bWantDeliveryLocation, bPrintIntervalsOnly, objCurrentClerk, bWantKVTicketType, objSeatingAreaPrinterRec, szWebOrderTextDescription, objSeatingAreaRec, objCurrencySettings, szLocalDeliveryLocation, enumLocalOptions, iReceiptPrinterNo, bOnThread, szAppPath)
+            DoKPSendingProc(retVal, arrAllIntervals, objThisEcr, objTransaction, szChitPrefix, lChitNo, lPrinterNo, bOnlyPrintKPQtyGreaterThan1, bPrintIntervalsOnly, objCurrentClerk, bOnlyPrintKPCondimentQtyGreaterThan1, objSeatingAreaPrinterRec, szWebOrderTextDescription, objSeatingAreaRec, objCurrencySettings, szLocalDeliveryLocation, enumLocalOptions, iReceiptPrinterNo, bOnThread, szAppPath)
             ' Same positional mapping. lThisPrintSequence is taken ByRef as
             ' lHighestLineSequenceNo, and bDeliveryLocationScenario becomes bDontMerge. This pass
             ' runs even when m_bNeedsKVSending was cleared above.
-            DoKVSendingProc(retVal, arrAllIntervals, objThisEcr, objTransaction, szChitPrefix, lChitNo, lPrinterNo, bWantDeliveryLocation, bPrintIntervalsOnly, objCurrentClerk, bWantKVTicketType, objSeatingAreaPrinterRec, szWebOrderTextDescription, objSeatingAreaRec, objCurrencySettings, szLocalDeliveryLocation, enumLocalOptions, iReceiptPrinterNo, bOnThread, szAppPath, szLocation, bFinal, lThisPrintSequence, bDeliveryLocationScenario, arrAllTicketTypes)
+            DoKVSendingProc(retVal, arrAllIntervals, objThisEcr, objTransaction, szChitPrefix, lChitNo, lPrinterNo, bOnlyPrintKPQtyGreaterThan1, bPrintIntervalsOnly, objCurrentClerk, bOnlyPrintKPCondimentQtyGreaterThan1, objSeatingAreaPrinterRec, szWebOrderTextDescription, objSeatingAreaRec, objCurrencySettings, szLocalDeliveryLocation, enumLocalOptions, iReceiptPrinterNo, bOnThread, szAppPath, szLocation, bFinal, lThisPrintSequence, bDeliveryLocationScenario, arrAllTicketTypes)
 
 
             ' Runs before the journal pass, so the journal copies the flags as they stand after
