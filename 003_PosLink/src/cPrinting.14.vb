@@ -322,6 +322,7 @@ Partial Public Class cPrinting
           If (objLine IsNot Nothing) AndAlso (objLine.LineType = cTransItem.eLineTypes.eItem AndAlso Not objLine.ErrorCorrected) Then
             iTicketReprintQty = objLine.TicketsToPrint - objLine.TicketsPrinted
             If (iTicketReprintQty > 0) Then
+              Dim bTicketAdded As Boolean = False
               ' Each unit of quantity takes its own ticket number, and every number is printed
               ' once per outstanding ticket. For example, quantity 2, TicketsToPrint 3 and
               ' TicketsPrinted 1 give two numbers printed twice each, which is four tickets.
@@ -333,6 +334,7 @@ Partial Public Class cPrinting
                 End If
                 lTicketNo = objTracking.NextNumber(cControl.ControlTypes.eTicket, objCurrentClerk, objThisEcr, bUnattended, gblOptions.szAppPath)
                 If (lTicketNo > 0) Then
+                  bTicketAdded = True
                   For iThisQty = 1 To iTicketReprintQty
                     If (objPrintDoc Is Nothing) Then
                       objPrintDoc = New cPrintDocument
@@ -392,9 +394,9 @@ Partial Public Class cPrinting
                   Next
                 End If
               Next
-              ' The outstanding count is recorded as printed before the document is sent, so a
-              ' later call for the same line finds nothing left to print.
-              objLine.TicketsPrinted = objLine.TicketsPrinted + iTicketReprintQty
+              ' When any ticket was added, the outstanding count is recorded as printed before the
+              ' document is sent, so a later call for the same line finds nothing left to print.
+              If (bTicketAdded) Then objLine.TicketsPrinted = objLine.TicketsPrinted + iTicketReprintQty
             End If
           End If
         Next
