@@ -615,8 +615,8 @@ Partial Public Class cPrinting
         Dim sDataFields() As String
         Dim sData As String
 
-        ' These date parts and dBalance are declared outside the media loop and never reset. A
-        ' deposit line that lacks them prints the values read from the previous deposit line.
+        ' These date parts and dBalance are declared outside the media loop and reset for each
+        ' deposit line, so a line that lacks them prints zero values.
         Dim iDayFrom As Integer
         Dim iMonthFrom As Integer
         Dim iYearFrom As Integer
@@ -644,6 +644,13 @@ Partial Public Class cPrinting
                 objDepRec.m_szForename = String.Empty
                 objDepRec.m_szSurname = String.Empty
                 objDepRec.m_szDescription = String.Empty
+                iDayFrom = 0
+                iMonthFrom = 0
+                iYearFrom = 0
+                iDayTo = 0
+                iMonthTo = 0
+                iYearTo = 0
+                dBalance = 0.0
 
 
                 ' Fields are positional after splitting on ChrW(3): 0 ref, 1-4 title, forename,
