@@ -149,8 +149,8 @@ Partial Public Class cPrinting
     End Sub
 
     ''' <summary>
-    ''' Appends a points block and a value-card block for the sale's employee to objPrintDoc. This
-    ''' method never calls PrintOnThread, so the caller is responsible for printing. Nothing is
+    ''' Appends a points block and a value-card block for the sale's employee to objPrintDoc. A
+    ''' document passed in is left for the caller to print; one created here is printed here. Nothing is
     ''' added when there is no receipt printer or no employee points line item.
     ''' </summary>
     Private Shared Sub PrintEmployeeSale(ByVal objTrans As cTransaction, ByVal szReceiptNo As String, ByVal objPrintDoc As cPrintDocument, ByRef objCurrentClerk As EposDatabase.cClerkRec, ByVal objThisEcr As cECRRec, ByVal iReceiptPrinterNo As Integer)
@@ -169,6 +169,7 @@ Partial Public Class cPrinting
         Dim dTotalBalance As Double
         Dim dCardBalance As Double
         Dim dNewCardBalance As Double
+        Dim blnInternalPrintDocCreated As Boolean = False
 
         If iReceiptPrinterNo <= 0 Then Exit Sub
 
@@ -188,6 +189,7 @@ Partial Public Class cPrinting
         If objPointsTotals.dQty <> 0 Then
 
             If objPrintDoc Is Nothing Then
+                blnInternalPrintDocCreated = True
                 objPrintDoc = New cPrintDocument
                 objPrintDoc.DocDesc = "PrintEmployeeSale"
                 objPrintDoc.PrinterNo = iReceiptPrinterNo
@@ -289,6 +291,7 @@ Partial Public Class cPrinting
             ' Reached only when the value-media quantity is non-zero. The points block above may
             ' already have created the document.
             If objPrintDoc Is Nothing Then
+                blnInternalPrintDocCreated = True
                 objPrintDoc = New cPrintDocument
                 objPrintDoc.DocDesc = "PrintEmployeeSale"
                 objPrintDoc.PrinterNo = iReceiptPrinterNo
@@ -373,6 +376,11 @@ Partial Public Class cPrinting
             objLine.AddDashesLine(True, cPrintDocLine.enumJustify.eCentre, cPrintDocLine.eTemplateLineType.eNone)
             objPrintDoc.AddLine = objLine
 
+        End If
+
+        If blnInternalPrintDocCreated Then
+            objPrintDoc.AddFooterLine(objCurrentClerk, objThisEcr, "R")
+            objPrintDoc.PrintOnThread(gblOptions.szAppPath, objThisEcr)
         End If
 
     End Sub
