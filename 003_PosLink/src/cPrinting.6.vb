@@ -91,8 +91,8 @@ Partial Public Class cPrinting
                         If objTItem.ErrorCorrected = False Then
                             ' Totals are keyed by Offset, so several gained or used lines for
                             ' the same stamp card merge into one entry. The opening balance
-                            ' comes from the first gained line seen for that card. A card that
-                            ' appears only in the used list has no opening set here.
+                            ' comes from the first gained line seen for that card, or from its
+                            ' first used line when the card has no gained line.
                             If colTotals.ContainsKey(objTItem.Offset) Then
                                 objTotal = CType(colTotals.Item(objTItem.Offset), cStampTotals)
                             Else
@@ -115,6 +115,7 @@ Partial Public Class cPrinting
                             Else
                                 objTotal = New cStampTotals
                                 objTotal.m_lStampOffset = objTItem.Offset
+                                objTotal.m_lOpening = CLng(objTItem.OpeningBalance)
                                 colTotals.Add(objTItem.Offset, objTotal)
                             End If
                             objTotal.m_lUsed += objTItem.Quantity
