@@ -317,7 +317,7 @@ Partial Public Class cPrinting
                         Dim sField2 As String = String.Empty
                         Dim sField3 As String = String.Empty
                         Dim sField4 As String = String.Empty
-                        ' Fields are filled only when the row has one to four cells. Any missing
+                        ' Cells beyond the fourth are ignored. Any missing
                         ' field stays empty, so two cells give fields 1 and 2 and leave 3 and 4
                         ' blank.
                         If aCells.Length = 1 Then
@@ -332,7 +332,7 @@ Partial Public Class cPrinting
                             sField2 = aCells(1).Text
                             sField3 = aCells(2).Text
                         End If
-                        If aCells.Length = 4 Then
+                        If aCells.Length >= 4 Then
                             sField1 = aCells(0).Text
                             sField2 = aCells(1).Text
                             sField3 = aCells(2).Text
