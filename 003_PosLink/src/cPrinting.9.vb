@@ -83,6 +83,8 @@ Partial Public Class cPrinting
                         sCurrency = sDefaultCurrency
                     End If
                     ' Check to see what style this line is
+                    iAlignment = cPrintDocLine.enumJustify.eLeft
+                    If Not objColData(0).CollInfo Is Nothing Then
                     Select Case objColData(0).CollInfo.StringAlignment
                         Case StringAlignment.Center
                             iAlignment = cPrintDocLine.enumJustify.eCentre
@@ -91,6 +93,7 @@ Partial Public Class cPrinting
                         Case Else
                             iAlignment = cPrintDocLine.enumJustify.eLeft
                     End Select
+                    End If
                     If Not objColData(0).CollInfo Is Nothing Then
                         If objColData(0).CollInfo.Font.Style = FontStyle.Bold Then
                             bBold = True
