@@ -896,6 +896,9 @@ Public Class cRCloudRequests
                     objResult.m_objBooking.DecodeJSON(decoder, "data", -1)
                 End If
 
+            Else
+                objResult.m_bError = True
+                objResult.m_szError = DecodeError(objWebResult.m_szError)
             End If
         End If
         Return objResult
