@@ -120,6 +120,11 @@ Class cRDPSessions
                     ' get the client IP address
                     iReturned = 0
                     pBuffer = IntPtr.Zero
+                    szIPAddress = String.Empty
+                    szUserName = String.Empty
+                    szDomainName = String.Empty
+                    szAppDirectory = String.Empty
+                    oClientDisplay = New WTS_CLIENT_DISPLAY
                     Try
                         bSuccess = NativeMethods.WTSQuerySessionInformation(hServer, si.iSessionID, NativeMethods.WTS_INFO_CLASS.WTSClientAddress, pBuffer, iReturned)
                     Catch ex As Exception
@@ -135,6 +140,7 @@ Class cRDPSessions
                         '   AddressFamily is the family type; AddressLength is the length of the address; and data only has up to four bytes of the address, starting from the third byte.
                         '   It seems that the first two bytes are always 0. Otherwise, why does the data offset start at 2 of the returned byte array?"
                         szIPAddress = oClientAddress.bAddress(2) & "." & oClientAddress.bAddress(3) & "." & oClientAddress.bAddress(4) & "." & oClientAddress.bAddress(5)
+                        Call NativeMethods.WTSFreeMemory(pBuffer)
                     End If
 
                     ' get username
@@ -145,6 +151,7 @@ Class cRDPSessions
                     End Try
                     If bSuccess Then
                         szUserName = Runtime.InteropServices.Marshal.PtrToStringAnsi(pBuffer)
+                        Call NativeMethods.WTSFreeMemory(pBuffer)
                     End If
 
                     ' get domain name
@@ -155,6 +162,7 @@ Class cRDPSessions
                     End Try
                     If bSuccess Then
                         szDomainName = Runtime.InteropServices.Marshal.PtrToStringAnsi(pBuffer)
+                        Call NativeMethods.WTSFreeMemory(pBuffer)
                     End If
 
                     ' get the client display resolution
@@ -166,6 +174,7 @@ Class cRDPSessions
 
                     If bSuccess Then
                         oClientDisplay = CType(Runtime.InteropServices.Marshal.PtrToStructure(pBuffer, oClientDisplay.GetType), WTS_CLIENT_DISPLAY)
+                        Call NativeMethods.WTSFreeMemory(pBuffer)
                     End If
 
                     ' get the client application directory path
@@ -177,6 +186,7 @@ Class cRDPSessions
 
                     If bSuccess Then
                         szAppDirectory = Runtime.InteropServices.Marshal.PtrToStringAnsi(pBuffer)
+                        Call NativeMethods.WTSFreeMemory(pBuffer)
                     End If
 
                     ' output to the Log
