@@ -301,14 +301,14 @@ Partial Public Class cResTableInterface
                 ' so this Length call depends on Decode having run first.
                 If m_szCurrentStage.Length = 0 Then bAvailable = True
                 If m_szCurrentStage.ToLower = "arrived" Then bAvailable = True
-                If m_szStatus.ToLower = "complete" Then bAvailable = True
+                If m_szStatus IsNot Nothing AndAlso m_szStatus.ToLower = "complete" Then bAvailable = True
 
                 ' These overrides must stay after the True assignments above; reordering them
                 ' would let "complete" seat a party that is already seated or has left.
                 If m_szCurrentStage.ToLower = "left" Then bAvailable = False
                 If m_szCurrentStage.ToLower = "seated" Then bAvailable = False
 
-                If m_szStatus.ToLower = "in_progress" Then bAvailable = False
+                If m_szStatus IsNot Nothing AndAlso m_szStatus.ToLower = "in_progress" Then bAvailable = False
 
 
                 Return bAvailable

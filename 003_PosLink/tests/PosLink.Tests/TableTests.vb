@@ -365,7 +365,10 @@ Public Class TableTests
         Try
             m_objTill.OnUi(Sub() m_objTill.Engine.InitResInterface())
             Day.Keypad(m_objTill, "16")
-            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Assert.False(Day.Press(m_objTill, "FunctionBar", "Open Table", 3000))
+            Dim objConfirm As frmTableReservationConfirm = m_objTill.Dialog(Of frmTableReservationConfirm)()
+            Assert.StartsWith("You Are Seating Table", Day.Answer(m_objTill, "Confirm"))
+            Assert.True(m_objTill.Closed(objConfirm))
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
             gblOptions.objCurrentTransaction.ResCheckID = "B1"
             gblOptions.objCurrentTransaction.ResBookingRef = "9001"
