@@ -80,9 +80,9 @@ Partial Public Class cResTableInterface
 												objTrans.Modifier = objValue.m_lplu
 											End If
 											' A measure option changes the parent line's total
-											' once, not per quantity, and leaves m_dPrice as the
+											' per quantity, and leaves m_dPrice as the
 											' base price.
-											objTrans.m_dTotalValue += objValue.m_dprice_change
+											objTrans.m_dTotalValue += objValue.m_dprice_change * objItem.m_iQty
 										End If
 									Else
 
