@@ -46,10 +46,10 @@ Partial Public Class cResTableInterface
 
                 Dim objres As cRCloudRequests.cGetBookingResult
                 ' Reuse the last successful rcloudv5 result when its ResCheckID equals
-                ' szBookingRef. That saves a web call; any other case fetches by szResCheckID.
+                ' szResCheckID. That saves a web call; any other case fetches by szResCheckID.
                 If m_objLastBookingCache Is Nothing = False AndAlso
                    m_objLastBookingCache.m_objBooking Is Nothing = False AndAlso
-                   m_objLastBookingCache.m_objBooking.ResCheckID = szBookingRef Then
+                   m_objLastBookingCache.m_objBooking.ResCheckID = szResCheckID Then
                     objres = m_objLastBookingCache
                 End If
                 If objres Is Nothing Then
