@@ -131,9 +131,10 @@ Partial Public Class cResTableInterface
             End If
 
 
-            objR.Dispose()
-            objR = Nothing
         End If
+
+        objR.Dispose()
+        objR = Nothing
 
 
     End Sub
@@ -297,7 +298,7 @@ Partial Public Class cResTableInterface
             EposDatabase.cLog.Log(m_szAppPath, m_eLogType, szDMNPostError)
 
             objData = m_objWebRequests.DoPostRequest(szReqURL & "v4/bookings/" & szBookingID, objHeader, szPostData, "application/json", "application/json")
-            If Not (objData.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
+            If (objData.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError) Then
                 With objRes
                     .m_eErrorState = eNumErrorState.eNoError
                     .m_eResState = eStatus

@@ -388,6 +388,47 @@ Public Class TableTests
         Day.PayCash(m_objTill, String.Empty)
     End Sub
 
+    ''' <summary>
+    ''' Update Table Status set to Seated, on table 16 holding DesignMyNight booking B1: the stage is posted to that booking
+    ''' and, as DesignMyNight answers with the booking at that stage, the till says the status was set.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateTableStatusPostsTheStageToDesignMyNightAndSaysItWasSet()
+        Dim arrPosts As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("dmn",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then
+                    arrPosts.Enqueue(c.Request.Url.AbsolutePath & " " & szBody)
+                    Return "{""payload"":{""booking"":{""_id"":""B1"",""current_stage"":""seated""}}}"
+                End If
+                Return "{""payload"":{""venue"":{""_id"":""V1"",""name"":""Cafe""}}}"
+            End Function, szURL)
+        Dim lFunction As Long = m_objTill.AddFunction(cFunctions.FunctionKey.eUpdateTableStatus)
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = @p0 WHERE FunctionNo = @p1", False, CInt(cTransaction.eNumResStatus.eSeated), lFunction))
+        Call New cFunctions().RemoveCacheRec(CInt(lFunction))
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, StringVal1, StringVal2, StringVal3, StringVal4, Combo1, Combo3) VALUES (@p0, @p1, 'V1', 'app', 'secret', @p2, 5)", False,
+                                          CInt(cInterfaces.eInterfaceType.eTableReservation), szURL, CInt(cInterfaces.cTableResInterface.enumReservationInterface.eDesignMyNight)))
+        Try
+            m_objTill.OnUi(Sub() m_objTill.Engine.InitResInterface())
+            Day.Keypad(m_objTill, "16")
+            Day.Press(m_objTill, "FunctionBar", "Open Table")
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            gblOptions.objCurrentTransaction.ResCheckID = "B1"
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = lFunction}, 5000))
+            Assert.StartsWith("Reservation Status Set To", Day.Answer(m_objTill, "OK"))
+            Assert.Equal({"/dmn/v4/bookings/B1 {""current_stage"": ""seated""}"}, arrPosts.ToArray())
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType = @p0", False, CInt(cInterfaces.eInterfaceType.eTableReservation)))
+            m_objTill.OnUi(Sub() m_objTill.Engine.InitResInterface())
+            Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = 0 WHERE FunctionNo = @p0", False, lFunction))
+            Call New cFunctions().RemoveCacheRec(CInt(lFunction))
+            objServer.Stop()
+        End Try
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
     ''' <summary>The total stored on table 5's track (0 when it has none).</summary>
     Private Shared Function TableTotal() As Double
         Dim objTracks As New cTrackingMaster
