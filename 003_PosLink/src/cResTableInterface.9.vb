@@ -541,7 +541,7 @@ Partial Public Class cResTableInterface
             ' The number is stored as given here. Unlike the TableNo setter, this does not trim
             ' it.
             m_szNumber = szTableNo
-            m_lTableId = lAreaID
+            m_lAreaID = lAreaID
         End Sub
 
         Public Property TableNo As String
