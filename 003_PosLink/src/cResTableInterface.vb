@@ -341,7 +341,8 @@ Partial Public Class cResTableInterface
   ''' while 12:08 gives a gap of 7 and stays at 12:15.
   ''' </summary>
   Public Function MakeNextBookingTime() As DateTime
-    Dim dtNow As New DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day, DateTime.Now.Hour, DateTime.Now.Minute, 0)
+    Dim dtClock As DateTime = DateTime.Now
+    Dim dtNow As New DateTime(dtClock.Year, dtClock.Month, dtClock.Day, dtClock.Hour, dtClock.Minute, 0)
     Dim dtTime As New DateTime(dtNow.Year, dtNow.Month, dtNow.Day, dtNow.Hour, dtNow.Minute, 0)
     Dim tsDiff As TimeSpan
 
