@@ -625,7 +625,7 @@ Public Class cRetailForceRequests
 		GetClientId()
 
 		If ClientId.Length > 0 Then
-			Dim szURL As String = MakeURL("information/client/" & ClientId & "/getVatIdentification?vatPercent=" & dTaxRate & "&requestDate=" & MakeUrlDate(Date.Now))
+			Dim szURL As String = MakeURL("information/client/" & ClientId & "/getVatIdentification?vatPercent=" & dTaxRate.ToString(Globalization.CultureInfo.InvariantCulture) & "&requestDate=" & MakeUrlDate(Date.Now))
 
 			Dim objReqRes As EposWebComms.cWebRequest.cWebRequestResult = DoGETRequest(szURL)
 			' Only a network-level error is decoded as a service error. Any other outcome is
@@ -684,7 +684,7 @@ Public Class cRetailForceRequests
 				End If
 			End If
 		Else
-			objVaidateResult.m_bError = False
+			objVaidateResult.m_bError = True
 			objVaidateResult.m_szError = "Failed To Get Client Id"
 		End If
 
@@ -722,7 +722,7 @@ Public Class cRetailForceRequests
 				End If
 			End If
 		Else
-			objStoreResult.m_bError = False
+			objStoreResult.m_bError = True
 			objStoreResult.m_szError = "Failed To Get Client Id"
 		End If
 
@@ -759,7 +759,7 @@ Public Class cRetailForceRequests
 				End If
 			End If
 		Else
-			objStoreResult.m_bError = False
+			objStoreResult.m_bError = True
 			objStoreResult.m_szError = "Failed To Get Client Id"
 		End If
 
@@ -885,7 +885,7 @@ Public Class cRetailForceRequests
 				m_objClientId.ClientId = objReadClients.m_objThisClientRec.UniqueClientId
 				m_objClientId.GetTssInit()
 				m_objClientId.Update()
-			Else
+			ElseIf Not objReadClients.m_bError Then
 				' A new client is activated only when no matching one exists, and it starts with
 				' the TSS marked as not initialised. If activation fails, the cached record is
 				' left as it was.
@@ -925,6 +925,9 @@ Public Class cRetailForceRequests
 
 					objTssInitResult.m_bError = True
 					DecodeError(objJson, objGet, objTssInitResult.m_szError, objGet.m_iStatusCode)
+				ElseIf CInt(objGet.m_iStatusCode) < 200 OrElse CInt(objGet.m_iStatusCode) > 299 Then
+					objTssInitResult.m_bError = True
+					objTssInitResult.m_szError = "Invalid Status Code " & CInt(objGet.m_iStatusCode)
 				Else
 					objTssInitResult.m_bError = False
 					Dim szData As String = objGet.m_szData
@@ -937,6 +940,9 @@ Public Class cRetailForceRequests
 
 						objTssInitResult.m_bError = True
 						DecodeError(objJson, objPut, objTssInitResult.m_szError, objPut.m_iStatusCode)
+					ElseIf CInt(objPut.m_iStatusCode) < 200 OrElse CInt(objPut.m_iStatusCode) > 299 Then
+						objTssInitResult.m_bError = True
+						objTssInitResult.m_szError = "Invalid Status Code " & CInt(objPut.m_iStatusCode)
 					Else
 						objTssInitResult.m_bError = False
 						m_objClientId.SetTssInit(True)
@@ -1135,6 +1141,9 @@ Public Class cRetailForceRequests
 
 			objRes.m_bError = True
 			DecodeError(objJson, objReqRes, objRes.m_szError, objReqRes.m_iStatusCode)
+		ElseIf objReqRes.m_iStatusCode <> Net.HttpStatusCode.OK Then
+			objRes.m_bError = True
+			objRes.m_szError = "Invalid Status Code " & CInt(objReqRes.m_iStatusCode)
 		Else
 			objRes.m_bError = False
 			' The body is the client id as a JSON string, so the quotes are stripped: "abc" with
