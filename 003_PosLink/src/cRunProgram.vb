@@ -117,6 +117,7 @@ Public Class cRunProgram
                         bKilled = True
                     Catch ex As Exception
                     End Try
+                    proc.Dispose()
                 Next
             End If
 
@@ -177,7 +178,10 @@ Public Class cRunProgram
 
                 If Not myProcess Is Nothing Then
                     ' The process started by RunProgram is always killed, whatever its name.
-                    If proc.Id = myProcess.Id Then bKill = True
+                    Try
+                        If proc.Id = myProcess.Id Then bKill = True
+                    Catch ex As Exception
+                    End Try
                 End If
 
                 If bKill = True Then
@@ -230,10 +234,18 @@ Public Class cRunProgram
             End If
         End If
 
+        Dim szOtherProcessesToKill As String = String.Empty
+        If Not myProcess Is Nothing Then
+            Try
+                szOtherProcessesToKill = myProcess.ProcessName
+            Catch ex2 As Exception
+                szOtherProcessesToKill = String.Empty
+            End Try
+        End If
+
         'Close & Dispose any current Process Watcher
         CloseProcess()
 
-        Dim szOtherProcessesToKill As String = String.Empty
         Dim szThisProcessName As String
 
         If myProcess Is Nothing Then
@@ -241,12 +253,6 @@ Public Class cRunProgram
             ' Without EnableRaisingEvents the Exited handler never runs, m_bProgramExited stays
             ' False and WaitForClose can only time out.
             myProcess.EnableRaisingEvents = True
-        Else
-            Try
-                szOtherProcessesToKill = myProcess.ProcessName
-            Catch ex2 As Exception
-                szOtherProcessesToKill = String.Empty
-            End Try
         End If
 
         ' Reset before starting so an exit from an earlier run cannot satisfy WaitForClose.
@@ -507,9 +513,9 @@ Public Class cRunProgram
                 End Try
 
                 If szThisProcessName.Length > 0 Then
-                    If szThisProcessName.ToLower = szOtherProcessesToKill.ToLower AndAlso Not proc.Id = myProcess.Id Then
+                    If szThisProcessName.ToLower = szOtherProcessesToKill.ToLower Then
                         Try
-                            proc.Kill()
+                            If Not proc.Id = myProcess.Id Then proc.Kill()
                         Catch ex2 As Exception
                         End Try
                     End If
