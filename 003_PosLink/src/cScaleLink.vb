@@ -144,7 +144,7 @@ Public Class cScaleLink
             m_eErrorCode = eDataStatus.eDataOK
 
             Dim arrData() As Char = m_szData.ToCharArray
-            Dim szErr As String = "00"
+            Dim szErr As String = String.Empty
             Dim szMode As String = String.Empty
             m_szReadWeight = String.Empty
 
@@ -173,7 +173,7 @@ Public Class cScaleLink
 
                 m_eWeightType = eWeightType.eKG
 
-                Select Case szMode.ToUpper
+                Select Case szMode.Trim.ToUpper
                     Case "KG" : m_eWeightType = eWeightType.eKG
                     Case "LB" : m_eWeightType = eWeightType.eLB
                     Case "G" : m_eWeightType = eWeightType.eGramm
