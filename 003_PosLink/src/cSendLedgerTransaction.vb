@@ -85,10 +85,10 @@ Public Class cSendLedgerTransaction
                     ' line writes no file.
                     j = m.StringData1.Split(","c)
                     If j.Length = 4 Then
-                        Dim lCompany As Long
-                        Dim lLoc As Long
-                        Dim lEcrNo As Long
-                        Dim lRecId As Long
+                        Dim lCompany As Long = 0
+                        Dim lLoc As Long = 0
+                        Dim lEcrNo As Long = 0
+                        Dim lRecId As Long = 0
 
                         ' A part that fails to convert is not reported. Only company, location and
                         ' ECR are checked below, so a bad record id does not stop the file from
@@ -226,10 +226,10 @@ Public Class cSendLedgerTransaction
                     Dim j() As String
                     j = m.StringData1.Split(","c)
                     If j.Length = 4 Then
-                        Dim lCompany As Long
-                        Dim lLoc As Long
-                        Dim lEcrNo As Long
-                        Dim lRecId As Long
+                        Dim lCompany As Long = 0
+                        Dim lLoc As Long = 0
+                        Dim lEcrNo As Long = 0
+                        Dim lRecId As Long = 0
 
                         Try
                             lCompany = CLng(j(0))
