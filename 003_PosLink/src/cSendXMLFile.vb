@@ -89,9 +89,11 @@ Public Class cSendXMLFile
                     Dim szPostData As String = String.Empty
                     If sr IsNot Nothing Then
                         szPostData = sr.ReadToEnd()
+                    Else
+                        Exit For
                     End If
                     EposDatabase.cUtilities.CloseStreamReader(sr)
-                    ' An empty or unreadable file counts as sent and is deleted, not retried.
+                    ' An empty file counts as sent and is deleted, not retried.
                     If szPostData.Length > 0 Then
                         ' Only paths on drive c: are treated as a local target. Anything else is
                         ' posted as a URL.
@@ -144,12 +146,12 @@ Public Class cSendXMLFile
     Private m_bAbortWait As Boolean = False
 
     ''' <summary>
-    ''' Each pass retries Failed first, then new transactions, then notifications. Any exception
-    ''' ends the thread and clears m_bRunning, after which WriteFile writes nothing.
+    ''' Each pass retries Failed first, then new transactions, then notifications. An exception is
+    ''' logged and the next pass follows; m_bRunning is cleared only by Close.
     ''' </summary>
     Private Sub DoSendFiles()
-        Try
-            While m_bRunning
+        While m_bRunning
+            Try
                 Dim lTotSend As Long = 0
 
                 If m_bRunning = True Then
@@ -180,10 +182,11 @@ Public Class cSendXMLFile
                     ' carries over and skips the next wait.
                     m_bAbortWait = False
                 End If
-            End While
-        Catch ex As Exception
-            m_bRunning = False
-        End Try
+            Catch ex As Exception
+                EposDatabase.cLog.Log(m_szAppPath, EposDatabase.cLog.eLogType.SendTransXML, "Send Loop Error " & ex.Message)
+                System.Threading.Thread.Sleep(1000)
+            End Try
+        End While
     End Sub
 
 #Region "Write Files"
