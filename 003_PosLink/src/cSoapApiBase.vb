@@ -54,7 +54,7 @@ Public Class cSoapServiceBase
                 cs.FlushFinalBlock()
                 Encrypt = Convert.ToBase64String(ms.ToArray())
             Catch ex As Exception
-                Encrypt = ex.Message
+                Encrypt = String.Empty
             End Try
             des.Clear()
             CloseCryptoStream(cs)
@@ -183,6 +183,8 @@ Public Class cSoapServiceBase
                 iStart = szStart.IndexOf("/")
                 If iStart <> -1 Then
                     DomainFromURL = Mid(szStart, 1, iStart)
+                Else
+                    DomainFromURL = szStart
                 End If
             End If
         End If
@@ -518,6 +520,9 @@ Public Class cSoapServiceBase
             If iIndex > -1 Then
                 Dim szRest As String = Mid(szHTTP, iIndex + szStartTag.Length + 1)
                 iIndex = szRest.IndexOf(szEndTag)
+                If iIndex = -1 Then
+                    iIndex = szRest.IndexOf(szEndTag.ToLower)
+                End If
                 If iIndex > -1 Then
                     getHTTPElement = Mid(szRest, 1, iIndex)
                 End If
