@@ -377,8 +377,8 @@ Public Class cSodaRequests
             Dim szJSON As String = String.Empty
 
             szJSON &= "{"
-            ' The value is written as CStr of the Double, not as a quoted string.
-            szJSON &= EposDatabase.cUtilities.AddJSONField("value", CStr(dValue), False, False)
+            ' The value is written as the invariant-culture text of the Double, not as a quoted string.
+            szJSON &= EposDatabase.cUtilities.AddJSONField("value", dValue.ToString(System.Globalization.CultureInfo.InvariantCulture), False, False)
             szJSON &= "}"
 
             EposDatabase.cLog.Log(m_szAppPath, Me.m_eLogID, "URL: " & szURL & " POST -> " & szJSON)
@@ -427,7 +427,7 @@ Public Class cSodaRequests
             Dim szJSON As String = String.Empty
 
             szJSON &= "{"
-            szJSON &= EposDatabase.cUtilities.AddJSONField("amount", CStr(dValue), False, True)
+            szJSON &= EposDatabase.cUtilities.AddJSONField("amount", dValue.ToString(System.Globalization.CultureInfo.InvariantCulture), False, True)
             szJSON &= EposDatabase.cUtilities.AddJSONField("description", szReasonDesc, True, False)
             szJSON &= "}"
 
