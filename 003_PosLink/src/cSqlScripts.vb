@@ -39,7 +39,8 @@ Public Class cSqlScripts
             ' Takes the text from the eighth character, after "UPDATE ", up to SET. For example,
             ' "UPDATE PLU SET PRICE=1" gives "PLU".
             szTable = Mid(szSqlUp, 8)
-            Dim iPos As Integer = szTable.IndexOf("SET")
+            Dim objSet As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(szTable, "\sSET\s", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim iPos As Integer = If(objSet.Success, objSet.Index, -1)
             If iPos <> -1 Then
                 szTable = Mid(szTable, 1, iPos)
             End If
@@ -62,8 +63,11 @@ Public Class cSqlScripts
         If objRegExList IsNot Nothing Then
             Dim objRegList As Text.RegularExpressions.Regex = New Text.RegularExpressions.Regex("[^ ]+")
             Dim objMatch As Text.RegularExpressions.Match = objRegExList.Match(szSqlUp)
+            If Not objMatch.Success Then
+                objMatch = New Text.RegularExpressions.Regex("^DELETE\s{1,}").Match(szSqlUp)
+            End If
             ' The table name is the first word after the first FROM that has whitespace on both
-            ' sides.
+            ' sides, or after DELETE when FROM is omitted.
             Return objRegList.Match(szSqlUp.Substring(objMatch.Index + objMatch.Length)).Value
         End If
 
