@@ -210,15 +210,15 @@ Public Class cSteltronicInterface
     End Property
 
     Private Function CreateDateTimeString(ByVal dtDate As Date, ByVal bShortYear As Boolean) As String
-        Dim iYear As Integer = Date.Now.Year
+        Dim iYear As Integer = dtDate.Year
 
         If bShortYear Then iYear -= 2000
 
         Return CStr(iYear) & _
-                                 Date.Now.Month.ToString.PadLeft(2, "0"c) & _
-                                 Date.Now.Day.ToString.PadLeft(2, "0"c) & _
-                                 Date.Now.Hour.ToString.PadLeft(2, "0"c) & _
-                                 Date.Now.Minute.ToString.PadLeft(2, "0"c)
+                                 dtDate.Month.ToString.PadLeft(2, "0"c) & _
+                                 dtDate.Day.ToString.PadLeft(2, "0"c) & _
+                                 dtDate.Hour.ToString.PadLeft(2, "0"c) & _
+                                 dtDate.Minute.ToString.PadLeft(2, "0"c)
     End Function
 
     Private Function MakePLUNO(ByVal iModNo As Integer, ByVal lPLUNO As Long) As String
