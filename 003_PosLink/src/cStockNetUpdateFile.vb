@@ -219,6 +219,7 @@ Public Class cStockNetUpdateFile
         objRead = EposDatabase.cUtilities.OpenFileStreamReader(m_szFileName)
 
         If Not objRead Is Nothing Then
+            Try
             Dim objType As Type
             Dim objRecordSet As EposDatabase.cRecordset
             Dim arrLine() As String
@@ -261,6 +262,14 @@ Public Class cStockNetUpdateFile
                         '******************************************************************
                         '                If header then set current table name
                         '******************************************************************
+                        If m_CurrentRecordSet Is Nothing = False Then
+                            If m_arrTables.Contains(m_CurrentRecordSet.TableName) = False Then
+                                m_arrTables.Add(m_CurrentRecordSet.TableName)
+                            End If
+                            m_CurrentRecordSet.Close()
+                            m_CurrentRecordSet = Nothing
+                        End If
+
                         m_szCurrentTable = arrLine(1)
 
                         iFieldNo = 0
@@ -339,7 +348,7 @@ Public Class cStockNetUpdateFile
 
                         End If
 
-                        ' Stays Nothing only while no header has matched a known record set. Such
+                        ' Nothing when this header matched no known record set. Such
                         ' headers skip the options and clerk backups.
                         If m_CurrentRecordSet Is Nothing Then
                             EposDatabase.cLog.Log(szAppPath, EposDatabase.cLog.eLogType.JustFileAppend, "m_CurrentRecordSet NULL For " & CurrentTable)
@@ -465,8 +474,9 @@ Public Class cStockNetUpdateFile
                 End Select
                 lLinePos += 1
             Loop
-
+            Finally
             EposDatabase.cUtilities.CloseStreamReader(objRead)
+            End Try
         Else
             objReturn.m_bError = True
             objReturn.m_szError = "Failed To Open Update File: " & m_szFileName
@@ -476,7 +486,7 @@ Public Class cStockNetUpdateFile
             Threading.Thread.Sleep(200)
         End If
 
-        ' Only the table that is still current when the file ends is added to TablesUsed here.
+        ' The table that is still current when the file ends is added to TablesUsed here.
         If m_CurrentRecordSet Is Nothing = False Then
             If m_arrTables.Contains(m_CurrentRecordSet.TableName) = False Then
                 m_arrTables.Add(m_CurrentRecordSet.TableName)

@@ -326,4 +326,52 @@ Public Class OutsideServicesTests
             Next
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Get Updates first applies an update file left in StockNetUpdates: an add line after a second header, for a table the
+    ''' till doesn't have, goes nowhere, not into the media table the header before named.
+    ''' </summary>
+    <Fact>
+    Public Sub GetUpdatesAddsNoLineOfAnUnknownTableToTheTableBefore()
+        Day.SignedOn(m_objTill)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("fileimport",
+            Function(c, szBody) Day.SoapResponse(Day.SoapAction(c.Request), "http://www.jalnodex.co.uk/FileImportService", "<m_bError>false</m_bError>"), szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.WebServiceUserName, objOptions.WebServicePassword, objOptions.FileImportServiceURL, objOptions.FileImportServiceTimeout}
+        Dim iEcrNo As Integer = gblOptions.cThisECR.EcrNo
+        Dim szFile As String = m_objTill.AppPath & "StockNetUpdates" & Path.DirectorySeparatorChar & "1.upd"
+        Directory.CreateDirectory(Path.GetDirectoryName(szFile))
+        Dim szUs As String = ChrW(31)
+        File.WriteAllText(szFile, String.Join(vbCrLf, "H" & szUs & "Medias" & szUs & "MediaNo" & szUs & "Description",
+                                              "H" & szUs & "NoSuchTable" & szUs & "MediaNo" & szUs & "Description", "3" & szUs & "99" & szUs & "Ghost"))
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.WebServiceUserName = "updates" : objOptions.WebServicePassword = "pw"
+            objOptions.FileImportServiceURL = szURL
+            objOptions.FileImportServiceTimeout = 10
+            gblOptions.cThisECR.EcrNo = 1
+            Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eGetStockNetTillUpdates)}
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Assert.Equal("Check For Updates Now", Day.Answer(m_objTill, "Yes"))
+            Dim objUpdates As frmGetStockLinkUpdates = m_objTill.Dialog(Of frmGetStockLinkUpdates)()
+            Dim dtUntil As Date = Now.AddSeconds(60)
+            Do While File.Exists(szFile) AndAlso Now < dtUntil
+                Thread.Sleep(200)
+            Loop
+            Assert.False(File.Exists(szFile), "the update file was not applied")
+            Dim objMedias As New cRecordset
+            Assert.True(objMedias.Open("SELECT * FROM Medias WHERE MediaNo = 99", True))
+            Assert.True(objMedias.EOF, "the unknown table's line went into Medias")
+            objMedias.Close()
+            Day.Answer(m_objTill, "OK")
+            Assert.True(m_objTill.Closed(objUpdates))
+        Finally
+            gblOptions.cThisECR.EcrNo = iEcrNo
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.WebServiceUserName = CStr(arrWas(2)) : objOptions.WebServicePassword = CStr(arrWas(3))
+            objOptions.FileImportServiceURL = CStr(arrWas(4)) : objOptions.FileImportServiceTimeout = CInt(arrWas(5))
+            objServer.Close()
+            File.Delete(szFile)
+            Assert.True(New cRecordset().Execute("DELETE FROM Medias WHERE MediaNo = 99"))
+        End Try
+    End Sub
 End Class
