@@ -106,6 +106,10 @@ Partial Public Class cTracking
 
         If (objThisEcr Is Nothing = False) Then
             For Each aTrackType As EposDatabase.cTransaction.eTrackType In arrTracksToDo
+                arrTCPTracks = Nothing
+                arrTCPSuspendedTracks = Nothing
+                arrLocalTracks = Nothing
+                arrLocalSuspendedTracks = Nothing
 
                 Select Case (aTrackType)
 
@@ -437,7 +441,7 @@ Partial Public Class cTracking
                     oResult.m_szError = ""
                 Else
                     oResult.m_szFileName = szTempFileName
-                    oResult.m_bError = False
+                    oResult.m_bError = True
                     oResult.m_szError = "Failed To Get Receipt File"
                 End If
 
