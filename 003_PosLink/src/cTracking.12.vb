@@ -328,6 +328,7 @@ Partial Public Class cTracking
             m_eLineType = eLineType
             m_eStatusCode = eStatusCode
             m_szOrderNo = szOrderNo
+            m_objGetSteltronicgRec = New EposComms.cTCPClient2.cSteltronicOrdersTillRec()
             ' Each Start_ call creates a new thread. Nothing waits on it here.
             m_objThread = New Thread(AddressOf DoWork_GetSteltronicOrders)
             m_objThread.Start()
@@ -374,12 +375,14 @@ Partial Public Class cTracking
 
         Public Sub Start_UpdateKioskOrder(ByVal objKioskOrderRec As cKioskOrders.cKioskOrdersRec)
             m_objKioskOrderRec = objKioskOrderRec
+            m_objUpdateKioskOrderRec = New EposComms.cTCPClient2.cUpdateKioskOrderResult()
             m_objThread = New Thread(AddressOf DoWork_UpdateKioskOrder)
             m_objThread.Start()
         End Sub
 
         Public Sub Start_UpdateInStoreOrder(ByVal objKioskOrderRec As cInstoreOrders.cInStoreOrdersRec)
             m_objInStoreOrderRec = objKioskOrderRec
+            m_objUpdateInStoreOrderRec = New EposComms.cTCPClient2.cUpdateInStoreOrderResult()
             m_objThread = New Thread(AddressOf DoWork_UpdateInStoreOrder)
             m_objThread.Start()
         End Sub
@@ -401,8 +404,8 @@ Partial Public Class cTracking
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGettingKioskOrders, "In DoWork_UpdateKioskOrder Connect OK To: " & m_objConnectToEcr.IPAddress)
             Else
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGettingKioskOrders, "In DoWork_UpdateKioskOrder Connect FAIL To: " & m_objConnectToEcr.IPAddress)
-                m_objRemoveWaitingRec.m_bError = True
-                m_objRemoveWaitingRec.m_szError = cUsrTxt.Txt("Failed To Connect To #1", m_objConnectToEcr.FormattedDescriptionWithIP)
+                m_objUpdateKioskOrderRec.m_bError = True
+                m_objUpdateKioskOrderRec.m_szError = cUsrTxt.Txt("Failed To Connect To #1", m_objConnectToEcr.FormattedDescriptionWithIP)
             End If
             m_objTCPCLient.Disconnect()
             m_bComplete = True
@@ -415,8 +418,8 @@ Partial Public Class cTracking
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGettingKioskOrders, "In DoWork_UpdateInStoreOrder Connect OK To: " & m_objConnectToEcr.IPAddress)
             Else
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.eGettingKioskOrders, "In DoWork_UpdateInStoreOrder Connect FAIL To: " & m_objConnectToEcr.IPAddress)
-                m_objRemoveWaitingRec.m_bError = True
-                m_objRemoveWaitingRec.m_szError = cUsrTxt.Txt("Failed To Connect To #1", m_objConnectToEcr.FormattedDescriptionWithIP)
+                m_objUpdateInStoreOrderRec.m_bError = True
+                m_objUpdateInStoreOrderRec.m_szError = cUsrTxt.Txt("Failed To Connect To #1", m_objConnectToEcr.FormattedDescriptionWithIP)
             End If
             m_objTCPCLient.Disconnect()
             m_bComplete = True
