@@ -389,7 +389,10 @@ Partial Public Class cTracking
               objTrackMaster.setFields("OnEcr", objThisEcr.EcrNo)
             End If
             objTrackMaster.setFields("TimeBillPrinted", Date.Now)
-            objTrackMaster.Update()
+            If objTrackMaster.Update() = False Then
+              objResult.m_bError = True
+              objResult.m_szError = cUsrTxt.Txt("Cannot Update TrackMaster Database")
+            End If
           Else
             objResult.m_bError = True
           End If
@@ -648,7 +651,9 @@ Partial Public Class cTracking
           bResult = objLocalTrackMaster.Update()
           ' The file is rewritten only after the record update succeeds.
           If bResult Then
-            objTransaction.Serialize(gblOptions.szAppPath & "TRACKS\" & objTransaction.TransactionGUID & ".Bin")
+            If objTransaction.Serialize(gblOptions.szAppPath & "TRACKS\" & objTransaction.TransactionGUID & ".Bin") = 0 Then
+              bResult = False
+            End If
           End If
         End If
       Else
@@ -660,7 +665,7 @@ Partial Public Class cTracking
       ' track type. A local lookup error also takes this path.
       If bTrackExistLocally = False Then
         If bTrackStorage = True Then
-          ConnectToTrackMaster(False, True, True, Nothing, EposDatabase.cLog.eLogType.Information,
+          ConnectToTrackMaster(False, True, bAllowToSelectLocalMode, Nothing, EposDatabase.cLog.eLogType.Information,
                                objCurrentClerk, objThisEcr, bUnattended, szAppPath)
           ' With no server connection bResult keeps its local value, which is False here.
           If Not m_eTrackMasterResult.TcpTrackMaster Is Nothing Then
