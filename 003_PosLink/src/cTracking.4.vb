@@ -268,6 +268,7 @@ Partial Public Class cTracking
 					cLog.Log(szAppPath, eLogType.Err, "GetTrack Return: " & result.eReturn & " Error: " & result.szError, SeverityLevel.Err)
 					Dim objResult As frmPopupBase.eButtonSelected
 					Dim objInfoWin = New frmMsgBox("Cannot Open " & TrackDesc(eType), String.Empty)
+					eErrorSelection = eErrorSelection.eNone
 					If result.EFTLockedOnECR > 0 Then
 						objInfoWin.Prompt = result.TrackDescription & " is locked by a PDQ payment device." & vbNewLine & "To continue, please cancel or complete the transaction on the payment device"
 						eErrorSelection = eErrorSelection.eShowUnLockEFT
@@ -933,6 +934,17 @@ Partial Public Class cTracking
 																		End If
 																	End If
 																Case eErrorSelection.eShowUnLockEFT
+																	If bEftBillRelease = False Then
+																		objSec = ClerkSecurityOverride(objBaseForm, "You Are Not Permitted To EFT Unlock", 0, 30, objThisEcr, bUnattended)
+																		If Not objSec Is Nothing Then bEftBillRelease = objSec.m_bAllowEftBillRelease
+																	End If
+																	If bEftBillRelease = False Then
+																		Disconnect()
+																		cLog.Log(szAppPath, eLogType.TrackAdd, "Out GetTrack Type: " & eType & " Offset: " & lOffset & " Create: " & bCreate & " Unattended: " & bUnattended & " Return Nothing7")
+																		objReturn.m_objTrans = Nothing
+																		objReturn.m_szErrorMessage = "Transaction EFT Locked"
+																		Return objReturn
+																	End If
 																	If Not objBillLodge Is Nothing Then
 																		Dim objStartResult As cBillLodgeProcess.cStartResult
 																		objStartResult = objBillLodge.AbortEFT(result.szFileName)
@@ -1002,6 +1014,8 @@ Partial Public Class cTracking
 															objCustomJournal.Mode = CustomControl.CustomJournal.eJournalMode.eSale
 														End If
 
+													Case Else
+														bContinueMultiEntry = False
 												End Select
 											End While
 											' The chosen bill was found, so leave the outer master
