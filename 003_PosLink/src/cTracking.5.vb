@@ -547,7 +547,8 @@ Partial Public Class cTracking
             End If
 
         Catch ex As Exception
-
+            objResult.m_bError = True
+            objResult.m_szError = ex.Message
         End Try
 
         Return objResult
@@ -860,7 +861,7 @@ Partial Public Class cTracking
 
             szResult = CStr(New cControl().NextNumber(eType))
             'Must be 8 digit for printing - must be 3 digit ecr no + 5 digit billnumber
-            szResult = objThisEcr.EcrNo.ToString.PadRight(3, "0"c) & szResult
+            szResult = objThisEcr.EcrNo.ToString.PadLeft(3, "0"c) & szResult
 
             Try
                 ' A string that cannot convert to Long, such as one past its range, gives 0

@@ -260,6 +260,13 @@ Public Class PrintingTests
         End Try
     End Sub
 
+    ''' <summary>A ticket number taken with no tracking master is the till's number, then its own counter (till 5, 7: 57).</summary>
+    <Fact>
+    Public Sub ATicketNumberTakenWithNoMasterIsTheTillsNumberThenItsCounter()
+        Dim lCounter As Long = Math.Max(1, New cControl().GetNextNo(cControl.ControlTypes.eTicket))
+        Assert.Equal(CLng("5" & lCounter), New cTracking().NextNumber(cControl.ControlTypes.eTicket, Nothing, New cECRRec With {.EcrNo = 5}, True, gblOptions.szAppPath))
+    End Sub
+
     ''' <summary>
     ''' Set Terminal KP Enabled set up for kitchen printer 1 (flag bit 1, eSetTerminalKPKVEnabled 221 numbered as its type) turns
     ''' kitchen printer 1 alone on for the terminal, in its record and on its row.
