@@ -31,10 +31,10 @@ Partial Public Class cTracking
         ElseIf Me.m_eTrackMasterResult.Result = eTrackMasterResponse.eLocalMode Then
             Dim objControl As New EposDatabase.cControl
             szNumber = CStr(objControl.NextNumber(eType, lMaxNo))
-            ' The till number is padded on the right to three digits, then the counter is
-            ' appended. Till 5 with counter 42 gives "500" & "42" = 50042; till 12 gives "120" &
-            ' "42" = 12042. A till number of three or more digits gets no padding.
-            szNumber = objThisEcr.EcrNo.ToString.PadRight(3, "0"c) & szNumber
+            ' The till number is padded on the left to three digits, then the counter is
+            ' appended. Till 5 with counter 42 gives "005" & "42" = 542; till 12 gives "012" &
+            ' "42" = 1242. A till number of three or more digits gets no padding.
+            szNumber = objThisEcr.EcrNo.ToString.PadLeft(3, "0"c) & szNumber
             Try
                 ' CLng throws if the joined digits exceed the Long range, and the result then
                 ' falls back to 0.
