@@ -259,7 +259,7 @@ Partial Public Class cTracking
 				' StoreLocal returns a new result object that replaces this one, so on this path
 				' m_objWriteSalesRes and any error set after WritePendingSales do not reach the
 				' caller.
-				objStoreTrackResult = StoreLocal(objTrans, False, lClerkID, iCourseStatus, ObjBaseForm, False, objThisEcr, False)
+				objStoreTrackResult = StoreLocal(objTrans, False, lClerkID, iCourseStatus, ObjBaseForm, False, objThisEcr, bUnattended)
 
 				If objStoreTrackResult.m_eStatus = cStoreTrackResult.eStoreTrackStatus.eOK Then
 
@@ -461,13 +461,15 @@ Partial Public Class cTracking
 			Dim objTrackMaster As New cTrackingMaster
 
 			If objTrackMaster.FindTrack(True, objThisEcr.EcrLocation, cTransaction.eTrackType.eCashSale, lClerkID, -1, False, True, bTraining, bKeepSeparateTrainingTracks, True).m_bFound Then
-				' Only the current row is compared; if it is the caller's own track, the result
-				' stays False.
-				If objTrackMaster.StringValue("TrackFileName") = szCurrentTrackGUID Then
+				' Every row found is compared; rows for the caller's own track are skipped.
+				While Not objTrackMaster.EOF
+					If objTrackMaster.StringValue("TrackFileName") = szCurrentTrackGUID Then
 
-				Else
-					bHaveSales = True
-				End If
+					Else
+						bHaveSales = True
+					End If
+					objTrackMaster.MoveNext()
+				End While
 			End If
 
 			objTrackMaster.Close()
@@ -539,7 +541,7 @@ Partial Public Class cTracking
 
 					If Not objFileStream Is Nothing Then
 
-						bResult = m_eTrackMasterResult.TcpTrackMaster.UpdateTrackInfo(lCurrentClerkID, objThisEcr.EcrLocation, cTrans, objFileStream, objCurrentClerk.TrainingClerk, objThisEcr.EcrNo, bReleaseTrackLock)
+						bResult = m_eTrackMasterResult.TcpTrackMaster.UpdateTrackInfo(lCurrentClerkID, objThisEcr.EcrLocation, cTrans, objFileStream, If(objCurrentClerk Is Nothing, False, objCurrentClerk.TrainingClerk), objThisEcr.EcrNo, bReleaseTrackLock)
 
 						EposDatabase.cUtilities.CloseFileStream(objFileStream)
 
@@ -692,13 +694,13 @@ Partial Public Class cTracking
 						objGratuitiesList = cTrans.GetLineItems(cTransItem.eLineTypes.eGenericDiscountValue, 0)
 
 						If Not objGratuitiesList Is Nothing AndAlso objGratuitiesList.Count > 0 Then
-							' A track is added once for each uncorrected line whose AltDescription
-							' equals the card number, so two such lines put the same track in the
-							' list twice.
+							' A track is added once when any uncorrected line's AltDescription
+							' equals the card number.
 							For Each r As cTransItem In objGratuitiesList
 								If r.ErrorCorrected = False Then
 									If r.AltDescription = szCardNo Then
 										objTheseTracks.Add(objTrackMaster)
+										Exit For
 									End If
 								End If
 							Next
