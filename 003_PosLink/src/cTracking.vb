@@ -643,14 +643,18 @@ Partial Public Class cTracking
                     ChangeTransactionGUID.m_bError = True
                     ChangeTransactionGUID.m_szError = "Failed To Update TrackMaster: " & objTrackMaster.GetLastError.Description
                 Else
-                    ' The old file is deleted only after the row update succeeds. The new file is
-                    ' then written at the path built from the updated GUID, offset and type.
-                    EposDatabase.cUtilities.DeleteFile(objFromTrackRec.GetTrackPath(szAppPath))
+                    ' The new file is written only after the row update succeeds, at the path built
+                    ' from the updated GUID, offset and type. The old file is deleted once it is written.
+                    Dim szOldTrackPath As String = objFromTrackRec.GetTrackPath(szAppPath)
                     objFromTrackRec.m_szFileName = objNewTrack.TransactionGUID
                     objFromTrackRec.m_Offset = objNewTrack.Offset
                     objFromTrackRec.m_Type = objNewTrack.TrackType
-                    ' m_szError is passed to Serialize, but m_bError is not changed here.
-                    objNewTrack.Serialize(objFromTrackRec.GetTrackPath(szAppPath), ChangeTransactionGUID.m_szError)
+                    ' m_szError is passed to Serialize, and m_bError is set if nothing is written.
+                    If objNewTrack.Serialize(objFromTrackRec.GetTrackPath(szAppPath), ChangeTransactionGUID.m_szError) <= 0 Then
+                        ChangeTransactionGUID.m_bError = True
+                    ElseIf Not String.Equals(szOldTrackPath, objFromTrackRec.GetTrackPath(szAppPath), StringComparison.OrdinalIgnoreCase) Then
+                        EposDatabase.cUtilities.DeleteFile(szOldTrackPath)
+                    End If
                 End If
             End If
         Else
