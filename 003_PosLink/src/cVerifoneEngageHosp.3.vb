@@ -129,7 +129,7 @@ Partial Public Class cVerifoneEngageHosp
                         Me.MessageCategory = eMessageCategory.Display
                     Case "EnableService"
                         Me.MessageCategory = eMessageCategory.EnableService
-                    Case "EventType"
+                    Case "Event", "EventType"
                         Me.MessageCategory = eMessageCategory.EventType
                     Case "GetTotals"
                         Me.MessageCategory = eMessageCategory.GetTotals
@@ -288,10 +288,9 @@ Partial Public Class cVerifoneEngageHosp
             For iLoop As Integer = 0 To szFields.Length - 1
                 Select Case iLoop
                     Case 0
-                        ' Field 0 is assigned straight to an Integer, so an empty or non-numeric
-                        ' code raises InvalidCastException. DecodeError uses StringToInt and skips
-                        ' empty fields instead.
-                        Me.Code = szFields(iLoop)
+                        ' Field 0 is converted with StringToInt, as DecodeError does; DecodeError
+                        ' also skips empty fields.
+                        Me.Code = StringToInt(szFields(iLoop))
                     ' The message is the eighteenth comma-separated field, so a record with fewer
                     ' than 18 fields keeps the previous Message. Split ignores quoting, so a
                     ' message containing a comma is cut at that comma.
@@ -442,6 +441,7 @@ Partial Public Class cVerifoneEngageHosp
                 ' used as the prefix for that element's fields.
                 theParent = thejs.GetValue("SaleToPOIResponse.DisplayResponse.OutputResult")
                 If theParent Is Nothing = False Then
+                    Me.DisplayResponse.OutputResult = Nothing
                     For Each szElement As String In theParent.ArrayFields()
                         Dim theOutputResult As New OutputResult
 
@@ -450,6 +450,13 @@ Partial Public Class cVerifoneEngageHosp
                         theOutputResult.Response.Result = thejs.GetString(szElement & ".Response.Result")
                         theOutputResult.Response.ErrorCondition = thejs.GetString(szElement & ".Response.ErrorCondition")
                         theOutputResult.Response.AdditionalResponse = thejs.GetString(szElement & ".Response.AdditionalResponse")
+
+                        Dim iIndex As Integer = 0
+                        If Me.DisplayResponse.OutputResult Is Nothing = False Then
+                            iIndex = Me.DisplayResponse.OutputResult.Length
+                        End If
+                        ReDim Preserve Me.DisplayResponse.OutputResult(iIndex)
+                        Me.DisplayResponse.OutputResult(iIndex) = theOutputResult
                     Next
                 End If
             End If
