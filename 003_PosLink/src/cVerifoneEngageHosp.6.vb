@@ -271,9 +271,9 @@ Partial Public Class cVerifoneEngageHosp
                                  End If
 
                                  If Date.Compare(Date.Now, m_dtTransactionTimeOut) > 0 Then
-                                    ' A last record with result 6 is treated as success with
-                                    ' whatever HandleTRecData captured from it, not as a timeout.
-                                    If objTRecord.TransactionResult = 6 Then
+                                    ' A last record with result 6 and an auth code is treated as
+                                    ' success with whatever HandleTRecData captured from it, not as a timeout.
+                                    If objTRecord.TransactionResult = 6 AndAlso objTRecord.AuthCode.Length > 0 Then
                                        cLog.Log(m_szAppPath, m_eLogID, "DoTransactionMsg Timeout - But Using Last 6 Message")
                                        objResult.m_eErrorCode = cChipPinResult.eErrorCode.eNOError
                                        objResult.ErrorText = ""
@@ -289,7 +289,7 @@ Partial Public Class cVerifoneEngageHosp
                                  ' that keeps receiving data is not aborted until the terminal
                                  ' goes quiet.
                                  If m_bAbortSession Then
-                                    If objTRecord.TransactionResult = 6 Then
+                                    If objTRecord.TransactionResult = 6 AndAlso objTRecord.AuthCode.Length > 0 Then
                                        cLog.Log(m_szAppPath, m_eLogID, "DoTransactionMsg Timeout - But Using Last 6 Message")
                                        objResult.m_eErrorCode = cChipPinResult.eErrorCode.eNOError
                                        objResult.ErrorText = ""
@@ -321,6 +321,7 @@ Partial Public Class cVerifoneEngageHosp
                         objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                         objResult.ErrorText = "Failed To Send Data"
                         cLog.Log(m_szAppPath, m_eLogID, objResult.ErrorText)
+                        CloseClient(objTransactionClient)
                      End If
                   Else
                      objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
@@ -566,7 +567,7 @@ Partial Public Class cVerifoneEngageHosp
 
          sArray = szPrintText.Split(ChrW(10))
          For Each sCheckLine In sArray
-            If sCheckLine.Length > 0 Then
+            If sCheckLine.Replace(vbCr, "").Length > 0 Then
                sCheckLine = sCheckLine.Replace(Chr(163), "")
                sCheckLine = sCheckLine.Replace(vbLf, "")
                ' Removes the CR left by CRLF line endings once the text has been split on LF.
