@@ -190,6 +190,8 @@ Partial Public Class cVerifoneEngageHosp
                 m_objListener = New TcpListener(IPAddress.Any, m_iPortNo)
             Catch ex As Exception
                 m_objListener = Nothing
+                objResult.m_bError = True
+                objResult.m_szError = ex.Message
             End Try
             If m_objListener IsNot Nothing Then
                 m_objListener.Server.ReceiveBufferSize = 65530
