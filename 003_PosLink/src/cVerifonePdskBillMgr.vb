@@ -53,11 +53,13 @@ Public Class cVerifonePdskBillMgr
             m_objDeviceTimer = Nothing
         End If
 
-        For Each objActiveDevice In m_arrPatDevices.Values
-            SendDisconnect(objActiveDevice, 100)
-            objActiveDevice.m_objTransPort.Close()
-            objActiveDevice.m_bNeedReconnect = True
-        Next
+        SyncLock m_arrPatDevices
+            For Each objActiveDevice In m_arrPatDevices.Values
+                SendDisconnect(objActiveDevice, 100)
+                objActiveDevice.m_objTransPort.Close()
+                objActiveDevice.m_bNeedReconnect = True
+            Next
+        End SyncLock
 
         If Not m_objEFTConnectv3TransactionStatus Is Nothing Then
             m_objEFTConnectv3TransactionStatus.StopServer()
@@ -89,6 +91,8 @@ Public Class cVerifonePdskBillMgr
         End If
 
         Dim signal As AutoResetEvent = CType(stateInfo, AutoResetEvent)
+        SyncLock m_arrPatDevices
+        Dim arrSeenKeys As New List(Of String)
         Dim objEftDevices As New EposDatabase.cEFTDevices
         Dim objEFTDeviceArray As ArrayList = objEftDevices.FindDevices(EposDatabase.cEFTDevices.eEFTSystem.eDeviceVerifonePayAtTable)
         If objEFTDeviceArray.Count > 0 Then
@@ -96,6 +100,7 @@ Public Class cVerifonePdskBillMgr
                 If Not m_objEFTConnectv3TransactionStatus Is Nothing Then
                     'now check if server active existing
                     Dim szKey As String = objEftRec.IP + ":" + CStr(objEftRec.CommsType)
+                    arrSeenKeys.Add(szKey)
                     If objEftRec.EftMode = EposDatabase.cEFTDevices.eEftMode.ServerActive Then
                         If Not m_arrPatDevices.ContainsKey(szKey) Then
                             'add device to active devices
@@ -118,10 +123,22 @@ Public Class cVerifonePdskBillMgr
                 End If
             Next
         End If
+        If Not m_objEFTConnectv3TransactionStatus Is Nothing Then
+            'devices no longer configured shouldn't exist
+            For Each szOldKey As String In New List(Of String)(m_arrPatDevices.Keys)
+                If Not arrSeenKeys.Contains(szOldKey) Then
+                    Dim objOldDevice As PdskDevice = m_arrPatDevices(szOldKey)
+                    SendDisconnect(objOldDevice, 100)
+                    objOldDevice.m_objTransPort.Close()
+                    m_arrPatDevices.Remove(szOldKey)
+                End If
+            Next
+        End If
         For Each objActiveDevice In m_arrPatDevices.Values
             If m_bRunning Then
                 If objActiveDevice.m_bNeedReconnect Then
                     objActiveDevice.m_objTransPort.Close()
+                    objActiveDevice.m_bNeedReconnect = False
                 End If
                 If Not objActiveDevice.m_objTransPort.Connected Then
                     objActiveDevice.m_objTransPort.Close()
@@ -138,6 +155,7 @@ Public Class cVerifonePdskBillMgr
                 End If
             End If
         Next
+        End SyncLock
         signal.Set()
         m_bInTimer = False
     End Sub
