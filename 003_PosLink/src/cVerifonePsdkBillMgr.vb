@@ -90,12 +90,14 @@ Public Class cVerifonePsdkBillMgr
             m_objDeviceTimer = Nothing
         End If
 
+        SyncLock m_arrPatDevices
         For Each objPsdkDevice As PsdkDevice In m_arrPatDevices.Values
             SendDisconnect(objPsdkDevice, 20)
             objPsdkDevice.m_objTransPort.Close()
             objPsdkDevice.m_bNeedReconnect = True
 
         Next
+        End SyncLock
 
 
         ' does the main server need to be stopped at the same time as the bill mgr?   I think not as once a moblile is connectwd then it stays connrcted for the life of the ePOS app.
@@ -151,6 +153,8 @@ Public Class cVerifonePsdkBillMgr
 
             objList = (New EposDatabase.cEFTDevices).FindDevices(EposDatabase.cEFTDevices.eEFTSystem.VeriFoneCtlsPsdk)
 
+            SyncLock m_arrPatDevices
+            Dim arrSeenKeys As New List(Of String)
             If objList.Count > 0 Then
 
                 For Each objEFTRec As EposDatabase.cEFTDeviceRec In objList
@@ -158,6 +162,7 @@ Public Class cVerifonePsdkBillMgr
                     If m_objEFTConnectv3TransactionStatus IsNot Nothing Then
 
                         Dim szKey As String = objEFTRec.IP & ":" & CInt(objEFTRec.CommsType)
+                        arrSeenKeys.Add(szKey)
 
 
                         If objEFTRec.EftMode = EposDatabase.cEFTDevices.eEftMode.PayAtTableMode Then
@@ -202,6 +207,17 @@ Public Class cVerifonePsdkBillMgr
 
             End If
 
+            ' Devices no longer configured are dropped
+            If m_objEFTConnectv3TransactionStatus IsNot Nothing Then
+                For Each szOldKey As String In New List(Of String)(m_arrPatDevices.Keys)
+                    If Not arrSeenKeys.Contains(szOldKey) Then
+                        SendDisconnect(m_arrPatDevices(szOldKey), 100)
+                        m_arrPatDevices(szOldKey).m_objTransPort.Close()
+                        m_arrPatDevices.Remove(szOldKey)
+                    End If
+                Next
+            End If
+
             ' Handle my devices
             For Each objPsdkDevice As PsdkDevice In m_arrPatDevices.Values
 
@@ -209,6 +225,7 @@ Public Class cVerifonePsdkBillMgr
 
                     If objPsdkDevice.m_bNeedReconnect Then
                         objPsdkDevice.m_objTransPort.Close()
+                        objPsdkDevice.m_bNeedReconnect = False
                     End If
 
                     If Not objPsdkDevice.m_objTransPort.Connected Then
@@ -239,6 +256,7 @@ Public Class cVerifonePsdkBillMgr
                 End If
 
             Next
+            End SyncLock
 
             autoEvent.Set()
 
