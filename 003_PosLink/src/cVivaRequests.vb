@@ -178,7 +178,8 @@ Public Class cVivaRequests
         Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(sURL:=szURL, objHeaderInfo:=Nothing, szDataToPost:=objStringBuilder.ToString, szContentType:="application/xml")
 
         If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
-            cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & objWebRequestResult.m_szData)
+            ' The session id the login returns is masked, as the calls that use it mask it.
+            cLog.Log(m_szAppPath, m_eLogID, "RESPONSE OK-> " & objWebRequestResult.m_iStatusCode & " Data: " & RegularExpressions.Regex.Replace(objWebRequestResult.m_szData, "(<SESSIONID[^>]*>)[^<]*", "$1***"))
 
             If objWebRequestResult.m_szData.Length > 0 Then
                 Dim objDoc As New Xml.XmlDocument
@@ -268,9 +269,9 @@ Public Class cVivaRequests
         If szAction = "Payment" Then
             objStringBuilder.Append("<urn:RecordMoneyCardUsage soapenv:encodingStyle='http://schemas.xmlsoap.org/soap/encoding/'>")
             objStringBuilder.Append("<ovw7:RECORDMONEYCARDUSAGEREQ>")
-            ' The Double is turned into text with the current culture's formatting. For example,
-            ' 12.5 is written as "12,5" where the decimal separator is a comma.
-            objStringBuilder.Append("<AMOUNT>" & dValue & "</AMOUNT>")
+            ' The Double is turned into text with invariant formatting, so 12.5 is always
+            ' written as "12.5" whatever the current culture.
+            objStringBuilder.Append("<AMOUNT>" & dValue.ToString(System.Globalization.CultureInfo.InvariantCulture) & "</AMOUNT>")
             objStringBuilder.Append("<SEARCH>")
             objStringBuilder.Append("<MEDIACODE>" & szMediaCodeXml & "</MEDIACODE>")
             objStringBuilder.Append("</SEARCH>")
@@ -279,7 +280,7 @@ Public Class cVivaRequests
         ElseIf szAction = "Refund" Then
             objStringBuilder.Append("<urn:RecordMoneyCardRecharge soapenv:encodingStyle='http://schemas.xmlsoap.org/soap/encoding/'>")
             objStringBuilder.Append("<ovw7:RECORDMONEYCARDRECHARGEREQ>")
-            objStringBuilder.Append("<AMOUNT>" & dValue & "</AMOUNT>")
+            objStringBuilder.Append("<AMOUNT>" & dValue.ToString(System.Globalization.CultureInfo.InvariantCulture) & "</AMOUNT>")
             objStringBuilder.Append("<SEARCH>")
             objStringBuilder.Append("<MEDIACODE>" & szMediaCodeXml & "</MEDIACODE>")
             objStringBuilder.Append("</SEARCH>")
@@ -312,14 +313,14 @@ Public Class cVivaRequests
 
         ' Uses the session id from the token, which may be the cached one from an earlier call.
         Dim szURL As String = MakeURL("IWsAPIMoneyCard?OvwSessionId=" & objToken.m_szToken)
-        cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " GET Bearer " & objToken.m_szToken)
+        cLog.Log(m_szAppPath, m_eLogID, "URL: " & MakeURL("IWsAPIMoneyCard?OvwSessionId=***") & " GET Bearer ***")
 
         Dim objStringBuilder As New StringBuilder
         objStringBuilder.Append("<soapenv:Envelope xmlns:xsi='http://www.w3.org/2001/XMLSchema-instance' xmlns:xsd='http://www.w3.org/2001/XMLSchema' xmlns:soapenv='http://schemas.xmlsoap.org/soap/envelope/' xmlns:urn='urn:WsAPIMoneyCardIntf-IWsAPIMoneyCard'>")
         objStringBuilder.Append("<soapenv:Header/>")
         objStringBuilder.Append("<soapenv:Body>")
         objStringBuilder.Append("<urn:ReadMoneyCardOperation soapenv:encodingStyle='http://schemas.xmlsoap.org/soap/encoding/'>")
-        objStringBuilder.Append("<ReadMoneyCardOperationReq xsi:type='ovw7: READMONEYCARDOPERATIONREQ' xmlns:ovw7='http: //omniticket.network/ovw7'>")
+        objStringBuilder.Append("<ReadMoneyCardOperationReq xsi:type='ovw7:READMONEYCARDOPERATIONREQ' xmlns:ovw7='http://omniticket.network/ovw7'>")
         objStringBuilder.Append("<SEARCH xsi:type='ovw7:TICKETINPUTSEARCH'>")
         objStringBuilder.Append("<MEDIACODE xsi:type='xsd:string'>" & SecurityElement.Escape(szVoucherCode) & "</MEDIACODE>")
         objStringBuilder.Append("</SEARCH>")
@@ -401,7 +402,7 @@ Public Class cVivaRequests
         Dim szRequest As String = CreateRequest(szAction:="Payment", dValue:=dValue, szSwipeCode:=szVoucherCode)
 
         ' The request holds no credentials, so it is logged whole.
-        cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & szRequest & " Bearer " & objToken.m_szToken)
+        cLog.Log(m_szAppPath, m_eLogID, "URL: " & MakeURL("IWsAPIMoneyCard?OvwSessionId=***") & " POST -> " & szRequest & " Bearer ***")
         Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(sURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, szDataToPost:=szRequest, szContentType:="application/xml")
 
         If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
@@ -467,7 +468,7 @@ Public Class cVivaRequests
         ' "Refund" selects the recharge request in CreateRequest.
         Dim szRequest As String = CreateRequest(szAction:="Refund", dValue:=dValue, szSwipeCode:=szVoucherCode)
 
-        cLog.Log(m_szAppPath, m_eLogID, "URL: " & szURL & " POST -> " & szRequest & " Bearer " & objToken.m_szToken)
+        cLog.Log(m_szAppPath, m_eLogID, "URL: " & MakeURL("IWsAPIMoneyCard?OvwSessionId=***") & " POST -> " & szRequest & " Bearer ***")
         Dim objWebRequestResult As cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(sURL:=szURL, objHeaderInfo:=objToken.m_objHeaders, szDataToPost:=szRequest, szContentType:="application/xml")
 
         If objWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
