@@ -158,12 +158,12 @@ Public Class cVoucherPrinting
 
 					If objVoucherRec.m_objHeadRec.m_lVoucherNo > 0 Then
 
-						objResult.m_bPrint = True
-
 						If objVoucherRec.m_objHeadRec.m_bEnabled Then
 							If EposDatabase.cUtilities.DateRangeValid(dtCurr, objVoucherRec.m_objHeadRec.RunFrom, objVoucherRec.m_objHeadRec.RunTo) Then
 
 								If objTimeRes.IsAllowed(EposDatabase.cTimeRestrictionsRec.eNumRestrictionTypes.eVoucher, objVoucherRec.m_objHeadRec.m_lVoucherNo) Then
+
+									objResult.m_bPrint = True
 
 									If objResult.m_bPrint Then
 										If objVoucherRec.m_objHeadRec.m_lBasketGroup > 0 Then
