@@ -59,7 +59,10 @@ Public Class cWastageReasons
                     If iCount > 0 Then
                         ' With exactly one usable code the dialog is never shown.
                         If iCount = 1 Then
-                            objCodesRec = objData.m_arrCodes(0)
+                            For Each objCodesRec In objData.m_arrCodes
+                                If Not objCodesRec Is Nothing AndAlso _
+                                   Not objCodesRec.m_szCode Is Nothing Then Exit For
+                            Next
                             objResult.m_objReasonRec.m_lCodeNo = EposDatabase.cUtilities.StringToLong(objCodesRec.m_szCode)
                             objResult.m_objReasonRec.Description = objCodesRec.m_szTranslation
                         Else
