@@ -125,8 +125,8 @@ Public Class cWebServiceBase
       Return objResult
     End If
 
-    ' iTries counts only token refreshes after a 401, so at most two. A repeat after a closed
-    ' connection is not counted. The body runs at least once, so the returned result is never
+    ' iTries counts token refreshes after a 401 and repeats after a closed connection, at most
+    ' two in all. The body runs at least once, so the returned result is never
     ' Nothing.
     While iTries < 2 AndAlso Not bExit
       ' The full request body is written to the log.
@@ -157,6 +157,8 @@ Public Class cWebServiceBase
           ' other error returns at once.
           If objResult.m_szError.IndexOf("The underlying connection was closed") <= -1 Then
             bExit = True
+          Else
+            iTries += 1
           End If
         End If
       Else
@@ -217,6 +219,8 @@ Public Class cWebServiceBase
         Else
           If objResult.m_szError.IndexOf("The underlying connection was closed") <= -1 Then
             bExit = True
+          Else
+            iTries += 1
           End If
         End If
       Else
@@ -268,6 +272,8 @@ Public Class cWebServiceBase
         Else
           If objResult.m_szError.IndexOf("The underlying connection was closed") <= -1 Then
             bExit = True
+          Else
+            iTries += 1
           End If
         End If
       Else
