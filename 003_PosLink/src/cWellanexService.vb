@@ -161,8 +161,8 @@ Public Class cWellanexService
             End Try
         End If
 
-        ' When no result comes back, the request XML is written to the room log.
-        If objResult Is Nothing Then
+        ' When no result comes back from a created service, the request XML is written to the room log.
+        If objResult Is Nothing AndAlso m_objService IsNot Nothing Then
             cLog.Log(gblOptions.szAppPath, cLog.eLogType.ROOM_LOG, m_objService.GetRequestXml)
         End If
 
