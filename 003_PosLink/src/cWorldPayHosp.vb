@@ -1485,6 +1485,7 @@ Public Class cWorldPayHosp
         m_iPort = iTransPort
         m_szIP = szIP
         m_iInstanceNo = iInstanceNo
+        m_dValue = dValue
         m_bRefund = bRefund
         m_szAppPath = szAppPath
         m_bCNP = bCNP
@@ -1827,8 +1828,8 @@ Public Class cWorldPayHosp
         Try
             While m_bWorldPayPolling
                 If m_arrWordPayTracks.Count > 0 Then
+                    Dim objSock As New cTCP(False, m_szAppPath, cLog.eLogType.None)
                     Try
-                        Dim objSock As New cTCP(False, m_szAppPath, cLog.eLogType.None)
                         Dim objEnum As IDictionaryEnumerator
                         objEnum = CType(m_arrWordPayTracks.Clone, Hashtable).GetEnumerator
                         While objEnum.MoveNext
@@ -1844,12 +1845,13 @@ Public Class cWorldPayHosp
                             End If
                         End While
 
+                    Catch ex As Exception
+
+                    Finally
                         If objSock IsNot Nothing Then
                             objSock.Disconnect()
                             objSock = Nothing
                         End If
-                    Catch ex As Exception
-
                     End Try
                 End If
                 SendWPTracks()
@@ -1872,7 +1874,7 @@ Public Class cWorldPayHosp
         If m_arrWordPayTracks.Count > 0 Then
             Try
                 Dim objEnum As IDictionaryEnumerator
-                objEnum = m_arrWordPayTracks.GetEnumerator
+                objEnum = CType(m_arrWordPayTracks.Clone, Hashtable).GetEnumerator
                 While objEnum.MoveNext
                     Dim objTemp As DictionaryEntry = CType(objEnum.Current, DictionaryEntry)
                     Dim objRec As cWorldPayRecs = CType(objTemp.Value, cWorldPayRecs)
@@ -2416,9 +2418,11 @@ Public Class cWorldPayHosp
                                             "In PollEnded")
         Dim objRec As cWorldPayRecs = CType(sender, cWorldPayRecs)
 
-        If m_arrWordPayTracks.ContainsKey(objRec.TransKey) Then
-            m_arrWordPayTracks.Remove(objRec.TransKey)
-        End If
+        SyncLock m_objTrackLock
+            If m_arrWordPayTracks.ContainsKey(objRec.TransKey) Then
+                m_arrWordPayTracks.Remove(objRec.TransKey)
+            End If
+        End SyncLock
         If objRec.EFTLockSet > 0 Then
             Dim objTrackMstr As New cTrackingMaster
             objTrackMstr.Execute("UPDATE " & objTrackMstr.TableName & " SET EFTLockedByEcr=0 Where TrackFileName='" & objRec.TransGUID.Replace("'", "''") & "'", True)
