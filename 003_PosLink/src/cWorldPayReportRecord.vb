@@ -83,9 +83,9 @@ Public Class cWorldPayReportRecord
 
         Dim szLines() As String = szData.Split(New Char() {Chr(10)})
         For iLoop As Integer = 0 To szLines.Length - 1
-            ' A line whose value holds a further "=" splits into more than two parts and is
-            ' skipped like a malformed line.
-            Dim szFields() As String = szLines(iLoop).Split(New Char() {Chr(61)})
+            ' Only the first "=" separates key from value, so a value may itself hold "=".
+            ' A line without "=" is skipped like a malformed line.
+            Dim szFields() As String = szLines(iLoop).Split(New Char() {Chr(61)}, 2)
             If szFields.Length <> 2 Then Continue For
             ' Val reads leading digits only, so a non-numeric key becomes 0 and falls to Case
             ' Else.
