@@ -685,7 +685,7 @@ Public Class cWorldPayTRecord
             Dim val As Double = m_dTransValve
             ' Unlike CashBackValue and GratuityValue, this sign follows the reply's transaction
             ' type code (field 2), not TransType.
-            If m_eTransTypeResult = eTransTypeResult.eRefund Then val = m_dTransValve * -1
+            If m_eTransTypeResult = eTransTypeResult.eRefund OrElse m_eTransTypeResult = eTransTypeResult.eRefundWithToken Then val = m_dTransValve * -1
             Return val
         End Get
     End Property
@@ -770,9 +770,9 @@ Public Class cWorldPayTRecord
                     ' below still appear in the log.
                     Log(szAppPath, eLogType.WorldPay, "DecodeTRec: " & MaskReplyLine(szLine))
                     Try
-                        Dim part() As String = szLine.Split(CChar("="))
-                        ' A line whose value itself contains '=' splits into more than two parts
-                        ' and is skipped without a "Not Handled" entry.
+                        Dim part() As String = szLine.Split(New Char() {"="c}, 2)
+                        ' A line is split only at its first '=', so a value may itself contain '='.
+                        ' A line with no '=' is skipped without a "Not Handled" entry.
                         If part.Length = 2 Then
                             Dim field As Integer = StringToInt(part(0))
                             Dim fieldval As String = StringtoString(CStr(part(1)))
