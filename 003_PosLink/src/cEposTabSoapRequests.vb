@@ -159,6 +159,7 @@ Public Class cEposTabSoapRequests
                     Try
                         DirectCast(GetWebRequest, HttpWebRequest).Headers.Add("Authorization", "Basic " + m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

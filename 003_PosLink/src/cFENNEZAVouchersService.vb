@@ -180,11 +180,12 @@ Public Class cFENNEZAVouchersSoapRequests
 
                 ' The value is sent as it stands after "Basic ", so it must already be the encoded
                 ' credentials. An empty value sends no header. A failure to add the header is
-                ' swallowed and the request goes without it.
+                ' passed on to the caller.
                 If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         objWebRequest.Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

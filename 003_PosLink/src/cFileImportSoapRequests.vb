@@ -204,11 +204,11 @@ Partial Public Class cFileImportSoapRequests
                 ' "Basic " unchanged, so it must already be in the encoded form the server
                 ' expects.
                 If Not String.IsNullOrEmpty(m_szAuthHeader) Then
-                    ' If the header cannot be added, the call still goes out, without
-                    ' authorisation.
+                    ' If the header cannot be added, the error is passed on to the caller.
                     Try
                         requestHttp.Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

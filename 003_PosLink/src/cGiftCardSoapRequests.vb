@@ -161,6 +161,7 @@ Public Class cGiftCardSoapRequests
                     Try
                         DirectCast(GetWebRequest, HttpWebRequest).Headers.Add("Authorization", "Basic " + m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

@@ -271,13 +271,13 @@ Public Class cPaydiantSoapRequests
                 DirectCast(objWR, System.Net.HttpWebRequest).KeepAlive = m_bKeepAlive
                 DirectCast(objWR, System.Net.HttpWebRequest).SendChunked = m_bSendChunked
 
-                ' An empty AuthHeader means no Authorization header. A failed Add sends the
-                ' request without it.
+                ' An empty AuthHeader means no Authorization header. A failed Add is passed on
+                ' to the caller.
                 If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     Try
                         DirectCast(objWR, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
 

@@ -180,11 +180,12 @@ Public Class cPosLinkCashLessSoapRequests
 
                 ' Sent unchanged after "Basic ", so the value must already be the encoded
                 ' credentials. An empty value sends no Authorization header. If adding the header
-                ' fails, the error is swallowed and the request goes without it.
+                ' fails, the error is passed on to the caller.
                 If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         objWebRequest.Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

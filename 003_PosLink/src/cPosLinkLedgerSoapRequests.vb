@@ -144,11 +144,12 @@ Public Class cPosLinkLedgerSoapRequests
 
                 ' An empty value sends no Authorization header. The text is put after "Basic "
                 ' unchanged, so it has to be the already encoded credentials. If adding the header
-                ' throws, the request is sent without it.
+                ' throws, the error is passed on to the caller.
                 If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     Try
                         CType(objWR, Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

@@ -330,11 +330,12 @@ Public Class cPosLinkLoyaltySoapRequests
                 DirectCast(objRequest, HttpWebRequest).SendChunked = m_bSendChunked
                 ' AuthHeader must already hold the encoded Basic credentials, because only the
                 ' "Basic " prefix is added here. An empty value sends no Authorization header, and
-                ' a failure adding it is swallowed.
+                ' a failure adding it is passed on to the caller.
                 If Not String.IsNullOrEmpty(Me.m_szAuthHeader) Then
                     Try
                         DirectCast(objRequest, HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

@@ -145,11 +145,12 @@ Public Class cPosLinkPlayLinkSoapRequests
 
                 ' An empty value means no Authorization header is sent. The value follows "Basic "
                 ' as given, so it must already be the encoded credential string. If adding the
-                ' header fails, the error is ignored and the request goes out without it.
+                ' header fails, the error is passed on to the caller.
                 If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     Try
                         CType(objWR, Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

@@ -149,10 +149,11 @@ Public Class cPosLinkTableResSoapRequests
                 CType(objWebRequest, System.Net.HttpWebRequest).SendChunked = Me.m_bSendChunked
 
                 If Not String.IsNullOrEmpty(m_szAuthHeader) Then
-                    ' A failure to add the header is swallowed; the request is still sent.
+                    ' A failure to add the header is passed on to the caller.
                     Try
                         CType(objWebRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " + m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
                 ' Recorded for KillConnections. The ServicePoint is shared per host and port, so

@@ -159,11 +159,11 @@ Public Class cPosLinkVoucherSoapRequests
                 CType(objWebRequest, System.Net.HttpWebRequest).SendChunked = Me.m_bSendChunked
 
                 If Not String.IsNullOrEmpty(m_szAuthHeader) Then
-                    ' If the header cannot be added, the error is swallowed and the request goes
-                    ' out without it.
+                    ' If the header cannot be added, the error is passed on to the caller.
                     Try
                         CType(objWebRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " + m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
                 ' Kept for KillConnections. A ServicePoint is shared by all requests to the same

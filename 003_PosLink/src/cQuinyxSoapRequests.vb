@@ -368,12 +368,12 @@ Public Class cQuinyxSoapRequests
             If (Not (objWebReq Is Nothing) AndAlso TypeOf objWebReq Is HttpWebRequest) Then
                 CType(objWebReq, HttpWebRequest).KeepAlive = m_bKeepAlive
                 CType(objWebReq, HttpWebRequest).SendChunked = m_bSendChunked
-                ' If adding the header fails, the failure is swallowed and the request goes
-                ' out without it.
+                ' If adding the header fails, the failure is passed on to the caller.
                 If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         CType(objWebReq, HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

@@ -541,7 +541,7 @@ Public Class cRezlynxSoapRequests
                     Try
                         CType(objRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
 

@@ -481,13 +481,13 @@ Public Class cSagePayAPISoapRequests
                 CType(w, HttpWebRequest).SendChunked = Me.m_bSendChunked
 
                 ' The stored value is sent after "Basic " exactly as given, so it must already be
-                ' in the encoded user:password form. If adding the header fails, the request goes
-                ' out without it.
+                ' in the encoded user:password form. If adding the header fails, the error is
+                ' passed on to the caller.
                 If (Not String.IsNullOrEmpty(Me.m_szAuthHeader)) Then
                     Try
                         CType(w, HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                     Catch exAddAuth As Exception
-                        ' Do nothing just absorb it.
+                        Throw
                     End Try
                 End If
 

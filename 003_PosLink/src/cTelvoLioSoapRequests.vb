@@ -319,13 +319,13 @@ Public Class cTelvoLioSoapRequests
             If objWebRequest IsNot Nothing AndAlso TypeOf objWebRequest Is HttpWebRequest Then
                 DirectCast(objWebRequest, HttpWebRequest).KeepAlive = m_bKeepAlive
                 DirectCast(objWebRequest, HttpWebRequest).SendChunked = m_bSendChunked
-                If (m_szAuthHeader.Length > 0) Then
+                If (Not String.IsNullOrEmpty(m_szAuthHeader)) Then
                     Try
                         ' The value is sent after "Basic " exactly as stored. No encoding is done
                         ' here.
                         DirectCast(objWebRequest, HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
-
+                        Throw
                     End Try
 
                 End If

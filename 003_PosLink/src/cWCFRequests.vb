@@ -333,7 +333,7 @@ Public Class cPosLinkRoomSoapRequests
                         Try
                             CType(objRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                         Catch ex As Exception
-                            'Op may already have been used
+                            Throw
                         End Try
                     End If
 
@@ -722,7 +722,7 @@ Public Class cPosLinkConnectSoapRequests
                         Try
                             CType(objRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                         Catch ex As Exception
-                            'Op may already have been used
+                            Throw
                         End Try
                     End If
 

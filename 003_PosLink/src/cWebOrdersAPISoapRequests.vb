@@ -285,12 +285,12 @@ Public Class cWebOrdersAPISoapRequests
                 DirectCast(objWR, System.Net.HttpWebRequest).SendChunked = m_bSendChunked
 
                 ' An empty AuthHeader sends no Authorization header. If Add fails, the error
-                ' is swallowed and the request goes out without it.
+                ' is passed on to the caller.
                 If Not String.IsNullOrEmpty(m_szAuthHeader) Then
                     Try
                         DirectCast(objWR, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
 
