@@ -329,7 +329,7 @@ Public Class cPosLinkRoomSoapRequests
                     CType(objRequest, System.Net.HttpWebRequest).SendChunked = Me.m_bSendChunked
                     ' The stored value is appended after "Basic " unchanged, so it must already be
                     ' the encoded credential string. An empty value sends no Authorization header.
-                    If Me.m_szAuthHeader.Length > 0 Then
+                    If Not String.IsNullOrEmpty(Me.m_szAuthHeader) Then
                         Try
                             CType(objRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                         Catch ex As Exception
@@ -718,7 +718,7 @@ Public Class cPosLinkConnectSoapRequests
                     CType(objRequest, System.Net.HttpWebRequest).SendChunked = Me.m_bSendChunked
                     ' The value follows "Basic " verbatim and must already be encoded. An empty
                     ' value sends no header.
-                    If Me.m_szAuthHeader.Length > 0 Then
+                    If Not String.IsNullOrEmpty(Me.m_szAuthHeader) Then
                         Try
                             CType(objRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " & Me.m_szAuthHeader)
                         Catch ex As Exception
