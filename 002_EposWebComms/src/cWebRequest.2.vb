@@ -18,8 +18,9 @@ Partial Public Class cWebRequest
     Private Delegate Sub DelegateUpdateProgressBar(ByVal objControl As System.Windows.Forms.ProgressBar, ByVal iVal As Integer)
 
     ''' <summary>
-    ''' Parses an HTML listing in which entries are separated by "&lt;br&gt;". Lines without a ":"
-    ''' or without a positive size are skipped. m_arrFiles stays Nothing when no entry qualifies.
+    ''' Parses an HTML listing in which entries are separated by "&lt;br&gt;", the last one ended
+    ''' by "&lt;/p&gt;" where there is one. Lines without a ":" or without a positive size are
+    ''' skipped. m_arrFiles stays Nothing when no entry qualifies.
     ''' </summary>
     Public Function GetFiles(ByVal szURL As String) As cGetFilesResult
 
@@ -40,8 +41,11 @@ Partial Public Class cWebRequest
                 While p1 >= 0
 
                     ' The match is case-sensitive, so "<BR>" does not split entries. Text after
-                    ' the last "<br>" is never parsed.
+                    ' the last "<br>" is parsed only up to a "</p>".
                     p1 = szFiles.IndexOf("<br>")
+                    If p1 = -1 Then
+                        p1 = szFiles.IndexOf("</p>")
+                    End If
 
                     If p1 > -1 Then
 
@@ -111,7 +115,8 @@ Partial Public Class cWebRequest
 
                             End If
                         End If
-                        ' Mid is 1-based, so p1 + 5 starts just after the 4-character "<br>".
+                        ' Mid is 1-based, so p1 + 5 starts just after the 4-character "<br>" or
+                        ' "</p>".
                         szFiles = Mid(szFiles, p1 + 5)
                     End If
                 End While

@@ -755,8 +755,8 @@ Public Class cWebRequest
 
     ''' <summary>
     ''' Parses an HTML directory listing shaped like the sample below. Each entry is the text before
-    ''' a "&lt;br&gt;". The layout is fixed-width: date, two spaces, a two-digit hour, ":", minutes,
-    ''' AM/PM, size, then the link.
+    ''' a "&lt;br&gt;", or before "&lt;/p&gt;" for the last one. The layout is fixed-width: date,
+    ''' two spaces, a two-digit hour, ":", minutes, AM/PM, size, then the link.
     ''' </summary>
     Public Function GetFiles(ByVal szURL As String) As cGetFilesResult
         Dim objRét As New cGetFilesResult
@@ -789,6 +789,9 @@ Public Class cWebRequest
 
                 Do While lIndex >= 0
                     lIndex = szWork.IndexOf("<br>")
+                    If lIndex = -1 Then
+                        lIndex = szWork.IndexOf("</p>")
+                    End If
                     If lIndex > -1 Then
                         szLine = Mid(szWork, 1, lIndex)
                         If szLine.Length > 0 Then
@@ -858,7 +861,7 @@ Public Class cWebRequest
                         End If
 
                         ' lIndex is 0-based, so Mid(.., lIndex + 5) resumes just past the
-                        ' 4-character "<br>".
+                        ' 4-character "<br>" or "</p>".
                         szWork = Mid(szWork, lIndex + 5)
 
                     End If
@@ -939,6 +942,7 @@ Public Class cWebRequest
             If lI > -1 Then
                 objRet.m_szError = objRet.m_szError.Replace(vbLf, "")
                 objRet.m_szError = objRet.m_szError.Replace(vbCr, "")
+                lI = objRet.m_szError.IndexOf("<BODY>")
                 Dim szWork As String = Mid(objRet.m_szError, lI + 7)
                 lI = szWork.IndexOf("</BODY>")
                 If lI = -1 Then
@@ -1669,7 +1673,6 @@ Public Class cWebRequest
         If Not (m_objWebRequest Is Nothing) Then
             HandleResponse(objResponse, objRet)
             HandleResponseStream(objResponse, objRet)
-            HandleResponseHeaders(objResponse, objRet)
             HandleResponseHeaders(objResponse, objRet)
         End If
 

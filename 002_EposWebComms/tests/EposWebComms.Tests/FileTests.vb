@@ -34,6 +34,11 @@ Public Class FileTests
     Public Sub GetFiles_ReadsNameSizeAndTimeOfEachListedFile()
         Using objServer As New LocalServer(
             Sub(c, szBody)
+                If c.Request.Url.AbsolutePath = "/p/" Then
+                    LocalServer.Reply(c, 200, "text/html", "<html><body><p><br>12/1/2023 11:45 AM         1234 <A HREF=""/p/menu.txt"">menu.txt</A>" &
+                        "<br> 3/14/2024  9:00 AM           99 <A HREF=""/p/ver.txt"">ver.txt</A></p></body></html>")
+                    Return
+                End If
                 LocalServer.Reply(c, 200, "text/html", "<html><body><pre><A HREF=""/"">[To Parent Directory]</A><br><br>" & vbCrLf &
                     " 3/13/2024  3:04 PM        &lt;dir&gt; <A HREF=""/files/old/"">old</A><br>" & vbCrLf &
                     "12/1/2023 11:45 AM         1234 <A HREF=""/files/menu.txt"">menu.txt</A><br>" &
@@ -51,6 +56,11 @@ Public Class FileTests
             Assert.Equal("prices.csv", objRes.m_arrFiles(1).m_szFileName)
             Assert.Equal(36L, objRes.m_arrFiles(1).m_lSize)
             Assert.Equal(New Date(2024, 3, 13, 12, 4, 0), objRes.m_arrFiles(1).m_dtDateTime)
+
+            objRes = New cWebRequest(RequestTests.NewAppPath(), "1.0").GetFiles(objServer.BaseUrl & "p/")
+            Assert.Equal(2, objRes.m_arrFiles.Length)
+            Assert.Equal("ver.txt", objRes.m_arrFiles(1).m_szFileName)
+            Assert.Equal(99L, objRes.m_arrFiles(1).m_lSize)
         End Using
     End Sub
 
