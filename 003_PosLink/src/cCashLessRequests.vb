@@ -117,7 +117,7 @@ Public Class cCashLessRequests
         If m_objService IsNot Nothing Then
             If cGlobalOptions.GetOption.LoyaltyWebServiceURL.Length > 5 Then
                 Try
-                    m_objService.Url = MakeURL(cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/PosLinkCashLessService.asmx")
+                    m_objService.Url = MakeURL(If(cGlobalOptions.GetOption.LoyaltyWebServiceURL.EndsWith("/"), cGlobalOptions.GetOption.LoyaltyWebServiceURL, cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/") & "PosLinkCashLessService.asmx")
                 Catch ex As System.Exception
                     MyBase.LastException = ex.Message
                     objResult.m_bResult = False

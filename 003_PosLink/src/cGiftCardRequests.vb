@@ -7,7 +7,7 @@ Partial Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements 
 
   Private m_objService As cGiftCardSoapRequests = Nothing
   Private Shared m_objGiftToken As cRequestTokenResult = Nothing
-  Private m_szGotTokenCompany As String = String.Empty
+  Private Shared m_szGotTokenCompany As String = String.Empty
 
   Public Class cGiftCardCreditDebitResult
     Public m_eErrorCode As eGiftCardErrorCodes
@@ -227,7 +227,7 @@ Partial Public Class cGiftCardRequests : Inherits cSoapServiceBase : Implements 
     If Not m_objService Is Nothing Then
       If URL.Length > 5 Then
         Try
-          m_objService.Url = URL & "/GiftCardWebService.asmx"
+          m_objService.Url = If(URL.EndsWith("/"), URL, URL & "/") & "GiftCardWebService.asmx"
         Catch ex As Exception
           LastException = ex.Message
           oRet.m_bResult = False

@@ -246,7 +246,7 @@ Public Class cPayPalRequests
         If m_objService IsNot Nothing Then
             If cGlobalOptions.GetOption.PayPalServiceURL.Length > 5 Then
                 Try
-                    m_objService.Url = cGlobalOptions.GetOption.PayPalServiceURL & "/PayPalService.asmx"
+                    m_objService.Url = If(cGlobalOptions.GetOption.PayPalServiceURL.EndsWith("/"), cGlobalOptions.GetOption.PayPalServiceURL, cGlobalOptions.GetOption.PayPalServiceURL & "/") & "PayPalService.asmx"
                 Catch ex As Exception
                     LastException = ex.Message
                     SetupService.m_bResult = False

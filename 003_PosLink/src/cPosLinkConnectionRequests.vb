@@ -108,7 +108,7 @@ Public Class cPosLinkConnectionRequests
             If (cGlobalOptions.GetOption.WebOrdersServiceURL.Length > 5) Then
 
                 Try
-                    m_objService.Url = cGlobalOptions.GetOption.WebOrdersServiceURL & "/PosLinkService.asmx"
+                    m_objService.Url = If(cGlobalOptions.GetOption.WebOrdersServiceURL.EndsWith("/"), cGlobalOptions.GetOption.WebOrdersServiceURL, cGlobalOptions.GetOption.WebOrdersServiceURL & "/") & "PosLinkService.asmx"
                 Catch ex As Exception
                     LastException = ex.Message
                     objResult.m_bResult = False

@@ -286,7 +286,7 @@ Public Class cPosLinkLedgerDepositRequests
             If (cGlobalOptions.GetOption.LoyaltyWebServiceURL.Length > 5) Then
 
                 Try
-                    m_objService.Url = cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/PosLinkLedgerDepositService.asmx"
+                    m_objService.Url = If(cGlobalOptions.GetOption.LoyaltyWebServiceURL.EndsWith("/"), cGlobalOptions.GetOption.LoyaltyWebServiceURL, cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/") & "PosLinkLedgerDepositService.asmx"
                 Catch ex As Exception
                     LastException = ex.Message
                     objResult.m_bResult = False

@@ -59,7 +59,7 @@ Public Class cPosLinkPlayLinkRequests
             If EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL.Length > 5 Then
 
                 Try
-                    m_objService.Url = (EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/PosLinkPlayLinkService.asmx")
+                    m_objService.Url = (If(EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL.EndsWith("/"), EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL, EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/") & "PosLinkPlayLinkService.asmx")
                 Catch ex As Exception
                     LastException = ex.Message
                     objReturn.m_bResult = False

@@ -199,7 +199,7 @@ Public Class cPosLinkRoomRequests
             If EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL.Length > 5 Then
 
                 Try
-                    m_objService.Url = (EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/PosLinkRoomService.asmx")
+                    m_objService.Url = (If(EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL.EndsWith("/"), EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL, EposDatabase.cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/") & "PosLinkRoomService.asmx")
                 Catch ex As Exception
                     LastException = ex.Message
                     objReturn.m_bResult = False
