@@ -1234,8 +1234,8 @@ Public Class cChipAndPin
         If objClient Is Nothing = True Then Return False
         If objClient Is Nothing = True Then Return False
 
-        ' The full payload is written to the log before it is sent.
-        cLog.Log(gblOptions.szAppPath, eLogID, "Sending: " & szData)
+        ' The payload's length is written to the log before it is sent.
+        cLog.Log(gblOptions.szAppPath, eLogID, "Sending: " & szData.Length & " bytes")
         Dim arrData() As Byte = ConvertStringToByteArray(szData, bUseDefaultEncoding)
         Dim bSent As Boolean = WriteTCPData(objClient, arrData)
         If bSent = True Then

@@ -210,7 +210,7 @@ Public Class cTCP
     ''' end is found, then raises onTransactionDataRecieved if the instance was built for
     ''' transactions, or onStatusDataRecieved otherwise. The loop ends when m_bConnected goes False,
     ''' when the socket reports not connected, or when a handler sets DisConnect. Only the
-    ''' DisConnect route closes the socket on the way out.
+    ''' DisConnect route or an exception closes the socket on the way out.
     ''' </summary>
     Private Sub DataEventWatcher()
         Dim dtBuffEndTime As Date
@@ -225,8 +225,8 @@ Public Class cTCP
         Dim bDisconnected As Boolean = False
 
         cLog.Log(m_szAppPath, m_eLogType, String.Concat("In ENTER DATA EVENTS FOR PORT ", m_iPort))
-        ' Any exception ends the watcher silently. The thread then stops with no log entry and no
-        ' call to DisconnectProc, so the socket stays open with nobody reading events.
+        ' Any exception ends the watcher. It is logged and the socket is closed through
+        ' DisconnectProc.
         Try
 
             While m_bConnected
@@ -317,10 +317,9 @@ Public Class cTCP
                             szCurrString = String.Empty
                             arrStringData = Nothing
                             While (Date.Now < dtBuffEndTime)
-                                ' This wait has no deadline of its own. It spins until data
-                                ' arrives or the connection drops, so the 30-second window is only
-                                ' checked between reads.
-                                While lAvail < 1
+                                ' This wait also ends when the 30-second window runs out, so a
+                                ' partial packet from a silent peer is still handed on below.
+                                While lAvail < 1 AndAlso Date.Now < dtBuffEndTime
                                     lAvail = Available
                                     If m_bConnected AndAlso IsConnected Then
                                         If lAvail < 1 Then
@@ -537,9 +536,11 @@ Public Class cTCP
                 End If
             End While
         Catch ex As Exception
+            cLog.Log(m_szAppPath, m_eLogType, String.Concat("DataEventWatcher Exception On Port ", CStr(m_iPort), ": ", ex.Message))
+            bDisconnected = True
         End Try
-        ' The socket is closed here only when a handler asked for it. Other exits leave it to the
-        ' owner.
+        ' The socket is closed here only when a handler asked for it or an exception ended the
+        ' loop. Other exits leave it to the owner.
         If bDisconnected Then
             DisconnectProc()
         End If
@@ -1184,7 +1185,7 @@ Public Class cTCP
         Return arrBytes
     End Function
     ''' <summary>
-    ''' This overload logs the whole outgoing text at eLogType.
+    ''' This overload logs the outgoing length and the result at eLogType.
     ''' </summary>
     Function SendTCPData(ByVal szData As String, ByVal bWaitForReplyChar As Boolean, eLogType As cLog.eLogType) As Boolean
 
@@ -1192,7 +1193,7 @@ Public Class cTCP
         arrSendData = ConvertStringToByteArray(szData)
 
         Dim objResult As cWriteTCPDataResult = WriteTCPData(arrSendData, bWaitForReplyChar)
-        cLog.Log(m_szAppPath, eLogType, "SEND ->> " & szData & " Result: " & objResult.m_bOk & " Wait: " & bWaitForReplyChar & " " & objResult.m_szError)
+        cLog.Log(m_szAppPath, eLogType, "SEND ->> " & szData.Length & " bytes Result: " & objResult.m_bOk & " Wait: " & bWaitForReplyChar & " " & objResult.m_szError)
         Return objResult.m_bOk
 
     End Function
@@ -1585,7 +1586,7 @@ Public Class cTCP
             Else
                 szDataToSend = objTRec.SendString(True, objDevice, bPromptForCashBack, bPromptForGratuity, bPromptForGratuityOnPED)
             End If
-            If gblOptions.szAppPath IsNot Nothing Then cLog.Log(gblOptions.szAppPath, Me.m_eLogType, "SEND: " & szDataToSend)
+            If gblOptions.szAppPath IsNot Nothing Then cLog.Log(gblOptions.szAppPath, Me.m_eLogType, "SEND: " & szDataToSend.Length & " bytes")
             If SendTCPData(szDataToSend, False, m_eLogType) Then
                 ' The eOnlinePayments and eIngenicoBlueMini systems are not waited on. Every other
                 ' system reads one reply with a 10-second limit.
@@ -1867,8 +1868,8 @@ Public Class cTCP
 
     ''' <summary>
     ''' Sets EnableEvents to True and starts the watcher thread. A Thread object can be started only
-    ''' once, so Start on one that has already run throws. That is reported as False, with
-    ''' EnableEvents reset.
+    ''' once, so a new one is created when the previous one was already started. A failed start is
+    ''' reported as False, with EnableEvents reset.
     ''' </summary>
     Function StartEventWatcher() As Boolean
 
@@ -1884,7 +1885,7 @@ Public Class cTCP
 
         Try
 
-            If m_objEventThread Is Nothing Then
+            If m_objEventThread Is Nothing OrElse (m_objEventThread.ThreadState And System.Threading.ThreadState.Unstarted) = 0 Then
                 m_objEventThread = New System.Threading.Thread(AddressOf Me.DataEventWatcher)
                 m_objEventThread.Name = "cTCP EventThread Port " & Me.Port
             End If
@@ -2043,14 +2044,14 @@ Public Class cTCP
 
         Try
 
-            iReadbytes = m_objSocket.Receive(arrByte, Offset, Size, Sockets.SocketFlags.None)
+            iReadbytes = m_objSocket.Receive(arrByte, 0, Size, Sockets.SocketFlags.None)
         Catch ex As Exception
             iReadbytes = -1
         End Try
         If iReadbytes > 0 Then
 
             For lLoop As Integer = 0 To arrByte.Length - 1
-                buffer(lLoop) = Chr(arrByte(lLoop))
+                buffer(Offset + lLoop) = Chr(arrByte(lLoop))
             Next
         End If
 
