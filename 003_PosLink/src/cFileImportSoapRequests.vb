@@ -203,12 +203,12 @@ Partial Public Class cFileImportSoapRequests
                 ' An empty AuthHeader sends no Authorization header. The value is appended to
                 ' "Basic " unchanged, so it must already be in the encoded form the server
                 ' expects.
-                If m_szAuthHeader.Length > 0 Then
-                    ' If the header cannot be added, the call still goes out, without
-                    ' authorisation.
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
+                    ' If the header cannot be added, the error is passed on to the caller.
                     Try
                         requestHttp.Headers.Add("Authorization", "Basic " & m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 

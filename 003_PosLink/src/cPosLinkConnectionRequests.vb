@@ -36,6 +36,9 @@ Public Class cPosLinkConnectionRequests
     ''' <returns>true if setup</returns>
     ''' <remarks></remarks>
     Private Function SetupService(ByVal szURL As String) As cSetupServiceResult
+        If szURL Is Nothing Then
+            Return SetupService()
+        End If
         Dim objResult As New cSetupServiceResult
         objResult.m_bResult = True
         objResult.m_szError = String.Empty
@@ -105,7 +108,7 @@ Public Class cPosLinkConnectionRequests
             If (cGlobalOptions.GetOption.WebOrdersServiceURL.Length > 5) Then
 
                 Try
-                    m_objService.Url = cGlobalOptions.GetOption.WebOrdersServiceURL & "/PosLinkService.asmx"
+                    m_objService.Url = If(cGlobalOptions.GetOption.WebOrdersServiceURL.EndsWith("/"), cGlobalOptions.GetOption.WebOrdersServiceURL, cGlobalOptions.GetOption.WebOrdersServiceURL & "/") & "PosLinkService.asmx"
                 Catch ex As Exception
                     LastException = ex.Message
                     objResult.m_bResult = False

@@ -104,6 +104,9 @@ Public Class cPosLinkLedgerDepositRequests
     ''' <returns>true if setup</returns>
     ''' <remarks></remarks>
     Private Function SetupService(ByVal szURL As String) As cSetupServiceResult
+        If szURL Is Nothing Then
+            Return SetupService()
+        End If
         Dim objResult As New cSetupServiceResult
         objResult.m_bResult = True
         objResult.m_szError = String.Empty
@@ -283,7 +286,7 @@ Public Class cPosLinkLedgerDepositRequests
             If (cGlobalOptions.GetOption.LoyaltyWebServiceURL.Length > 5) Then
 
                 Try
-                    m_objService.Url = cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/PosLinkLedgerDepositService.asmx"
+                    m_objService.Url = If(cGlobalOptions.GetOption.LoyaltyWebServiceURL.EndsWith("/"), cGlobalOptions.GetOption.LoyaltyWebServiceURL, cGlobalOptions.GetOption.LoyaltyWebServiceURL & "/") & "PosLinkLedgerDepositService.asmx"
                 Catch ex As Exception
                     LastException = ex.Message
                     objResult.m_bResult = False

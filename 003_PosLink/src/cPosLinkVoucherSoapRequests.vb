@@ -38,8 +38,7 @@ Public Class cPosLinkVoucherSoapRequests
         Private m_bSendChunked As Boolean
         ''' <summary>
         ''' Sent after "Basic " exactly as given, so it must already hold the encoded credential.
-        ''' Empty means no Authorization header is sent. It must not be Nothing, because
-        ''' GetWebRequest reads its Length on every request.
+        ''' Empty or Nothing means no Authorization header is sent.
         ''' </summary>
         Private m_szAuthHeader As String = String.Empty
         Private m_objSerivePoint As ServicePoint
@@ -159,12 +158,12 @@ Public Class cPosLinkVoucherSoapRequests
                 CType(objWebRequest, System.Net.HttpWebRequest).KeepAlive = Me.m_bKeepAlive
                 CType(objWebRequest, System.Net.HttpWebRequest).SendChunked = Me.m_bSendChunked
 
-                If m_szAuthHeader.Length > 0 Then
-                    ' If the header cannot be added, the error is swallowed and the request goes
-                    ' out without it.
+                If Not String.IsNullOrEmpty(m_szAuthHeader) Then
+                    ' If the header cannot be added, the error is passed on to the caller.
                     Try
                         CType(objWebRequest, System.Net.HttpWebRequest).Headers.Add("Authorization", "Basic " + m_szAuthHeader)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
                 ' Kept for KillConnections. A ServicePoint is shared by all requests to the same
