@@ -364,26 +364,26 @@ Public Class cYOYORequests
                     If objItem IsNot Nothing Then
                         szXML = szXML & "<item>"
 
-                        szXML = szXML & "<description>" & objItem.m_szDescription & "</description>"
+                        szXML = szXML & "<description>" & System.Security.SecurityElement.Escape(objItem.m_szDescription) & "</description>"
                         szXML = szXML & "<lineNo>" & objItem.m_iLineNo & "</lineNo>"
                         szXML = szXML & "<productCode>" & objItem.m_lProductCode & "</productCode>"
 
                         szXML = szXML & "<quantity>" & objItem.m_iQty & "</quantity>"
 
                         szXML = szXML & "<categories>"
-                        szXML = szXML & "<category>" & objItem.m_szSalesGroupDesc & "</category>"
+                        szXML = szXML & "<category>" & System.Security.SecurityElement.Escape(objItem.m_szSalesGroupDesc) & "</category>"
                         szXML = szXML & "</categories>"
 
-                        szXML = szXML & "<itemGross>" & objItem.m_dItemGross & "</itemGross>"
-                        szXML = szXML & "<itemNet>" & objItem.m_dItemNet & "</itemNet>"
-                        szXML = szXML & "<itemTax>" & objItem.m_dItemTax & "</itemTax>"
+                        szXML = szXML & "<itemGross>" & objItem.m_dItemGross.ToString(Globalization.CultureInfo.InvariantCulture) & "</itemGross>"
+                        szXML = szXML & "<itemNet>" & objItem.m_dItemNet.ToString(Globalization.CultureInfo.InvariantCulture) & "</itemNet>"
+                        szXML = szXML & "<itemTax>" & objItem.m_dItemTax.ToString(Globalization.CultureInfo.InvariantCulture) & "</itemTax>"
 
                         ' This must match the bFinal flag used for the basket total, so the line
                         ' fields and the total describe the same amounts.
                         If bFinal Then
-                            szXML = szXML & "<amountPaidNonYoyo>" & objItem.AmountPaidNonYoyo & "</amountPaidNonYoyo>"
+                            szXML = szXML & "<amountPaidNonYoyo>" & objItem.AmountPaidNonYoyo.ToString(Globalization.CultureInfo.InvariantCulture) & "</amountPaidNonYoyo>"
                         Else
-                            szXML = szXML & "<totalToPay>" & objItem.m_dTotalToPay & "</totalToPay>"
+                            szXML = szXML & "<totalToPay>" & objItem.m_dTotalToPay.ToString(Globalization.CultureInfo.InvariantCulture) & "</totalToPay>"
                         End If
 
                         szXML = szXML & "</item>"
@@ -412,10 +412,10 @@ Public Class cYOYORequests
                         szXML = szXML & "<paymentMethod>"
                         szXML = szXML & "<paymentType>" & objItem.m_szPaymentType & "</paymentType>"
                         If objItem.m_szDetail.Length > 0 Then
-                            szXML = szXML & "<detail>" & objItem.m_szDetail & "</detail>"
+                            szXML = szXML & "<detail>" & System.Security.SecurityElement.Escape(objItem.m_szDetail) & "</detail>"
                         End If
                         If objItem.m_szReference.Length > 0 Then
-                            szXML = szXML & "<reference>" & objItem.m_szReference & "</reference>"
+                            szXML = szXML & "<reference>" & System.Security.SecurityElement.Escape(objItem.m_szReference) & "</reference>"
                         End If
                         ' Dates with a year of 1900 or earlier, including the default for a Date
                         ' that was never set, write no expiry element. This keeps the expiry to
@@ -432,8 +432,9 @@ Public Class cYOYORequests
         End Function
 
         ''' <summary>
-        ''' Builds the full XML request as one string. Doubles are concatenated using the thread's
-        ''' current culture, and text values are inserted as given.
+        ''' Builds the full XML request as one string. Amounts are written with a '.' decimal point
+        ''' whatever the thread's culture, and the sale's own texts (descriptions, categories,
+        ''' payment detail and reference) are escaped for XML.
         ''' </summary>
         Public Function CreateYOYORequest(ByVal szAPIKey As String, ByVal szClientID As String, ByVal iEcrNo As Integer, ByVal szAction As String, ByVal dValue As Double, ByVal szBarCode As String, ByVal szCurrencyCode As String, ByVal arrTransItems As cYOYORequests.cPaymentResult.cYOYOTransItem(), ByVal arrPaymentItems As cYOYORequests.cPaymentResult.cYOYOPayItem(), ByVal bFinal As Boolean, ByRef objCurrentClerk As cClerkRec, ByVal lTransID As Long, ByVal szBasketRef As String) As String
             Dim szPostData As String = String.Empty
@@ -488,9 +489,9 @@ Public Class cYOYORequests
                 ' Final registrations report the amount paid outside the wallet. Payments and
                 ' reversals report the amount to pay.
                 If bFinal Then
-                    szPostData = szPostData & "<basketAmountPaidNonYoyo>" & dValue & "</basketAmountPaidNonYoyo>"
+                    szPostData = szPostData & "<basketAmountPaidNonYoyo>" & dValue.ToString(Globalization.CultureInfo.InvariantCulture) & "</basketAmountPaidNonYoyo>"
                 Else
-                    szPostData = szPostData & "<basket_total_to_pay>" & dValue & "</basket_total_to_pay>"
+                    szPostData = szPostData & "<basket_total_to_pay>" & dValue.ToString(Globalization.CultureInfo.InvariantCulture) & "</basket_total_to_pay>"
                 End If
 
                 If arrTransItems IsNot Nothing AndAlso arrTransItems.Length > 0 Then
@@ -688,7 +689,7 @@ Public Class cYOYORequests
                     End If
 
                     ' If there is no messageId, the error comes from the response's h1 element.
-                    ' Otherwise the status message must read COMPLETED for an unlisted id to pass.
+                    ' Otherwise the status must read COMPLETED for an unlisted id to pass.
                     If objPayResult.m_szMessageID IsNot Nothing Then
                         Select Case objPayResult.m_szMessageID.ToUpper
                             Case "M_200"
@@ -700,7 +701,7 @@ Public Class cYOYORequests
                             Case "M_204"
                                 objPayResult.m_bError = False
                             Case Else
-                                If objPayResult.m_szStatusMessage.ToUpper <> "COMPLETED" Then
+                                If objPayResult.m_szStatus.ToUpper <> "COMPLETED" Then
                                     objPayResult.m_bError = True
                                     objPayResult.m_szError = objPayResult.m_szStatusMessage
                                 End If
@@ -1168,7 +1169,7 @@ Public Class cYOYORequests
                             Case "M_210"
                                 objPayResult.m_bError = False
                             Case Else
-                                If objPayResult.m_szStatusMessage.ToUpper <> "COMPLETED" Then
+                                If objPayResult.m_szStatus.ToUpper <> "COMPLETED" Then
                                     objPayResult.m_bError = True
                                     objPayResult.m_szError = objPayResult.m_szStatusMessage
                                 End If

@@ -1,4 +1,4 @@
-''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como.</summary>
+''' <summary>Job 6, payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como; a YOYO wallet payment the service completes is paid.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -628,6 +628,34 @@ Public Class PaymentTests
         Finally
             DeleteRows("Medias", "MediaNo = 25")
             Day.SalesScreen(m_objTill)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A YOYO wallet payment of 2.50 asked on a till in a culture with a decimal comma goes with a decimal point, and one the
+    ''' service completes (status COMPLETED, under a message id of its own) is paid for the amount it authorises.
+    ''' </summary>
+    <Fact>
+    Public Sub AYoyoPaymentTheServiceCompletesIsPaid()
+        Dim szRequest As String = String.Empty
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("yoyo",
+            Function(c, szBody)
+                szRequest = szBody
+                Return "<service><result><status>COMPLETED</status><statusMessage>Payment Taken</statusMessage><messageId>M_230</messageId></result>" &
+                       "<detail><amountAuthorised>2.50</amountAuthorised></detail></service>"
+            End Function, szURL)
+        Dim objCulture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Try
+            Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Dim objResult As cYOYORequests.cPaymentResult = New cYOYORequests(gblOptions.cThisECR, m_objTill.AppPath, szURL, "key7", "client7", 10, "L1", "C12", "1.0").
+                MakePayment(Nothing, Nothing, 2.5, "9900123", "GBP", Nothing, cYOYORequests.eYOYOBarcodeType.ePayment, Nothing)
+            Assert.Contains("<basket_total_to_pay>2.5</basket_total_to_pay>", szRequest)
+            Assert.False(objResult.m_bError, objResult.m_szError)
+            Assert.Equal(2.5, objResult.m_dAuthValue)
+        Finally
+            Thread.CurrentThread.CurrentCulture = objCulture
+            objServer.Stop()
         End Try
     End Sub
 
