@@ -186,7 +186,7 @@ Public Class ciLinkDataBuffer
 				End If
 
 				'' Set the JobCode according to the Command received
-				Select Case m_szCommand.ToUpper()
+				Select Case m_szCommand.TrimEnd(Chr(13), Chr(10)).ToUpper()
 					Case "BILLIST2"
 						m_eJobCode = enumJob.GETBILLLIST
 					Case "GETBILL2"
@@ -357,7 +357,7 @@ Public Class ciLinkDataBuffer
 				Dim lLen As Integer = m_arrData.Length - 1
 				' The CR LF check looks at the end of the whole buffer, not the new chunk, so the
 				' terminator may arrive split across two calls.
-				If (m_arrData(lLen) = 10 AndAlso m_arrData(lLen - 1) = 13) Then
+				If (lLen > 0 AndAlso m_arrData(lLen) = 10 AndAlso m_arrData(lLen - 1) = 13) Then
 					EndPktProc(True)
 				End If
 				' Without CR LF, the first comma field is tried as a command on every call. Until
