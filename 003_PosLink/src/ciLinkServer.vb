@@ -129,6 +129,8 @@ Public Class ciLinkServer
                 m_objListener_29000 = New TcpListener(IPAddress.Any, Me.m_iPort)
             Catch ex As Exception
                 m_objListener_29000 = Nothing
+                objResult.m_bError = True
+                objResult.m_szError = ex.Message
             End Try
 
             If m_objListener_29000 IsNot Nothing Then
@@ -139,7 +141,7 @@ Public Class ciLinkServer
                     m_objListener_29000.Start()
                     m_bServerRunning = True
                 Catch ex As Exception
-                    ' The result reports an error only when Start throws, and carries the
+                    ' The result reports an error when Start throws, and carries the
                     ' exception message.
                     objResult.m_bError = True
                     objResult.m_szError = ex.Message
@@ -249,6 +251,7 @@ Public Class ciLinkServer
                 End While
             Catch ex As Exception
             End Try
+            m_objListener_29000 = Nothing
         End If
 
 
