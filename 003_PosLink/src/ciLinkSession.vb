@@ -167,7 +167,7 @@ Partial Public Class cILinkSession
                 ' reads the terminal's LF-terminated reply before sending the next block.
                 If iCount >= 10 Then
 
-                    If SendData(objClientSocket, szPrintBlock) = False Then Exit For
+                    If SendData(objClientSocket, szPrintBlock) = False Then Exit Sub
 
                     Thread.Sleep(100)
 
