@@ -57,7 +57,7 @@ Public Class cHttpsCerts
             If (m_lOriginalProtocols <> 0) Then
                 System.Net.ServicePointManager.SecurityProtocol = m_lOriginalProtocols
             Else
-                System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Ssl3 Or System.Net.SecurityProtocolType.Tls
+                System.Net.ServicePointManager.SecurityProtocol = CType(0, System.Net.SecurityProtocolType)
             End If
             m_lOriginalProtocols = 0
         Catch ex As Exception
@@ -187,8 +187,8 @@ Public Class cHttpsCerts
         If m_bHandlerAdded = False Then
             If (System.Net.ServicePointManager.ServerCertificateValidationCallback Is Nothing) Then
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateCertificate
+                m_bHandlerAdded = True
             End If
-            m_bHandlerAdded = True
         End If
     End Sub
 

@@ -175,4 +175,19 @@ Public Class RequestTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DontHandleTLS_AfterHandleTLS_GivesBackTheProtocolsItFound()
+        Dim lProtocols As SecurityProtocolType = ServicePointManager.SecurityProtocol
+        Try
+            cHttpsCerts.DontHandleTLS()
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.SystemDefault
+            cHttpsCerts.HandleTLS()
+            Assert.Equal(SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls11, ServicePointManager.SecurityProtocol)
+            cHttpsCerts.DontHandleTLS()
+            Assert.Equal(SecurityProtocolType.SystemDefault, ServicePointManager.SecurityProtocol)
+        Finally
+            ServicePointManager.SecurityProtocol = lProtocols
+        End Try
+    End Sub
+
 End Class
