@@ -448,12 +448,13 @@ Public Class frmAdjustmentGroups
                     Dim iPos As Integer = 0
                     ' The branch is found by the enum name that AddTreeNode stored as its Name.
                     Dim objNode As TreeNode = TreeItems.Nodes(objItemData.m_eType.ToString)
+                    iPos = objNode.Nodes.Count
                     ' Reinserts before the first sibling whose m_iIndex is equal or higher.
                     ' Example: removing index 4 with siblings 2, 3 and 6 puts it before 6.
                     For Each objSubNode As TreeNode In objNode.Nodes
-                        iPos = objSubNode.Index
                         Dim objItem2 As ListItemDataRec = objSubNode.Tag
                         If objItem2.m_iIndex >= objItemData.m_iIndex Then
+                            iPos = objSubNode.Index
                             Exit For
                         End If
                     Next
