@@ -186,9 +186,8 @@ Public Class frmAdjustments
         m_RstAdjustments.SetFields("PrintFlag", flgPrinterFlags.Flag)
         m_RstAdjustments.SetFields("Flags3", flgAdjustments3.Flag)
         m_RstAdjustments.SetFields("RewardMethod", comRewardMethod.SelectedItemData)
-        ' Val reads the leading number of the text with '.' as the decimal point and gives 0 for
-        ' empty text. The other amounts are read through DoubleValue instead.
-        m_RstAdjustments.SetFields("RewardValue", Val(txtRewardValue.Text))
+        ' The reward amounts are read through DoubleValue, like the other amounts.
+        m_RstAdjustments.SetFields("RewardValue", txtRewardValue.DoubleValue)
         m_RstAdjustments.SetFields("RewardMinValue", txtRewardMinValue.DoubleValue)
         m_RstAdjustments.SetFields("RewardMaxValue", txtRewardMaxValue.DoubleValue)
         m_RstAdjustments.SetFields("DiscountUsing", comDiscountUsing.SelectedItemData)
