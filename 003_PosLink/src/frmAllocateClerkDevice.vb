@@ -106,7 +106,7 @@ Public Class frmAllocateClerkDevice
         ' This returns whatever code is on display, which is empty if nothing was read or it was
         ' cleared.
         Me.ReturnString = Me.lblDisplay.Text
-        cLog.Log(gblOptions.szAppPath, cLog.eLogType.Debug, "AllocateClerkDevice OnOKPressed Method: " & m_Method & " ReturnString: " & ReturnString)
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.Debug, "AllocateClerkDevice OnOKPressed Method: " & m_Method)
         Me.CloseForm(DialogResult.OK)
     End Sub
 
@@ -119,7 +119,7 @@ Public Class frmAllocateClerkDevice
         Dim objMagConfig As New EposDatabase.cMagCardConfig
         Dim szDallasCode As String = String.Empty
 
-        cLog.Log(gblOptions.szAppPath, cLog.eLogType.Debug, "m_objKeyboardInstance_OnPacketRecieved Method: " & m_Method & " Data: " & e.TrackData(1))
+        cLog.Log(gblOptions.szAppPath, cLog.eLogType.Debug, "m_objKeyboardInstance_OnPacketRecieved Method: " & m_Method & " SwipeType: " & e.SwipeType)
 
         Select Case e.SwipeType
             Case cKeyboardWedge.ReaderTypes.eClear
