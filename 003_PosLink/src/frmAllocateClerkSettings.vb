@@ -110,7 +110,7 @@ Public Class frmAllocateClerkSettings
         End If
     End Sub
 
-    Private Sub comOnlyAllowedOnEcr_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comOnlyAllowedOnEcr.SelectedValueChanged
+    Private Sub comOnlyAllowedOnEcr_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comOnlyAllowedOnEcr.SelectedValueChanged, comOnlyAllowedOnLocation.SelectedValueChanged
         ResetActivity()
     End Sub
 
