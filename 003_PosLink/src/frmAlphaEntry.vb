@@ -300,7 +300,7 @@ Public Class frmAlphaEntry
             End If
         Else
             If m_bShowFullKeyboard Then
-                KeyPadControl1.InitFullKeyboard(lblDisplay, cGlobalOptions.GetOption.m_ButtonColour, cGlobalOptions.GetOption.m_ButtonTextColour, bRotateMouse, theme, cGlobalOptions.GetOption.DefaultFontName, GetDefaultFontSize, cGlobalOptions.GetOption.DefaultFontStyle)
+                KeyPadControl1.InitFullKeyboard(lblDisplay, Color.LightGray, Color.Black, bRotateMouse, theme, cFonts.DefaultFontName(), cFonts.DefaultFontSize, FontStyle.Regular)
             ElseIf bAddSpace Then
                 KeyPadControl1.InitStandardAlphaLayoutWithBKSpaceAndSpaceBar(lblDisplay, Color.LightGray, Color.Black, bRotateMouse, theme, cFonts.DefaultFontName(), cFonts.DefaultFontSize, FontStyle.Regular)
             Else
