@@ -203,11 +203,12 @@ Partial Public Class frmBase
                         End If
                     Catch
                     End Try
-                ' bIgnore is left False for this case, so after the handler the message still goes
-                ' on to MyBase.WndProc.
+                ' bIgnore is set once the handler returns, so the result it set is not overwritten
+                ' by MyBase.WndProc.
                 Case NativeMethods.WM_COPYDATA
                     Try
                         HandleCopyDataMsg(m)
+                        bIgnore = True
                     Catch
                     End Try
                 Case &H16 ' WM_ENDSESSION
