@@ -295,6 +295,7 @@ Partial Public Class frmChipAndPinProcess
                             Case "D"
                                 'Decimal
                                 eNumber = 0
+                                bCancelPressed = False
                                 szQuestion = objQuestionMsg.m_szMessage
                                 Dim objEntry As New frmEntry(szQuestion, cMagCardConfig.eNumCardTypes.None, 10, False, False, String.Empty)
                                 objEntry.DecimalPlaces = objQuestionMsg.m_iDP
@@ -314,6 +315,7 @@ Partial Public Class frmChipAndPinProcess
                             Case "S"
                                 'String
                                 szEntryText = String.Empty
+                                bQuestionWasCancelled = False
                                 Dim ob As frmPopupKeyboard = New frmPopupKeyboard(Nothing, cGlobalOptions.GetOption.m_BackGround1, cGlobalOptions.GetOption.m_BackGround2, cGlobalOptions.GetOption.m_ButtonColour, cGlobalOptions.GetOption.m_TextColour, gblOptions.cThisECR.ButtonTheme, gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.PrintReportImmediately), 0, False, "Enter Details", cGlobalOptions.GetOption.m_ButtonTextColour, gblOptions.eLookAndFeel)
 
                                 ob.ShowDialog()
@@ -591,6 +593,10 @@ Partial Public Class frmChipAndPinProcess
             Catch ex As Exception
                 objMainRet.m_bError = True
                 objMainRet.m_szError = "UpdateClubbyEFTConnectApp " & ex.Message
+                If Not m_objPayScenceSocket Is Nothing Then
+                    m_objPayScenceSocket.Close()
+                    m_objPayScenceSocket = Nothing
+                End If
             End Try
 
         End If
