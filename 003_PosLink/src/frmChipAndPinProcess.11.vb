@@ -493,7 +493,7 @@ Partial Public Class frmChipAndPinProcess
                                 szMessageText &= EposDatabase.cUtilities.AddJSONField("MainMode", CStr(m_eMainMode), False, True)
 
                                 ' LastConnectedIp is sent only with sales.
-                                szMessageText &= EposDatabase.cUtilities.AddJSONField("LastConnectedIp", m_objDevice.LastConnectedIp, False, True)
+                                szMessageText &= EposDatabase.cUtilities.AddJSONField("LastConnectedIp", m_objDevice.LastConnectedIp, True, True)
 
                                 If m_objTransaction IsNot Nothing Then
                                     szMessageText &= EposDatabase.cUtilities.AddJSONField("TrackType", CStr(m_objTransaction.TrackType), False, True)
