@@ -246,6 +246,7 @@ Partial Public Class frmChipAndPinProcess
                         obji.ItemData = objRefund
                         objSel.AddItem(obji)
                     Next
+                    objRefund = Nothing
 
                     objSel.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
 
