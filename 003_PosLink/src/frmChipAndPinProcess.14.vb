@@ -1507,7 +1507,7 @@ Partial Public Class frmChipAndPinProcess
                                         m_objOciusStatus.Flush()
                                         Dim bState1 As Boolean = m_objOciusStatus.StartEventWatcher()
                                         Dim bState2 As Boolean = True
-                                        If Not bState1 And Not bState2 Then
+                                        If Not bState1 Or Not bState2 Then
                                             SafeUpdateLabel("", cUsrTxt.Txt("Failed To Start Event Watchers"))
                                             m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                             m_objResult.ErrorText = cUsrTxt.Txt("Failed To Start Event Watchers")
@@ -1545,7 +1545,7 @@ Partial Public Class frmChipAndPinProcess
 
                                 Else
                                     m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
-                                    m_objResult.ErrorText = cUsrTxt.Txt("Failed To Connect To Status Port") & vbCrLf & "On IP: " & m_objDevice.IP & vbCrLf & m_objDevice.DeviceConnectError
+                                    If String.IsNullOrEmpty(m_objResult.ErrorText) Then m_objResult.ErrorText = cUsrTxt.Txt("Failed To Connect To Status Port") & vbCrLf & "On IP: " & m_objDevice.IP & vbCrLf & m_objDevice.DeviceConnectError
                                     CloseThreads()
                                 End If
 
@@ -1596,7 +1596,7 @@ Partial Public Class frmChipAndPinProcess
                                     m_objOciusStatus.TimeOutSeconds = 30
                                     Dim bState1 As Boolean = m_objOciusStatus.StartEventWatcher()
                                     Dim bState2 As Boolean = True
-                                    If Not bState1 And Not bState2 Then
+                                    If Not bState1 Or Not bState2 Then
                                         SafeUpdateLabel("", cUsrTxt.Txt("Failed To Start Event Watchers"))
                                         m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                         m_objResult.ErrorText = cUsrTxt.Txt("Failed To Start Event Watchers")
@@ -1842,7 +1842,7 @@ Partial Public Class frmChipAndPinProcess
                                 ' the status object is always set at this point.
                                 Dim bState1 As Boolean = m_objOciusStatus.StartEventWatcher()
                                 Dim bState2 As Boolean = True
-                                If Not bState1 And Not bState2 Then
+                                If Not bState1 Or Not bState2 Then
                                     SafeUpdateLabel("", cUsrTxt.Txt("Failed To Start Event Watchers"))
                                     m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                     m_objResult.ErrorText = cUsrTxt.Txt("Failed To Start Event Watchers")
@@ -1896,7 +1896,7 @@ Partial Public Class frmChipAndPinProcess
                         Select Case m_eMainMode
                             Case cChipAndPin.enumChipPinMode.eEFTReport
                                 Dim objReportResult As ceServiceEFT.cReportResult = m_objeServiceTransaction.DoReport(m_eReportNo)
-                                m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+                                m_objResult.m_eErrorCode = If(objReportResult.m_bError, cChipPinResult.eErrorCode.eError, cChipPinResult.eErrorCode.eNOError)
                                 m_objResult.ErrorText = objReportResult.m_szError
                                 If objReportResult.m_bError Then
                                     SafeUpdateLabel("", objReportResult.m_szError)
@@ -2012,7 +2012,7 @@ Partial Public Class frmChipAndPinProcess
                                     m_objOciusStatus.TimeOutSeconds = 30
                                     Dim bState1 As Boolean = m_objOciusStatus.StartEventWatcher()
                                     Dim bState2 As Boolean = True
-                                    If Not bState1 And Not bState2 Then
+                                    If Not bState1 Or Not bState2 Then
                                         SafeUpdateLabel("", cUsrTxt.Txt("Failed To Start Event Watchers"))
                                         m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
                                         m_objResult.ErrorText = cUsrTxt.Txt("Failed To Start Event Watchers")
@@ -2208,7 +2208,7 @@ Partial Public Class frmChipAndPinProcess
                                 End If
                             End If
                             SafeUpdateLabel("", cUsrTxt.Txt("Waiting For Terminal"))
-                            m_objPort.DiscardInBuffer()
+                            If IsSerialPortOpen Then m_objPort.DiscardInBuffer()
                             ' The result exchange only goes ahead when the first byte from the
                             ' terminal is ENQ. Anything else is reported as "Device Did Not Send
                             ' Data".
