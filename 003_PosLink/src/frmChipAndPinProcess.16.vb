@@ -567,7 +567,7 @@ Partial Public Class frmChipAndPinProcess
         Dim TimeOutTime As DateTime
         TimeOutTime = Date.Now.AddSeconds(10)
         ' Only acts while no comms have arrived yet.
-        If Not m_bGotComms Then
+        While Not m_bGotComms
             If Date.Now > TimeOutTime Then
                 SafeUpdateLabel(String.Empty, "Not Ready")
                 m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
@@ -576,10 +576,11 @@ Partial Public Class frmChipAndPinProcess
                 SafeShowOKButton(20)
 
                 Thread.Sleep(0)
+                Exit While
             Else
                 Thread.Sleep(100)
             End If
-        End If
+        End While
         Thread.Sleep(0)
     End Sub
 
@@ -717,6 +718,8 @@ Partial Public Class frmChipAndPinProcess
             If m_objOciusLogon.SendTCPData(objStatReply.SendString(m_objDevice), True, m_eLogID) = False Then
                 cLog.Log(m_szAppPath, m_eLogID, "HandleButtonComms - m_objOciusLogon.IsConnected - Failed To Get Response From Ocius")
                 SafeUpdateLabel("Error", "Failed To Get Response From Ocius")
+                m_objResult.m_eErrorCode = cChipPinResult.eErrorCode.eError
+                m_objResult.ErrorText = cUsrTxt.Txt("Failed To Get Response From Ocius")
                 SafeShowOKButton(20)
             End If
         Else
