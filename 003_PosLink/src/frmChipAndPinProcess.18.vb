@@ -553,8 +553,8 @@ Partial Public Class frmChipAndPinProcess
                             Dim objAns As New cOciusContinueTransactionRecord
                             Dim bAsk As Boolean = True
                             Dim objEntry As frmOciusEntry
-                            ' The CSC prompt is shown again until the operator confirms it. Each
-                            ' attempt sends its answer record before the next prompt.
+                            ' The CSC prompt sends its answer record once the operator confirms
+                            ' it. Cancel sends a cancel record and closes the prompt.
                             Do While bAsk = True
                                 objEntry = Nothing
 
@@ -581,6 +581,7 @@ Partial Public Class frmChipAndPinProcess
                                 If m_objOciusTransaction Is Nothing = False Then
                                     m_objOciusTransaction.SendTCPData(objAns.SendString(m_objDevice), False, m_eLogID)
                                 End If
+                                If bAsk = True Then Exit Do
                             Loop
                         End If
 
