@@ -286,8 +286,8 @@ Partial Public Class frmChipAndPinProcess
                             MakePAXReport("Debits", "debit", IndexArray, xmlDecoder, objReport)
                             MakePAXReport("Ebt", "ebt", IndexArray, xmlDecoder, objReport)
                             MakePAXReport("Gift", "gift", IndexArray, xmlDecoder, objReport)
-                            MakePAXReport("Loyalty", "gift", IndexArray, xmlDecoder, objReport)
-                            MakePAXReport("Cash", "gift", IndexArray, xmlDecoder, objReport)
+                            MakePAXReport("Loyalty", "loyalty", IndexArray, xmlDecoder, objReport)
+                            MakePAXReport("Cash", "cash", IndexArray, xmlDecoder, objReport)
                             MakePAXReport("Check", "check", IndexArray, xmlDecoder, objReport)
                             objReport.Print(m_objReportView, mainModule.gblOptions.cThisECR.ReceiptPrinter, "Local Total Report")
                         Case cOciusReport.eOciusReports.eLocalGetTotalsReportPartB
