@@ -302,7 +302,7 @@ Partial Public Class frmChipAndPinProcess
                 cLog.Log(m_szAppPath, m_eLogID, "In " & "SafeShowPayScenceButtons" & " EX: " & ex.Message, cLog.SeverityLevel.ERR)
             End Try
         Else
-            SafeUpdateLabel("Payment Sense", objButtons.m_szMessage)
+            SafeUpdateLabel("Payment Sense", If(objButtons Is Nothing, String.Empty, objButtons.m_szMessage))
 
             ' Counts the buttons added so an OK button can be shown when there were no questions.
             Dim iButtonID As Integer = 0
@@ -321,6 +321,7 @@ Partial Public Class frmChipAndPinProcess
             ' answered.
             If iButtonID = 0 Then
                 ButtonText(1, "OK", eEnumButtonAction.eStandard, 1)
+                SafeSetKeyPadVisible(True)
             End If
         End If
     End Sub
@@ -461,10 +462,10 @@ Partial Public Class frmChipAndPinProcess
                     frmEnt.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
                 End If
                 If dMaxVal > 0 Then
-                    ' CLng rounds to the nearest whole number and sends halves to the even one, so
-                    ' a maximum of 50.5 becomes 50 and 51.5 becomes 52. The typed cap can
-                    ' therefore sit slightly below or above dMaxVal.
-                    frmEnt.MaxValue = CLng(dMaxVal)
+                    ' Math.Floor drops any fraction before CLng, so a maximum of 50.5 becomes 50
+                    ' and 51.5 becomes 51. The typed cap can therefore sit slightly below
+                    ' dMaxVal but never above it.
+                    frmEnt.MaxValue = CLng(Math.Floor(dMaxVal))
                 End If
                 frmEnt.BringToFront()
                 frmEnt.ShowDialog()
