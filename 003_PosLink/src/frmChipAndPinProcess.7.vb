@@ -317,7 +317,7 @@ Partial Public Class frmChipAndPinProcess
             Dim bWriteOk As Boolean = True
 
             Try
-                WriteData(szStringToSend)
+                bWriteOk = WriteData(szStringToSend)
             Catch ex As Exception
                 bWriteOk = False
             End Try
@@ -358,7 +358,7 @@ Partial Public Class frmChipAndPinProcess
             Dim bWriteOk As Boolean = True
 
             Try
-                WriteData(szStringToSend)
+                bWriteOk = WriteData(szStringToSend)
             Catch ex As Exception
                 bWriteOk = False
             End Try
@@ -546,7 +546,7 @@ Partial Public Class frmChipAndPinProcess
             Try
                 m_objPort.Write(szData)
             Catch ex As Exception
-                bGotIt = False
+                Return False
             End Try
         Else
             Return False
@@ -813,6 +813,11 @@ CloseGracefully:
                         End If
 
                 End Select
+
+                If bGotReply = False Then
+                    objResult.m_bError = True
+                    objResult.m_szError = "Failed To Get Reply"
+                End If
 
             End If
 
