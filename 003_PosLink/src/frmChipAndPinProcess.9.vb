@@ -108,9 +108,8 @@ Partial Public Class frmChipAndPinProcess
                 End If
                 sRequestString = String.Empty
 
-                objRes.Data = AllReturnData
-
-                If AllReturnData.Length > 0 Then
+                If objRes.eErrorCode = eTCPErrorCodes.eNOERROR AndAlso AllReturnData.Length > 0 Then
+                    objRes.Data = AllReturnData
                     objRes.eErrorCode = eTCPErrorCodes.eNOERROR
                 Else
                     objRes.eErrorCode = eTCPErrorCodes.eSpecificError
