@@ -378,7 +378,7 @@ Public Class frmClerkMessages
     End Sub
 
     Private Sub lstMessages_OnOkPressed(ByVal sender As Object, ByVal e As CustomControl.RoundedListview.RoundedListviewEventArgs) Handles lstMessages.OnOkPressed
-        If e.Item IsNot Nothing Then
+        If e.Item IsNot Nothing AndAlso m_eMessageMode = eMessageMode.eMessages Then
             m_eMessageMode = eMessageMode.eRead
             m_objCurrentMessage = e.Item
             FillView()
@@ -448,6 +448,7 @@ Public Class frmClerkMessages
                 Dim objClerkMsgRec As EposDatabase.cClerkMsgRec = CType(m_objCurrentMessage.ItemData, cClerkMsgRec)
                 If objClerkMsgRec IsNot Nothing Then
                     m_arrDeletedMessages.Add(objClerkMsgRec)
+                    m_arrMessagesToSend.Remove(objClerkMsgRec)
 
                     Dim objClerkMessages As New EposDatabase.cClerkMessage
                     ' Quotes in the file name are doubled so the literal stays intact. The row is
@@ -466,9 +467,9 @@ Public Class frmClerkMessages
 
     Private Sub frmClerkMessages_OnOKPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.OnOKPressed
         If m_eMessageMode = eMessageMode.eNewMessage Then
-            ' Splitting on CR alone leaves the LF of each CrLf at the start of the next line. For
-            ' example, "a" & vbNewLine & "b" gives "a" and vbLf & "b".
-            Dim arrLines As String() = txtReplyMessage.Text.Split(ControlChars.Cr)
+            ' Each CrLf ends a line. For
+            ' example, "a" & vbNewLine & "b" gives "a" and "b".
+            Dim arrLines As String() = txtReplyMessage.Text.Split(New String() {vbNewLine}, StringSplitOptions.None)
             Dim objClerkMessage As New cClerkMessage
             Dim objClerkMsgRec As New cClerkMsgRec
             objClerkMsgRec.m_szSubject = txtSubject.Text
@@ -594,7 +595,7 @@ Public Class frmClerkMessages
         InputKeyboard1.MultiLine = True
     End Sub
 
-    Private Sub lblSubJect_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSubJect.GotFocus
+    Private Sub lblSubJect_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSubJect.GotFocus, txtSubject.GotFocus
         InputKeyboard1.MultiLine = False
     End Sub
 
