@@ -127,9 +127,9 @@ Public Class frmClerkOverideEntry
                     End If
                 End If
 
-            End If
 
-            Me.CloseForm(System.Windows.Forms.DialogResult.OK)
+                Me.CloseForm(System.Windows.Forms.DialogResult.OK)
+            End If
         End If
     End Sub
     Private Sub m_objKeyboardInstance_OnKeyPress(ByVal sender As Object, ByVal e As cKeyboardWedge.WedgeKeyPressEventArgs) Handles m_objKeyboardInstance.OnKeyPress
