@@ -603,6 +603,7 @@ Public Class frmCreateBillFromSeats
         objRec.m_lLevelNo = Me.m_iCurrentLevel
         objRec.m_X2 = objRec.m_X1 + objRec.m_lWidth
         objRec.m_Y2 = objRec.m_Y1 + objRec.m_lHeight
+        objRec.StatusInfo = Me.m_objCurrentSelectedTable.StatusInfo
         Me.m_CollZoomedItems.Add(objRec)
 
         ' Passing Nothing for the Graphics makes the seat routines record each seat as its own
