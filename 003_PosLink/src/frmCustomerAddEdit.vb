@@ -351,7 +351,7 @@ Public Class frmCustomerAddEdit
             m_objSelected.m_szFax = txtFax.Text
             m_objSelected.m_szLocation = m_szLocation
             m_objSelected.BuildingName = txtBuildingname.Text
-            m_objSelected.CardNo = m_szAssignCard
+            If m_szAssignCard.Length > 0 Then m_objSelected.CardNo = m_szAssignCard
             ' Without m_bUpdateStockNet, or without a company code, OK closes at once and nothing
             ' is sent or written.
             If m_bUpdateStockNet = True Then
@@ -436,11 +436,16 @@ Public Class frmCustomerAddEdit
                             objFW.WriteLine(szLine)
 
                             objFW.CloseFile()
+                            bOk = True
+                        Else
+                            ' With the file not opened either, the error shows and the dialog
+                            ' stays open.
+                            Dim objForm As New frmMsgBox("Error", objFW.LastError)
+                            objForm.initOK()
+                            objForm.SetAutoCloseTimeOut(10, eButtonSelected.eButton1)
+                            objForm.ShowDialog()
+                            objForm.Dispose()
                         End If
-
-                        ' The dialog closes with OK whether or not the file could be opened, so
-                        ' the caller gets the customer either way.
-                        bOk = True
                     End If
                 Else
                     bOk = True
