@@ -113,8 +113,8 @@ Public Class frmCustomerSearch
 
     ''' <summary>
     ''' Inserts the customer or updates the existing one, keyed on Code and Location. Returns True
-    ''' only when Update succeeds. A failed Update shows a message box. A failed Open returns False,
-    ''' because bRes starts as False.
+    ''' only when Update succeeds. A failed Update shows a message box. A failed Open shows a message
+    ''' box and returns False, because bRes starts as False.
     ''' </summary>
     Private Function AddCustomer(ByVal objAddedRec As EposDatabase.cCustomerInfo) As Boolean
 
@@ -169,6 +169,11 @@ Public Class frmCustomerSearch
                 msg.ShowDialog()
                 msg.Dispose()
             End If
+        Else
+            Dim msg As New frmMsgBox("Error On Customer Table", rsTemp.GetLastError)
+            msg.initOK()
+            msg.ShowDialog()
+            msg.Dispose()
         End If
         rsTemp.Close()
 
