@@ -89,13 +89,13 @@ Public Class frmCustomersSearchList
     End Sub
 
     ''' <summary>
-    ''' Starts at most one search thread per form instance, since m_objLoadThread2 is never cleared;
+    ''' Starts a search thread unless the previous one is still running;
     ''' it reuses DoWork, which branches on m_eSystem.
     ''' </summary>
     Private Sub FindNeonCustomers()
 
         lstCustomers.NoRecordsText = "Please Wait..."
-        If m_objLoadThread2 Is Nothing Then
+        If m_objLoadThread2 Is Nothing OrElse Not m_objLoadThread2.IsAlive Then
             m_objLoadThread2 = New System.Threading.Thread(AddressOf DoWork)
             m_objLoadThread2.Start()
         End If
@@ -148,8 +148,8 @@ Public Class frmCustomersSearchList
     End Sub
 
     ''' <summary>
-    ''' Asks for a name, switches the form to name search and reloads the list. A cancelled entry or
-    ''' a single word leaves the current list and mode unchanged.
+    ''' Asks for a name, switches the form to name search and reloads the list. A cancelled entry,
+    ''' a single word or a load still running leaves the current list and mode unchanged.
     ''' </summary>
     Private Sub ManunalCheckinProc()
         Dim szUserName As String = String.Empty
@@ -168,7 +168,7 @@ Public Class frmCustomersSearchList
         ' dropped. An empty entry splits into one element and fails the length check.
         Dim UserNames As String() = szUserName.Split(" "c)
 
-        If szUserName.Length > 0 AndAlso UserNames.Length > 1 Then
+        If szUserName.Length > 0 AndAlso UserNames.Length > 1 AndAlso (m_objLoadThread Is Nothing OrElse Not m_objLoadThread.IsAlive) AndAlso (m_objLoadThread2 Is Nothing OrElse Not m_objLoadThread2.IsAlive) Then
             ' The mode must be set before the thread starts, because DoWork reads m_eSystem to
             ' choose between the in-casino list and the name search.
             m_eSystem = eSystem.eManualCheckedInCustomer
