@@ -163,7 +163,7 @@ Public Class frmDialogProcess
                     Prompt = cUsrTxt.Txt("Waiting For Updates To Complete")
 
                     Threading.Thread.Sleep(3000)
-                    While m_objForm IsNot Nothing
+                    While m_objForm IsNot Nothing AndAlso Not m_objForm.IsDisposed
                         Threading.Thread.Sleep(250)
                     End While
                     Prompt = cUsrTxt.Txt("Updates Completed")
