@@ -52,7 +52,9 @@ Public Class frmDrawerLift
     End If
 
     Dim c As New cClerk
-    c.InitComboWithSecurity(comClerks, objCurrentClerk.SecurityLevel(gblOptions.cThisECR))
+    If objCurrentClerk IsNot Nothing Then
+      c.InitComboWithSecurity(comClerks, objCurrentClerk.SecurityLevel(gblOptions.cThisECR))
+    End If
     comClerks.SelectedItemData = m_lCurrentClerk
     ' Unless the flag allows it, the lift is always booked to the clerk passed in.
     If objFlags.GetFlag(FunctionFlags.cCashLift.Flags.ALLOW_CLERK_SELECT) = False Then
