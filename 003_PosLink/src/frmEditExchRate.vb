@@ -40,6 +40,13 @@ Public Class frmEditExchRate
     End Sub
 
     Private Sub frmEditExchRate_OnOKPressed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.OnOKPressed
+        If txtLastTradeDate.Text <> "" AndAlso Not IsDate(txtLastTradeDate.Text) Then
+            Dim oMsg As New frmMsgBox(cUsrTxt.Txt("Error"), cUsrTxt.Txt("Invalid Date"))
+            oMsg.initOK()
+            oMsg.ShowDialog()
+            oMsg.Dispose()
+            Exit Sub
+        End If
         m_objMediaRec.m_dExchRate = txtExchRate.DoubleValue
         ' An empty date box keeps the record's existing date.
         If txtLastTradeDate.Text <> "" Then
