@@ -471,6 +471,7 @@ Public Class frmEditKey
         objDefaultKey.FontStyle = objForCheck.FontStyle
         objDefaultKey.UseItemDescription = objForCheck.UseItemDescription
         objDefaultKey.SecurityEnabled = objForCheck.SecurityEnabled
+        objDefaultKey.SecurityGroupsFlag = objForCheck.SecurityGroupsFlag
         objDefaultKey.TextAlignment = objForCheck.TextAlignment
         objDefaultKey.Modifier = objForCheck.Modifier
         objDefaultKey.PromptGroup = objForCheck.PromptGroup
@@ -553,6 +554,14 @@ Public Class frmEditKey
             m_objKey.UseItemDescription = objKey.UseItemDescription
             If objKey.UseItemDescription <> objDefaultKey.UseItemDescription Then chkUseItemsDescription.Enabled = False
             objDefaultKey.UseItemDescription = objKey.UseItemDescription
+
+            m_objKey.SecurityEnabled = objKey.SecurityEnabled
+            If objKey.SecurityEnabled <> objDefaultKey.SecurityEnabled Then chkSecurityEnabled.Enabled = False
+            objDefaultKey.SecurityEnabled = objKey.SecurityEnabled
+
+            m_objKey.SecurityGroupsFlag = objKey.SecurityGroupsFlag
+            If objKey.SecurityGroupsFlag <> objDefaultKey.SecurityGroupsFlag Then lstSecurity.Enabled = False
+            objDefaultKey.SecurityGroupsFlag = objKey.SecurityGroupsFlag
         Next objKey
 
         If m_objKey IsNot Nothing Then
@@ -608,7 +617,9 @@ Public Class frmEditKey
                 Dim fs As System.IO.FileStream = cUtilities.OpenFileStream(szFullImageFileName)
                 If fs IsNot Nothing Then
                     Try
-                        PicImage.Image = Image.FromStream(fs)
+                        Using imgLoaded As Image = Image.FromStream(fs)
+                            PicImage.Image = New Bitmap(imgLoaded)
+                        End Using
                     Catch ex As Exception
                         PicImage.Image = Nothing
                     End Try

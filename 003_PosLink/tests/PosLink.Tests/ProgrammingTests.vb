@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings, and
 ''' one saved unchanged keeps its condiment list; a clerk added on its screen signs on; a key set on its keyboard's edit
-''' screen does what it was set to; a media saved on its screen pays at once; a time restriction added on a media's screen
+''' screen does what it was set to, and keys edited there together keep their security; a media saved on its screen pays at once; a time restriction added on a media's screen
 ''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
 ''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
@@ -263,6 +263,24 @@ Public Class ProgrammingTests
         Day.Press(m_objTill, "MainKeyboard", "Cuppa")
         Assert.Equal("Tea 1.80 = 1.80", Day.Journal(m_objTill))
         Day.PayCash(m_objTill, "200")
+    End Sub
+
+    ' Two keys of the Manager's level (9), security on, edited together and OK pressed: both keep it.
+    <Fact>
+    Public Sub KeysEditedTogetherKeepTheirSecurity()
+        Dim arrKeys As New ArrayList
+        For iCol As Integer = 1 To 2
+            arrKeys.Add(New KeyboardControl.cButton(Color.AliceBlue, iCol) With {.SecurityEnabled = True, .SecurityGroupsFlag = "09"})
+        Next
+        Assert.True(m_objTill.OnUi(Sub()
+                                       Using objEdit As New frmEditKey(New KeyboardControl, New ComboBoxEx, cFunctions.ScreenType.EposKeys, arrKeys, cKeyboardHeadRec.eKeyBoardType.MainKeyboard, 1)
+                                           objEdit.Show()
+                                           objEdit.CloseDialog()
+                                       End Using
+                                   End Sub, 10000))
+        For Each objKey As KeyboardControl.cButton In arrKeys
+            Assert.Equal("09 True", objKey.SecurityGroupsFlag & " " & objKey.SecurityEnabled)
+        Next
     End Sub
 
     ' A new keyboard's setup screen, Copy From the Bar keyboard (2) answered Yes: its Bar Tea key is on the screen.
