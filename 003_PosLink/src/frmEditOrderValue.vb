@@ -75,6 +75,11 @@ Public Class frmEditOrderValue
     Private Sub KeyPadControl1_OnButtonEnter(ByVal Sender As Object, ByVal e As CustomControl.Keypad.KeypadEventArgs) Handles KeyPadControl1.OnButtonEnter
 
         ReturnString = KeyPadControl1.Value
+        m_objStockRec.m_dQty = EposDatabase.cUtilities.StringToDouble(txtQty.Text)
+        m_objStockRec.m_dPrice = EposDatabase.cUtilities.StringToDouble(txtPrice.Text)
+        If m_objProduct IsNot Nothing Then
+            m_objProduct.Barcode = txtBarCode.Text
+        End If
         CloseForm(DialogResult.OK)
 
     End Sub
