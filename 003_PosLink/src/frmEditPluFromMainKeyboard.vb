@@ -392,7 +392,7 @@ Public Class frmEditPluFromMainKeyboard
         End If
 
         If bUpdateStock = True Then
-            recPluStock.m_lOffset = m_lCurrentOffset
+            recPluStock.m_lOffset = If(lGroupNoNo > 0, lGroupNoNo, m_lCurrentOffset)
             recPluStock.m_eType = eCountDownType
             recPluStock.PluCountDownQty = Val(Me.txtPluCountDownLevel.Text)
             recPluStock.m_bPhohibitSaleBelowZero = Me.chkDisableWhenZero.Checked
@@ -524,6 +524,12 @@ Public Class frmEditPluFromMainKeyboard
             Me.comSalesGroup.SelectedItemData = m_rstPlu.LongValue("SalesGroupNo")
 
         Else
+            Me.txtDescription.Text = String.Empty
+            Me.chkDisabled.Checked = False
+            Me.txtKPDescription.Text = String.Empty
+            Me.txtReceiptDescription.Text = String.Empty
+            Me.txtSecondaryDescription.Text = String.Empty
+
             ' A new PLU starts with every trigger list and the sales group set to item data 0.
             Me.comSalesGroup.SelectedItemData = 0
             Me.comTriggerList01.SelectedItemData = 0
