@@ -453,7 +453,9 @@ Public Class frmEditPluOptionsKey
                 pFileStream = EposDatabase.cUtilities.OpenFileStream(szFile)
                 If pFileStream IsNot Nothing Then
                     Try
-                        PicImage.Image = System.Drawing.Image.FromStream(pFileStream)
+                        Using pTemp As System.Drawing.Image = System.Drawing.Image.FromStream(pFileStream)
+                            PicImage.Image = New System.Drawing.Bitmap(pTemp)
+                        End Using
                     Catch ex As Exception
                         PicImage.Image = Nothing
                     End Try
