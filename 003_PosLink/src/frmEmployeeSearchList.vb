@@ -470,6 +470,11 @@ Public Class frmEmployeeSearchList
         Dim frmEnter As frmAlphaEntry
         Dim arrSearchFields(0) As SoapApis.Loyalty.EmployeeSearchField
 
+        ' The load search must finish first, since DoWork and InitListCols share the list and mode.
+        If m_objLoadThread IsNot Nothing AndAlso m_objLoadThread.IsAlive Then
+            Exit Sub
+        End If
+
         frmEnter = New frmAlphaEntry("Enter Pepper User Name", cMagCardConfig.eNumCardTypes.All, 0, _
                                                 False, True, True, False)
         ' The entry dialog closes by itself after the configured dialog timeout. Only an OK result
