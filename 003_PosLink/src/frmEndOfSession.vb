@@ -172,8 +172,8 @@ Public Class frmEndOfSession
         Dim arrFiles() As String
         Dim szStockLinkDriectory As String = StockLinkFolder
 
-        ' This runs whether or not StockLink started. It waits until the data folder holds no .prg
-        ' files, then pauses before closing.
+        ' This runs whether or not StockLink started. While the status thread runs, it waits until
+        ' the data folder holds no .prg files; then it pauses before closing.
         Do
             ' Polls once a second.
             Threading.Thread.Sleep(1000)
@@ -183,7 +183,7 @@ Public Class frmEndOfSession
             Else
                 bWaiting = True
             End If
-        Loop Until bWaiting = True
+        Loop Until bWaiting = True OrElse m_bRunning = False
         Threading.Thread.Sleep(5000)
         CloseForm(System.Windows.Forms.DialogResult.OK)
     End Sub
