@@ -251,6 +251,7 @@ Public Class frmEnterStockCount
 
         comSubCategory.SelectedItemData = 0
 
+        comType.Items.Clear()
         comType.Items.Add(New ComboBoxExItem("<<ALL>>", -1))
         comType.Items.Add(New ComboBoxExItem("Product", 0))
         comType.Items.Add(New ComboBoxExItem("Recipe", 1))
@@ -261,6 +262,11 @@ Public Class frmEnterStockCount
     End Sub
 
     Private Sub DoWork()
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New System.Windows.Forms.MethodInvoker(AddressOf DoWork))
+            Exit Sub
+        End If
+
         InitArray()
 
         m_rstStockTakingProducts.InitRoundedListView(lstItems, m_arrItems, m_lSubCatFilter, m_eEntryMode, m_lCurrentItemType)
@@ -290,8 +296,8 @@ Public Class frmEnterStockCount
 #End Region
 
     Private Sub frmEnterStockCount_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        ' DoWork runs on its own thread, so the form shows and takes focus while m_arrItems is
-        ' still being filled.
+        ' DoWork is started from its own thread and runs on the form's thread, so the form shows
+        ' and takes focus before m_arrItems is filled.
         Dim objThread As New Threading.Thread(AddressOf DoWork)
 
         objThread.Start()
