@@ -89,6 +89,7 @@ Public Class frmEnterTransfer
 
     Private Sub InitArray()
         Dim szSQL As String
+        SyncLock m_arrItems
         m_arrItems.Clear()
         ' Both collections are cleared so that reloading does not duplicate products.
         m_arrKeys.Clear()
@@ -113,6 +114,7 @@ Public Class frmEnterTransfer
             Loop
             m_rstStockTakingProducts.Close()
         End If
+        End SyncLock
     End Sub
     Private Sub InitHeader()
         If m_rstStockTakingOrderHeader.Open("Select * From StockTakingOrderHeader Where Location='" & SqlText(m_szLocation) & "' And OrderType=" & CInt(cStockTakingOrderHeader.eNumOrderType.eStockTransfer) & " AND OrderNo='" & SqlText(m_szNoteNumber) & "'", False) Then
@@ -189,6 +191,7 @@ Public Class frmEnterTransfer
         ' The selection dialog shares m_arrItems and raises OnProductAdd while it is shown.
         ' Because the field is WithEvents, the handler is connected only while it is assigned. It
         ' is cleared after disposal.
+        SyncLock m_arrItems
         m_frmProductSelection = New frmAddProduct(m_arrItems)
         Dim sz As Size
         sz.Width = Me.ClientRectangle.Width - 10
@@ -197,6 +200,7 @@ Public Class frmEnterTransfer
         Dim szNew As Size = cUtilities.ScaleDimensions(m_frmProductSelection.Size, sz, 150)
         m_frmProductSelection.Size = szNew
         m_frmProductSelection.ShowDialog(Me)
+        End SyncLock
 
         m_frmProductSelection.Dispose()
         m_frmProductSelection = Nothing
@@ -540,6 +544,7 @@ Public Class frmEnterTransfer
             szBarcode = szBarcode.ToUpper
 
             'First of all... Lookup something !
+            SyncLock m_arrItems
             For Each objItem As cStockTakingProducts.cProductRec In m_arrItems
                 ' The first product with a matching barcode is used, and the loop stops there.
                 If objItem.Barcode.ToUpper = szBarcode Then
@@ -557,6 +562,7 @@ Public Class frmEnterTransfer
                     Exit For
                 End If
             Next
+            End SyncLock
             If bFound = False Then
                 ' The scanned barcode replaces the #1 placeholder in the message.
                 ShowError(cUsrTxt.Txt("Error"), cUsrTxt.Txt("Barcode #1 Not Found", New String() {szBarcode}))
@@ -591,7 +597,9 @@ Public Class frmEnterTransfer
             objDetail = DirectCast(e.Item.ItemData, cOrderDetRec)
             If objDetail IsNot Nothing Then
                 Dim objProductRec As cStockTakingProducts.cProductRec
-                objProductRec = Me.m_rstStockTakingProducts.FindCache(objDetail.m_szLocation, objDetail.m_iCategory, objDetail.m_lProductNo, objDetail.m_iSupLineNum)
+                SyncLock m_arrItems
+                    objProductRec = Me.m_rstStockTakingProducts.FindCache(objDetail.m_szLocation, objDetail.m_iCategory, objDetail.m_lProductNo, objDetail.m_iSupLineNum)
+                End SyncLock
 
                 Dim frmEnter As New frmEditOrderValue(objDetail, objProductRec)
                 frmEnter.ShowDialog(Me)
