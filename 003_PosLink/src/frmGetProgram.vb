@@ -277,6 +277,7 @@ Public Class frmGetProgram
 
                                             Case frmPopupBase.eButtonSelected.eButton2
                                                 bAborted = True
+                                                bGetFailed = True
                                                 Exit Do
                                             Case Else
 
