@@ -347,7 +347,6 @@ Public Class frmGetStockLinkUpdates
         If (arrDirs IsNot Nothing) Then
             If (arrDirs.Count > 0) Then
                 For Each szDir As String In arrDirs
-                    EposDatabase.cUtilities.DeleteFilesFromFolder(szDir)
                     ' The last path segment is used as the image folder. For example,
                     ' "...\FailedImages\PLUNotes" gives "PLUNotes".
                     szFolder = System.IO.Path.GetFileNameWithoutExtension(szDir)
