@@ -199,16 +199,16 @@ Public Class frmIPSelect
 
         If arrIPToScan.Count <> 0 Then
             UpDateTitle("Scanning")
-            ' The countdown starts at 255, one per instance created below for last octets 1 to
-            ' 255. OnScanComplete removes its handler on the first event, so each instance lowers
-            ' it once, after its first tested address.
-            m_lPending = 255
+            ' The countdown starts at 255 per subnet, one per address tested by the instances
+            ' created below for last octets 1 to 255. OnScanComplete lowers it once for each
+            ' tested address.
+            m_lPending = 255 * arrIPToScan.Count
             Dim lLoop As Integer
             m_arrScanInstances.Clear()
             ' Set while instances are being created. EndScanThread(False) waits on it, so
             ' m_arrScanInstances is not walked while this loop still adds to it.
             m_bScanProcessing = True
-            For lLoop = 1 To m_lPending
+            For lLoop = 1 To 255
                 If m_bScanThreadRunning = False Then Exit For
                 Dim szIP As String = szPartIP & CStr(lLoop)
                 Dim objScanIP As New cScanIP(arrIPToScan, m_iPortNo, Me.RoundedListview1, m_bScanThreadRunning, lLoop)
@@ -232,9 +232,7 @@ Public Class frmIPSelect
     End Sub
 
     Public Sub OnScanComplete(ByVal sender As Object, ByVal szIP As String, ByVal bOK As Boolean)
-        ' Detaching on the first event keeps each instance to one decrement; later addresses
-        ' scanned by the same instance update neither the count nor the title.
-        RemoveHandler DirectCast(sender, cScanIP).ScanComplete, AddressOf Me.OnScanComplete
+        ' Each instance raises one event per subnet it tests, and every event lowers the count.
         ' Events arrive on up to 255 scan threads at once, so the decrement and the title choice
         ' are done under one lock. The lock object is Shared, so every open instance of this
         ' dialog uses the same lock.
@@ -456,13 +454,16 @@ Public Class frmIPSelect
         UpDateTitle("Scan Stopped")
         If bFromCancel = False Then
             ' With an OK, wait until instance creation has finished before stopping. With Cancel,
-            ' only clear the flag, so the creation loop and the start loop in StartScan stop
-            ' early.
+            ' clear the flag first, so the creation loop and the start loop in StartScan stop
+            ' early, then wait for the creation loop to finish.
             Do Until m_bScanProcessing = False
                 System.Threading.Thread.Sleep(100)
             Loop
         Else
             m_bScanThreadRunning = False
+            Do Until m_bScanProcessing = False
+                System.Threading.Thread.Sleep(100)
+            Loop
         End If
         UpDateTitle("Ending Scan")
         m_bScanThreadRunning = False
