@@ -132,7 +132,7 @@ Partial Class frmJournalQuery
         '
         'dtToTime
         '
-        Me.dtToTime.CustomFormat = "hh:mm"
+        Me.dtToTime.CustomFormat = "HH:mm"
         Me.dtToTime.Format = System.Windows.Forms.DateTimePickerFormat.Custom
         Me.dtToTime.Location = New System.Drawing.Point(486, 117)
         Me.dtToTime.Name = "dtToTime"
@@ -152,7 +152,7 @@ Partial Class frmJournalQuery
         '
         'dtFromTime
         '
-        Me.dtFromTime.CustomFormat = "hh:mm"
+        Me.dtFromTime.CustomFormat = "HH:mm"
         Me.dtFromTime.Format = System.Windows.Forms.DateTimePickerFormat.Custom
         Me.dtFromTime.Location = New System.Drawing.Point(236, 116)
         Me.dtFromTime.Name = "dtFromTime"
