@@ -25,6 +25,11 @@ Public Class frmKioskOrders
       ''' fetch while this is set.
       ''' </summary>
       Private m_iUpdatingStatus As Integer = 0
+      ''' <summary>
+      ''' Raised each time a button handler starts a status change. The poll thread discards a
+      ''' fetch that overlapped one.
+      ''' </summary>
+      Private m_iStatusGeneration As Integer = 0
       Private m_bBreakWait As Boolean = False
 #End Region
 #Region " New "
@@ -194,10 +199,12 @@ Public Class frmKioskOrders
             Thread.Sleep(300)
             Dim objTrack As New cTracking
             Dim iMinutes As Integer
+            Dim iGeneration As Integer
             While m_bRunning = True
 
                   '#*  bStatusChanged is used to update the screen 
                   '#*  IF THERE IS A SATUS CHANGE (collected / Sent to Kitchen / Cancelled etx) (  uodate screen)
+                  iGeneration = Thread.VolatileRead(m_iStatusGeneration)
                   If m_iUpdatingStatus = 0 Then          ' Do not select whilst updating the status
                         ' Snapshot of the rows shown before this pass, keyed by order reference
                         ' plus kiosk id. Every key that comes back in the fetched and filtered
@@ -216,6 +223,7 @@ Public Class frmKioskOrders
                         Next
                         Dim bStatusChanged As Boolean = False
                         m_objGetKioskOrdersResult = objTrack.GetKioskOrders(gblOptions.cThisECR)
+                        If m_iUpdatingStatus <> 0 OrElse iGeneration <> Thread.VolatileRead(m_iStatusGeneration) Then m_objGetKioskOrdersResult = Nothing
                         If m_objGetKioskOrdersResult IsNot Nothing Then
                               If m_objGetKioskOrdersResult.m_bError Then
                                     ' On an error, or on an empty result, only the prompt changes.
@@ -493,6 +501,7 @@ Public Class frmKioskOrders
                                     ' poll thread does not fetch and merge while this record is
                                     ' half written.
                                     m_iUpdatingStatus += 1
+                                    Interlocked.Increment(m_iStatusGeneration)
                                     ' The local row is updated and repainted first. The tracking
                                     ' service is told next, and the kitchen video status is sent
                                     ' last, only when the saved transaction file can be read.
@@ -516,6 +525,7 @@ Public Class frmKioskOrders
                                     m_iUpdatingStatus -= 1
                               Case cKioskOrders.cKioskOrdersRec.eStatusCode.eReady
                                     m_iUpdatingStatus += 1
+                                    Interlocked.Increment(m_iStatusGeneration)
                                     objHeaderRec.m_dtCollectedTime = Date.Now
                                     objHeaderRec.m_eStatusCode = cKioskOrders.cKioskOrdersRec.eStatusCode.eCollected
                                     UpdateItem(objSelectedItem, objHeaderRec)
@@ -738,6 +748,7 @@ Public Class frmKioskOrders
                                                                         ' was called when the row was found. A partial
                                                                         ' payment therefore writes the row back with its
                                                                         ' status unchanged.
+                                                                        Interlocked.Increment(m_iStatusGeneration)
                                                                         objUpdate.Update()
                                                                         UpdateItem(objSelItem, objHeaderRec)
                                                                         Me.RoundedListview1.SafeInvalidate()
@@ -803,6 +814,8 @@ Public Class frmKioskOrders
       ''' </summary>
       Private Sub CancelTrans(ByRef objHeaderRec As cKioskOrders.cKioskOrdersRec, ByVal objSelItem As CustomControl.RoundedListview.RoundedListViewItem)
             If objHeaderRec IsNot Nothing Then
+                  m_iUpdatingStatus += 1
+                  Interlocked.Increment(m_iStatusGeneration)
                   Dim szFileName As String = gblOptions.szAppPath & "KioskOrders\" & objHeaderRec.m_szTrackGUID & ".bin"
                   Dim objTrans As cTransaction = cTransaction.Deserialize(szFileName, False, Nothing)
                   If objTrans IsNot Nothing Then
@@ -846,6 +859,7 @@ Public Class frmKioskOrders
                   Dim objTrack = New cTracking
                   objTrack.UpdateKioskOrder(objHeaderRec, gblOptions.cThisECR)
                   objTrack.Disconnect()
+                  m_iUpdatingStatus -= 1
                   InitButton(objHeaderRec)
             End If
       End Sub
