@@ -150,7 +150,7 @@ Public Class frmListLokeCheckins
 
         If m_objServericeResult Is Nothing Then
 
-            RoundedListview1.NoRecordsText = "Please Wait..."
+            SetNoRecordsText("Please Wait...")
             ShowWaitCursor(True)
 
             Dim _objNeonInterface As cInterfaces.cLokeInterface = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.LokeService, gblOptions.szAppPath)
@@ -165,7 +165,7 @@ Public Class frmListLokeCheckins
 
             m_objServericeResult = _objLokeRequest.GetCustomers()
             If m_objServericeResult.m_bError Then
-                RoundedListview1.NoRecordsText = "Error: " & m_objServericeResult.m_szError
+                SetNoRecordsText("Error: " & m_objServericeResult.m_szError)
             End If
 
             _objLokeRequest.Dispose() : _objLokeRequest = Nothing
@@ -179,7 +179,7 @@ Public Class frmListLokeCheckins
             If Not m_objServericeResult.m_bError Then
                 DisplayCheckInsProc(m_objServericeResult)
             Else
-                RoundedListview1.NoRecordsText = m_objServericeResult.m_szError
+                SetNoRecordsText(m_objServericeResult.m_szError)
             End If
         End If
 
@@ -222,6 +222,26 @@ Public Class frmListLokeCheckins
 
     End Sub
     ''' <summary>
+    ''' Runs a change of the list on the form's thread. The form may be closed and disposed
+    ''' before the load thread ends; the change is then dropped.
+    ''' </summary>
+    Private Sub InvokeOnForm(ByVal objMethod As [Delegate], ByVal ParamArray arrArgs() As Object)
+        Try
+            Me.Invoke(objMethod, arrArgs)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub SetNoRecordsText(ByVal szText As String)
+        If Me.InvokeRequired Then
+            InvokeOnForm(New Action(Of String)(AddressOf SetNoRecordsText), szText)
+        Else
+            NoRecordsText = szText
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Only records with a non-empty customer id get a row.
     ''' </summary>
     Private Sub DisplayCheckInsProc(ByVal objServericeResult As cLokeRequests.cGetCustomersResult)
@@ -259,22 +279,22 @@ Public Class frmListLokeCheckins
                             objNewItem.SetItem(2, 1, objCheckIn.m_szcheckInNumber)
                             objNewItem.SetItem(3, 1, objCheckIn.FullName)
                             objNewItem.SetItem(4, 1, cUtilities.FormatTimeString(objCheckIn.m_dtcheckInDate, False))
-                            AddItem(objNewItem)
+                            InvokeOnForm(New Action(Of CustomControl.RoundedListview.RoundedListViewItem)(AddressOf AddItem), objNewItem)
                         End If
                     End If
                 Next
 
                 ' The rows are added first and the selection is cleared afterwards.
                 If DontSelectFirstItem Then
-                    RoundedListview1.unselectAll()
+                    InvokeOnForm(New Windows.Forms.MethodInvoker(AddressOf RoundedListview1.unselectAll))
                 End If
 
             Else
                 ' A missing customer array shows the same text as an empty check-in list.
-                Me.NoRecordsText = cUsrTxt.Txt("No Customers Checked In")
+                SetNoRecordsText(cUsrTxt.Txt("No Customers Checked In"))
             End If
         Else
-            Me.NoRecordsText = cUsrTxt.Txt("No Customers Checked In")
+            SetNoRecordsText(cUsrTxt.Txt("No Customers Checked In"))
         End If
 
     End Sub
