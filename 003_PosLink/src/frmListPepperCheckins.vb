@@ -144,7 +144,7 @@ Public Class frmListPepperCheckins
 
 
             ' Shown in the empty list while the fetch is in progress.
-            RoundedListview1.NoRecordsText = "Please Wait..."
+            SetNoRecordsText("Please Wait...")
             ShowWaitCursor(True)
 
             Dim objInterface As cInterfaces.cPepperInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.ePepper, gblOptions.szAppPath), cInterfaces.cPepperInterface)
@@ -158,7 +158,7 @@ Public Class frmListPepperCheckins
             ' Nothing means the call failed. The handler's last exception becomes the empty-list
             ' text, and the handler is still disposed below.
             If m_objServericeResult Is Nothing Then
-                RoundedListview1.NoRecordsText = "Error: " & objServiceHandler.LastException
+                SetNoRecordsText("Error: " & objServiceHandler.LastException)
             End If
 
             objServiceHandler.Dispose()
@@ -175,7 +175,7 @@ Public Class frmListPepperCheckins
                 DisplayCheckInsProc(m_objServericeResult)
 
             Else
-                RoundedListview1.NoRecordsText = m_objServericeResult.m_szError
+                SetNoRecordsText(m_objServericeResult.m_szError)
             End If
         End If
     End Sub
@@ -265,6 +265,26 @@ Public Class frmListPepperCheckins
     End Sub
 
 
+    ''' <summary>
+    ''' Runs a change of the list on the form's thread. The form may be closed and disposed
+    ''' before the load thread ends; the change is then dropped.
+    ''' </summary>
+    Private Sub InvokeOnForm(ByVal objMethod As [Delegate], ByVal ParamArray arrArgs() As Object)
+        Try
+            Me.Invoke(objMethod, arrArgs)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub SetNoRecordsText(ByVal szText As String)
+        If Me.InvokeRequired Then
+            InvokeOnForm(New Action(Of String)(AddressOf SetNoRecordsText), szText)
+        Else
+            NoRecordsText = szText
+        End If
+    End Sub
+
     Private Sub DisplayCheckInsProc(ByVal objServericeResult As cPepperRequests.cGetPepperTabsResult)
 
         If objServericeResult IsNot Nothing Then
@@ -314,20 +334,20 @@ Public Class frmListPepperCheckins
                             objItem.SetItem(5, 1, "")
                         End If
 
-                        AddItem(objItem)
+                        InvokeOnForm(New Action(Of RoundedListview.RoundedListViewItem)(AddressOf AddItem), objItem)
                     End If
                 Next
 
                 ' Stops the list's default selection from standing as a choice the user never
                 ' made.
                 If DontSelectFirstItem Then
-                    RoundedListview1.unselectAll()
+                    InvokeOnForm(New Windows.Forms.MethodInvoker(AddressOf RoundedListview1.unselectAll))
                 End If
             Else
-                NoRecordsText = cUsrTxt.Txt("No Customers Checked In")
+                SetNoRecordsText(cUsrTxt.Txt("No Customers Checked In"))
             End If
         Else
-            NoRecordsText = cUsrTxt.Txt("No Customers Checked In")
+            SetNoRecordsText(cUsrTxt.Txt("No Customers Checked In"))
         End If
     End Sub
 
