@@ -24,7 +24,7 @@ Public Class frmLocations
         m_rstLocations.DeleteALL("LocationNo = " & m_lCurrentOffset)
         ' The value returned is the result of this restriction delete, not of the location delete
         ' above it.
-        Dim bResult As Boolean = m_rstLocationsRestrict.DeleteALL("LocationNo=" & m_lCurrentOffset & " AND RestrictType=" & EposDatabase.cLocationsRestrict.eRestrictType.raAdjustments)
+        Dim bResult As Boolean = m_rstLocationsRestrict.DeleteALL("LocationNo=" & m_lCurrentOffset)
         ' Both caches are updated after the deletes so that later lookups do not see rows that
         ' were just removed.
         m_rstLocations.RemoveCacheRec(m_lCurrentOffset)
