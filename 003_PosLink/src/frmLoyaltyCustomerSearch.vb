@@ -215,9 +215,9 @@ Public Class frmLoyaltyCustomerSearch
                comOption.Items.Add(objItem)
             Next
             If comOption.Items.Count > 0 Then
-               ' The saved index is applied as it stands. -1 means there is no saved choice, so
-               ' the first field is selected.
-               If m_lComboIndex > -1 Then
+               ' The saved index is applied when the list holds it. -1, or an index saved from a
+               ' longer list, selects the first field.
+               If m_lComboIndex > -1 AndAlso m_lComboIndex < comOption.Items.Count Then
                   comOption.SelectedIndex = m_lComboIndex
                Else
                   comOption.SelectedIndex = 0
@@ -490,11 +490,11 @@ Public Class frmLoyaltyCustomerSearch
       If e.ButtonKey.IsUserKey Then
          ' Matches on the key's text in lower case, so this has to agree with the labels set for
          ' UserKey1 and UserKey2.
-         If e.ButtonKey.m_szKeyText.ToLower = "add new" Then
+         If e.ButtonKey.m_szKeyText.ToLower = "add new" OrElse e.ButtonKey.m_szKeyText.ToLower = cUsrTxt.Txt("Add New").ToLower Then
             m_eEditMode = eEditMode.eAddNew
             CloseForm(System.Windows.Forms.DialogResult.OK)
          End If
-         If e.ButtonKey.m_szKeyText.ToLower = "edit" Then
+         If e.ButtonKey.m_szKeyText.ToLower = "edit" OrElse e.ButtonKey.m_szKeyText.ToLower = cUsrTxt.Txt("Edit").ToLower Then
             ' Edit works on the highlighted row. It does not use a row picked earlier through
             ' OnSelectItem.
             If lstCustomers.SelectedItem Is Nothing Then
