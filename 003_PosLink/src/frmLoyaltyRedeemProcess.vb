@@ -113,6 +113,9 @@ Public Class frmLoyaltyRedeemProcess
             If (m_bUnattended) Then
                 DoProcess()
             Else
+                ' The window handle is created before the worker starts, so its Safe* calls always
+                ' marshal to this thread and run once ShowDialog pumps messages.
+                Dim hDialog As IntPtr = Me.Handle
                 m_objThread = New Thread(AddressOf DoProcess)
                 m_objThread.Name = "frmLoyaltyRedeemProcess.DoProcess"
                 m_objThread.Start()
@@ -148,8 +151,8 @@ Public Class frmLoyaltyRedeemProcess
         End Get
     End Property
     Private Sub DoProcess()
-        ' InvokeRequired is False until the window handle exists. The pause gives ShowDialog time
-        ' to create it before this thread updates the prompt.
+        ' The window handle already exists when this thread starts. The pause gives ShowDialog
+        ' time to show the dialog before this thread updates the prompt.
         Thread.Sleep(300)
         Select Case m_eLoyaltyRedeemSystem
             Case eNumLoyaltyRedeemSystem.eBelrilor
