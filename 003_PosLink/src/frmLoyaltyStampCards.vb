@@ -96,6 +96,7 @@ Public Class frmLoyaltyStampCards
         Return bResult
     End Function
     Public Overrides Function SaveRecord() As Boolean
+        Dim bResult As Boolean = True
         ' If no header exists for this offset, a new one is inserted carrying the offset.
         ' Otherwise the existing row is edited in place.
         If m_rstLoyaltyStampCards.Open("Select * From LoyaltyStampCardHeader Where Offset=" & m_lCurrentOffset, False) Then
@@ -122,15 +123,21 @@ Public Class frmLoyaltyStampCards
             m_rstLoyaltyStampCards.SetFields("MaxRewardMethod", Me.comMaxRewardPeriod.SelectedItemData)
 
 
-            m_rstLoyaltyStampCards.Update()
+            If m_rstLoyaltyStampCards.Update() = False Then
+                bResult = False
+            End If
 
         End If
         m_rstLoyaltyStampCards.Close()
         ' Both child tables are rewritten from the list views on every save, even when nothing in
-        ' them changed. Their results are not checked, and the method always returns True.
-        SaveQualifyItems()
-        SaveRewardItems()
-        Return True
+        ' them changed. The method returns False if the header or either child save fails.
+        If SaveQualifyItems() = False Then
+            bResult = False
+        End If
+        If SaveRewardItems() = False Then
+            bResult = False
+        End If
+        Return bResult
     End Function
     Public Sub InitQualifyView()
 
