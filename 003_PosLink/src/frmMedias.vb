@@ -191,14 +191,15 @@ Public Overrides Function DeleteRecord() As Boolean
 
         ' Time and seating-area restrictions are written only after the media row is stored, so
         ' they are never saved without a media row.
-        If m_rstMedias.Update Then
+        Dim bSaved As Boolean = m_rstMedias.Update
+        If bSaved Then
             m_rstTimeRestrictions.SaveListView(MyBase.m_lCurrentOffset, Me.lstRestrictions, cTimeRestrictionsRec.eNumRestrictionTypes.TimeRestriction)
             m_RstSeatAreaRestrictions.SaveListView(m_lCurrentOffset, Me.lstSeatingAreas, cSeatingAreaRestrictionsRec.eNumRestrictionTypes.MediaSeatingAreaRestriction)
         End If
 
         ' The recordset is closed whether or not Update succeeded.
         m_rstMedias.Close()
-        Return True
+        Return bSaved
 
     End Function
 
@@ -301,8 +302,14 @@ Public Overrides Function DeleteRecord() As Boolean
 
     Private Sub frmCID_OnOKPressed(ByVal sender As Object, ByVal e As PosLink.frmProgramBase.ProgramOKEventArgs) Handles MyBase.OnOKPressed
 
-        ' SaveRecord always returns True, so its result is not checked.
-        SaveRecord()
+        ' SaveRecord returns False when the media row could not be stored.
+        If Not SaveRecord() Then
+            Dim dlgMsgBox As New frmMsgBox("Error", "Unable To Save Media")
+            dlgMsgBox.initOK()
+            dlgMsgBox.AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds
+            dlgMsgBox.ShowDialog()
+            dlgMsgBox.Dispose()
+        End If
 
     End Sub
 
