@@ -244,6 +244,13 @@ Public Class frmNeonCustomersSearchList
         ' InitListCols also clears the rows from the previous load.
         If m_szForename.Length > 0 Then
             m_eSystem = eSystem.eManualCheckedInCustomer
+            ' The in-casino load is stopped so it cannot overwrite the search results.
+            Try
+                If m_objLoadThread IsNot Nothing Then
+                    cUtilities.AbortThread(m_objLoadThread)
+                End If
+            Catch ex As Exception
+            End Try
             'Set up the listview columns
             InitListCols()
             FindNeonCustomers()
@@ -258,11 +265,13 @@ Public Class frmNeonCustomersSearchList
     ''' </summary>
     Private Sub DoWork()
 
+        Dim _objNeonRequest As cPlaytechNeonRequests = Nothing
+
         Try
 
 
             Dim _objNeonInterface As cInterfaces.cPlaytechNeonInterface = New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.PlaytechNeon)
-            Dim _objNeonRequest As cPlaytechNeonRequests = New cPlaytechNeonRequests(gblOptions.cThisECR,
+            _objNeonRequest = New cPlaytechNeonRequests(gblOptions.cThisECR,
                                                                                      gblOptions.szAppPath,
                                                                                      _objNeonInterface.URL,
                                                                                      _objNeonInterface.TimeOut,
@@ -328,9 +337,11 @@ Public Class frmNeonCustomersSearchList
             lstCustomers.SizeToCols(3)
             lstCustomers.SafeInvalidate()
 
-            _objNeonRequest.Dispose()
-
         Catch ex As Exception
+        Finally
+            If _objNeonRequest IsNot Nothing Then
+                _objNeonRequest.Dispose()
+            End If
         End Try
 
     End Sub
