@@ -452,6 +452,10 @@ Public Class frmPlayLinkView
                             objItem.SetItem(5, 1, objTotal.RepQuantity)
 
                             Me.lblCurrent.Text = CStr(objTotal.RepQuantity)
+                            If cGlobalOptions.GetOption.PlayLinkMaxCapacity > 0 Then
+                                Me.lblAvailable.Text = CStr(cGlobalOptions.GetOption.PlayLinkMaxCapacity - objTotal.RepQuantity)
+                                Me.lblPercent.Text = CStr(System.Math.Round((objTotal.RepQuantity / cGlobalOptions.GetOption.PlayLinkMaxCapacity) * 100, 0))
+                            End If
 
                             Me.RoundedListview1.AddFooterItem(objItem)
                             Me.RoundedListview1.SafeInvalidate()
