@@ -110,7 +110,7 @@ Public Class frmPluNotes
                         Dim sTestString As String = ""
                         ' The wrap width comes from the receipt printer's character count,
                         ' measured as that many "X" characters at 10 point in the report font.
-                        sTestString = sTestString.PadLeft(m_iPrinterMaxChars, "X")
+                        sTestString = sTestString.PadLeft(If(m_iPrinterMaxChars > 0, m_iPrinterMaxChars, 42), "X")
                         objFontSize = objG.MeasureString(sTestString, CustomControl.cFonts.GetFont(szFontName, 10, FontStyle.Regular), ReportView1.ViewWidth)
                     Else
                         objFontSize = New SizeF(ReportView1.ViewWidth - 240, 1)
@@ -200,8 +200,6 @@ Public Class frmPluNotes
                         ' FileChecksum reads the file back.
                         cUtilities.CloseFileStream(strm)
                         If Not bError Then
-                            cUtilities.DeleteFile(gblOptions.szAppPath & sImportFile)
-
                             ' Now check checksum it matches, 
                             ' If checksum provided, do not bother if none sent
                             Dim sFileCheckSum As String = cUtilities.FileChecksum(sThisFile)
@@ -239,15 +237,15 @@ Public Class frmPluNotes
         objEposFiles = Nothing
         ' Wait up to 5 × 200 ms = 1 second for Load to set m_bLoaded, so the window handle exists
         ' before ShowSupportNotes calls Invoke. Without a handle InvokeRequired returns False and
-        ' the report would be built on this worker thread. The Local_Support.txt path jumps past
+        ' the report would be built on this worker thread. The Local_Support.txt path also uses
         ' this wait.
+ShowFile:
         For i As Integer = 1 To 5
             If m_bLoaded Then
                 Exit For
             End If
             System.Threading.Thread.Sleep(200)
         Next
-ShowFile:
         ShowSupportNotes()
     End Sub
     ''' <summary>
@@ -518,13 +516,20 @@ ShowFile:
 
                             For Each objAllergen As SoapApis.EposDataImport.cNutritionInfoRec In objThisRec.m_arrRecs
                                 ReDim arrLines(1)
-                                Dim objImage As cWebRequest.cGetImageResult
-                                objImage = objImageLoader.GetImage(objAllergen.m_sIconURL)
+                                Dim objImage As cWebRequest.cGetImageResult = Nothing
+                                If Not bImageTimedOutOnce Then
+                                    objImage = objImageLoader.GetImage(objAllergen.m_sIconURL)
+                                    If objImage.m_bTimeOut Then
+                                        bImageTimedOutOnce = True
+                                    End If
+                                End If
 
                                 arrLines(0) = String.Empty
                                 arrLines(1) = objAllergen.m_sDescription
                                 lGroupLine = ReportView1.AddLine(arrLines, szFontName, 10, FontStyle.Regular, , CustomControl.ReportViewLine.enumPrinterLineTypes.ptAllergen, False)
-                                ReportView1.SetImage(lGroupLine, 1, objImage.m_objImage)
+                                If Not objImage Is Nothing Then
+                                    ReportView1.SetImage(lGroupLine, 1, objImage.m_objImage)
+                                End If
                             Next
                         End If
                     End If
@@ -695,7 +700,9 @@ ShowFile:
                 Dim objStream As System.IO.FileStream = cUtilities.OpenFileStream(sImageFile)
                 If Not objStream Is Nothing Then
                     Try
-                        objPluImage = System.Drawing.Image.FromStream(objStream)
+                        Using objTmpImage As System.Drawing.Image = System.Drawing.Image.FromStream(objStream)
+                            objPluImage = New Bitmap(objTmpImage)
+                        End Using
                     Catch ex As Exception
                         objPluImage = Nothing
                     End Try
