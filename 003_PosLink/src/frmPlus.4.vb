@@ -174,6 +174,7 @@ Partial Public Class frmPlus
             If Not TaxGroupLink Is Nothing Then
                 ' Only link nodes can be removed. Seating area and tax group nodes stay.
                 If TaxGroupLink.m_eNodeType = EposDatabase.cTaxGroupLinks.cTaxGroupsLinksTreeRec.eTaxGroupLinkNodeType.TaxGroupLink Then
+                    m_arrDeletedTaxGroups.Add(Node)
                     Node.Remove()
                 End If
             End If
