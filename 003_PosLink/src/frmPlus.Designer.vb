@@ -1206,7 +1206,7 @@ Partial Class frmPlus
         Me.btnAddBarcode.Text = "Add"
         'btnRemoveBarcode
         Me.btnRemoveBarcode.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnRemoveBarcode.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnRemoveBarcode.DialogResult = System.Windows.Forms.DialogResult.None
         Me.btnRemoveBarcode.Location = New System.Drawing.Point(679, 319)
         Me.btnRemoveBarcode.Name = "btnRemoveBarcode"
         Me.btnRemoveBarcode.Size = New System.Drawing.Size(86, 31)
