@@ -737,7 +737,7 @@ Partial Public Class frmBase
 
     ''' <summary>
     ''' The wait cursor on or off. Windows counts Cursor.Show and Hide, so m_bCursorVisible keeps
-    ''' them paired; the cursor is hidden again only when the terminal's eShowMouseCursor flag is set.
+    ''' them paired; the cursor is hidden again only when the terminal's eShowMouseCursor flag is not set.
     ''' </summary>
     Private Sub ShowWaitCursor(ByVal bShowCursor As Boolean)
         If bShowCursor Then
@@ -750,7 +750,7 @@ Partial Public Class frmBase
         Else
             Me.Cursor = Cursors.Default
             m_eCusrorState = eCursorState.eNormal
-            If gblOptions.cThisECR IsNot Nothing AndAlso gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.eShowMouseCursor) AndAlso m_bCursorVisible Then
+            If gblOptions.cThisECR IsNot Nothing AndAlso Not gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.eShowMouseCursor) AndAlso m_bCursorVisible Then
                 System.Windows.Forms.Cursor.Hide()
                 m_bCursorVisible = False
             End If

@@ -966,7 +966,7 @@ Public Class frmPopupBase
     ''' <summary>
     ''' Windows counts Cursor.Show and Hide calls, so m_bCursorVisible keeps them paired and no
     ''' second Show is issued. The cursor is hidden again only when the terminal's eShowMouseCursor
-    ''' flag is set.
+    ''' flag is not set.
     ''' </summary>
     Public Sub ShowWaitCursor(ByVal bShowCursor As Boolean)
         If Me.InvokeRequired Then
@@ -989,7 +989,7 @@ Public Class frmPopupBase
                 If gblOptions.cThisECR IsNot Nothing Then
                     bFlag = gblOptions.cThisECR.GetFlag1(cECRRec.eFlags1.eShowMouseCursor)
                 End If
-                If bFlag AndAlso m_bCursorVisible = True Then
+                If bFlag = False AndAlso m_bCursorVisible = True Then
                     System.Windows.Forms.Cursor.Hide()
                     m_bCursorVisible = False
                 End If
@@ -1353,6 +1353,10 @@ Public Class frmPopupBase
     ''' </summary>
     Private Sub OpenFromCentre()
         Dim objSize As New Size(0, 0)
+        ' Waits for ShowDialog to create the window, so every step is marshalled to the UI thread.
+        While Not Me.IsHandleCreated AndAlso Not Me.IsDisposed
+            System.Threading.Thread.Sleep(m_iDelaySpeed)
+        End While
         While objSize.Width < m_iDialogWidth Or objSize.Height < m_iDialogHeight
             If objSize.Width < m_iDialogWidth Then
                 objSize.Width = objSize.Width + 1
