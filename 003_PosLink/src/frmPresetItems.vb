@@ -25,6 +25,7 @@ Public Class frmPresetItems
 
     Public Overrides Function SaveRecord() As Boolean
         Dim iLineNumIndex As Integer
+        Dim bAllSaved As Boolean = True
 
         SaveRecord = False
 
@@ -45,7 +46,7 @@ Public Class frmPresetItems
             ' second fails, the lines saved are 1 and 2.
             iLineNumIndex = 1
             ' The old detail rows are deleted first, so the list replaces them entirely. If that
-            ' delete fails, no lines are written, yet the function still returns True.
+            ' delete fails, no lines are written and the function returns False.
             If m_rstPresetItemsDet.DeleteALL("PresetType=" & m_lCurrentOffset) Then
                 ' The cache entry is keyed by the preset type as a string.
                 m_rstPresetItemsDet.RemoveCacheRec(CStr(m_lCurrentOffset))
@@ -56,12 +57,16 @@ Public Class frmPresetItems
                         rec.m_iLineNum = iLineNumIndex
                         If rec.UpdateRec() Then
                             iLineNumIndex += 1
+                        Else
+                            bAllSaved = False
                         End If
                     End If
                 Next
+            Else
+                bAllSaved = False
             End If
 
-            SaveRecord = True
+            SaveRecord = bAllSaved
         Else
             SaveRecord = False
         End If
@@ -175,7 +180,7 @@ Public Class frmPresetItems
         Me.lstLines.Items.Add(cItem)
     End Sub
 
-    Private Sub btnMoveDown_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lstLines.MouseUp
+    Private Sub btnMoveDown_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnMoveDown.MouseUp
         Me.lstLines.Focus()
     End Sub
     ''' <summary>
