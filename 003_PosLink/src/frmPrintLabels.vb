@@ -138,7 +138,7 @@ Public Class frmPrintLabels
 
     Private Sub InputKeyboard1_OnButton(ByVal sender As Object, ByVal e As CustomControl.OnScreenKeyboard.OnButtonEventArgs) Handles InputKeyboard1.OnButton
         ' In PLU mode this key returns to the group list. In group mode it does nothing.
-        If e.ButtonKey.m_eKeyType = CustomControl.OnScreenKeyboard.eKeyTypes.eUserKey2 _
+        If e.ButtonKey.m_eKeyType = CustomControl.OnScreenKeyboard.eKeyTypes.eUserDefined1 _
              Then
             Select Case m_eSelectMode
                 Case frmPrintLabels.eSelectMode.ePlu
