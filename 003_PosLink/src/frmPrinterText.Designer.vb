@@ -110,7 +110,7 @@ Partial Class frmPrinterText
       '
       Me.btnDeleteDetail.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
       Me.btnDeleteDetail.ButtonTheme = CustomControl.fsButton.Themes.Gradiant
-      Me.btnDeleteDetail.Location = New System.Drawing.Point(837, 219)
+      Me.btnDeleteDetail.Location = New System.Drawing.Point(467, 281)
       Me.btnDeleteDetail.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
       Me.btnDeleteDetail.Name = "btnDeleteDetail"
       Me.btnDeleteDetail.Size = New System.Drawing.Size(88, 31)
