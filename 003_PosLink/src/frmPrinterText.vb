@@ -149,12 +149,14 @@ Public Class frmPrinterText
          m_rstPrinterTextHead.Close()
 
          Dim iNewLineNum As Integer = 1
+         Dim bDetOK As Boolean = False
          ' All detail rows for this offset are deleted and rewritten from the list, so list order
          ' becomes LineNum order. The number advances only when a row is written, so written rows
          ' stay numbered 1, 2, 3 with no gaps.
          If m_rstPrinterTextDet.DeleteALL("TextType=" & m_lCurrentOffset) Then
             ' Clears the cached rows so the deleted ones are not served afterward.
             m_rstPrinterTextDet.RemoveCacheRec(m_lCurrentOffset)
+            bDetOK = True
 
             Dim cDetRec As cPrinterTextDetail.cPrinterTextDetailRec
             For Each itm As ListViewItem In Me.lstLines.Items
@@ -163,13 +165,14 @@ Public Class frmPrinterText
                   cDetRec.m_iLineNum = iNewLineNum
                   If cDetRec.UpdateRec Then
                      iNewLineNum = iNewLineNum + 1
+                  Else
+                     bDetOK = False
                   End If
                End If
             Next
          End If
-         ' The result depends only on the head open. The detail delete and the row writes do not
-         ' change it.
-         bSaveOK = True
+         ' The result also depends on the detail delete and every row write succeeding.
+         bSaveOK = bDetOK
       Else
          bSaveOK = False
       End If
@@ -287,7 +290,7 @@ Public Class frmPrinterText
       Me.lstLines.Items.Add(itmItem)
    End Sub
 
-   Private Sub btnMoveDown_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lstLines.MouseUp
+   Private Sub btnMoveDown_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnMoveDown.MouseUp
       Me.lstLines.Focus()
    End Sub
 
