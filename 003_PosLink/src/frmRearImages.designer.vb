@@ -198,7 +198,7 @@ Partial Class frmRearImages
         '
         Me.btnDeleteDetail.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right),System.Windows.Forms.AnchorStyles)
         Me.btnDeleteDetail.ButtonTheme = CustomControl.fsButton.Themes.Transparent
-        Me.btnDeleteDetail.Location = New System.Drawing.Point(880, 361)
+        Me.btnDeleteDetail.Location = New System.Drawing.Point(404, 435)
         Me.btnDeleteDetail.Margin = New System.Windows.Forms.Padding(4, 2, 4, 2)
         Me.btnDeleteDetail.Name = "btnDeleteDetail"
         Me.btnDeleteDetail.Size = New System.Drawing.Size(113, 37)
