@@ -103,7 +103,8 @@ Public Class frmRearImages
             m_rstRearImagesHead.SetFields("ShowType", comShowType.SelectedItemData)
 
             ' The restriction lists are saved only when the head row was written.
-            If m_rstRearImagesHead.Update() Then
+            Dim bHeadSaved As Boolean = m_rstRearImagesHead.Update()
+            If bHeadSaved Then
                 m_rstTimeRestrictions.SaveListView(m_lCurrentOffset, lstRestrictions, EposDatabase.cTimeRestrictionsRec.eNumRestrictionTypes.RearImages)
                 m_rstTerminalRestrictions.SaveListView(m_lCurrentOffset, lstTerminalRestrictions, EposDatabase.cTillRestrictionsRec.eNumRestrictionTypes.RearImages)
                 m_RstDateRestrictions.SaveListView(m_lCurrentOffset, lstDateRestrictions, EposDatabase.cDateRestrictionsRec.eNumRestrictionTypes.RearImages)
@@ -116,9 +117,10 @@ Public Class frmRearImages
 
             ' Lines are replaced wholesale, not matched. All rows for the offset go first, then
             ' each list row is inserted again. If the delete fails, no lines are written.
-            If m_rstRearImagesDet.DeleteALL("Offset=" & m_lCurrentOffset) Then
+            If bHeadSaved AndAlso m_rstRearImagesDet.DeleteALL("Offset=" & m_lCurrentOffset) Then
                 ' Drops the cached lines so they are not served after being replaced.
                 m_rstRearImagesDet.RemoveCacheRec(m_lCurrentOffset)
+                bOK = True
                 For Each it As ListViewItem In lstLines.Items
                     Dim cRec As EposDatabase.cRearImagesDetail.cRearImagesDetailRec = it.Tag
                     ' Rows without a record in Tag are skipped and do not use up a line number.
@@ -143,7 +145,6 @@ Public Class frmRearImages
                 Next
 
             End If
-            bOK = True
         Else
             bOK = False
         End If
