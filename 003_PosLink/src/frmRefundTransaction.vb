@@ -267,7 +267,7 @@ Public Class frmRefundTransaction
                 ' The Integer is converted to Boolean, so any non-zero quantity, including a
                 ' negative one, takes the division branch.
                 If m_iOriginalQty Then
-                    Return (AdjustmentsTotal / m_iOriginalQty)
+                    Return (OriginalAdjustmentsTotal / m_iOriginalQty)
                 Else
                     Return 0D
                 End If
@@ -281,7 +281,7 @@ Public Class frmRefundTransaction
         Public ReadOnly Property TotalValueOfOne() As Decimal
             Get
                 If m_iOriginalQty Then
-                    Return (m_dTotalValue / m_iOriginalQty)
+                    Return (m_dOriginalValue / m_iOriginalQty)
                 Else
                     Return 0D
                 End If
