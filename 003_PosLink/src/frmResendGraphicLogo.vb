@@ -102,6 +102,7 @@ Public Class frmResendGraphicLogo
     Private Sub RoundedListview1_OnOkPressed(ByVal sender As System.Object, ByVal e As CustomControl.RoundedListview.RoundedListviewEventArgs) Handles RoundedListview1.OnOkPressed
         ' Pressing OK with nothing selected does nothing.
         If e.Item Is Nothing Then Exit Sub
+        If Not Me.RoundedListview1.Visible Then Exit Sub
 
         Dim rPrinter As cPrintersRec
 
@@ -116,8 +117,9 @@ Public Class frmResendGraphicLogo
             m_arrPrinters.Add(rPrinter)
         End If
 
-        ' The send runs off the UI thread so the form keeps repainting. The list stays hidden
-        ' until the send finishes, so OK cannot be pressed again meanwhile.
+        ' The send runs off the UI thread so the form keeps repainting. The list is hidden here
+        ' and stays hidden until the send finishes, so OK cannot be pressed again meanwhile.
+        SetRoundedListViewEnabled(False)
         Dim SendLogoThread As New System.Threading.Thread(AddressOf DoSendLogo)
         SendLogoThread.Start()
 
