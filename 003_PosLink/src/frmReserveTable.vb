@@ -62,6 +62,12 @@ Public Class frmReserveTable
     End Sub
 
     Private Sub InputKeyboard1_OnButtonEnter(sender As Object, e As CustomControl.OnScreenKeyboard.OnButtonEventArgs) Handles InputKeyboard1.OnButtonEnter
+        Try
+            m_objRec.m_lCovers = txtCovers.Text
+        Catch ex As Exception
+            m_objRec.m_lCovers = 0
+        End Try
+
         m_objRec.m_szCustomerName = txtCustomerName.Text
         CloseForm(DialogResult.OK)
     End Sub
