@@ -79,7 +79,7 @@ Public Class frmSaveAs
         If szDefaultSearchLocation.Length > 0 Then
             ' Drop the trailing backslash so GetDirectoryName returns the real parent, e.g.
             ' "D:\Data\" would give "D:\Data" but "D:\Data" gives "D:\".
-            If szDefaultSearchLocation.EndsWith("\") = True Then
+            If szDefaultSearchLocation.EndsWith("\") = True AndAlso szDefaultSearchLocation <> Path.GetPathRoot(szDefaultSearchLocation) Then
                 szDefaultSearchLocation = Mid(szDefaultSearchLocation, 1, szDefaultSearchLocation.Length - 1)
             End If
             Dim oItem As New RoundedListview.RoundedListViewItem
