@@ -47,6 +47,8 @@ Public Class frmSeatingAreas
 
         m_rstSeatingAreaZones.DeleteALL("AreaNo = " & m_lCurrentOffset)
 
+        m_rstSeatingAreaDefaultKeyboards.DeleteALL("AreaNo = @p0", m_lCurrentOffset)
+
         ' The zone cache is rebuilt after the zones for this area go, so it stops holding them.
         m_rstSeatingAreaZones.Cache()
 
