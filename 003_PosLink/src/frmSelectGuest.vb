@@ -104,7 +104,7 @@ Public Class frmSelectGuest
 
 
     ''' <summary>
-    ''' Reads column 1, which holds the room number when the room column is shown and the name
+    ''' Reads the name column, which is column 2 when the room column is shown and column 1
     ''' otherwise. Returns an empty string when nothing was chosen.
     ''' </summary>
     Public ReadOnly Property GuestName() As String
@@ -114,7 +114,7 @@ Public Class frmSelectGuest
             If Me.m_SelectedItem Is Nothing Then
                 str = String.Empty
             Else
-                str = CStr(Me.m_SelectedItem.Item(1, 1))
+                str = CStr(Me.m_SelectedItem.Item(If(Me.m_bShowRoomNo, 2, 1), 1))
 
             End If
 
