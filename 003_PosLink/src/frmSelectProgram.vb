@@ -915,7 +915,12 @@ Public Class frmSelectProgram
 
             End If
         End If
-        m_CurrentRecSet.InitProgramView(RoundedListview1, m_objSelectedProg.ProgramNo, m_szFilterField, CStr(m_objFilterVal), mainModule.gblOptions.szAppPath)
+        If UserClerkSelection Then
+            Dim cClerk As New EposDatabase.cClerk
+            cClerk.InitProgramViewWithSecurity(RoundedListview1, m_objSelectedProg.ProgramNo, m_szFilterField, CStr(m_objFilterVal), mainModule.gblOptions.szAppPath, ClerkSecurityLevel)
+        Else
+            m_CurrentRecSet.InitProgramView(RoundedListview1, m_objSelectedProg.ProgramNo, m_szFilterField, CStr(m_objFilterVal), mainModule.gblOptions.szAppPath)
+        End If
         RoundedListview1.Refresh()
 
     End Sub

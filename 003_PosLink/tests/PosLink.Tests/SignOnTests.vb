@@ -159,6 +159,40 @@ Public Class SignOnTests
         End Try
     End Sub
 
+    ' Clerk settings for all clerks (eSetClerkSettings, Flag1 eAllClerks) with Alice (level 9) on: the clerks' list leaves out
+    ' clerk 8 (level 8), and still does once it is filtered by Security Level 8.
+    <Fact>
+    Public Sub TheClerkListFilteredStillLeavesOutClerksBelowTheClerksLevel()
+        Day.SignedOn(m_objTill)
+        m_objTill.AddClerk(8, 0)
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eSetClerkSettings)}
+        Assert.True(New cRecordset().Execute("UPDATE Functions SET Flag1 = 1 WHERE FunctionNo = @p0", False, objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim objSelect As frmSelectProgram = Nothing
+        Try
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            objSelect = m_objTill.Dialog(Of frmSelectProgram)()
+            Dim objList As RoundedListview = CType(objSelect.Controls.Find("RoundedListview1", True)(0), RoundedListview)
+            Assert.True(objList.HasItemData(1L))
+            Assert.False(objList.HasItemData(8L))
+            m_objTill.OnUi(Sub()
+                               CType(objSelect.Controls.Find("comFilterField", True)(0), ComboBoxEx).SelectedIndex = 1
+                               CType(objSelect.Controls.Find("comFilterValue", True)(0), ComboBoxEx).SelectedItemData = 8
+                               Dim objFilter As Control = objSelect.Controls.Find("btnFilter", True)(0)
+                               objFilter.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objFilter, {EventArgs.Empty})
+                           End Sub)
+            Assert.False(objList.HasItemData(8L))
+        Finally
+            If objSelect IsNot Nothing Then m_objTill.OnUi(Sub() objSelect.CloseForm(DialogResult.Cancel))
+            If objSelect IsNot Nothing Then Assert.True(m_objTill.Closed(objSelect))
+            Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = @p0", False, objKey.KeyOffset))
+            Assert.True(New cRecordset().Execute("DELETE FROM Clerks WHERE ClerkID = 8; DELETE FROM ClerkSecurity WHERE SecurityLevel = 8"))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            Call New cClerk().RemoveCacheRec(Nothing)
+            Call New cClerkSecurity().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>A card's tracks typed into the form by the keyboard-wedge reader, as its key presses reach the form.</summary>
     Private Sub Swipe(ByVal objForm As Form, ByVal szTracks As String)
         m_objTill.OnUi(Sub()
