@@ -212,6 +212,7 @@ Public Class frmSendStockTakingUpdates
                                 m_bError = True
                                 Prompt = objEPOSDataImport.LastException
                             End If
+                            If m_bError Then Exit For
                         Next
                 End Select
             Else
