@@ -22,7 +22,7 @@ Public Class frmSendToStockNet
     Private m_eMode As eNumMode = eNumMode.eSend
 
     ''' <summary>
-    ''' Failed send blocks from the last run. Start resets it, but OnOK does not.
+    ''' Failed send blocks and image uploads from the last run. Start resets it, but OnOK does not.
     ''' </summary>
     Public ReadOnly Property ErrorCount() As Long
         Get
@@ -407,6 +407,11 @@ Public Class frmSendToStockNet
                                                         oRes = New cEPOSFileImportRequests.SendFileResult
                                                         oRes.ErrorMessage = m_EPOSFileImportService.LastException
                                                         oRes.IsError = True
+                                                    End If
+                                                    If oRes.IsError Then
+                                                        m_lErrorCount += 1
+                                                        cLog.Log(gblOptions.szAppPath, cLog.eLogType.eError, "SendProgramData: " & oRes.ErrorMessage, cLog.SeverityLevel.eSevere)
+                                                        UpdateLabel(oRes.ErrorMessage, True)
                                                     End If
                                                 End If
                                             End If
