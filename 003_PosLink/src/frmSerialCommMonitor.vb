@@ -22,14 +22,16 @@ Public Class frmSerialCommMonitor
         m_bOpenOut = False
 
         If m_objReadThread_In IsNot Nothing Then
-            While m_objReadThread_In.ThreadState = Threading.ThreadState.Running
-                Threading.Thread.Sleep(400)
+            While m_objReadThread_In.IsAlive
+                System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(50)
             End While
         End If
         m_objReadThread_In = Nothing
         If m_objReadThread_Out IsNot Nothing Then
-            While m_objReadThread_Out.ThreadState = Threading.ThreadState.Running
-                Threading.Thread.Sleep(400)
+            While m_objReadThread_Out.IsAlive
+                System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(50)
             End While
         End If
         m_objReadThread_Out = Nothing
@@ -332,7 +334,7 @@ Public Class frmSerialCommMonitor
                         If m_objSerialPortOut IsNot Nothing Then
                             If m_objSerialPortOut.IsOpen = True Then
                                 Try
-                                    m_objSerialPortOut.Write(sz)
+                                    m_objSerialPortOut.Write(ar, 0, 1)
                                 Catch ex As Exception
                                 End Try
                             End If
@@ -379,7 +381,7 @@ Public Class frmSerialCommMonitor
                         If m_objSerialPortIn IsNot Nothing Then
                             If m_objSerialPortIn.IsOpen = True Then
                                 Try
-                                    m_objSerialPortIn.Write(sz)
+                                    m_objSerialPortIn.Write(ar, 0, 1)
                                 Catch ex As Exception
                                 End Try
                             End If
