@@ -17,6 +17,7 @@ Public Class frmSetBrightness
         ' Allowed levels are 1 to 100, so 0 cannot be picked.
         UpDownEx1.InitRange(1, 100)
         UpDownEx1.Value = m_objCurrentBrightness.m_iCurrentBrightNess
+        m_iBightnessLevel = m_objCurrentBrightness.m_iCurrentBrightNess
 
     End Sub
 
