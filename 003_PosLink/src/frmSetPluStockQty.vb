@@ -6,6 +6,7 @@ Imports EposComms
 Public Class frmSetPluStockQty
     Inherits frmPopupBase
     Public m_objPluStockRec As New cPluStockRec
+    Private m_bCountdownKeyed As Boolean
     Public Property DecimalPlaces() As Integer
         Get
             Return KeyPadControl1.DecimalPlaces
@@ -19,10 +20,10 @@ Public Class frmSetPluStockQty
         ' Only key types that sort below FunctionButton turn the countdown on; function keys leave
         ' the countdown choice unchanged.
         If e.KeyType < fsButton.eButtonTypes.FunctionButton Then
-            ' This tests the record flag, not the radio, so once a key has set it, later keys do
+            ' This tests a form flag, not the radio, so once a key has set it, later keys do
             ' not re-select Enabled.
-            If m_objPluStockRec.m_bEnablePluCountdown = False Then
-                m_objPluStockRec.m_bEnablePluCountdown = True
+            If m_bCountdownKeyed = False Then
+                m_bCountdownKeyed = True
                 RdoCountDownEnabled.Checked = True
             End If
         End If
@@ -106,5 +107,6 @@ Public Class frmSetPluStockQty
         RdoCountDownDisabled.Checked = Not m_objPluStockRec.m_bEnablePluCountdown
         rdoDisabledOnZero.Checked = m_objPluStockRec.m_bPhohibitSaleBelowZero
         rdoEnabledOnZero.Checked = Not m_objPluStockRec.m_bPhohibitSaleBelowZero
+        m_bCountdownKeyed = m_objPluStockRec.m_bEnablePluCountdown
     End Sub
 End Class
