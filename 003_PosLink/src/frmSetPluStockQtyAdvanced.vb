@@ -18,6 +18,7 @@ Public Class frmSetPluStockQtyAdvanced
     Private m_szPLUDescription As String = ""
     Private m_objPLUStockRec As cTCPClient2.cGetAdvancedPLUStockQtyResult
     Private m_objData As New cTCPClient2.cSetAdvancedPLUStockQtyData
+    Private m_bSending As Boolean = False
 
     Public m_objNewBalance As cPluStockQtyBalance.cEngine.cBalanceRec
 
@@ -57,7 +58,10 @@ Public Class frmSetPluStockQtyAdvanced
     Private Sub frmTableEntry_OnOKPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.OnOKPressed
         ' With nothing queued, the form closes at once. Otherwise the form is closed by
         ' SendStockDataProc once the send completes.
+        If m_bSending Then Return
+
         If m_objData.HasData Then
+            m_bSending = True
             Dim objThread As New Thread(AddressOf SendStockDataProc)
             objThread.Start()
         Else
@@ -270,6 +274,8 @@ Public Class frmSetPluStockQtyAdvanced
     End Sub
 
     Private Sub DoAdjustmentProc()
+        If m_bSending Then Exit Sub
+
         Dim bCancel As Boolean = False
         Dim lReason As Long
         Dim reasonRec As cReasonCodesRec
@@ -315,6 +321,8 @@ Public Class frmSetPluStockQtyAdvanced
     End Sub
 
     Private Sub DoWasteProc()
+        If m_bSending Then Exit Sub
+
         ' Waste is refused when the balance is zero or negative.
         If m_objPLUStockRec.TotalBalance > 0 Then
             Dim bCancel As Boolean = False
