@@ -171,7 +171,7 @@ Public Class frmShowRoomsBalance
   Public ReadOnly Property GuestName() As String
     Get
       If Not m_SelectedItem Is Nothing Then
-        Return CStr(m_SelectedItem.Item(1, 1))
+        Return m_szGuestName
       End If
 
       Return String.Empty
