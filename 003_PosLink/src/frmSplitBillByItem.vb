@@ -94,8 +94,8 @@ Public Class frmSplitBillByItem
             Dim eAdjLineType As cTransItem.eLineTypes = objAdjustment.LineType
 
             Dim objAdjustmentItem As cAdjustmentItem
-            If m_arrAdjustments.ContainsKey(objTotal.lAdjustMentNo) Then
-                objAdjustmentItem = m_arrAdjustments.Item(objTotal.lAdjustMentNo)
+            If m_arrAdjustments.ContainsKey(objTotal.szKey) Then
+                objAdjustmentItem = m_arrAdjustments.Item(objTotal.szKey)
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.ePosLink, "In AddAdjustment Use Existing: " & objTotal.lAdjustMentNo)
             Else
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.ePosLink, "In AddAdjustment Add New: " & objTotal.lAdjustMentNo)
@@ -207,9 +207,11 @@ Public Class frmSplitBillByItem
         Next
 
         If arrSeatNos.Count > 0 Then
-            For Each objJournal In m_objJournals
+            For iJournal As Integer = 0 To m_objJournals.Length - 1
+                objJournal = m_objJournals(iJournal)
                 If arrSeatNos.ContainsKey(objJournal.iTransactionPos) Then
                     objJournal.iSeatNo = arrSeatNos.Item(objJournal.iTransactionPos)
+                    m_objJournals(iJournal).iSeatNo = objJournal.iSeatNo
                     If objJournal.iSeatNo > 0 Then
                         Dim objSeatInfo As cSeatInfo = m_objTrans.GetSeat(objJournal.iSeatNo)
                         If objSeatInfo IsNot Nothing Then
@@ -217,7 +219,7 @@ Public Class frmSplitBillByItem
                         Else
                             objJournal.objJournal.SetMessage(False, "Seat " & objJournal.iSeatNo)
                         End If
-                        If m_objTrans.TrackName.Length = 0 Then m_objTrans.TrackName = m_objTrans.GetSeat(objJournal.iSeatNo).SeatName
+                        If m_objTrans.TrackName.Length = 0 Then m_objTrans.TrackName = If(objSeatInfo IsNot Nothing, objSeatInfo.SeatName, "Seat " & objJournal.iSeatNo)
                     End If
                 End If
             Next
@@ -574,7 +576,7 @@ Public Class frmSplitBillByItem
                         ' decimals is rounded up or down to pennies. bRoundUp is flipped and
                         ' passed back by reference, so the direction alternates from one discount
                         ' or item to the next.
-                        Dim dNewValuePost As String() = dNewValue.ToString.Split("."c)
+                        Dim dNewValuePost As String() = dNewValue.ToString("0.###############", System.Globalization.CultureInfo.InvariantCulture).Split("."c)
                         If dNewValuePost.Length = 2 AndAlso dNewValuePost(1).Length > 2 Then
                             If bRoundUp Then
                                 dNewValue = cUtilities.RoundUp(dNewValue, 2)
