@@ -540,9 +540,8 @@ Public Class frmStockNetSelectLedgerDeposit
         ' The service is only called when the chosen filter differs from the current one, so
         ' pressing the already active button does not refetch.
         If eNewOption <> m_eCurrentFilter Then
-            m_eCurrentFilter = eNewOption
             Dim objRet As New SoapApis.LedgerReference.cGetLedgerDepositListResult
-            Select Case m_eCurrentFilter
+            Select Case eNewOption
                 Case eFilterOption.eALL
                     objRet = m_objService.GetLedgerDepositList(gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year, Now.Hour, Now.Minute, SoapApis.LedgerReference.enumLedgerDepositListMode.eAll)
                     If Not objRet Is Nothing Then
@@ -551,6 +550,7 @@ Public Class frmStockNetSelectLedgerDeposit
                                 RoundedListview1.NoRecordsText = "No Deposits Available"
                             End If
                             ' The buttons are only updated once the request succeeds.
+                            m_eCurrentFilter = eNewOption
                             chkAllDays.Checked = True
                             chkTodays.Checked = False
                             chkNext7Days.Checked = False
@@ -565,6 +565,7 @@ Public Class frmStockNetSelectLedgerDeposit
                                 RoundedListview1.NoRecordsText = "No Deposits Available For " & cUtilities.FormatDateString(m_dtBusDate, False, "/")
                             End If
                             chkAllDays.Checked = False
+                            m_eCurrentFilter = eNewOption
                             chkTodays.Checked = True
                             chkNext7Days.Checked = False
                             InitList(objRet.m_arrRecords)
@@ -588,6 +589,7 @@ Public Class frmStockNetSelectLedgerDeposit
                             End If
                             chkAllDays.Checked = False
                             chkTodays.Checked = False
+                            m_eCurrentFilter = eNewOption
                             chkNext7Days.Checked = True
 
                             Dim bAdd As Boolean
