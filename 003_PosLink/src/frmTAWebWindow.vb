@@ -361,7 +361,10 @@ Public Class frmTAWebWindow
     Private Sub DoCloseThread()
         ' The done page stays on screen about one second before the form closes with OK.
         System.Threading.Thread.Sleep(1000)
-        DoCloseForm(System.Windows.Forms.DialogResult.OK)
+        Try
+            Me.Invoke(New Action(Of System.Windows.Forms.DialogResult)(AddressOf DoCloseForm), System.Windows.Forms.DialogResult.OK)
+        Catch ex As Exception
+        End Try
     End Sub
 
 
