@@ -264,7 +264,7 @@ Public Class frmTablePlanSetup
     End Sub
 
     Public Overrides Function SaveRecord() As Boolean
-        Dim fOK As Boolean = False
+        Dim fOK As Boolean = True
 
         ' DoDataExchange reads this form's controls, not objHeader. Every header in Headers is
         ' therefore written with the current description, image, reservation flag and plan size.
@@ -278,13 +278,13 @@ Public Class frmTablePlanSetup
                 End If
 
                 DoDataExchange(m_rstTableHead)
-                fOK = m_rstTableHead.Update()
+                If m_rstTableHead.Update() = False Then fOK = False
             End If
             m_rstTableHead.Close()
         Next
 
         SaveDetails(m_rstTablePlanDet, m_lCurrentOffset)
-        Return True
+        Return fOK
     End Function
 
     ''' <summary>
@@ -629,11 +629,10 @@ Public Class frmTablePlanSetup
                     End Select
                 End If
 
-                objFrm.Dispose()
-                objFrm = Nothing
-
                 TablePlan1.RefreshTable(objTable)
             End If
+            objFrm.Dispose()
+            objFrm = Nothing
         End If
 
     End Sub
