@@ -130,7 +130,7 @@ Partial Public Class frmTaxGroupLinksBulkAdd
                         ' With no link for this area, find the item node itself in the caller's
                         ' tree. If the item is not there, the ticked item is skipped.
                         objFindNode = GetTreeNode(objTreeRec.m_eLinkType, objTreeRec.m_lItemOffset)
-                        If Not objFindNode Is Nothing Then
+                        If Not objFindNode Is Nothing AndAlso cUtilities.ObjectToLong(comTaxGroup.SelectedItemData) >= 1 Then
                             Dim objLinkTreeRec As New cTaxGroupLinks.cTaxGroupsLinksTreeRec(cTaxGroupLinks.cTaxGroupsLinksTreeRec.eTaxGroupLinkNodeType.ltn_TAXGROUP, objTreeRec.m_eLinkType, -1, CLng(comSeatingArea.SelectedItemData), CLng(comTaxGroup.SelectedItemData), objTreeRec.m_lItemOffset)
                             ' New links are drawn in blue in the caller's tree.
                             m_objTreeControl.AddTreeNode(objFindNode.Nodes, objLinkTreeRec.NodeText, 0, CheckBoxState.None, objLinkTreeRec).ForeColor = Drawing.Color.Blue
