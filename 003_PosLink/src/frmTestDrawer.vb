@@ -238,6 +238,7 @@ Public Class frmTestDrawer
     End Sub
 
     Private Sub frmTestDrawer_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        m_bThreadLoopRunning = False
         m_CashDraw.StopReadStatus()
     End Sub
 
@@ -277,7 +278,20 @@ Public Class frmTestDrawer
         SafeUpdateText(txtDataValue, e.ByteVal().ToString)
         ' Pads to two hex digits. For example, 10 shows as "0A".
         SafeUpdateText(txtDataHex, Hex(e.ByteVal).PadLeft(2, "0"c))
-        BitReturnData.Value = CInt(e.ByteVal)
+        SafeUpdateBits(CInt(e.ByteVal))
+    End Sub
+
+    Private Delegate Sub DelegateBits(ByVal iValue As Integer)
+    Private Sub SafeUpdateBits(ByVal iValue As Integer)
+        If BitReturnData.InvokeRequired = True Then
+            Try
+                BitReturnData.BeginInvoke(New DelegateBits(AddressOf SafeUpdateBits), New Object() {iValue})
+            Catch ex As Exception
+                'ignore
+            End Try
+        Else
+            BitReturnData.Value = iValue
+        End If
     End Sub
 
     ''' <summary>
@@ -363,7 +377,7 @@ Public Class frmTestDrawer
                     End Try
                     EposDatabase.cUtilities.CloseStreamReader(objReader)
                 End If
-                szSaveLine = szSaveLine.Trim
+                szSaveLine = If(szSaveLine, String.Empty).Trim
                 If (szSaveLine.Length > 0) Then
                     eResponse = SafeShowMsgBox(String.Empty, "Continue From HEX " & szSaveLine, 20, 2)
                     If (eResponse <> frmPopupBase.eButtonSelected.eButton1) Then
@@ -399,6 +413,7 @@ Public Class frmTestDrawer
                 eResponse = frmPopupBase.eButtonSelected.eButton1
             End If
             If (eResponse <> frmPopupBase.eButtonSelected.eButton1) Then
+                m_bThreadLoopRunning = False
                 Exit While
             End If
 
@@ -478,7 +493,12 @@ Public Class frmTestDrawer
         Dim n As Integer
         Dim byValue As Byte
         Dim ideviceNo As String = String.Empty
-        n = CInt("&H" & txtDrawer1Stat.Text)
+        Try
+            n = CInt("&H" & txtDrawer1Stat.Text)
+        Catch ex As Exception
+            SafeShowMsgBox(String.Empty, "Drawer1 Closed must hold a hex number", 20, 1)
+            Return
+        End Try
 
         ' This prompt shows the port in decimal, while the status label and the saved result use
         ' hex.
@@ -497,6 +517,7 @@ Public Class frmTestDrawer
                     ' scanning from the next port.
                     If (eResponse = frmPopupBase.eButtonSelected.eButton1) Then
                         SafeUpdateText(txtDrawer1Stat, Hex(n))
+                        m_bThreadLoopRunning = False
                         Exit While
                     End If
                 End If
