@@ -174,15 +174,13 @@ Public Class frmThemes
             End If
 
             If Not m_bMaster Then
-                m_objThemes.DeleteFile(gblOptions.szAppPath, m_szStringItemData, EposDatabase.cGlobalOptions.GetOption.CompanyCode, m_bMaster)
+                Return m_objThemes.DeleteFile(gblOptions.szAppPath, m_szStringItemData, EposDatabase.cGlobalOptions.GetOption.CompanyCode, m_bMaster)
             End If
         End If
     End Function
 
     Public Overrides Function SaveRecord() As Boolean
-        m_objThemes.Save(gblOptions.szAppPath, m_szStringItemData, Me.txtDescription.Text, m_bMaster, EposDatabase.cGlobalOptions.GetOption.CompanyCode)
-
-        Return True
+        Return m_objThemes.Save(gblOptions.szAppPath, m_szStringItemData, Me.txtDescription.Text, m_bMaster, EposDatabase.cGlobalOptions.GetOption.CompanyCode)
     End Function
 
 
