@@ -714,7 +714,7 @@ Partial Class frmVoucherDesign
         '
         Me.btnDeleteDetail.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnDeleteDetail.ButtonTheme = CustomControl.fsButton.Themes.CSSOrange
-        Me.btnDeleteDetail.Location = New System.Drawing.Point(1076, 263)
+        Me.btnDeleteDetail.Location = New System.Drawing.Point(602, 337)
         Me.btnDeleteDetail.Margin = New System.Windows.Forms.Padding(4, 2, 4, 2)
         Me.btnDeleteDetail.Name = "btnDeleteDetail"
         Me.btnDeleteDetail.Size = New System.Drawing.Size(113, 37)
