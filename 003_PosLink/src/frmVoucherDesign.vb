@@ -113,9 +113,7 @@ Public Class frmVoucherDesign
         m_rstVoucherDesignHead.SetFields("Expiredays", txtDays.LongValue)
         m_rstVoucherDesignHead.SetFields("Enabled", chkEnabled.Checked)
         m_rstVoucherDesignHead.SetFields("LinkedAdjustment", comOffsetNo.SelectedItemData)
-        ' Val reads the leading number with a period as decimal separator and gives 0 for empty
-        ' text, so "12.50" becomes 12.5.
-        m_rstVoucherDesignHead.SetFields("SubTotalMin", Val(txtSubTotalMin.Text))
+        m_rstVoucherDesignHead.SetFields("SubTotalMin", txtSubTotalMin.DoubleValue)
         m_rstVoucherDesignHead.SetFields("RunFromDate", dtPrintFrom.Value)
         m_rstVoucherDesignHead.SetFields("RunToDate", dtPrintTo.Value)
         m_rstVoucherDesignHead.SetFields("BasketGroup", comBasketGroup.SelectedItemData)
@@ -312,7 +310,7 @@ Public Class frmVoucherDesign
         InitItem(cItem, objDetRec)
         lstLines.Items.Add(cItem)
     End Sub
-    Private Sub btnMoveDown_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles lstLines.MouseUp
+    Private Sub btnMoveDown_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles btnMoveDown.MouseUp
         lstLines.Focus()
     End Sub
     ''' <summary>
