@@ -98,6 +98,8 @@ Public Class frmWIFIAccessPoints
             End If
             Thread.Sleep(1000)
         End While
+        ' The interface is released here so it is never closed while a scan is in progress.
+        m_objWanClient.CloseInterFace()
     End Sub
     Public Overrides Function DeleteRecord() As Boolean
         ' The result stays False if the query fails to open; Close is still called.
@@ -169,17 +171,17 @@ Public Class frmWIFIAccessPoints
     Private Sub frmWIFIAccessPoints_OnCancelPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.OnCancelPressed
         ' Threads are not joined. They stop at their next check of m_bRunning.
         m_bRunning = False
-        m_objWanClient.CloseInterFace()
+        If m_objSearchThread Is Nothing OrElse Not m_objSearchThread.IsAlive Then m_objWanClient.CloseInterFace()
 
     End Sub
     Private Sub frmCID_OnDeletePressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.OnDeletePressed
         m_bRunning = False
-        m_objWanClient.CloseInterFace()
+        If m_objSearchThread Is Nothing OrElse Not m_objSearchThread.IsAlive Then m_objWanClient.CloseInterFace()
         DeleteRecord()
     End Sub
     Private Sub frmCID_OnOKPressed(ByVal sender As Object, ByVal e As PosLink.frmProgramBase.ProgramOKEventArgs) Handles Me.OnOKPressed
         m_bRunning = False
-        m_objWanClient.CloseInterFace()
+        If m_objSearchThread Is Nothing OrElse Not m_objSearchThread.IsAlive Then m_objWanClient.CloseInterFace()
         SaveRecord()
     End Sub
 
