@@ -95,6 +95,8 @@ Public Class frmWastageBook
                         objDoc.PrinterNo = gblOptions.cThisECR.ReceiptPrinter
                         objDoc.DocDesc = "WastageBook"
                         cPrinting.PrintWastageBook(objDoc, arrWastageLines, gblOptions.cThisECR, dtBusDate, lWastageNo, m_objCurrentClerk)
+                        Dim szError As String = String.Empty
+                        objDoc.Print(gblOptions.szAppPath, gblOptions.cThisECR, False, szError, 1)
                         'We want to save the wastage report
                         objDoc.SaveReportToJournal(m_objCurrentClerk)
                     End If

@@ -280,7 +280,7 @@ Public Class EndOfDayTests
     ''' <summary>
     ''' A wastage sale (Coffee and Cake, finished by the wastage media) leaves its lines in the till's wastage book, which the till's
     ''' comms service hands out: End of Session warns of them; View Wastage Record lists them, its Print prints them under the business
-    ''' date, and its OK sends them to the data import service's SavePosLinkWastage, journals the book with the wastage number it gives
+    ''' date, and its OK sends them to the data import service's SavePosLinkWastage, prints and journals the book with the wastage number it gives
     ''' and takes them off the book, so End of Session goes on to its terminal without a warning.
     ''' </summary>
     <Fact>
@@ -342,6 +342,7 @@ Public Class EndOfDayTests
                 Thread.Sleep(200)
             Loop
             Assert.Matches("Wastage Book.*\n.*" & szDate & ".*\n.*Wastage No:7.*\n.*\t +\r\n.*\t1 +Coffee", cUtilities.ReadFile(szJournal, True))
+            Assert.Contains("Wastage No:7", Day.Printer().Received("Wastage No:7"))
             Dim objLines As New cWastageBookDet
             Assert.True(objLines.Open("SELECT * FROM WastageBookDet", True) AndAlso objLines.EOF, "the lines posted are still in the book")
             objLines.Close()
