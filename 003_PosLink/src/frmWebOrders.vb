@@ -1206,11 +1206,9 @@ Public Class frmWebOrders
                                 Next
                             End If
 
-                            ' The balance is tested with <> 0 rather than > 0, so an overpaid
-                            ' order also goes to PayForTrans. PayForTrans only takes a payment
-                            ' when the outstanding amount is above zero; otherwise it shows
-                            ' "Transaction Is Paid" and the status stays as it was.
-                            If System.Decimal.Subtract(dTotalGross, dPaid) <> 0 Then
+                            ' Only an order with an outstanding amount above zero goes to
+                            ' PayForTrans; an overpaid order needs no further payment.
+                            If System.Decimal.Subtract(dTotalGross, dPaid) > 0 Then
                                 'Pay Outstanding
                                 Me.PayForTrans(objRec, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, _
                                         gblOptions.objCCTVDevice)
@@ -1223,11 +1221,11 @@ Public Class frmWebOrders
                                 Next
                             End If
 
-                            ' Delivery is recorded only when payments exactly match the amount
+                            ' Delivery is recorded only when payments cover the amount
                             ' due. A part payment, or a payment step the user cancels, leaves the
                             ' order in eReadyForCollection or eSentToKP, so the status button
                             ' stays available.
-                            If System.Decimal.Subtract(dTotalGross, dPaid) = 0 Then
+                            If System.Decimal.Subtract(dTotalGross, dPaid) <= 0 Then
                                 If (Me.m_objHandleKeys Is Nothing) = False Then
                                     objResult = Me.m_objHandleKeys.UpdateWebOrderStatus(objRec, eOrderStatus.eDelivered, False)
                                 End If
