@@ -29,6 +29,7 @@ Public Class frmZoomTable
 
         Dim br As Rectangle = New Rectangle(0, 0, objTablePlan.Width, objTablePlan.Height)
         m_targetBM = New Bitmap(br.Width, br.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+        objTablePlan.DrawToBitmap(m_targetBM, br)
         ' The cut-out is the table's rectangle plus 10 pixels on every side, which is why the
         ' source starts at m_X1 - 10, m_Y1 - 10. Both sizes must come out positive or New Bitmap
         ' throws.
