@@ -95,7 +95,7 @@ Public Class frmxFerClerkLock
                 Else
                     objItem.SetItem(2, 1, "NOT LOCKED")
                 End If
-                objItem.SetItem(3, 1, objTracking.m_dSubTotal)
+                objItem.SetItem(3, 1, Format(objTracking.m_dSubTotal, "#0.00"))
                 objItem.SetItem(4, 1, objTracking.PLUCount)
                 objItem.ItemData = objTracking
                 Me.lstTransactions.AddItem(objItem)
