@@ -286,7 +286,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
             objEntry.ShowDialog(m_ObjBaseForm)
             If objEntry.DialogResult = System.Windows.Forms.DialogResult.OK Then
                 ' A value of zero resets the keypad instead of setting a quantity of 0.
-                If CLng(objEntry.ReturnLong) > 0 Then
+                If objEntry.ReturnLong > 0 Then
                     m_ObjKeyPad.QtyText = CStr(objEntry.ReturnLong)
                 Else
                     ResetKeyPad(bUnattended)
@@ -745,7 +745,7 @@ cGlobalOptions.GetOption.CompanyCode, gblOptions.cThisECR, False, True, Nothing,
         End If
 
 
-        Return CLng(lTemp)
+        Return lTemp
     End Function
 
 
