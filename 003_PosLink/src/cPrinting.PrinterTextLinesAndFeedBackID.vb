@@ -557,7 +557,7 @@ Partial Public Class cPrinting
                                         ' The business date is used, not the calendar date, so a
                                         ' sale made after midnight still belongs to its trading
                                         ' day.
-                                        objTrans.CustomerFeedBackID = GenFeedBackID(objThisECR.BusinessDate.DayOfYear, CInt(iNext), objWebResult.m_lID)
+                                        objTrans.CustomerFeedBackID = GenFeedBackID(objThisECR.BusinessDate.DayOfYear, iNext, objWebResult.m_lID)
                                     End If
                                 End If
                             End If
