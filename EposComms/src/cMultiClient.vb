@@ -74,7 +74,7 @@ Public Class cMultiClient
     Private Sub Scan(ByVal objJob As cScanJob, ByVal iTimeOut As Integer)
         RaiseEvent OnScanStart(Me, New ScanEventArgs(objJob))
         Dim objClient As New cTCPClient2(m_szAppPath, m_objThisEcr)
-        If Not m_bAborted AndAlso objClient.ConnectWithTimeout(objJob.IPAddress, 16000, iTimeOut) Then
+        If Not m_bAborted AndAlso objClient.ConnectWithTimeout(objJob.IPAddress, cTCPClient2.JOB_SERVER_PORT, iTimeOut) Then
             objJob.Result = objClient.InitJob(m_eJobCode, m_szData, m_iTimeOut)
             objClient.Disconnect()
         End If

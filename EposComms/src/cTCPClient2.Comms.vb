@@ -17,7 +17,7 @@ Partial Public Class cTCPClient2
     Private Const PAIR_SEPARATOR As Char = ChrW(31)
     Public Const ITEM_SEPARATOR As Char = ChrW(29)
     Private Const CONNECT_SECONDS As Integer = 5
-    Private Const JOB_SERVER_PORT As Integer = 16000
+    Friend Const JOB_SERVER_PORT As Integer = 16000
 
     Private m_szAppPath As String = String.Empty
     Private m_objThisEcr As cECRRec
