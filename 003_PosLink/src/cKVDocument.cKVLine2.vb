@@ -135,8 +135,8 @@ Partial Public Class cKVDocument
                 szWork &= CStr(cUtilities.BoolToNumber(m_bCourseAway)) & ChrW(31)
                 ' A GUID field left as Nothing concatenates as empty text, giving an empty
                 ' field rather than a missing one.
-                szWork &= CStr(m_szPluModGUID) & ChrW(31)
-                szWork &= CStr(m_szLinkedPluModGUID) & ChrW(31)
+                szWork &= m_szPluModGUID & ChrW(31)
+                szWork &= m_szLinkedPluModGUID & ChrW(31)
                 szWork &= CStr(cUtilities.BoolToNumber(m_bManualMessage)) & ChrW(31)
                 szWork &= "0" & ChrW(31)
 
@@ -239,8 +239,8 @@ Partial Public Class cKVDocument
                 szWork &= CStr(m_iLineSeq) & ChrW(31)
                 szWork &= CStr(m_lKPCatLinkedLineNo) & ChrW(31)
                 szWork &= CStr(cUtilities.BoolToNumber(m_bCourseAway)) & ChrW(31)
-                szWork &= CStr(m_szPluModGUID) & ChrW(31)
-                szWork &= CStr(m_szLinkedPluModGUID) & ChrW(31)
+                szWork &= m_szPluModGUID & ChrW(31)
+                szWork &= m_szLinkedPluModGUID & ChrW(31)
                 ' From here on the fields exist only in the QSR record.
                 szWork &= CStr(m_iQSRSendSequence) & ChrW(31)
 

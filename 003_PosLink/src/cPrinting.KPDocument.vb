@@ -277,7 +277,7 @@ Partial Public Class cPrinting
                 ' MainPLUKey is set only when a main PLU exists and is otherwise left at its
                 ' default. LineKey and LinkedLineKey are copied for every PLU line.
                 If Not TransLine.MainPlu Is Nothing Then
-                    LineRec.MainPLUKey = CType(TransLine.MainPlu, EposDatabase.cTransItem).LineKey
+                    LineRec.MainPLUKey = TransLine.MainPlu.LineKey
                 End If
                 PrintDoc.AddLine = LineRec
             End If

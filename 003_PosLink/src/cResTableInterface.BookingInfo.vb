@@ -350,7 +350,7 @@ Partial Public Class cResTableInterface
                     objValue = objJSON.GetValue("Tables")
                     If objValue Is Nothing = False Then
                         For Each szTable As String In objValue.m_arrArrayVals
-                            lTableID = StringToLong(CStr(szTable))
+                            lTableID = StringToLong(szTable)
                             ' Ids of zero or less, and ids GetTable does not know, are skipped.
                             ' The result lists table numbers, e.g. "12,14", not service ids.
                             If lTableID > 0 Then

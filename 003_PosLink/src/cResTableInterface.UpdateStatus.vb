@@ -381,8 +381,8 @@ Partial Public Class cResTableInterface
             If Not objRec Is Nothing Then
                 ' A slot counts only when it is enabled and its LongItemData is above zero.
                 ' Otherwise 0 is returned, so an unset course code reads the same as no code.
-                If objRec.m_bDisabled = False AndAlso CType(objRec.LongItemData, Long) > 0 Then
-                    Return CType(objRec.LongItemData, Long)
+                If objRec.m_bDisabled = False AndAlso objRec.LongItemData > 0 Then
+                    Return objRec.LongItemData
                 End If
 
             End If
