@@ -85,8 +85,7 @@ Partial Public Class cTracking
                 sortedPOSLines.Add(objTrans.TransactionPos, objTrans.TransactionPos)
             End If
 
-            For Each dictObject As DictionaryEntry In sortedPOSLines
-                Dim dict As DictionaryEntry = DirectCast(dictObject, DictionaryEntry)
+            For Each dict As DictionaryEntry In sortedPOSLines
                 Dim iPos As Integer = CInt(dict.Value)
                 Dim objclsItem As EposDatabase.cTransItem = objTrans.GetLineItemWithTransPOS(EposDatabase.cTransItem.eLineTypes.SecurityLine, iPos)
                 If Not objclsItem Is Nothing AndAlso objclsItem.WantNotifications Then
