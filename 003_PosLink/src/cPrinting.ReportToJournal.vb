@@ -263,7 +263,7 @@ Partial Public Class cPrinting
                         LineObj = New cPrintDocLine
                         ' The dashes and the footer are added here. The closing dashes are added
                         ' after the Select, giving three lines in all.
-                        LineObj.AddDashesLine(True, cPrintDocLine.enumJustify.eLeft, cPrintDocLine.eTemplateLineType.eNone) 'CR20140516
+                        LineObj.AddDashesLine(True, cPrintDocLine.enumJustify.eLeft, cPrintDocLine.eTemplateLineType.eNone)
                         alJournalPrintedLines.Add(LineObj.JournalLine(JournalLineOrder))
                         ' This declares three elements, indexes 0 to 2. A row with only two cells
                         ' gets an empty third footer because the Try absorbs the index error.
@@ -286,7 +286,7 @@ Partial Public Class cPrinting
                         ' This is the same three-line layout as the standard footer, but without a
                         ' currency symbol and with the quantity on the right.
                         LineObj = New cPrintDocLine
-                        LineObj.AddDashesLine(True, cPrintDocLine.enumJustify.eLeft, cPrintDocLine.eTemplateLineType.eNone) 'CR20140516
+                        LineObj.AddDashesLine(True, cPrintDocLine.enumJustify.eLeft, cPrintDocLine.eTemplateLineType.eNone)
                         alJournalPrintedLines.Add(LineObj.JournalLine(JournalLineOrder))
                         Dim aStrFooters(2) As String
                         Dim a As Integer
