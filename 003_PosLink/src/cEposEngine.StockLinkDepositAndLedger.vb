@@ -135,7 +135,7 @@ Partial Public Class cEposEngine
 
         Dim objGetDetailsResult As New cGetDeviceDetailsResult
 
-        Dim objAllDevices As ArrayList = CType(New cEFTDevices, cEFTDevices).FindDevices(eEFTTYpe, eftMode)
+        Dim objAllDevices As ArrayList = New cEFTDevices().FindDevices(eEFTTYpe, eftMode)
 
         ' No devices gives a result with no device and m_bCancel still False. Callers must check
         ' both fields.
