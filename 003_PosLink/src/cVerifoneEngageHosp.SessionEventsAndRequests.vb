@@ -2,7 +2,7 @@ Imports EposDatabase
 Imports Newtonsoft.Json
 Imports CustomControl
 Imports System.Net.WebSockets
-Imports VixsWebsocketSharp
+Imports WebSocketSharp
 
 
 Partial Public Class cVerifoneEngageHosp
