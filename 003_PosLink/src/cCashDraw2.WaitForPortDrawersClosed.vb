@@ -244,7 +244,7 @@ Partial Public Class cCashDraw2
             ' before each read.
             If Me.ValueToSendToGetStatus > 0 Then
                 'If an output value needs to be set off to get the status we can do that
-                WritePortChar(CInt(iOutPort), Me.ValueToSendToGetStatus)
+                WritePortChar(iOutPort, Me.ValueToSendToGetStatus)
                 System.Threading.Thread.Sleep(Me.DelayOnDrawerFire)
             End If
 
