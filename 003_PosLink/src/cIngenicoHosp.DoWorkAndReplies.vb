@@ -313,40 +313,35 @@ Partial Public Class cIngenicoHosp
                     ' The field holds minor units: "1250" becomes 12.50. The same rule applies to
                     ' the other _Value properties.
                     Dim Val As Long = EposDatabase.cUtilities.StringToLong(SplitSalePaidAmount)
-                    Dim dVal As Decimal = Val / 100
-                    Return dVal
+                    Return Val / 100
                 End Get
             End Property
 
             Public ReadOnly Property FinalTransactionAmount_Value() As Decimal
                 Get
                     Dim Val As Long = EposDatabase.cUtilities.StringToLong(FinalTransactionAmount)
-                    Dim dVal As Decimal = Val / 100
-                    Return dVal
+                    Return Val / 100
                 End Get
             End Property
 
             Public ReadOnly Property GratuityAmount_Value() As Decimal
                 Get
                     Dim Val As Long = EposDatabase.cUtilities.StringToLong(GratuityAmount)
-                    Dim dVal As Decimal = Val / 100
-                    Return dVal
+                    Return Val / 100
                 End Get
             End Property
 
             Public ReadOnly Property CashbackAmount_Value() As Decimal
                 Get
                     Dim Val As Long = EposDatabase.cUtilities.StringToLong(CashbackAmount)
-                    Dim dVal As Decimal = Val / 100
-                    Return dVal
+                    Return Val / 100
                 End Get
             End Property
 
             Public ReadOnly Property AvailableAmount_Value() As Decimal
                 Get
                     Dim Val As Long = EposDatabase.cUtilities.StringToLong(AvailableAmount)
-                    Dim dVal As Decimal = Val / 100
-                    Return dVal
+                    Return Val / 100
                 End Get
             End Property
 

@@ -497,8 +497,7 @@ Partial Public Class cIngenicoHosp
                 Public Function OutStanding(dPayments As Decimal) As Decimal
 
                     ' A negative result means overpaid: 20 to pay less 25 paid gives -5.
-                    Dim dValue As Decimal = m_dTotalToPay - dPayments
-                    Return dValue
+                    Return m_dTotalToPay - dPayments
 
                 End Function
 

@@ -69,11 +69,7 @@ Partial Public Class cVerifoneEngageHosp
                 ''' Example: 50.00 - 30.00 = 20.00, and 50.00 - 60.00 = -10.00.
                 ''' </summary>
                 Public Function OutStanding(ByVal dPayments As Decimal) As Decimal
-                    Dim dAmount As Decimal
-
-                    dAmount = m_dTotalToPay - dPayments
-
-                    Return dAmount
+                    Return m_dTotalToPay - dPayments
                 End Function
 
                 Public ReadOnly Property SaleText() As String

@@ -572,9 +572,7 @@ Partial Public Class frmChipAndPinProcess
     End Function
 
     Private Function GetCommideaSettings(eEftSystem As EposDatabase.cEFTDevices.eEFTSystem) As cGetIntegrationVersionResult
-        Dim objResult = New cCommideaUtils().GetVerifoneSettings(String.Empty)
-
-        Return objResult
+        Return New cCommideaUtils().GetVerifoneSettings(String.Empty)
 
     End Function
 
