@@ -479,7 +479,7 @@ Partial Public Class cEposEngine
 
 	''' <summary>
 	''' Resends failed track files while the flag is set, only while InactiveTimerEnabled. In local
-	''' mode it waits 5 seconds between passes, otherwise DATADUMPCHECK_SECONDS (10).
+	''' mode it waits 5 seconds between passes, otherwise 10.
 	''' </summary>
 	Private Sub SendFailedTrackData()
 		Dim objTracking As New cTracking
@@ -493,7 +493,7 @@ Partial Public Class cEposEngine
 				If gblOptions.bSystemInLocalMode Then
 					WaitSeconds(5)
 				Else
-					WaitSeconds(DATADUMPCHECK_SECONDS)
+					WaitSeconds(10)
 				End If
 			End If
 		End While

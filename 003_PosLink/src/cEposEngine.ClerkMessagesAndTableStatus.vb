@@ -339,7 +339,7 @@ Partial Public Class cEposEngine
             End Try
             ' The wait sits outside the Try, so a pass that throws still waits before the next
             ' one.
-            WaitSecondsWithBreak2(DATADUMPCHECK_SECONDS)
+            WaitSecondsWithBreak2(10)
         Loop
         cLog.Log(gblOptions.szAppPath, cLog.eLogType.PostSalesData2, "Out PostSalesData2 State = " & CStr(m_bPostSales2ThreadRunning))
     End Sub
@@ -382,7 +382,7 @@ Partial Public Class cEposEngine
                         End If
                     End If
                 End If
-                WaitSecondsWithBreak1(DATADUMPCHECK_SECONDS)
+                WaitSecondsWithBreak1(10)
             Catch ex As Exception
                 DoAssert(ex)
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.PostSalesData1, "PostSalesData1 Exception: " & ex.Message, cLog.SeverityLevel.Exception)

@@ -85,7 +85,7 @@ Partial Public Class cEposEngine
                         If Not bUnattended Then
                             ' Any answer other than Yes, including the default No button, flags an
                             ' error with an empty message. That error blocks posting below.
-                            If SafeShowMsgBox(cUsrTxt.Txt("Signature"), cUsrTxt.Txt("Signature OK ?"), BUSDATECHECK_SECONDS, cUsrTxt.Txt("Yes"), cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
+                            If SafeShowMsgBox(cUsrTxt.Txt("Signature"), cUsrTxt.Txt("Signature OK ?"), 60, cUsrTxt.Txt("Yes"), cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) <> frmPopupBase.eButtonSelected.eButton1 Then
                                 objResult.m_bError = True
                                 objResult.m_szError = String.Empty
                             End If

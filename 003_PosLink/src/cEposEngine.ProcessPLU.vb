@@ -2154,7 +2154,7 @@ Partial Public Class cEposEngine
                                         If bUnattended = False Then
                                             eButtonSelected = SafeShowMsgBox(cUsrTxt.Txt("Age Check"),
                                                                              szOutPut,
-                                                                             Me.BUSDATECHECK_SECONDS,
+                                                                             60,
                                                                              cUsrTxt.Txt("Yes"),
                                                                              cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2)
                                         Else
@@ -2193,7 +2193,7 @@ Partial Public Class cEposEngine
                                         If bUnattended = False Then
                                             eButtonSelected = SafeShowMsgBox(cUsrTxt.Txt("Age Check"),
                                                                              szOutPut,
-                                                                             Me.BUSDATECHECK_SECONDS,
+                                                                             60,
                                                                              cUsrTxt.Txt("Yes"),
                                                                              cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2)
                                         Else

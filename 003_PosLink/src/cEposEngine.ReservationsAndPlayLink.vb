@@ -477,7 +477,7 @@ Partial Public Class cEposEngine
             ' Centres the 100-wide colour box: half the form width minus 50.
             Dim iX As Integer = objForm.Width / 2
             ' The first row sits 10 below the title.
-            Dim iY As Integer = objForm.TitleHeight + DATADUMPCHECK_SECONDS
+            Dim iY As Integer = objForm.TitleHeight + 10
             iX -= iWidth / 2
 
             If objSlotRec IsNot Nothing Then

@@ -350,11 +350,7 @@ Partial Public Class cEposEngine
                                                         End Try
 
                                                         Try
-                                                            ' The DRI field is read from the index held in
-                                                            ' DATADUMPCHECK_SECONDS. Changing that constant
-                                                            ' moves which field is read here and in the .ADD
-                                                            ' branch.
-                                                            lDRI = arrStamp(DATADUMPCHECK_SECONDS)
+                                                            lDRI = arrStamp(10)
                                                         Catch ex As Exception
                                                             lDRI = -1
                                                         End Try
@@ -637,10 +633,10 @@ Partial Public Class cEposEngine
                                                     If szThisLine1 IsNot Nothing Then
                                                         Dim arrStamp As String() = szThisLine1.Split(strArray_Seperator_ASCII_31)
                                                         ' A line shorter than 9 fields is resized to
-                                                        ' DATADUMPCHECK_SECONDS entries. The added entries
+                                                        ' 10 entries. The added entries
                                                         ' are Nothing.
                                                         If arrStamp.Length < 9 Then
-                                                            ReDim Preserve arrStamp(DATADUMPCHECK_SECONDS - 1)
+                                                            ReDim Preserve arrStamp(9)
                                                         End If
                                                         ' An empty or missing field 7 becomes "0", so the
                                                         ' Long conversion in the gain-points call does not
@@ -669,7 +665,7 @@ Partial Public Class cEposEngine
                                                         End Try
 
                                                         Try
-                                                            lDRI = arrStamp(DATADUMPCHECK_SECONDS)
+                                                            lDRI = arrStamp(10)
                                                         Catch ex As Exception
                                                             lDRI = -1
                                                         End Try

@@ -527,11 +527,11 @@ Partial Public Class cEposEngine
                             cLog.Log(gblOptions.szAppPath, cLog.eLogType.LiveStore, "Out SendLiveStoreFiles " & "Files = " & gblOptions.iLiveStoreFilesToSendCount)
                         Else
                             'no files to send
-                            iSleepSeconds = DATADUMPCHECK_SECONDS
+                            iSleepSeconds = 10
                         End If  ' If m_iLiveStoreFilesToSendCount > 0
                     Else
                         'no files to send
-                        iSleepSeconds = DATADUMPCHECK_SECONDS
+                        iSleepSeconds = 10
                     End If  'If arr
                 Else
                     m_szLastLiveStore_ServiceException = String.Empty

@@ -1095,7 +1095,7 @@ Partial Public Class cEposEngine
                                         objOrder.InitFromTrans(objTrans, iTransPos, cStockNetConnection.enumOrderType.ePosTransaction, objEcr, gblOptions.szVersionString, objExternalAppClerk)
                                         objProcResult = FinalStockNetConnectionProc(objMedia, objAddedItem, objTrans, objTracking, objEcr, objExternalAppClerk, objPOSLinkKeyEventArgs, bError, szError, False, CDec(dValue), bResult, objOrder, objTabInterface, cLog.eLogType.ePosLinkLog, 0, 0, 0)
                                         objResponse.AddResponseData(9, objProcResult.m_szJSON)
-                                        objResponse.AddResponseData(DATADUMPCHECK_SECONDS, bResult)
+                                        objResponse.AddResponseData(10, bResult)
                                     Else
                                         bError = True
                                         szError = "Transaction Already Finalised At This Position"

@@ -71,7 +71,7 @@ Partial Public Class cEposEngine
 
 
     Private Sub CheckUpdatesThreadProc()
-        Dim iDefaultCountDown As Integer = DATADUMPCHECK_SECONDS
+        Dim iDefaultCountDown As Integer = 10
 
         Dim lUpdateCount As Long = 0
         Dim iImageUpdateCount As Integer = 0
