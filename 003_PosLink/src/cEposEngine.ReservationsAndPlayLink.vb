@@ -530,7 +530,7 @@ Partial Public Class cEposEngine
                             If objBookingsHead.EOF Then
                                 objBookingsHead.AddNew()
                                 objBookingsHead.SetFields("BookingRef", lBookingRef)
-                                objBookingsHead.SetFields("LocalTrans", CInt(1))
+                                objBookingsHead.SetFields("LocalTrans", 1)
                             Else
                                 objBookingsHead.Edit()
                             End If

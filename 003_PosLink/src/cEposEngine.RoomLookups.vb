@@ -227,7 +227,7 @@ Partial Public Class cEposEngine
             Next
 
             If bFound Then
-                frmGuest.ShowDialog(CType(m_ObjBaseForm, IWin32Window))
+                frmGuest.ShowDialog(m_ObjBaseForm)
                 If frmGuest.DialogResult = DialogResult.OK Then
                     objRetValue.m_szGuestName = frmGuest.GuestName
                     ' ItemData1 holds the BedroomOccupant added above, so this cast must match the
@@ -288,7 +288,7 @@ Partial Public Class cEposEngine
                             ' Every row uses the room number from the reply, not the typed one.
                             frmGuest.AddGuest(objResult.m_szRoomNo, objGuest.m_szGuestName, objGuest, Nothing, 0, 0)
                         Next
-                        frmGuest.ShowDialog(CType(m_ObjBaseForm, IWin32Window))
+                        frmGuest.ShowDialog(m_ObjBaseForm)
                         If frmGuest.DialogResult = DialogResult.OK Then
                             objSelected = CType(frmGuest.ItemData1, cFidelioRoomsComms.cGetRoomInfoResult.cGuestDetail)
                             If Not objSelected Is Nothing Then
@@ -367,7 +367,7 @@ Partial Public Class cEposEngine
                             End If
                         Next
                         If bFound Then
-                            frmGuest.ShowDialog(CType(m_ObjBaseForm, IWin32Window))
+                            frmGuest.ShowDialog(m_ObjBaseForm)
                             If frmGuest.DialogResult = DialogResult.OK Then
                                 Dim objSelectedGuest As cWelcomeSystemsRooms.cGuestInfo = CType(frmGuest.ItemData1, cWelcomeSystemsRooms.cGuestInfo)
                                 Dim objSelectedRoom As cWelcomeSystemsRooms.cRoomInfo = CType(frmGuest.ItemData2, cWelcomeSystemsRooms.cRoomInfo)
@@ -446,7 +446,7 @@ Partial Public Class cEposEngine
                     Next
                 End If
                 If bFound Then
-                    frmGuest.ShowDialog(CType(m_ObjBaseForm, IWin32Window))
+                    frmGuest.ShowDialog(m_ObjBaseForm)
                     If frmGuest.DialogResult = DialogResult.OK Then
                         ' Uses SelectedItem rather than ItemData1. A missing item or missing item
                         ' data is reported like a cancel.
@@ -534,7 +534,7 @@ Partial Public Class cEposEngine
                                 Next
                             End If
                             If bFound Then
-                                frmGuest.ShowDialog(CType(m_ObjBaseForm, IWin32Window))
+                                frmGuest.ShowDialog(m_ObjBaseForm)
                                 If frmGuest.DialogResult = DialogResult.OK Then
                                     objRetValue.m_szGuestName = frmGuest.GuestName
                                     ' The folio ID is the chosen item's number as text. The
@@ -648,7 +648,7 @@ Partial Public Class cEposEngine
 
             If Not objRetValue.m_bError Then
                 If bFound Then
-                    frmGuest.ShowDialog(CType(m_ObjBaseForm, IWin32Window))
+                    frmGuest.ShowDialog(m_ObjBaseForm)
                     If frmGuest.DialogResult = DialogResult.OK Then
                         objBooking = CType(frmGuest.ItemData1, cHighLevelSoftware.cBookingInfo)
                         If Not objBooking Is Nothing Then

@@ -761,7 +761,7 @@ Partial Public Class cEposEngine
             Exit Sub
         End If
 
-        Dim szText As String = cUsrTxt.Txt("Table") & " " & CStr(objTable.Caption)
+        Dim szText As String = cUsrTxt.Txt("Table") & " " & objTable.Caption
         If objTable.m_lCovers > 0 Then szText &= "  " & cUsrTxt.Txt("Covers") & ": " & objTable.m_lCovers
         If objTable.CustomerName IsNot Nothing AndAlso objTable.CustomerName.Length > 0 Then szText &= "  " & objTable.CustomerName
         m_objTablePlanKey.TableText = szText
