@@ -479,7 +479,6 @@ Partial Public Class cEposEngine
             'now if there is chaining we need to add it in to the last item sold
             If PLU_Keyaction.bChainSellLists Then
 
-                'bug 1628 19 OCT 2020
                 Dim szMainPluKey As String = String.Empty
                 ' Linked items hang off the main item found by ActiveCondiment.MainPluKey. If it
                 ' is not found, nothing is sold and condiment mode is not ended here.
