@@ -38,7 +38,7 @@ Partial Public Class cEposEngine
 
         ' Despite the b prefix this is a String. It starts empty, and a non-empty value later
         ' means the sale is already using a card.
-        Dim bAlreadyUsingCard As String = New String(CType(String.Empty, Char()))
+        Dim bAlreadyUsingCard As String = String.Empty
 
         If objTrans IsNot Nothing Then
             ' In training mode the result is an error. The card number stays empty, so control

@@ -377,7 +377,7 @@ ByRef objSalesBroadcast As EposDatabase.cSalesBroadcast, objThisEcr As cECRRec) 
 
         ' Normalised so later length and equality checks never meet Nothing.
         If szCardNo Is Nothing Then szCardNo = String.Empty
-        Dim szCurrentCardNo As String = New String(CType(String.Empty, Char()))
+        Dim szCurrentCardNo As String = String.Empty
 
         Dim drEntry As DialogResult
         If Not objTrans Is Nothing Then
