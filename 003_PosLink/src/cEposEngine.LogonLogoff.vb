@@ -580,7 +580,7 @@ Partial Public Class cEposEngine
                                     ' (or, when nobody was signed on, sets the clone's ClerkID to
                                     ' -1) and puts objTrans2 back.
                                     Dim objPrevClerk As cClerkRec = objCurrentClerk
-                                    objCurrentClerk = DirectCast(objNextClerk.Clone, cClerkRec)
+                                    objCurrentClerk = objNextClerk.Clone
 
 
                                     '--------------------------------------

@@ -57,7 +57,7 @@ Partial Public Class cEposEngine
 
                 Dim bDoTimeandAttendance As Boolean = False
                 Dim objTimeAttendanceSystem As cTimeAttendanceInterface.enumTimeAttendanceSystem
-                objTimeAttendanceSystem = CType(objTimeAttendanceInterface.TimeAttendanceSystem, cTimeAttendanceInterface.enumTimeAttendanceSystem)
+                objTimeAttendanceSystem = objTimeAttendanceInterface.TimeAttendanceSystem
                 ' Only the SydeBex system gets the Break In/Out key, while any system other than
                 ' None gets Clock On/Off.
                 If objTimeAttendanceSystem = cTimeAttendanceInterface.enumTimeAttendanceSystem.SydeBex Then

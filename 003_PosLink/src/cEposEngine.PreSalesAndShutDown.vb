@@ -126,7 +126,7 @@ Partial Public Class cEposEngine
                         If objMedia IsNot Nothing Then
                             ' PrePayMedia is set on the object returned by Clone rather than on
                             ' the record from FindCache.
-                            Dim objPreSaleMedia As EposDatabase.cMediaRec = CType(objMedia.Clone, EposDatabase.cMediaRec)
+                            Dim objPreSaleMedia As EposDatabase.cMediaRec = objMedia.Clone
                             objPreSaleMedia.PrePayMedia = True
                             Me.ProcessMediaFunction(objJournal, gblOptions.szAppPath, objThisEcr, objPreSaleMedia, objDetail.m_dTotalValue, bInSale, String.Empty, EposDatabase.cKeyboardWedge.ReaderTypes.eUnknown, -1, False, objTrans, objbookingSecurity, False, objCurrentClerk, objKeyEventArgs, objRearForm, bUnattended, 1, m_eLastMediaMethod, m_ObjBaseForm, False, objThisEcr.EcrLocation, objFromKeyboard, bFromMacro, objRearDisplay, objSalesBroadcast, objCCTVDevice, False, False, cTransItem.eAddSource.eKeyboard, Nothing, String.Empty)
 

@@ -323,16 +323,16 @@ Partial Public Class cEposEngine
                         Dim arrIRCTerminals As New ArrayList
                         Dim objFile As New cIRCFile
                         If objFile.Find(-1, True) Then
-                            Do Until DirectCast(objFile, cRecordset).EOF
+                            Do Until objFile.EOF
                                 Dim objTerminalItem As New CustomControl.RoundedListview.RoundedListViewItem
-                                objTerminalItem.ItemData = DirectCast(objFile, cRecordset).Fields("EcrNo")
+                                objTerminalItem.ItemData = objFile.Fields("EcrNo")
                                 arrIRCTerminals.Add(objTerminalItem)
-                                DirectCast(objFile, cRecordset).MoveNext()
+                                objFile.MoveNext()
                             Loop
                         End If
                         ' The terminal list is read in full and the recordset closed before any
                         ' connection is opened, so no recordset stays open during the transfers.
-                        DirectCast(objFile, cRecordset).Close()
+                        objFile.Close()
                         objFile = Nothing
 
                         For Each ircTerminal As CustomControl.RoundedListview.RoundedListViewItem In arrIRCTerminals
@@ -383,9 +383,9 @@ Partial Public Class cEposEngine
             Dim objDatabase As New cWebOrdersHead
             Dim objWebOrderRec As SoapApis.WebOrdersReference.cWebOrderRec
             Dim arrResults As New ArrayList
-            If DirectCast(objDatabase, cRecordset).Open("Select * From WebOrdersHeader Where (OrderStatus = " & SoapApis.WebOrdersReference.eOrderStatus.eReadyFordelivery & ") AND (OrderType <> " & SoapApis.WebOrdersReference.eOrderType.eEpos & ")", False) Then
-                If Not DirectCast(objDatabase, cRecordset).EOF Then
-                    Do While Not DirectCast(objDatabase, cRecordset).EOF
+            If objDatabase.Open("Select * From WebOrdersHeader Where (OrderStatus = " & SoapApis.WebOrdersReference.eOrderStatus.eReadyFordelivery & ") AND (OrderType <> " & SoapApis.WebOrdersReference.eOrderType.eEpos & ")", False) Then
+                If Not objDatabase.EOF Then
+                    Do While Not objDatabase.EOF
                         objWebOrderRec = New SoapApis.WebOrdersReference.cWebOrderRec
                         cWebOrdersAPI.InitRec(objWebOrderRec, objDatabase)
                         If objWebOrderRec.m_eCanceledStatus = SoapApis.WebOrdersReference.eNumCanceledStatus.eNormal Then
@@ -410,13 +410,13 @@ Partial Public Class cEposEngine
                             End If
                         End If
 
-                        DirectCast(objDatabase, cRecordset).MoveNext()
+                        objDatabase.MoveNext()
                     Loop
                 End If
             End If
             ' Matching orders are all gathered first, and the recordset is closed before any
             ' status update is sent. Close runs even when Open failed.
-            DirectCast(objDatabase, cRecordset).Close()
+            objDatabase.Close()
             If arrResults.Count > 0 Then
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.eWebOrders, "SetAutoDeliveryCollection - Got " & arrResults.Count & " Records")
                 For Each objWebOrderRec In arrResults
@@ -445,9 +445,9 @@ Partial Public Class cEposEngine
         ' AND binds before OR, so rows with PrintOrderStatus ePrintRejected are selected whatever
         ' their OrderStatus, cancelled ones included. The checks in the loop below then decide
         ' whether each of them prints.
-        If DirectCast(objWebOrders, cRecordset).Open("Select * From WebOrdersHeader Where (OrderStatus <> " & SoapApis.WebOrdersReference.eOrderStatus.eCancelled & ") AND (PrintOrderStatus=" & SoapApis.WebOrdersReference.ePrintOrderStatus.eOrderAcknowledgedNotPrinted & ") OR (PrintOrderStatus=" & SoapApis.WebOrdersReference.ePrintOrderStatus.ePrintRejected & ")", False) Then
-            If Not DirectCast(objWebOrders, cRecordset).EOF Then
-                Do Until DirectCast(objWebOrders, cRecordset).EOF
+        If objWebOrders.Open("Select * From WebOrdersHeader Where (OrderStatus <> " & SoapApis.WebOrdersReference.eOrderStatus.eCancelled & ") AND (PrintOrderStatus=" & SoapApis.WebOrdersReference.ePrintOrderStatus.eOrderAcknowledgedNotPrinted & ") OR (PrintOrderStatus=" & SoapApis.WebOrdersReference.ePrintOrderStatus.ePrintRejected & ")", False) Then
+            If Not objWebOrders.EOF Then
+                Do Until objWebOrders.EOF
                     objWeborder = New SoapApis.WebOrdersReference.cWebOrderRec
                     cWebOrdersAPI.InitRec(objWeborder, objWebOrders)
                     bOK = False
@@ -509,16 +509,16 @@ Partial Public Class cEposEngine
                         End If
                     End If
 
-                    DirectCast(objWebOrders, cRecordset).MoveNext()
+                    objWebOrders.MoveNext()
                 Loop
                 If iCount <> 0 Then
                     cLog.Log(gblOptions.szAppPath, cLog.eLogType.eWebOrders, "** Out PrintWebOrderReciepts End Count: " & iCount & " **")
                 End If
             End If
         Else
-            cLog.Log(gblOptions.szAppPath, cLog.eLogType.eWebOrders, "Failed To Open WebOrdersHead Error: " & DirectCast(objWebOrders, cRecordset).GetLastError.Description)
+            cLog.Log(gblOptions.szAppPath, cLog.eLogType.eWebOrders, "Failed To Open WebOrdersHead Error: " & objWebOrders.GetLastError.Description)
         End If
-        DirectCast(objWebOrders, cRecordset).Close()
+        objWebOrders.Close()
     End Sub
     Private Sub SetWebOrdersNotification(ByVal objResult As SoapApis.WebOrdersReference.cPollWebOrdersResult)
         If Not objResult Is Nothing Then

@@ -316,7 +316,7 @@ Partial Public Class cEposEngine
                 'Use the ECR button theme
                 m_objMainKeyboard.KeyboardTheme = gblOptions.cThisECR.ThisEcrButtonTheme
             Else
-                m_objMainKeyboard.KeyboardTheme = CType(rstHead.m_Theme, CustomControl.fsButton.Themes)
+                m_objMainKeyboard.KeyboardTheme = rstHead.m_Theme
             End If
         Else
             m_objMainKeyboard.KeyboardTheme = EposDatabase.cGlobalOptions.GetOption.DefaultTheme

@@ -70,7 +70,7 @@ Partial Public Class cEposEngine
             listrs.Close()
 
             objListSelection.SetDisplayType(3, False, 2, 0)
-            objListSelection.ShowDialog(CType(m_ObjBaseForm, System.Windows.Forms.IWin32Window))
+            objListSelection.ShowDialog(m_ObjBaseForm)
 
             If objListSelection.DialogResult = System.Windows.Forms.DialogResult.OK Then
                 lSelectedSeatingArea = CLng(objListSelection.SelectedItem())
