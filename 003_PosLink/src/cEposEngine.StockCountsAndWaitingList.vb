@@ -53,9 +53,9 @@ Partial Public Class cEposEngine
             If listrs.Find(String.Empty, False) Then
 
                 Do Until listrs.EOF()
-                    ' Areas with a restriction-type-2 entry for this terminal's location are left
+                    ' Areas with a seating-area restriction entry for this terminal's location are left
                     ' out of the list.
-                    If m_rstLocationRestrict.FindCache(gblOptions.cThisECR.EcrLocation, CType(2, cLocationsRestrict.eRestrictType), CLng(listrs.Fields("AreaNo"))) Is Nothing Then
+                    If m_rstLocationRestrict.FindCache(gblOptions.cThisECR.EcrLocation, cLocationsRestrict.eRestrictType.raSeatingAreas, CLng(listrs.Fields("AreaNo"))) Is Nothing Then
                         Dim objListItem As New RoundedListViewItem
                         ' ItemData holds the area number, which SelectedItem returns after OK.
                         objListItem.ItemData = listrs.LongValue("AreaNo")
@@ -532,7 +532,7 @@ Partial Public Class cEposEngine
 
         Dim lReason As Long = 0
 
-        If cGlobalFlags.GetOption(CType(133, cGlobalFlags.eFlagOptions)) = False Then
+        If cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eLegacyRedeemPoints) = False Then
 
             Dim objPosLinkLoyaltyRequests As New cPosLinkLoyaltyRequests(gblOptions.cThisECR, gblOptions.szAppPath, _
                                                                             cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, _
@@ -545,7 +545,7 @@ Partial Public Class cEposEngine
 
             If result IsNot Nothing Then
                 ' Only error status 0 is accepted. Any other status returns 0 without a prompt.
-                If (result.m_eErrorCode = CType(0, SoapApis.Loyalty.eNumErrorStatus)) Then
+                If (result.m_eErrorCode = SoapApis.Loyalty.eNumErrorStatus.NoError) Then
                     If result.m_arrCodes IsNot Nothing Then
 
                         Dim objCodeRec As SoapApis.Loyalty.CodesRec
