@@ -177,7 +177,7 @@ Partial Public Class cEposEngine
                 ' The image folder is joined to "Keyboard\" directly, so szImageFolders must end
                 ' with a path separator.
                 If objKeyBoardHead.BackGroundImage.Length > 0 Then
-                    'ECR specific image requests. FA-24.
+                    'ECR specific image requests.
                     m_objMainKeyboard.BackgroundImageFile = gblOptions.szImageFolders & "Keyboard\" & objKeyBoardHead.BackGroundImage
                 End If
                 m_objMainKeyboard.ImageScaleFormat = objKeyBoardHead.m_eImageScale

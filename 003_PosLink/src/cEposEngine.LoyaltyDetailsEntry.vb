@@ -351,7 +351,7 @@ Partial Public Class cEposEngine
                     ' fail with "No Card Number". A supplied card skips the dialog by treating it
                     ' as OK.
                     If szCardNo.Length = 0 Then
-                        If Not bUnattended Then 'Case 4632
+                        If Not bUnattended Then
                             Dim objCardInput As New frmEntry("ThankQ", cMagCardConfig.eNumCardTypes.eThankQ_ScannedCard, 0, False, False, "Scan Card")
                             With objCardInput
                                 .AutoCloseTimeOut = cGlobalOptions.GetOption.DialogTimeoutSeconds

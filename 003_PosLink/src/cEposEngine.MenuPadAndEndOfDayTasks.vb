@@ -286,7 +286,6 @@ Partial Public Class cEposEngine
         Return sRet
     End Function
 
-    'H1193
     Public Function SendOffLineTransactions(ByVal bUnattended As Boolean, ByRef objLabel As System.Windows.Forms.Label, ByVal bFromKeyPress As Boolean, ByVal objSelectedDevice As cEFTDeviceRec, ByRef objCurrentClerk As cClerkRec, ByRef objKeyEventArgs As PosLinkKeyEventArgs, ByVal bLogout As Boolean) As KEYRETURN_STRUCT
         Dim sRet As KEYRETURN_STRUCT = Nothing
         If objSelectedDevice Is Nothing Then
@@ -319,7 +318,6 @@ Partial Public Class cEposEngine
                     ' bLogout only takes effect in unattended mode; the attended dialog path never
                     ' sends a logoff.
                     objForm.SendOffLineTransactions()
-                    'H1193
                     If bLogout Then
                         'send logoff
                         objForm.SendLogout()
@@ -339,7 +337,6 @@ Partial Public Class cEposEngine
                 objForm = Nothing
             End If
         Else
-            ' H1953
             sRet.szText = cUsrTxt.Txt("OffLine Sending Disabled")
             sRet.iRetCode = EngineEnums.eNumRetCode.ResultError
         End If

@@ -100,7 +100,7 @@ Partial Public Class cEposEngine
                             End If
                         End If
                     End If
-                    ' 2021-02-12 Add Reset in Kitchen Video display (E442-62) 
+                    ' 2021-02-12 Add Reset in Kitchen Video display
                     cPrinting.UpdateKVStatus(gblOptions.szAppPath, objTrans, cKVDocument.enumQSRStatus.eSetPagerNo, objThisEcr, objCurrentClerk, Nothing, True)
                 End If
 
@@ -160,7 +160,7 @@ Partial Public Class cEposEngine
                 'the cash & ledger min/max conditions & actions would have been factored in from the original transaction
                 Dim objMedia As cMediaRec = (New cMedia).FindCache(objTransItem.Offset)
 
-                ' 2021-03-10 Get Correct Currency Code (PUP-507)
+                ' 2021-03-10 Get Correct Currency Code
                 Dim currencyCode As String = GetCurrencyCode(objMedia)
 
                 ' Ledger deposit and ledger settlement both go through RemoveLedgerDeposit with
