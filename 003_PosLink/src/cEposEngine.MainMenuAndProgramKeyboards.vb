@@ -49,14 +49,14 @@ Partial Public Class cEposEngine
 
         m_objMainKeyboard.BackColor = Color.Transparent
 
-        Dim objMainKeySnazzy As cMainMenuKeybDet
+        Dim objMainMenuKeyDet As cMainMenuKeybDet
         Dim objMainKeyboardHead As cKeyboardHeadRec
         ' This table lists the main menu options the keyboard must always offer.
         ' ShowHideMainMenuKey removes each option it finds on the saved layout, so only the
         ' missing ones are added at the end.
         Dim rst As New Collections.Hashtable
 
-        objMainKeySnazzy = New cMainMenuKeybDet
+        objMainMenuKeyDet = New cMainMenuKeybDet
 
         rst.Add(cMainMenuProgOptions.eOptions.Logon, "Logon")
         rst.Add(cMainMenuProgOptions.eOptions.ProgrammingMode, "Program Mode")
@@ -76,7 +76,7 @@ Partial Public Class cEposEngine
         End If
 
         'Load associated buttons from the Database
-        Dim KeySnazzyObjs As cKeyboardDetCache
+        Dim objKeyDetCache As cKeyboardDetCache
         Dim lLoadedKeyboard As Boolean = False
         If Not bForceRefresh Then
 
@@ -88,7 +88,7 @@ Partial Public Class cEposEngine
         '---------------------------------------------------------------------
         ' Load the kestrok keys from the database associated with this key
         '---------------------------------------------------------------------
-        KeySnazzyObjs = objMainKeySnazzy.FindCache(lOffset)
+        objKeyDetCache = objMainMenuKeyDet.FindCache(lOffset)
 
         'Create Controls on to the screen for each btn object
         Dim KeyDownType As KeyboardControl.cButton.eKeyBoardType = KeyboardControl.cButton.eKeyBoardType.MainMenu
@@ -119,8 +119,8 @@ Partial Public Class cEposEngine
 
         Dim objKeyDownObj As cKeyboardDetRec
 
-        If Not KeySnazzyObjs Is Nothing Then
-            For Each item In KeySnazzyObjs.m_CollPages
+        If Not objKeyDetCache Is Nothing Then
+            For Each item In objKeyDetCache.m_CollPages
 
                 objKeyDownObj = item.Value
 
@@ -427,7 +427,7 @@ Partial Public Class cEposEngine
 
 
         'Load associated buttons from the Database
-        Dim KeySnazzyObjs As cKeyboardDetCache
+        Dim objKeyDetCache As cKeyboardDetCache
         Dim lLoadedKeyboard As Boolean = False
         If Not bForceRefresh Then
             lCurrentKeyboard = m_objMainKeyboard.KeyboardLevel
@@ -436,7 +436,7 @@ Partial Public Class cEposEngine
         '---------------------------------------------------------------------
         ' Load the kestrok keys from the database associated with this key
         '---------------------------------------------------------------------
-        KeySnazzyObjs = objProgKey.FindCache(1)
+        objKeyDetCache = objProgKey.FindCache(1)
 
         Dim iExitModeCount As Integer = 0
         Dim bExitProgramExists As Boolean = False
@@ -451,13 +451,13 @@ Partial Public Class cEposEngine
         Dim item As KeyValuePair(Of String, cKeyboardDetRec)
         Dim objKeyDownObj As cKeyboardDetRec
 
-        If Not KeySnazzyObjs Is Nothing Then
+        If Not objKeyDetCache Is Nothing Then
 
             ' On a small device the stored positions, sizes and fonts are ignored. The handheld
             ' keys are reflowed one cell each, in key order, across as many pages as they need.
             If m_eDeviceMode = enumDeviceMode.eSmallDevice Then
 
-                Dim arrMyWork As New ArrayList(KeySnazzyObjs.m_CollPages.Keys)
+                Dim arrMyWork As New ArrayList(objKeyDetCache.m_CollPages.Keys)
 
                 ' Keys are visited in the sorted order of the collection's string keys, and that
                 ' order decides where each key lands.
@@ -471,7 +471,7 @@ Partial Public Class cEposEngine
                 Dim strKeyOffset As String
                 For Each strKeyOffset In arrMyWork
 
-                    objKeyDownObj = KeySnazzyObjs.m_CollPages.Item(strKeyOffset)
+                    objKeyDownObj = objKeyDetCache.m_CollPages.Item(strKeyOffset)
 
                     ' Only keys flagged for handheld use are placed on a small device.
                     If objKeyDownObj.HandHeldIncludeKey(False, True) Then
@@ -557,7 +557,7 @@ Partial Public Class cEposEngine
 
             Else
 
-                For Each item In KeySnazzyObjs.m_CollPages
+                For Each item In objKeyDetCache.m_CollPages
                     objKeyDownObj = item.Value
 
                     KeyOut = m_objMainKeyboard.Init(gblOptions.szAppPath, objKeyDownObj.m_KeyboardNo, _
