@@ -29,7 +29,7 @@ Partial Public Class cEposEngine
                 ' be edited. They are rebuilt after the comp, whatever its result.
                 If (CurrentMode = eMode.ePaymentScreen) Then
                     ' Remove Any Subtotals and turn On Editing
-                    objTrans.RemoveSubTotalLines(gblOptions.szAppPath, , objJournal, CurrencySymbolFormatted, Nothing, objCurrentClerk, objThisEcr, objSalesBroadcast, False, objRearForm, CType(objRearDisplay, cRearDisplay), objCCTVDevice)
+                    objTrans.RemoveSubTotalLines(gblOptions.szAppPath, , objJournal, CurrencySymbolFormatted, Nothing, objCurrentClerk, objThisEcr, objSalesBroadcast, False, objRearForm, objRearDisplay, objCCTVDevice)
                 End If
 
                 Dim objTransItem As cTransItem = Nothing
@@ -316,7 +316,7 @@ Partial Public Class cEposEngine
                                                     ' 7/15 = 0.4667. The first line gets 10.00 x 0.4667
                                                     ' = 4.6667, rounded down to 4.66, and the last line
                                                     ' gets 7.00 - 4.66 = 2.34.
-                                                    Dim dPercentBreak As Double = (CDbl(dValue) / CDbl(dItemValue))
+                                                    Dim dPercentBreak As Double = (dValue / CDbl(dItemValue))
 
                                                     Dim dNewValue As Decimal = CDec(dValue)
 
