@@ -100,7 +100,7 @@ Partial Public Class cEposEngine
                                 End If
                             End If
 
-                            If (objReturn.iRetCode = 0 AndAlso iReasonCount > 0) Then
+                            If (objReturn.iRetCode = eNumRetCode.ResultOK AndAlso iReasonCount > 0) Then
                                 If (Not bUnattended) Then
                                     objFrm.ShowDialog(m_ObjBaseForm)
                                     If (objFrm.DialogResult() = DialogResult.OK) Then
@@ -140,7 +140,7 @@ Partial Public Class cEposEngine
 
                     ' From here on, a zero return code is taken to mean no earlier step failed or
                     ' was cancelled.
-                    If (objReturn.iRetCode = 0) Then
+                    If (objReturn.iRetCode = eNumRetCode.ResultOK) Then
                         Dim lReason As Long = 0
 
                         Dim lCompCodeNo As Long = 0
@@ -210,7 +210,7 @@ Partial Public Class cEposEngine
                                 End If
                             End If
 
-                            If (objReturn.iRetCode = 0) Then
+                            If (objReturn.iRetCode = eNumRetCode.ResultOK) Then
                                 If (objCompList.Count > 0) Then
                                     ' A zero summed total is refused here. This also keeps the
                                     ' ratio calculation below from dividing by zero.
@@ -298,7 +298,7 @@ Partial Public Class cEposEngine
                                                 End If
                                             End If
 
-                                            If (objReturn.iRetCode = 0) Then
+                                            If (objReturn.iRetCode = eNumRetCode.ResultOK) Then
                                                 ' The value entry has no MaxValue, so the cap to the
                                                 ' summed line totals is applied here. A value equal
                                                 ' to the total gives a ratio of 1, and every line is
@@ -342,7 +342,7 @@ Partial Public Class cEposEngine
                                             End If
                                         End If
 
-                                        If (objReturn.iRetCode = 0) Then
+                                        If (objReturn.iRetCode = eNumRetCode.ResultOK) Then
                                             Dim szReason As String = String.Empty
                                             ' The free-text reason is only asked for on an
                                             ' attended terminal when the key requests it.
@@ -363,7 +363,7 @@ Partial Public Class cEposEngine
                                                 objFrm = Nothing
                                             End If
 
-                                            If (objReturn.iRetCode = 0) Then
+                                            If (objReturn.iRetCode = eNumRetCode.ResultOK) Then
                                                 ' An empty typed reason falls back to the reason
                                                 ' description, or to "Complimentary" when no reason
                                                 ' was chosen.
@@ -417,7 +417,7 @@ Partial Public Class cEposEngine
                         SafeInitPaymentKeyboard(objJournal, True, False, objTrans)
                     End If
 
-                    If (objReturn.iRetCode = 0) Then
+                    If (objReturn.iRetCode = eNumRetCode.ResultOK) Then
                         ' A sale comped down to nothing to pay can be finalised straight away with
                         ' the media type whose type is none. The prompt defaults to the second
                         ' button ("No").
@@ -513,7 +513,7 @@ Partial Public Class cEposEngine
                     objReturn = ShowKPPreview(objTrans, objCurrentClerk)
                 End If
 
-                If (objReturn.iRetCode = 0) Then
+                If (objReturn.iRetCode = eNumRetCode.ResultOK) Then
                     For Each objTransItem In objTrans.Transactions.Items
                         ' Groups already cashed off are skipped so their items are not sent a
                         ' second time.

@@ -30,7 +30,7 @@ Partial Public Class cEposEngine
 
         ' The whole return structure comes from this check. Later steps look only at its iRetCode.
         tRet = CheckNormalTransaction(objTrans, True)
-        If tRet.iRetCode = 0 Then
+        If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             If Not objTrans Is Nothing Then
                 ' A missing transaction is not rejected here. It falls through to the
                 ' NoTransaction branch further down.
@@ -182,7 +182,7 @@ Partial Public Class cEposEngine
         tRet.szText = String.Empty
 
         tRet = CheckNormalTransaction(objTrans, True)
-        If tRet.iRetCode = 0 Then
+        If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             If Not objTrans Is Nothing Then
                 If objTrans.TrackType <> cTransaction.eTrackType.Sales Then
                     tRet.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -339,7 +339,7 @@ Partial Public Class cEposEngine
         tRet.szText = String.Empty
 
         tRet = CheckNormalTransaction(objTrans, True)
-        If tRet.iRetCode = 0 Then
+        If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             If Not objTrans Is Nothing Then
                 If objTrans.TrackType <> cTransaction.eTrackType.Sales Then
                     tRet.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -400,7 +400,7 @@ Partial Public Class cEposEngine
 
                 ' The add runs only when the code is exactly 0. A non-error, non-zero code from
                 ' CheckNormalTransaction therefore adds nothing but is still returned.
-                If tRet.iRetCode = 0 Then
+                If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
                     objTrans.AddDRSPaidOut(objJournal, CurrencySymbolFormatted, dPaymentValue, objCurrentClerk, objThisECR, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride, objFlags.m_lMediaRestriction, iQuantity)
                 End If
             End If
@@ -429,7 +429,7 @@ Partial Public Class cEposEngine
         tRet.szText = String.Empty
 
         tRet = CheckNormalTransaction(objTrans, True)
-        If tRet.iRetCode = 0 Then
+        If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             If Not objTrans Is Nothing Then
                 If objTrans.TrackType <> cTransaction.eTrackType.Sales Then
                     tRet.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -469,7 +469,7 @@ Partial Public Class cEposEngine
                             objEntry.Dispose()
                             objEntry = Nothing
                         End If
-                        If tRet.iRetCode = 0 AndAlso dPaymentValue <> 0 Then
+                        If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK AndAlso dPaymentValue <> 0 Then
                             ' Values of 9999999 or more are refused as over the limit.
                             If dPaymentValue < 9999999 Then
                                 ' If the transaction already holds a deposit line, its customer is
@@ -524,7 +524,7 @@ Partial Public Class cEposEngine
                                         End If
 
                                         ' If we are still ok then finish.
-                                        If tRet.iRetCode = 0 Then
+                                        If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
                                             objTrans.AddDepositReceived(objJournal, CurrencySymbolFormatted, dPaymentValue, _
                                                                         objCurrentClerk, gblOptions.cThisECR, _
                                                                         objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride, szAccountandName, objRec1.m_szEmail)
@@ -572,7 +572,7 @@ Partial Public Class cEposEngine
         tRet.szText = String.Empty
 
         tRet = CheckNormalTransaction(objTrans, True)
-        If tRet.iRetCode = 0 Then
+        If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             If Not objTrans Is Nothing Then
                 If objTrans.TrackType <> cTransaction.eTrackType.Sales Then
                     tRet.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -613,7 +613,7 @@ Partial Public Class cEposEngine
                     End If
                     ' A confirmed value of 0 ends the function without adding anything or setting
                     ' an error.
-                    If tRet.iRetCode = 0 AndAlso dPaymentValue <> 0 Then
+                    If tRet.iRetCode = EngineEnums.eNumRetCode.ResultOK AndAlso dPaymentValue <> 0 Then
                         ' Values of 9999999 or more are refused as over the limit.
                         If dPaymentValue < 9999999 Then
                             If tRet.iRetCode <> EngineEnums.eNumRetCode.ResultError Then

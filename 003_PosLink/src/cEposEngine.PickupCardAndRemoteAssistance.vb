@@ -36,7 +36,7 @@ Partial Public Class cEposEngine
 
         ' A fresh structure has iRetCode 0, so this skips the lookup once the entry dialog was
         ' cancelled.
-        If KeyreturnStructure.iRetCode = 0 Then
+        If KeyreturnStructure.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             If szCardNo.Length > 0 Then
                 Dim bOutOfDate As Boolean
                 Dim objTracks As Collection
@@ -106,7 +106,7 @@ Partial Public Class cEposEngine
                 End If
 
 
-                If KeyreturnStructure.iRetCode = 0 Then
+                If KeyreturnStructure.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
                     If szCardNo.Length > 0 Then
 
 
@@ -128,7 +128,7 @@ Partial Public Class cEposEngine
 
                         ' After the check against this transaction, the card is checked against
                         ' every track held by the tracking store.
-                        If KeyreturnStructure.iRetCode = 0 Then
+                        If KeyreturnStructure.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
                             'check to see if this card has already been assigned to a track.
 
                             Dim bOutOfDate As Boolean
@@ -149,7 +149,7 @@ Partial Public Class cEposEngine
 
                         End If
 
-                        If KeyreturnStructure.iRetCode = 0 Then
+                        If KeyreturnStructure.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
                             ' Reached only when both checks found no existing allocation.
                             objTrans.AddTrackPickupCard(objJournal, CurrencySymbolFormatted, szCardNo, objCurrentClerk, gblOptions.cThisECR, m_objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice, objKeyEventArgs.SecurityClerkOverride)
                         End If
@@ -281,7 +281,7 @@ Partial Public Class cEposEngine
             KeyBoard.Dispose() : KeyBoard = Nothing
         End If
 
-        If KeyreturnStructure.iRetCode = 0 Then
+        If KeyreturnStructure.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
             ' An empty entry from the keyboard does nothing and returns with no error and no
             ' message.
             If szEmail.Length > 0 Then
@@ -550,7 +550,7 @@ Partial Public Class cEposEngine
 
                         End If
 
-                        If KeyreturnStructure.iRetCode = 0 Then
+                        If KeyreturnStructure.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
 
                             Dim cBars As New cBarcodes
                             Dim cBR As New cBarcodeRec

@@ -280,7 +280,7 @@ Partial Public Class cEposEngine
         End If
 
         ' The balance lookup runs only if no error was set above and a card number exists.
-        If RetStruct.iRetCode = 0 AndAlso szCardNox.Length > 0 Then
+        If RetStruct.iRetCode = EngineEnums.eNumRetCode.ResultOK AndAlso szCardNox.Length > 0 Then
 
             Select Case objCheckFlags.m_eCashLessType
                 Case cOptionsRec.eCashLessSystem.ePayPoint

@@ -39,7 +39,7 @@ Partial Public Class cEposEngine
         ' code is 0.
         ReturnInfo = GetSelectedClerkForFunction(objCurrentClerk, bPasssword, iClerkID)
 
-        If iClerkID > 0 AndAlso ReturnInfo.iRetCode = 0 Then
+        If iClerkID > 0 AndAlso ReturnInfo.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
 
             Dim objSetClerkDevice As New frmAllocateClerkDevice(iClerkID)
             objSetClerkDevice.ShowDialog(m_ObjBaseForm)
