@@ -130,7 +130,7 @@ Partial Public Class cEposEngine
 
                                 ' Go on only while eStatus still equals its starting value. Either
                                 ' parse failure above sets eExpired and stops this payment here.
-                                If eStatus = 0 Then
+                                If eStatus = cZapperRequests.eACKStatus.eUNKNOWN Then
                                     If htTrackNames.ContainsKey(lTransGUID) Then
                                         cTRec = CType(htTrackNames(lTransGUID), cTrackMasterRec)
                                         ' Only a track with m_iOnEcr of 0 is paid. Any other value
@@ -274,10 +274,9 @@ Partial Public Class cEposEngine
                                 eStatus = cZapperRequests.eACKStatus.eSuccessful
                             End If
 
-                            ' Only a non-zero status is acknowledged. Whichever status equals 0
-                            ' leaves the payment unacknowledged on this pass, so check the enum
-                            ' values before changing any status set below.
-                            If eStatus <> 0 Then cZaproClient.AckPayment(cPayment.m_szPaymentId, szError, eStatus)
+                            ' Only a status other than eUNKNOWN is acknowledged. A payment left at
+                            ' eUNKNOWN stays unacknowledged on this pass.
+                            If eStatus <> cZapperRequests.eACKStatus.eUNKNOWN Then cZaproClient.AckPayment(cPayment.m_szPaymentId, szError, eStatus)
                             cLog.Log(gblOptions.szAppPath, cLog.eLogType.eZapperEvents, "Payment End Status: " & eStatus & " Error: " & szError)
                         Next
                     End If
