@@ -611,7 +611,7 @@ Partial Public Class cEposEngine
 		Dim objPepperRequests As New cPepperRequests(gblOptions.cThisECR.EcrNo, gblOptions.cThisECR.Description, gblOptions.cThisECR.PepperTerminalCode, gblOptions.szAppPath, objPepperInterface.URL, objPepperInterface.ApplicationID, objPepperInterface.APIToken, objPepperInterface.LocationID, objPepperInterface.TimeOut, EposDatabase.cGlobalOptions.GetOption.LocationCode, EposDatabase.cGlobalOptions.GetOption.CompanyCode, gblOptions.szVersionString)
 		Dim objPepperResult As cPepperRequests.cGetPepperUserDetailResult
 		If bUnattended Then
-			objPepperResult = objPepperRequests.GetPepperUserDetail(szUserID, DATADUMPCHECK_SECONDS)
+			objPepperResult = objPepperRequests.GetPepperUserDetail(szUserID, 10)
 		Else
 			objPepperResult = objPepperRequests.GetPepperUserDetail(szUserID, objPepperInterface.TimeOut)
 		End If

@@ -43,7 +43,7 @@ Partial Public Class cEposEngine
 
             objResult.iRetCode = EngineEnums.eNumRetCode.ResultOK
 
-            Dim objJob As New frmTCPJob(Nothing, gblOptions.szAppPath, gblOptions.cThisECR, EposComms.cTCPServer2.IRCJobTypes.RequestIsNewMaster, String.Empty, DATADUMPCHECK_SECONDS, 30, frmTCPJob.eMethod.eTCP, gblOptions.cThisECR.IPAddress)
+            Dim objJob As New frmTCPJob(Nothing, gblOptions.szAppPath, gblOptions.cThisECR, EposComms.cTCPServer2.IRCJobTypes.RequestIsNewMaster, String.Empty, 10, 30, frmTCPJob.eMethod.eTCP, gblOptions.cThisECR.IPAddress)
             Dim arrIPs As ArrayList = Nothing
 
             objJob.AutoCloseTimeOut = 0
@@ -128,7 +128,7 @@ Partial Public Class cEposEngine
                     Else
 
                         Dim eRes As frmPopupBase.eButtonSelected
-                        eRes = SafeShowMsgBox(EposDatabase.cUsrTxt.Txt("Tracking"), EposDatabase.cUsrTxt.Txt("Make This Master Terminal") & " ?", DATADUMPCHECK_SECONDS, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2)
+                        eRes = SafeShowMsgBox(EposDatabase.cUsrTxt.Txt("Tracking"), EposDatabase.cUsrTxt.Txt("Make This Master Terminal") & " ?", 10, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2)
 
                         If eRes <> frmPopupBase.eButtonSelected.eButton1 Then
                             objResult.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -214,7 +214,7 @@ Partial Public Class cEposEngine
                     ' A failed broadcast marks the result as an error, but the status bar,
                     ' journal, e-mail and online broadcast below still run, because the
                     ' configuration and tracking changes above are already saved.
-                    Dim objJob2 As New frmTCPJob(gblOptions.szAppPath, gblOptions.cThisECR, EposComms.cUDPSender.eIRCJobTypes.OLIR, gblOptions.cThisECR.TCPSendString, DATADUMPCHECK_SECONDS, 30, frmTCPJob.eMethod.eUDP, gblOptions.cThisECR.IPAddress)
+                    Dim objJob2 As New frmTCPJob(gblOptions.szAppPath, gblOptions.cThisECR, EposComms.cUDPSender.eIRCJobTypes.OLIR, gblOptions.cThisECR.TCPSendString, 10, 30, frmTCPJob.eMethod.eUDP, gblOptions.cThisECR.IPAddress)
 
                     objJob2.AutoCloseTimeOut = 0
 

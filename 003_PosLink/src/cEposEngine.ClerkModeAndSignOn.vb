@@ -188,7 +188,7 @@ Partial Public Class cEposEngine
                 objMsgBox = New frmMsgBox(szTitle, szMessage)
                 objMsgBox.ButtonText(1, cUsrTxt.Txt("OK"))
                 ' Closes itself after 60 seconds as if OK had been pressed.
-                objMsgBox.SetAutoCloseTimeOut(BUSDATECHECK_SECONDS, frmPopupBase.eButtonSelected.eButton1)
+                objMsgBox.SetAutoCloseTimeOut(60, frmPopupBase.eButtonSelected.eButton1)
                 objMsgBox.TopMost = True
 
                 ' The alert sound is optional; it plays only when the file is in the application

@@ -76,7 +76,7 @@ Partial Public Class cEposEngine
 
             ' This widens the box rather than shrinking it, leaving exactly a 60 margin. A 1024
             ' working area with an 800 scaled box gives a width of 964; a 1000 box is left as is.
-            If Me.WorkingArea.Width - iBoxSize.Width > BUSDATECHECK_SECONDS Then iBoxSize.Width = Me.WorkingArea.Width - BUSDATECHECK_SECONDS
+            If Me.WorkingArea.Width - iBoxSize.Width > 60 Then iBoxSize.Width = Me.WorkingArea.Width - 60
 
             objSelectionFrm.Size = iBoxSize
 

@@ -231,7 +231,7 @@ Partial Public Class cEposEngine
 
                                             If (objCompRec.m_eValueType = FunctionFlags.cComplimentary.eCompValueType.ePercentage) Then
                                                 If (Not bUnattended) Then
-                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Percentage"), cMagCardConfig.eNumCardTypes.enumNone, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Percentage"), cMagCardConfig.eNumCardTypes.enumNone, 10, False, False, String.Empty)
                                                     objEntry.DecimalPlaces = 0
                                                     objEntry.MaxEntryLength = 3
                                                     objEntry.MaxValue = 100
@@ -274,7 +274,7 @@ Partial Public Class cEposEngine
                                                 If (Not bUnattended) Then
                                                     ' Money entry allows 2 decimal places but sets no
                                                     ' maximum. The total is checked after entry instead.
-                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.enumNone, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                                                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.enumNone, 10, False, False, String.Empty)
                                                     objEntry.DecimalPlaces = 2
                                                     objEntry.MaxEntryLength = 6
 

@@ -108,9 +108,9 @@ Partial Public Class cEposEngine
         EposDatabase.cUtilities.CreateFolder(szAppPath & "PLUStock\Failed")
 
 
-        ' Starts from BUSDATECHECK_SECONDS (60) and is lowered to 7 when the terminal runs in
+        ' Starts from 60 and is lowered to 7 when the terminal runs in
         ' small-device mode.
-        Dim iCheckBusDateDays As Integer = BUSDATECHECK_SECONDS
+        Dim iCheckBusDateDays As Integer = 60
         If (gblOptions.eDeviceMode = enumDeviceMode.eSmallDevice) Then
             iCheckBusDateDays = 7
         End If
@@ -126,7 +126,7 @@ Partial Public Class cEposEngine
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "StockNetUpdates\Backup", "*.*", 20)
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "DataDump", "*.*", 2)
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "FailedTrackComms", "*.*", 2)
-        EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "FailedWebVouchers", "*.*", DATADUMPCHECK_SECONDS)
+        EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "FailedWebVouchers", "*.*", 10)
         ' The only use of iCheckBusDateDays: 60 normally, 7 on a small device.
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "Journal", "*.txt", iCheckBusDateDays)
         ' Patterns aimed at szAppPath itself act on the application root. Any new root file whose
@@ -156,10 +156,10 @@ Partial Public Class cEposEngine
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "ReportTotals", "*.{d}", 0)
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "LiveStore", "*.*", 30)
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "LiveStore\Failed", "*.*", 30)
-        EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "LiveStore\XMLLog", "*.*", DATADUMPCHECK_SECONDS)
+        EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "LiveStore\XMLLog", "*.*", 10)
 
         'UPDATED FOLDERS
-        EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "NoneRoomsSales", "*.*", DATADUMPCHECK_SECONDS)
+        EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "NoneRoomsSales", "*.*", 10)
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "Images\Keyboard\", "*.tmp", 0)
         EposDatabase.cUtilities.DeleteFilesFromFolder(szAppPath & "WebOrderStatusToSend", "*.*", 3)
 
@@ -631,7 +631,7 @@ Partial Public Class cEposEngine
             cTracking.m_objMasterTerminal = New cECRRec
             gblOptions.cThisECR.IsMaster = False
             If bWantNoMasterMessage Then
-                SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("No Tracking Master Found"), DATADUMPCHECK_SECONDS, cUsrTxt.Txt("OK"))
+                SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("No Tracking Master Found"), 10, cUsrTxt.Txt("OK"))
             End If
         Else
             cTracking.MasterTerminal.InitFromEcrRec(objMaster)

@@ -132,7 +132,7 @@ Partial Public Class cEposEngine
             Dim bInactiveTimerEnabled As Boolean = InactiveTimerEnabled
             InactiveTimerEnabled = True
             m_bBreakWait1 = True
-            WaitForPendingSalesWrite(DATADUMPCHECK_SECONDS * 2)
+            WaitForPendingSalesWrite(10 * 2)
             InactiveTimerEnabled = bInactiveTimerEnabled
 
             Dim objTotals As New cReportTotals
@@ -150,10 +150,10 @@ Partial Public Class cEposEngine
                                                                                                  gblOptions.szVersionString)
 
             ' A sales recording error does not stop the close. The message box closes itself after
-            ' BUSDATECHECK_SECONDS, even on unattended runs.
+            ' 60 seconds, even on unattended runs.
             If objResultSales.m_bError = True Then
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.Interfaces, "Record Sales Data Error: " & objResultSales.m_szError)
-                SafeShowMsgBox("Reset Sales Error", objResultSales.m_szError, BUSDATECHECK_SECONDS, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+                SafeShowMsgBox("Reset Sales Error", objResultSales.m_szError, 60, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
 
             End If
 
@@ -162,7 +162,7 @@ Partial Public Class cEposEngine
             ' Catch-up runs skip the disk check and the EFT info step.
             If bIsCatchupProc = False Then
 
-                CheckFreeDiskSpace(DATADUMPCHECK_SECONDS)
+                CheckFreeDiskSpace(10)
 
                 If m_eDeviceMode <> enumDeviceMode.eSmallDevice Then
                     EFTInfo_Function(Nothing, Nothing, Nothing, objKeyEventArgs, objCurrentClerk, bFromBoot)

@@ -31,7 +31,7 @@ Partial Public Class cEposEngine
         objKeyReturnStruct.szText = String.Empty
         objKeyReturnStruct.iRetCode = eNumRetCode.ResultOK
 
-        cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "In AllocateBioMetricDevice_Function")
+        cLog.Log(gblOptions.szAppPath, 10, "In AllocateBioMetricDevice_Function")
 
         Dim bOpen As Boolean = False
         Try
@@ -79,7 +79,7 @@ Partial Public Class cEposEngine
                 Else
                     objKeyReturnStruct.bResetFunctionBarPage = False
                     objKeyReturnStruct.iRetCode = eNumRetCode.ResultError
-                    cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "AllocateBio Abort")
+                    cLog.Log(gblOptions.szAppPath, 10, "AllocateBio Abort")
                 End If
                 objalocateBio.Dispose()
                 objalocateBio = Nothing
@@ -88,10 +88,10 @@ Partial Public Class cEposEngine
             ' The reader is reopened whenever a clerk was selected, including when the dialog was
             ' cancelled.
             If lSelectedClerk > 0 Then
-                cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "AllocateBio Reopen Reader")
+                cLog.Log(gblOptions.szAppPath, 10, "AllocateBio Reopen Reader")
                 Dim objResult As cBioMetric.cBioMetricResult = OpenBioMetrics(False, Nothing)
                 If Not objResult Is Nothing Then
-                    cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "AllocateBio OpenBioMetrics Result = " & objResult.m_bOK & " Error: " & objResult.m_szError)
+                    cLog.Log(gblOptions.szAppPath, 10, "AllocateBio OpenBioMetrics Result = " & objResult.m_bOK & " Error: " & objResult.m_szError)
                 End If
 
                 If objKeyReturnStruct.iRetCode = eNumRetCode.ResultOK Then
@@ -99,7 +99,7 @@ Partial Public Class cEposEngine
                         ' A failed reopen is shown to the user but does not stop the template
                         ' sends below.
                         If objResult.m_bOK = False Then
-                            cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "BioMetrics Failed: " & objResult.m_szError)
+                            cLog.Log(gblOptions.szAppPath, 10, "BioMetrics Failed: " & objResult.m_szError)
                             SafeShowMsgBox("Error", "BioMetrics Failed: " & objResult.m_szError, 30, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
                         End If
 
@@ -109,7 +109,7 @@ Partial Public Class cEposEngine
                             While enumUserItem.MoveNext
                                 Dim itemuser As DictionaryEntry = DirectCast(enumUserItem.Current, DictionaryEntry)
                                 objTemp = itemuser.Value
-                                cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "AllocateBio Clerk: " & objTemp.m_lClerkID & " Finger " & objTemp.m_lFingerID & " Mode: " & objTemp.m_eMode)
+                                cLog.Log(gblOptions.szAppPath, 10, "AllocateBio Clerk: " & objTemp.m_lClerkID & " Finger " & objTemp.m_lFingerID & " Mode: " & objTemp.m_eMode)
                                 Select Case objTemp.m_eMode
                                     Case frmAllocateBioMetricDevice.cAssignment.eAllocMode.eAssigned
                                         ' The saved template is copied under the same file name
@@ -128,7 +128,7 @@ Partial Public Class cEposEngine
                         End If
                     End If
                 Else
-                    cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "Result not ok user pressed cancel")
+                    cLog.Log(gblOptions.szAppPath, 10, "Result not ok user pressed cancel")
                 End If
 
             End If
@@ -143,13 +143,13 @@ Partial Public Class cEposEngine
             If cUtilities.FileExists(gblOptions.szAppPath & "BioMetricsV2.dll") = False Then
                 objKeyReturnStruct.szText &= Chr(13) & Chr(10) & cUsrTxt.Txt("BioMetricsV2.dll Not Found")
             End If
-            cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "Error: " & objKeyReturnStruct.szText)
+            cLog.Log(gblOptions.szAppPath, 10, "Error: " & objKeyReturnStruct.szText)
         End If
 
         If objKeyReturnStruct.iRetCode = eNumRetCode.ResultOK Then
-            cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "Out AllocateBioMetricDevice_Function")
+            cLog.Log(gblOptions.szAppPath, 10, "Out AllocateBioMetricDevice_Function")
         Else
-            cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "Out AllocateBioMetricDevice_Function Error: " & objKeyReturnStruct.szText)
+            cLog.Log(gblOptions.szAppPath, 10, "Out AllocateBioMetricDevice_Function Error: " & objKeyReturnStruct.szText)
         End If
         Return objKeyReturnStruct
     End Function
@@ -497,12 +497,12 @@ Partial Public Class cEposEngine
                 If objAdjustmentResult.iRetCode = eNumRetCode.ResultError Then
                     objCheckResult = objEagleEyeRequests.CheckVoucher(szVoucherCode, objCurrentClerk, eReaderType, cEagleEyeRequests.eNumMessageType.eUNLOCK, objCheckResult.m_szTransNo, objTrans.RefundFlags.IsRefund, BaseCurrency)
                     If objCheckResult.m_bError = True Then
-                        cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
+                        cLog.Log(gblOptions.szAppPath, 10, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
                     End If
                 ElseIf bValidateOnly = True Then
                     objCheckResult = objEagleEyeRequests.CheckVoucher(szVoucherCode, objCurrentClerk, eReaderType, cEagleEyeRequests.eNumMessageType.eUNLOCK, objCheckResult.m_szTransNo, objTrans.RefundFlags.IsRefund, BaseCurrency)
                     If objCheckResult.m_bError = True Then
-                        cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
+                        cLog.Log(gblOptions.szAppPath, 10, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
                     End If
 
                 End If
@@ -515,7 +515,7 @@ Partial Public Class cEposEngine
             If objCheckResult.m_bDontReleaseLock = False Then
                 objCheckResult = objEagleEyeRequests.CheckVoucher(szVoucherCode, objCurrentClerk, eReaderType, cEagleEyeRequests.eNumMessageType.eUNLOCK, objCheckResult.m_szTransNo, objTrans.RefundFlags.IsRefund, BaseCurrency)
                 If objCheckResult.m_bError = True Then
-                    cLog.Log(gblOptions.szAppPath, DATADUMPCHECK_SECONDS, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
+                    cLog.Log(gblOptions.szAppPath, 10, "EagleEye Unlock Failed: " & objCheckResult.m_szError)
                 End If
             End If
         End If

@@ -128,7 +128,7 @@ Partial Public Class cEposEngine
                             End If
                         Case 99999
                             'LOOK UP PIN
-                            Dim fEntry As New frmEntry("Pin Required", eNumCardTypes.eMagstripe, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                            Dim fEntry As New frmEntry("Pin Required", eNumCardTypes.eMagstripe, 10, False, False, String.Empty)
                             fEntry.ShowDialog(m_ObjBaseForm)
                             If fEntry.DialogResult = Windows.Forms.DialogResult.OK Then
                                 ' szPin is kept across passes and sent with every later charge

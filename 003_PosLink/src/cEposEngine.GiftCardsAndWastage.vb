@@ -31,7 +31,7 @@ Partial Public Class cEposEngine
         ' A preset value of zero or less in the function record means the value has to be keyed
         ' in.
         If objFlags.m_dValue <= 0 Then
-            Dim objfrmEntry As frmEntry = New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumValueOnly, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+            Dim objfrmEntry As frmEntry = New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumValueOnly, 10, False, False, String.Empty)
             objfrmEntry.DecimalPlaces = 2
             objfrmEntry.ShowDialog(m_ObjBaseForm)
             If (objfrmEntry.DialogResult = System.Windows.Forms.DialogResult.OK) Then
@@ -504,7 +504,7 @@ Partial Public Class cEposEngine
         objret.szJournalText = String.Empty
 
         Dim objFlags As New EposDatabase.FunctionFlags.cEnterFloat(objRec)
-        Dim objSingleEntry As New frmEntry(cUsrTxt.Txt("Enter Float"), cMagCardConfig.eNumCardTypes.eNumValueOnly, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+        Dim objSingleEntry As New frmEntry(cUsrTxt.Txt("Enter Float"), cMagCardConfig.eNumCardTypes.eNumValueOnly, 10, False, False, String.Empty)
         Dim dFloatValue As Double = 0
         Dim objReportTotals As New EposDatabase.cReportTotals
         ' The float already stored for this terminal is read so that the entry dialog starts with

@@ -225,7 +225,7 @@ Partial Public Class cEposEngine
 
                             Dim rsCs As cKeyboardDetRec = kvp.Value
                             Dim objButton As CustomControl.KeyboardControl.cButton = m_objMainKeyboard.Init(gblOptions.szAppPath,
-                                   rsCs.m_KeyboardNo, rsCs.Sector(DATADUMPCHECK_SECONDS, 6), rsCs.SectorCol(6), rsCs.SectorRow(DATADUMPCHECK_SECONDS), rsCs.m_TextColour, rsCs.m_KeyColour, rsCs.m_KeyType, rsCs.KeyText,
+                                   rsCs.m_KeyboardNo, rsCs.Sector(10, 6), rsCs.SectorCol(6), rsCs.SectorRow(10), rsCs.m_TextColour, rsCs.m_KeyColour, rsCs.m_KeyType, rsCs.KeyText,
                                    rsCs.m_KeyOffset, rsCs.m_KeysRight, rsCs.m_KeysDown, rsCs.m_SecurityEnabled, rsCs.m_SecurityGroups, rsCs.m_BtnImagePos,
                                    rsCs.m_szImageFileName, rsCs.m_FontFamily, rsCs.m_FontSize, rsCs.m_FontStyle, rsCs.m_UseItemDescription, rsCs.CountDownGroup,
                                    rsCs.ItemData, eButtonKeyType, String.Empty, rsCs.m_eTextAlignment, rsCs.m_iModifier, rsCs.m_iPromptGroup)

@@ -233,7 +233,7 @@ Partial Public Class cEposEngine
                 m_objWebOrderService.SetPollMode(False)
             End If
             Dim iNumOrders As Integer = 0
-            objResult = m_objWebOrderService.AddWebOrdersToDatabase(Now(), DATADUMPCHECK_SECONDS, m_szWebOrders_ServiceException, bLongPoll)
+            objResult = m_objWebOrderService.AddWebOrdersToDatabase(Now(), 10, m_szWebOrders_ServiceException, bLongPoll)
 
             m_dtLastWebOrdersPollTime = Now()
 

@@ -289,7 +289,7 @@ Partial Public Class cEposEngine
             '-----------------------------------------------------------------------
             Dim dlgSelect As New frmStockNetSelectLedgerDeposit(objRetValue.dRetValue, frmStockNetSelectLedgerDeposit.enumMode.eDeposit, gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year, frmStockNetSelectLedgerDeposit.ePrintType.eNone, bRefund)
             Dim szNewSize As Size = cUtilities.ScaleDimensions(dlgSelect.Size, WorkingArea(), 0)
-            If WorkingArea.Width - szNewSize.Width > BUSDATECHECK_SECONDS Then szNewSize.Width = WorkingArea.Width - BUSDATECHECK_SECONDS
+            If WorkingArea.Width - szNewSize.Width > 60 Then szNewSize.Width = WorkingArea.Width - 60
             dlgSelect.Size = szNewSize
             If objGetRet Is Nothing Then
                 dlgSelect.InitList(Nothing)
@@ -464,7 +464,7 @@ Partial Public Class cEposEngine
             '----------------------------------------------------------------------------------------------------
             Dim dlgSelectLedgerRef As New frmStockNetSelectLedgerDeposit(objRetValues.dRetValue, frmStockNetSelectLedgerDeposit.enumMode.eSettlement, gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year, frmStockNetSelectLedgerDeposit.ePrintType.eNone, bRefund)
             Dim szNewSize As Size = cUtilities.ScaleDimensions(dlgSelectLedgerRef.Size, WorkingArea(), 0)
-            If WorkingArea.Width - szNewSize.Width > BUSDATECHECK_SECONDS Then szNewSize.Width = WorkingArea.Width - BUSDATECHECK_SECONDS
+            If WorkingArea.Width - szNewSize.Width > 60 Then szNewSize.Width = WorkingArea.Width - 60
             dlgSelectLedgerRef.Size = szNewSize
             If objGetRet Is Nothing Then
                 dlgSelectLedgerRef.InitList(Nothing)

@@ -65,7 +65,7 @@ Partial Public Class cEposEngine
                                                     If iCheckDBVal <> iDBVal AndAlso iDBVal = 0 Then
 														'Slight change in some drivers, wifi = 0 with short delay.
                                                         Dim iDiff As Integer = iCheckDBVal - iDBVal
-														If iDiff > 0 AndAlso iDiff < DATADUMPCHECK_SECONDS Then
+														If iDiff > 0 AndAlso iDiff < 10 Then
 															cLog.Log(gblOptions.szAppPath, cLog.eLogType.Monitor, objInterFace.InterfaceName & " DB Movement: " & iDiff & " Old: " & iCheckDBVal & " New: " & iDBVal)
                                                             iDBVal = iCheckDBVal
                                                         End If
@@ -243,7 +243,7 @@ Partial Public Class cEposEngine
 	Private Sub SyncTimeThread()
 
 		Const CHECK_SECONDS As Integer = 5
-		Dim iBusDateTimeCheckMins As Integer = BUSDATECHECK_SECONDS 'Check Every Hour
+		Dim iBusDateTimeCheckMins As Integer = 60 'Check Every Hour
 
 		' The due time starts at the current time, not a full interval ahead.
 		m_dtNextSyncTimeDue = Date.Now
@@ -263,7 +263,7 @@ Partial Public Class cEposEngine
 								' the sync.
 								If m_bSyncTimeThreadRunning = True Then
 									If SyncTime(False) = True Then
-                                        iBusDateTimeCheckMins = BUSDATECHECK_SECONDS
+                                        iBusDateTimeCheckMins = 60
                                     Else
                                         iBusDateTimeCheckMins = 2
                                     End If

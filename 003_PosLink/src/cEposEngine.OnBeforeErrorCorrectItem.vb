@@ -350,7 +350,7 @@ Partial Public Class cEposEngine
                             Dim eOK As frmPopupBase.eButtonSelected = frmPopupBase.eButtonSelected.eButton1
                             If Not bUnattended Then
                                 If eCorrectMethod = cTransItem.eCorrectionType.eCancelItem Then
-                                    eOK = SafeShowMsgBox(cUsrTxt.Txt("Cancel Didix Transaction"), cUsrTxt.Txt("Cancel This Item With Didix ?"), DATADUMPCHECK_SECONDS, cUsrTxt.Txt("OK"), cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+                                    eOK = SafeShowMsgBox(cUsrTxt.Txt("Cancel Didix Transaction"), cUsrTxt.Txt("Cancel This Item With Didix ?"), 10, cUsrTxt.Txt("OK"), cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
                                 Else
                                     eOK = frmPopupBase.eButtonSelected.eButton1
                                 End If

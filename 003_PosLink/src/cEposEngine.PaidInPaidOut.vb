@@ -79,7 +79,7 @@ Partial Public Class cEposEngine
                     objReason = Nothing
 
                     If tRet.iRetCode <> EngineEnums.eNumRetCode.ResultError Then
-                        Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Paid In Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                        Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Paid In Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, 10, False, False, String.Empty)
                         objEntry.DecimalPlaces = 2
                         ' All value entry in this file uses two decimal places and at most six
                         ' keyed characters. Larger amounts cannot be typed here.
@@ -245,7 +245,7 @@ Partial Public Class cEposEngine
                     objReason = Nothing
 
                     If tRet.iRetCode <> EngineEnums.eNumRetCode.ResultError Then
-                        Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Paid Out Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                        Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Paid Out Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, 10, False, False, String.Empty)
                         objEntry.DecimalPlaces = 2
                         objEntry.MaxEntryLength = 6
                         objEntry.ShowDialog(m_ObjBaseForm)
@@ -383,7 +383,7 @@ Partial Public Class cEposEngine
                 End If
 
                 If dPaymentValue <= 0 Then
-                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Paid Out Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                    Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Paid Out Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, 10, False, False, String.Empty)
                     objEntry.DecimalPlaces = 2
                     objEntry.MaxEntryLength = 6
                     objEntry.ShowDialog(m_ObjBaseForm)
@@ -455,7 +455,7 @@ Partial Public Class cEposEngine
                         ' A non-zero preset value skips the entry dialog.
                         Dim dPaymentValue As Double = objFlags.m_dPresetValue
                         If dPaymentValue = 0 Then
-                            Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                            Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, 10, False, False, String.Empty)
                             objEntry.DecimalPlaces = 2
                             objEntry.MaxEntryLength = 6
                             objEntry.ShowDialog(m_ObjBaseForm)
@@ -598,7 +598,7 @@ Partial Public Class cEposEngine
                     ' settlement.
                     Dim dPaymentValue As Double = 0
                     If dPaymentValue = 0 Then
-                        Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                        Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, 10, False, False, String.Empty)
                         objEntry.DecimalPlaces = 2
                         objEntry.MaxEntryLength = 6
                         objEntry.ShowDialog(m_ObjBaseForm)
@@ -665,7 +665,7 @@ Partial Public Class cEposEngine
 
         Dim objFlags As New FunctionFlags.cOnAccount(objRec)
         If Not objTrans Is Nothing Then
-            Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+            Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eNumNotUsed, 10, False, False, String.Empty)
             objEntry.DecimalPlaces = 2
             objEntry.MaxEntryLength = 6
             objEntry.ShowDialog(m_ObjBaseForm)

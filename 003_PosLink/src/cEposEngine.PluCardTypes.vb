@@ -499,7 +499,7 @@ Partial Public Class cEposEngine
             ' error.
             If dTotalVal = 0 Then
 
-                Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eDecimal, DATADUMPCHECK_SECONDS, False, False, String.Empty)
+                Dim objEntry As New frmEntry(cUsrTxt.Txt("Enter Value"), cMagCardConfig.eNumCardTypes.eDecimal, 10, False, False, String.Empty)
                 objEntry.DecimalPlaces = 2
                 objEntry.MaxEntryLength = 6
                 objEntry.ShowDialog(m_ObjBaseForm)
@@ -518,7 +518,7 @@ Partial Public Class cEposEngine
             Dim objSize As Size = cUtilities.ScaleDimensions(objList.Size, WorkingArea, 0)
             ' With a working area 1024 wide and a scaled form 800 wide, the gap of 224 exceeds 60,
             ' so the form becomes 964 wide and leaves 60 spare.
-            If WorkingArea.Width - objSize.Width > BUSDATECHECK_SECONDS Then objSize.Width = WorkingArea.Width - BUSDATECHECK_SECONDS
+            If WorkingArea.Width - objSize.Width > 60 Then objSize.Width = WorkingArea.Width - 60
             objList.Size = objSize
             If objResult Is Nothing = False Then
                 objList.InitList(objResult.m_arrRecords)

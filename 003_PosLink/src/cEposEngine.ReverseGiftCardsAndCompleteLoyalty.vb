@@ -36,7 +36,7 @@ Partial Public Class cEposEngine
                 ' When attended, only eCorrectWithModify prompts. Other correction types reverse
                 ' without asking.
                 If eCorrectMethod = EposDatabase.cTransItem.eCorrectionType.eCorrectWithModify Then
-                    eResponse = SafeShowMsgBox("Cancel Toggle Transaction", "Cancel This Item With Toggle ?", DATADUMPCHECK_SECONDS, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"))
+                    eResponse = SafeShowMsgBox("Cancel Toggle Transaction", "Cancel This Item With Toggle ?", 10, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"))
                     ' Cancel aborts the correction with ResultError and no message text.
                     If eResponse = frmPopupBase.eButtonSelected.eButton2 Then
                         objRetValue.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -91,7 +91,7 @@ Partial Public Class cEposEngine
             ' and every unattended run, cancels the Givex transaction without asking.
             If eCorrectMethod = EposDatabase.cTransItem.eCorrectionType.eCorrectWithModify Then
                 If Not bUnattended Then
-                    eResponse = SafeShowMsgBox("Cancel Givex Transaction", "Cancel This Item With Givex ?", DATADUMPCHECK_SECONDS, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"))
+                    eResponse = SafeShowMsgBox("Cancel Givex Transaction", "Cancel This Item With Givex ?", 10, EposDatabase.cUsrTxt.Txt("OK"), EposDatabase.cUsrTxt.Txt("Cancel"))
                 Else
                     eResponse = frmPopupBase.eButtonSelected.eButton1
                 End If

@@ -57,7 +57,7 @@ Partial Public Class cEposEngine
             If eCorrectMethod = cTransItem.eCorrectionType.eCorrectWithRefunds Then
                 eRes = SafeShowMsgBox("Cancel Voucher", _
                                       "Cancel This Voucher ?", _
-                                      DATADUMPCHECK_SECONDS, _
+                                      10, _
                                       cUsrTxt.Txt("OK"), _
                                       cUsrTxt.Txt("Cancel"))
             Else
@@ -134,7 +134,7 @@ Partial Public Class cEposEngine
             If eCorrectMethod = cTransItem.eCorrectionType.eCorrectWithRefunds Then
                 eRes = SafeShowMsgBox("Cancel Yoyo Transaction", _
                                       "Cancel This Item With Yoyo ?", _
-                                      DATADUMPCHECK_SECONDS, _
+                                      10, _
                                       cUsrTxt.Txt("OK"), _
                                       cUsrTxt.Txt("Cancel"))
             Else

@@ -303,8 +303,8 @@ Partial Public Class cEposEngine
             Dim frmSelect As New frmStockNetSelectLedgerDeposit(CDbl(dPluPrice), frmStockNetSelectLedgerDeposit.enumMode.eMakePayment, mainModule.gblOptions.cThisECR.BusinessDate.Day, mainModule.gblOptions.cThisECR.BusinessDate.Month, mainModule.gblOptions.cThisECR.BusinessDate.Year, frmStockNetSelectLedgerDeposit.ePrintType.ePrintCurrent, bRefund)
             Dim sizScaledForm As Size = EposDatabase.cUtilities.ScaleDimensions(frmSelect.Size, WorkingArea(), 0)
 
-            If WorkingArea().Width - sizScaledForm.Width > BUSDATECHECK_SECONDS Then
-                sizScaledForm.Width = WorkingArea().Width - BUSDATECHECK_SECONDS
+            If WorkingArea().Width - sizScaledForm.Width > 60 Then
+                sizScaledForm.Width = WorkingArea().Width - 60
             End If
             frmSelect.Size = sizScaledForm
 

@@ -122,11 +122,11 @@ Partial Public Class cEposEngine
                     If bUnattended = False Then
                       Dim frmLedger As New frmStockNetSelectLedgerDeposit(dValue, False, gblOptions.cThisECR.BusinessDate.Day, gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year, frmStockNetSelectLedgerDeposit.ePrintType.eNone, bRefund)
                       Dim szFormScaleDims = cUtilities.ScaleDimensions(frmLedger.Size, WorkingArea, 0)
-                      ' This only ever widens the form, leaving exactly BUSDATECHECK_SECONDS
+                      ' This only ever widens the form, leaving exactly 60
                       ' free. A 1024 wide area with an 800 wide form gives 964. With a 1000 wide
                       ' form the gap is 24, so the width stays.
-                      If WorkingArea.Width - szFormScaleDims.Width > BUSDATECHECK_SECONDS Then
-                        szFormScaleDims.Width = WorkingArea.Width - BUSDATECHECK_SECONDS
+                      If WorkingArea.Width - szFormScaleDims.Width > 60 Then
+                        szFormScaleDims.Width = WorkingArea.Width - 60
                       End If
                       frmLedger.Size = szFormScaleDims
                       frmLedger.InitList(objRes.m_arrRecords)
@@ -224,8 +224,8 @@ Partial Public Class cEposEngine
           Dim szFormScaleDims = cUtilities.ScaleDimensions(frmLedger.Size, WorkingArea, 0)
           ' Same widening rule as the numeric path: if the gap is 60 or less, the scaled width
           ' is kept.
-          If WorkingArea.Width - szFormScaleDims.Width > BUSDATECHECK_SECONDS Then
-            szFormScaleDims.Width = WorkingArea.Width - BUSDATECHECK_SECONDS
+          If WorkingArea.Width - szFormScaleDims.Width > 60 Then
+            szFormScaleDims.Width = WorkingArea.Width - 60
           End If
           frmLedger.Size = szFormScaleDims
           If Not objResNew Is Nothing Then

@@ -96,7 +96,7 @@ Partial Public Class cEposEngine
             Dim eReply As frmPopupBase.eButtonSelected = frmPopupBase.eButtonSelected.eButton1
 
             If bWantConfirmation Then
-                eReply = Me.SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("A New Tracking Master Has Come OnLine") & vbCrLf & objNewMasterEcr.FormattedDescription & vbCrLf & cUsrTxt.Txt("Switch To This Master Terminal") & " ?", DATADUMPCHECK_SECONDS, cUsrTxt.Txt("OK"), cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2)
+                eReply = Me.SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("A New Tracking Master Has Come OnLine") & vbCrLf & objNewMasterEcr.FormattedDescription & vbCrLf & cUsrTxt.Txt("Switch To This Master Terminal") & " ?", 10, cUsrTxt.Txt("OK"), cUsrTxt.Txt("Cancel"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2)
             End If
 
             If eReply = frmPopupBase.eButtonSelected.eButton1 Then
@@ -126,7 +126,7 @@ Partial Public Class cEposEngine
                 End If
 
                 If bWantMessage Then
-                    Me.SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("Tracking Master Terminal Has Changed") & vbCrLf & cUsrTxt.Txt("Tracking Master Is Now") & vbCrLf & cTracking.MasterTerminal.FormattedDescriptionWithIP, DATADUMPCHECK_SECONDS, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
+                    Me.SafeShowMsgBox(cUsrTxt.Txt("Tracking Master"), cUsrTxt.Txt("Tracking Master Terminal Has Changed") & vbCrLf & cUsrTxt.Txt("Tracking Master Is Now") & vbCrLf & cTracking.MasterTerminal.FormattedDescriptionWithIP, 10, cUsrTxt.Txt("OK"), String.Empty, String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton1)
                 End If
             End If
         End If

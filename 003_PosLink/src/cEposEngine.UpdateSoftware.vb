@@ -31,7 +31,7 @@ Partial Public Class cEposEngine
         KeyRet.szText = String.Empty
 
         'Check to see if the OS supports .Net Core
-        If cUtilities.OSVersionNo() < DATADUMPCHECK_SECONDS Then
+        If cUtilities.OSVersionNo() < 10 Then
             If eFrameWork = cECRRec.SoftwareFrameWorkTypes.Core Then
                 eFrameWork = cECRRec.SoftwareFrameWorkTypes.NetFramework
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.eTypeError, "Cannot Use .Net Core as OS Version is " & cUtilities.OSVersionNo(), cLog.SeverityLevel.seTrace)

@@ -605,7 +605,7 @@ Partial Public Class cEposEngine
                                 If objTrLine.UserID = szUserID Then
 
                                     'now work out if its available to use
-                                    If objTrans.AdjustmentTriggeredTimes(lKeyOffset, szItemData, DATADUMPCHECK_SECONDS, szUserID) = 0 Then
+                                    If objTrans.AdjustmentTriggeredTimes(lKeyOffset, szItemData, 10, szUserID) = 0 Then
 
                                         Dim bDoneAdjustment As Boolean = False
                                         objKeyReturn = Adjustment_KeyAction(objJournal, _
@@ -614,7 +614,7 @@ Partial Public Class cEposEngine
                                                                             objFromKeybard, _
                                                                             bFromMacro, _
                                                                             szItemData, _
-                                                                            DATADUMPCHECK_SECONDS, _
+                                                                            10, _
                                                                             objKeyEventArgs, _
                                                                             m_objRearForm, _
                                                                             bUnattended, _
@@ -634,7 +634,7 @@ Partial Public Class cEposEngine
                                             If Not objAdjResult Is Nothing AndAlso Not objAdjResult.AdjustmentLines Is Nothing Then
                                                 For Each objAdjLine As cTransItem In objAdjResult.AdjustmentLines
                                                     objAdjLine.CardTypeUsed = eCardType.Ecloud5LoyaltyCard
-                                                    objAdjLine.VoucherSystem = DATADUMPCHECK_SECONDS
+                                                    objAdjLine.VoucherSystem = 10
                                                     ' The voucher line's user is copied onto each
                                                     ' discount line, so later per-user counts find it.
                                                     objAdjLine.UserID = objTrLine.UserID

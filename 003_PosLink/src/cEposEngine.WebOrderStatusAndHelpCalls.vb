@@ -563,8 +563,8 @@ Partial Public Class cEposEngine
                                                           gblOptions.cThisECR.BusinessDate.Month, gblOptions.cThisECR.BusinessDate.Year, _
                                                           frmStockNetSelectLedgerDeposit.ePrintType.ePrintAllCurrent, bRefund)
             Dim objSize As Size = ScaleDimensions(frm.Size, WorkingArea, 0)
-            If (WorkingArea.Width - objSize.Width) > BUSDATECHECK_SECONDS Then
-                objSize.Width = WorkingArea.Width - BUSDATECHECK_SECONDS
+            If (WorkingArea.Width - objSize.Width) > 60 Then
+                objSize.Width = WorkingArea.Width - 60
             End If
             frm.Size = objSize
 
