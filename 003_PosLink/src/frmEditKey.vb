@@ -330,7 +330,7 @@ Public Class frmEditKey
 
             If comTextPosition.Enabled Then objKey.TextAlignment = CInt(comTextPosition.SelectedItemData)
             If comImagePosition.Enabled Then objKey.ImagePosition = CInt(comImagePosition.SelectedItemData)
-            If txtKeyText.Enabled Then objKey.KeyText = CStr(txtKeyText.Text)
+            If txtKeyText.Enabled Then objKey.KeyText = txtKeyText.Text
             ' The key type is written before the EMULATED check below, so a key switched to
             ' EMULATED in this dialog is initialised too.
             If comKeyType.Enabled Then objKey.KeyType = CInt(comKeyType.SelectedItemData)

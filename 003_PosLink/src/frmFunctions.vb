@@ -63,13 +63,13 @@ Public Class frmFunctions
 
         If txtDoubleVal1.Visible Then
             ' Val reads only the leading number, so "12.5abc" saves 12.5 and an empty box saves 0.
-            m_rstFunctions.SetFields("DoubleValue1", CType(Val(txtDoubleVal1.Text), Double))
+            m_rstFunctions.SetFields("DoubleValue1", Val(txtDoubleVal1.Text))
         Else
             m_rstFunctions.SetFields("DoubleValue1", 0)
         End If
 
         If txtDoubleVal2.Visible Then
-            m_rstFunctions.SetFields("DoubleValue2", CType(Val(txtDoubleVal2.Text), Double))
+            m_rstFunctions.SetFields("DoubleValue2", Val(txtDoubleVal2.Text))
         Else
             m_rstFunctions.SetFields("DoubleValue2", 0)
         End If

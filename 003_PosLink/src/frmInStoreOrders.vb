@@ -104,7 +104,7 @@ Public Class frmInStoreOrders
 
                         Dim objTrans As cTransaction = cTransaction.Deserialize(szFilename, False, Nothing)
                         If objTrans Is Nothing = False Then
-                            Dim decBalance As Decimal = CDec(objTrans.TotalToPay)
+                            Dim decBalance As Decimal = objTrans.TotalToPay
                             If decBalance > 0 Then
                                 btnCollected.Text = "Pay " & cUtilities.FormatNumber(CDbl(decBalance), 2)
                                 btnCollected.Visible = True
@@ -129,7 +129,7 @@ Public Class frmInStoreOrders
 
             Dim objTrans As cTransaction = cTransaction.Deserialize(szFilename, False, Nothing)
             If objTrans Is Nothing = False Then
-                Dim decBalance As Decimal = CDec(objTrans.TotalToPay)
+                Dim decBalance As Decimal = objTrans.TotalToPay
                 If decBalance > 0 Then
                     Dim objForm As New frmMsgBox("Pay For Order", "Pay " & cUtilities.FormatNumber(CDbl(decBalance), 2))
                     objForm.initOKCancel()
@@ -159,7 +159,7 @@ Public Class frmInStoreOrders
                                             ' Negated so that AddMinutes goes back from the
                                             ' collection time. A collection at 12:30 with 15
                                             ' cooking minutes gives a kitchen print time of 12:15.
-                                            Dim dblCookingTime As Double = CDbl(objInstoreOrders.DoubleValue("CookingTimeMins")) * -1
+                                            Dim dblCookingTime As Double = objInstoreOrders.DoubleValue("CookingTimeMins") * -1
 
 
                                             Dim dtPrintTime As Date = dtCollection.AddMinutes(dblCookingTime)
