@@ -188,9 +188,9 @@ Public Class frmKPRedirect
         ' The "Local Receipt" choice carries a record with number -1, and "None" carries no record
         ' (number 0). These two values are what Mapping is compared against and what gets saved.
         Dim rstPrinterRec As New EposDatabase.cPrintersRec
-        rstPrinterRec.m_lPrinterNo = CInt(-1)
+        rstPrinterRec.m_lPrinterNo = -1
         Dim rstLocalKVRec As New EposDatabase.cKitchenVideoRec
-        rstLocalKVRec.m_lKVNo = CInt(-1)
+        rstLocalKVRec.m_lKVNo = -1
         If iMaxKitchen > 0 Then
             For i = 1 To iMaxKitchen
                 Dim bFlag As Boolean = False
@@ -257,7 +257,7 @@ Public Class frmKPRedirect
                             objItem.m_objItemData = Nothing
 
                             ' A mapping of 0 means the output is currently redirected to none.
-                            If m_rstKPKVOptions.Mapping(cKPKVOptions.ePrinterRecType.ePrinter, i) = CInt(0) Then
+                            If m_rstKPKVOptions.Mapping(cKPKVOptions.ePrinterRecType.ePrinter, i) = 0 Then
                                 objItem.m_bSelected = True
                             End If
                             objButton.AddButton(objItem)
@@ -283,7 +283,7 @@ Public Class frmKPRedirect
                             objItem.m_szDescription = "None"
                             objItem.m_objItemData = Nothing
 
-                            If m_rstKPKVOptions.Mapping(cKPKVOptions.ePrinterRecType.eKitchenVideo, i) = CInt(0) Then
+                            If m_rstKPKVOptions.Mapping(cKPKVOptions.ePrinterRecType.eKitchenVideo, i) = 0 Then
                                 objItem.m_bSelected = True
                             End If
                             objButton.AddButton(objItem)

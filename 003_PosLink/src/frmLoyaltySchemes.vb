@@ -53,8 +53,8 @@ Public Class frmLoyaltySchemes
         ' Columns are added only on the first call. Later calls just clear the items.
         If lstCardRanges.Columns.Count < 1 Then
             Call lstCardRanges.Columns.Clear()
-            Call lstCardRanges.Columns.Add("From", CInt(260), HorizontalAlignment.Left)
-            Call lstCardRanges.Columns.Add("To", CInt(260), HorizontalAlignment.Left)
+            Call lstCardRanges.Columns.Add("From", 260, HorizontalAlignment.Left)
+            Call lstCardRanges.Columns.Add("To", 260, HorizontalAlignment.Left)
         End If
         lstCardRanges.Items.Clear()
 
@@ -76,8 +76,8 @@ Public Class frmLoyaltySchemes
         If lstStampCards.Columns.Count < 1 Then
             Call lstStampCards.Columns.Clear()
 
-            Call lstStampCards.Columns.Add("Offset", CInt(100), HorizontalAlignment.Left)
-            Call lstStampCards.Columns.Add("Description", CInt(260), HorizontalAlignment.Left)
+            Call lstStampCards.Columns.Add("Offset", 100, HorizontalAlignment.Left)
+            Call lstStampCards.Columns.Add("Description", 260, HorizontalAlignment.Left)
 
 
         End If
@@ -312,7 +312,7 @@ Public Class frmLoyaltySchemes
         Dim cItem As ListViewItem
         If objList.SelectedItems.Count <> 0 Then
             ' Both lists have MultiSelect off, so index 0 is the only selection.
-            cItem = CType(objList.SelectedItems(0), ListViewItem)
+            cItem = objList.SelectedItems(0)
             If cItem Is Nothing = False Then
                 Call RemoveItem(cItem, objList)
 
