@@ -108,7 +108,7 @@ Public Class frmLoyaltyCustomerSearch
 
       ' The OFF state uses light grey at alpha 155, so it shows as partly see-through.
       Me.btnexactmatch.OffColour = Color.FromArgb(155, Color.LightGray.R, Color.LightGray.G, Color.LightGray.B)
-      Me.btnexactmatch.Theme = CType(11, CustomControl.fsButton.Themes)
+      Me.btnexactmatch.Theme = CustomControl.fsButton.Themes.BtnGreen
 
       objItem = New CustomControl.ButtonToggleControl.cButtonToggleItem
       objItem.m_objItemData = True
@@ -411,7 +411,7 @@ Public Class frmLoyaltyCustomerSearch
                      End If
                   Next
 
-               ElseIf objSearchResult.m_eErrorCode = 0 Then
+               ElseIf objSearchResult.m_eErrorCode = Loyalty.eNumErrorStatus.NoError Then
                   Dim objMsgBox As frmMsgBox = New frmMsgBox("Error", "No Records Found For " & objOptions.m_szFieldName & " = " & arrOptions(0).m_szSearchVal)
                   If m_bShowAddNew Then
                      objMsgBox.ButtonText(1, "OK")
