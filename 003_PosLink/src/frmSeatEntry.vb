@@ -261,9 +261,9 @@ Public Class frmSeatEntry
                 ' With no selection the input starts empty, and an OK result changes nothing.
                 Select Case m_CurrentType
                     Case eItemType.eTable
-                        frmNumInput.Text = CStr(m_CurrentTable.Caption)
+                        frmNumInput.Text = m_CurrentTable.Caption
                     Case eItemType.eSeat
-                        frmNumInput.Text = CStr(m_CurrentSeat.Caption)
+                        frmNumInput.Text = m_CurrentSeat.Caption
                 End Select
                 frmNumInput.ShowDialog()
                 If frmNumInput.DialogResult = DialogResult.OK Then
@@ -277,7 +277,7 @@ Public Class frmSeatEntry
                             If m_CurrentTable.Caption = "" Then
                                 Me.lblDesc.Text = cUsrTxt.Txt("Table") & " " & CStr(m_CurrentTable.m_lTableNo)
                             Else
-                                Me.lblDesc.Text = CStr(m_CurrentTable.Caption)
+                                Me.lblDesc.Text = m_CurrentTable.Caption
 
                             End If
                         Case eItemType.eSeat
@@ -288,7 +288,7 @@ Public Class frmSeatEntry
                             If m_CurrentSeat.Caption = "" Then
                                 Me.lblDesc.Text = cUsrTxt.Txt("Seat") & " " & CStr(m_CurrentSeat.m_iSeatNo)
                             Else
-                                Me.lblDesc.Text = CStr(m_CurrentSeat.Caption)
+                                Me.lblDesc.Text = m_CurrentSeat.Caption
                             End If
                     End Select
                     ' Redraws the view so the new caption shows.
@@ -318,7 +318,7 @@ Public Class frmSeatEntry
                                     If m_CurrentTable.Caption = "" Then
                                         Me.lblDesc.Text = cUsrTxt.Txt("Table") & " " & CStr(m_CurrentTable.m_lTableNo)
                                     Else
-                                        Me.lblDesc.Text = CStr(m_CurrentTable.Caption)
+                                        Me.lblDesc.Text = m_CurrentTable.Caption
                                     End If
                                 Case eItemType.eSeat
                                     m_CurrentSeat.Caption = cReasonCode.Description
@@ -326,7 +326,7 @@ Public Class frmSeatEntry
                                     If m_CurrentSeat.Caption = "" Then
                                         Me.lblDesc.Text = cUsrTxt.Txt("Seat") & " " & CStr(m_CurrentSeat.m_iSeatNo)
                                     Else
-                                        Me.lblDesc.Text = CStr(m_CurrentSeat.Caption)
+                                        Me.lblDesc.Text = m_CurrentSeat.Caption
                                     End If
                             End Select
                             Me.SeatView1.SafeInvalidate()

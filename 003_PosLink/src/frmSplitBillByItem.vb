@@ -395,8 +395,8 @@ Public Class frmSplitBillByItem
                                                     Dim dAmountToDeductDiff As Double = Math.Round(objItem.TotalValueIgnoreComps - dAmountToDeduct, 2)
                                                     Dim dMediaBaseDiff As Double = Math.Round(objItem.MediaBaseValue - dMediaBaseAmount, 2)
                                                     Dim dStockQuantityDiff As Double = Math.Round(objItem.StockQuantity - dStockQuantity, 2)
-                                                    Dim dCompValueDiff As Double = Math.Round(CDbl(objItem.CompValue) - dCompValue, 2)
-                                                    Dim dSetMenuDeductionValueDiff As Double = Math.Round(CDbl(objItem.SetMenuDeductionValueForCondiment) - dSetMenuDeductValue, 2)
+                                                    Dim dCompValueDiff As Double = Math.Round(objItem.CompValue - dCompValue, 2)
+                                                    Dim dSetMenuDeductionValueDiff As Double = Math.Round(objItem.SetMenuDeductionValueForCondiment - dSetMenuDeductValue, 2)
 
                                                     Dim dAmountToDeductEachTotal As Double = 0
                                                     Dim dMediaBaseAmountEachTotal As Double = 0

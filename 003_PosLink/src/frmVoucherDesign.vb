@@ -465,7 +465,7 @@ Public Class frmVoucherDesign
                 Case Else
             End Select
         End If
-        comOffsetNo.SelectedItem = CLng(lOffsetNum)
+        comOffsetNo.SelectedItem = lOffsetNum
     End Sub
 
 End Class
