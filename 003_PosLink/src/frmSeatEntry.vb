@@ -107,7 +107,7 @@ Public Class frmSeatEntry
         Dim cTableRowObj As cTablePlanDet
         Dim ctableRow As cTablePlanDetRec
         ' KeyOffset is set to the loop index, and OnButtonUp casts it back to eNumKeybActions. Key
-        ' positions and enum values must stay in the same order. Case 1 is eOpen.
+        ' positions and enum values must stay in the same order.
         For iLoop = 1 To iNoKeys
             keyb_but = New KeyboardControl.cButton(cGlobalOptions.GetOption.m_ButtonColour, 1, iLoop, 1, 1, KeyboardControl.cButton.eKeyBoardType.eButtons)
             keyb_but.KeyType = KeyboardControl.cButton.enumKeyTypes.eFunction
@@ -115,7 +115,7 @@ Public Class frmSeatEntry
             keyb_but.TextColour = cGlobalOptions.GetOption.m_ButtonTextColour
 
             Select Case iLoop
-                Case 1
+                Case eNumKeybActions.eOpen
                     keyb_but.KeyText = cUsrTxt.Txt("Open") '"Open"
                 Case eNumKeybActions.ePrintSummary
                     keyb_but.KeyText = cUsrTxt.Txt("Print Summary") '"Print Summary"

@@ -237,7 +237,7 @@ Public Class frmSelectPreSalesBooking
             ' A missing result or a non-zero error code leaves the list cleared, and NoRecordsText
             ' keeps whatever it held before.
             If exResult IsNot Nothing Then
-                If exResult.m_eErrorCode = 0 Then
+                If exResult.m_eErrorCode = SoapApis.EposDataImport.eNumErrorStatus.OK Then
 
                     If aryBookings Is Nothing Then
                         RoundedListview1.NoRecordsText = cUsrTxt.Txt("No Bookings For") & " " & cUtilities.FormatDateString(m_dtBusDate, False, "/")
@@ -357,7 +357,7 @@ Public Class frmSelectPreSalesBooking
         ShowHeaders = True
 
         If objResult IsNot Nothing Then
-            If objResult.m_eErrorCode = 0 Then
+            If objResult.m_eErrorCode = SoapApis.PlayLinkReference.eNumErrorStatus.eNoError Then
                 If objResult.m_arrRecs Is Nothing Then
                     RoundedListview1.NoRecordsText = cUsrTxt.Txt("No Checkins For") & " " & cUtilities.FormatDateString(dtDate, False, "/")
                 Else
