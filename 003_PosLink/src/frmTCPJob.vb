@@ -102,7 +102,7 @@ Public Class frmTCPJob
     ''' with OK.
     ''' </summary>
     Private Sub m_objScanner_AllComplete(ByVal sender As Object, ByVal bError As Boolean, ByVal szError As String) Handles m_objScanner.AllComplete
-        'If there was an error with a request in the list then the queue will complete but will have an error dfescription overide issue #5061
+        'If there was an error with a request in the list then the queue will complete but will have an error dfescription overide
         If bError Then
             Me.Prompt = szError
             Me.WantExitButton = True
