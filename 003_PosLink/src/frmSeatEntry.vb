@@ -107,7 +107,7 @@ Public Class frmSeatEntry
         Dim cTableRowObj As cTablePlanDet
         Dim ctableRow As cTablePlanDetRec
         ' KeyOffset is set to the loop index, and OnButtonUp casts it back to eNumKeybActions. Key
-        ' positions and enum values must stay in the same order. Case 1 is eOpen.
+        ' positions and enum values must stay in the same order.
         For iLoop = 1 To iNoKeys
             keyb_but = New KeyboardControl.cButton(cGlobalOptions.GetOption.m_ButtonColour, 1, iLoop, 1, 1, KeyboardControl.cButton.eKeyBoardType.eButtons)
             keyb_but.KeyType = KeyboardControl.cButton.enumKeyTypes.eFunction
@@ -115,7 +115,7 @@ Public Class frmSeatEntry
             keyb_but.TextColour = cGlobalOptions.GetOption.m_ButtonTextColour
 
             Select Case iLoop
-                Case 1
+                Case eNumKeybActions.eOpen
                     keyb_but.KeyText = cUsrTxt.Txt("Open") '"Open"
                 Case eNumKeybActions.ePrintSummary
                     keyb_but.KeyText = cUsrTxt.Txt("Print Summary") '"Print Summary"
@@ -261,9 +261,9 @@ Public Class frmSeatEntry
                 ' With no selection the input starts empty, and an OK result changes nothing.
                 Select Case m_CurrentType
                     Case eItemType.eTable
-                        frmNumInput.Text = CStr(m_CurrentTable.Caption)
+                        frmNumInput.Text = m_CurrentTable.Caption
                     Case eItemType.eSeat
-                        frmNumInput.Text = CStr(m_CurrentSeat.Caption)
+                        frmNumInput.Text = m_CurrentSeat.Caption
                 End Select
                 frmNumInput.ShowDialog()
                 If frmNumInput.DialogResult = DialogResult.OK Then
@@ -277,7 +277,7 @@ Public Class frmSeatEntry
                             If m_CurrentTable.Caption = "" Then
                                 Me.lblDesc.Text = cUsrTxt.Txt("Table") & " " & CStr(m_CurrentTable.m_lTableNo)
                             Else
-                                Me.lblDesc.Text = CStr(m_CurrentTable.Caption)
+                                Me.lblDesc.Text = m_CurrentTable.Caption
 
                             End If
                         Case eItemType.eSeat
@@ -288,7 +288,7 @@ Public Class frmSeatEntry
                             If m_CurrentSeat.Caption = "" Then
                                 Me.lblDesc.Text = cUsrTxt.Txt("Seat") & " " & CStr(m_CurrentSeat.m_iSeatNo)
                             Else
-                                Me.lblDesc.Text = CStr(m_CurrentSeat.Caption)
+                                Me.lblDesc.Text = m_CurrentSeat.Caption
                             End If
                     End Select
                     ' Redraws the view so the new caption shows.
@@ -318,7 +318,7 @@ Public Class frmSeatEntry
                                     If m_CurrentTable.Caption = "" Then
                                         Me.lblDesc.Text = cUsrTxt.Txt("Table") & " " & CStr(m_CurrentTable.m_lTableNo)
                                     Else
-                                        Me.lblDesc.Text = CStr(m_CurrentTable.Caption)
+                                        Me.lblDesc.Text = m_CurrentTable.Caption
                                     End If
                                 Case eItemType.eSeat
                                     m_CurrentSeat.Caption = cReasonCode.Description
@@ -326,7 +326,7 @@ Public Class frmSeatEntry
                                     If m_CurrentSeat.Caption = "" Then
                                         Me.lblDesc.Text = cUsrTxt.Txt("Seat") & " " & CStr(m_CurrentSeat.m_iSeatNo)
                                     Else
-                                        Me.lblDesc.Text = CStr(m_CurrentSeat.Caption)
+                                        Me.lblDesc.Text = m_CurrentSeat.Caption
                                     End If
                             End Select
                             Me.SeatView1.SafeInvalidate()
