@@ -775,7 +775,7 @@ Public Class cWorldPayTRecord
                         ' A line with no '=' is skipped without a "Not Handled" entry.
                         If part.Length = 2 Then
                             Dim field As Integer = StringToInt(part(0))
-                            Dim fieldval As String = StringtoString(CStr(part(1)))
+                            Dim fieldval As String = StringtoString(part(1))
                             Select Case field
                                 ' These fields are received but not stored. Listing them keeps
                                 ' them out of the "Not Handled" log.

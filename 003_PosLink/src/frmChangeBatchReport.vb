@@ -803,19 +803,19 @@ Public Class frmChangeBatchReport
         ' Capture the current offset choices before the lists are cleared, so they can be put back
         ' after reloading. A combo with nothing selected is taken as -1, which is the "All ..."
         ' entry in every list.
-        If CObj(cboCurrentMain.SelectedItemData) IsNot Nothing Then
+        If cboCurrentMain.SelectedItemData IsNot Nothing Then
             lCurrentMainSel = CLng(cboCurrentMain.SelectedItemData)
         Else
             lCurrentMainSel = -1
         End If
 
-        If CObj(cboCurrentSub.SelectedItemData) IsNot Nothing Then
+        If cboCurrentSub.SelectedItemData IsNot Nothing Then
             lCurrentSubSel = CLng(cboCurrentSub.SelectedItemData)
         Else
             lCurrentSubSel = -1
         End If
 
-        If CObj(cboCurrentSub2.SelectedItemData) IsNot Nothing Then
+        If cboCurrentSub2.SelectedItemData IsNot Nothing Then
             lCurrentSub2Sel = CLng(cboCurrentSub2.SelectedItemData)
         Else
             lCurrentSub2Sel = -1
