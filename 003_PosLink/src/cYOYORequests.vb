@@ -229,7 +229,7 @@ Public Class cYOYORequests
             cLog.Log(gblOptions.szAppPath, cLog.eLogType.General, "Response <<- " & ResultObj.m_szData & " Error: " & ResultObj.m_szError & " Status: " & ResultObj.m_iStatusCode & " Seconds: " & ResultObj.m_dSeconds)
             ' Only a non-zero transport error code takes the save path. Unparsable XML, empty
             ' bodies and rejected messages are reported back but never saved for a retry.
-            If ResultObj.m_eErrorCode = 0 Then
+            If ResultObj.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
                 If ResultObj.m_szData.Length > 0 Then
                     Dim xmlDoc As New XmlDocument
                     Try
@@ -666,7 +666,7 @@ Public Class cYOYORequests
         Dim ResultObj As EposWebComms.cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(m_szBaseURL, Nothing, Resultstring, "application/xml", String.Empty)
         cLog.Log(gblOptions.szAppPath, cLog.eLogType.General, "Response <<- " & ResultObj.m_szData & " Error: " & ResultObj.m_szError & " Status: " & ResultObj.m_iStatusCode & " Seconds: " & ResultObj.m_dSeconds)
 
-        If ResultObj.m_eErrorCode = 0 Then
+        If ResultObj.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             If ResultObj.m_szData.Length > 0 Then
                 Dim xmlDoc As New XmlDocument
                 Try
@@ -1131,7 +1131,7 @@ Public Class cYOYORequests
         Dim ResultObj As EposWebComms.cWebRequest.cWebRequestResult = m_objWebRequests.DoPostRequest(m_szBaseURL, Nothing, Resultstring, "application/xml", String.Empty)
 
         cLog.Log(gblOptions.szAppPath, cLog.eLogType.General, "Response <<- " & ResultObj.m_szData & " Error: " & ResultObj.m_szError & " Status: " & ResultObj.m_iStatusCode & " Seconds: " & ResultObj.m_dSeconds)
-        If ResultObj.m_eErrorCode = 0 Then
+        If ResultObj.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             If ResultObj.m_szData.Length > 0 Then
                 ' The raw response is logged a second time here, before it is parsed.
                 cLog.Log(gblOptions.szAppPath, cLog.eLogType.General, ResultObj.m_szData)

@@ -669,8 +669,7 @@ Public Class frmAdjustmentGroups
                     End Try
 
 
-                    ' Column 5 is MODIFER_DESC_COL.
-                    objItem.SetItem(5, 1, ModifierDesc(objItemData.m_iModifier))
+                    objItem.SetItem(MODIFER_DESC_COL, 1, ModifierDesc(objItemData.m_iModifier))
                     ExtendedList2.Refresh()
                 End If
                 objChild.Dispose()

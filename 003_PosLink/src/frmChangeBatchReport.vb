@@ -938,7 +938,7 @@ Public Class frmChangeBatchReport
             m_objRec.m_eReportType = rep.ReportNo
         Else
             ' When no report type is chosen, 0 is stored as the report type.
-            m_objRec.m_eReportType = CType(0, EposDatabase.cReportTotals.eNumReports)
+            m_objRec.m_eReportType = EposDatabase.cReportTotals.eNumReports.eNone
         End If
 
 
