@@ -72,7 +72,7 @@ Partial Public Class frmBase
 
 #Region "Window Message Handling"
 
-  'EPOS-946-8 - Window Messages 
+  ' Window Messages
   Private Const WM_COPYDATA As Int32 = &H4A
   Private Const WM_POWERBROADCAST As Int32 = &H218
   Private Const WM_SYSCOMMAND As Int32 = &H112
