@@ -43,6 +43,7 @@ Public Class cWellanexService
 
 				If (objResult.m_bResult) Then
 
+					' v1.3.35
 					m_objService.Timeout = (WebServiceTimeout * 1000)
 
 					' Set proxy

@@ -1921,6 +1921,7 @@ Public Class cWorldPayHosp
                                       ByVal objTrackRec As cTrackMasterRec) As cClerkRec
         Dim objClerk As cClerkRec = Nothing
         Dim objMstr As New cClerk
+        '1.05.03.0028
         'In the case of a pay at table payment / refund, Which clerk will be linked
         'to the transaction? current behaviour is the last clerk on the bill,
         'is this correct or should it be the clerk that opened the table?
@@ -2161,6 +2162,7 @@ Public Class cWorldPayHosp
                 objNewRec.TransGUID = objTrans.TransactionGUID
                 objNewRec.TransValue = dTotal
 
+                '1.05.03.0028
                 'In the case of a pay at table payment / refund, Which clerk will be linked
                 'to the transaction? current behaviour is the last clerk on the bill,
                 'is this correct or should it be the clerk that opened the table?
