@@ -211,7 +211,7 @@ Partial Public Class frmBase
                         bIgnore = True
                     Catch
                     End Try
-                Case &H16 ' WM_ENDSESSION
+                Case WM_ENDSESSION
                     Try
                         If m_ProcessKeys IsNot Nothing Then
                             ' While biometrics are installing, this thread blocks for half a

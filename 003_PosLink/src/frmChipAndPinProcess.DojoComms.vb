@@ -34,7 +34,7 @@ Partial Public Class frmChipAndPinProcess
 
                     Dim objResKeypad As KeyPadDialogResult
 
-                    objResKeypad = ShowKeyPadPrompt(2, 13, PAYSCENCE_PORT, "Enter Cashback Amount", 60)
+                    objResKeypad = ShowKeyPadPrompt(2, 13, 10000, "Enter Cashback Amount", 60)
 
                     ' A cancelled keypad leaves the amount unchanged, which is zero after the
                     ' reset in HandleDojoComms.
@@ -55,7 +55,7 @@ Partial Public Class frmChipAndPinProcess
 
                     Dim objResKeypad As KeyPadDialogResult
 
-                    objResKeypad = ShowKeyPadPrompt(2, 13, PAYSCENCE_PORT, "Enter Tips Amount", 60)
+                    objResKeypad = ShowKeyPadPrompt(2, 13, 10000, "Enter Tips Amount", 60)
 
                     If Not objResKeypad.m_bCancel Then
                         m_dTipsAmount = cUtilities.StringToDecimal(objResKeypad.m_szVal)

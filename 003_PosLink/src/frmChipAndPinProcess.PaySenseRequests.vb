@@ -452,7 +452,7 @@ Partial Public Class frmChipAndPinProcess
 
                         ' This connects to the device's IP address, or the local one if none is
                         ' set, on port 10000.
-                        If m_objPayScenceSocket.Connect(m_objDevice.IPAddressLocalIfNone, CInt(PAYSCENCE_PORT)) = True Then
+                        If m_objPayScenceSocket.Connect(m_objDevice.IPAddressLocalIfNone, PAYSCENCE_PORT) = True Then
 
                             Select Case eOperation
 
