@@ -105,7 +105,7 @@ Public Class frmLoyaltyTopup
             ' Zero or negative amounts are rejected before any web service call is made.
             If lDouble > 0 Then
                 Dim lLastReqResult As SoapApis.Loyalty.ServiceCallResult
-                lLastReqResult = lCashLess.TopUpCash(m_objLoyInfo.m_lCustomerNo, CType(lDouble, Double))
+                lLastReqResult = lCashLess.TopUpCash(m_objLoyInfo.m_lCustomerNo, lDouble)
 
                 If (lLastReqResult.m_eErrorCode = SoapApis.Loyalty.eNumErrorStatus.Success) Then
                     ' The amount is added to awarded cash only after the service reports Success,
