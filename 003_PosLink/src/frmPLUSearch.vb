@@ -128,7 +128,7 @@ Public Class frmPLUSearch
     End Sub
 
     Private Sub InputKeyboard1_OnButton(ByVal sender As Object, ByVal e As CustomControl.OnScreenKeyboard.OnButtonEventArgs) Handles InputKeyboard1.OnButton
-        Dim oKey As CustomControl.OnScreenKeyboard.sKeyDef = DirectCast(e.ButtonKey, CustomControl.OnScreenKeyboard.sKeyDef)
+        Dim oKey As CustomControl.OnScreenKeyboard.sKeyDef = e.ButtonKey
         ' This key only acts on the item list. It mirrors cancel there but never closes the form.
         If oKey.m_eKeyType = CustomControl.OnScreenKeyboard.eKeyTypes.eUserDefined1 Then
             Select Case m_eSelectMode
