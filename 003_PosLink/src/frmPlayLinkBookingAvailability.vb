@@ -316,8 +316,8 @@ Public Class frmPlayLinkBookingAvailability
                     objKeyboardDet.m_KeysRight = 1
                     objKeyboardDet.m_PageNo = iPage
                     objKeyboardDet.m_KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.eLinkPageLinkKey
-                    objKeyboardDet.m_KeyColour = CInt(cGlobalOptions.GetOption.m_ButtonColour.ToArgb)
-                    objKeyboardDet.m_TextColour = CInt(cGlobalOptions.GetOption.m_ButtonTextColour.ToArgb)
+                    objKeyboardDet.m_KeyColour = cGlobalOptions.GetOption.m_ButtonColour.ToArgb
+                    objKeyboardDet.m_TextColour = cGlobalOptions.GetOption.m_ButtonTextColour.ToArgb
                     objKeyboardDet.KeyText = String.Empty
                     objKeyboardDet.m_szImageFileName = "LeftArrow.bmp"
                     objKeyboardDet.m_BtnImagePos = CustomControl.Theme.ImagePosition.eCentre
@@ -356,8 +356,8 @@ Public Class frmPlayLinkBookingAvailability
                     objKeyboardDet.m_PageNo = iPage
                     objKeyboardDet.m_KeyOffset = 1
                     objKeyboardDet.m_KeyboardNo = lKeyBaordNo
-                    objKeyboardDet.m_KeyColour = CInt(cGlobalOptions.GetOption.m_ButtonColour.ToArgb)
-                    objKeyboardDet.m_TextColour = CInt(cGlobalOptions.GetOption.m_ButtonTextColour.ToArgb)
+                    objKeyboardDet.m_KeyColour = cGlobalOptions.GetOption.m_ButtonColour.ToArgb
+                    objKeyboardDet.m_TextColour = cGlobalOptions.GetOption.m_ButtonTextColour.ToArgb
                     objKeyboardDet.m_KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.eLinkPageLinkKey
                     objKeyboardDet.KeyText = String.Empty
                     objKeyboardDet.m_szImageFileName = "RightArrow.bmp"
@@ -400,8 +400,8 @@ Public Class frmPlayLinkBookingAvailability
                 objKeyboardDet.m_PageNo = iPage
                 objKeyboardDet.m_KeyCol = iCol
                 objKeyboardDet.m_KeyRow = iRow
-                objKeyboardDet.m_KeyColour = CInt(cGlobalOptions.GetOption.m_ButtonColour.ToArgb)
-                objKeyboardDet.m_TextColour = CInt(cGlobalOptions.GetOption.m_ButtonTextColour.ToArgb)
+                objKeyboardDet.m_KeyColour = cGlobalOptions.GetOption.m_ButtonColour.ToArgb
+                objKeyboardDet.m_TextColour = cGlobalOptions.GetOption.m_ButtonTextColour.ToArgb
 
                 Me.MainKeyboard.Init(mainModule.gblOptions.szAppPath, objKeyboardDet.m_KeyboardNo, objKeyboardDet.m_PageNo, objKeyboardDet.m_KeyCol, objKeyboardDet.m_KeyRow,
                             objKeyboardDet.m_TextColour, objKeyboardDet.m_KeyColour, objKeyboardDet.m_KeyType,
