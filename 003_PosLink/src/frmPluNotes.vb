@@ -837,7 +837,7 @@ ShowFile:
                                 Continue For
                             Case "{fontsize}"
                                 arrLines = sLine.Split(",")
-                                If arrLines.Length = 2 Then lgTextSize = CSng(cUtilities.StringToSingle(arrLines(1)))
+                                If arrLines.Length = 2 Then lgTextSize = cUtilities.StringToSingle(arrLines(1))
                                 Continue For
                             Case "{fontstyle}"
                                 arrLines = sLine.Split(",")
@@ -846,7 +846,7 @@ ShowFile:
                                         ' Under Option Strict Off the integer converts straight to
                                         ' FontStyle, whose flags add up: Bold 1, Italic 2,
                                         ' Underline 4, Strikeout 8, so 3 is bold italic.
-                                        lgFontStyle = CInt(cUtilities.StringToInt(arrLines(1)))
+                                        lgFontStyle = cUtilities.StringToInt(arrLines(1))
                                     Catch ex As Exception
                                         lgFontStyle = FontStyle.Regular
                                     End Try
@@ -857,7 +857,7 @@ ShowFile:
                                 If arrLines.Length = 2 Then
                                     Try
                                         ' The value is a StringAlignment: 0 Near, 1 Center, 2 Far.
-                                        lgAlign = CInt(cUtilities.StringToInt(arrLines(1)))
+                                        lgAlign = cUtilities.StringToInt(arrLines(1))
                                     Catch ex As Exception
                                         lgAlign = StringAlignment.Near
                                     End Try
@@ -867,9 +867,9 @@ ShowFile:
                             Case "{fontcolour}"
                                 arrLines = sLine.Split(",")
                                 If arrLines.Length = 4 Then
-                                    lgRed = CInt(cUtilities.StringToInt(arrLines(1)))
-                                    lgGreen = CInt(cUtilities.StringToInt(arrLines(2)))
-                                    lgBlue = CInt(cUtilities.StringToInt(arrLines(3)))
+                                    lgRed = cUtilities.StringToInt(arrLines(1))
+                                    lgGreen = cUtilities.StringToInt(arrLines(2))
+                                    lgBlue = cUtilities.StringToInt(arrLines(3))
                                     ' Color.FromArgb throws for any component outside 0 to 255,
                                     ' and then the previous colour is kept.
                                     Try
