@@ -301,7 +301,7 @@ Public Class frmRefundTransaction
                         objItem = CType(DE.Value, cAdjustmentItemRec)
                         'Produce the reversing adjustment since
                         'we are refunding the transaction
-                        dVal += CDbl(objItem.m_dValue)
+                        dVal += objItem.m_dValue
                     Next
                 End If
                 Return dVal
@@ -317,7 +317,7 @@ Public Class frmRefundTransaction
                         objItem = CType(DE.Value, cAdjustmentItemRec)
                         'Produce the reversing adjustment since
                         'we are refunding the transaction
-                        dVal += CDbl(objItem.m_dOriginalValue)
+                        dVal += objItem.m_dOriginalValue
                     Next
                 End If
                 Return Math.Round(dVal, 2)
@@ -618,7 +618,7 @@ Public Class frmRefundTransaction
                                                     objLVItem.SetItem(3, 1, objRec.m_lTransNo)
                                                     objLVItem.SetItem(4, 1, objRec.m_szOrderNo)
                                                     objLVItem.SetItem(5, 1, EposDatabase.cTransaction.TrackTypeDescription(CType(objRec.m_iTrackType, EposDatabase.cTransaction.eTrackType), objRec.m_lTrackOffset))
-                                                    objLVItem.SetItem(6, 1, EposDatabase.cUtilities.FormatVal(CDbl(objRec.m_dTotal)))
+                                                    objLVItem.SetItem(6, 1, EposDatabase.cUtilities.FormatVal(objRec.m_dTotal))
                                                     ' DoOKMode reads the chosen sale back from ItemData.
                                                     objLVItem.ItemData = objRec
                                                     Me.lstTransactions.Items.Add(objLVItem)
@@ -641,7 +641,7 @@ Public Class frmRefundTransaction
                                                     objLVItem.SetItem(3, 1, objRec.m_lTransNo)
                                                     objLVItem.SetItem(4, 1, objRec.m_szOrderNo)
                                                     objLVItem.SetItem(5, 1, EposDatabase.cTransaction.TrackTypeDescription(CType(objRec.m_iTrackType, EposDatabase.cTransaction.eTrackType), objRec.m_lTrackOffset))
-                                                    objLVItem.SetItem(6, 1, EposDatabase.cUtilities.FormatVal(CDbl(objRec.m_dTotal)))
+                                                    objLVItem.SetItem(6, 1, EposDatabase.cUtilities.FormatVal(objRec.m_dTotal))
                                                     objLVItem.ItemData = objRec
                                                     Me.lstTransactions.Items.Add(objLVItem)
                                                 End If
@@ -660,7 +660,7 @@ Public Class frmRefundTransaction
                                                     objLVItem.SetItem(2, 1, EposDataBase.cUtilities.FormatTime(objRec.m_iSalDateHour, objRec.m_iSalDateMin))
                                                     objLVItem.SetItem(3, 1, objRec.m_lTransNo)
                                                     objLVItem.SetItem(4, 1, EposDatabase.cTransaction.TrackTypeDescription(CType(objRec.m_iTrackType, EposDatabase.cTransaction.eTrackType), objRec.m_lTrackOffset))
-                                                    objLVItem.SetItem(5, 1, EposDatabase.cUtilities.FormatVal(CDbl(objRec.m_dTotal)))
+                                                    objLVItem.SetItem(5, 1, EposDatabase.cUtilities.FormatVal(objRec.m_dTotal))
                                                     objLVItem.ItemData = objRec
                                                     Me.lstTransactions.Items.Add(objLVItem)
                                                 End If
