@@ -470,7 +470,7 @@ Public Class frmPopupBase
             Case eNumCardTypes.eClerkCard
                 Select Case eCardType
                     Case eNumCardTypes.eUnKnown
-                        szOffset = objMagRules.OffsetString ' 20081023 - Bug 4772 - Allow Staff Barcode
+                        szOffset = objMagRules.OffsetString ' Allow Staff Barcode
                     Case eNumCardTypes.eClerkCard
                         szOffset = objMagRules.OffsetString
                     Case Else
