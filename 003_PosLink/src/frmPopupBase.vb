@@ -368,7 +368,7 @@ Public Class frmPopupBase
         End If
 
         If m_bSwipeOnly Then
-            If m_eSwipeType = 0 Then m_bSwipeOnly = False
+            If m_eSwipeType = eNumCardTypes.eNone Then m_bSwipeOnly = False
         End If
         If m_szSwipeText.Length = 0 Then
             ' The preferred card type follows the swipe type only in this case. A caller that
