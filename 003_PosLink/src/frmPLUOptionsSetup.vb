@@ -472,8 +472,8 @@ Public Class frmPLUOptionsSetup
                 If arrSortedIndex.Count > 0 Then
                     Dim de As IDictionaryEnumerator = arrSortedIndex.GetEnumerator
                     While de.MoveNext
-                        Dim zz As DictionaryEntry = CType(de.Current, DictionaryEntry)
-                        Dim objItem As CustomControl.ButtonOptionsList.cButtonOptionsListSection.cButtonOptionsRow = zz.Value
+                        Dim objEntry As DictionaryEntry = CType(de.Current, DictionaryEntry)
+                        Dim objItem As CustomControl.ButtonOptionsList.cButtonOptionsListSection.cButtonOptionsRow = objEntry.Value
 
                         objSection.AddRow(objItem)
 
