@@ -16,7 +16,7 @@ Public Class cFileSender
     Dim m_eLogID As EposDatabase.cLog.eLogType
     Dim m_objThread As System.Threading.Thread = Nothing
     Dim m_szFailedPath As String = String.Empty
-    Dim m_iMoveAfterDays As Integer = 0 'IN64-223
+    Dim m_iMoveAfterDays As Integer = 0
     ''' <summary>
     ''' The handler sets bResult True to have the file deleted. bConnectionError True keeps the file
     ''' in place and ends the current batch.
@@ -24,7 +24,7 @@ Public Class cFileSender
     Event OnProcessFile(ByVal sender As Object, ByVal szData As String, ByVal szFileName As String, ByRef bResult As Boolean, ByRef bConnectionError As Boolean, ByVal szAppPath As String)
 
     Public Sub StartThread(ByVal szAppPath As String, ByVal szSubFolder As String, ByVal szExt As String, ByVal eLogID As EposDatabase.cLog.eLogType, ByVal objThreadPriority As System.Threading.ThreadPriority, ByVal szFailedPath As String, ByVal iMoveAfterDays As Integer)
-        '*** IN160 Added parameter szFailedPath As String ***
+        '*** Added parameter szFailedPath As String ***
 
         m_szAppPath = szAppPath
         m_szSubFolder = szSubFolder
@@ -35,21 +35,20 @@ Public Class cFileSender
         m_eLogID = eLogID
         m_bRunning = True
         m_szFailedPath = szFailedPath
-        m_iMoveAfterDays = iMoveAfterDays 'IN64-223
+        m_iMoveAfterDays = iMoveAfterDays
 
         Dim szPath As String = m_szAppPath & m_szSubFolder
-        EposDatabase.cUtilities.CreateFolder(szPath) 'IN95
+        EposDatabase.cUtilities.CreateFolder(szPath)
 
-        '*** IN160 Add ***
         If (m_szFailedPath.Length > 0) Then
             EposDatabase.cUtilities.CreateFolder(szPath & "\" & m_szFailedPath)
         End If
 
         For Each oExt As String In m_arrExt
             If (m_szFailedPath.Length > 0) Then
-                EposDatabase.cUtilities.DeleteFilesFromFolder(szPath & "\" & m_szFailedPath, "*." & oExt, 31) '***ES3-314 relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
+                EposDatabase.cUtilities.DeleteFilesFromFolder(szPath & "\" & m_szFailedPath, "*." & oExt, 31) '***relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
             End If
-            EposDatabase.cUtilities.DeleteFilesFromFolder(szPath, "*." & oExt, 31) '***ES3-314 relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
+            EposDatabase.cUtilities.DeleteFilesFromFolder(szPath, "*." & oExt, 31) '***relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
         Next
 
 
@@ -68,7 +67,7 @@ Public Class cFileSender
         End Try
     End Sub
 
-    '***ES3-65 Autofinacnce***
+    '***Autofinacnce***
     Public Sub OutPutReportLine(ByRef oReportViewer As CustomControl.ReportView, ByVal eventName As String)
         Dim arrLine(1) As String
         ' The red FALSE row appears only when the worker is stopped.
@@ -86,9 +85,9 @@ Public Class cFileSender
         End If
         oReportViewer.AddLine(arrLine)
     End Sub
-    '***ES3-65 Autofinacnce***
+    '***Autofinacnce***
     Public Sub StartThread(ByVal szAppPath As String, ByVal szSubFolder As String, ByVal arrExt As ArrayList, ByVal eLogID As EposDatabase.cLog.eLogType, ByVal objThreadPriority As System.Threading.ThreadPriority, ByVal szFailedPath As String, ByVal iMoveAfterDays As Integer)
-        '*** IN160 Added parameter szFailedPath As String ***
+        '*** Added parameter szFailedPath As String ***
 
         m_szAppPath = szAppPath
         m_szSubFolder = szSubFolder
@@ -97,21 +96,20 @@ Public Class cFileSender
         m_eLogID = eLogID
         m_bRunning = True
         m_szFailedPath = szFailedPath
-        m_iMoveAfterDays = iMoveAfterDays 'IN64-223
+        m_iMoveAfterDays = iMoveAfterDays
 
         Dim szPath As String = m_szAppPath & m_szSubFolder
-        EposDatabase.cUtilities.CreateFolder(szPath) 'IN95
+        EposDatabase.cUtilities.CreateFolder(szPath)
 
-        '*** IN160 Add ***
         If (m_szFailedPath.Length > 0) Then
             EposDatabase.cUtilities.CreateFolder(szPath & "\" & m_szFailedPath)
         End If
 
         For Each oExt As String In m_arrExt
             If (m_szFailedPath.Length > 0) Then
-                EposDatabase.cUtilities.DeleteFilesFromFolder(szPath & "\" & m_szFailedPath, "*." & oExt, 31) '***ES3-314 relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
+                EposDatabase.cUtilities.DeleteFilesFromFolder(szPath & "\" & m_szFailedPath, "*." & oExt, 31) '***relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
             End If
-            EposDatabase.cUtilities.DeleteFilesFromFolder(szPath, "*." & oExt, 31) '***ES3-314 relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
+            EposDatabase.cUtilities.DeleteFilesFromFolder(szPath, "*." & oExt, 31) '***relaxing time interval to 31 seconds (Service 10 seconds, Devices 20 Seconds)
         Next
 
 
@@ -196,7 +194,7 @@ Public Class cFileSender
                                                     ' pass.
                                                     If (bConnectionError = False) AndAlso (bDeleteFile = False) AndAlso (m_szFailedPath.Length > 0) Then
                                                         Dim bMoveFile As Boolean = False
-                                                        If (m_iMoveAfterDays > 0) Then 'IN64-223
+                                                        If (m_iMoveAfterDays > 0) Then
                                                             Dim dtFile As DateTime = EposDatabase.cUtilities.FileDate(oFile)
                                                             ' With m_iMoveAfterDays = 3, a file dated on the
                                                             ' 10th is retried each pass and moved on the first
