@@ -104,7 +104,7 @@ Public Class cFidelioRoomsComms
 
         If arrBytes Is Nothing = False Then
             For Each bThis As Byte In arrBytes
-                If bThis = &H3 Then
+                If bThis = ASCII.ETX Then
                     bEndFound = True
                 Else
                     If bEndFound Then
@@ -133,8 +133,8 @@ Public Class cFidelioRoomsComms
         Dim szCalcHExChar As String = String.Empty
         Dim bForceCheckOk As Boolean = False
 
-        If BytePos(arrBytes, &H2) > -1 Then
-            Dim arrCheckSumBytes As Byte() = CopyArray(arrBytes, &H2, &H3)
+        If BytePos(arrBytes, ASCII.STX) > -1 Then
+            Dim arrCheckSumBytes As Byte() = CopyArray(arrBytes, ASCII.STX, ASCII.ETX)
 
             If arrCheckSumBytes Is Nothing = False Then
                 Dim arrDataBlock As Byte() = CheckSumBytes(arrBytes)
@@ -198,18 +198,18 @@ Public Class cFidelioRoomsComms
         Dim szChkSum As String = String.Empty
 
         'Separate checksum from message
-        Dim p As Integer = szPacket.IndexOf(Chr(&H2S))
+        Dim p As Integer = szPacket.IndexOf(Chr(ASCII.STX))
         Dim p1 As Integer
 
         If p > -1 Then
             ' Mid is 1-based, so p + 1 starts the data at the STX itself.
             szData = Mid(szPacket, p + 1)
-            p1 = szData.IndexOf(Chr(&H3S))
+            p1 = szData.IndexOf(Chr(ASCII.ETX))
             If p1 > -1 Then
                 ' The checksum field starts at ETX. ETX, NUL, CR and LF are then stripped out of
                 ' it.
                 szChkSum = Mid(szData, p1 + 1)
-                szChkSum = szChkSum.Replace(Chr(3S), "")
+                szChkSum = szChkSum.Replace(Chr(ASCII.ETX), "")
                 szChkSum = szChkSum.Replace(vbNullChar, "")
                 szChkSum = szChkSum.Replace(vbCr, "")
                 szChkSum = szChkSum.Replace(vbLf, "")
@@ -490,13 +490,13 @@ Public Class cFidelioRoomsComms
                 End If
             End If
 
-            Dim p As Integer = objRes.m_szData.IndexOf(Chr(&H2S))
+            Dim p As Integer = objRes.m_szData.IndexOf(Chr(ASCII.STX))
             If p > -1 Then
                 ' IndexOf is 0-based and Mid is 1-based, so p + 2 starts just after STX. For STX
                 ' "ABC" ETX "X", p is 0, the block becomes "ABC" ETX "X", ETX sits at 3, and
                 ' Mid(1, 3) leaves "ABC". Without an STX the block stays empty.
                 objRes.m_szDataBlock = Mid(objRes.m_szData, p + 2)
-                p = objRes.m_szDataBlock.IndexOf(Chr(&H3S))
+                p = objRes.m_szDataBlock.IndexOf(Chr(ASCII.ETX))
                 If p > -1 Then
                     objRes.m_szDataBlock = Mid(objRes.m_szDataBlock, 1, p)
                 End If
