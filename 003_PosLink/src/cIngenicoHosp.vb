@@ -461,7 +461,7 @@ Partial Public Class cIngenicoHosp
                                                         ' A non-zero return code is only logged. The loop
                                                         ' carries on with the next payment and the bill is
                                                         ' still saved afterwards.
-                                                        If objFinalRes.m_iRetCode <> 0 Then
+                                                        If objFinalRes.m_iRetCode <> eNumRetCode.ResultOK Then
                                                             LogData("**** WARNING  ProcessMediaFinal Returned: " & objFinalRes.m_iRetCode & " " & objFinalRes.m_szText & " ****", args.ClientIP, args.ClientPort, args.m_eLogid)
                                                         Else
                                                             LogData("ProcessMediaFinal Returned OK", args.ClientIP, args.ClientPort, args.m_eLogid)
