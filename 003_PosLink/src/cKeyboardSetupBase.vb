@@ -285,7 +285,7 @@ Public Class cKeyboardSetupBase
                             ' A key counts as empty only when its type is 0 and it has neither
                             ' text nor an image. An empty key is deleted if it has a database ID,
                             ' and otherwise nothing is written for it.
-                            If objKey.KeyType = 0 And objKey.KeyText.Length = 0 AndAlso objKey.ImageFileName.Length = 0 Then
+                            If objKey.KeyType = CustomControl.KeyboardControl.cButton.enumKeyTypes.eNone And objKey.KeyText.Length = 0 AndAlso objKey.ImageFileName.Length = 0 Then
                                 bDelete = True
                             End If
 
