@@ -142,29 +142,29 @@ Public Class cGarlarexVouchers
                     ' ReadLine returns Nothing at end of file, which ends the loop. Blank lines
                     ' are skipped.
                     szLine = rsFile.ReadLine
-                    If szLine Is Nothing = False AndAlso CInt(szLine.Length) > 0 Then
+                    If szLine Is Nothing = False AndAlso szLine.Length > 0 Then
 
                         'Seperate the parameters
                         szParam = szLine.Split(",")
 
                         'Make sure there is something there
-                        If CInt(szParam.Length) >= 1 Then
+                        If szParam.Length >= 1 Then
                             ' Keywords match in any case, but each keyword expects an exact field
                             ' count, so a line with extra commas is ignored. Prompt text therefore
                             ' cannot contain a comma.
                             Select Case szParam(0).ToUpper
                                 Case "PRINTER"
                                     'Work out the printer no no
-                                    If CInt(szParam.Length) = 2 Then
+                                    If szParam.Length = 2 Then
                                         'We have a printer no
                                         m_lPrinterNo = cUtilities.StringToLong(szParam(1))
                                     End If
                                 Case "PROMPT"
                                     'Set up the prompts
-                                    If CInt(szParam.Length) = 2 Then
+                                    If szParam.Length = 2 Then
                                         'we have a prompt without a prompt no treat it as 1
                                         SetUserPrompt(1, cUtilities.StringtoString(szParam(1)))
-                                    ElseIf CInt(szParam.Length) = 3 Then
+                                    ElseIf szParam.Length = 3 Then
                                         'We have a prompt with a prompt number
                                         iPromptNo = cUtilities.StringToInt(szParam(2))
                                         ' A prompt number of zero or below is ignored.
@@ -176,13 +176,13 @@ Public Class cGarlarexVouchers
                                     'not broken down as passed straight to garlarex
                                     '9 characters omitted at the start
                                     szCommand = Mid(szLine, 10)
-                                    If CInt(szCommand.Length) > 0 Then
+                                    If szCommand.Length > 0 Then
                                         m_arrCommands.Add(szCommand)
                                     End If
                                 Case "PLU"
                                     'Load the plus here
                                     'There are three fields the plu no, the relating voucher plu no and the ticket type
-                                    If CInt(szParam.Length) = 4 Then
+                                    If szParam.Length = 4 Then
                                         ' For example, "1001-1003" links 1001, 1002 and 1003 to
                                         ' one cVoucherPLU, and a single number gives a range of
                                         ' one. Only the first two parts of the split are used.
@@ -192,7 +192,7 @@ Public Class cGarlarexVouchers
                                         lVoucherPLU = cUtilities.StringToLong(szParam(2))
                                         szTicketType = cUtilities.StringtoString(szParam(3))
                                         If lVoucherPLU > 0 Then
-                                            If CInt(szPlus.Length) = 1 Then
+                                            If szPlus.Length = 1 Then
                                                 lPluFrom = cUtilities.StringToLong(szPlus(0))
                                                 lPluto = lPluFrom
                                             Else

@@ -28,7 +28,7 @@ Public Class cKVPassControl
     Private m_objFailedThread As Thread = Nothing
     Public Sub StartFailedThread()
         ' Only one retry thread is created per instance.
-        If CBool(m_objFailedThread Is Nothing) Then
+        If m_objFailedThread Is Nothing Then
             m_objFailedThread = New Thread(AddressOf SendFailedKVFiles)
             m_objFailedThread.Name = "SendFailedKVFiles"
             m_objFailedThread.Priority = ThreadPriority.Lowest
@@ -45,7 +45,7 @@ Public Class cKVPassControl
         Dim iTransNo As Long
         Dim szFolderName As String
 
-        If arrFolders Is Nothing = False AndAlso CInt(arrFolders.Count) > 0 Then
+        If arrFolders Is Nothing = False AndAlso arrFolders.Count > 0 Then
             For Each szFolder As String In arrFolders
                 szFolderName = IO.Path.GetFileNameWithoutExtension(szFolder)
                 Try
@@ -241,7 +241,7 @@ Public Class cKVPassControl
                 End While
             End If
             'If we have a kitchen video then build a pc string.
-            If CInt(m_arrKVS.Count) > 0 Then
+            If m_arrKVS.Count > 0 Then
                 bBusInfo = True
                 iQtyToCancelOrder = 0
                 iQuantity = 0
@@ -304,7 +304,7 @@ Public Class cKVPassControl
     Public Sub Start()
         ' Nothing starts if no line changed or if this instance has already started, so each
         ' instance sends at most once.
-        If CBool(m_objThread Is Nothing) AndAlso CInt(m_szPacketData.Length) > 0 Then
+        If m_objThread Is Nothing AndAlso m_szPacketData.Length > 0 Then
             m_objThread = New Thread(AddressOf DoWork)
             m_objThread.Priority = ThreadPriority.BelowNormal
             m_objThread.Name = "KVPassControl_DoWork"
@@ -323,7 +323,7 @@ Public Class cKVPassControl
         Dim htAvoid As Hashtable
         Dim oWrite As StreamWriter
 
-        If CInt(m_szPacketData.Length) > 0 AndAlso CInt(m_arrKVS.Count) > 0 Then
+        If m_szPacketData.Length > 0 AndAlso m_arrKVS.Count > 0 Then
             ' The year is not padded, but the month and day are. The GUID keeps names unique, and
             ' the same name is used in every device's failed folder for this packet.
             szFileName = m_iBusDate_Year & m_iBusDate_Month.ToString.PadLeft(2, "0"c) & m_iBusDate_Day.ToString.PadLeft(2, "0"c) & "-" & Guid.NewGuid.ToString & ".Pct"

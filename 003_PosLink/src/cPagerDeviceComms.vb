@@ -213,7 +213,7 @@ Public Class cPagerDeviceComms
 				objF = objDecoder.GetValue(szRoot, x, "orderType")
 				If objF IsNot Nothing Then m_szOrderType = objF.StringValue
 				objF = objDecoder.GetValue(szRoot, x, "paged")
-				If objF IsNot Nothing Then m_bPaged = CBool(objF.BoolValue)
+				If objF IsNot Nothing Then m_bPaged = objF.BoolValue
 				objF = objDecoder.GetValue(szRoot, x, "name")
 				If objF IsNot Nothing Then m_szName = objF.StringValue
 
