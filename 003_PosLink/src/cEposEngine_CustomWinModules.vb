@@ -173,7 +173,7 @@ Partial Public Class cEposEngine
                                   ' With a limit of 50, a balance of -50 locks it and -49.99 does
                                   ' not. A limit of 0 means no check. dFundBal only includes
                                   ' m_objFundBalance, not the overdraft balance.
-                                  If (posPro.m_objCashLessFund.m_dOverDraftLimit > 0 AndAlso dFundBal < 0 AndAlso CDec(dFundBal * -1) >= posPro.m_objCashLessFund.m_dOverDraftLimit) Then
+                                  If (posPro.m_objCashLessFund.m_dOverDraftLimit > 0 AndAlso dFundBal < 0 AndAlso dFundBal * -1 >= posPro.m_objCashLessFund.m_dOverDraftLimit) Then
                                     bLockOut = True
                                   End If
                                   If (Not bLockOut) Then
@@ -203,7 +203,7 @@ Partial Public Class cEposEngine
                               If (posPro.m_objCashLessFund.m_dMaxRedemptionValue > 0 AndAlso posPro.m_objCashLessFund.m_dTotalRedeptionValue > posPro.m_objCashLessFund.m_dMaxRedemptionValue) Then
                                 bLockOut = True
                               End If
-                              If (posPro.m_objCashLessFund.m_dOverDraftLimit > 0 AndAlso dFundBal < 0 AndAlso CDec(dFundBal * -1) >= posPro.m_objCashLessFund.m_dOverDraftLimit) Then
+                              If (posPro.m_objCashLessFund.m_dOverDraftLimit > 0 AndAlso dFundBal < 0 AndAlso dFundBal * -1 >= posPro.m_objCashLessFund.m_dOverDraftLimit) Then
                                 bLockOut = True
                               End If
                               If (Not bLockOut) Then

@@ -824,7 +824,7 @@ Public Class cFiscalEngine
 					' It also gives Gross 12.00, Net 10.40 and Tax 1.60.
 					objProcessLine.m_objNewDocRef.BaseGrossValue = dTotalValue
 					objProcessLine.m_objNewDocRef.BaseNetValue = CDbl(dTotalValue) - dItemTotalTax
-					objProcessLine.m_objNewDocRef.BaseTaxValue = CDbl(objProcessLine.m_objNewDocRef.BaseGrossValue) - objProcessLine.m_objNewDocRef.BaseNetValue
+					objProcessLine.m_objNewDocRef.BaseTaxValue = objProcessLine.m_objNewDocRef.BaseGrossValue - objProcessLine.m_objNewDocRef.BaseNetValue
 					Dim objVatId As cFiscalisationVatId.cFiscalisationVatIdRec = GetVatId(dTaxRateUsed)
 					' If no VAT id is found, VatIdentification keeps its default. VatPercent is
 					' still set.
@@ -835,7 +835,7 @@ Public Class cFiscalEngine
 					objProcessLine.m_objNewDocRef.NetValue = CDbl(dTotalValue + dDiscount) - dItemTotalTax
 
 					objProcessLine.m_objNewDocRef.GrossValue = dTotalValue + dDiscount
-					objProcessLine.m_objNewDocRef.TaxValue = CDbl(objProcessLine.m_objNewDocRef.GrossValue) - objProcessLine.m_objNewDocRef.NetValue
+					objProcessLine.m_objNewDocRef.TaxValue = objProcessLine.m_objNewDocRef.GrossValue - objProcessLine.m_objNewDocRef.NetValue
 
 					objProcessLine.m_objNewDocRef.BusinessTransactionType = cRetailForceRequests.eBusinessTransactionTypes.Sale
 

@@ -836,7 +836,7 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
             Dim objGetProxyResult = cProxy.GetProxy(m_objThisEcr)
             ' When no proxy is obtained, the Proxy property is left unchanged.
             If objGetProxyResult.m_bOK Then
-               m_objService.Proxy = CType(objGetProxyResult.m_objProxy, IWebProxy)
+               m_objService.Proxy = objGetProxyResult.m_objProxy
             End If
             m_objService.KeepAliveService = KeepAliveService
             m_objService.SendChunked = SendChunked

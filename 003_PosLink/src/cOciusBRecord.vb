@@ -352,7 +352,7 @@ Public Class cOciusBRecord
                 szTransType = "20"
             End If
 
-            Return szSendString & "2=" & szTransType & lfUnicode & "3=" & CStr(FormatDouble(dValue)) & lfUnicode & "97=" & MerchantReferenceNumberInvoice & lfUnicode & "99=0"
+            Return szSendString & "2=" & szTransType & lfUnicode & "3=" & FormatDouble(dValue) & lfUnicode & "97=" & MerchantReferenceNumberInvoice & lfUnicode & "99=0"
         End Get
     End Property
 
