@@ -744,8 +744,7 @@ Public Class cOciusTRecord
         Get
             ' Gratuity and cash back are taken off the reply's sale value. For example, 25.00 with
             ' 2.00 gratuity and 3.00 cash back gives 20.00.
-            Dim dSale As Decimal = CDec(m_dSaleValue - (m_dGratuity + m_dCashBackValue))
-            Return dSale
+            Return CDec(m_dSaleValue - (m_dGratuity + m_dCashBackValue))
         End Get
     End Property
 
