@@ -258,7 +258,7 @@ Partial Public Class cEposEngine
                                             If objPlayLinkRequest Is Nothing Then objPlayLinkRequest = New cPosLinkPlayLinkRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
                                             Dim objUpdateResult As cHandlePlayLinkCheckInCheckOutResult = objPlayLinkRequest.HandlePlayLinkCheckInCheckOut(szRequestFilename, arrToSend, arrToSend.Length, eBookingStatus.eCheckInSold)
                                             If Not objUpdateResult Is Nothing Then
-                                                If objUpdateResult.m_eErrorCode = 0 Then
+                                                If objUpdateResult.m_eErrorCode = SoapApis.PlayLinkReference.eNumErrorStatus.eNoError Then
                                                     m_szLastPlayLink_ServiceException = String.Empty
                                                     bSendOK = True
                                                 Else
@@ -276,7 +276,7 @@ Partial Public Class cEposEngine
                                             If objPlayLinkRequest Is Nothing Then objPlayLinkRequest = New cPosLinkPlayLinkRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
                                             Dim objUpdateResult As cHandlePlayLinkCheckInCheckOutResult = objPlayLinkRequest.HandlePlayLinkCheckInCheckOut(szRequestFilename, arrToSend, arrToSend.Length, eBookingStatus.eCheckOutVoid)
                                             If Not objUpdateResult Is Nothing Then
-                                                If objUpdateResult.m_eErrorCode = 0 Then
+                                                If objUpdateResult.m_eErrorCode = SoapApis.PlayLinkReference.eNumErrorStatus.eNoError Then
                                                     m_szLastPlayLink_ServiceException = String.Empty
                                                     bSendOK = True
                                                 Else
@@ -291,7 +291,7 @@ Partial Public Class cEposEngine
                                             If objPlayLinkRequest Is Nothing Then objPlayLinkRequest = New cPosLinkPlayLinkRequests(gblOptions.cThisECR, gblOptions.szAppPath, cGlobalOptions.GetOption.CompanyCode, cGlobalOptions.GetOption.LocationCode, cGlobalOptions.GetOption.WebServiceUserName, cGlobalOptions.GetOption.WebServicePassword, gblOptions.objLicenceInfo, gblOptions.szVersionString, gblOptions.objProxyDetails)
                                             Dim objUpdateResult As cUpdatePlayLinkBookingResult = objPlayLinkRequest.UpdatePlayLinkBooking(szRequestFilename, arrToSend, arrToSend.Length)
                                             If Not objUpdateResult Is Nothing Then
-                                                If objUpdateResult.m_eErrorCode = 0 Then
+                                                If objUpdateResult.m_eErrorCode = SoapApis.PlayLinkReference.eNumErrorStatus.eNoError Then
                                                     m_szLastPlayLink_ServiceException = String.Empty
                                                     bSendOK = True
                                                 Else

@@ -201,7 +201,7 @@ Public Class cGammaRequests
     Private Sub HandleWebResponse(ByVal objWebRes As EposWebComms.cWebRequest.cWebRequestResult, ByRef bError As Boolean, ByRef szErrorVal As String)
         ' An error code of 0 means the request succeeded. The body is left for the caller to
         ' parse.
-        If objWebRes.m_eErrorCode = 0 Then
+        If objWebRes.m_eErrorCode = EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             bError = False
             szErrorVal = ""
         ElseIf objWebRes.m_szData.Length = 0 Then

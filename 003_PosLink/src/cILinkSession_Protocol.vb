@@ -46,7 +46,7 @@ Partial Public Class cILinkSession
             ' A nonzero eForceOnlyTrack ignores lPKBillID and treats lOrigBillID as the table
             ' number (Offset). Only live, non-backup rows of that type match, and the first by
             ' Offset is taken.
-            If eForceOnlyTrack <> 0 Then
+            If eForceOnlyTrack <> cTransaction.eTrackType.eNone Then
                 Dim lTableNo As Long
                 lTableNo = lOrigBillID
                 If objTrackMasterTable.Open("Select * From " & objTrackMasterTable.TableName & " Where Offset=" & lTableNo & " AND LocalTrack=0 AND TrackType=" & eForceOnlyTrack & " AND IsBackup=0 Order By Offset") = True Then
