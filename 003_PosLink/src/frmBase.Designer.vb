@@ -145,7 +145,7 @@ Partial Class frmBase
         Me.TerminalLock1.BackColor = System.Drawing.Color.Transparent
         Me.TerminalLock1.BackImageFile = ""
         Me.TerminalLock1.DecimalPlaces = 0
-        Me.TerminalLock1.Location = New System.Drawing.Point(234, WM_INPUT)
+        Me.TerminalLock1.Location = New System.Drawing.Point(234, 255)
         Me.TerminalLock1.MaxLength = CType(0, Long)
         Me.TerminalLock1.Name = "TerminalLock1"
         Me.TerminalLock1.Password = False
@@ -355,7 +355,7 @@ Partial Class frmBase
         Me.TablePlan1.GridSpacing = 10
         Me.TablePlan1.InactivityBillTimeout = 5
         Me.TablePlan1.InactivityMainTimeout = 30
-        Me.TablePlan1.Location = New System.Drawing.Point(243, WM_INPUT)
+        Me.TablePlan1.Location = New System.Drawing.Point(243, 255)
         Me.TablePlan1.MaxLevels = 0
         Me.TablePlan1.Mode = CustomControl.TablePlan.enumMode.TableSelect
         Me.TablePlan1.MouseEventsDisabled = False
