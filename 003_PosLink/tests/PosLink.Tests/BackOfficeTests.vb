@@ -2,7 +2,7 @@ Imports CustomControl.Keypad
 Imports Mono.Data.Sqlite
 
 ''' <summary>
-''' Job 10, the back office, by a clerk signed on (its number keyed, then the clerk logon function): the
+''' The back office, by a clerk signed on (its number keyed, then the clerk logon function): the
 ''' program backup and its restore into a new database, the database backup; a sale in the sales file for head office; a
 ''' delivery's stored line on the delivery screen that stock taking opens.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The day's till for jobs 3 to 9: DaySeed.sql, what a till's owner programs, loaded once on the
+''' The day's till: DaySeed.sql, what a till's owner programs, loaded once on the
 ''' tests' till, and its keys pressed by their text through the keyboards' own presses.
 ''' </summary>
 Friend Module Day

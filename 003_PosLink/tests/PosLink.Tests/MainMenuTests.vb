@@ -1,7 +1,7 @@
 Imports CustomControl.Keypad
 
 ''' <summary>
-''' Job 2, the main menu: each option, pressed as a main menu options key of a keyboard, reaches its
+''' The main menu: each option, pressed as a main menu options key of a keyboard, reaches its
 ''' mode or action (the engine raises OnMainMenuSelection, the form runs HandleMenuSelection).
 ''' </summary>
 <Collection("Till")>

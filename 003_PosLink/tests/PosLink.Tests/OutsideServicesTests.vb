@@ -1,4 +1,4 @@
-''' <summary>Job 12, outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there.</summary>
+''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there.</summary>
 <Collection("Till")>
 Public Class OutsideServicesTests
     Private ReadOnly m_objTill As TillFixture

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 7, printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
+''' Printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
 ''' does not answer is reported, and the sale is stored all the same; a receipt template designed on its screen prints the
 ''' sale's items and taxes whole; a sale's cash back is on its receipt; Send Logo sends the logo to the printer chosen; Test
 ''' Print on the printers' screen prints its character table.

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 9, programming: a PLU's description and price changed and saved on its screen are what the next sale rings, and
+''' Programming: a PLU's description and price changed and saved on its screen are what the next sale rings, and
 ''' one saved unchanged keeps its condiment list; a clerk added on its screen signs on; a key set on its keyboard's edit
 ''' screen does what it was set to, and keys edited there together keep their security; a media saved on its screen pays at once; a time restriction added on a media's screen
 ''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration

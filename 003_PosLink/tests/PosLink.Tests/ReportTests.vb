@@ -1,4 +1,4 @@
-''' <summary>Job 8, reports: the X report's totals are the day's sales; the Z report's too, and the totals it reported are then zero at its level; a report's level and lines' settings, Print X, the paid ins and outs; End of Day's business date deadline and its terminals.</summary>
+''' <summary>Reports: the X report's totals are the day's sales; the Z report's too, and the totals it reported are then zero at its level; a report's level and lines' settings, Print X, the paid ins and outs; End of Day's business date deadline and its terminals.</summary>
 <Collection("Till")>
 Public Class ReportTests
     Private ReadOnly m_objTill As TillFixture

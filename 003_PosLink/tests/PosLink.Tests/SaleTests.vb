@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 4, a sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
+''' A sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
 ''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order;
 ''' a timed event enabled again prices the next sale, a PLU shift not set to stay goes after one item, and a language
 ''' change keeps the sales function bar.

@@ -1,4 +1,4 @@
-''' <summary>Job 3, clerk sign-on: a clerk number keyed on the numeric pad and the Clerk Logon key; a wrong number is refused; a card allocated to a clerk signs the clerk on.</summary>
+''' <summary>Clerk sign-on: a clerk number keyed on the numeric pad and the Clerk Logon key; a wrong number is refused; a card allocated to a clerk signs the clerk on.</summary>
 <Collection("Till")>
 Public Class SignOnTests
     Private ReadOnly m_objTill As TillFixture

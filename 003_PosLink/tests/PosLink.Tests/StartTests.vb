@@ -1,4 +1,4 @@
-''' <summary>Job 1, the start: a new database, the tables checked, the sales screen; no start without a licence.</summary>
+''' <summary>The start: a new database, the tables checked, the sales screen; no start without a licence.</summary>
 <Collection("Till")>
 Public Class StartTests
     Private ReadOnly m_objTill As TillFixture

@@ -1,4 +1,4 @@
-''' <summary>Job 5, tables: a table is opened by number, its items stored, then recalled and paid; a seating area's key loads its keyboard.</summary>
+''' <summary>Tables: a table is opened by number, its items stored, then recalled and paid; a seating area's key loads its keyboard.</summary>
 <Collection("Till")>
 Public Class TableTests
     Private ReadOnly m_objTill As TillFixture

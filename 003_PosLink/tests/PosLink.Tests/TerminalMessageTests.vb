@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 11, terminal messages: what another till sends over loopback UDP (cEposEngine.RunUDPJob,
+''' Terminal messages: what another till sends over loopback UDP (cEposEngine.RunUDPJob,
 ''' as the other till's record) reaches this till's UDP server and is acted on.
 ''' </summary>
 <Collection("Till")>
