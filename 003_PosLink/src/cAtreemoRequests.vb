@@ -1652,7 +1652,7 @@ Public Class cAtreemoRequests
         szJ += cUtilities.AddJSONField("Tax", dTaxTotal, False, True)
         szJ += cUtilities.AddJSONField("Gross", dSaleTotal, False, True)
         szJ += cUtilities.AddJSONField("Source", "PosLink", True, True)
-        szJ += cUtilities.AddJSONField("ApplyRedeeemVoucher", CBool(False), False, True)
+        szJ += cUtilities.AddJSONField("ApplyRedeeemVoucher", False, False, True)
         szJ += cUtilities.AddJSONField("ReceiptCode", szEposReceiptCode, True, True)
         lCustomerID = 0
         szVoucherCode = String.Empty
@@ -1689,7 +1689,7 @@ Public Class cAtreemoRequests
         ' EarnPoints and MemberNumber are sent only when there is a customer line. A customer
         ' found only through a voucher sends a CtcID without them.
         If objCustomerLine IsNot Nothing Then
-            szJ += cUtilities.AddJSONField("EarnPoints", CBool(bEarnPoints), False, True)
+            szJ += cUtilities.AddJSONField("EarnPoints", bEarnPoints, False, True)
             szJ += cUtilities.AddJSONField("MemberNumber", objCustomerLine.CardNoUsed, True, True)
         End If
         szJ += cUtilities.AddJSONField("CustomField1", "", True, True)
@@ -1858,7 +1858,7 @@ Public Class cAtreemoRequests
         szJ += cUtilities.AddJSONField("ClerkID", objClerkInfo.m_lLastClerkID, True, True)
         szJ += cUtilities.AddJSONField("Tax", dTaxTotal, False, True)
         szJ += cUtilities.AddJSONField("Source", "PosLink", True, True)
-        szJ += cUtilities.AddJSONField("ApplyRedeeemVoucher", CBool(False), False, True)
+        szJ += cUtilities.AddJSONField("ApplyRedeeemVoucher", False, False, True)
         szJ += cUtilities.AddJSONField("ReceiptCode", szEposReceiptCode, True, True)
         szJ += cUtilities.AddJSONField("CustomField1", "", True, True)
         szJ += cUtilities.AddJSONField("CustomField2", "", True, True)
