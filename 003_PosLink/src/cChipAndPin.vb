@@ -68,7 +68,7 @@ Public Class cChipAndPin
                 End If
                 ' The register request always goes to port 17000 with a 10 s socket timeout. The
                 ' socket is closed after every attempt, whatever the outcome.
-                If objClient.Connect(objDevice.IPAddressLocalIfNone, CInt(iPort)) = True Then
+                If objClient.Connect(objDevice.IPAddressLocalIfNone, iPort) = True Then
                     objPaySense.ReportType = cPayScenseRecord.eNumReportType.eRegisterForPAT
                     objPaySense.TerminalID = objDevice.TerminalID
                     objPaySense.TerminalType = objDevice.PaySenseTerminalType
@@ -625,7 +625,7 @@ Public Class cChipAndPin
                     End Try
 
                     Try
-                        objPort.BaudRate = CInt(iBaudRate)
+                        objPort.BaudRate = iBaudRate
                     Catch ex As Exception
                     End Try
 
