@@ -465,7 +465,7 @@ Public Class cComoRequests
                     ' Amounts are sent per unit: a line of quantity 3 totalling 7.50 gives a gross
                     ' amount of 2.50.
                     objPurchase.m_arrItems(iPos).m_dGrossAmount = oTI.TotalValue / oTI.Quantity
-                    objPurchase.m_arrItems(iPos).m_dNetAmount = System.Convert.ToDouble((oTI.AdjustedValue(True) / oTI.Quantity))
+                    objPurchase.m_arrItems(iPos).m_dNetAmount = (oTI.AdjustedValue(True) / oTI.Quantity)
                     objPurchase.m_arrItems(iPos).m_lPosLinkLineKey = oTI.LineKey
                     objPurchase.m_arrItems(iPos).m_szaction = szAction
                     ' Refund baskets carry negative unit amounts, and every item is marked
