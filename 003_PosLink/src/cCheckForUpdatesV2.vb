@@ -1072,8 +1072,7 @@ Public Class cCheckForUpdatesV2
                     iHour = 0
                 End If
                 Try
-                    Dim dtLocal As New Date(dtDate.Year, dtDate.Month, dtDate.Day, iHour, iMin, 0)
-                    Return dtLocal
+                    Return New Date(dtDate.Year, dtDate.Month, dtDate.Day, iHour, iMin, 0)
                 Catch ex As Exception
 
                 End Try
@@ -1085,8 +1084,7 @@ Public Class cCheckForUpdatesV2
                 szSec = arrBits(2)
 
                 Try
-                    Dim dtLocal As New Date(dtDate.Year, dtDate.Month, dtDate.Day, CInt(szHour), CInt(szMin), CInt(szSec))
-                    Return dtLocal
+                    Return New Date(dtDate.Year, dtDate.Month, dtDate.Day, CInt(szHour), CInt(szMin), CInt(szSec))
                 Catch ex As Exception
 
                 End Try
@@ -1106,8 +1104,7 @@ Public Class cCheckForUpdatesV2
             szDay = arrBits(1)
             szYear = arrBits(2)
             Try
-                Dim dtLocal As New Date(CInt(szYear), CInt(szMonth), CInt(szDay), 0, 0, 0)
-                Return (dtLocal)
+                Return New Date(CInt(szYear), CInt(szMonth), CInt(szDay), 0, 0, 0)
             Catch ex As Exception
 
             End Try
@@ -1118,8 +1115,7 @@ Public Class cCheckForUpdatesV2
                 szDay = arrBits(1)
                 szYear = arrBits(2)
                 Try
-                    Dim dtLocal As New Date(CInt(szYear), CInt(szMonth), CInt(szDay), 0, 0, 0)
-                    Return (dtLocal)
+                    Return New Date(CInt(szYear), CInt(szMonth), CInt(szDay), 0, 0, 0)
                 Catch ex As Exception
 
                 End Try
