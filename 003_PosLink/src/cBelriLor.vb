@@ -969,10 +969,10 @@ Public Class cBelriLor
 
                 If SendData(arrbuff) Then
                     Dim objStartTransReply As cDataReply = GetReplyBytes(4, 10)
-                    If objStartTransReply.m_eErrorCode = 0 Then
+                    If objStartTransReply.m_eErrorCode = cDataReply.eDataStatus.eDataOK Then
                         Dim iReplyLen As Integer = BigEndianTounsignedint(objStartTransReply.m_arrData)
                         Dim objPollTransReply As cDataReply = GetReplyBytes(iReplyLen, 10)
-                        If objPollTransReply.m_eErrorCode = 0 Then
+                        If objPollTransReply.m_eErrorCode = cDataReply.eDataStatus.eDataOK Then
                             Dim objDataReply1 As New cDataReply
                             For Each by As Byte In objStartTransReply.m_arrData
                                 objDataReply1.AddData(by)
@@ -1182,10 +1182,10 @@ Public Class cBelriLor
                     PrepareOutputPacket(arrbuff, eNumMessageType.eMESSAGE_POLL_TRANS_RESULT, Nothing)
                     If SendData(arrbuff) Then
                         objStartTransReply = GetReplyBytes(4, 10)
-                        If objStartTransReply.m_eErrorCode = 0 Then
+                        If objStartTransReply.m_eErrorCode = cDataReply.eDataStatus.eDataOK Then
                             iReplyLen = BigEndianTounsignedint(objStartTransReply.m_arrData)
                             objPollTransReply = GetReplyBytes(iReplyLen, 10)
-                            If objPollTransReply.m_eErrorCode = 0 Then
+                            If objPollTransReply.m_eErrorCode = cDataReply.eDataStatus.eDataOK Then
                                 Dim objDataReply As New cDataReply
                                 Dim szData As String = String.Empty
                                 For Each by As Byte In objStartTransReply.m_arrData
