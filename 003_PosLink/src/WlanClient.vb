@@ -956,7 +956,7 @@ Public Class WlanClient
          End Try
 
          ' Zero means success. A thrown call maps to -1.
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Return True
          Else
             Return False
@@ -971,7 +971,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Return True
          Else
             Return False
@@ -1082,7 +1082,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Return True
          Else
             Return False
@@ -1109,7 +1109,7 @@ Public Class WlanClient
 
          ' PtrToStructure copies each entry, so the native list can be freed before returning. It
          ' is freed on every path.
-         If iResult = 0 Then arrNetworks = ConvertAvailableNetworkListPtr(availNetListPtr)
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then arrNetworks = ConvertAvailableNetworkListPtr(availNetListPtr)
 
          WlanFreeMemory(availNetListPtr)
          Return arrNetworks
@@ -1127,7 +1127,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Try
                iValue = System.Runtime.InteropServices.Marshal.ReadInt32(valuePtr)
             Catch ex As Exception
@@ -1154,7 +1154,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Try
                objResult.m_iResult = System.Runtime.InteropServices.Marshal.ReadInt32(valuePtr)
             Catch ex As Exception
@@ -1178,7 +1178,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then arrEntries = ConvertBssListPtr(bssListPtr)
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then arrEntries = ConvertBssListPtr(bssListPtr)
 
          WlanFreeMemory(bssListPtr)
          Return arrEntries
@@ -1196,7 +1196,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then arrEntries = ConvertBssListPtr(bssListPtr)
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then arrEntries = ConvertBssListPtr(bssListPtr)
 
          WlanFreeMemory(bssListPtr)
          System.Runtime.InteropServices.Marshal.FreeHGlobal(ssidPtr)
@@ -1213,7 +1213,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Try
                Dim header As NativeMethods.Wlan.WlanProfileInfoListHeader = DirectCast(System.Runtime.InteropServices.Marshal.PtrToStructure(profileListPtr, GetType(NativeMethods.Wlan.WlanProfileInfoListHeader)), NativeMethods.Wlan.WlanProfileInfoListHeader)
                Dim profileInfos(header.numberOfItems - 1) As NativeMethods.Wlan.WlanProfileInfo
@@ -1245,7 +1245,7 @@ Public Class WlanClient
             iResult = -1
          End Try
 
-         If iResult = 0 Then szXml = System.Runtime.InteropServices.Marshal.PtrToStringUni(profileXmlPtr)
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then szXml = System.Runtime.InteropServices.Marshal.PtrToStringUni(profileXmlPtr)
 
          WlanFreeMemory(profileXmlPtr)
 
@@ -1317,7 +1317,7 @@ Public Class WlanClient
             iResult = -1
          End If
 
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Return True
          Else
             Return False
@@ -1345,7 +1345,7 @@ Public Class WlanClient
 
          System.Runtime.InteropServices.Marshal.FreeHGlobal(valuePtr)
 
-         If iResult = 0 Then
+         If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
             Return True
          Else
             Return False
@@ -1399,7 +1399,7 @@ Public Class WlanClient
                iResult = -1
             End Try
 
-            If iResult = 0 Then
+            If iResult = NativeMethods.Wlan.ERROR_SUCCESS Then
                Try
                   connection = DirectCast(System.Runtime.InteropServices.Marshal.PtrToStructure(valuePtr, GetType(NativeMethods.Wlan.WlanConnectionAttributes)), NativeMethods.Wlan.WlanConnectionAttributes)
                Catch ex As Exception
