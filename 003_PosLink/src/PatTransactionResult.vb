@@ -34,5 +34,5 @@ Public Class PatTransactionResult
 
 
     'Contactless Payment
-    Public Property PrinterType As EposDatabase.cPrinters.eNumPrinterModels = CType(17, EposDatabase.cPrinters.eNumPrinterModels)
+    Public Property PrinterType As EposDatabase.cPrinters.eNumPrinterModels = EposDatabase.cPrinters.eNumPrinterModels.eICS8000
 End Class
