@@ -208,7 +208,7 @@ Public Class cPdskSession
         Dim objReturn As New cLockTrackResult
         Dim objTrackingTable As New cTrackingMaster
 
-        cLog.Log(m_szAppPath, m_eLogId, "In LockTrack For EFT No: " & iEftNo & " Offset: " & objTrackInfo.m_lOffset & " TrackType: " & CType(objTrackInfo.m_eTrackType, Integer) & " TransPOS: " & CType(objTrackInfo.m_iTransPos, Integer))
+        cLog.Log(m_szAppPath, m_eLogId, "In LockTrack For EFT No: " & iEftNo & " Offset: " & objTrackInfo.m_lOffset & " TrackType: " & CType(objTrackInfo.m_eTrackType, Integer) & " TransPOS: " & objTrackInfo.m_iTransPos)
         If objTrackingTable.Open("Select * From " & objTrackingTable.TableName & " Where Offset=" & objTrackInfo.m_lOffset & " AND TrackType=" & CType(objTrackInfo.m_eTrackType, Integer) & cPdskSession.SQLPARAM & " Order By Offset", False) = True Then
             If objTrackingTable.EOF = False Then
                 cLog.Log(m_szAppPath, m_eLogId, "In LockTrack RecordID: " & objTrackingTable.LongValue("ID"))

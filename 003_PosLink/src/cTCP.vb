@@ -1377,17 +1377,17 @@ Public Class cTCP
             szCommand = "REQINFO,"
             Select Case iCount
                 Case 1
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 2
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 3
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 4
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 5
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 6
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
             End Select
             If SendTCPData(szCommand + vbCrLf, False, m_eLogType) Then
                 If bWAit Then

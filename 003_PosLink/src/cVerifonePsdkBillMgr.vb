@@ -437,9 +437,9 @@ Public Class cVerifonePsdkBillMgr
                   .LogId = m_eLogID,
                   .ReturnValue = objDecoder.GetBool("ReturnValue"),
                   .ResponseCode = objDecoder.GetLong("ResponseCode"),
-                  .TotalAmount = CDbl(objDecoder.GetInteger("TransactionAmount") / 100),
-                  .CashBack = CDbl(objDecoder.GetInteger("CashbackAmount") / 100),
-                  .Gratuity = CDbl(objDecoder.GetInteger("GratuityAmount") / 100),
+                  .TotalAmount = objDecoder.GetInteger("TransactionAmount") / 100,
+                  .CashBack = objDecoder.GetInteger("CashbackAmount") / 100,
+                  .Gratuity = objDecoder.GetInteger("GratuityAmount") / 100,
                   .GUIShown = objDecoder.GetBool("guishown"),
                   .ResponseMsg = MakeResponseMsg(objDecoder),
                   .AuthCode = objDecoder.GetString("AuthorisationCode"),
@@ -504,7 +504,7 @@ Public Class cVerifonePsdkBillMgr
         szResponseVals &= EposDatabase.cUtilities.AddJSONField("ItemData", szItemData, True)
         szResponseVals &= EposDatabase.cUtilities.AddJSONField("ValueType", CInt(eValueType))
         szResponseVals &= EposDatabase.cUtilities.AddJSONField("TerminalIP", szTerminalIP, True)
-        szResponseVals &= EposDatabase.cUtilities.AddJSONField("EftNo", CInt(iEftNo))
+        szResponseVals &= EposDatabase.cUtilities.AddJSONField("EftNo", iEftNo)
 
 
         Select Case iMessage
@@ -733,8 +733,8 @@ Public Class cVerifonePsdkBillMgr
         szSendString &= EposDatabase.cUtilities.AddJSONField("TerminalPort", objPsdkDevice.m_objDeviceRec.PortNo)
 
         szSendString &= EposDatabase.cUtilities.AddJSONField("CommsType", CInt(objPsdkDevice.m_objDeviceRec.CommsType))
-        szSendString &= EposDatabase.cUtilities.AddJSONField("ComPort", CInt(objPsdkDevice.m_objDeviceRec.m_iComPort))
-        szSendString &= EposDatabase.cUtilities.AddJSONField("BaudRate", CInt(objPsdkDevice.m_objDeviceRec.m_iBaudRate))
+        szSendString &= EposDatabase.cUtilities.AddJSONField("ComPort", objPsdkDevice.m_objDeviceRec.m_iComPort)
+        szSendString &= EposDatabase.cUtilities.AddJSONField("BaudRate", objPsdkDevice.m_objDeviceRec.m_iBaudRate)
 
 
         szSendString &= EposDatabase.cUtilities.AddJSONField("MerchantID", "", True)
@@ -807,8 +807,8 @@ Public Class cVerifonePsdkBillMgr
         szSendString &= EposDatabase.cUtilities.AddJSONField("TerminalPort", objPsdkDevice.m_objDeviceRec.PortNo)
 
         szSendString &= EposDatabase.cUtilities.AddJSONField("CommsType", CInt(objPsdkDevice.m_objDeviceRec.CommsType))
-        szSendString &= EposDatabase.cUtilities.AddJSONField("ComPort", CInt(objPsdkDevice.m_objDeviceRec.m_iComPort))
-        szSendString &= EposDatabase.cUtilities.AddJSONField("BaudRate", CInt(objPsdkDevice.m_objDeviceRec.m_iBaudRate))
+        szSendString &= EposDatabase.cUtilities.AddJSONField("ComPort", objPsdkDevice.m_objDeviceRec.m_iComPort)
+        szSendString &= EposDatabase.cUtilities.AddJSONField("BaudRate", objPsdkDevice.m_objDeviceRec.m_iBaudRate)
 
         szSendString &= EposDatabase.cUtilities.AddJSONField("MerchantID", "", True)
 

@@ -1222,7 +1222,7 @@ Public Class cWebRequest
 
             If Not (m_objWebRequest Is Nothing) Then
                 If Not (objProxy Is Nothing) Then
-                    wr = CType(m_objWebRequest, Net.HttpWebRequest)
+                    wr = m_objWebRequest
                     wr.Proxy = objProxy
                 End If
 
@@ -1249,7 +1249,7 @@ Public Class cWebRequest
                 Try
                     ' ContentLength is -1 when the server sends none, which disables both size
                     ' checks.
-                    lSize = CType(objResp.ContentLength, Long)
+                    lSize = objResp.ContentLength
                 Catch ex As Exception
                     lSize = 0
                 End Try
