@@ -114,8 +114,7 @@ Public Class cPosLinkTableResSoapRequests
                 End If
             End If
 
-            Dim objReader As XmlReader = XmlReader.Create(New StringReader(szXml))
-            Return objReader
+            Return XmlReader.Create(New StringReader(szXml))
         End Function
         Public ReadOnly Property GetResponseXml() As String
             Get

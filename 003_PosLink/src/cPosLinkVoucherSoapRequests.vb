@@ -122,8 +122,7 @@ Public Class cPosLinkVoucherSoapRequests
             End If
 
             ' The deserializer reads this string, not the network stream.
-            Dim objReader As XmlReader = XmlReader.Create(New StringReader(szXml))
-            Return objReader
+            Return XmlReader.Create(New StringReader(szXml))
         End Function
         Public ReadOnly Property GetResponseXml() As String
             Get

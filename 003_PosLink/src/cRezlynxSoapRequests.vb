@@ -495,9 +495,7 @@ Public Class cRezlynxSoapRequests
             End If
             ' The proxy deserializes from this string, not from the network stream, so it never
             ' sees a reply header that was removed.
-            Dim objXmlReader2 As System.Xml.XmlReader = System.Xml.XmlReader.Create(New System.IO.StringReader(szInnerXml))
-
-            Return objXmlReader2
+            Return System.Xml.XmlReader.Create(New System.IO.StringReader(szInnerXml))
         End Function
 
         ''' <summary>

@@ -518,8 +518,7 @@ Public Class cSagePayAPISoapRequests
         Protected Overrides Function GetWebResponse(ByVal request As System.Net.WebRequest) As System.Net.WebResponse
             ' Passes the response through unchanged. Reading and header removal happen in
             ' GetReaderForMessage.
-            Dim response As WebResponse = MyBase.GetWebResponse(request)
-            Return response
+            Return MyBase.GetWebResponse(request)
         End Function
 
         Public Sub KillConnections()

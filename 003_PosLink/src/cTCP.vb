@@ -1202,8 +1202,7 @@ Public Class cTCP
         Dim arrSendData() As Byte
         arrSendData = ConvertStringToByteArray(szData)
 
-        Dim objResult As TCP_REPLY_STRUCT = WriteTCPData2(arrSendData)
-        Return objResult
+        Return WriteTCPData2(arrSendData)
 
     End Function
 
