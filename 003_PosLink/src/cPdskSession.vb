@@ -141,7 +141,7 @@ Public Class cPdskSession
                 Next
                 ' Track type 0 means nothing usable was decoded, for example from an empty
                 ' message. Nothing is unlocked and no JSON is added to szResponse.
-                If objTrackInfo.m_eTrackType <> 0 Then
+                If objTrackInfo.m_eTrackType <> cTransaction.eTrackType.None Then
                     'unlock
                     UnLockTrack(objTrackInfo, 0)
                 Else

@@ -478,7 +478,7 @@ Public Class cPlaytechNeonRequests
     ''' checked later by GetResponse.
     ''' </summary>
     Private Sub HandleWebResponse(ByVal objWebRes As EposWebComms.cWebRequest.cWebRequestResult, ByRef bSuccessVal As Boolean, ByRef szErrorVal As String)
-        If objWebRes.m_eErrorCode <> 0 Then
+        If objWebRes.m_eErrorCode <> EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eNoError Then
             bSuccessVal = False
             szErrorVal = objWebRes.m_szError
             Return

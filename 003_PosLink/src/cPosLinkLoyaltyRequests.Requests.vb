@@ -96,7 +96,7 @@ Partial Public Class cPosLinkLoyaltyRequests
             End Try
         End If
         If objResult Is Nothing Then
-            objResult = New Loyalty.ServiceTestResult With {.m_eCompanyError = CType(1, Loyalty.eNumErrorStatus), .m_szCompanyError = LastException}
+            objResult = New Loyalty.ServiceTestResult With {.m_eCompanyError = Loyalty.eNumErrorStatus.eError, .m_szCompanyError = LastException}
         End If
         Return objResult
     End Function

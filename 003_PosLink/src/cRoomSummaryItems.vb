@@ -457,7 +457,7 @@ Public Class cRoomSummaryItems
             Else
                 ' With no transaction item, the line type is 0 and the key, offset and description
                 ' stay at their defaults. The posting methods skip such lines.
-                m_eLineType = CType(0, EposDatabase.cTransItem.eLineTypes)
+                m_eLineType = EposDatabase.cTransItem.eLineTypes.eNone
             End If
             If m_iQty < 0 Then
                 m_iQty = m_iQty * -1

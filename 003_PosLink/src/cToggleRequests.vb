@@ -110,7 +110,7 @@ Public Class cToggleRequests
             szError = objReply.m_szError
         Else
             iErrorCode = objJSON.GetInteger("error_code")
-            szError = If(iErrorCode = 0, String.Empty, objJSON.GetString("message"))
+            szError = If(iErrorCode = eErrorCodes.eNoErrorSuccess, String.Empty, objJSON.GetString("message"))
         End If
         Return objJSON
     End Function
