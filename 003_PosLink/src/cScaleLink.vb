@@ -148,7 +148,7 @@ Public Class cScaleLink
             Dim szMode As String = String.Empty
             m_szReadWeight = String.Empty
 
-            If arrData.Length >= CR Then
+            If arrData.Length >= 13 Then
 
                 m_szReadWeight = arrData(1) & arrData(2) & arrData(3) & arrData(4) & arrData(5) & arrData(6)
                 szMode = arrData(7) & arrData(8)
