@@ -593,7 +593,7 @@ Public Class cPsdkSession
                                         bAddToBillList = True
                                     End If
 
-                                    'JIRA: SHA-756: only show tracks if they have something to pay for.
+                                    'Only show tracks if they have something to pay for.
                                     If bAddToBillList = True AndAlso eFilterType = EposDatabase.cTransaction.eTrackType.None AndAlso objTrans.TotalToPay() <= 0 Then
                                         bAddToBillList = False
                                     End If
