@@ -57,7 +57,7 @@ Public Class cQueryData
         Dim z() As String = Nothing
 
 
-        Dim xxx() As cQueryData = Nothing
+        Dim arrQueryData() As cQueryData = Nothing
         Dim jj As Integer
         If Not szQuery Is Nothing Then
             If szQuery.Length > 0 Then
@@ -82,13 +82,13 @@ Public Class cQueryData
                                         ' value is kept.
                                         If y.Length = 2 Then
 
-                                            If xxx Is Nothing Then
+                                            If arrQueryData Is Nothing Then
                                                 jj = 0
                                             Else
-                                                jj = xxx.Length
+                                                jj = arrQueryData.Length
                                             End If
-                                            ReDim Preserve xxx(jj)
-                                            xxx(jj) = New cQueryData(y(0), y(1))
+                                            ReDim Preserve arrQueryData(jj)
+                                            arrQueryData(jj) = New cQueryData(y(0), y(1))
                                         End If
                                     End If
                                 End If
@@ -100,7 +100,7 @@ Public Class cQueryData
             End If
         End If
 
-        Return xxx
+        Return arrQueryData
 
     End Function
 End Class
