@@ -5,7 +5,7 @@ Imports EposDatabase
 ''' Outcome of finishing a media payment. m_arrTaxLines is created with the instance, while
 ''' m_objEndTransResult and m_objKPResult may be Nothing.
 ''' </summary>
-Public Class cProcessMediaFinalResult 'Added class
+Public Class cProcessMediaFinalResult 'Patch 4.2368  Added class
     Public m_iRetCode As eNumRetCode
     Public m_szText As String = String.Empty
     Public m_szMsgBoxTitleText As String = String.Empty ' Optional title

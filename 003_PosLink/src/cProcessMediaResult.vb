@@ -9,7 +9,7 @@ Public Class cProcessMediaResult
     Public szMsgBoxTitleText As String = String.Empty
     Public bMakeFormFocus As Boolean
     Public bShowTextIfOKResult As Boolean
-    Public bResetFunctionBarPage As Boolean
+    Public bResetFunctionBarPage As Boolean ' Patch 4.2312
     Public objMediaItem As cTransItem
     Public bComplete As Boolean
     Public m_objKPResult As cPrinting.cSendToKPsResult = Nothing
@@ -26,6 +26,6 @@ Public Class cProcessMediaResult
         objRetValue.szMsgBoxTitleText = szMsgBoxTitleText
         objRetValue.bMakeFormFocus = bMakeFormFocus
         objRetValue.bShowTextIfOKResult = bShowTextIfOKResult
-        objRetValue.bResetFunctionBarPage = bResetFunctionBarPage
+        objRetValue.bResetFunctionBarPage = bResetFunctionBarPage ' Patch 4.2312
     End Sub
 End Class
