@@ -1202,8 +1202,7 @@ Public Class cTCP
         Dim arrSendData() As Byte
         arrSendData = ConvertStringToByteArray(szData)
 
-        Dim objResult As TCP_REPLY_STRUCT = WriteTCPData2(arrSendData)
-        Return objResult
+        Return WriteTCPData2(arrSendData)
 
     End Function
 
@@ -1377,17 +1376,17 @@ Public Class cTCP
             szCommand = "REQINFO,"
             Select Case iCount
                 Case 1
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 2
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 3
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 4
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 5
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
                 Case 6
-                    szCommand = szCommand & CInt(iCount)
+                    szCommand = szCommand & iCount
             End Select
             If SendTCPData(szCommand + vbCrLf, False, m_eLogType) Then
                 If bWAit Then

@@ -368,7 +368,7 @@ Public Class frmPopupBase
         End If
 
         If m_bSwipeOnly Then
-            If m_eSwipeType = 0 Then m_bSwipeOnly = False
+            If m_eSwipeType = eNumCardTypes.eNone Then m_bSwipeOnly = False
         End If
         If m_szSwipeText.Length = 0 Then
             ' The preferred card type follows the swipe type only in this case. A caller that
@@ -470,7 +470,7 @@ Public Class frmPopupBase
             Case eNumCardTypes.eClerkCard
                 Select Case eCardType
                     Case eNumCardTypes.eUnKnown
-                        szOffset = objMagRules.OffsetString ' 20081023 - Bug 4772 - Allow Staff Barcode
+                        szOffset = objMagRules.OffsetString ' Allow Staff Barcode
                     Case eNumCardTypes.eClerkCard
                         szOffset = objMagRules.OffsetString
                     Case Else
