@@ -60,7 +60,7 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
       ''' <summary>
       ''' Matching uses the trimmed, upper-cased TextResponse, so "ap " and "AP" both give
       ''' eApproved. Several spellings share a code, such as AP and APPROVED, or AP NEW INFO and
-      ''' AP-NEW INFO.
+      ''' AP-NEW INFO. Any other text, an empty one included, gives eDecline.
       ''' </summary>
       Public ReadOnly Property ResponseCode() As eResponseCode
          Get
@@ -85,6 +85,7 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
                Case "AP-NOT CAPTURED" : Return eResponseCode.eNotCapturedRetry
                Case "REVERSED" : Return eResponseCode.eReversed
                Case "PARTIAL AP" : Return eResponseCode.ePartialApproved
+               Case Else : Return eResponseCode.eDecline
             End Select
          End Get
       End Property
