@@ -599,11 +599,13 @@ Partial Public Class cIngenicoHosp
 
             Public Sub Decode(ByVal szData As String, ByVal szAppPath As String, ByVal eLogID As EposDatabase.cLog.eLogType, ByVal szClientIP As String, ByVal iClientPort As Integer)
                 Dim szResponseString As String = ""
-                ' Reads only the first 12 characters, in the same order as MessageFrame2.
+                ' Reads the first 67 characters, in the same order as MessageFrame2: 2+1+8+1, then
+                ' the 55-character response field.
                 GetData(szData, 2, EposNo)
                 GetData(szData, 1, TransactionStatus)
                 GetData(szData, 8, Amount)
                 GetData(szData, 1, PaymentMode)
+                GetData(szData, 55, szResponseString)
                 ResponseData.Decode(szResponseString, szAppPath, eLogID, szClientIP, iClientPort)
             End Sub
         End Class
