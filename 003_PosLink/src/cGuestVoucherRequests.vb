@@ -444,9 +444,10 @@ Public Class cGuestVoucherRequests
         ' the result is marked as failed.
         If String.IsNullOrEmpty(objRet.m_szRequestId) = False Then
             cLog.Log(m_szAppPath, m_eLogType, "GuestVoucher GetRedeemMonetaryDetails Start")
-            ' The loop ends only when a poll returns an EResponse error code or a status of
-            ' success, fail or error; pending and any other status send the next request straight
-            ' away, with no wait between requests and no attempt limit.
+            ' The loop ends only when a poll fails (an error answer, a timeout or a lost
+            ' connection all give eError) or returns a status of success, fail or error; pending
+            ' and any other status send the next request straight away, with no wait between
+            ' requests and no attempt limit.
             Do While bContinue = True
                 ' The poll address is the URL of the original POST plus "/requests/" and the id,
                 ' so m_szUrl must be set before this is called. A monetary redemption, for
