@@ -710,6 +710,9 @@ Public Class cAcrelecKiosk
 
         SyncLock Me
             Try
+                m_objExportRet.m_bError = False
+                m_objExportRet.m_szError = String.Empty
+
                 Log(m_szAppPath, cLog.eLogType.eException, "In ExportMenuProc To: " & ExportFolder)
 
                 CreateFolder(ExportFolder)

@@ -2,7 +2,8 @@ Imports Newtonsoft.Json.Linq
 
 ''' <summary>
 ''' The kiosks' order server (cGenericKiosk) on its interface's port: an order's price comes back as
-''' JSON, its terminal id leaving this till's number alone; vouchers need the order they name.
+''' JSON, its terminal id leaving this till's number alone; vouchers need the order they name. The
+''' Acrelec kiosk's menu export reports each export's own result.
 ''' </summary>
 <Collection("Till")>
 Public Class KioskTests
@@ -47,6 +48,29 @@ Public Class KioskTests
             Assert.Equal("Order Not Found", CStr(Fetch(iPort, "ORDER?orderid=9282&deviceid=K2")("Result")("message")))
         Finally
             m_objTill.Engine.CloseGenericKiosk()
+        End Try
+    End Sub
+
+    ''' <summary>A menu export into a folder that can't be made fails; the next, into one that can, writes the menu and reports no error.</summary>
+    <Fact>
+    Public Sub AMenuExportAfterAFailedOneReportsItsOwnResult()
+        Day.Seed(m_objTill)
+        Dim szBlocker As String = m_objTill.AppPath & "AcrelecBlocker"
+        Dim szFolder As String = m_objTill.AppPath & "AcrelecMenu" & Path.DirectorySeparatorChar
+        File.WriteAllText(szBlocker, String.Empty)
+        Dim objKiosk As New cAcrelecKiosk With {.AppPath = m_objTill.AppPath, .ExportFolder = szBlocker & Path.DirectorySeparatorChar & "Menu"}
+        Try
+            Dim objResult As cAcrelecKiosk.cExportMenuResult = objKiosk.ExportMenu(False, Date.Today)
+            Assert.True(objResult.m_bError)
+            Assert.StartsWith("Failed To Open File: ", objResult.m_szError)
+
+            objKiosk.ExportFolder = szFolder
+            objResult = objKiosk.ExportMenu(False, Date.Today)
+            Assert.False(objResult.m_bError, objResult.m_szError)
+            Assert.Contains("<Products>", File.ReadAllText(szFolder & "AcrelecData.xml"))
+        Finally
+            File.Delete(szBlocker)
+            If Directory.Exists(szFolder) Then Directory.Delete(szFolder, True)
         End Try
     End Sub
 
