@@ -296,19 +296,19 @@ Partial Public Class cUtilities
     End Function
 
     ''' <summary>
-    ''' Takes the first tag-length-value item off szData ("tag" two characters, length two hex
+    ''' Takes the first tag-length-value item off szData (tag one character, length two hex
     ''' digits, then the value): szName gets the tag and the value comes back; szData keeps the rest
     ''' and is emptied when it does not hold a whole item.
     ''' </summary>
     Public Shared Function GetTVL(ByRef szData As String, ByRef szName As String) As String
         szName = String.Empty
         szData = StringtoString(szData)
-        If szData.Length < 4 Then szData = String.Empty : Return String.Empty
-        Dim iLen As Integer = CInt(hextoLong(szData.Substring(2, 2)))
-        If szData.Length < 4 + iLen Then szData = String.Empty : Return String.Empty
-        szName = szData.Substring(0, 2)
-        Dim szValue As String = szData.Substring(4, iLen)
-        szData = szData.Substring(4 + iLen)
+        If szData.Length < 3 Then szData = String.Empty : Return String.Empty
+        Dim iLen As Integer = CInt(hextoLong(szData.Substring(1, 2)))
+        If szData.Length < 3 + iLen Then szData = String.Empty : Return String.Empty
+        szName = szData.Substring(0, 1)
+        Dim szValue As String = szData.Substring(3, iLen)
+        szData = szData.Substring(3 + iLen)
         Return szValue
     End Function
 
