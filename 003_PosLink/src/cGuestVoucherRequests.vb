@@ -143,7 +143,7 @@ Public Class cGuestVoucherRequests
                 Dim szPayLoad As String
                 szPayLoad = "{"
                 szPayLoad = szPayLoad & cUtilities.AddJSONField("amount", dAmount, False, True)
-                szPayLoad = szPayLoad & cUtilities.AddJSONField("voucherNumber", szVoucherNumber)
+                szPayLoad = szPayLoad & cUtilities.AddJSONField("voucherNumber", szVoucherNumber, True, False)
                 szPayLoad = szPayLoad & "}"
                 cLog.Log(m_szAppPath, m_eLogType, "RedeemMonetary JSON Payload: " & szPayLoad)
                 ' An empty base URL fails without sending anything. The headers are still built
@@ -195,7 +195,7 @@ Public Class cGuestVoucherRequests
                     arrRecs.Append(cUtilities.AddJSONField("id", objExp.m_lid, False, True))
                     arrRecs.Append(cUtilities.AddJSONField("name", objExp.m_szname, , True))
                     arrRecs.Append(cUtilities.AddJSONField("price", objExp.m_dprice, False, True))
-                    arrRecs.Append(cUtilities.AddJSONField("mappingCode", objExp.m_szmappingCode))
+                    arrRecs.Append(cUtilities.AddJSONField("mappingCode", objExp.m_szmappingCode, True, False))
                     arrRecs.Append("}")
                 Next
                 ' The separating comma is written only when at least one experience was added, so
@@ -204,7 +204,7 @@ Public Class cGuestVoucherRequests
                     szPayLoad = szPayLoad & cUtilities.AddJSONArray("experiences", arrRecs.ToString)
                     szPayLoad = szPayLoad & ","
                 End If
-                szPayLoad = szPayLoad & cUtilities.AddJSONField("voucherNumber", szVoucherNumber)
+                szPayLoad = szPayLoad & cUtilities.AddJSONField("voucherNumber", szVoucherNumber, True, False)
                 szPayLoad = szPayLoad & "}"
                 cLog.Log(m_szAppPath, m_eLogType, "RedeemMonetary JSON Payload: " & szPayLoad)
                 If m_szBaseURL.Length > 0 Then
@@ -259,7 +259,7 @@ Public Class cGuestVoucherRequests
         cLog.Log(m_szAppPath, m_eLogType, "CheckVoucher VoucherNumber: " & szVoucherNumber)
         Dim szPayLoad As String
         szPayLoad = "{"
-        szPayLoad = szPayLoad & cUtilities.AddJSONField("voucherNumber", szVoucherNumber)
+        szPayLoad = szPayLoad & cUtilities.AddJSONField("voucherNumber", szVoucherNumber, True, False)
         szPayLoad = szPayLoad & "}"
         cLog.Log(m_szAppPath, m_eLogType, "CheckVoucher JSON Payload: " & szPayLoad)
         objHeaders = MakeRequestHeaders()
@@ -359,7 +359,7 @@ Public Class cGuestVoucherRequests
                 Dim szPayLoad As String
                 szPayLoad = "{"
                 szPayLoad = szPayLoad & cUtilities.AddJSONField("amount", dAmount, False, True)
-                szPayLoad = szPayLoad & cUtilities.AddJSONField("redemptionRequestId", szRequestId)
+                szPayLoad = szPayLoad & cUtilities.AddJSONField("redemptionRequestId", szRequestId, True, False)
                 szPayLoad = szPayLoad & "}"
                 cLog.Log(m_szAppPath, m_eLogType, "reverse JSON Payload: " & szPayLoad)
                 If m_szBaseURL.Length > 0 Then
@@ -393,7 +393,7 @@ Public Class cGuestVoucherRequests
             Case "experience"
                 Dim szPayLoad As String
                 szPayLoad = "{"
-                szPayLoad = szPayLoad & cUtilities.AddJSONField("redemptionRequestId", szRequestId)
+                szPayLoad = szPayLoad & cUtilities.AddJSONField("redemptionRequestId", szRequestId, True, False)
                 szPayLoad = szPayLoad & "}"
                 cLog.Log(m_szAppPath, m_eLogType, "reverse JSON Payload: " & szPayLoad)
                 If m_szBaseURL.Length > 0 Then
