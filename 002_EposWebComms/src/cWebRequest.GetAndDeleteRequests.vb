@@ -11,7 +11,7 @@ Partial Public Class cWebRequest
     ''' order, then closes the response and reshapes any error text. Only status 301 is followed
     ''' here.
     ''' </summary>
-    Public Function DoGETRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szContent As String, ByVal szAccept As String) As cWebRequestResult
+    Public Function DoGETRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szContent As String, ByVal szAccept As String, Optional ByVal iRedirects As Integer = 0) As cWebRequestResult
 
         Dim objRet As New cWebRequestResult
         Dim objResp As System.Net.HttpWebResponse = Nothing
@@ -48,7 +48,12 @@ Partial Public Class cWebRequest
                 Dim objVal As cHeaderInfo.cHeaderInfoRec = objRet.m_objResponseHeaders.GetHeader("Location")
 
                 If objVal Is Nothing = False Then
-                    objRet = Me.DoGETRequest(objVal.HeaderValue, objHeaderInfo, szContent, szAccept)
+                    If iRedirects < m_objWebRequest.MaximumAutomaticRedirections Then
+                        objRet = Me.DoGETRequest(objVal.HeaderValue, objHeaderInfo, szContent, szAccept, iRedirects + 1)
+                    Else
+                        objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                        objRet.m_szError = "Too many automatic redirections were attempted."
+                    End If
                 Else
                     objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
                     objRet.m_szError = "URL Moved But No Location"
@@ -63,7 +68,7 @@ Partial Public Class cWebRequest
     ''' Same sequence as DoGETRequest, using the DELETE method. A 301 repeats the DELETE at the new
     ''' Location.
     ''' </summary>
-    Public Function DoDELETERequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szContent As String, ByVal szAccept As String) As cWebRequestResult
+    Public Function DoDELETERequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szContent As String, ByVal szAccept As String, Optional ByVal iRedirects As Integer = 0) As cWebRequestResult
 
         Dim objRet As New cWebRequestResult
         Dim objResp As System.Net.HttpWebResponse = Nothing
@@ -97,7 +102,12 @@ Partial Public Class cWebRequest
                 Dim objVal As cHeaderInfo.cHeaderInfoRec = objRet.m_objResponseHeaders.GetHeader("Location")
 
                 If objVal Is Nothing = False Then
-                    objRet = Me.DoDELETERequest(objVal.HeaderValue, objHeaderInfo, szContent, szAccept)
+                    If iRedirects < m_objWebRequest.MaximumAutomaticRedirections Then
+                        objRet = Me.DoDELETERequest(objVal.HeaderValue, objHeaderInfo, szContent, szAccept, iRedirects + 1)
+                    Else
+                        objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                        objRet.m_szError = "Too many automatic redirections were attempted."
+                    End If
                 Else
                     objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
                     objRet.m_szError = "URL Moved But No Location"

@@ -7,9 +7,9 @@ Partial Public Class cWebRequest
     ''' <summary>
     ''' The body is UTF-8 encoded. Nothing means no body and no ContentLength. Timing starts after
     ''' encoding, whereas DoGETRequest starts timing on entry. A 301 resends the same body to the
-    ''' new Location.
+    ''' new Location, for as many redirects in a row as the request's MaximumAutomaticRedirections.
     ''' </summary>
-    Public Function DoPostRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, Optional ByVal szAccept As String = "") As cWebRequestResult
+    Public Function DoPostRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, Optional ByVal szAccept As String = "", Optional ByVal iRedirects As Integer = 0) As cWebRequestResult
 
         Dim objRet As New cWebRequestResult
         Dim objResp As System.Net.HttpWebResponse = Nothing
@@ -52,7 +52,12 @@ Partial Public Class cWebRequest
                 Dim objVal As cHeaderInfo.cHeaderInfoRec = objRet.m_objResponseHeaders.GetHeader("Location")
 
                 If objVal Is Nothing = False Then
-                    objRet = Me.DoPostRequest(objVal.HeaderValue, objHeaderInfo, szDataToPost, szContentType, szAccept)
+                    If iRedirects < m_objWebRequest.MaximumAutomaticRedirections Then
+                        objRet = Me.DoPostRequest(objVal.HeaderValue, objHeaderInfo, szDataToPost, szContentType, szAccept, iRedirects + 1)
+                    Else
+                        objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                        objRet.m_szError = "Too many automatic redirections were attempted."
+                    End If
                 Else
                     objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
                     objRet.m_szError = "URL Moved But No Location"
@@ -67,7 +72,7 @@ Partial Public Class cWebRequest
     ''' szDataToPost must not be Nothing, because Encoding.GetBytes throws on Nothing. Otherwise
     ''' follows the DoPostRequest sequence with PUT.
     ''' </summary>
-    Public Function DoPUTRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, ByVal szAccept As String) As cWebRequestResult
+    Public Function DoPUTRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, ByVal szAccept As String, Optional ByVal iRedirects As Integer = 0) As cWebRequestResult
 
         Dim objRet As New cWebRequestResult
         Dim objResp As System.Net.HttpWebResponse = Nothing
@@ -103,7 +108,12 @@ Partial Public Class cWebRequest
                 Dim objVal As cHeaderInfo.cHeaderInfoRec = objRet.m_objResponseHeaders.GetHeader("Location")
 
                 If objVal Is Nothing = False Then
-                    objRet = Me.DoPUTRequest(objVal.HeaderValue, objHeaderInfo, szDataToPost, szContentType, szAccept)
+                    If iRedirects < m_objWebRequest.MaximumAutomaticRedirections Then
+                        objRet = Me.DoPUTRequest(objVal.HeaderValue, objHeaderInfo, szDataToPost, szContentType, szAccept, iRedirects + 1)
+                    Else
+                        objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                        objRet.m_szError = "Too many automatic redirections were attempted."
+                    End If
                 Else
                     objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
                     objRet.m_szError = "URL Moved But No Location"
@@ -118,7 +128,7 @@ Partial Public Class cWebRequest
     ''' szDataToPost must not be Nothing, because Encoding.GetBytes throws on Nothing. Otherwise
     ''' follows the DoPostRequest sequence with PATCH.
     ''' </summary>
-    Public Function DoPATCHRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, ByVal szAccept As String) As cWebRequestResult
+    Public Function DoPATCHRequest(ByVal sURL As String, ByVal objHeaderInfo As cHeaderInfo, ByVal szDataToPost As String, ByVal szContentType As String, ByVal szAccept As String, Optional ByVal iRedirects As Integer = 0) As cWebRequestResult
 
         Dim objRet As New cWebRequestResult
         Dim objResp As System.Net.HttpWebResponse = Nothing
@@ -154,7 +164,12 @@ Partial Public Class cWebRequest
                 Dim objVal As cHeaderInfo.cHeaderInfoRec = objRet.m_objResponseHeaders.GetHeader("Location")
 
                 If objVal Is Nothing = False Then
-                    objRet = Me.DoPATCHRequest(objVal.HeaderValue, objHeaderInfo, szDataToPost, szContentType, szAccept)
+                    If iRedirects < m_objWebRequest.MaximumAutomaticRedirections Then
+                        objRet = Me.DoPATCHRequest(objVal.HeaderValue, objHeaderInfo, szDataToPost, szContentType, szAccept, iRedirects + 1)
+                    Else
+                        objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
+                        objRet.m_szError = "Too many automatic redirections were attempted."
+                    End If
                 Else
                     objRet.m_eErrorCode = cWebRequestResult.eNumErrorCodes.eError
                     objRet.m_szError = "URL Moved But No Location"

@@ -89,6 +89,31 @@ Public Class RequestTests
     End Sub
 
     <Fact>
+    Public Sub MovedPermanently_BackToItself_StopsAtTheRequestsRedirectLimit()
+        ' The server sends the request back to itself 60 times before it answers, so a client
+        ' that follows without a limit ends with that answer instead of running on for ever.
+        Dim iRequests As Integer = 0
+        Using objServer As New LocalServer(
+            Sub(c, szBody)
+                If Threading.Interlocked.Increment(iRequests) <= 60 Then
+                    c.Response.RedirectLocation = c.Request.Url.ToString()
+                    LocalServer.Reply(c, 301, String.Empty, String.Empty)
+                Else
+                    LocalServer.Reply(c, 200, "text/plain", "answered")
+                End If
+            End Sub)
+            Dim objReq As New cWebRequest(NewAppPath(), "1.0") With {.DisableRedirect = True}
+
+            Dim objRes As cWebRequest.cWebRequestResult = objReq.DoPostRequest(objServer.BaseUrl & "loop", Nothing, "a=1", "application/x-www-form-urlencoded", String.Empty)
+
+            Assert.Equal(Codes.eError, objRes.m_eErrorCode)
+            Assert.Equal(HttpStatusCode.MovedPermanently, objRes.m_iStatusCode)
+            Assert.Equal("Too many automatic redirections were attempted.", objRes.m_szError)
+            Assert.Equal(51, iRequests)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ErrorStatus_GivesTheBodyText_OrTheExceptionMessageWithoutABody()
         Using objServer As New LocalServer(
             Sub(c, szBody)
