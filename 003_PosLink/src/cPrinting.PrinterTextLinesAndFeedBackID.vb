@@ -565,7 +565,7 @@ Partial Public Class cPrinting
                     End If
                 End If
             Case EposDatabase.cOptionsRec.eFeedBackIDType.eSystemGenerated
-                If EposDatabase.cGlobalOptions.GetOption.FeedBackIDType = EposDatabase.cOptionsRec.eFeedBackIDType.eGetFeedBackIDFromOnline Then
+                If EposDatabase.cGlobalOptions.GetOption.FeedBackIDType = EposDatabase.cOptionsRec.eFeedBackIDType.eSystemGenerated Then
                     If objTrans.CustomerFeedBackID.Length = 0 Then
                         Dim Requests As New cEPOSDataImportRequests(EposDatabase.cGlobalOptions.GetOption.CompanyCode, EposDatabase.cGlobalOptions.GetOption.LocationCode, objThisECR, gblOptions.szAppPath, _
                                                                               EposDatabase.cGlobalOptions.GetOption.WebServiceUserName, _

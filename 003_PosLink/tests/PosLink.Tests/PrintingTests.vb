@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
 ''' does not answer is reported, and the sale is stored all the same; a receipt template designed on its screen prints the
-''' sale's items and taxes whole; a sale's cash back is on its receipt; Send Logo sends the logo to the printer chosen; Test
-''' Print on the printers' screen prints its character table.
+''' sale's items and taxes whole; a sale's cash back is on its receipt; a receipt gives the sale the feedback ID the till
+''' makes; Send Logo sends the logo to the printer chosen; Test Print on the printers' screen prints its character table.
 ''' </summary>
 <Collection("Till")>
 Public Class PrintingTests
@@ -257,6 +257,37 @@ Public Class PrintingTests
             If m_objTill.Engine.RecieptOn <> bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
             Assert.True(New cRecordset().Execute("DELETE FROM Functions WHERE FunctionNo = " & objCashback.KeyOffset))
             Caches()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Feedback IDs made by the till (eSystemGenerated), company 12 at L1, with this terminal's online ID 42 as the till keeps it
+    ''' (FeedBackID.txt): a paid sale's receipt gives the sale its feedback ID, company 612 in base 36 first.
+    ''' </summary>
+    <Fact>
+    Public Sub ASystemGeneratedFeedbackIDIsGivenToTheSaleOnItsReceipt()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrOld() As Object = {objOptions.FeedBackIDType, objOptions.CompanyCode, objOptions.LocationCode}
+        Dim szKept As String = Path.Combine(m_objTill.AppPath, "FeedBackID.txt")
+        File.WriteAllText(szKept, "1,1,2024,12,L1," & gblOptions.cThisECR.EcrNo & ",42" & vbCrLf)
+        objOptions.FeedBackIDType = cOptionsRec.eFeedBackIDType.eSystemGenerated
+        objOptions.CompanyCode = "12"
+        objOptions.LocationCode = "L1"
+        Dim bReceipt As Boolean = m_objTill.Engine.RecieptOn
+        If Not bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
+            Day.PayCash(m_objTill, String.Empty)
+            objPrinter.Received("Cash")
+            Assert.Matches("^" & EposDatabase.cUtilities.Base36Encode(612) & "-[0-9A-Z]{5}-[0-9A-Z]{3}[0-9]$", objTrans.CustomerFeedBackID)
+        Finally
+            If m_objTill.Engine.RecieptOn <> bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+            objOptions.FeedBackIDType = CType(arrOld(0), cOptionsRec.eFeedBackIDType)
+            objOptions.CompanyCode = CStr(arrOld(1))
+            objOptions.LocationCode = CStr(arrOld(2))
+            File.Delete(szKept)
         End Try
     End Sub
 
