@@ -143,7 +143,7 @@ Partial Public Class cCashDraw2
             While bContinue
                 If bWaitForIOPort(1) Then
                     'We have the address just wait until pressed
-                    WinIOGetPhysLong(iOutPort, iPortVal, szErrMsg)
+                    WinIOGetPhysLong(iInPort, iPortVal, szErrMsg)
                     ' Keeps the lowest 8 bits. For a 32-bit value the padded binary string is 32
                     ' characters long, and Mid from 25 takes the last 8. Example: &H1234ABCD gives
                     ' &HCD, which is 205.
