@@ -451,7 +451,7 @@ Partial Public Class cEposEngine
                                                                         Case 3
                                                                             objCustomerInfo.m_szFirstName = szLine
                                                                         Case 4
-                                                                            objCustomerInfo.m_szLocation = szLine
+                                                                            objCustomerInfo.m_szLastName = szLine
                                                                         Case 5
                                                                             objCustomerInfo.m_szAddress1 = szLine
                                                                         Case 6
@@ -477,7 +477,7 @@ Partial Public Class cEposEngine
                                                                         Case 16
                                                                             objCustomerInfo.m_szCompanyName = szLine
                                                                         Case 17
-                                                                            objCustomerInfo.m_szPhone = szLine
+                                                                            objCustomerInfo.m_szMobile = szLine
                                                                         Case 20
                                                                             iLegacyVisitPart = szLine
                                                                         Case 21

@@ -1,4 +1,4 @@
-''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there.</summary>
+''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there.</summary>
 <Collection("Till")>
 Public Class OutsideServicesTests
     Private ReadOnly m_objTill As TillFixture
@@ -372,6 +372,41 @@ Public Class OutsideServicesTests
             objServer.Close()
             File.Delete(szFile)
             Assert.True(New cRecordset().Execute("DELETE FROM Medias WHERE MediaNo = 99"))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A new customer kept to be sent, as the customer screen writes one while the loyalty service can't be reached (location,
+    ''' number, title, first name, surname, addresses, post code, phone, email, fax, birth date, company, mobile ...), reaches the
+    ''' loyalty service with the surname, phone and mobile each in its own field.
+    ''' </summary>
+    <Fact>
+    Public Sub AKeptNewCustomerReachesTheLoyaltyServiceWithItsSurnamePhoneAndMobile()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("loyalty",
+            Function(c, szBody)
+                arrCalls.Enqueue(szBody)
+                Return Day.SoapResponse(Day.SoapAction(c.Request), "http://poslinkloyaltywebservice.example/", "<m_bError>false</m_bError><m_lCustomerNo>7</m_lCustomerNo>")
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Dim objFile As New cSalesFileWriter(cSalesFileWriter.eNumType.NewCustomers, m_objTill.AppPath, gblOptions.cThisECR.BusinessDate, gblOptions.cThisECR.EcrNo, 0, "CUS")
+        Assert.True(objFile.OpenFile())
+        objFile.WriteLine(String.Join(ChrW(31), "L1", "-1", "Ms", "Ann", "Lee", "1 High St", "", "", "", "AB1 2CD", "01632 960000", "ann@example.com", "", "1", "1", "1980",
+                                      "", "07700 900000", "0", "0", "1", "1", "1900", "", "1", "", "1", "4", "3", "2024", "") & ChrW(31))
+        Assert.True(objFile.CloseFile())
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            Assert.True(CBool(GetType(cEposEngine).GetMethod("SendLoyaltyFilesV2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m_objTill.Engine, Nothing)))
+            Dim szSent As String = Assert.Single(arrCalls)
+            For Each szField As String In {"<m_szForename>Ann</m_szForename>", "<m_szSurname>Lee</m_szSurname>", "<m_szTelephoneNo>01632 960000</m_szTelephoneNo>", "<m_szMobileNo>07700 900000</m_szMobileNo>"}
+                Assert.Contains(szField, szSent)
+            Next
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            objServer.Close()
+            File.Delete(Path.Combine(m_objTill.AppPath, cSalesFileWriter.GetFolder(cSalesFileWriter.eNumType.NewCustomers), objFile.FileNameUsed()))
         End Try
     End Sub
 End Class
