@@ -240,16 +240,16 @@ Partial Public Class cEposEngine
                     For Each dicEntry In arrOptionsSorted
                         objItem = dicEntry.Value
                         objTransLine = AddPLUToTransaction(m_objButtonOptionScreen.m_objTransaction, m_objButtonOptionScreen.m_objJournal, CurrencySymbolFormatted, 1, objItem.m_dValue, objItem.m_objPluRec, objItem.m_dValue, m_objButtonOptionScreen.m_objClerk, gblOptions.cThisECR, szMainPluKey, Nothing, String.Empty, False, True, Nothing, 1, gblOptions.objRearDisplay, gblOptions.objSalesBroadcast, 0, False, -1, 0, cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eCondimentsOnSeparateLines), cGlobalFlags.GetOption(cGlobalFlags.eFlagOptions.eCondimentPriceOnKP), String.Empty, 0, 0, objItem.m_iModifier, gblOptions.objCCTVDevice, String.Empty, False, m_objStatusBarBottom, objItem.m_szPrefix, False, 0, 0, False, DateTime.MinValue, String.Empty, String.Empty, m_objButtonOptionScreen.m_objKeyEventArgs.SecurityClerkOverride, True, objItem.m_szText, False, gblOptions.cThisECR.EcrLocation, cTransItem.eAddSource.eNormal, 0, False, m_objButtonOptionScreen.m_szOptionsGUID, objItem.m_dValue, DateTime.MinValue, False, False, objItem.m_szSuffix, 0, 0, False)
-                        ' This key is what the reconciliation step compares against group GUID and
-                        ' button number.
-                        objTransLine.LinkedPluModKey = objItem.Key
-                        objTransLine.SoldAsCondiment = True
-                        objTransLine.PrinterGroup = m_objButtonOptionScreen.m_objMainPlu.PrinterGroup
-                        m_objButtonOptionScreen.m_objTransaction.SetKPKVProperties(m_objButtonOptionScreen.m_objMainPlu, objTransLine)
-                        ' Each line is added under the key of the line before it: the first under
-                        ' the main PLU, later ones chained in m_iPos order.
-                        szMainPluKey = objTransLine.Key
                         If Not objTransLine Is Nothing Then
+                            ' This key is what the reconciliation step compares against group GUID and
+                            ' button number.
+                            objTransLine.LinkedPluModKey = objItem.Key
+                            objTransLine.SoldAsCondiment = True
+                            objTransLine.PrinterGroup = m_objButtonOptionScreen.m_objMainPlu.PrinterGroup
+                            m_objButtonOptionScreen.m_objTransaction.SetKPKVProperties(m_objButtonOptionScreen.m_objMainPlu, objTransLine)
+                            ' Each line is added under the key of the line before it: the first under
+                            ' the main PLU, later ones chained in m_iPos order.
+                            szMainPluKey = objTransLine.Key
                             'Reset The Qty's
                             m_objButtonOptionScreen.m_objTransaction.ResetModifier(m_objButtonOptionScreen.m_objJournal)
                             m_objButtonOptionScreen.m_objTransaction.ResetPrefix(m_objButtonOptionScreen.m_objJournal)

@@ -2,7 +2,8 @@ Imports System.Reflection
 
 ''' <summary>
 ''' The PLU options screen: a sandwich's options list (Plain by default, Cheese or Ham instead) opened
-''' by the PLU Options key on its line; an option pressed only chooses, OK adds it under the sandwich.
+''' by the PLU Options key on its line; an option pressed only chooses, OK adds it under the sandwich; an option whose PLU
+''' is gone adds nothing, and OK still leaves the screen.
 ''' </summary>
 <Collection("Till")>
 Public Class PluOptionsTests
@@ -77,5 +78,18 @@ Public Class PluOptionsTests
         m_objTill.OnUi(Sub() szLast = String.Join("; ", objJournal.Items.Cast(Of CustomJournal.CJournalItem).Reverse().Take(2).Reverse().Select(
             Function(o) o.Description & " " & o.Items.Values.Cast(Of CustomJournal.CJournalItem.cItem).Sum(Function(i) Val(i.Value)).ToString("0.00"))))
         Assert.Equal("Sandwich 4.00; Cheese 0.50", szLast)
+
+        ' Cheese's PLU gone from the PLU file: on another sandwich, Cheese then OK adds no line for it and leaves the options; the
+        ' sandwich stays on the sale.
+        Assert.True(New cRecordset().Execute("DELETE FROM PLUS WHERE PLUNo = 7105"))
+        Call New cPlu().RemoveCacheRec(Nothing)
+        PressKey(KeyboardControl.cButton.enumKeyTypes.PLU, 7110)
+        m_objTill.OnUi(Sub() objJournal.SelectItem(objJournal.Items.Cast(Of CustomJournal.CJournalItem).Last().VisibleKey))
+        PressKey(KeyboardControl.cButton.enumKeyTypes.FUNCTION_KEY, 72)
+        Tap(objList, Function() New Point(CInt(objList.ClientSize.Width / objList.Cols * 1.5), CInt(objList.HeaderItemHeight + objList.ListItemHeight / 2)))
+        Tap(objList, Function() New Point(CInt(objList.ClientSize.Width - objList.ClientSize.Width / objList.Cols / 2), CInt(objList.ClientSize.Height - objList.ListItemHeight / 2)))
+        Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
+        m_objTill.OnUi(Sub() szLast = objJournal.Items.Cast(Of CustomJournal.CJournalItem).Last().Description)
+        Assert.Equal("Sandwich", szLast)
     End Sub
 End Class
