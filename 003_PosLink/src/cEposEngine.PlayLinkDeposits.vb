@@ -118,7 +118,7 @@ Partial Public Class cEposEngine
                                             objManBookingRes.m_objBooking.m_szLastName & ChrW(3) & ChrW(3) & _
                                             objManBookingRes.m_objBooking.m_dtBusDate.Day & ChrW(3) & _
                                             objManBookingRes.m_objBooking.m_dtBusDate.Month & ChrW(3) & _
-                                            objManBookingRes.m_objBooking.m_dtBusDate.Year & _
+                                            objManBookingRes.m_objBooking.m_dtBusDate.Year & ChrW(3) & _
                                             objManBookingRes.m_objBooking.m_iTotalUnits & ChrW(3) & _
                                             objManBookingRes.m_objBooking.m_lBookingRef & ChrW(3) & _
                                             objRet.dRetValue & ChrW(3) & _
