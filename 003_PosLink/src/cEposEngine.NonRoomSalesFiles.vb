@@ -318,8 +318,8 @@ Partial Public Class cEposEngine
       End If
    End Sub
    ''' <summary>
-   ''' bDeleteFile True means the caller deletes the file. It is raised or lowered per media total,
-   ''' so the last total processed decides the result.
+   ''' bDeleteFile True means the caller deletes the file. It is raised per media total, and a
+   ''' failed total lowers it and ends the loop, so the file is kept unless it went to Failed.
    ''' </summary>
    Private Sub SendOperaFile(objRoomsInterface As cRoomSiteIdsDetailRec, objSiteIdRec As cReasonCodesRec, szFile As String, ByRef bDeleteFile As Boolean)
       'Handle Opera File 
@@ -385,18 +385,18 @@ Partial Public Class cEposEngine
                         Dim oPostingResult As New cPostToRoomResult
                         HandleExternalDeviceRoomProc(gblOptions.szAppPath, RoomPostingRec, oTransaction, objClerk, arrItems, oTotal.lOffset, oTotal.dValue, oPostingResult, objRoomsInterface, gblOptions.cThisECR, True, True, oTransaction.LastDateTimeSold)
                         ' Connection and interface errors keep the file for a retry. Any other
-                        ' error moves it to Failed and stops before the remaining totals.
+                        ' error moves it to Failed. Either way the remaining totals are not posted.
                         If oPostingResult.m_bError Then
                            bDeleteFile = False
                            cLog.Log(gblOptions.szAppPath, cLog.eLogType.eMewsError, "SendNoneRoomSales Error: " & oPostingResult.m_szError)
                            If Not oPostingResult.m_bConnectionError AndAlso Not oPostingResult.m_bInterfaceError Then
-                              ' If the move fails, the loop goes on, and a later successful total
-                              ' can set the flag back to True.
+                              ' If the move fails, the file is kept for a retry.
                               If cUtilities.MoveFileEx(szFile, gblOptions.szAppPath & "NoneRoomsSales\Failed\" & Path.GetFileName(szFile)) Then
                                  bDeleteFile = True
                                  Exit Sub
                               End If
                            End If
+                           Exit Do
                         Else
                            bDeleteFile = True
                         End If
