@@ -172,8 +172,8 @@ Partial Public Class cEposEngine
 
                     Case EngineEnums.eMode.eMenu
                         ' A configured main-menu keyboard fills the whole area between the
-                        ' status bars. Otherwise a masked PIN pad is shown with the menu
-                        ' beside it and the menu pad below it.
+                        ' status bars. Otherwise a masked PIN pad is shown across the top
+                        ' half, with the menu and the menu pad (only one is shown) below it.
                         If gblOptions.cThisECR.MainMenuKeyboard > 0 Then
                             locKeyboardHoriz = New Point(0, m_objStatusBarTop.Top + iTopBarSize)
                             MainKeyboard.Height = objClientRec.Height - iTopBarSize - iTopBarSize
@@ -191,10 +191,10 @@ Partial Public Class cEposEngine
 
                             If m_objNewMenu Is Nothing = False Then
                                 m_objNewMenu.BackColor = m_ObjBaseForm.BackColor
-                                m_objNewMenu.Top = NumericKeyboard.Top
-                                m_objNewMenu.Left = NumericKeyboard.Left + 5
-                                m_objNewMenu.Width = NumericKeyboard.Left + NumericKeyboard.Width - objClientRec.Width - 20
-                                m_objNewMenu.Height = objClientRec.Height - iTopBarSize - iTopBarSize - NumericKeyboard.Top
+                                m_objNewMenu.Top = NumericKeyboard.Top + NumericKeyboard.Height + 5
+                                m_objNewMenu.Left = NumericKeyboard.Left
+                                m_objNewMenu.Width = NumericKeyboard.Width
+                                m_objNewMenu.Height = objClientRec.Height - (NumericKeyboard.Top + NumericKeyboard.Height) - iTopBarSize - 5
                             End If
 
                             If m_objMenuPad Is Nothing = False Then

@@ -238,4 +238,27 @@ Public Class MainMenuTests
         Assert.False(m_objTill.Form.IsDisposed)
         Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
     End Sub
+
+    ''' <summary>On a small device with no main menu keyboard, the menu is laid out below the PIN pad, as wide as it.</summary>
+    <Fact>
+    Public Sub OnASmallDeviceTheMenuSitsBelowThePinPad()
+        Dim eOldDevice As mainModule.enumDeviceMode = gblOptions.eDeviceMode
+        Dim lOldKeyboard As Long = gblOptions.cThisECR.MainMenuKeyboard
+        Dim objPad As Control = m_objTill.Ctl("NumericKeyboard")
+        Dim objMenu As Control = m_objTill.Ctl("MenuGrid1")
+        Try
+            gblOptions.eDeviceMode = mainModule.enumDeviceMode.eSmallDevice
+            gblOptions.cThisECR.MainMenuKeyboard = 0
+            m_objTill.OnUi(Sub()
+                               m_objTill.Engine.CurrentMode = eMode.eMenu
+                               m_objTill.Engine.SafeSizeControls()
+                           End Sub)
+            Assert.Equal(objPad.Width, objMenu.Width)
+            Assert.True(objMenu.Top > objPad.Bottom)
+        Finally
+            gblOptions.eDeviceMode = eOldDevice
+            gblOptions.cThisECR.MainMenuKeyboard = lOldKeyboard
+            Day.SalesScreen(m_objTill)
+        End Try
+    End Sub
 End Class
