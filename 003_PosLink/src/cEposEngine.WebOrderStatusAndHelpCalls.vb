@@ -251,7 +251,7 @@ Partial Public Class cEposEngine
         ' and the Update result is ignored.
         If Not objResult Is Nothing Then
             If objResult.m_objError.m_bError = False Then
-                objHeaderRec.m_eNumOrderStatus = eNewPrintedStatus
+                objHeaderRec.m_eReceiptPrintedStatus = eNewPrintedStatus
             End If
         End If
 

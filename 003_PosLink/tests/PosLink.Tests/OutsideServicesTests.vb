@@ -132,6 +132,35 @@ Public Class OutsideServicesTests
     End Sub
 
     ''' <summary>
+    ''' A receipt printed status the web orders service takes is kept as the order's printed status; its order status stays.
+    ''' </summary>
+    <Fact>
+    Public Sub ReceiptPrintedStatusLeavesTheOrderStatusAsItWas()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("weborders",
+            Function(c, szBody)
+                Dim szAction As String = Day.SoapAction(c.Request)
+                If szAction = "UpdateReceiptPrintedStatus" Then Return Day.SoapResponse(szAction, "http://webordersapi.example/", "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>")
+                If szAction.Length > 0 Then Return Day.SoapResponse(szAction, "http://webordersapi.example/", """token-12""")
+                c.Response.ContentType = "application/json"
+                Return """token-12"""
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.WebServiceUserName = "till" : objOptions.WebServicePassword = "pw"
+            objOptions.WebOrdersAPIWebServiceTimeout = 10
+            objOptions.WebOrdersServiceURL = szURL
+            Dim objOrder As New SoapApis.WebOrdersReference.cWebOrderRec With {.m_lOrderNo = 701, .m_lCustomerID = 99, .m_eNumOrderStatus = SoapApis.WebOrdersReference.eOrderStatus.eSentToKP}
+            Assert.False(cEposEngine.UpdateReceiptPrintedStatus(objOrder, SoapApis.WebOrdersReference.ePrintOrderStatus.ePrinted).m_objError.m_bError)
+            Assert.Equal(SoapApis.WebOrdersReference.eOrderStatus.eSentToKP, objOrder.m_eNumOrderStatus)
+            Assert.Equal(SoapApis.WebOrdersReference.ePrintOrderStatus.ePrinted, objOrder.m_eReceiptPrintedStatus)
+        Finally
+            objOptions.WebOrdersServiceURL = String.Empty
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A ThankQ member (card 1234 keyed, then Add Member) on a sale of Coffee and Tea paid 4.30: the transaction the till's
     ''' sender posts to ThankQ carries both items and the sale's total.
     ''' </summary>
