@@ -414,7 +414,7 @@ Partial Public Class cEposEngine
 	''' Works in two passes. If the first dialog asks for loyalty processing, the customer is found
 	''' by email, loyalty details and allowed rewards are applied, and the total is worked out
 	''' again. The dialog is then called a second time for the new amount, with the reference from
-	''' the first call.
+	''' the first call. A customer not found for the email gives an error and no second call.
 	''' </summary>
 	Private Function HandlePaydiantQRMedia(ByVal objThisEcr As EposDatabase.cECRRec, ByRef objJournal As CustomControl.CustomJournal, ByVal dValue As Double,
 								   ByVal objMediaRec As EposDatabase.cMediaRec,
@@ -487,10 +487,10 @@ Partial Public Class cEposEngine
 							End If
 						End If
 
+						' Passing True with the first call's transaction reference and swipe number
+						' marks this as the follow-up to that call.
+						objResult = objPaydiant.ShowPaidentDialog(dValue, objMediaRec, objTrans, objResult.m_szSwipeNo, objRearForm, True, objResult.m_szTransRef, objInterface.IntegrationType)
 					End If
-					' Passing True with the first call's transaction reference and swipe number
-					' marks this as the follow-up to that call.
-					objResult = objPaydiant.ShowPaidentDialog(dValue, objMediaRec, objTrans, objResult.m_szSwipeNo, objRearForm, True, objResult.m_szTransRef, objInterface.IntegrationType)
 
 				End If
 			End If
@@ -498,8 +498,8 @@ Partial Public Class cEposEngine
 			objPaydiant = Nothing
 
 			' The result here comes from the last dialog call, which is the second one when
-			' loyalty was processed.
-			If objResult.m_bError = False Then
+			' loyalty was processed. A loyalty customer not found keeps its error.
+			If objResult.m_bError = False AndAlso objReturn.m_iRetCode = eNumRetCode.ResultOK Then
 				objReturn.m_iRetCode = eNumRetCode.ResultOK
 				objReturn.m_dValue = objResult.m_dAuthValue
 				objReturn.m_szTransRef = objResult.m_szTransRef
