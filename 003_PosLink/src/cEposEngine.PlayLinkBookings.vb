@@ -432,8 +432,8 @@ Partial Public Class cEposEngine
                         frmMsgBox = Nothing
 
                         ' For bookings pulled into the transaction, check-in is offered with No as
-                        ' the default.
-                        If objBookingRec.m_bPullTransaction Then
+                        ' the default, once the booking was confirmed and saved without error.
+                        If objBookingRec.m_bPullTransaction AndAlso objPassed = frmPopupBase.eButtonSelected.eButton2 AndAlso objReturn.iRetCode = EngineEnums.eNumRetCode.ResultOK Then
 
                             If SafeShowMsgBox(EposDatabase.cUsrTxt.Txt("Check In"), EposDatabase.cUsrTxt.Txt("Check In Booking #1", CStr(objBookingRec.m_objHeader.m_lBookingRef)), 30, EposDatabase.cUsrTxt.Txt("Yes"), EposDatabase.cUsrTxt.Txt("No"), String.Empty, String.Empty, frmPopupBase.eButtonSelected.eButton2) = frmPopupBase.eButtonSelected.eButton1 Then
                                 Dim objRecSet As EposDatabase.cMediaRec
