@@ -129,7 +129,7 @@ Partial Public Class cExternalDeviceRoomComms
 
     Public Function PostToRoom(ByVal szAppPath As String, ByVal objPost As cPostToRoomData, ByVal iEcrNo As Integer) As cPostToRoomResult
         Dim objRet As New cPostToRoomResult With {.m_szErrorDesc = String.Empty, .m_szReference = String.Empty}
-        Dim objRequest As New XElement("PostRequest", New XAttribute("RoomNo", objPost.m_szRoomNo), New XAttribute("EcrNo", iEcrNo), New XAttribute("SiteID", objPost.SiteID), New XAttribute("AreaID", objPost.AreaID),
+        Dim objRequest As New XElement("PostRequest", New XAttribute("RoomNo", objPost.m_szRoomNo), New XAttribute("EcrNo", iEcrNo), New XAttribute("SiteID", cUtilities.StringtoString(objPost.SiteID)), New XAttribute("AreaID", cUtilities.StringtoString(objPost.AreaID)),
             New XAttribute("GuestNo", objPost.m_iGuestNumber), New XAttribute("CheckNo", objPost.m_lCheckNo), New XAttribute("TransNo", objPost.m_lTransNo),
             New XAttribute("Sequence", objPost.m_lRoomPostingSequence), New XAttribute("ClerkID", objPost.m_lClerkID), New XAttribute("ProfitCentre", objPost.m_iProfitCenter),
             New XAttribute("MediaNo", objPost.m_lMediaNo), New XAttribute("Total", objPost.m_dMediaTotal), New XAttribute("Tips", objPost.m_dTipTotal), New XAttribute("Discount", objPost.m_dDiscTotal),

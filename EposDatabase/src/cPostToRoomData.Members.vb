@@ -21,8 +21,8 @@ Partial Public Class cPostToRoomData
         m_szRoomNo = If(szRoomNo, String.Empty)
     End Sub
 
-    Public Property SiteID As Long
-    Public Property AreaID As Long
+    Public Property SiteID As String
+    Public Property AreaID As String
     Public m_dTipTotal As Double
     Public m_dDiscTotal As Double
     Public m_dCalcServiceCharge As Double
