@@ -146,6 +146,7 @@ Public Class OutsideServicesTests
                 Return """token-12"""
             End Function, szURL)
         Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.WebServiceUserName, objOptions.WebServicePassword, objOptions.WebOrdersAPIWebServiceTimeout, objOptions.WebOrdersServiceURL}
         Try
             objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.WebServiceUserName = "till" : objOptions.WebServicePassword = "pw"
             objOptions.WebOrdersAPIWebServiceTimeout = 10
@@ -155,7 +156,8 @@ Public Class OutsideServicesTests
             Assert.Equal(SoapApis.WebOrdersReference.eOrderStatus.eSentToKP, objOrder.m_eNumOrderStatus)
             Assert.Equal(SoapApis.WebOrdersReference.ePrintOrderStatus.ePrinted, objOrder.m_eReceiptPrintedStatus)
         Finally
-            objOptions.WebOrdersServiceURL = String.Empty
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.WebServiceUserName = CStr(arrWas(2)) : objOptions.WebServicePassword = CStr(arrWas(3))
+            objOptions.WebOrdersAPIWebServiceTimeout = CInt(arrWas(4)) : objOptions.WebOrdersServiceURL = CStr(arrWas(5))
             objServer.Close()
         End Try
     End Sub
