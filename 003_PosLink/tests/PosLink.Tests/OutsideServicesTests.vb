@@ -1,4 +1,4 @@
-''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there.</summary>
+''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there; a non-room sale posted to a hotel on TCP there, kept while one of its media totals fails.</summary>
 <Collection("Till")>
 Public Class OutsideServicesTests
     Private ReadOnly m_objTill As TillFixture
@@ -273,6 +273,84 @@ Public Class OutsideServicesTests
             Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
             Call New cFunctions().RemoveCacheRec(Nothing)
             objTransmitter.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A sale of Coffee and Tea paid 1.00 on Gift Voucher and the rest in cash, left to post to the hotel (an Opera site on TCP at
+    ''' a loopback address) as a non-room sale: the hotel hangs up on the first posting and takes each one after. The file is kept
+    ''' for the next pass, so both media totals reach the hotel before it is deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub ANonRoomSaleIsKeptUntilEachOfItsMediaTotalsIsPosted()
+        Day.SignedOn(m_objTill)
+        Dim objHotel As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objHotel.Start()
+        ' The media numbers of the postings the hotel took.
+        Dim arrPosted As New Concurrent.ConcurrentQueue(Of String)
+        Dim objThread As New Thread(
+            Sub()
+                Try
+                    Dim iCalls As Integer = 0
+                    Do
+                        Using objClient As Net.Sockets.TcpClient = objHotel.AcceptTcpClient()
+                            iCalls += 1
+                            If iCalls = 1 Then Continue Do
+                            Dim objStream As Net.Sockets.NetworkStream = objClient.GetStream()
+                            Dim szRequest As String = String.Empty
+                            Dim iByte As Integer = objStream.ReadByte()
+                            Do While iByte >= 0 AndAlso iByte <> 3
+                                szRequest &= ChrW(iByte)
+                                iByte = objStream.ReadByte()
+                            Loop
+                            arrPosted.Enqueue(Text.RegularExpressions.Regex.Match(szRequest, "MediaNo=""(\d+)""").Groups(1).Value)
+                            Dim arrReply() As Byte = Text.Encoding.ASCII.GetBytes(ChrW(2) & "<PostReply Reference=""R" & iCalls & """ />" & ChrW(3))
+                            objStream.Write(arrReply, 0, arrReply.Length)
+                        End Using
+                    Loop
+                Catch ex As Exception
+                End Try
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Assert.True(New cRecordset().Open("INSERT INTO RoomSiteIdDetail (SiteId, Interface, CommsMode, ConnectedToEcr, URL, IPPort, TimeOut) VALUES (7, @p0, @p1, 0, '127.0.0.1', @p2, 5); " &
+                                          "INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description, ItemData, Disabled) VALUES (@p3, 7, 'Hotel', 'H1', 0)", False,
+                                          CInt(cRoomSiteIdsDetail.enumRoomsSystem.eOpera), CInt(cRoomSiteIdsDetail.enumCommsMode.DriverPassThrough),
+                                          CType(objHotel.LocalEndpoint, Net.IPEndPoint).Port, CInt(cReasonCodes.eReasonCodes.eNonRoomSalesPostingCode)))
+        Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
+        Call New cReasonCodes().RemoveCacheRec(Nothing)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim lSiteWas As Long = objOptions.m_lNonRoomSalesSiteId
+        Dim szFile As String = m_objTill.AppPath & "NoneRoomsSales" & Path.DirectorySeparatorChar & "1.trn"
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Day.Keypad(m_objTill, "100")
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = 2})
+            Day.Press(m_objTill, "FunctionBar", "Cash")
+            ' The stored sale (the newest of today's) is the non-room sale's file; the posting starts once the file is whole.
+            Dim szStored As String = String.Empty
+            For Each szSale As String In Directory.GetFiles(Path.Combine(m_objTill.AppPath, "TodaysTransactions"), "*.Bin")
+                If szStored.Length = 0 OrElse File.GetLastWriteTime(szSale) > File.GetLastWriteTime(szStored) Then szStored = szSale
+            Next
+            File.Copy(szStored, szFile)
+            objOptions.m_lNonRoomSalesSiteId = 7
+
+            Dim dtUntil As Date = Now.AddSeconds(60)
+            Do While File.Exists(szFile) AndAlso Now < dtUntil
+                Thread.Sleep(200)
+            Loop
+            Assert.False(File.Exists(szFile))
+            Assert.Contains("1", arrPosted)
+            Assert.Contains("2", arrPosted)
+        Finally
+            objOptions.m_lNonRoomSalesSiteId = lSiteWas
+            objHotel.Stop()
+            Assert.True(New cRecordset().Open("DELETE FROM RoomSiteIdDetail WHERE SiteId = 7; DELETE FROM ReasonCodes WHERE ReasonType = @p0 AND ReasonNo = 7", False,
+                                              CInt(cReasonCodes.eReasonCodes.eNonRoomSalesPostingCode)))
+            Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
+            Call New cReasonCodes().RemoveCacheRec(Nothing)
+            File.Delete(szFile)
         End Try
     End Sub
 
