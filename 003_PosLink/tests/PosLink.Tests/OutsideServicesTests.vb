@@ -1,4 +1,4 @@
-''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there.</summary>
+''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there; a non-room sale posted to a hotel on TCP there, kept while one of its media totals fails.</summary>
 <Collection("Till")>
 Public Class OutsideServicesTests
     Private ReadOnly m_objTill As TillFixture
@@ -132,6 +132,37 @@ Public Class OutsideServicesTests
     End Sub
 
     ''' <summary>
+    ''' A receipt printed status the web orders service takes is kept as the order's printed status; its order status stays.
+    ''' </summary>
+    <Fact>
+    Public Sub ReceiptPrintedStatusLeavesTheOrderStatusAsItWas()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("weborders",
+            Function(c, szBody)
+                Dim szAction As String = Day.SoapAction(c.Request)
+                If szAction = "UpdateReceiptPrintedStatus" Then Return Day.SoapResponse(szAction, "http://webordersapi.example/", "<m_eNumAcceptStatus>eActive</m_eNumAcceptStatus>")
+                If szAction.Length > 0 Then Return Day.SoapResponse(szAction, "http://webordersapi.example/", """token-12""")
+                c.Response.ContentType = "application/json"
+                Return """token-12"""
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.WebServiceUserName, objOptions.WebServicePassword, objOptions.WebOrdersAPIWebServiceTimeout, objOptions.WebOrdersServiceURL}
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.WebServiceUserName = "till" : objOptions.WebServicePassword = "pw"
+            objOptions.WebOrdersAPIWebServiceTimeout = 10
+            objOptions.WebOrdersServiceURL = szURL
+            Dim objOrder As New SoapApis.WebOrdersReference.cWebOrderRec With {.m_lOrderNo = 701, .m_lCustomerID = 99, .m_eNumOrderStatus = SoapApis.WebOrdersReference.eOrderStatus.eSentToKP}
+            Assert.False(cEposEngine.UpdateReceiptPrintedStatus(objOrder, SoapApis.WebOrdersReference.ePrintOrderStatus.ePrinted).m_objError.m_bError)
+            Assert.Equal(SoapApis.WebOrdersReference.eOrderStatus.eSentToKP, objOrder.m_eNumOrderStatus)
+            Assert.Equal(SoapApis.WebOrdersReference.ePrintOrderStatus.ePrinted, objOrder.m_eReceiptPrintedStatus)
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.WebServiceUserName = CStr(arrWas(2)) : objOptions.WebServicePassword = CStr(arrWas(3))
+            objOptions.WebOrdersAPIWebServiceTimeout = CInt(arrWas(4)) : objOptions.WebOrdersServiceURL = CStr(arrWas(5))
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A ThankQ member (card 1234 keyed, then Add Member) on a sale of Coffee and Tea paid 4.30: the transaction the till's
     ''' sender posts to ThankQ carries both items and the sale's total.
     ''' </summary>
@@ -244,6 +275,84 @@ Public Class OutsideServicesTests
             Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
             Call New cFunctions().RemoveCacheRec(Nothing)
             objTransmitter.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A sale of Coffee and Tea paid 1.00 on Gift Voucher and the rest in cash, left to post to the hotel (an Opera site on TCP at
+    ''' a loopback address) as a non-room sale: the hotel hangs up on the first posting and takes each one after. The file is kept
+    ''' for the next pass, so both media totals reach the hotel before it is deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub ANonRoomSaleIsKeptUntilEachOfItsMediaTotalsIsPosted()
+        Day.SignedOn(m_objTill)
+        Dim objHotel As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        objHotel.Start()
+        ' The media numbers of the postings the hotel took.
+        Dim arrPosted As New Concurrent.ConcurrentQueue(Of String)
+        Dim objThread As New Thread(
+            Sub()
+                Try
+                    Dim iCalls As Integer = 0
+                    Do
+                        Using objClient As Net.Sockets.TcpClient = objHotel.AcceptTcpClient()
+                            iCalls += 1
+                            If iCalls = 1 Then Continue Do
+                            Dim objStream As Net.Sockets.NetworkStream = objClient.GetStream()
+                            Dim szRequest As String = String.Empty
+                            Dim iByte As Integer = objStream.ReadByte()
+                            Do While iByte >= 0 AndAlso iByte <> 3
+                                szRequest &= ChrW(iByte)
+                                iByte = objStream.ReadByte()
+                            Loop
+                            arrPosted.Enqueue(Text.RegularExpressions.Regex.Match(szRequest, "MediaNo=""(\d+)""").Groups(1).Value)
+                            Dim arrReply() As Byte = Text.Encoding.ASCII.GetBytes(ChrW(2) & "<PostReply Reference=""R" & iCalls & """ />" & ChrW(3))
+                            objStream.Write(arrReply, 0, arrReply.Length)
+                        End Using
+                    Loop
+                Catch ex As Exception
+                End Try
+            End Sub) With {.IsBackground = True}
+        objThread.Start()
+        Assert.True(New cRecordset().Open("INSERT INTO RoomSiteIdDetail (SiteId, Interface, CommsMode, ConnectedToEcr, URL, IPPort, TimeOut) VALUES (7, @p0, @p1, 0, '127.0.0.1', @p2, 5); " &
+                                          "INSERT INTO ReasonCodes (ReasonType, ReasonNo, Description, ItemData, Disabled) VALUES (@p3, 7, 'Hotel', 'H1', 0)", False,
+                                          CInt(cRoomSiteIdsDetail.enumRoomsSystem.eOpera), CInt(cRoomSiteIdsDetail.enumCommsMode.DriverPassThrough),
+                                          CType(objHotel.LocalEndpoint, Net.IPEndPoint).Port, CInt(cReasonCodes.eReasonCodes.eNonRoomSalesPostingCode)))
+        Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
+        Call New cReasonCodes().RemoveCacheRec(Nothing)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim lSiteWas As Long = objOptions.m_lNonRoomSalesSiteId
+        Dim szFile As String = m_objTill.AppPath & "NoneRoomsSales" & Path.DirectorySeparatorChar & "1.trn"
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.Press(m_objTill, "MainKeyboard", "Tea")
+            Day.Press(m_objTill, "FunctionBar", "Payment Screen")
+            Day.Keypad(m_objTill, "100")
+            m_objTill.Press(m_objTill.Ctl("FunctionBar"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.eMedia, .KeyOffset = 2})
+            Day.Press(m_objTill, "FunctionBar", "Cash")
+            ' The stored sale (the newest of today's) is the non-room sale's file; the posting starts once the file is whole.
+            Dim szStored As String = String.Empty
+            For Each szSale As String In Directory.GetFiles(Path.Combine(m_objTill.AppPath, "TodaysTransactions"), "*.Bin")
+                If szStored.Length = 0 OrElse File.GetLastWriteTime(szSale) > File.GetLastWriteTime(szStored) Then szStored = szSale
+            Next
+            File.Copy(szStored, szFile)
+            objOptions.m_lNonRoomSalesSiteId = 7
+
+            Dim dtUntil As Date = Now.AddSeconds(60)
+            Do While File.Exists(szFile) AndAlso Now < dtUntil
+                Thread.Sleep(200)
+            Loop
+            Assert.False(File.Exists(szFile))
+            Assert.Contains("1", arrPosted)
+            Assert.Contains("2", arrPosted)
+        Finally
+            objOptions.m_lNonRoomSalesSiteId = lSiteWas
+            objHotel.Stop()
+            Assert.True(New cRecordset().Open("DELETE FROM RoomSiteIdDetail WHERE SiteId = 7; DELETE FROM ReasonCodes WHERE ReasonType = @p0 AND ReasonNo = 7", False,
+                                              CInt(cReasonCodes.eReasonCodes.eNonRoomSalesPostingCode)))
+            Call New cRoomSiteIdsDetail().RemoveCacheRec(Nothing)
+            Call New cReasonCodes().RemoveCacheRec(Nothing)
+            File.Delete(szFile)
         End Try
     End Sub
 
@@ -372,6 +481,41 @@ Public Class OutsideServicesTests
             objServer.Close()
             File.Delete(szFile)
             Assert.True(New cRecordset().Execute("DELETE FROM Medias WHERE MediaNo = 99"))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A new customer kept to be sent, as the customer screen writes one while the loyalty service can't be reached (location,
+    ''' number, title, first name, surname, addresses, post code, phone, email, fax, birth date, company, mobile ...), reaches the
+    ''' loyalty service with the surname, phone and mobile each in its own field.
+    ''' </summary>
+    <Fact>
+    Public Sub AKeptNewCustomerReachesTheLoyaltyServiceWithItsSurnamePhoneAndMobile()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("loyalty",
+            Function(c, szBody)
+                arrCalls.Enqueue(szBody)
+                Return Day.SoapResponse(Day.SoapAction(c.Request), "http://poslinkloyaltywebservice.example/", "<m_bError>false</m_bError><m_lCustomerNo>7</m_lCustomerNo>")
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Dim objFile As New cSalesFileWriter(cSalesFileWriter.eNumType.NewCustomers, m_objTill.AppPath, gblOptions.cThisECR.BusinessDate, gblOptions.cThisECR.EcrNo, 0, "CUS")
+        Assert.True(objFile.OpenFile())
+        objFile.WriteLine(String.Join(ChrW(31), "L1", "-1", "Ms", "Ann", "Lee", "1 High St", "", "", "", "AB1 2CD", "01632 960000", "ann@example.com", "", "1", "1", "1980",
+                                      "", "07700 900000", "0", "0", "1", "1", "1900", "", "1", "", "1", "4", "3", "2024", "") & ChrW(31))
+        Assert.True(objFile.CloseFile())
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            Assert.True(CBool(GetType(cEposEngine).GetMethod("SendLoyaltyFilesV2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m_objTill.Engine, Nothing)))
+            Dim szSent As String = Assert.Single(arrCalls)
+            For Each szField As String In {"<m_szForename>Ann</m_szForename>", "<m_szSurname>Lee</m_szSurname>", "<m_szTelephoneNo>01632 960000</m_szTelephoneNo>", "<m_szMobileNo>07700 900000</m_szMobileNo>"}
+                Assert.Contains(szField, szSent)
+            Next
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            objServer.Close()
+            File.Delete(Path.Combine(m_objTill.AppPath, cSalesFileWriter.GetFolder(cSalesFileWriter.eNumType.NewCustomers), objFile.FileNameUsed()))
         End Try
     End Sub
 End Class
