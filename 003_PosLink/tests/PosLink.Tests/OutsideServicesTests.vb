@@ -211,6 +211,47 @@ Public Class OutsideServicesTests
     End Sub
 
     ''' <summary>
+    ''' Check Gift Card Balance of the guest voucher system for card 1234 keyed: the voucher service, which reads its requests as
+    ''' strict JSON, is asked for voucher 1234 ({"voucherNumber": "1234"}, no comma before the brace) and the balance it gives is
+    ''' shown and printed.
+    ''' </summary>
+    <Fact>
+    Public Sub AGuestVoucherBalanceIsAskedInJsonTheServiceReadsAndShown()
+        Day.SignedOn(m_objTill)
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim objStrict As New Text.RegularExpressions.Regex("^\{\s*""voucherNumber""\s*:\s*""1234""\s*\}$")
+        Dim arrPosted As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("vouchers",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "GET" Then Return "{""id"": ""1234"", ""status"": ""success"", ""balance"": 12.5, ""type"": ""monetary""}"
+                arrPosted.Enqueue(c.Request.Url.AbsolutePath & " " & szBody)
+                If objStrict.IsMatch(szBody) Then Return "{""requestId"": ""R1""}"
+                c.Response.StatusCode = 400
+                Return "{""message"": ""Invalid JSON""}"
+            End Function, szURL)
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, StringVal1, StringVal2, StringVal3, Combo1) VALUES (@p0, @p1, 'key7', 'S1', 10)", False,
+                                          CInt(cInterfaces.eInterfaceType.eGuestVoucher), szURL))
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eCheckGiftCardBalance)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1=@p0 WHERE FunctionNo=@p1", False, CInt(FunctionFlags.cCheckGiftCardBalance.eGiftCardSystem.eGiftGuestVoucher), objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Day.Keypad(m_objTill, "1234")
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Dim szShown As String = Day.Answer(m_objTill, "OK")
+            Assert.Equal("/vouchers/guestvoucherapi/S1/vouchers/check {""voucherNumber"": ""1234""}", Day.CallTo(arrPosted, "/vouchers/", 15))
+            Assert.Matches("Balance: \D*12\.50", szShown)
+            Assert.Matches("Gift Balance: \D*12\.50", objPrinter.Received("APPROVED"))
+        Finally
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType=@p0", False, CInt(cInterfaces.eInterfaceType.eGuestVoucher)))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo=@p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Buzz Pager for pager 7 on a network transmitter (PlusPaging, system 3), a stand-in on the transmitter's port 3700 at a
     ''' loopback address: the till logs on to the service the transmitter offers, pages pager 7, reads the transmitter's answer
     ''' to that page (ret 0 taken, ret 1 refused) and hangs up.
