@@ -84,12 +84,12 @@ Public Class PluOptionsTests
         Assert.True(New cRecordset().Execute("DELETE FROM PLUS WHERE PLUNo = 7105"))
         Call New cPlu().RemoveCacheRec(Nothing)
         PressKey(KeyboardControl.cButton.enumKeyTypes.PLU, 7110)
-        m_objTill.OnUi(Sub() objJournal.SelectItem(objJournal.Items.Cast(Of CustomJournal.CJournalItem).Last().VisibleKey))
+        m_objTill.OnUi(Sub() objJournal.SelectItem(CType(objJournal.Items(objJournal.Items.Count - 1), CustomJournal.CJournalItem).VisibleKey))
         PressKey(KeyboardControl.cButton.enumKeyTypes.FUNCTION_KEY, 72)
         Tap(objList, Function() New Point(CInt(objList.ClientSize.Width / objList.Cols * 1.5), CInt(objList.HeaderItemHeight + objList.ListItemHeight / 2)))
         Tap(objList, Function() New Point(CInt(objList.ClientSize.Width - objList.ClientSize.Width / objList.Cols / 2), CInt(objList.ClientSize.Height - objList.ListItemHeight / 2)))
         Assert.Equal(eMode.eSalesMode, m_objTill.Engine.CurrentMode)
-        m_objTill.OnUi(Sub() szLast = objJournal.Items.Cast(Of CustomJournal.CJournalItem).Last().Description)
+        m_objTill.OnUi(Sub() szLast = CType(objJournal.Items(objJournal.Items.Count - 1), CustomJournal.CJournalItem).Description)
         Assert.Equal("Sandwich", szLast)
     End Sub
 End Class
