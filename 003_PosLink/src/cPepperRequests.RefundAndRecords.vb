@@ -348,12 +348,12 @@ Partial Public Class cPepperRequests
       Select Case m_eSortOrder
         Case eSortOrder.eCheckInDateAsc
           ' The comparer's own SortOrder decides the order, not that of the records being sorted.
-          ' Here y is compared against x, so records created later sort first. For example, a
-          ' check-in created at 10:05 comes before one created at 09:40.
-          iResult = objY.m_dtCreated.Ticks.CompareTo(objX.m_dtCreated.Ticks)
-        Case eSortOrder.eCheckInDateDesc
-          ' Here x is compared against y, so the earliest created record sorts first.
+          ' Here x is compared against y, so the earliest created record sorts first. For example, a
+          ' check-in created at 09:40 comes before one created at 10:05.
           iResult = objX.m_dtCreated.Ticks.CompareTo(objY.m_dtCreated.Ticks)
+        Case eSortOrder.eCheckInDateDesc
+          ' Here y is compared against x, so records created later sort first.
+          iResult = objY.m_dtCreated.Ticks.CompareTo(objX.m_dtCreated.Ticks)
         Case eSortOrder.eNameAsc
           ' This reads FullName, so an unset name compares as an empty string.
           ' String.CompareTo is culture-sensitive.

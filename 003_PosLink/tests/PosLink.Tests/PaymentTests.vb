@@ -1,4 +1,4 @@
-''' <summary>Payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como; a YOYO wallet payment the service completes is paid.</summary>
+''' <summary>Payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como; a YOYO wallet payment the service completes is paid; Pepper check-ins sort by check-in time in the order asked.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -657,6 +657,20 @@ Public Class PaymentTests
             Thread.CurrentThread.CurrentCulture = objCulture
             objServer.Stop()
         End Try
+    End Sub
+
+    ''' <summary>Pepper check-ins sorted by their check-in time: ascending puts the earlier one first, descending the later one.</summary>
+    <Fact>
+    Public Sub PepperCheckinsSortByCheckInTimeInTheOrderAsked()
+        Dim objEarly As New cPepperRequests.cPepperCheckinRec With {.m_dtCreated = New Date(2026, 1, 5, 9, 40, 0)}
+        Dim objLate As New cPepperRequests.cPepperCheckinRec With {.m_dtCreated = New Date(2026, 1, 5, 10, 5, 0)}
+        Dim arrCheckins As New ArrayList
+        arrCheckins.Add(objLate)
+        arrCheckins.Add(objEarly)
+        arrCheckins.Sort(New cPepperRequests.cPepperCheckinRec With {.SortOrder = cPepperRequests.cPepperCheckinRec.eSortOrder.eCheckInDateAsc})
+        Assert.Same(objEarly, arrCheckins(0))
+        arrCheckins.Sort(New cPepperRequests.cPepperCheckinRec With {.SortOrder = cPepperRequests.cPepperCheckinRec.eSortOrder.eCheckInDateDesc})
+        Assert.Same(objLate, arrCheckins(0))
     End Sub
 
     ''' <summary>
