@@ -320,8 +320,8 @@ Partial Public Class cILinkSession
 
         End If
         cLog.Log(m_szAppPath, cLog.eLogType.eiLinkVerifone, ClientIP & " Started new session")
-        ' The loop repeats only while nothing has arrived. Any complete packet, even an empty one,
-        ' or any incomplete packet with data ends the session.
+        ' Any complete packet, even an empty one, ends the session, and so does an incomplete one:
+        ' data cut short, a timeout with nothing sent, a dropped link or no client at all.
         Do
 
             objDataBuffer.Reset()
@@ -390,10 +390,9 @@ Partial Public Class cILinkSession
             Else
                 If objDataBuffer.DataString.Length > 0 Then
                     cLog.Log(m_szAppPath, cLog.eLogType.eiLinkVerifone, ClientIP & " InComplete Packet: " & objDataBuffer.DataString)
-                    CloseConnection(False)
-                    Exit Sub
-
                 End If
+                CloseConnection(False)
+                Exit Sub
             End If
 
         Loop

@@ -1,4 +1,4 @@
-''' <summary>Payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como; a YOYO wallet payment the service completes is paid; Pepper check-ins sort by check-in time in the order asked.</summary>
+''' <summary>Payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como; a YOYO wallet payment the service completes is paid; Pepper check-ins sort by check-in time in the order asked; a session waiting for a pay manager result with no terminal ends.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -671,6 +671,17 @@ Public Class PaymentTests
         Assert.Same(objEarly, arrCheckins(0))
         arrCheckins.Sort(New cPepperRequests.cPepperCheckinRec With {.SortOrder = cPepperRequests.cPepperCheckinRec.eSortOrder.eCheckInDateDesc})
         Assert.Same(objLate, arrCheckins(0))
+    End Sub
+
+    ''' <summary>A bill manager session waiting for a pay manager result with no terminal socket ends, and does not wait for ever.</summary>
+    <Fact>
+    Public Sub APayManagerResultSessionWithNoTerminalEnds()
+        Dim objSession As New cILinkSession(m_objTill.AppPath, Nothing, False, False, gblOptions.cThisECR, False, False, False, 0, False, True, -1, 0, False,
+                                            gblOptions.cThisECR.BusinessDate, 0, 30, cILinkSession.eCommsMode.eSocket, gblOptions.cThisECR.BillManagerClerkType, "", False, m_objTill.Engine, 0)
+        Dim objWork As New Thread(AddressOf objSession.DoWorkGetPayMgrResult)
+        objWork.IsBackground = True
+        objWork.Start()
+        Assert.True(objWork.Join(10000))
     End Sub
 
     ''' <summary>
