@@ -95,6 +95,8 @@ Partial Public Class cVerifoneEngageHosp
             Case cSession.eStage.eLogonDevice
               Dim objResult As REQINFOResult
 
+              ' Each pass signs in afresh: an earlier pass's logon does not carry over.
+              bOk = False
               'send the REQINFO command to check the logged on status on the cash drawer
               objResult = DoReqInfoCommand()
               If (objResult.IsError) = False Then
