@@ -444,10 +444,10 @@ Public Class cGuestVoucherRequests
         ' the result is marked as failed.
         If String.IsNullOrEmpty(objRet.m_szRequestId) = False Then
             cLog.Log(m_szAppPath, m_eLogType, "GuestVoucher GetRedeemMonetaryDetails Start")
-            ' The loop ends only when a poll fails (an error answer, a timeout or a lost
-            ' connection all give eError) or returns a status of success, fail or error; pending
-            ' and any other status send the next request straight away, with no wait between
-            ' requests and no attempt limit.
+            ' The loop ends when a poll fails (an error answer, a timeout or a lost connection
+            ' all give eError) or returns any status but pending; success alone is no error.
+            ' Pending sends the next request straight away, with no wait between requests and
+            ' no attempt limit.
             Do While bContinue = True
                 ' The poll address is the URL of the original POST plus "/requests/" and the id,
                 ' so m_szUrl must be set before this is called. A monetary redemption, for
@@ -477,7 +477,7 @@ Public Class cGuestVoucherRequests
                     objRet.m_szStatus = objResponse.GetString("status")
 
                     ' The raw status is reported before it is interpreted, so the till also sees
-                    ' statuses that do not end the loop.
+                    ' pending, which does not end the loop.
                     RaiseEvent OnStatus(Me, New StatusEventArgs("GuestVoucher", objRet.m_szStatus))
                     Select Case objRet.m_szStatus.ToLower
                         Case "success"
@@ -492,7 +492,11 @@ Public Class cGuestVoucherRequests
                         Case "pending"
                             'Continue
                         Case Else
-                            'Continue
+                            bContinue = False
+                            objRet.m_bError = True
+                            If objRet.m_szError.Length = 0 Then
+                                objRet.m_szError = "Unknown Status: " & objRet.m_szStatus
+                            End If
                     End Select
                 End If
             Loop
@@ -575,7 +579,11 @@ Public Class cGuestVoucherRequests
                         Case "pending"
                             'Continue
                         Case Else
-                            'Continue
+                            bContinue = False
+                            objRet.m_bError = True
+                            If objRet.m_szError.Length = 0 Then
+                                objRet.m_szError = "Unknown Status: " & objRet.m_szStatus
+                            End If
                     End Select
                 End If
             Loop

@@ -559,4 +559,31 @@ Public Class OutsideServicesTests
             File.Delete(Path.Combine(m_objTill.AppPath, cSalesFileWriter.GetFolder(cSalesFileWriter.eNumType.NewCustomers), objFile.FileNameUsed()))
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The guest voucher service takes a check of voucher 1234 and then answers its polls with no status: the check ends as
+    ''' an error that says so, and does not poll on for ever.
+    ''' </summary>
+    <Fact>
+    Public Sub AGuestVoucherCheckWhosePollGivesNoStatusEndsAsAnError()
+        Dim iPolls As Integer = 0
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("vouchers",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then Return "{""requestId"": ""R1""}"
+                Interlocked.Increment(iPolls)
+                Return "{""id"": ""1234""}"
+            End Function, szURL)
+        Dim objResult As cGuestVoucherRequests.CheckVoucherResult = Nothing
+        Dim objCheck As New Thread(Sub() objResult = New cGuestVoucherRequests(gblOptions.cThisECR, m_objTill.AppPath, szURL, 10, "key7", "S1", "C12", "1").CheckVoucher("1234")) With {.IsBackground = True}
+        Try
+            objCheck.Start()
+            Assert.True(objCheck.Join(15000), "still polling after " & iPolls & " polls")
+            Assert.True(objResult.m_bError)
+            Assert.Equal("Unknown Status: ", objResult.m_szError)
+        Finally
+            objServer.Close()
+        End Try
+    End Sub
 End Class
