@@ -286,9 +286,9 @@ Public Class cStockNetAPIRequests
         If Me.HasCredentials Then
 
             Dim ReqResult As cWebRequest.cWebRequestResult = MakeGetCall("api/poshandler/Init?" &
-               "companyCode=" & Me.CompanyCode & _
+               "companyCode=" & cUtilities.UrlEncode2(Me.CompanyCode) & _
                "&existingSession=" & szSessionKey & _
-               "&location=" & Me.LocationCode & _
+               "&location=" & cUtilities.UrlEncode2(Me.LocationCode) & _
                "&terminalNo=" & m_objThisEcr.EcrNo & _
                "&userName=" & cUtilities.UrlEncode2(Me.UserName) & _
                "&password=" & cUtilities.UrlEncode2(Me.Password))
@@ -329,9 +329,9 @@ Public Class cStockNetAPIRequests
             ' Only this call sends posLocation, and it names the session parameter sessionKey
             ' where InitService names it existingSession.
             Dim ReqResult As cWebRequest.cWebRequestResult = MakeGetCall("api/poshandler/status?" &
-                   "companyCode=" & Me.CompanyCode & _
+                   "companyCode=" & cUtilities.UrlEncode2(Me.CompanyCode) & _
                    "&sessionKey=" & szSessionKey & _
-                   "&location=" & Me.LocationCode & _
+                   "&location=" & cUtilities.UrlEncode2(Me.LocationCode) & _
                    "&terminalNo=" & m_objThisEcr.EcrNo & _
                    "&userName=" & cUtilities.UrlEncode2(Me.UserName) & _
                    "&password=" & cUtilities.UrlEncode2(Me.Password) & _

@@ -586,4 +586,30 @@ Public Class OutsideServicesTests
             objServer.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The stock service's status call for company code "C&1" at location "L 1#2": the service reads the codes back whole,
+    ''' each in its own query value.
+    ''' </summary>
+    <Fact>
+    Public Sub TheStockServiceGetsCodesWithAnAmpersandSpaceOrHashWhole()
+        Dim arrQueries As New Concurrent.ConcurrentQueue(Of Collections.Specialized.NameValueCollection)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("stocknet",
+            Function(c, szBody)
+                arrQueries.Enqueue(c.Request.QueryString)
+                c.Response.ContentType = "application/json"
+                Return "{""isError"": false}"
+            End Function, szURL)
+        Try
+            Dim objRequests As New cStockNetAPIRequests(gblOptions.cThisECR, m_objTill.AppPath, szURL, 10, False, False, "till", "pw", "C&1", "L 1#2")
+            Assert.False(objRequests.Status("", "").m_bError)
+            Dim objQuery As Collections.Specialized.NameValueCollection = Assert.Single(arrQueries)
+            Assert.Equal("C&1", objQuery("companyCode"))
+            Assert.Equal("L 1#2", objQuery("location"))
+            Assert.Equal("pw", objQuery("password"))
+        Finally
+            objServer.Close()
+        End Try
+    End Sub
 End Class
