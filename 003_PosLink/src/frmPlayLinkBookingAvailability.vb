@@ -97,17 +97,20 @@ Public Class frmPlayLinkBookingAvailability
             ' CInt throws OverflowException if the area number is outside the Integer range.
             objResult = m_objService.GetPlayLinkBookings(CInt(iArea), dtDate.Day, dtDate.Month, dtDate.Year, SoapApis.PlayLinkReference.eBookingStatus.eAll)
             ' Only a result with eNoError is stored, together with the area and date it belongs
-            ' to.
+            ' to. A failed fetch drops what was stored, so the bookings of another area or day
+            ' are never returned as these.
             If objResult IsNot Nothing AndAlso objResult.m_eErrorCode = SoapApis.PlayLinkReference.eNumErrorStatus.eNoError Then
                 m_lLastArea = iArea
                 m_stLastDate = dtDate
                 m_objAreaDateBookings = objResult
+            Else
+                m_objAreaDateBookings = Nothing
             End If
         End If
 
-        ' Callers read m_eErrorCode without a null check. When nothing has ever been fetched, this
-        ' returns a new result marked eCommsError with the service's last exception text instead
-        ' of Nothing.
+        ' Callers read m_eErrorCode without a null check. When nothing is stored, this returns a
+        ' new result marked eCommsError with the service's last exception text instead of
+        ' Nothing.
         If m_objAreaDateBookings Is Nothing Then
             objResult = New SoapApis.PlayLinkReference.cGetPlayLinkBookingsResult
             objResult.m_eErrorCode = SoapApis.PlayLinkReference.eNumErrorStatus.eCommsError

@@ -612,4 +612,38 @@ Public Class OutsideServicesTests
             objServer.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The play area booking screen asks for the bookings of area 1 today, then of area 2, which the booking service fails to
+    ''' give: area 2 gets the failure, not area 1's bookings as its own.
+    ''' </summary>
+    <Fact>
+    Public Sub PlayAreaBookingsThatFailForAnotherAreaAreNotTheAreaBefore()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("playlink",
+            Function(c, szBody)
+                If szBody.Contains("<iBookingArea>1<") Then
+                    Return Day.SoapResponse("GetPlayLinkBookings", "http://poslinkplaylinkwebservice.example/",
+                                            "<m_arrBookings><cPlayLinkBookingHeadRec><m_lBookingRef>5</m_lBookingRef></cPlayLinkBookingHeadRec></m_arrBookings><m_eErrorCode>eNoError</m_eErrorCode>")
+                End If
+                c.Response.StatusCode = 500
+                Return String.Empty
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Dim objForm As frmPlayLinkBookingAvailability = Nothing
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            m_objTill.OnUi(Sub() objForm = New frmPlayLinkBookingAvailability(Today, Nothing, Today, New SortedList, 1, CType(m_objTill.Ctl("CustomJournal1"), CustomJournal),
+                                                                               CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)))
+            Dim objArea1 As SoapApis.PlayLinkReference.cGetPlayLinkBookingsResult = objForm.GetBookingsForDayArea(1, Today)
+            Assert.Equal(SoapApis.PlayLinkReference.eNumErrorStatus.eNoError, objArea1.m_eErrorCode)
+            Assert.Equal(5L, objArea1.m_arrBookings(0).m_lBookingRef)
+            Assert.NotEqual(SoapApis.PlayLinkReference.eNumErrorStatus.eNoError, objForm.GetBookingsForDayArea(2, Today).m_eErrorCode)
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            If objForm IsNot Nothing Then m_objTill.OnUi(Sub() objForm.Dispose())
+            objServer.Close()
+        End Try
+    End Sub
 End Class
