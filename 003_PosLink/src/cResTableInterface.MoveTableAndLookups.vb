@@ -124,12 +124,13 @@ Partial Public Class cResTableInterface
                 End If
             Case cInterfaces.cTableResInterface.enumReservationInterface.PARS_TS
                 Dim objWebResponse As cWebRequest.cWebRequestResult
-                ' Fetches the booking before the move. On a general error this only logs and
-                ' leaves the Select. The result keeps the copied booking fields, and no error
-                ' state is set on this path.
+                ' Fetches the booking before the move. On a general error this logs, sets the
+                ' error and leaves the Select. The result keeps the copied booking fields.
                 objWebResponse = m_objOAuth.MakeGetRequest(m_szAppPath, "WebServices/Epos/V1/Restaurant/" & TableLocation & "/Booking/" & objBooking.ResCheckID, String.Empty, m_eLogType)
                 If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cLog.Log(m_szAppPath, m_eLogType, "MoveTable Err: " & objWebResponse.m_szError)
+                    objResult.ErrorState = eNumErrorState.eError
+                    objResult.ErrorMessage = objWebResponse.m_szError
                     Exit Select
                 End If
                 Dim objJson As New cJSONDecoderEx(objWebResponse.m_szData)
@@ -234,6 +235,8 @@ Partial Public Class cResTableInterface
                         Else
                             If objWebResponse.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                                 cLog.Log(m_szAppPath, m_eLogType, "MoveTable Err: " & objWebResponse.m_szError)
+                                objResult.ErrorState = eNumErrorState.eError
+                                objResult.ErrorMessage = objWebResponse.m_szError
                                 Exit Select
                             End If
                         End If

@@ -117,10 +117,10 @@ Partial Public Class cResTableInterface
                             ' Only eError counts as failure here. Any other code goes on to save
                             ' and decode the reply.
                             If objWebReply.m_eErrorCode <> EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
-                                ' The reply is written to ResSetup.XML only when non-empty, and
-                                ' before it is decoded. A reply that then fails to decode is still
-                                ' the one saved.
-                                If objWebReply.m_szData IsNot Nothing AndAlso objWebReply.m_szData.Length > 0 Then
+                                ' The reply is written to ResSetup.XML only when it decodes, so a
+                                ' reply that is empty or not XML leaves the last good setup for the
+                                ' fall-back below.
+                                If New cXML().Decode(objWebReply.m_szData, "") = True Then
                                     '
                                     Dim sw As IO.StreamWriter = cUtilities.OpenStreamWriter(sFile, False, False)
                                     If sw IsNot Nothing Then

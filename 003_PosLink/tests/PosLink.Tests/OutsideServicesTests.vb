@@ -1,4 +1,4 @@
-''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there; a non-room sale posted to a hotel on TCP there, kept while one of its media totals fails.</summary>
+''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there; a non-room sale posted to a hotel on TCP there, kept while one of its media totals fails; a guest voucher check, the stock service's status, play area bookings and a reservation service's setup and table move, each when its service fails or answers oddly.</summary>
 <Collection("Till")>
 Public Class OutsideServicesTests
     Private ReadOnly m_objTill As TillFixture
@@ -645,5 +645,48 @@ Public Class OutsideServicesTests
             If objForm IsNot Nothing Then m_objTill.OnUi(Sub() objForm.Dispose())
             objServer.Close()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The reservation diary's web link (eResDiaryWeb) opened while its setup download is not setup data: the setup saved
+    ''' from the last good download stays as it was, and the link opens from it.
+    ''' </summary>
+    <Fact>
+    Public Sub AResDiarySetupDownloadThatIsNotXmlLeavesTheSavedSetupToOpenFrom()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("resdiary",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then Return "{""access_token"": ""t1"", ""expires_in"": 3600}"
+                Return "Service busy"
+            End Function, szURL)
+        Dim szDir As String = Path.Combine(Path.GetTempPath(), "ressetup" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(szDir)
+        Dim szSetup As String = "<Restaurant><TimeZone>GMT</TimeZone><Segments><Segment><Name>All Day</Name><SegmentId>1</SegmentId>" &
+                                "<Areas><Area><AreaId>3</AreaId><Description>Bar</Description></Area></Areas></Segment></Segments></Restaurant>"
+        File.WriteAllText(szDir & "ResSetup.XML", szSetup)
+        Try
+            Dim objRec As cInterfaces.cTableResInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eTableReservation), cInterfaces.cTableResInterface)
+            Dim objReply As cResTableInterface.cResult = New cResTableInterface(szDir, "1").OpenInterface(szDir, "C12", cInterfaces.cTableResInterface.enumReservationInterface.eResDiaryWeb, 0,
+                                                                                                      szURL, "1234", "second", "app", "L1", objRec, "1")
+            Assert.Equal(szSetup, File.ReadAllText(szDir & "ResSetup.XML"))
+            Assert.Equal(cResTableInterface.eNumErrorState.eNoError, objReply.ErrorState)
+        Finally
+            objServer.Close()
+            Directory.Delete(szDir, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A booking moved with its bill from table 1 to table 2 on the reservation service (PARS_TS) whose fetch of the booking
+    ''' fails: the move reports the error, so the booking is not taken as moved.
+    ''' </summary>
+    <Fact>
+    Public Sub ABookingMoveWhoseBookingFetchFailsReportsTheError()
+        Dim objRec As cInterfaces.cTableResInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eTableReservation), cInterfaces.cTableResInterface)
+        Dim objInterface As New cResTableInterface(m_objTill.AppPath, "1")
+        objInterface.OpenInterface(m_objTill.AppPath, "C12", cInterfaces.cTableResInterface.enumReservationInterface.PARS_TS, 0, "http://127.0.0.1:9/", "1234", "second", "app", "L1", objRec, "1")
+        Dim objBooking As New cResTableInterface.cResult With {.ResCheckID = "B1", .GuestName = "Ann"}
+        Assert.Equal(cResTableInterface.eNumErrorState.eError, objInterface.MoveTable(objBooking, 1, 2, 0, Nothing).ErrorState)
     End Sub
 End Class
