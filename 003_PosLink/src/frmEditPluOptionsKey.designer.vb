@@ -89,7 +89,7 @@ Partial Class frmEditPluOptionsKey
         Me.txtKeyText.LookFeel = CustomControl.InputBox.enumLookAndFeel.Textbox
         Me.txtKeyText.Margin = New System.Windows.Forms.Padding(4, 4, 4, 4)
         Me.txtKeyText.Name = "txtKeyText"
-        Me.txtKeyText.PopupType = CustomControl.InputBox.MaskOptions.Numeric
+        Me.txtKeyText.PopupType = CustomControl.InputBox.MaskOptions.[Default]
         Me.txtKeyText.Size = New System.Drawing.Size(508, 26)
         Me.txtKeyText.TabIndex = 82
         '

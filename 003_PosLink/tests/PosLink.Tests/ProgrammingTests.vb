@@ -5,7 +5,8 @@
 ''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
 ''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
-''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's.
+''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's; a PLU options key's
+''' text takes letters.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -680,5 +681,21 @@ Public Class ProgrammingTests
                     objScreen.CloseDialog()
                 End Using
             End Sub, 10000))
+    End Sub
+
+    ' A PLU options key's text typed on its edit screen, a character at a time as the window system sends them: letters go in.
+    <Fact>
+    Public Sub PluOptionsKeyTextTakesLetters()
+        Dim szText As String = Nothing
+        Assert.True(m_objTill.OnUi(Sub()
+                                       Using objEdit As New frmEditPluOptionsKey(Nothing, Nothing, Nothing, 0)
+                                           Dim objBox As Control = objEdit.Controls.Find("txtKeyText", True)(0)
+                                           For Each chKey As Char In "Oat"
+                                               GetType(Control).GetMethod("WndProc", NONPUBLIC).Invoke(objBox.Controls(0), {Message.Create(objBox.Controls(0).Handle, &H102, New IntPtr(AscW(chKey)), IntPtr.Zero)})
+                                           Next
+                                           szText = objBox.Text
+                                       End Using
+                                   End Sub, 10000))
+        Assert.Equal("Oat", szText)
     End Sub
 End Class
