@@ -350,11 +350,12 @@ Public Class frmEnquiry
 
             Case eEnquiryType.eRefusalReasons
                 Me.Title = cUsrTxt.Txt("Select Reason")
-                m_RecordSet = New cPagers
+                m_RecordSet = New cReasonCodes
                 RoundedListview1.SetHeaderText(1, "No")
                 RoundedListview1.SetHeaderText(2, "Reason")
                 RoundedListview1.ShowHeaders = True
                 szOrderBy = "Description"
+                m_szWhereClause = "ReasonType=" & cReasonCodes.eReasonCodes.eCreditRefusalReasons
 
             Case eEnquiryType.eInterVals
                 m_RecordSet = New cIntervalAreas

@@ -6,7 +6,7 @@
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
 ''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
 ''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's; a PLU options key's
-''' text takes letters.
+''' text takes letters; the refusal reasons' enquiry lists the credit refusal reasons.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -697,5 +697,26 @@ Public Class ProgrammingTests
                                        End Using
                                    End Sub, 10000))
         Assert.Equal("Oat", szText)
+    End Sub
+
+    ' A credit refusal reason (4201) and a refund reason (4202): the refusal reasons' enquiry lists the refusal reason alone, by its text.
+    <Fact>
+    Public Sub RefusalReasonsEnquiryListsTheRefusalReasons()
+        Assert.True(New cReasonCodes().UpdateReason(cReasonCodes.eReasonCodes.eCreditRefusalReasons, 4201, "Card Declined", False))
+        Assert.True(New cReasonCodes().UpdateReason(cReasonCodes.eReasonCodes.RefundReasons, 4202, "Faulty", False))
+        Try
+            Dim objListed As New List(Of String)
+            Assert.True(m_objTill.OnUi(Sub()
+                                           Using objEnquiry As New frmEnquiry(frmEnquiry.eEnquiryType.eRefusalReasons, gblOptions.cThisECR, -1, 0, False, False, Nothing)
+                                               For Each objItem As RoundedListview.RoundedListViewItem In CType(objEnquiry.Controls.Find("RoundedListview1", True)(0), RoundedListview).GetItems()
+                                                   objListed.Add(CStr(objItem.Item(2, 1)))
+                                               Next
+                                           End Using
+                                       End Sub, 10000))
+            Assert.Equal({"Card Declined"}, objListed)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM ReasonCodes WHERE ReasonNo IN (4201, 4202)"))
+            Call New cReasonCodes().RemoveCacheRec(Nothing)
+        End Try
     End Sub
 End Class
