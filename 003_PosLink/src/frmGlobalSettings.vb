@@ -75,7 +75,7 @@ Public Class frmGlobalSettings
         Dim lFilter As cGlobalSettings.eGlobalSettingsType = m_lCurrentOffset
         ' The test window opens only for this one settings type; for any other type the button
         ' does nothing.
-        If m_objLoadedInterface IsNot Nothing AndAlso lFilter = cGlobalSettings.eGlobalSettingsType.eWebFilters Then
+        If m_objLoadedInterface IsNot Nothing AndAlso lFilter = cGlobalSettings.eGlobalSettingsType.eCashDrawer Then
             Dim f As New frmTestDrawer
             f.ShowDialog()
             f.Dispose()

@@ -6,7 +6,8 @@
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
 ''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
 ''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's; a PLU options key's
-''' text takes letters; the refusal reasons' enquiry lists the credit refusal reasons.
+''' text takes letters; the refusal reasons' enquiry lists the credit refusal reasons; global settings' cash drawer
+''' group's Test opens the drawer test.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -717,6 +718,24 @@ Public Class ProgrammingTests
         Finally
             Assert.True(New cRecordset().Execute("DELETE FROM ReasonCodes WHERE ReasonNo IN (4201, 4202)"))
             Call New cReasonCodes().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' Global settings' cash drawer group, its Test button clicked: the drawer test opens.
+    <Fact>
+    Public Sub CashDrawerSettingsTestOpensTheDrawerTest()
+        Dim objScreen As frmGlobalSettings = Nothing
+        m_objTill.OnUi(Sub()
+                           objScreen = New frmGlobalSettings
+                           objScreen.LoadRecord(cGlobalSettings.eGlobalSettingsType.eCashDrawer, String.Empty)
+                       End Sub)
+        Try
+            Assert.False(Click(objScreen, "btnTest"))
+            Dim objTest As frmTestDrawer = m_objTill.Dialog(Of frmTestDrawer)()
+            m_objTill.OnUi(Sub() objTest.Close())
+            Assert.True(m_objTill.Closed(objTest))
+        Finally
+            m_objTill.OnUi(Sub() objScreen.Dispose())
         End Try
     End Sub
 End Class
