@@ -121,7 +121,8 @@ Public Class cListHandler
                 If szWhere.Length > 0 Then szWhere &= " AND "
                 szWhere &= objDef.m_szFieldName & " = "
                 If objDef.m_bString Then szApend = "'"
-                szWhere &= szApend & objDef.m_szFieldVal & szApend
+                ' Single quotes are doubled so a text value stays one quoted literal.
+                szWhere &= szApend & objDef.m_szFieldVal.Replace("'", "''") & szApend
             Next
         End If
         Return szWhere
@@ -446,17 +447,17 @@ Public Class cListHandler
 
 #Region "FieldDef - Public CLass"
     ''' <summary>
-    ''' The value is converted with CLng, so it must be numeric text; CLng throws
-    ''' InvalidCastException otherwise. m_bString only controls quoting in the WHERE clause.
+    ''' The value is kept as the text given, so a text field's offset (m_bString set) may hold
+    ''' any text. m_bString only controls quoting in the WHERE clause.
     ''' </summary>
     Public Class FieldDef
         Public m_szFieldName As String
-        Public m_szFieldVal As Long
+        Public m_szFieldVal As String
         Public m_bString As Boolean
 
         Public Sub New(ByVal szFieldName As String, ByVal szVal As String, ByVal bString As Boolean)
             m_szFieldName = szFieldName
-            m_szFieldVal = CLng(szVal)
+            m_szFieldVal = szVal
             m_bString = bString
         End Sub
     End Class

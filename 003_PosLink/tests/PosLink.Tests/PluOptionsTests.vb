@@ -92,4 +92,38 @@ Public Class PluOptionsTests
         m_objTill.OnUi(Sub() szLast = CType(objJournal.Items(objJournal.Items.Count - 1), CustomJournal.CJournalItem).Description)
         Assert.Equal("Sandwich", szLast)
     End Sub
+
+    ''' <summary>
+    ''' A list of lines kept under a text field's value (cListHandler, as the PLU's variants and the room site's codes
+    ''' are kept under a number): the lines under "Bar 71" are listed, and a line added is saved under it.
+    ''' </summary>
+    <Fact>
+    Public Sub ALineListUnderATextValueListsAndSavesItsLines()
+        Add(New cRoomSiteChargeCodes, "Description", "Bar 71", "RezChargeCode", "B1")
+        Add(New cRoomSiteChargeCodes, "Description", "Food 71", "RezChargeCode", "F1")
+        Try
+            Using objView As New ListView
+                Dim objList As New cListHandler(New cRoomSiteChargeCodes, "RezChargeCode", objView, Nothing, Nothing)
+                objList.SetCol(1, "Code", "RezChargeCode", 100, HorizontalAlignment.Left)
+                objList.LoadListView(New cListHandler.FieldDef() {New cListHandler.FieldDef("Description", "Bar 71", True)})
+                Assert.Equal(1, objList.Rows)
+                Assert.Equal("B1", objView.Items(0).Text)
+                Dim objLine As New cListHandler.cListItemRec
+                objLine.AddColItem(1, "B2")
+                objList.AddListItem(objLine)
+                Assert.True(objList.SaveListView())
+            End Using
+            Dim objCodes As New cRoomSiteChargeCodes
+            Assert.True(objCodes.Open("SELECT * FROM RoomSiteChargeCodes WHERE Description = 'Bar 71' ORDER BY RezChargeCode", False))
+            Dim szCodes As String = String.Empty
+            Do Until objCodes.EOF
+                szCodes &= objCodes.StringValue("RezChargeCode") & " "
+                objCodes.MoveNext()
+            Loop
+            objCodes.Close()
+            Assert.Equal("B1 B2 ", szCodes)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM RoomSiteChargeCodes WHERE Description IN ('Bar 71', 'Food 71')"))
+        End Try
+    End Sub
 End Class
