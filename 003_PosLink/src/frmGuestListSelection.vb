@@ -180,6 +180,7 @@ Public Class frmGuestListSelection
     Private m_objFilters As New cRezlynxSoapRequests.ReservationBookingSearchFilters
 
     Private m_arrStatus(0) As cRezlynxSoapRequests.BookingSearchBookingStatus
+    Private m_objLastQuery As Threading.Thread = Nothing
 
     ''' <summary>
     ''' Adds one row per named guest on each booking, so a booking with two guests gives two rows
@@ -234,8 +235,10 @@ Public Class frmGuestListSelection
     ''' Runs on the thread started by StartQuery. The list is cleared first so that results for a
     ''' new type are not mixed with the previous ones.
     ''' </summary>
-    Private Sub DoWork()
-
+    Private Sub DoWork(ByVal objPrevious As Object)
+        ' The query started before this one finishes first, so one query at a time uses the
+        ' filters and the list, and its rows never land after this one's clear.
+        If Not objPrevious Is Nothing Then CType(objPrevious, Threading.Thread).Join()
 
         ' The enum value is passed as the service booking type: Bedroom 0, Function 1, NRA 2,
         ' Master 3.
@@ -359,11 +362,12 @@ Public Class frmGuestListSelection
     End Sub
 
     ''' <summary>
-    ''' A new thread is started for every call, and nothing here waits for or joins an earlier one.
+    ''' A new thread is started for every call, and it waits for the one started before it.
     ''' </summary>
     Private Sub StartQuery()
         Dim t1 As New Threading.Thread(AddressOf DoWork)
-        t1.Start()
+        t1.Start(m_objLastQuery)
+        m_objLastQuery = t1
     End Sub
 
     ''' <summary>
