@@ -135,7 +135,7 @@ Partial Public Class cEposEngine
                           Exit Select
                         End If
                       Else
-                        objRet.iRetCode = ResultError
+                        objVoucherResult.iRetCode = ResultError
                         Exit Select
                       End If
                     Else

@@ -729,4 +729,45 @@ Public Class SaleTests
             Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ' A PassBook (FlyPay) media voucher of 2.00 on a 2.50 sale: its amount prompt cancelled, no media is added and the key
+    ' reports it as not done (the key's return in the till's key log).
+    <Fact>
+    Public Sub APassBookMediaVoucherWhoseAmountIsCancelledIsNotDone()
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("passbook", AddressOf PassBookVoucher, szURL)
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, StringVal1, Combo1) VALUES (@p0, @p1, 10)", False, CInt(cInterfaces.eInterfaceType.ePassBook), szURL))
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eRedeemWebVoucher)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = @p1 WHERE FunctionNo = @p0", False, objKey.KeyOffset, CInt(FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eVoucherSystemFlyPay)))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim szKeyLog As String = Path.Combine(m_objTill.AppPath, "LogFiles", "KeypadHits.log")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Dim iLogLength As Integer = If(File.Exists(szKeyLog), File.ReadAllText(szKeyLog).Length, 0)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Day.Answer(m_objTill, "1", "2", "3", "Enter")
+            Dim objAmount As frmEntry = m_objTill.Dialog(Of frmEntry)()
+            Assert.Equal("Enter Value Of Voucher To Redeem", objAmount.Title)
+            Dim objExit As Control = objAmount.Controls.Find("btnExit", True)(0)
+            m_objTill.OnUi(Sub() objExit.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objExit, {EventArgs.Empty}))
+            Assert.True(m_objTill.Closed(objAmount))
+            Dim szOut As String = String.Empty
+            For iWait As Integer = 1 To 50
+                If File.Exists(szKeyLog) Then szOut = File.ReadAllText(szKeyLog).Substring(iLogLength)
+                If szOut.Contains("Out Func: " & CInt(cFunctions.FunctionKey.eRedeemWebVoucher) & " ") Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.Matches("Out Func: " & CInt(cFunctions.FunctionKey.eRedeemWebVoucher) & " No: " & objKey.KeyOffset & " .* Ret: " & CInt(EngineEnums.eNumRetCode.ResultError), szOut)
+            Assert.Equal("Coffee 2.50 = 2.50", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            objServer.Close()
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType = @p0", False, CInt(cInterfaces.eInterfaceType.ePassBook)))
+        End Try
+    End Sub
+
+    ''' <summary>The PassBook service's answer: a media voucher (type 1) of 2.00 on the cash media.</summary>
+    Private Shared Function PassBookVoucher(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
+        Return Day.SoapResponse("Voucher", "http://passbook.example/", "<m_bError>false</m_bError><m_dValue>2</m_dValue><m_iType>1</m_iType><m_lOffset>1</m_lOffset>")
+    End Function
 End Class
