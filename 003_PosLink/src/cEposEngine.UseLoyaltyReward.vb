@@ -461,8 +461,8 @@ Partial Public Class cEposEngine
                                                                                              0)
 
                                                 ' If the service call fails, objKeyReturn becomes an
-                                                ' error. This method does not remove the adjustment
-                                                ' lines already added above.
+                                                ' error and the adjustment lines already added above
+                                                ' are error corrected below.
                                                 If Not result Is Nothing Then
                                                     If Not result.m_bError Then
                                                         ' The local tally of points spent rises only when
@@ -488,6 +488,11 @@ Partial Public Class cEposEngine
                                                     objKeyReturn.iRetCode = eNumRetCode.ResultError
                                                     objKeyReturn.szMsgBoxTitleText = cUsrTxt.Txt("Error")
                                                     objKeyReturn.szText = objServices.LastException
+                                                End If
+                                                If objKeyReturn.iRetCode <> eNumRetCode.ResultOK AndAlso objAdjResult IsNot Nothing AndAlso objAdjResult.AdjustmentLines IsNot Nothing Then
+                                                    For Each objTrLine As cTransItem In objAdjResult.AdjustmentLines
+                                                        ErrorCorrectItem(objJournal, objTrLine, cTransItem.eCorrectionType.eErrorCorrectAdjustment, True, False, False, objTrans, False, objCurrentClerk, objKeyEventArgs, m_objRearForm, True, False, False, Nothing, objThisEcr, objSalesBroadcast, objRearDisplay, objCCTVDevice, False, m_eCurrentMode, True)
+                                                    Next
                                                 End If
                                                 ' The service object is disposed on every path once
                                                 ' the call returns.

@@ -770,4 +770,40 @@ Public Class SaleTests
     Private Shared Function PassBookVoucher(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
         Return Day.SoapResponse("Voucher", "http://passbook.example/", "<m_bError>false</m_bError><m_dValue>2</m_dValue><m_iType>1</m_iType><m_lOffset>1</m_lOffset>")
     End Function
+
+    ' A points reward (10% Off for 20 of the card's 50 points) on a 2.50 sale while the loyalty service refuses the use: the
+    ' refusal is shown and the discount it added is taken off again.
+    <Fact>
+    Public Sub APointsRewardTheLoyaltyServiceRefusesTakesItsDiscountOff()
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("loyalty", AddressOf RefusedPointsReward, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
+        Dim objCard As New cTransactionItems.cLoyaltyInfo With {.CardNo = "L100", .OpeningPoints = 50}
+        objCard.m_lCustomerNo = 7
+        objCard.AddReward(New cTransactionItems.cLoyaltyInfo.cPointsRewardRec With {.m_lRewardNo = 3, .m_lAdjustmentNo = 1, .m_iPoints = 20})
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            m_objTill.OnUi(Sub() objTrans.AddStockLinkLoyaltyCustomer(objJournal, String.Empty, objCard, gblOptions.cThisECR, gblOptions.objCurrentClerk, Nothing, Nothing, False, False,
+                                                                       Nothing, Nothing, False, String.Empty, False, Nothing, False, False, 0, False, String.Empty))
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.UseLoyaltyReward,
+                                                                                                          .DatabaseID = eUseRewardType.eRedeemPoints, .KeyOffset = 3}, 5000))
+            Assert.Equal("Reward Refused", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Coffee 2.50; 10% Off 0.00 voided = 2.50", Day.Journal(m_objTill))
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            objServer.Close()
+            Dim objLine As cTransItem = objTrans.GetLineItem(cTransItem.eLineTypes.eLoyaltyCustomer)
+            If objLine IsNot Nothing Then m_objTill.OnUi(Sub() objTrans.RemoveItem(objJournal, objLine, False, Nothing))
+        End Try
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ''' <summary>The loyalty service's answer: every use of a reward is refused.</summary>
+    Private Shared Function RefusedPointsReward(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
+        Return Day.SoapResponse(Day.SoapAction(c.Request), "http://poslinkloyaltywebservice.example/", "<m_bError>true</m_bError><m_szError>Reward Refused</m_szError>")
+    End Function
 End Class
