@@ -364,7 +364,7 @@ Partial Public Class cPrinting
         Dim objPrintLine As cPrintDocLine
 
         ' When Open fails, nothing prints and bError and szError are left as the caller passed
-        ' them. Only an empty result sets them.
+        ' them. An empty result sets them, and so does a print sent at once that fails.
         If objReceiptVoucherDetail.Open("Select * From ReceiptVoucherDetail Where VoucherNo=" & lVoucherNo, False) Then
             If objReceiptVoucherDetail.EOF = False Then
                 Dim objPrintDoc As New cPrintDocument
@@ -433,11 +433,12 @@ Partial Public Class cPrinting
 
                 objPrintDoc.AddFooterLine(objClerkRec, objThisEcr, "RV")
 
-                ' The two branches differ only in the eHowToPrint mode passed to Print.
+                ' The two branches differ in the eHowToPrint mode passed to Print. Only the
+                ' one sent at once reports a failed print through bError.
                 If bOnThread Then
                     objPrintDoc.Print(szAppPath, objThisEcr, True, szError, cPrintDocument.eHowToPrint.PrintOnThread_NoQuery)
                 Else
-                    objPrintDoc.Print(szAppPath, objThisEcr, True, szError, cPrintDocument.eHowToPrint.DoNotPrint)
+                    If Not objPrintDoc.Print(szAppPath, objThisEcr, True, szError, cPrintDocument.eHowToPrint.DoNotPrint) Then bError = True
                 End If
 
             Else

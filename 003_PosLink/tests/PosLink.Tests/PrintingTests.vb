@@ -413,4 +413,44 @@ Public Class PrintingTests
         Assert.True(m_objTill.Closed(objSend))
         Return szStatus
     End Function
+
+    ' Print Voucher (receipt voucher 1, its text 'FIVE OFF') on a sale: the voucher service issues code V123 and the voucher is
+    ' printed at once on the receipt printer, its text and code; with the printer not answering (127.26.0.1, where nothing
+    ' listens), the failure is shown.
+    <Fact>
+    Public Sub PrintVoucherPrintsTheIssuedVoucherAndReportsAPrinterThatDoesNotAnswer()
+        Dim objPrinter As LoopbackPrinter = Day.Printer()
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("vouchers", AddressOf IssuedVoucher, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Assert.True(New cRecordset().Open("INSERT INTO ReceiptVoucherDetail (VoucherNo, LineNum, ReceiptText, IsBold, IsDoubleHeight, IsDoubleWidth, IsUnderLine, Justification) " &
+                                          "VALUES (1, 1, 'FIVE OFF', 0, 0, 0, 0, 0)", False))
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePrintVoucher)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = 1 WHERE FunctionNo = @p0", False, objKey.KeyOffset))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim szAddress As String = Nothing
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL.TrimEnd("/"c) : objOptions.LoyaltyWebServiceTimeout = 10
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            objPrinter.Received(String.Empty)
+            Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 5000))
+            Assert.Matches("FIVE OFF[\s\S]*V123", objPrinter.Received("V123"))
+            szAddress = PrinterAddress("127.26.0.1")
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 5000))
+            Assert.Equal("Failed To Connect To: 127.26.0.1", Day.Answer(m_objTill, "OK"))
+        Finally
+            If szAddress IsNot Nothing Then PrinterAddress(szAddress)
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            objServer.Close()
+            Assert.True(New cRecordset().Open("DELETE FROM ReceiptVoucherDetail WHERE VoucherNo = 1", False))
+        End Try
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ''' <summary>The voucher service's answer: voucher 1 issued with code V123.</summary>
+    Private Shared Function IssuedVoucher(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
+        Return Day.SoapResponse("OnIssueMultiVoucher", "http://poslinkvoucherservice.example/", "<m_arrIssuedVouchers><cOnIssueVoucherResult2><m_bError>false</m_bError>" &
+                                "<m_lVoucherNo>1</m_lVoucherNo><m_szVoucherCode>V123</m_szVoucherCode></cOnIssueVoucherResult2></m_arrIssuedVouchers><m_bError>false</m_bError>")
+    End Function
 End Class
