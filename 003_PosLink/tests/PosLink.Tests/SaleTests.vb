@@ -729,4 +729,81 @@ Public Class SaleTests
             Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
+
+    ' A PassBook (FlyPay) media voucher of 2.00 on a 2.50 sale: its amount prompt cancelled, no media is added and the key
+    ' reports it as not done (the key's return in the till's key log).
+    <Fact>
+    Public Sub APassBookMediaVoucherWhoseAmountIsCancelledIsNotDone()
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("passbook", AddressOf PassBookVoucher, szURL)
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, StringVal1, Combo1) VALUES (@p0, @p1, 10)", False, CInt(cInterfaces.eInterfaceType.ePassBook), szURL))
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eRedeemWebVoucher)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = @p1 WHERE FunctionNo = @p0", False, objKey.KeyOffset, CInt(FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eVoucherSystemFlyPay)))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Dim szKeyLog As String = Path.Combine(m_objTill.AppPath, "LogFiles", "KeypadHits.log")
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Dim iLogLength As Integer = If(File.Exists(szKeyLog), File.ReadAllText(szKeyLog).Length, 0)
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Day.Answer(m_objTill, "1", "2", "3", "Enter")
+            Dim objAmount As frmEntry = m_objTill.Dialog(Of frmEntry)()
+            Assert.Equal("Enter Value Of Voucher To Redeem", objAmount.Title)
+            Dim objExit As Control = objAmount.Controls.Find("btnExit", True)(0)
+            m_objTill.OnUi(Sub() objExit.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objExit, {EventArgs.Empty}))
+            Assert.True(m_objTill.Closed(objAmount))
+            Dim szOut As String = String.Empty
+            For iWait As Integer = 1 To 50
+                If File.Exists(szKeyLog) Then szOut = File.ReadAllText(szKeyLog).Substring(iLogLength)
+                If szOut.Contains("Out Func: " & CInt(cFunctions.FunctionKey.eRedeemWebVoucher) & " ") Then Exit For
+                Thread.Sleep(200)
+            Next
+            Assert.Matches("Out Func: " & CInt(cFunctions.FunctionKey.eRedeemWebVoucher) & " No: " & objKey.KeyOffset & " .* Ret: " & CInt(EngineEnums.eNumRetCode.ResultError), szOut)
+            Assert.Equal("Coffee 2.50 = 2.50", Day.Journal(m_objTill))
+            Day.PayCash(m_objTill, String.Empty)
+        Finally
+            objServer.Close()
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType = @p0", False, CInt(cInterfaces.eInterfaceType.ePassBook)))
+        End Try
+    End Sub
+
+    ''' <summary>The PassBook service's answer: a media voucher (type 1) of 2.00 on the cash media.</summary>
+    Private Shared Function PassBookVoucher(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
+        Return Day.SoapResponse("Voucher", "http://passbook.example/", "<m_bError>false</m_bError><m_dValue>2</m_dValue><m_iType>1</m_iType><m_lOffset>1</m_lOffset>")
+    End Function
+
+    ' A points reward (10% Off for 20 of the card's 50 points) on a 2.50 sale while the loyalty service refuses the use: the
+    ' refusal is shown and the discount it added is taken off again.
+    <Fact>
+    Public Sub APointsRewardTheLoyaltyServiceRefusesTakesItsDiscountOff()
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("loyalty", AddressOf RefusedPointsReward, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
+        Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
+        Dim objCard As New cTransactionItems.cLoyaltyInfo With {.CardNo = "L100", .OpeningPoints = 50}
+        objCard.m_lCustomerNo = 7
+        objCard.AddReward(New cTransactionItems.cLoyaltyInfo.cPointsRewardRec With {.m_lRewardNo = 3, .m_lAdjustmentNo = 1, .m_iPoints = 20})
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            m_objTill.OnUi(Sub() objTrans.AddStockLinkLoyaltyCustomer(objJournal, String.Empty, objCard, gblOptions.cThisECR, gblOptions.objCurrentClerk, Nothing, Nothing, False, False,
+                                                                       Nothing, Nothing, False, String.Empty, False, Nothing, False, False, 0, False, String.Empty))
+            Assert.False(m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.UseLoyaltyReward,
+                                                                                                          .DatabaseID = eUseRewardType.eRedeemPoints, .KeyOffset = 3}, 5000))
+            Assert.Equal("Reward Refused", Day.Answer(m_objTill, "OK"))
+            Assert.Equal("Coffee 2.50; 10% Off 0.00 voided = 2.50", Day.Journal(m_objTill))
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            objServer.Close()
+            Dim objLine As cTransItem = objTrans.GetLineItem(cTransItem.eLineTypes.eLoyaltyCustomer)
+            If objLine IsNot Nothing Then m_objTill.OnUi(Sub() objTrans.RemoveItem(objJournal, objLine, False, Nothing))
+        End Try
+        Day.PayCash(m_objTill, String.Empty)
+    End Sub
+
+    ''' <summary>The loyalty service's answer: every use of a reward is refused.</summary>
+    Private Shared Function RefusedPointsReward(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
+        Return Day.SoapResponse(Day.SoapAction(c.Request), "http://poslinkloyaltywebservice.example/", "<m_bError>true</m_bError><m_szError>Reward Refused</m_szError>")
+    End Function
 End Class
