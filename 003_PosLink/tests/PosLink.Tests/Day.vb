@@ -270,6 +270,9 @@ Friend Module Day
                         Dim arrBytes As Byte() = Text.Encoding.UTF8.GetBytes(fnAnswer(c, New StreamReader(c.Request.InputStream).ReadToEnd()))
                         c.Response.OutputStream.Write(arrBytes, 0, arrBytes.Length)
                         c.Response.Close()
+                    Catch ex As ObjectDisposedException
+                        ' Closed: Mono's IsListening stays True after Close, so the loop ends here.
+                        Exit While
                     Catch ex As Exception
                     End Try
                 End While
