@@ -1,4 +1,4 @@
-''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there; a non-room sale posted to a hotel on TCP there, kept while one of its media totals fails.</summary>
+''' <summary>Outside services: the till's web-orders poller against a head office on 127.0.0.1; Get Updates against the file import service there; a kept new customer sent to the loyalty service there; a non-room sale posted to a hotel on TCP there, kept while one of its media totals fails; a guest voucher check, the stock service's status, play area bookings and a reservation service's setup and table move, each when its service fails or answers oddly.</summary>
 <Collection("Till")>
 Public Class OutsideServicesTests
     Private ReadOnly m_objTill As TillFixture
@@ -558,5 +558,135 @@ Public Class OutsideServicesTests
             objServer.Close()
             File.Delete(Path.Combine(m_objTill.AppPath, cSalesFileWriter.GetFolder(cSalesFileWriter.eNumType.NewCustomers), objFile.FileNameUsed()))
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The guest voucher service takes a check of voucher 1234 and then answers its polls with no status: the check ends as
+    ''' an error that says so, and does not poll on for ever.
+    ''' </summary>
+    <Fact>
+    Public Sub AGuestVoucherCheckWhosePollGivesNoStatusEndsAsAnError()
+        Dim iPolls As Integer = 0
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("vouchers",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then Return "{""requestId"": ""R1""}"
+                Interlocked.Increment(iPolls)
+                Return "{""id"": ""1234""}"
+            End Function, szURL)
+        Dim objResult As cGuestVoucherRequests.CheckVoucherResult = Nothing
+        Dim objCheck As New Thread(Sub() objResult = New cGuestVoucherRequests(gblOptions.cThisECR, m_objTill.AppPath, szURL, 10, "key7", "S1", "C12", "1").CheckVoucher("1234")) With {.IsBackground = True}
+        Try
+            objCheck.Start()
+            Assert.True(objCheck.Join(15000), "still polling after " & iPolls & " polls")
+            Assert.True(objResult.m_bError)
+            Assert.Equal("Unknown Status: ", objResult.m_szError)
+        Finally
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The stock service's status call for company code "C&1" at location "L 1#2": the service reads the codes back whole,
+    ''' each in its own query value.
+    ''' </summary>
+    <Fact>
+    Public Sub TheStockServiceGetsCodesWithAnAmpersandSpaceOrHashWhole()
+        Dim arrQueries As New Concurrent.ConcurrentQueue(Of Collections.Specialized.NameValueCollection)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("stocknet",
+            Function(c, szBody)
+                arrQueries.Enqueue(c.Request.QueryString)
+                c.Response.ContentType = "application/json"
+                Return "{""isError"": false}"
+            End Function, szURL)
+        Try
+            Dim objRequests As New cStockNetAPIRequests(gblOptions.cThisECR, m_objTill.AppPath, szURL, 10, False, False, "till", "pw", "C&1", "L 1#2")
+            Assert.False(objRequests.Status("", "").m_bError)
+            Dim objQuery As Collections.Specialized.NameValueCollection = Assert.Single(arrQueries)
+            Assert.Equal("C&1", objQuery("companyCode"))
+            Assert.Equal("L 1#2", objQuery("location"))
+            Assert.Equal("pw", objQuery("password"))
+        Finally
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The play area booking screen asks for the bookings of area 1 today, then of area 2, which the booking service fails to
+    ''' give: area 2 gets the failure, not area 1's bookings as its own.
+    ''' </summary>
+    <Fact>
+    Public Sub PlayAreaBookingsThatFailForAnotherAreaAreNotTheAreaBefore()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("playlink",
+            Function(c, szBody)
+                If szBody.Contains("<iBookingArea>1<") Then
+                    Return Day.SoapResponse("GetPlayLinkBookings", "http://poslinkplaylinkwebservice.example/",
+                                            "<m_arrBookings><cPlayLinkBookingHeadRec><m_lBookingRef>5</m_lBookingRef></cPlayLinkBookingHeadRec></m_arrBookings><m_eErrorCode>eNoError</m_eErrorCode>")
+                End If
+                c.Response.StatusCode = 500
+                Return String.Empty
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Dim objForm As frmPlayLinkBookingAvailability = Nothing
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            m_objTill.OnUi(Sub() objForm = New frmPlayLinkBookingAvailability(Today, Nothing, Today, New SortedList, 1, CType(m_objTill.Ctl("CustomJournal1"), CustomJournal),
+                                                                               CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)))
+            Dim objArea1 As SoapApis.PlayLinkReference.cGetPlayLinkBookingsResult = objForm.GetBookingsForDayArea(1, Today)
+            Assert.Equal(SoapApis.PlayLinkReference.eNumErrorStatus.eNoError, objArea1.m_eErrorCode)
+            Assert.Equal(5L, objArea1.m_arrBookings(0).m_lBookingRef)
+            Assert.NotEqual(SoapApis.PlayLinkReference.eNumErrorStatus.eNoError, objForm.GetBookingsForDayArea(2, Today).m_eErrorCode)
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            If objForm IsNot Nothing Then m_objTill.OnUi(Sub() objForm.Dispose())
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The reservation diary's web link (eResDiaryWeb) opened while its setup download is not setup data: the setup saved
+    ''' from the last good download stays as it was, and the link opens from it.
+    ''' </summary>
+    <Fact>
+    Public Sub AResDiarySetupDownloadThatIsNotXmlLeavesTheSavedSetupToOpenFrom()
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("resdiary",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then Return "{""access_token"": ""t1"", ""expires_in"": 3600}"
+                Return "Service busy"
+            End Function, szURL)
+        Dim szDir As String = Path.Combine(Path.GetTempPath(), "ressetup" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(szDir)
+        Dim szSetup As String = "<Restaurant><TimeZone>GMT</TimeZone><Segments><Segment><Name>All Day</Name><SegmentId>1</SegmentId>" &
+                                "<Areas><Area><AreaId>3</AreaId><Description>Bar</Description></Area></Areas></Segment></Segments></Restaurant>"
+        File.WriteAllText(szDir & "ResSetup.XML", szSetup)
+        Try
+            Dim objRec As cInterfaces.cTableResInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eTableReservation), cInterfaces.cTableResInterface)
+            Dim objReply As cResTableInterface.cResult = New cResTableInterface(szDir, "1").OpenInterface(szDir, "C12", cInterfaces.cTableResInterface.enumReservationInterface.eResDiaryWeb, 0,
+                                                                                                      szURL, "1234", "second", "app", "L1", objRec, "1")
+            Assert.Equal(szSetup, File.ReadAllText(szDir & "ResSetup.XML"))
+            Assert.Equal(cResTableInterface.eNumErrorState.eNoError, objReply.ErrorState)
+        Finally
+            objServer.Close()
+            Directory.Delete(szDir, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A booking moved with its bill from table 1 to table 2 on the reservation service (PARS_TS) whose fetch of the booking
+    ''' fails: the move reports the error, so the booking is not taken as moved.
+    ''' </summary>
+    <Fact>
+    Public Sub ABookingMoveWhoseBookingFetchFailsReportsTheError()
+        Dim objRec As cInterfaces.cTableResInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eTableReservation), cInterfaces.cTableResInterface)
+        Dim objInterface As New cResTableInterface(m_objTill.AppPath, "1")
+        objInterface.OpenInterface(m_objTill.AppPath, "C12", cInterfaces.cTableResInterface.enumReservationInterface.PARS_TS, 0, "http://127.0.0.1:9/", "1234", "second", "app", "L1", objRec, "1")
+        Dim objBooking As New cResTableInterface.cResult With {.ResCheckID = "B1", .GuestName = "Ann"}
+        Assert.Equal(cResTableInterface.eNumErrorState.eError, objInterface.MoveTable(objBooking, 1, 2, 0, Nothing).ErrorState)
     End Sub
 End Class

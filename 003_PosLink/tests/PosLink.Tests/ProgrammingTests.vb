@@ -5,7 +5,9 @@
 ''' refuses the media outside its time; a function type touched on its screen is shown and saved; terminal configuration
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
 ''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
-''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's.
+''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's; a PLU options key's
+''' text takes letters; the refusal reasons' enquiry lists the credit refusal reasons; global settings' cash drawer
+''' group's Test opens the drawer test.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -680,5 +682,60 @@ Public Class ProgrammingTests
                     objScreen.CloseDialog()
                 End Using
             End Sub, 10000))
+    End Sub
+
+    ' A PLU options key's text typed on its edit screen, a character at a time as the window system sends them: letters go in.
+    <Fact>
+    Public Sub PluOptionsKeyTextTakesLetters()
+        Dim szText As String = Nothing
+        Assert.True(m_objTill.OnUi(Sub()
+                                       Using objEdit As New frmEditPluOptionsKey(Nothing, Nothing, Nothing, 0)
+                                           Dim objBox As Control = objEdit.Controls.Find("txtKeyText", True)(0)
+                                           For Each chKey As Char In "Oat"
+                                               GetType(Control).GetMethod("WndProc", NONPUBLIC).Invoke(objBox.Controls(0), {Message.Create(objBox.Controls(0).Handle, &H102, New IntPtr(AscW(chKey)), IntPtr.Zero)})
+                                           Next
+                                           szText = objBox.Text
+                                       End Using
+                                   End Sub, 10000))
+        Assert.Equal("Oat", szText)
+    End Sub
+
+    ' A credit refusal reason (4201) and a refund reason (4202): the refusal reasons' enquiry lists the refusal reason alone, by its text.
+    <Fact>
+    Public Sub RefusalReasonsEnquiryListsTheRefusalReasons()
+        Assert.True(New cReasonCodes().UpdateReason(cReasonCodes.eReasonCodes.eCreditRefusalReasons, 4201, "Card Declined", False))
+        Assert.True(New cReasonCodes().UpdateReason(cReasonCodes.eReasonCodes.RefundReasons, 4202, "Faulty", False))
+        Try
+            Dim objListed As New List(Of String)
+            Assert.True(m_objTill.OnUi(Sub()
+                                           Using objEnquiry As New frmEnquiry(frmEnquiry.eEnquiryType.eRefusalReasons, gblOptions.cThisECR, -1, 0, False, False, Nothing)
+                                               For Each objItem As RoundedListview.RoundedListViewItem In CType(objEnquiry.Controls.Find("RoundedListview1", True)(0), RoundedListview).GetItems()
+                                                   objListed.Add(CStr(objItem.Item(2, 1)))
+                                               Next
+                                           End Using
+                                       End Sub, 10000))
+            Assert.Equal({"Card Declined"}, objListed)
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM ReasonCodes WHERE ReasonNo IN (4201, 4202)"))
+            Call New cReasonCodes().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' Global settings' cash drawer group, its Test button clicked: the drawer test opens.
+    <Fact>
+    Public Sub CashDrawerSettingsTestOpensTheDrawerTest()
+        Dim objScreen As frmGlobalSettings = Nothing
+        m_objTill.OnUi(Sub()
+                           objScreen = New frmGlobalSettings
+                           objScreen.LoadRecord(cGlobalSettings.eGlobalSettingsType.eCashDrawer, String.Empty)
+                       End Sub)
+        Try
+            Assert.False(Click(objScreen, "btnTest"))
+            Dim objTest As frmTestDrawer = m_objTill.Dialog(Of frmTestDrawer)()
+            m_objTill.OnUi(Sub() objTest.Close())
+            Assert.True(m_objTill.Closed(objTest))
+        Finally
+            m_objTill.OnUi(Sub() objScreen.Dispose())
+        End Try
     End Sub
 End Class
