@@ -117,22 +117,18 @@ Partial Public Class cResTableInterface
                             ' Only eError counts as failure here. Any other code goes on to save
                             ' and decode the reply.
                             If objWebReply.m_eErrorCode <> EposWebComms.cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
-                                ' The reply is written to ResSetup.XML only when it decodes, so a
-                                ' reply that is empty or not XML leaves the last good setup for the
-                                ' fall-back below.
-                                If New cXML().Decode(objWebReply.m_szData, "") = True Then
+                                objXML = New cXML()
+                                ' A decode failure sets eError and drops objXML. The cached-file
+                                ' fall-back below can still turn this into a success. The reply is
+                                ' written to ResSetup.XML only when it decodes, so a reply that is
+                                ' empty or not XML leaves the last good setup for that fall-back.
+                                If objXML.Decode(objWebReply.m_szData, objWebReply.m_szResponseContent) = True Then
                                     '
                                     Dim sw As IO.StreamWriter = cUtilities.OpenStreamWriter(sFile, False, False)
                                     If sw IsNot Nothing Then
                                         sw.Write(objWebReply.m_szData)
                                     End If
                                     cUtilities.CloseStreamWriter(sw)
-                                End If
-                                '
-                                objXML = New cXML()
-                                ' A decode failure sets eError and drops objXML. The cached-file
-                                ' fall-back below can still turn this into a success.
-                                If objXML.Decode(objWebReply.m_szData, objWebReply.m_szResponseContent) = True Then
                                     objReply.ErrorState = eNumErrorState.eNoError
                                     objReply.ErrorMessage = String.Empty
                                 Else

@@ -444,6 +444,8 @@ Public Class PrintingTests
             objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
             objServer.Close()
             Assert.True(New cRecordset().Open("DELETE FROM ReceiptVoucherDetail WHERE VoucherNo = 1", False))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo = @p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
         Day.PayCash(m_objTill, String.Empty)
     End Sub

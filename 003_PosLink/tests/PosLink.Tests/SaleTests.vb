@@ -763,6 +763,8 @@ Public Class SaleTests
         Finally
             objServer.Close()
             Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType = @p0", False, CInt(cInterfaces.eInterfaceType.ePassBook)))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo = @p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
         End Try
     End Sub
 
