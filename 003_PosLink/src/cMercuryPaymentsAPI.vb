@@ -304,12 +304,14 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
 
    ''' <summary>
    ''' Voids the sale or refund described by a result from CreditTransaction. It returns a new
-   ''' result; the original is read for its data, and for refunds its amount is negated.
+   ''' result; the original is only read for its data, and for refunds the amount sent is its
+   ''' amount negated.
    ''' </summary>
    Public Function ReverseTransaction(objOriginalRet As cCreditTransactionResult) As cCreditTransactionResult
 
       Dim objCreditTransactionResult As New cCreditTransactionResult
       Dim szResponse As String = String.Empty
+      Dim dAuthorizedValue As Decimal = objOriginalRet.m_dAuthorizedValue
 
       objCreditTransactionResult.m_szError = String.Empty
 
@@ -341,10 +343,9 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
                Case eNumTransType.eSale
                   szSoapString &= "            <TranCode>VoidSaleByRecordNo</TranCode>" & vbCrLf
                Case eNumTransType.eRefund
-                  ' This changes the caller's result object, not a copy. Refund results hold
-                  ' negative amounts, so a refund stored as -12.50 is voided as 12.50. Reversing
-                  ' the same refund result a second time would send -12.50.
-                  objOriginalRet.m_dAuthorizedValue = objOriginalRet.m_dAuthorizedValue * -1
+                  ' Refund results hold negative amounts, so a refund stored as -12.50 is voided
+                  ' as 12.50. The caller's result keeps -12.50, so a second void sends 12.50 too.
+                  dAuthorizedValue = dAuthorizedValue * -1
                   szSoapString &= "            <TranCode>VoidReturnByRecordNo</TranCode>" & vbCrLf
             End Select
          Else
@@ -352,7 +353,7 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
                Case eNumTransType.eSale
                   szSoapString &= "            <TranCode>VoidSale</TranCode>" & vbCrLf
                Case eNumTransType.eRefund
-                  objOriginalRet.m_dAuthorizedValue = objOriginalRet.m_dAuthorizedValue * -1
+                  dAuthorizedValue = dAuthorizedValue * -1
                   szSoapString &= "            <TranCode>VoidReturn</TranCode>" & vbCrLf
             End Select
          End If
@@ -391,7 +392,7 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
          szSoapString &= "            <Amount>" & vbCrLf
          ' This is the Authorize amount from the original reply, not the amount first requested.
          ' Format always gives two decimals: 7 becomes 7.00 and -3.5 becomes -3.50.
-         szSoapString &= "                  <Purchase>" & Format(objOriginalRet.m_dAuthorizedValue, "#0.00") & "</Purchase>" & vbCrLf
+         szSoapString &= "                  <Purchase>" & Format(dAuthorizedValue, "#0.00") & "</Purchase>" & vbCrLf
          szSoapString &= "            </Amount>" & vbCrLf
          If objOriginalRet.OrigPinBlock.Length > 0 Then
             szSoapString &= "        <PIN>" & vbCrLf
@@ -401,12 +402,12 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
          End If
 
          If objOriginalRet.TerminalName.Length > 0 Then
-            szSoapString &= "            <TerminalName>" & objOriginalRet.TerminalName & "</TerminalName>" & vbCrLf
+            szSoapString &= "            <TerminalName>" & System.Security.SecurityElement.Escape(objOriginalRet.TerminalName) & "</TerminalName>" & vbCrLf
             szSoapString &= "            <TerminalID>" & objOriginalRet.TerminalID & "</TerminalID>" & vbCrLf
          End If
 
          If objOriginalRet.OperatorID.Length > 0 Then
-            szSoapString &= "            <OperatorID>" & objOriginalRet.OperatorID & "</OperatorID>" & vbCrLf
+            szSoapString &= "            <OperatorID>" & System.Security.SecurityElement.Escape(objOriginalRet.OperatorID) & "</OperatorID>" & vbCrLf
          End If
 
          szSoapString &= "            <TranInfo>" & vbCrLf
@@ -646,14 +647,14 @@ Public Class cMercuryPaymentsAPI : Inherits cSoapServiceBase : Implements IDispo
          End If
 
          If objCreditTransactionResult.TerminalName.Length > 0 Then
-            szSoapString &= "            <TerminalName>" & objCreditTransactionResult.TerminalName & "</TerminalName>" & vbCrLf
+            szSoapString &= "            <TerminalName>" & System.Security.SecurityElement.Escape(objCreditTransactionResult.TerminalName) & "</TerminalName>" & vbCrLf
             szSoapString &= "            <TerminalID>" & objCreditTransactionResult.TerminalID & "</TerminalID>" & vbCrLf
          End If
 
          ' The clerk's description is sent as the operator. No clerk, or an empty description,
          ' leaves OperatorID out.
          If Not (objClerk Is Nothing) AndAlso (objClerk.Description.Length > 0) Then
-            szSoapString &= "            <OperatorID>" & objClerk.Description & "</OperatorID>" & vbCrLf
+            szSoapString &= "            <OperatorID>" & System.Security.SecurityElement.Escape(objClerk.Description) & "</OperatorID>" & vbCrLf
          End If
 
          szSoapString &= "      </Transaction>" & vbCrLf

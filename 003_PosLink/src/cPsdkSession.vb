@@ -53,6 +53,7 @@ Public Class cPsdkSession
 
         m_szAppPath = szAppPath
         m_objThisEcr = objThisEcr
+        m_eBillManagerClerkType = objThisEcr.BillManagerClerkType
 
     End Sub
 

@@ -76,6 +76,7 @@ Public Class cVerifonePsdkBillMgr
         m_bShowClerks = m_objThisEcr.GetFlag2(EposDatabase.cECRRec.eFlags2.BillManagerDisplayClerks)
         m_bShowTables = m_objThisEcr.GetFlag2(EposDatabase.cECRRec.eFlags2.BillManagerDsiplayTables)
         m_bShowTabs = m_objThisEcr.GetFlag2(EposDatabase.cECRRec.eFlags2.BillManagerDisplayTabs)
+        m_eBillManagerClerkType = m_objThisEcr.BillManagerClerkType
 
         m_szCurrencyCode = szBaseCurrency
 

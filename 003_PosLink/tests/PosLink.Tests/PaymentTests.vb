@@ -1,4 +1,4 @@
-''' <summary>Payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como; a YOYO wallet payment the service completes is paid; Pepper check-ins sort by check-in time in the order asked; a session waiting for a pay manager result with no terminal ends.</summary>
+''' <summary>Payment: cash tendered on the subtotal gives the change and fires the cash drawer through its port; a media key refuses what its tender checks refuse; a voucher the till holds pays its value; Como pays the amount it is asked, and asks a member swiped on the sale for a code Como sends them, gets the benefits for that member and the codes kept for them, and names the member at the end of the sale; a room charge and a ledger deposit pay through their services; an Ocius card terminal logs on when asked and pays what it approves; a ledger sale's customer search offers Add New on its keyboard, and a sale to a new ledger writes the ledger, which the next sale on it adds to; a gift card added is credited through Como; a YOYO wallet payment the service completes is paid; Pepper check-ins sort by check-in time in the order asked; a session waiting for a pay manager result with no terminal ends; a pay-at-table bill manager set to the track owner gives the owner; a card gateway refund by a clerk named with an ampersand is sent as XML and voided for its amount each time it is asked.</summary>
 <Collection("Till")>
 Public Class PaymentTests
     Private ReadOnly m_objTill As TillFixture
@@ -682,6 +682,62 @@ Public Class PaymentTests
         objWork.IsBackground = True
         objWork.Start()
         Assert.True(objWork.Join(10000))
+    End Sub
+
+    ''' <summary>
+    ''' A pay-at-table bill manager on a terminal set to the track owner clerk gives the clerk who opened the track, not the
+    ''' sale's last clerk.
+    ''' </summary>
+    <Fact>
+    Public Sub APayAtTableBillManagerSetToTheTrackOwnerGivesTheOwner()
+        m_objTill.AddClerk(2601, 0)
+        Dim eOld As cECRRec.eBillMgrClerkType = gblOptions.cThisECR.BillManagerClerkType
+        gblOptions.cThisECR.BillManagerClerkType = cECRRec.eBillMgrClerkType.TrackOwnerClerk
+        Try
+            Dim objBillMgr As New cVerifonePsdkBillMgr
+            objBillMgr.InIt(m_objTill.AppPath, gblOptions.cThisECR, "GBP", 1, 2, False, False, 1)
+            Dim objTrans As New cTransaction With {.LastActiveClerk = New cClerk().FindCache(1)}
+            Dim objTrack As New cTrackMasterRec With {.m_lFirstClerkSoldItem = 2601}
+            Assert.Equal(2601L, objBillMgr.GetClerkForTrans(objTrans, objTrack, cLog.eLogType.VerifonePsdkBillManager).ClerkID)
+        Finally
+            gblOptions.cThisECR.BillManagerClerkType = eOld
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A card refund of 12.50 by a clerk and on a terminal whose names hold an ampersand and angle brackets goes to the gateway
+    ''' as a request that reads as XML with those names; its void, asked twice of the same refund (as after a failed first void),
+    ''' sends 12.50 both times, with the names again.
+    ''' </summary>
+    <Fact>
+    Public Sub AGatewayRefundByAClerkNamedWithAnAmpersandIsSentAndVoidedForItsAmountEachTime()
+        Dim arrCalls As New Concurrent.ConcurrentQueue(Of String)
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = SoapService(SoapApis.SoapApis.cMercuryPaymentsSoapRequests.NS, arrCalls, szURL, "CreditTransaction",
+            Security.SecurityElement.Escape("<RStream><CmdResponse><CmdStatus>Approved</CmdStatus><TextResponse>AP</TextResponse></CmdResponse><TranResponse>" &
+                                            "<RecordNo>R7</RecordNo><OperatorID>Tom &amp; Jerry</OperatorID><Amount><Authorize>12.50</Authorize></Amount></TranResponse></RStream>"))
+        Try
+            Dim objGateway As New cMercuryPaymentsAPI(gblOptions.cThisECR, m_objTill.AppPath, szURL)
+            Dim objRefund As cMercuryPaymentsAPI.cCreditTransactionResult = objGateway.CreditTransaction("1.0", New cClerkRec With {.Description = "Tom & Jerry"}, -12.5D, "pw", "M1", 7,
+                "4000000000000002", "1229", cMercuryPaymentsAPI.eMercuryEntryType.eManual, New cECRRec With {.EcrNo = 3, .Description = "<Bar & Grill>"}, "", "", "",
+                cMercuryPaymentsAPI.eNumTransType.eRefund, cMercuryPaymentsAPI.eNumCardType.eCredit)
+            Assert.False(objRefund.m_bError, objRefund.m_szError)
+            Assert.False(objGateway.ReverseTransaction(objRefund).m_bError)
+            Assert.False(objGateway.ReverseTransaction(objRefund).m_bError)
+            Dim arrSent As New List(Of String)
+            For Each szCall As String In arrCalls
+                Dim objEnvelope As New Xml.XmlDocument
+                objEnvelope.LoadXml(szCall.Substring(szCall.IndexOf(" "c) + 1))
+                Dim objTran As New Xml.XmlDocument
+                objTran.LoadXml(objEnvelope.GetElementsByTagName("tran")(0).InnerText)
+                arrSent.Add(objTran.SelectSingleNode("//TranCode").InnerText & " " & objTran.SelectSingleNode("//Purchase").InnerText & " " &
+                            objTran.SelectSingleNode("//TerminalName").InnerText & " " & objTran.SelectSingleNode("//OperatorID").InnerText)
+            Next
+            Assert.Equal({"Return 12.50 <Bar & Grill> Tom & Jerry", "VoidReturnByRecordNo 12.50 <Bar & Grill> Tom & Jerry",
+                          "VoidReturnByRecordNo 12.50 <Bar & Grill> Tom & Jerry"}, arrSent)
+        Finally
+            objServer.Stop()
+        End Try
     End Sub
 
     ''' <summary>
