@@ -110,23 +110,29 @@ Partial Public Class cEposEngine
                         If objStoreTrackRes.m_eStatus = cTracking.cStoreTrackResult.eStoreTrackStatus.eOK Then
                             Dim lNextNumber As Long
                             lNextNumber = objTrack.NextNumber(cControl.ControlTypes.eBillNumbers, objCurrentClerk, gblOptions.cThisECR, bUnattended, gblOptions.szAppPath)
-                            If m_ObjBaseForm IsNot Nothing Then
-                                m_ObjBaseForm.SafeShowWaitCursor(True)
-                            End If
-                            Dim TrackResult As cTracking.cGetTrackResult
-                            TrackResult = objTrack.GetTrack(objJournal, True, objTrackType, objOffset, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, _
-                                                        m_objStatusBarBottom, CInt(lNextNumber), _
-                                                        m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, _
-                                                         Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
-                            objTrans = TrackResult.m_objTrans
-                            If objTrans IsNot Nothing Then
-                                If objFFAddBill.GetFlag(FunctionFlags.cAddBill.Flags.enterTrackName) Then
-                                    Call EnterTrackName(objJournal, String.Empty, objTrans, objCurrentClerk, objKeyEventArgs, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice)
+                            ' Zero or less means the master terminal gave no number.
+                            If lNextNumber > 0 Then
+                                If m_ObjBaseForm IsNot Nothing Then
+                                    m_ObjBaseForm.SafeShowWaitCursor(True)
                                 End If
-                                objTrans.FillJournal(objJournal, True, gblOptions.cThisECR, False, , objRearForm)
-                            End If
-                            If m_ObjBaseForm IsNot Nothing Then
-                                m_ObjBaseForm.SafeShowWaitCursor(False)
+                                Dim TrackResult As cTracking.cGetTrackResult
+                                TrackResult = objTrack.GetTrack(objJournal, True, objTrackType, objOffset, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, _
+                                                            m_objStatusBarBottom, CInt(lNextNumber), _
+                                                            m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, _
+                                                             Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
+                                objTrans = TrackResult.m_objTrans
+                                If objTrans IsNot Nothing Then
+                                    If objFFAddBill.GetFlag(FunctionFlags.cAddBill.Flags.enterTrackName) Then
+                                        Call EnterTrackName(objJournal, String.Empty, objTrans, objCurrentClerk, objKeyEventArgs, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice)
+                                    End If
+                                    objTrans.FillJournal(objJournal, True, gblOptions.cThisECR, False, , objRearForm)
+                                End If
+                                If m_ObjBaseForm IsNot Nothing Then
+                                    m_ObjBaseForm.SafeShowWaitCursor(False)
+                                End If
+                            Else
+                                NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                                NewKeyReturn.szText = cUsrTxt.Txt("Cannot Get Next Bill Number From Master Terminal")
                             End If
                         Else
                             NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
@@ -151,20 +157,26 @@ Partial Public Class cEposEngine
                         If m_ObjBaseForm IsNot Nothing Then
                             m_ObjBaseForm.SafeShowWaitCursor(True)
                         End If
-                        ' This second draw is not checked for zero or less, unlike the table-plan
-                        ' path.
+                        ' Zero or less means the master terminal gave no number, as on the
+                        ' table-plan path.
                         lNextNumber = objTrack.NextNumber(cControl.ControlTypes.eBillNumbers, objCurrentClerk, gblOptions.cThisECR, bUnattended, gblOptions.szAppPath)
-                        Dim TrackResult As cTracking.cGetTrackResult
-                        TrackResult = objTrack.GetTrack(objJournal, True, objTrackType, objOffset, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, _
-                                                         m_objStatusBarBottom, CInt(lNextNumber), _
-                                                         m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, _
-                                                          Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
-                        objTrans = TrackResult.m_objTrans
-                        If objTrans IsNot Nothing Then
-                            If objFFAddBill.GetFlag(FunctionFlags.cAddBill.Flags.enterTrackName) Then
-                                Call EnterTrackName(objJournal, String.Empty, objTrans, objCurrentClerk, objKeyEventArgs, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice)
+                        If lNextNumber > 0 Then
+                            Dim TrackResult As cTracking.cGetTrackResult
+                            TrackResult = objTrack.GetTrack(objJournal, True, objTrackType, objOffset, True, False, objCurrentClerk.TrainingClerk, m_objStatusBarTop, _
+                                                             m_objStatusBarBottom, CInt(lNextNumber), _
+                                                             m_ObjBaseForm, String.Empty, String.Empty, False, False, objCurrentClerk.EngineerClerk, _
+                                                              Nothing, objRearForm, m_objBillLodege, CurrentMode, objCurrentClerk, objTrans, gblOptions.cThisECR, bUnattended, String.Empty, objRearDisplay, objCCTVDevice, objSalesBroadcast, "BillNumber_Function", Me.GetCurrentSession, gblOptions.szAppPath)
+                            objTrans = TrackResult.m_objTrans
+                            If objTrans IsNot Nothing Then
+                                If objFFAddBill.GetFlag(FunctionFlags.cAddBill.Flags.enterTrackName) Then
+                                    Call EnterTrackName(objJournal, String.Empty, objTrans, objCurrentClerk, objKeyEventArgs, objRearForm, objRearDisplay, objSalesBroadcast, objCCTVDevice)
+                                End If
+                                objTrans.FillJournal(objJournal, True, gblOptions.cThisECR, False, , objRearForm)
                             End If
-                            objTrans.FillJournal(objJournal, True, gblOptions.cThisECR, False, , objRearForm)
+                        Else
+                            NewKeyReturn.bResetFunctionBarPage = False
+                            NewKeyReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                            NewKeyReturn.szText = cUsrTxt.Txt("Cannot Get Next Bill Number From Master Terminal")
                         End If
                         If m_ObjBaseForm IsNot Nothing Then
                             m_ObjBaseForm.SafeShowWaitCursor(False)
