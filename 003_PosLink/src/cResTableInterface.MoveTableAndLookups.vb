@@ -242,9 +242,13 @@ Partial Public Class cResTableInterface
                         End If
                     Else
                         cLog.Log(m_szAppPath, m_eLogType, "MoveTable -  Failed To Find Table Record For Table: " & lTableTo)
+                        objResult.ErrorState = eNumErrorState.eError
+                        objResult.ErrorMessage = "Failed To Find Table Record For Table: " & lTableTo
                     End If
                 Else
                     cLog.Log(m_szAppPath, m_eLogType, "MoveTable -  No DMN Settings")
+                    objResult.ErrorState = eNumErrorState.eError
+                    objResult.ErrorMessage = "No DMN Settings"
                 End If
             Case cInterfaces.cTableResInterface.enumReservationInterface.RCLOUD
                 ' The reply supplies covers and guest name. Reference, ID, state and type stay

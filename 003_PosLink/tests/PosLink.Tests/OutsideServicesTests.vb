@@ -689,4 +689,17 @@ Public Class OutsideServicesTests
         Dim objBooking As New cResTableInterface.cResult With {.ResCheckID = "B1", .GuestName = "Ann"}
         Assert.Equal(cResTableInterface.eNumErrorState.eError, objInterface.MoveTable(objBooking, 1, 2, 0, Nothing).ErrorState)
     End Sub
+
+    ''' <summary>
+    ''' A booking moved with its bill from table 1 to table 2 on DesignMyNight, whose venue has no table 2: nothing is sent
+    ''' and the move reports the error, so the booking is not taken as moved.
+    ''' </summary>
+    <Fact>
+    Public Sub ABookingMoveToATableTheVenueLacksReportsTheError()
+        Dim objRec As cInterfaces.cTableResInterface = CType(New cInterfaces().GetInterFace(cInterfaces.eInterfaceType.eTableReservation), cInterfaces.cTableResInterface)
+        Dim objInterface As New cResTableInterface(m_objTill.AppPath, "1")
+        objInterface.OpenInterface(m_objTill.AppPath, "C12", cInterfaces.cTableResInterface.enumReservationInterface.DESIGNMYNIGHT, 0, "http://127.0.0.1:9/", "V1", "second", "app", "V1", objRec, "1")
+        Dim objBooking As New cResTableInterface.cResult With {.ResCheckID = "B1", .GuestName = "Ann"}
+        Assert.Equal(cResTableInterface.eNumErrorState.eError, objInterface.MoveTable(objBooking, 1, 2, 0, Nothing).ErrorState)
+    End Sub
 End Class
