@@ -543,7 +543,9 @@ Public Class cGuestVoucherRequests
                     objRet.m_dBalance = objResponse.GetDouble("balance")
                     objRet.m_szType = objResponse.GetString("type")
                     ' Experiences are read only when the type is experience, compared without
-                    ' regard to case; monetary vouchers leave the list empty.
+                    ' regard to case; monetary vouchers leave the list empty. Each poll's list
+                    ' replaces the last, so a pending poll adds none twice.
+                    objRet.m_arrExperences.Clear()
                     If objRet.m_szType.ToLower = "experience" Then
                         Dim objExperences As cSimpleJSONRead.cFieldRec
                         objExperences = objResponse.GetValue("experiences")

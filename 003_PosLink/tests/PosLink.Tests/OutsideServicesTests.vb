@@ -588,6 +588,30 @@ Public Class OutsideServicesTests
     End Sub
 
     ''' <summary>
+    ''' The guest voucher service takes a check of experience voucher 1234, answers its first poll pending and its second
+    ''' success, each with the voucher's one experience: the check holds that experience once.
+    ''' </summary>
+    <Fact>
+    Public Sub AnExperienceVoucherCheckPolledPendingHoldsEachExperienceOnce()
+        Dim iPolls As Integer = 0
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("vouchers",
+            Function(c, szBody)
+                c.Response.ContentType = "application/json"
+                If c.Request.HttpMethod = "POST" Then Return "{""requestId"": ""R1""}"
+                Dim szStatus As String = If(Interlocked.Increment(iPolls) = 1, "pending", "success")
+                Return "{""id"": ""1234"", ""status"": """ & szStatus & """, ""type"": ""experience"", ""experiences"": [{""id"": 5, ""name"": ""Spa"", ""mappingCode"": ""SPA"", ""price"": 40}]}"
+            End Function, szURL)
+        Try
+            Dim objResult As cGuestVoucherRequests.CheckVoucherResult = New cGuestVoucherRequests(gblOptions.cThisECR, m_objTill.AppPath, szURL, 10, "key7", "S1", "C12", "1").CheckVoucher("1234")
+            Assert.False(objResult.m_bError)
+            Assert.Equal(5L, Assert.Single(objResult.m_arrExperences).m_lid)
+        Finally
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The stock service's status call for company code "C&1" at location "L 1#2": the service reads the codes back whole,
     ''' each in its own query value.
     ''' </summary>
