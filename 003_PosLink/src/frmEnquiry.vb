@@ -1062,6 +1062,12 @@ Public Class frmEnquiry
                             Item01.SetItem(2, 1, m_RecordSet.StringValue("Description"))
                             Item01.ItemData = m_RecordSet.Fields("TaxNo")
 
+                        Case eEnquiryType.eTaxRules
+                            Item01 = New RoundedListViewItem
+                            Item01.SetItem(1, 1, m_RecordSet.Fields("TaxGroupNo"))
+                            Item01.SetItem(2, 1, m_RecordSet.StringValue("Description"))
+                            Item01.ItemData = m_RecordSet.Fields("TaxGroupNo")
+
                     End Select
                     If Item01 IsNot Nothing Then
                         RoundedListview1.AddItem(Item01)

@@ -6,8 +6,8 @@
 ''' and a table plan saved on their screens are their rows; a tax rate saved on its screen is what the next sale uses; a
 ''' tax group link rule added on its screen is saved; a price level chosen with Edit Terminal Config's key is the terminal's;
 ''' a PLU note's image is picked by its picture; a PLU allocated to a key on the sales screen is the key's; a PLU options key's
-''' text takes letters; the refusal reasons' enquiry lists the credit refusal reasons; global settings' cash drawer
-''' group's Test opens the drawer test.
+''' text takes letters; the refusal reasons' enquiry lists the credit refusal reasons and the tax rules' enquiry the tax
+''' groups; global settings' cash drawer group's Test opens the drawer test.
 ''' </summary>
 <Collection("Till")>
 Public Class ProgrammingTests
@@ -718,6 +718,30 @@ Public Class ProgrammingTests
         Finally
             Assert.True(New cRecordset().Execute("DELETE FROM ReasonCodes WHERE ReasonNo IN (4201, 4202)"))
             Call New cReasonCodes().RemoveCacheRec(Nothing)
+        End Try
+    End Sub
+
+    ' Tax group 1 (Eat In Group): the tax rules' enquiry lists it by its number and text.
+    <Fact>
+    Public Sub TaxRulesEnquiryListsTheTaxGroups()
+        Dim objGroup As New cTaxGroupsHeader
+        objGroup.AddNew()
+        objGroup.SetFields("TaxGroupNo", 1)
+        objGroup.SetFields("Description", "Eat In Group")
+        Assert.True(objGroup.Update())
+        objGroup.Close()
+        Try
+            Dim objListed As New List(Of String)
+            Assert.True(m_objTill.OnUi(Sub()
+                                           Using objEnquiry As New frmEnquiry(frmEnquiry.eEnquiryType.eTaxRules, gblOptions.cThisECR, -1, 0, False, False, Nothing)
+                                               For Each objItem As RoundedListview.RoundedListViewItem In CType(objEnquiry.Controls.Find("RoundedListview1", True)(0), RoundedListview).GetItems()
+                                                   objListed.Add(CStr(objItem.Item(1, 1)) & " " & CStr(objItem.Item(2, 1)) & " " & CStr(objItem.ItemData))
+                                               Next
+                                           End Using
+                                       End Sub, 10000))
+            Assert.Equal({"1 Eat In Group 1"}, objListed)
+        Finally
+            Assert.True(New cTaxGroupsHeader().DeleteALL())
         End Try
     End Sub
 
