@@ -454,11 +454,17 @@ Public Class cWebVoucherRedeem
                 szSendXML = szSendXML & "<SOAP-ENV:Envelope xmlns:SOAP-ENV=""http://schemas.xmlsoap.org/soap/envelope/"" xmlns:ns1=""" & cRippleRetDetails.URL & """ xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:SOAP-ENC=""http://schemas.xmlsoap.org/soap/encoding/"" SOAP-ENV:encodingStyle=""http://schemas.xmlsoap.org/soap/encoding/""><SOAP-ENV:Body><ns1:redeemOffer><apiKey xsi:type=""xsd:string"">" & szPassword & "</apiKey><offerCode xsi:type=""xsd:string"">" & System.Security.SecurityElement.Escape(szVoucherCode) & "</offerCode><costCentre xsi:type=""xsd:string"">" & System.Security.SecurityElement.Escape(szLocation) & "</costCentre></ns1:redeemOffer></SOAP-ENV:Body></SOAP-ENV:Envelope>"
 
                 cWebRequestResult = cWebRequests.SendSOAPAction(cRippleRetDetails.URL, szSendXML)
-                ' Only a connection problem is checked. Other error codes and the response body
-                ' are not examined, so they are returned with no error set.
+                ' A request error is an internet error. A reply must carry an OK redeemOffer
+                ' response, as the check's must; any other text is the service's refusal.
                 If cWebRequestResult.m_eErrorCode = cWebRequest.cWebRequestResult.eNumErrorCodes.eError Then
                     cRet.m_bInternetError = True
                     cRet.m_szError = cWebRequestResult.m_szError
+                Else
+                    Dim szResponse As String = cUtilities.GetXMLValue(cWebRequestResult.m_objXML, "ns1:redeemOfferResponse")
+                    If szResponse.ToUpper() <> "OK" Then
+                        cRet.m_bError = True
+                        cRet.m_szError = szResponse
+                    End If
                 End If
 
                 cWebRequests = Nothing

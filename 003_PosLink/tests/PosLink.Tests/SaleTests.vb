@@ -1,8 +1,8 @@
 ''' <summary>
 ''' A sale: PLU keys ring their lines at their prices, a touched line is voided, a PLU that does not exist is
 ''' refused; a price level, a condiment and its lists, a discount, a refund, stock countdowns reset and an external order;
-''' a timed event enabled again prices the next sale, a PLU shift not set to stay goes after one item, and a language
-''' change keeps the sales function bar.
+''' a timed event enabled again prices the next sale, a PLU shift not set to stay goes after one item, a language
+''' change keeps the sales function bar, and a web voucher's refused redemption is shown.
 ''' </summary>
 <Collection("Till")>
 Public Class SaleTests
@@ -771,6 +771,37 @@ Public Class SaleTests
     ''' <summary>The PassBook service's answer: a media voucher (type 1) of 2.00 on the cash media.</summary>
     Private Shared Function PassBookVoucher(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
         Return Day.SoapResponse("Voucher", "http://passbook.example/", "<m_bError>false</m_bError><m_dValue>2</m_dValue><m_iType>1</m_iType><m_lOffset>1</m_lOffset>")
+    End Function
+
+    ' A RippleEffect voucher (code 001234, adjustment 1, 10% Off) on a 2.50 sale that the service's check passes but whose
+    ' redemption it refuses: the refusal is shown.
+    <Fact>
+    Public Sub ARippleEffectVoucherWhoseRedemptionIsRefusedShowsTheRefusal()
+        Dim szURL As String = Nothing
+        Dim objServer As Net.HttpListener = Day.LoopbackService("ripple", AddressOf RippleOffer, szURL)
+        Assert.True(New cRecordset().Open("INSERT INTO Interfaces (InterfaceType, StringVal1, Combo1) VALUES (@p0, @p1, 10)", False, CInt(cInterfaces.eInterfaceType.RippleEffect), szURL))
+        Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.eRedeemWebVoucher)}
+        Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = @p1 WHERE FunctionNo = @p0", False, objKey.KeyOffset, CInt(FunctionFlags.cRedeemWebVoucher.enumVoucherSystem.eVoucherSystemRippleEffect)))
+        Call New cFunctions().RemoveCacheRec(Nothing)
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Assert.False(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 3000))
+            Day.Answer(m_objTill, "0", "0", "1", "2", "3", "4", "Enter")
+            Assert.Equal("Offer Already Used", Day.Answer(m_objTill, "OK"))
+        Finally
+            objServer.Close()
+            Assert.True(New cRecordset().Open("DELETE FROM Interfaces WHERE InterfaceType = @p0", False, CInt(cInterfaces.eInterfaceType.RippleEffect)))
+            Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo = @p0", False, objKey.KeyOffset))
+            Call New cFunctions().RemoveCacheRec(Nothing)
+            Day.PayCash(m_objTill, String.Empty)
+        End Try
+    End Sub
+
+    ''' <summary>The RippleEffect service's answer: its check passes the offer, its redemption refuses it.</summary>
+    Private Shared Function RippleOffer(ByVal c As Net.HttpListenerContext, ByVal szBody As String) As String
+        Dim szAction As String = If(szBody.Contains("checkOffer"), "checkOffer", "redeemOffer")
+        Return "<SOAP-ENV:Envelope xmlns:SOAP-ENV=""http://schemas.xmlsoap.org/soap/envelope/"" xmlns:ns1=""urn:ripple""><SOAP-ENV:Body><ns1:" & szAction & "Response>" &
+               If(szAction = "checkOffer", "OK", "Offer Already Used") & "</ns1:" & szAction & "Response></SOAP-ENV:Body></SOAP-ENV:Envelope>"
     End Function
 
     ' A points reward (10% Off for 20 of the card's 50 points) on a 2.50 sale while the loyalty service refuses the use: the
