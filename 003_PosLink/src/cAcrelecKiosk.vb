@@ -759,8 +759,6 @@ Public Class cAcrelecKiosk
 
                 If fs IsNot Nothing Then
 
-                    DeleteFile(szRealFile)
-
                     If arrKeyboards.Count > 0 Then
 
                         For Each kvpK As DictionaryEntry In arrKeyboards
@@ -887,7 +885,10 @@ Public Class cAcrelecKiosk
 
                     objPLUTable.Close()
                     CloseStreamWriter(fs)
-                    If FileExists(szDataFile) Then
+                    If m_objExportRet.m_bError Then
+                        ' The menu file there stays: the new one is not whole.
+                    ElseIf FileExists(szDataFile) Then
+                        DeleteFile(szRealFile)
                         If MoveFileEx(szDataFile, szRealFile) = False Then
                             m_objExportRet.m_bError = True
                             m_objExportRet.m_szError = "Failed To Move File: " & szDataFile & " To: " & szRealFile

@@ -51,7 +51,10 @@ Public Class KioskTests
         End Try
     End Sub
 
-    ''' <summary>A menu export into a folder that can't be made fails; the next, into one that can, writes the menu and reports no error.</summary>
+    ''' <summary>
+    ''' A menu export into a folder that can't be made fails; the next, into one that can, writes the menu and reports no error; one
+    ''' there while the products table can't be opened fails and leaves that menu as it was.
+    ''' </summary>
     <Fact>
     Public Sub AMenuExportAfterAFailedOneReportsItsOwnResult()
         Day.Seed(m_objTill)
@@ -67,7 +70,16 @@ Public Class KioskTests
             objKiosk.ExportFolder = szFolder
             objResult = objKiosk.ExportMenu(False, Date.Today)
             Assert.False(objResult.m_bError, objResult.m_szError)
-            Assert.Contains("<Products>", File.ReadAllText(szFolder & "AcrelecData.xml"))
+            Dim szMenu As String = File.ReadAllText(szFolder & "AcrelecData.xml")
+            Assert.Contains("<Products>", szMenu)
+
+            Assert.True(New cRecordset().Execute("ALTER TABLE PLUS RENAME TO PLUSAway"))
+            Try
+                Assert.StartsWith("Failed To Open PLU File: ", objKiosk.ExportMenu(False, Date.Today).m_szError)
+            Finally
+                Assert.True(New cRecordset().Execute("ALTER TABLE PLUSAway RENAME TO PLUS"))
+            End Try
+            Assert.Equal(szMenu, File.ReadAllText(szFolder & "AcrelecData.xml"))
         Finally
             File.Delete(szBlocker)
             If Directory.Exists(szFolder) Then Directory.Delete(szFolder, True)
