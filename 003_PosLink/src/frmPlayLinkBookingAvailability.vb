@@ -823,13 +823,15 @@ Public Class frmPlayLinkBookingAvailability
         If lLineKey > 0 Then objRetRec.LineKey = lLineKey
 
         ' m_iQty sums capacity units, not item quantities. Items with no capacity unit add nothing
-        ' to admissions, capacity checks or MinBookingQty.
-        m_iQty += objRetRec.MajorGroup
+        ' to admissions, capacity checks or MinBookingQty, and nor do info lines (error-corrected
+        ' lines as saved), whose units and value were taken off when they were corrected.
+        If objRetRec.LineType <> EposDatabase.cTransItem.eLineTypes.eInfoString Then m_iQty += objRetRec.MajorGroup
 
-        ' PLU lines add to the running total and every other line type subtracts from it.
+        ' PLU lines add to the running total, info lines leave it, and every other line type
+        ' subtracts from it.
         If objRetRec.LineType = EposDatabase.cTransItem.eLineTypes.ePlu Then
             m_dTotal += CDec(objRetRec.TotalValue)
-        Else
+        ElseIf objRetRec.LineType <> EposDatabase.cTransItem.eLineTypes.eInfoString Then
             m_dTotal -= CDec(objRetRec.TotalValue)
         End If
 
