@@ -228,11 +228,17 @@ Partial Public Class cEposEngine
                 ' Abort from the edit form.
                 If Not objBookingRec Is Nothing Then
 
-                    ' A check-in chosen from the edit form (Abort) only sends the booking with the
-                    ' True flag. No deposit, confirmation or till sale follows on this path.
+                    ' Abort from the edit form only sends the booking with the True flag, and an
+                    ' error from the service is returned. No deposit, confirmation or till sale
+                    ' follows on this path.
                     If bCheckIn Then
 
-                        UpdatePlayLinkBookingToStockNet(objBookingRec, True)
+                        Dim objRetCheckIn As SoapApis.PlayLinkReference.cUpdatePlayLinkBookingResult = UpdatePlayLinkBookingToStockNet(objBookingRec, True)
+
+                        If objRetCheckIn.m_eErrorCode = SoapApis.PlayLinkReference.eNumErrorStatus.eNumError Then
+                            objReturn.iRetCode = EngineEnums.eNumRetCode.ResultError
+                            objReturn.szText = objRetCheckIn.m_szError
+                        End If
 
                     Else
 

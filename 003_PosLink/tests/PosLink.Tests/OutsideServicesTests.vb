@@ -648,6 +648,83 @@ Public Class OutsideServicesTests
     End Sub
 
     ''' <summary>
+    ''' A saved play area booking opened again whose second line was error corrected (kept as an info line with its units and
+    ''' value): the admissions and the total are those of the first line alone.
+    ''' </summary>
+    <Fact>
+    Public Sub AReopenedPlayAreaBookingCountsNoErrorCorrectedLine()
+        Dim szURL As String = Nothing
+        Dim szLines As String = String.Empty
+        For Each eType As EposDatabase.cTransItem.eLineTypes In {EposDatabase.cTransItem.eLineTypes.ePlu, EposDatabase.cTransItem.eLineTypes.eInfoString}
+            szLines &= "<cPlayLinkBookingDetRec><m_iItemType>" & CInt(eType) & "</m_iItemType><m_iQty>1</m_iQty><m_iUnits>2</m_iUnits><m_dValue>10</m_dValue></cPlayLinkBookingDetRec>"
+        Next
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("playlink",
+            Function(c, szBody) Day.SoapResponse("GetPlayLinkBookingsDetail", "http://poslinkplaylinkwebservice.example/",
+                                                 "<m_arrBookingDetail>" & szLines & "</m_arrBookingDetail><m_eErrorCode>eNoError</m_eErrorCode>"), szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Dim objForm As frmPlayLinkBookingAvailability = Nothing
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            Dim objHeader As New SoapApis.PlayLinkReference.cPlayLinkBookingHeadRec With {.m_lBookingRef = 5, .m_lID = 5}
+            Dim eResult As SoapApis.PlayLinkReference.eNumErrorStatus
+            m_objTill.OnUi(Sub()
+                               objForm = New frmPlayLinkBookingAvailability(Today, objHeader, Today, New SortedList, 1, CType(m_objTill.Ctl("CustomJournal1"), CustomJournal),
+                                                                            CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl))
+                               eResult = objForm.InitBooking().m_eErrorCode
+                           End Sub)
+            Assert.Equal(SoapApis.PlayLinkReference.eNumErrorStatus.eNoError, eResult)
+            Assert.Equal(2, objForm.Quantity)
+            Assert.Equal(10.0, CType(objForm.Controls.Find("CustomJournal1", True)(0), CustomJournal).SubTotal)
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            If objForm IsNot Nothing Then m_objTill.OnUi(Sub() objForm.Dispose())
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A play area booking opened from the bookings list and deleted there (the edit form's Abort) while the booking service
+    ''' refuses the update: the till shows the service's error.
+    ''' </summary>
+    <Fact>
+    Public Sub APlayAreaBookingTheServiceRefusesToDeleteShowsTheError()
+        Day.SignedOn(m_objTill)
+        Dim szURL As String = Nothing
+        Dim objServer As System.Net.HttpListener = Day.LoopbackService("playlink",
+            Function(c, szBody)
+                Dim szAction As String = Day.SoapAction(c.Request)
+                Dim szResult As String = "<m_eErrorCode>eNoError</m_eErrorCode>"
+                If szAction = "GetPlayLinkBookings" Then
+                    szResult = "<m_arrBookings><cPlayLinkBookingHeadRec><m_dtArriveTime>" & Today.AddHours(10).ToString("s") & "</m_dtArriveTime><m_dtBusDate>" & Today.ToString("s") &
+                               "</m_dtBusDate><m_lBookingRef>5</m_lBookingRef><m_lID>5</m_lID></cPlayLinkBookingHeadRec></m_arrBookings>" & szResult
+                ElseIf szAction = "UpdatePlayLinkBooking" Then
+                    szResult = "<m_eErrorCode>eNumError</m_eErrorCode><m_szError>Booking 5 is locked</m_szError>"
+                End If
+                Return Day.SoapResponse(szAction, "http://poslinkplaylinkwebservice.example/", szResult)
+            End Function, szURL)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
+        Try
+            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+            Assert.True(New cRecordset().Open("INSERT INTO PlayLinkAreas (Offset, Description) VALUES (91, 'Soft Play')", False))
+            m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePlayLinkTimeBookings)}, 3000)
+            Dim objList As frmPlayLinkBooking = m_objTill.Dialog(Of frmPlayLinkBooking)()
+            m_objTill.OnUi(Sub() GetType(frmPlayLinkBooking).GetMethod("lstBookings_OnItemDoubleClicked", NONPUBLIC).Invoke(objList, {Nothing, New RoundedListview.RoundedListviewEventArgs With {
+                               .Item = CType(CType(objList.Controls.Find("lstBookings", True)(0), RoundedListview).Items(0), RoundedListview.RoundedListViewItem)}}), 3000)
+            Dim objEdit As frmPlayLinkBookingAvailability = m_objTill.Dialog(Of frmPlayLinkBookingAvailability)()
+            m_objTill.OnUi(Sub() GetType(frmPlayLinkBookingAvailability).GetMethod("OnDelete", NONPUBLIC).Invoke(objEdit, Nothing), 3000)
+            Day.Answer(m_objTill, "Yes")
+            Assert.Equal("Booking 5 is locked", Day.Answer(m_objTill, "OK"))
+        Finally
+            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            Assert.True(New cRecordset().Execute("DELETE FROM PlayLinkAreas WHERE Offset = 91"))
+            objServer.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The reservation diary's web link (eResDiaryWeb) opened while its setup download is not setup data: the setup saved
     ''' from the last good download stays as it was, and the link opens from it.
     ''' </summary>
