@@ -719,7 +719,8 @@ Public Class OutsideServicesTests
             Assert.Equal("Booking 5 is locked", Day.Answer(m_objTill, "OK"))
         Finally
             objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
-            Assert.True(New cRecordset().Execute("DELETE FROM PlayLinkAreas WHERE Offset = 91"))
+            Assert.True(New cRecordset().Open("DELETE FROM PlayLinkAreas WHERE Offset = 91; DELETE FROM Functions WHERE FunctionNo=@p0", False, CInt(cFunctions.FunctionKey.ePlayLinkTimeBookings)))
+            Call New cFunctions().RemoveCacheRec(Nothing)
             objServer.Close()
         End Try
     End Sub
