@@ -61,6 +61,7 @@ Public Class cPdskSession
     Public Sub New(szAppPath As String, objThisEcr As cECRRec)
         m_szAppPath = szAppPath
         m_objThisEcr = objThisEcr
+        m_eBillManagerClerkType = objThisEcr.BillManagerClerkType
     End Sub
 
     ''' <summary>

@@ -43,6 +43,7 @@ Public Class cVerifonePdskBillMgr
         m_bShowClerks = m_objThisEcr.Flag2(EposDatabase.cECRRec.eFlags2.BillMgrSeparateTranData)
         m_bShowTables = m_objThisEcr.Flag2(EposDatabase.cECRRec.eFlags2.BillMgrShowTillBillsAsTables)
         m_bShowTabs = m_objThisEcr.Flag2(EposDatabase.cECRRec.eFlags2.BillMgrShowTillBillsAsTabs)
+        m_eBillManagerClerkType = m_objThisEcr.BillManagerClerkType
         m_szCurrencyCode = szBaseCurrency
     End Sub
     '-------------------------------------------------------------------------------
