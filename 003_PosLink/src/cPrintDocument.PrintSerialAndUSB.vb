@@ -192,7 +192,13 @@ Partial Public Class cPrintDocument
               If bOK Then
                 arrData = PrintArray(objPrinterRec, oConfig, SendLogo, i, True)
                 If arrData IsNot Nothing Then
-                  objTCPClient2.SendAndReply(arrData, 60)
+                  ' A send the remote terminal does not answer as done is an error and stops the
+                  ' remaining copies, as a short local send does.
+                  If objTCPClient2.SendAndReply(arrData, 60).Status <> EposComms.cTCPDataBuffer2.StatusTypes.eOK Then
+                    LastError = EposDatabase.cUsrTxt.Txt("Failed To Send All Data To Printer")
+                    bOKSoFar = True
+                    Exit For
+                  End If
                 End If
               End If
             Next i
@@ -491,7 +497,12 @@ Partial Public Class cPrintDocument
             If bOK Then
               arrData = PrintArray(objPrinterRec, oConfig, SendLogo, i, True)
               If arrData IsNot Nothing Then
-                objTCPClient2.SendAndReply(arrData, 60)
+                ' A send the remote terminal does not answer as done marks failure, as a short
+                ' local send does.
+                If objTCPClient2.SendAndReply(arrData, 60).Status <> EposComms.cTCPDataBuffer2.StatusTypes.eOK Then
+                  LastError = EposDatabase.cUsrTxt.Txt("Failed To Send All Data To Printer")
+                  bOKSoFar = True
+                End If
               End If
             End If
           Next i

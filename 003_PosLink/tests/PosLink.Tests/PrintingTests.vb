@@ -1,8 +1,9 @@
 ''' <summary>
 ''' Printing: the receipt of a paid sale reaches the receipt printer on a loopback TCP port; a receipt printer that
-''' does not answer is reported, and the sale is stored all the same; a receipt template designed on its screen prints the
-''' sale's items and taxes whole; a sale's cash back is on its receipt; a receipt gives the sale the feedback ID the till
-''' makes; Send Logo sends the logo to the printer chosen; Test Print on the printers' screen prints its character table.
+''' does not answer is reported, and the sale is stored all the same; so is a printer on another terminal's port whose send
+''' fails; a receipt template designed on its screen prints the sale's items and taxes whole; a sale's cash back is on its
+''' receipt; a receipt gives the sale the feedback ID the till makes; Send Logo sends the logo to the printer chosen; Test
+''' Print on the printers' screen prints its character table.
 ''' </summary>
 <Collection("Till")>
 Public Class PrintingTests
@@ -62,6 +63,51 @@ Public Class PrintingTests
             Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
         End Try
         Day.PayCash(m_objTill, "320")
+    End Sub
+
+    ' The receipt printer on a serial port, then a USB port, of terminal 98, whose comms service opens the port but answers the
+    ' receipt's send as failed (its printer out of paper): each failed print is reported.
+    <Fact>
+    Public Sub ARemoteSerialOrUSBPrinterWhoseSendFailsIsReported()
+        Dim objService As Net.Sockets.TcpListener = Day.StartService(m_objTill, 98, False)
+        Dim objAddress As Net.IPAddress = CType(objService.LocalEndpoint, Net.IPEndPoint).Address
+        objService.Stop()
+        objService = New Net.Sockets.TcpListener(objAddress, CommsService.CommsService.SERVICE_PORT)
+        objService.Start()
+        Dim objTerminal As New Thread(Sub()
+                                          Try
+                                              Do
+                                                  Using objClient As Net.Sockets.TcpClient = objService.AcceptTcpClient()
+                                                      Try
+                                                          Do
+                                                              Dim szJob As String = Text.Encoding.UTF8.GetString(EposComms.cTCPClient2.ReadFrame(objClient.GetStream())).Split(EposComms.cTCPClient2.FIELD_SEPARATOR)(0)
+                                                              Dim arrAnswer() As String = If(szJob.StartsWith("Open"), {"0", "9", "0"}, If(szJob = "SendAndReply", {"1", "Paper Out"}, {"0"}))
+                                                              EposComms.cTCPClient2.WriteFrame(objClient.GetStream(), Text.Encoding.UTF8.GetBytes(String.Join(EposComms.cTCPClient2.FIELD_SEPARATOR, arrAnswer)))
+                                                          Loop
+                                                      Catch ex As IOException
+                                                      End Try
+                                                  End Using
+                                              Loop
+                                          Catch ex As Exception
+                                          End Try
+                                      End Sub) With {.IsBackground = True}
+        objTerminal.Start()
+        Assert.True(New cRecordset().Execute("CREATE TABLE PrintersBefore AS SELECT * FROM Printers WHERE PrinterNo = 1"))
+        If Not m_objTill.Engine.RecieptOn Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Try
+            For Each eComms As cPrinters.eNumCommsType In {cPrinters.eNumCommsType.Serial, cPrinters.eNumCommsType.USB}
+                Assert.True(New cRecordset().Open("UPDATE Printers SET CommsType = @p0, AttachedToECR = 98, CommPort = 1, USBPortNo = 1 WHERE PrinterNo = 1", False, CInt(eComms)))
+                Call New cPrinters().RemoveCacheRec(Nothing)
+                Day.Press(m_objTill, "MainKeyboard", "Tea")
+                Day.PayCash(m_objTill, "180")
+                Assert.Equal("Failed To Send All Data To Printer", Day.Answer(m_objTill, "Cancel"))
+            Next
+        Finally
+            Assert.True(New cRecordset().Execute("DELETE FROM Printers WHERE PrinterNo = 1; INSERT INTO Printers SELECT * FROM PrintersBefore; DROP TABLE PrintersBefore"))
+            Call New cPrinters().RemoveCacheRec(Nothing)
+            Day.StopService(objService, 98)
+            Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        End Try
     End Sub
 
     ' Two paid sales with receipts on: the receipt history shows the last one first and its Print reprints the receipt on show;
