@@ -145,13 +145,18 @@ Partial Public Class cEposEngine
 											objReportRecord.InitFromReportTotalsString(strSplit)
 											' Up to four attempts; the loop stops at the first
 											' result with an empty error string. After four
-											' failures the line still goes to the stock file and
-											' nothing is logged. objResults then holds the last
-											' attempt's result.
+											' failures the error is logged and the line goes to a
+											' new file of this one's date, terminal and session, for
+											' a later pass to post; it goes to the stock file then.
 											For iRetry = 1 To 4
 												objResults = objReportTotalsDatabase.UpdateQtyVal(objReportRecord.ReportType, objReportRecord.TerminalNo, objReportRecord.ReportOffset, objReportRecord.SubReportOffset, objReportRecord.SubReportOffset2, objReportRecord.Quantity, objReportRecord.Value, objReportRecord.StockQuantity, objReportRecord.Weight)
 												If objResults.m_szError.Length = 0 Then Exit For
 											Next iRetry
+											If objResults.m_szError.Length > 0 Then
+												cEpos.Log(gblOptions.szAppPath, cEpos.LOGTYPE_BACKGROUND_TASK, "RecordSalesData UpdateQtyVal Failed: " & objResults.m_szError)
+												objReportTotalsDatabase.WriteSalesData(gblOptions.szAppPath, New ArrayList From {objReportRecord}, DtFileResult.m_dtBusDate, DtFileResult.m_iTerminalNo, DtFileResult.m_iSessionNo)
+												Continue Do
+											End If
 
 											' The writer is created lazily on the first
 											' non-cash-off record. It takes the business date,

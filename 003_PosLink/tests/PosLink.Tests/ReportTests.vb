@@ -1,4 +1,4 @@
-''' <summary>Reports: the X report's totals are the day's sales; the Z report's too, and the totals it reported are then zero at its level; a report's level and lines' settings, Print X, the paid ins and outs; End of Day's business date deadline and its terminals.</summary>
+''' <summary>Reports: the X report's totals are the day's sales; the Z report's too, and the totals it reported are then zero at its level; a report's level and lines' settings, Print X, the paid ins and outs; End of Day's business date deadline and its terminals; a total the database refuses, posted once it takes it.</summary>
 <Collection("Till")>
 Public Class ReportTests
     Private ReadOnly m_objTill As TillFixture
@@ -183,6 +183,40 @@ Public Class ReportTests
             Call New cFunctions().RemoveCacheRec(Nothing)
             Day.SignedOn(m_objTill)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A coffee's PLU total that the database refuses on every write (a trigger stands in for a database that fails) is kept,
+    ''' not dropped with its sales file, and is posted once the database takes it again.
+    ''' </summary>
+    <Fact>
+    Public Sub ATotalTheDatabaseRefusesIsPostedOnceItTakesIt()
+        Posted()
+        Dim objTotals As New cReportTotals
+        Dim dCoffee As Decimal = objTotals.GetSalesTotal(-1, cReportTotals.eNumReports.Plu, 101, -1, -1, 4)
+        Dim dCash As Decimal = objTotals.GetSalesTotal(-1, cReportTotals.eNumReports.Cash, -1, -1, -1, 4)
+        Dim szWhen As String = " ON ReportTotals WHEN NEW.ReportType = " & CInt(cReportTotals.eNumReports.Plu) & " AND NEW.ReportOffset = 101 BEGIN SELECT RAISE(ABORT, 'refused'); END; "
+        Assert.True(New cRecordset().Execute("CREATE TRIGGER RefusedEdit BEFORE UPDATE" & szWhen & "CREATE TRIGGER RefusedNew BEFORE INSERT" & szWhen))
+        Try
+            Day.Press(m_objTill, "MainKeyboard", "Coffee")
+            Day.PayCash(m_objTill, "250")
+            ' The sale's file is done once its cash is posted and the files there then have gone.
+            Dim dtStop As Date = Date.Now.AddSeconds(30)
+            Do Until objTotals.GetSalesTotal(-1, cReportTotals.eNumReports.Cash, -1, -1, -1, 4) = dCash + 2.5D
+                Assert.True(Date.Now < dtStop, "the sale's cash was not posted")
+                Thread.Sleep(200)
+            Loop
+            Dim arrFiles() As String = Directory.GetFiles(m_objTill.AppPath & "ReportTotals")
+            Do While arrFiles.Any(Function(f) File.Exists(f))
+                Assert.True(Date.Now < dtStop.AddSeconds(30), "the sale's file was not done")
+                Thread.Sleep(200)
+            Loop
+            Assert.Equal(dCoffee, objTotals.GetSalesTotal(-1, cReportTotals.eNumReports.Plu, 101, -1, -1, 4))
+        Finally
+            Assert.True(New cRecordset().Execute("DROP TRIGGER IF EXISTS RefusedEdit; DROP TRIGGER IF EXISTS RefusedNew"))
+        End Try
+        Posted()
+        Assert.Equal(dCoffee + 2.5D, objTotals.GetSalesTotal(-1, cReportTotals.eNumReports.Plu, 101, -1, -1, 4))
     End Sub
 
     ''' <summary>Waits until the till's posting thread (every 10 seconds) has recorded the paid sales in the day's totals.</summary>
