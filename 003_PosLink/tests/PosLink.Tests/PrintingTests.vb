@@ -93,7 +93,8 @@ Public Class PrintingTests
                                       End Sub) With {.IsBackground = True}
         objTerminal.Start()
         Assert.True(New cRecordset().Execute("CREATE TABLE PrintersBefore AS SELECT * FROM Printers WHERE PrinterNo = 1"))
-        If Not m_objTill.Engine.RecieptOn Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+        Dim bReceipt As Boolean = m_objTill.Engine.RecieptOn
+        If Not bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
         Try
             For Each eComms As cPrinters.eNumCommsType In {cPrinters.eNumCommsType.Serial, cPrinters.eNumCommsType.USB}
                 Assert.True(New cRecordset().Open("UPDATE Printers SET CommsType = @p0, AttachedToECR = 98, CommPort = 1, USBPortNo = 1 WHERE PrinterNo = 1", False, CInt(eComms)))
@@ -106,7 +107,7 @@ Public Class PrintingTests
             Assert.True(New cRecordset().Execute("DELETE FROM Printers WHERE PrinterNo = 1; INSERT INTO Printers SELECT * FROM PrintersBefore; DROP TABLE PrintersBefore"))
             Call New cPrinters().RemoveCacheRec(Nothing)
             Day.StopService(objService, 98)
-            Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
+            If m_objTill.Engine.RecieptOn <> bReceipt Then Day.Press(m_objTill, "FunctionBar", "Receipt On/Off")
         End Try
     End Sub
 
