@@ -458,7 +458,7 @@ Public Class PaymentTests
             Assert.StartsWith("DECLINED", Day.Answer(m_objTill, "OK"))
             Assert.True(m_objTill.Closed(objTerminal))
             Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30 = 4.30", Day.Journal(m_objTill))
-            Assert.False(Day.Press(m_objTill, "FunctionBar", "Card", 3000))
+            Assert.True(Day.Press(m_objTill, "FunctionBar", "Card"))
             Assert.Equal("Coffee 2.50; Tea 1.80; SUBTOTAL 4.30; Card 4.30 = 0.00", JournalWhenPaid())
         Finally
             For Each objListener As Net.Sockets.TcpListener In arrListeners
