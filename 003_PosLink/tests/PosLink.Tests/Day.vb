@@ -249,6 +249,19 @@ Friend Module Day
         Return szLines
     End Function
 
+    ''' <summary>The loyalty web service options (company C12, location L1, 10 s) pointed at szURL; what they held, for GiveBackLoyaltyService.</summary>
+    Friend Function LoyaltyService(ByVal szURL As String) As Object()
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
+        objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
+        Return arrWas
+    End Function
+
+    Friend Sub GiveBackLoyaltyService(ByVal arrWas() As Object)
+        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
+        objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+    End Sub
+
     ''' <summary>
     ''' An HTTP service on 127.0.0.1, on a free port under /szPath/ (its URL in szURL): each request is answered by fnAnswer
     ''' from the request and its body, as XML unless fnAnswer sets the content type or status.

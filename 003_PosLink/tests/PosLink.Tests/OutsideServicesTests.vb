@@ -539,22 +539,20 @@ Public Class OutsideServicesTests
                 arrCalls.Enqueue(szBody)
                 Return Day.SoapResponse(Day.SoapAction(c.Request), "http://poslinkloyaltywebservice.example/", "<m_bError>false</m_bError><m_lCustomerNo>7</m_lCustomerNo>")
             End Function, szURL)
-        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
-        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
         Dim objFile As New cSalesFileWriter(cSalesFileWriter.eNumType.NewCustomers, m_objTill.AppPath, gblOptions.cThisECR.BusinessDate, gblOptions.cThisECR.EcrNo, 0, "CUS")
         Assert.True(objFile.OpenFile())
         objFile.WriteLine(String.Join(ChrW(31), "L1", "-1", "Ms", "Ann", "Lee", "1 High St", "", "", "", "AB1 2CD", "01632 960000", "ann@example.com", "", "1", "1", "1980",
                                       "", "07700 900000", "0", "0", "1", "1", "1900", "", "1", "", "1", "4", "3", "2024", "") & ChrW(31))
         Assert.True(objFile.CloseFile())
+        Dim arrWas() As Object = Day.LoyaltyService(szURL)
         Try
-            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
             Assert.True(CBool(GetType(cEposEngine).GetMethod("SendLoyaltyFilesV2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m_objTill.Engine, Nothing)))
             Dim szSent As String = Assert.Single(arrCalls)
             For Each szField As String In {"<m_szForename>Ann</m_szForename>", "<m_szSurname>Lee</m_szSurname>", "<m_szTelephoneNo>01632 960000</m_szTelephoneNo>", "<m_szMobileNo>07700 900000</m_szMobileNo>"}
                 Assert.Contains(szField, szSent)
             Next
         Finally
-            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            Day.GiveBackLoyaltyService(arrWas)
             objServer.Close()
             File.Delete(Path.Combine(m_objTill.AppPath, cSalesFileWriter.GetFolder(cSalesFileWriter.eNumType.NewCustomers), objFile.FileNameUsed()))
         End Try
@@ -653,11 +651,9 @@ Public Class OutsideServicesTests
                 c.Response.StatusCode = 500
                 Return String.Empty
             End Function, szURL)
-        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
-        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
         Dim objForm As frmPlayLinkBookingAvailability = Nothing
+        Dim arrWas() As Object = Day.LoyaltyService(szURL)
         Try
-            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
             m_objTill.OnUi(Sub() objForm = New frmPlayLinkBookingAvailability(Today, Nothing, Today, New SortedList, 1, CType(m_objTill.Ctl("CustomJournal1"), CustomJournal),
                                                                                CType(m_objTill.Ctl("MainKeyboard"), KeyboardControl)))
             Dim objArea1 As SoapApis.PlayLinkReference.cGetPlayLinkBookingsResult = objForm.GetBookingsForDayArea(1, Today)
@@ -665,7 +661,7 @@ Public Class OutsideServicesTests
             Assert.Equal(5L, objArea1.m_arrBookings(0).m_lBookingRef)
             Assert.NotEqual(SoapApis.PlayLinkReference.eNumErrorStatus.eNoError, objForm.GetBookingsForDayArea(2, Today).m_eErrorCode)
         Finally
-            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            Day.GiveBackLoyaltyService(arrWas)
             If objForm IsNot Nothing Then m_objTill.OnUi(Sub() objForm.Dispose())
             objServer.Close()
         End Try
@@ -685,11 +681,9 @@ Public Class OutsideServicesTests
         Dim objServer As System.Net.HttpListener = Day.LoopbackService("playlink",
             Function(c, szBody) Day.SoapResponse("GetPlayLinkBookingsDetail", "http://poslinkplaylinkwebservice.example/",
                                                  "<m_arrBookingDetail>" & szLines & "</m_arrBookingDetail><m_eErrorCode>eNoError</m_eErrorCode>"), szURL)
-        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
-        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
         Dim objForm As frmPlayLinkBookingAvailability = Nothing
+        Dim arrWas() As Object = Day.LoyaltyService(szURL)
         Try
-            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
             Dim objHeader As New SoapApis.PlayLinkReference.cPlayLinkBookingHeadRec With {.m_lBookingRef = 5, .m_lID = 5}
             Dim eResult As SoapApis.PlayLinkReference.eNumErrorStatus
             m_objTill.OnUi(Sub()
@@ -701,7 +695,7 @@ Public Class OutsideServicesTests
             Assert.Equal(2, objForm.Quantity)
             Assert.Equal(10.0, CType(objForm.Controls.Find("CustomJournal1", True)(0), CustomJournal).SubTotal)
         Finally
-            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            Day.GiveBackLoyaltyService(arrWas)
             If objForm IsNot Nothing Then m_objTill.OnUi(Sub() objForm.Dispose())
             objServer.Close()
         End Try
@@ -727,11 +721,9 @@ Public Class OutsideServicesTests
                 End If
                 Return Day.SoapResponse(szAction, "http://poslinkplaylinkwebservice.example/", szResult)
             End Function, szURL)
-        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
-        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
         Const NONPUBLIC As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
+        Dim arrWas() As Object = Day.LoyaltyService(szURL)
         Try
-            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
             Assert.True(New cRecordset().Open("INSERT INTO PlayLinkAreas (Offset, Description) VALUES (91, 'Soft Play')", False))
             m_objTill.Press(m_objTill.Ctl("MainKeyboard"), New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePlayLinkTimeBookings)}, 3000)
             Dim objList As frmPlayLinkBooking = m_objTill.Dialog(Of frmPlayLinkBooking)()
@@ -742,7 +734,7 @@ Public Class OutsideServicesTests
             Day.Answer(m_objTill, "Yes")
             Assert.Equal("Booking 5 is locked", Day.Answer(m_objTill, "OK"))
         Finally
-            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            Day.GiveBackLoyaltyService(arrWas)
             Assert.True(New cRecordset().Open("DELETE FROM PlayLinkAreas WHERE Offset = 91; DELETE FROM Functions WHERE FunctionNo=@p0", False, CInt(cFunctions.FunctionKey.ePlayLinkTimeBookings)))
             Call New cFunctions().RemoveCacheRec(Nothing)
             objServer.Close()

@@ -469,16 +469,14 @@ Public Class PrintingTests
         Dim objPrinter As LoopbackPrinter = Day.Printer()
         Dim szURL As String = Nothing
         Dim objServer As Net.HttpListener = Day.LoopbackService("vouchers", AddressOf IssuedVoucher, szURL)
-        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
-        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
         Assert.True(New cRecordset().Open("INSERT INTO ReceiptVoucherDetail (VoucherNo, LineNum, ReceiptText, IsBold, IsDoubleHeight, IsDoubleWidth, IsUnderLine, Justification) " &
                                           "VALUES (1, 1, 'FIVE OFF', 0, 0, 0, 0, 0)", False))
         Dim objKey As New KeyboardControl.cButton With {.KeyType = KeyboardControl.cButton.enumKeyTypes.FunctionKey, .KeyOffset = m_objTill.AddFunction(cFunctions.FunctionKey.ePrintVoucher)}
         Assert.True(New cRecordset().Open("UPDATE Functions SET DropDownValue1 = 1 WHERE FunctionNo = @p0", False, objKey.KeyOffset))
         Call New cFunctions().RemoveCacheRec(Nothing)
         Dim szAddress As String = Nothing
+        Dim arrWas() As Object = Day.LoyaltyService(szURL.TrimEnd("/"c))
         Try
-            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL.TrimEnd("/"c) : objOptions.LoyaltyWebServiceTimeout = 10
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
             objPrinter.Received(String.Empty)
             Assert.True(m_objTill.Press(m_objTill.Ctl("FunctionBar"), objKey, 5000))
@@ -488,7 +486,7 @@ Public Class PrintingTests
             Assert.Equal("Failed To Connect To: 127.26.0.1", Day.Answer(m_objTill, "OK"))
         Finally
             If szAddress IsNot Nothing Then PrinterAddress(szAddress)
-            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            Day.GiveBackLoyaltyService(arrWas)
             objServer.Close()
             Assert.True(New cRecordset().Open("DELETE FROM ReceiptVoucherDetail WHERE VoucherNo = 1", False))
             Assert.True(New cRecordset().Open("DELETE FROM Functions WHERE FunctionNo = @p0", False, objKey.KeyOffset))

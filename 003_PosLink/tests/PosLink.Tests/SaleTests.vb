@@ -810,15 +810,13 @@ Public Class SaleTests
     Public Sub APointsRewardTheLoyaltyServiceRefusesTakesItsDiscountOff()
         Dim szURL As String = Nothing
         Dim objServer As Net.HttpListener = Day.LoopbackService("loyalty", AddressOf RefusedPointsReward, szURL)
-        Dim objOptions As cOptionsRec = cGlobalOptions.GetOption
-        Dim arrWas() As Object = {objOptions.CompanyCode, objOptions.LocationCode, objOptions.LoyaltyWebServiceURL, objOptions.LoyaltyWebServiceTimeout}
         Dim objJournal As CustomJournal = CType(m_objTill.Ctl("CustomJournal1"), CustomJournal)
         Dim objTrans As cTransaction = gblOptions.objCurrentTransaction
         Dim objCard As New cTransactionItems.cLoyaltyInfo With {.CardNo = "L100", .OpeningPoints = 50}
         objCard.m_lCustomerNo = 7
         objCard.AddReward(New cTransactionItems.cLoyaltyInfo.cPointsRewardRec With {.m_lRewardNo = 3, .m_lAdjustmentNo = 1, .m_iPoints = 20})
+        Dim arrWas() As Object = Day.LoyaltyService(szURL)
         Try
-            objOptions.CompanyCode = "C12" : objOptions.LocationCode = "L1" : objOptions.LoyaltyWebServiceURL = szURL : objOptions.LoyaltyWebServiceTimeout = 10
             Day.Press(m_objTill, "MainKeyboard", "Coffee")
             m_objTill.OnUi(Sub() objTrans.AddStockLinkLoyaltyCustomer(objJournal, String.Empty, objCard, gblOptions.cThisECR, gblOptions.objCurrentClerk, Nothing, Nothing, False, False,
                                                                        Nothing, Nothing, False, String.Empty, False, Nothing, False, False, 0, False, String.Empty))
@@ -827,7 +825,7 @@ Public Class SaleTests
             Assert.Equal("Reward Refused", Day.Answer(m_objTill, "OK"))
             Assert.Equal("Coffee 2.50; 10% Off 0.00 voided = 2.50", Day.Journal(m_objTill))
         Finally
-            objOptions.CompanyCode = CStr(arrWas(0)) : objOptions.LocationCode = CStr(arrWas(1)) : objOptions.LoyaltyWebServiceURL = CStr(arrWas(2)) : objOptions.LoyaltyWebServiceTimeout = CInt(arrWas(3))
+            Day.GiveBackLoyaltyService(arrWas)
             objServer.Close()
             Dim objLine As cTransItem = objTrans.GetLineItem(cTransItem.eLineTypes.eLoyaltyCustomer)
             If objLine IsNot Nothing Then m_objTill.OnUi(Sub() objTrans.RemoveItem(objJournal, objLine, False, Nothing))
